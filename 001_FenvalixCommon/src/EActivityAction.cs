@@ -1,0 +1,20 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// Opened is 0 and Exported is 9; add new actions at the end to keep existing values.
+    /// </summary>
+    public enum EActivityAction : int
+    {
+        Opened = 0,
+        Closed,
+        Modified,
+        Added,
+        Converted,
+        Deleted,
+        Merged,
+        Cloned,
+        Imported,
+        Exported
+    }
+
+}

@@ -1,0 +1,13 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// None has no label, so label lookups must handle a member without one.
+    /// </summary>
+    public enum EAltIDHandling : int
+    {
+        None = 0,
+        [EnumLabel("User/Reference ID")]            UserID,
+        [EnumLabel("Ancestral File Number (AFN)")]  AFN,
+        [EnumLabel("FamilySearch Family Tree ID")]  FSFTID,
+    }
+}

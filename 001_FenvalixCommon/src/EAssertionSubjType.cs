@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// Event is 0 and the default value, unlike EAssertedTargetClass where Events is 1.
+    /// </summary>
+    public enum EAssertionSubjType : int
+    {
+        Event = 0,
+        Family,
+        Group,
+    }
+}

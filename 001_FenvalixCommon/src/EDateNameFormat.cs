@@ -1,0 +1,11 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// The first member, Full, is the default value.
+    /// </summary>
+    public enum EDateNameFormat
+    {
+        Full,
+        Abbreviated
+    }
+}

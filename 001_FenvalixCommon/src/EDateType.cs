@@ -1,0 +1,17 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// dtUnknown is 0, so an unset value reads as unknown.
+    /// </summary>
+    public enum EDateType
+    {
+        dtUnknown,
+        dtText,
+        dtSingle,
+        dtPeriod,
+        dtRange,
+        dtPhrase,
+        dtQuarter,
+        dtConflict
+    }
+}

@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// Names where family data comes from.
+    /// </summary>
+    public enum EFamilySourceType
+    {
+        FamilyGroup,
+        External,
+        InfoRecLinks
+    }
+}

@@ -1,0 +1,11 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// CommonForm is the zero default.
+    /// </summary>
+    public enum EFormViewTypes
+    {
+        CommonForm,
+        DetailsForm
+    }
+}

@@ -1,0 +1,13 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// Generic is the zero default target for GEDCOM output.
+    /// </summary>
+    public enum EGEDCOMTarget
+    {
+        [EnumLabel("Generic")]
+        Generic,
+        [EnumLabel("FamilyTreeMaker")]
+        FamilyTreeMaker
+    }
+}

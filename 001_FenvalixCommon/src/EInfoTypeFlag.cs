@@ -1,0 +1,13 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// itNone is the zero default.
+    /// </summary>
+    public enum EInfoTypeFlag
+    {
+        itNone,
+        itPlacePart,
+        itSourceDetail,
+        itSourceField
+    }
+}

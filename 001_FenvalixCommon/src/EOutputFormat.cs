@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    public enum EOutputFormat
+    {
+        /// <summary>
+        /// Default is the zero default.
+        /// </summary>
+        Default,
+        Excel,
+        Pdf
+    }
+}

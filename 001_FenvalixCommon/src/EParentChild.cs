@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    public enum EParentChild
+    {
+        /// <summary>
+        /// Other is the zero default.
+        /// </summary>
+        Other,
+        Parent,
+        Child
+    }
+}

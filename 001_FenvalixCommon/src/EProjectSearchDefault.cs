@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    public enum EProjectSearchDefault
+    {
+        /// <summary>
+        /// ProjectID is the zero default.
+        /// </summary>
+        ProjectID,
+        AlternateID,
+        ProjectTitle
+    }
+}

@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    public enum EReportSubjDetailFormat
+    {
+        /// <summary>
+        /// FormStyle is the zero default.
+        /// </summary>
+        FormStyle,
+        TableStyle,
+        PdfStyle
+    }
+}

@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    public enum ERepositorySearchDefault
+    {
+        /// <summary>
+        /// RepositoryID is the zero default.
+        /// </summary>
+        RepositoryID,
+        AlternateID,
+        RepositoryName
+    }
+}

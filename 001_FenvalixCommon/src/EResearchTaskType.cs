@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    public enum EResearchTaskType
+    {
+        /// <summary>
+        /// Search is the zero default.
+        /// </summary>
+        Search,
+        Analysis,
+        Other
+    }
+}

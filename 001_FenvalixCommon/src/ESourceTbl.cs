@@ -1,0 +1,17 @@
+namespace Fenvalix.Common
+{
+    public enum ESourceTbl
+    {
+        /// <summary>
+        /// Names the tables that feed data.
+        /// </summary>
+        dsDocument,
+        dsDocContent,
+        dsPlace,
+        dsPlacePart,
+        dsSubjDocLink,
+        dsMedia,
+        dsSubject,
+        dsSource
+    }
+}

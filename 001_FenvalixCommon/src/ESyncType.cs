@@ -1,0 +1,33 @@
+namespace Fenvalix.Common
+{
+    public enum ESyncType
+    {
+        /// <summary>
+        /// None is 0. Only the members with labels are shown to users; the others are used inside
+        /// the program only.
+        /// </summary>
+        None,
+        [EnumLabel("Subjects")]
+        Subject,
+        [EnumLabel("Sources")]
+        Source,
+        [EnumLabel("Information Records")]
+        InfoRecord,
+        EventType,
+        [EnumLabel("Repositories")]
+        Repository,
+        Event,
+        Media,
+        FamilyType,
+        Family,
+        GroupType,
+        Group,
+        [EnumLabel("Projects")]
+        Project,
+        [EnumLabel("Research Objectives")]
+        Objective,
+        [EnumLabel("Research Tasks")]
+        Task,
+        Researcher
+    }
+}

@@ -1,0 +1,11 @@
+namespace Fenvalix.Common
+{
+    public enum ETemplateFormatType
+    {
+        /// <summary>
+        /// Form is the zero default.
+        /// </summary>
+        Form,
+        Spreadsheet
+    }
+}

@@ -1,0 +1,16 @@
+namespace Fenvalix.Common
+{
+    public enum ETemplateLevelType
+    {
+        /// <summary>
+        /// Names the level a template applies to.
+        /// </summary>
+        Document,
+        Details,
+        Source,
+        Project,
+        Objective,
+        Task,
+        Repository
+    }
+}

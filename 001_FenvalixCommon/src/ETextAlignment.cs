@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    public enum ETextAlignment
+    {
+        /// <summary>
+        /// Left is the zero default.
+        /// </summary>
+        Left,
+        Center,
+        Right
+    }
+}

@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    public enum ETreeSourceType
+    {
+        /// <summary>
+        /// Undefined is the zero default.
+        /// </summary>
+        Undefined,
+        AssertedTargetModel,
+        MediaLinkModel
+    }
+}

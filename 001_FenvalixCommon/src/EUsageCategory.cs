@@ -1,0 +1,12 @@
+namespace Fenvalix.Common
+{
+    public enum EUsageCategory
+    {
+        /// <summary>
+        /// Normal is the zero default.
+        /// </summary>
+        Normal,
+        General,
+        Remark
+    }
+}

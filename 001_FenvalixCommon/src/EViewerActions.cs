@@ -1,0 +1,13 @@
+namespace Fenvalix.Common
+{
+    public enum EViewerActions
+    {
+        /// <summary>
+        /// HideViewer is the zero default.
+        /// </summary>
+        HideViewer,
+        ShowViewer,
+        FloatViewer,
+        DockViewer
+    }
+}

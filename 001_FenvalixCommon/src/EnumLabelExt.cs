@@ -1,0 +1,48 @@
+using System;
+using System.Linq;
+
+namespace Fenvalix.Common
+{
+    public static class EnumLabelExt
+    {
+        /// <summary>
+        /// Gives the label from EnumLabelAttribute, or the member name when there is none. The
+        /// value must be a declared member, or no field is found.
+        /// </summary>
+        public static string GetLabel(this System.Enum @enum)
+        {
+            string descr = null;
+            var field = @enum.GetType().GetField(@enum.ToString());
+            var customAttribute = field.GetCustomAttributes(typeof(EnumLabelAttribute), false);
+            if (customAttribute is EnumLabelAttribute[] attrs)
+            {
+                descr = 0 < attrs.Length ? attrs[0].Label : @enum.ToString();
+            }
+            else
+            {
+                descr = @enum.ToString();
+            }
+
+            return descr;
+
+        }
+
+        /// <summary>
+        /// Returns the labels only, in the order of the underlying numeric values. Returns null
+        /// when T is not an enum.
+        /// </summary>
+        public static System.Collections.Generic.List<string> GetEnumList<T>() where T : struct
+        {
+            Type enumType = typeof(T);
+            if (enumType.IsEnum)
+            {
+                return System.Enum.GetValues(enumType).Cast<System.Enum>().Select((System.Enum x) => GetLabel(x)).ToList();
+            }
+            else
+            {
+                return null;
+            }
+        }
+
+    }
+}

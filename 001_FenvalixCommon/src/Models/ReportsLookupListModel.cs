@@ -1,0 +1,20 @@
+using Fenvalix;
+using Fenvalix.Net;
+
+
+namespace Fenvalix.Common.Models
+{
+    /// <summary>
+    /// The class has no members beyond an empty constructor.
+    /// </summary>
+    class ReportsLookupListModel
+    {
+        #region Ctor
+
+        public ReportsLookupListModel()
+        {
+        }
+
+        #endregion
+    }
+}

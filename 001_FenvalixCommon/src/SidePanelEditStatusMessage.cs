@@ -1,0 +1,11 @@
+using Fenvalix.Code.EPiconnectData.Util;
+
+namespace Fenvalix.Common
+{   
+    public class SidePanelEditStatusMessage
+    {
+        public EClzScreenTypes ScreenType { get; set; }
+        public EAssertedTargetClass AssertedTargetClass { get; set; }
+        public bool InEditableState { get; set; }
+    }
+}

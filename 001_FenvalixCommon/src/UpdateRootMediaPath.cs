@@ -1,0 +1,10 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// Announces a new root media path.
+    /// </summary>
+    public class UpdateRootMediaPath
+    {
+        public string? RootMediaPath { get; set; }
+    }
+}

@@ -1,0 +1,34 @@
+namespace BRIRENEX.Cloud.Base
+{
+    using System;
+    using System.ComponentModel;
+    using System.IO;
+
+    [DesignTimeVisible(false)]
+    public abstract class CloudStorageBase : CloudOAuthBase, ICloudStorageBase
+    {
+        public abstract bool CopyTo(String source, String target);
+        public abstract bool MoveTo(String source, String target);
+        public abstract bool DownloadFrom(string path, Stream stream);
+        public abstract bool DownloadFrom(string path, string fileName);
+        public abstract bool UploadTo(string path, Stream stream);
+        public abstract bool UploadTo(string path, string filename);
+        public abstract bool Edit(string path, Stream stream);
+        public abstract bool Edit(string path, string filename);
+        public abstract bool DeleteFile(string path);
+        public abstract bool CreateDir(string path);
+        public abstract bool RemoveDir(string path);
+
+        /// <summary>
+        /// The default validity is 3600 minutes, not seconds.
+        /// </summary>
+        public abstract ShareResult GetShare(string id, ShareVisibility visibility = ShareVisibility.Public, int shareValidityInMinutes = 3600);
+
+        public abstract ShareResult GetShare(CloudStorageItemBase item, ShareVisibility visibility = ShareVisibility.Public, int shareValidityInMinutes = 3600);
+
+        IContainer ICloudBase.Container
+        {
+            get { return Container; }
+        }
+    }
+}

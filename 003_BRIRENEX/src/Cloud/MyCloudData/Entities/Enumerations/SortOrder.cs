@@ -1,0 +1,11 @@
+namespace BRIRENEX.Cloud.MyCloudData.Entities.Enumerations
+{
+	/// <summary>
+	/// Direction of a query sort.
+	/// </summary>
+	public enum SortOrder
+	{
+		Ascending,
+		Descending
+	}
+}

@@ -1,0 +1,34 @@
+using System;
+using BRIRENEX.Cloud.Base;
+
+namespace BRIRENEX.Cloud.OneDrive
+{
+    /// <summary>
+    /// Folder list owned by a user; Add creates a folder from a server path.
+    /// </summary>
+    public class OneDriveFolderCollection : CloudStorageFolderCollection<OneDriveFolder>
+    {
+        #region Constructor
+        public OneDriveFolderCollection(Object parent)
+            : base(parent)
+        {
+        }
+        #endregion
+
+        #region Public Methods
+        /// <summary>
+        /// The new folder is added to this collection and returned, so the caller can read its
+        /// Items right away.
+        /// </summary>
+        public override OneDriveFolder Add(string referer)
+        {
+            var item = new OneDriveFolder()
+            {
+                Referer = referer,
+            };
+            Add(item);
+            return item;
+        }
+        #endregion
+    }
+}

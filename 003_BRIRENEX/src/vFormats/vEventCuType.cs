@@ -1,0 +1,14 @@
+namespace BRIRENEX.vFormats
+{
+	/// <summary>
+	/// Kind of calendar user.
+	/// </summary>
+	public enum vEventCuType
+	{
+		Individual,
+		Group,
+		Resource,
+		Room,
+		Unknown
+	}
+} 

@@ -1,0 +1,473 @@
+Option Explicit On
+
+Imports Fenvalix.Common
+Partial Public Class CBLCensus
+
+#Region " Constants "
+
+#End Region
+
+#Region " Type Definitions "
+
+#End Region
+
+#Region " Class Level Variables "
+
+#End Region
+
+#Region " Class Properties "
+
+#End Region
+
+#Region " General Procedures "
+
+    ''' <summary>
+    ''' Links a document to a person or business and returns the number of records inserted
+    ''' </summary>
+    Public Function CensusLink(ByVal DocumentType As v3DocTypeEnum, ByVal LinkFromID As String, ByVal LinkToID As String, Optional ByVal Mode As String = "People", Optional ByRef NewID As Integer = -1) As Integer
+        ' LinkFromID is the document ID. LinkToID is the person, or the business for the groups
+        ' that read Mode. NewID receives the new record ID as soon as it is chosen, before the
+        ' insert runs, so it is set even when 0 rows are written. It keeps its incoming value when
+        ' the type cannot be resolved or matches no Case. The return value is the number of rows
+        ' affected, and it is 0 when the insert raises an OleDbException.
+        Dim udtPeopleFileLinkAllCensus As ALLCensusDetails
+        Dim udtPeopleFileLinkDocuments As DocumentsDetails
+        Dim udtPeopleFileLinkUKCensus As UKCensusDetails
+        Dim udtPeopleFileLinkFRCensus As FRCensusDetails
+        Dim udtPeopleFileLinkFORCensus As FORCensusDetails, udtPeopleFileLinkFORCensus_A As FORCensusDetails, udtPeopleFileLinkFORCensus_B As FORCensusDetails
+        Dim udtPeopleFileLinkCANCensus As CANCensusDetails
+        Dim udtPeopleFileLinkCANCensus_A As CANCensusDetails_A
+        Dim udtPeopleFileLinkUSCensus As USCensusDetails, udtPeopleFileLinkUSCensus_A As USCensusDetails, udtPeopleFileLinkUSCensus_B As USCensusDetails, udtPeopleFileLinkUSCensus_C As USCensusDetails, udtPeopleFileLinkUSCensus_D As USCensusDetails
+        Dim udtPeopleFileLinkUSCensus_E As USCensusDetails_E
+        Dim udtPeopleFileLinkUSCensus_F As USCensusDetails_F
+        Dim udtPeopleFileLinkCensusSubs As CensusSubstDetails
+
+        Dim intReturnValue As Integer
+        Dim lngRecordsAffected As Long = 0
+        ' clsParm is passed to SPExecute empty. The insert values are placed on
+        ' gclsDAFenvalix.mcomCommand.Parameters instead.
+        Dim clsParm As New System.Collections.ArrayList()
+        Dim objPARM As New System.Data.OleDb.OleDbParameter()
+
+        ' If not supplied, lookup the document type
+        Dim strCmd As String = String.Empty
+        ' A type of 0 or dtNONE means the caller did not supply it, so it is read from the
+        ' document record named by LinkFromID. A LinkFromID that is not an integer ends the call
+        ' here with 0, before any parameter is touched.
+        If DocumentType = 0 OrElse DocumentType = v3DocTypeEnum.dtNONE Then
+            Dim clsDoc As New CBLDoc()
+            Dim lngDocID As Integer
+            If Integer.TryParse(LinkFromID, lngDocID) Then
+                DocumentType = clsDoc.DocumentGetType(lngDocID, gclsDAFenvalix)
+            Else
+                Return 0
+            End If
+        End If
+
+
+        ' Clearing here keeps parameters left on the shared command by an earlier call from
+        ' reaching a type that matches no Case below.
+        gclsDAFenvalix.mcomCommand.Parameters.Clear()
+        ' Each Case picks the table, builds the record and adds the parameters. The OLE DB
+        ' provider binds parameters by position, not by name, so the order of the AddWithValue
+        ' calls must match the parameter order declared in the stored query. The "@" names are
+        ' only labels.
+        Select Case DocumentType
+
+            Case v3DocTypeEnum.dtALLCENSUS_GB, v3DocTypeEnum.dtALLCENSUS_IR
+                ' The next ID is the table's highest ID plus one; for example, a highest ID of 41
+                ' gives 42. The same rule is used by every Case except US_F.
+                udtPeopleFileLinkAllCensus.ID = MaxIDGet(PFL_ALL_CENSUS_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkAllCensus.ID
+
+                udtPeopleFileLinkAllCensus.DocumentID = LinkFromID
+                udtPeopleFileLinkAllCensus.PersonID = LinkToID
+                udtPeopleFileLinkAllCensus.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkAllCensus.UpdateDate = GetDefDate()
+                udtPeopleFileLinkAllCensus.UpdatedBy = ""
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkAllCensus.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkAllCensus.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkAllCensus.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_ALL_CENSUS_INSERT
+
+            Case v3DocTypeEnum.dtCENSUS_BILL, v3DocTypeEnum.dtCENSUS_BILL_TRAVEL, v3DocTypeEnum.dtCENSUS_EXCISE, v3DocTypeEnum.dtCENSUS_EXCISE_TRAVEL, _
+                 v3DocTypeEnum.dtCENSUS_EXEMSCH, v3DocTypeEnum.dtCENSUS_EXEMSCH_TRAVEL, v3DocTypeEnum.dtCENSUS_HIST, v3DocTypeEnum.dtCENSUS_HIST_TRAVEL, v3DocTypeEnum.dtCENSUS_LIBREC, v3DocTypeEnum.dtCENSUS_LIBREL, v3DocTypeEnum.dtCENSUS_MILITIA, v3DocTypeEnum.dtDOCUMENT_GRABAGE
+                udtPeopleFileLinkDocuments.ID = MaxIDGet(PFL_DOCUMENTS_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkDocuments.ID
+
+                udtPeopleFileLinkDocuments.DocumentID = LinkFromID
+                udtPeopleFileLinkDocuments.PersonID = LinkToID
+                udtPeopleFileLinkDocuments.DocumentTypeID = CInt(DocumentType)
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkDocuments.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkDocuments.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkDocuments.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_DOCUMENTS_INSERT
+
+            Case v3DocTypeEnum.dtCENSUSUK_BAPBURMARR, v3DocTypeEnum.dtCENSUSUK_BILL, v3DocTypeEnum.dtCENSUSUK_DEEDINDVAS, v3DocTypeEnum.dtCENSUSUK_DEEDINDVBARG_P, v3DocTypeEnum.dtCENSUSUK_GRANTNAME, v3DocTypeEnum.dtCENSUSUK_INDIA, v3DocTypeEnum.dtCENSUSUK_IRISH, v3DocTypeEnum.dtCENSUSUK_NEWS
+                udtPeopleFileLinkUKCensus.ID = MaxIDGet(PFL_UK_CENSUS_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkUKCensus.ID
+
+                udtPeopleFileLinkUKCensus.DocumentID = LinkFromID
+                udtPeopleFileLinkUKCensus.PersonID = LinkToID
+                udtPeopleFileLinkUKCensus.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkUKCensus.UpdateDate = GetDefDate()
+                udtPeopleFileLinkUKCensus.UpdatedBy = ""
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkUKCensus.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkUKCensus.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkUKCensus.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_UK_CENSUS_INSERT
+
+            Case v3DocTypeEnum.dtCENSUSFR_ACTECON, v3DocTypeEnum.dtCENSUSFR_ACTENQ, v3DocTypeEnum.dtCENSUSFR_ACTMAR, v3DocTypeEnum.dtCENSUSFR_ACTNAIS, v3DocTypeEnum.dtCENSUSFR_ACTRELIG, v3DocTypeEnum.dtCENSUSFR_DOCETAT, v3DocTypeEnum.dtCENSUSFR_GREFIE, v3DocTypeEnum.dtCENSUSFR_MINU, _
+                 v3DocTypeEnum.dtCENSUSFR_PASS_ARTI, v3DocTypeEnum.dtCENSUSFR_AUTO, v3DocTypeEnum.dtCENSUSFR_MEDA, v3DocTypeEnum.dtCENSUSFR_NOTA, v3DocTypeEnum.dtCENSUSFR_PERI, v3DocTypeEnum.dtCENSUSFR_RUE, v3DocTypeEnum.dtCENSUSFR_TEMOIGNAGE
+                udtPeopleFileLinkFRCensus.ID = MaxIDGet(PFL_FR_CENSUS_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkFRCensus.ID
+
+                udtPeopleFileLinkFRCensus.DocumentID = LinkFromID
+                udtPeopleFileLinkFRCensus.PersonID = LinkToID
+                udtPeopleFileLinkFRCensus.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkFRCensus.UpdateDate = GetDefDate()
+                udtPeopleFileLinkFRCensus.UpdatedBy = ""
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkFRCensus.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkFRCensus.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkFRCensus.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_FR_CENSUS_INSERT
+
+            Case v3DocTypeEnum.dtCENSUSFOR_BILL
+                ' The three FOR Cases share one table and one insert query, so they draw from a
+                ' single ID sequence.
+                udtPeopleFileLinkFORCensus.ID = MaxIDGet(PFL_FOR_CENSUS_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkFORCensus.ID
+
+                udtPeopleFileLinkFORCensus.DocumentID = LinkFromID
+                udtPeopleFileLinkFORCensus.PersonID = LinkToID
+                udtPeopleFileLinkFORCensus.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkFORCensus.UpdateDate = GetDefDate()
+                udtPeopleFileLinkFORCensus.UpdatedBy = ""
+                udtPeopleFileLinkFORCensus.CountryType = 11
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkFORCensus.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkFORCensus.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkFORCensus.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_FOR_CENSUS_INSERT
+
+            Case v3DocTypeEnum.dtCENSUSFOR_PNG, v3DocTypeEnum.dtCENSUS_FINLAN
+                udtPeopleFileLinkFORCensus_A.ID = MaxIDGet(PFL_FOR_CENSUS_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkFORCensus_A.ID
+
+                udtPeopleFileLinkFORCensus_A.DocumentID = LinkFromID
+                udtPeopleFileLinkFORCensus_A.PersonID = LinkToID
+                udtPeopleFileLinkFORCensus_A.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkFORCensus_A.UpdateDate = GetDefDate()
+                udtPeopleFileLinkFORCensus_A.UpdatedBy = ""
+                udtPeopleFileLinkFORCensus_A.CountryType = 12
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkFORCensus_A.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkFORCensus_A.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkFORCensus_A.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_FOR_CENSUS_INSERT
+
+            Case v3DocTypeEnum.dtCENSUSFOR_ARG, v3DocTypeEnum.dtCENSUS_CHID, v3DocTypeEnum.dtCENSUS_CLOTHING, v3DocTypeEnum.dtCENSUSFOR_URU
+                udtPeopleFileLinkFORCensus_B.ID = MaxIDGet(PFL_FOR_CENSUS_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkFORCensus_B.ID
+
+                udtPeopleFileLinkFORCensus_B.DocumentID = LinkFromID
+                udtPeopleFileLinkFORCensus_B.PersonID = LinkToID
+                udtPeopleFileLinkFORCensus_B.UpdateDate = Now.Date
+                udtPeopleFileLinkFORCensus_B.UpdatedBy = gstrUserName
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkFORCensus_B.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkFORCensus_B.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkFORCensus_B.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_FOR_CENSUS_INSERT
+
+
+            Case v3DocTypeEnum.dtCENSUSCAN_1963CENSUS, v3DocTypeEnum.dtCENSUSCAN_1970CENSUS_DRAFT, v3DocTypeEnum.dtCENSUSCAN_1970CENSUS_LAST, v3DocTypeEnum.dtCENSUSCAN_1980CENSUS_MICROF, _
+                v3DocTypeEnum.dtCENSUSCAN_1990CENSUS_MICROF, v3DocTypeEnum.dtCENSUSCAN_1995CENSUS, v3DocTypeEnum.dtCENSUSCAN_CLOTHING, v3DocTypeEnum.dtCENSUSCAN_INDIV_TAXROLL, v3DocTypeEnum.dtCENSUSCAN_IMMIGR, v3DocTypeEnum.dtCENSUSCAN_MARRCERT, v3DocTypeEnum.dtCENSUSCAN_MERCHANT_GIVEAWAY, v3DocTypeEnum.dtCENSUSCAN_PERSONAL, v3DocTypeEnum.dtCENSUSCAN_TAXROLL, _
+                v3DocTypeEnum.dtCENSUSCAN_VOTERSLIST, v3DocTypeEnum.dtCENSUSCAN_LANDGRANT
+                udtPeopleFileLinkCANCensus.ID = MaxIDGet(PFL_CAN_CENSUS_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkCANCensus.ID
+
+                udtPeopleFileLinkCANCensus.DocumentID = LinkFromID
+                udtPeopleFileLinkCANCensus.PersonID = LinkToID
+                udtPeopleFileLinkCANCensus.UpdateDate = Now.Date
+                udtPeopleFileLinkCANCensus.UpdatedBy = gstrUserName
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkCANCensus.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkCANCensus.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkCANCensus.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_CAN_CENSUS_INSERT
+
+            ' This group can link to a business, as can the US_B, US_E and US_F groups. Their
+            ' queries take a business ID as the fourth parameter in place of DocumentTypeID, so
+            ' they receive no document type.
+            Case v3DocTypeEnum.dtCENSUSCAN_AUSTRALIA, v3DocTypeEnum.dtCENSUSCAN_AUST_CLOTHING, v3DocTypeEnum.dtCENSUSCAN_EMIG, v3DocTypeEnum.dtCENSUSCAN_HOMESTEADER, v3DocTypeEnum.dtCENSUSCAN_MILITARY, v3DocTypeEnum.dtCENSUSCAN_SA
+                udtPeopleFileLinkCANCensus_A.ID = MaxIDGet(PFL_CAN_CENSUS_TABLE_NAME_A, "ID") + 1
+                NewID = udtPeopleFileLinkCANCensus_A.ID
+
+                udtPeopleFileLinkCANCensus_A.DocumentID = LinkFromID
+                ' Only "People" and "Business" are recognised; -1 marks the side that is not
+                ' linked. Any other Mode leaves both PersonID and BusinessID at the structure's
+                ' defaults. Cases without this check ignore Mode and always link to a person.
+                If Mode = "People" Then
+                    udtPeopleFileLinkCANCensus_A.PersonID = LinkToID
+                    udtPeopleFileLinkCANCensus_A.BusinessID = -1
+                ElseIf Mode = "Business" Then
+                    udtPeopleFileLinkCANCensus_A.BusinessID = LinkToID
+                    udtPeopleFileLinkCANCensus_A.PersonID = -1
+                End If
+                udtPeopleFileLinkCANCensus_A.UpdateDate = Now.Date
+                udtPeopleFileLinkCANCensus_A.UpdatedBy = gstrUserName
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkCANCensus_A.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkCANCensus_A.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkCANCensus_A.DocumentID)
+                    .AddWithValue("@BusinessID", udtPeopleFileLinkCANCensus_A.BusinessID)
+                End With
+                strCmd = PFL_CAN_CENSUS_INSERT_A
+
+            Case v3DocTypeEnum.dtCENSUSUS_NAT_ACQUIST, v3DocTypeEnum.dtCENSUSUS_PNG, v3DocTypeEnum.dtCENSUSUS_PROB_CASE, v3DocTypeEnum.dtCENSUSUS_NEWSPAPER, v3DocTypeEnum.dtCENSUSUS_SERVICEREC, v3DocTypeEnum.dtCENSUS_UNIFORM
+                udtPeopleFileLinkUSCensus.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkUSCensus.ID
+
+                udtPeopleFileLinkUSCensus.DocumentID = LinkFromID
+                udtPeopleFileLinkUSCensus.PersonID = LinkToID
+                udtPeopleFileLinkUSCensus.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkUSCensus.UpdateDate = GetDefDate()
+                udtPeopleFileLinkUSCensus.UpdatedBy = ""
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkUSCensus.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkUSCensus.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkUSCensus.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_US_CENSUS_INSERT
+
+            Case v3DocTypeEnum.dtCENSUSUS_BDAY, v3DocTypeEnum.dtCENSUSUS_DIVORCE
+                udtPeopleFileLinkUSCensus_A.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_A, "ID") + 1
+                NewID = udtPeopleFileLinkUSCensus_A.ID
+
+                udtPeopleFileLinkUSCensus_A.DocumentID = LinkFromID
+                udtPeopleFileLinkUSCensus_A.PersonID = LinkToID
+                udtPeopleFileLinkUSCensus_A.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkUSCensus_A.UpdateDate = GetDefDate()
+                udtPeopleFileLinkUSCensus_A.UpdatedBy = ""
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkUSCensus_A.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkUSCensus_A.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkUSCensus_A.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_US_CENSUS_INSERT_A
+
+            Case v3DocTypeEnum.dtCENSUSUSMIL_COURT, v3DocTypeEnum.dtCENSUSUSMIL_LETTER, v3DocTypeEnum.dtCENSUSUSMIL_GEN, v3DocTypeEnum.dtCENSUSUSMIL_1811, v3DocTypeEnum.dtCENSUSUSMIL_OTHER, _
+                                v3DocTypeEnum.dtCENSUS_REGIMENTS, v3DocTypeEnum.dtCENSUSUSMIL_MST, v3DocTypeEnum.dtCENSUSUSMIL_1812, v3DocTypeEnum.dtCENSUSUSMIL_1846, v3DocTypeEnum.dtCENSUSUSMIL_1857_1866
+                udtPeopleFileLinkUSCensus_B.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_B, "ID") + 1
+                NewID = udtPeopleFileLinkUSCensus_B.ID
+
+                udtPeopleFileLinkUSCensus_B.DocumentID = LinkFromID
+                ' Same Mode rule as the CAN_A group: -1 marks the unlinked side, and an
+                ' unrecognised Mode sets neither field.
+                If Mode = "People" Then
+                    udtPeopleFileLinkUSCensus_B.PersonID = LinkToID
+                    udtPeopleFileLinkUSCensus_B.BusinessLinkedID = -1
+                ElseIf Mode = "Business" Then
+                    udtPeopleFileLinkUSCensus_B.PersonID = -1
+                    udtPeopleFileLinkUSCensus_B.BusinessLinkedID = LinkToID
+                End If
+
+                udtPeopleFileLinkUSCensus_B.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkUSCensus_B.UpdateDate = GetDefDate()
+                udtPeopleFileLinkUSCensus_B.UpdatedBy = ""
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkUSCensus_B.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkUSCensus_B.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkUSCensus_B.DocumentID)
+                    .AddWithValue("@BusinessLinkedID", udtPeopleFileLinkUSCensus_B.BusinessLinkedID)
+                End With
+                strCmd = PFL_US_CENSUS_INSERT_B
+
+            Case v3DocTypeEnum.dtCENSUSUSMIL_1813, v3DocTypeEnum.dtCENSUSUSMIL_1814, v3DocTypeEnum.dtCENSUSUSMIL_1815_1837, v3DocTypeEnum.dtCENSUSUSMIL_1848_56, _
+                v3DocTypeEnum.dtCENSUSUSMIL_1867_68, v3DocTypeEnum.dtCENSUSUSMIL_1869_89, v3DocTypeEnum.dtCENSUSUSMIL_1890_FORWARD, v3DocTypeEnum.dtCENSUSUS_INDIAN_TRADE, v3DocTypeEnum.dtCENSUSUS_1796_1811, v3DocTypeEnum.dtCENSUS_USMILCNCRC
+                udtPeopleFileLinkUSCensus_C.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_C, "ID") + 1
+                NewID = udtPeopleFileLinkUSCensus_C.ID
+
+                udtPeopleFileLinkUSCensus_C.DocumentID = LinkFromID
+                udtPeopleFileLinkUSCensus_C.PersonID = LinkToID
+                udtPeopleFileLinkUSCensus_C.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkUSCensus_C.UpdateDate = GetDefDate()
+                udtPeopleFileLinkUSCensus_C.UpdatedBy = ""
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkUSCensus_C.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkUSCensus_C.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkUSCensus_C.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_US_CENSUS_INSERT_C
+
+            Case v3DocTypeEnum.dtCENSUSUS_BILL
+                udtPeopleFileLinkUSCensus_D.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_D, "ID") + 1
+                NewID = udtPeopleFileLinkUSCensus_D.ID
+
+                udtPeopleFileLinkUSCensus_D.DocumentID = LinkFromID
+                udtPeopleFileLinkUSCensus_D.PersonID = LinkToID
+                udtPeopleFileLinkUSCensus_D.DocumentTypeID = CInt(DocumentType)
+                udtPeopleFileLinkUSCensus_D.UpdateDate = GetDefDate()
+                udtPeopleFileLinkUSCensus_D.UpdatedBy = ""
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkUSCensus_D.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkUSCensus_D.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkUSCensus_D.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_US_CENSUS_INSERT_D
+
+            Case v3DocTypeEnum.dtCENSUSUSMIL_PERHUG, v3DocTypeEnum.dtCENSUSUSMIL_1861_65, v3DocTypeEnum.dtCENSUSUSMIL_GALT, v3DocTypeEnum.dtCENSUS_MILITARY_DRAFT
+                udtPeopleFileLinkUSCensus_E.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_E, "ID") + 1
+                NewID = udtPeopleFileLinkUSCensus_E.ID
+
+                ' Saved in the class field so that a following dtCENSUSUSMIL_1872NAMES or
+                ' dtCENSUSUSMIL_1875NAMES link on this instance is written under the same ID.
+                mintID = udtPeopleFileLinkUSCensus_E.ID
+                udtPeopleFileLinkUSCensus_E.DocumentID = LinkFromID
+                ' Same Mode rule as the CAN_A group: -1 marks the unlinked side.
+                If Mode = "People" Then
+                    udtPeopleFileLinkUSCensus_E.PersonID = LinkToID
+                    udtPeopleFileLinkUSCensus_E.BusinessLinkedID = -1
+                ElseIf Mode = "Business" Then
+                    udtPeopleFileLinkUSCensus_E.PersonID = -1
+                    udtPeopleFileLinkUSCensus_E.BusinessLinkedID = LinkToID
+                End If
+                udtPeopleFileLinkUSCensus_E.UpdateDate = GetDefDate()
+                udtPeopleFileLinkUSCensus_E.UpdatedBy = ""
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkUSCensus_E.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkUSCensus_E.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkUSCensus_E.DocumentID)
+                    .AddWithValue("@BusinessLinkedID", udtPeopleFileLinkUSCensus_E.BusinessLinkedID)
+                End With
+                strCmd = PFL_US_CENSUS_INSERT_E
+
+            Case v3DocTypeEnum.dtCENSUSUSMIL_1872NAMES, v3DocTypeEnum.dtCENSUSUSMIL_1875NAMES
+                ' This ID is not drawn from a table. It is the last value placed in mintID by a
+                ' US_E link or by CensusUpdate on this instance, or 0 if neither has run. A US_E
+                ' link must therefore come first on the same instance when the two records are
+                ' meant to share an ID.
+                udtPeopleFileLinkUSCensus_F.ID = mintID
+                NewID = udtPeopleFileLinkUSCensus_F.ID
+
+                udtPeopleFileLinkUSCensus_F.DocumentID = LinkFromID
+                ' Same Mode rule as the CAN_A group: -1 marks the unlinked side.
+                If Mode = "People" Then
+                    udtPeopleFileLinkUSCensus_F.PersonID = LinkToID
+                    udtPeopleFileLinkUSCensus_F.BusinessLinkedID = -1
+                ElseIf Mode = "Business" Then
+                    udtPeopleFileLinkUSCensus_F.PersonID = -1
+                    udtPeopleFileLinkUSCensus_F.BusinessLinkedID = LinkToID
+                End If
+                udtPeopleFileLinkUSCensus_F.UpdateDate = GetDefDate()
+                udtPeopleFileLinkUSCensus_F.UpdatedBy = ""
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkUSCensus_F.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkUSCensus_F.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkUSCensus_F.DocumentID)
+                    .AddWithValue("@BusinessLinkedID", udtPeopleFileLinkUSCensus_F.BusinessLinkedID)
+                End With
+                strCmd = PFL_US_CENSUS_INSERT_F
+
+
+            Case v3DocTypeEnum.dtCENSUS_SUBST_ANTIQUE, v3DocTypeEnum.dtCENSUS_SUBST_BOOK, v3DocTypeEnum.dtCENSUS_SUBST_DIARY, v3DocTypeEnum.dtCENSUS_SUBST_OBITUARY, v3DocTypeEnum.dtCENSUS_SUBST_PHOTO, v3DocTypeEnum.dtCENSUS_SUBST_HARRIS_LEVEL, v3DocTypeEnum.dtCENSUS_SUBST_ENGLISH_ORIGIN, v3DocTypeEnum.dtCENSUS_SUBST_CHINESE_EXPLOSION, v3DocTypeEnum.dtCENSUS_SUBST_JAPAN_JAGER, v3DocTypeEnum.dtCENSUS_SUBST_OTHER_LANGUAGE, v3DocTypeEnum.dtCENSUS_SUBST_MISC
+                udtPeopleFileLinkCensusSubs.ID = MaxIDGet(PFL_CENSUS_SUBST_TABLE_NAME, "ID") + 1
+                NewID = udtPeopleFileLinkCensusSubs.ID
+
+                udtPeopleFileLinkCensusSubs.DocumentID = LinkFromID
+                udtPeopleFileLinkCensusSubs.PersonID = LinkToID
+                udtPeopleFileLinkCensusSubs.UpdateDate = Now.Date
+                udtPeopleFileLinkCensusSubs.UpdatedBy = gstrUserName
+
+                With gclsDAFenvalix.mcomCommand.Parameters
+                    .Clear()
+                    .AddWithValue("@ID", udtPeopleFileLinkCensusSubs.ID)
+                    .AddWithValue("@PersonID", udtPeopleFileLinkCensusSubs.PersonID)
+                    .AddWithValue("@DocumentID", udtPeopleFileLinkCensusSubs.DocumentID)
+                    .AddWithValue("@DocumentTypeID", DocumentType)
+                End With
+                strCmd = PFL_CENSUS_SUBST_INSERT
+
+
+        End Select
+        ' strCmd is still empty here when DocumentType matched no Case.
+        Try
+            ' Only OleDbException is caught. It leaves lngRecordsAffected at 0, so the caller sees
+            ' 0 rows. Any other exception reaches the caller.
+            lngRecordsAffected = CType(gclsDAFenvalix.SPExecute(strCmd, COLEDBDataAccess.CommandExecuteEnum.enmExecuteNonQuery, clsParm), Long)
+        Catch excError As System.Data.OleDb.OleDbException
+
+        End Try
+        intReturnValue = lngRecordsAffected
+        Return intReturnValue
+
+    End Function
+
+    ''' <summary>
+    ''' Sets mintID to rec before delegating to the two-argument overload, so a later US_F link on
+    ''' this instance takes rec as its ID.
+    ''' </summary>
+    Public Function CensusUpdate(ByVal DocumentType As v3DocTypeEnum, ByVal CensusDetail As Object, ByVal rec As Integer) As Integer
+        mintID = rec
+        Return CensusUpdate(DocumentType, CensusDetail)
+    End Function
+
+#End Region
+
+End Class

@@ -1,0 +1,121 @@
+using System.Collections.Generic;
+using Fenvalix.AccessSupport;
+using Fenvalix.Common;
+using Fenvalix.DataAccess;
+using Fenvalix.DataAccess.DataGetter;
+using Fenvalix.DataAccess.DataGetter.Modular;
+using Fenvalix.DataAccess.DataGetter.SQLite;
+using Fenvalix.DataAccess.DataSetter;
+using Fenvalix.DataAccess.DataSetter.SQLite;
+using Fenvalix.Models;
+using Fenvalix.Models.Action;
+using Fenvalix.Models.Address;
+using Fenvalix.Models.CaseManagement;
+using Fenvalix.Models.Event;
+using Fenvalix.Models.Group;
+using Fenvalix.Models.Investigation;
+using Fenvalix.Models.Person;
+using Fenvalix.Models.Property;
+using Fenvalix.Models.Setting;
+using Fenvalix.Models.Staff;
+using Fenvalix.Models.Tracking;
+using Dapper;
+using DevExpress.Mvvm;
+
+namespace Fenvalix.DataService
+{
+    public partial class DataContentLib
+    {
+        /// <summary>
+        /// Sets ACTUALNAME on the given subject from the name fields in the detail layout, so the
+        /// subject must be indexable by each field's INFODESCCODE string and expose SubjectType.
+        /// </summary>
+        public void UpdateActualName(dynamic subject)
+        {
+            string FirstName = string.Empty;
+            string MidName = string.Empty;
+
+            string LastName = string.Empty;
+            string OrgName = string.Empty;
+
+            ESubjectType subjectType = (ESubjectType)subject.SubjectType;
+            //Get LayoutList in detail
+            foreach (var row in _TemplateLib.GetDetailsLayout().Pages)
+            {
+                //Get Field List
+                foreach (var fieldVM in row.Fields)
+                {
+                    var code = fieldVM.INFODESCCODE.ToString();
+                    var type = fieldVM.INFOTYPECODE;
+                    if (IsNameColumn(code))
+                    {
+                        switch (subjectType)
+                        {
+                            case ESubjectType.Investigation:
+                            case ESubjectType.Thing:
+                            case ESubjectType.Organization:
+                            // Investigation, Thing, Organization and any unlisted kind read no
+                            // field, so BuildFullName gets four empty strings for them.
+                            default:
+                                break;
+                            case ESubjectType.Person:
+                                // For a person the field's INFOTYPECODE decides which name part it
+                                // fills, and a code that matches none of these leaves every part
+                                // unchanged.
+                                switch (fieldVM.INFOTYPECODE)
+                                {
+                                    case 50922524713815216L:
+                                        // When more than one layout field carries the same type
+                                        // code, the last one met in page and field order wins.
+                                        FirstName = subject[code].ToString();
+                                        break;
+                                    case 50922524713932581L:
+                                        MidName = subject[code].ToString();
+                                        break;
+                                    case 50922524721962890L:
+                                        LastName = subject[code].ToString();
+                                        break;
+                                    case 50922524721816677L:
+                                        OrgName = subject[code].ToString();
+                                        break;
+                                }
+                                break;
+                            case ESubjectType.Address:
+                                // Kinds other than Person keep their single identifying field in
+                                // FirstName, with the other parts left empty.
+                                if (fieldVM.INFOTYPECODE == 50922524721245718L)
+                                {
+                                    FirstName = subject[code].ToString();
+                                }
+                                break;
+                            case ESubjectType.Tracking:
+                                if (fieldVM.INFOTYPECODE == 50922524721169605L)
+                                {
+                                    FirstName = subject[code].ToString();
+                                }
+                                break;
+                            case ESubjectType.Group:
+                                if (fieldVM.INFOTYPECODE == 256397323669853457L)
+                                {
+                                    FirstName = subject[code].ToString();
+                                }
+                                break;
+                            case ESubjectType.Event:
+                                if (fieldVM.INFOTYPECODE == 200583198874438432L)
+                                {
+                                    FirstName = subject[code].ToString();
+                                }
+                                break;
+                        }
+                    }
+                }
+            }
+
+            // This runs even when no field matched, so ACTUALNAME is always rebuilt, from empty
+            // parts if need be.
+            subject["ACTUALNAME"] = TextUtils.BuildFullName(FirstName, MidName, LastName, OrgName, subjectType);
+
+        }
+
+    }
+}

@@ -1,0 +1,142 @@
+namespace Fenvalix.DataService
+{
+    using DevExpress.Utils.Zip;
+    using System;
+    using System.Windows;
+    using System.Windows.Controls;
+    using System.Windows.Media.Animation;
+
+    using DevExpress.Xpf.Grid;
+
+    using Fenvalix.Common;
+
+    using Fenvalix.DataAccess.Database.Managers;
+    using Fenvalix.DataService.Wrappers;
+    using Fenvalix.DataAccess.Database.Models;
+    using DevExpress.Data.Linq;
+    using Fenvalix.Common.Utils;
+    using Fenvalix.DataAccess;
+    using Fenvalix.AccessSupport;
+    using Fenvalix.Models.DatabaseDefinition.Models;
+    using DevExpress.Xpf.Printing;
+    using DevExpress.XtraReports.UI;
+
+
+	public partial class DataContentLib
+    {
+        /// <summary>
+        /// Fills the empty fields of a new detail record from the previous record. Only fields
+        /// whose value is null or an empty string are touched, so anything already entered is kept.
+        /// </summary>
+        public void PrepareDetailData(bool IsLink, bool CopyModeOn, dynamic prevRec, dynamic newRec)
+        {
+            long subjType = 0;
+            ESubjectType subjecttype = ESubjectType.All;
+            // A missing or non-numeric SUBJECTTYPE leaves the type as All, so the All rules below
+            // apply.
+            if (Int64.TryParse(newRec["SUBJECTTYPE"].ToString(), out subjType))
+                subjecttype = (ESubjectType)subjType;
+
+			foreach (FieldSetModelVM fieldset in _TemplateLib.GetDetailsLayout().Pages)
+			{							
+				foreach (FieldModelVM field in fieldset.Fields)
+				{
+					string infodesccode = field.INFODESCCODE.ToString();
+
+					bool IsSpecial = false;
+					switch (field.INFOTYPECODE)
+					{
+						case (long)EDetailInfoTypes.Connection:
+						case (long)EDetailInfoTypes.Company:
+						case (long)EDetailInfoTypes.Person:
+						case (long)EDetailInfoTypes.Prospect:
+						case (long)EDetailInfoTypes.InvoiceInfo:
+						case (long)EDetailInfoTypes.Company_C:
+						case (long)EDetailInfoTypes.Person_C:
+						case (long)EDetailInfoTypes.Prospect_C:
+						case (long)EDetailInfoTypes.SalesOrderInfo_C:
+						case (long)EDetailInfoTypes.InvoiceInfo_C:
+						case (long)EDetailInfoTypes.GoodsDevice:
+						case (long)EDetailInfoTypes.ResultDefRefLinks:
+							// Link-type fields are marked special only for linked records, and
+							// special fields are never copied or incremented.
+							IsSpecial = IsLink;
+							break;
+					}
+
+					// Repeating fields are copied only on page 0. On later pages they are left
+					// alone.
+					if (CopyModeOn && field.COPYNEXT && !(field.IsRepeatingField && fieldset.Page > 0) && !IsSpecial && string.IsNullOrEmpty(newRec[infodesccode].ToString()))
+					{                        
+						newRec[infodesccode] = prevRec[infodesccode];
+						// The Surname set here serves as the record's display name. It follows the
+						// field that names the record for its subject type. The _C subject types
+						// never take it.
+						switch (subjecttype)
+						{
+							case ESubjectType.Person_C:
+							case ESubjectType.Prospect_C:
+							case ESubjectType.Organization_C:
+							case ESubjectType.Interaction_C:
+							break;
+							
+							case ESubjectType.Person:
+							{
+								if (field.INFOTYPECODE == (long)EDetailInfoTypes.ConnectionName)
+									newRec.Surname = prevRec[infodesccode];
+							}
+							break;
+							
+							case ESubjectType.Organization:
+							{
+								if (field.INFOTYPECODE == (long)EDetailInfoTypes.Company)
+									newRec.Surname = prevRec[infodesccode];
+							}
+							break;
+
+							case ESubjectType.Prospect:
+							{
+								if (field.INFOTYPECODE == (long)EDetailInfoTypes.Prospect)																	
+									newRec.Surname = prevRec[infodesccode];																	
+							}
+							break;
+
+							case ESubjectType.SalesOrder:
+							{
+								if (field.INFOTYPECODE == (long)EDetailInfoTypes.SalesOrderInfo)								
+									newRec.Surname = prevRec[infodesccode];								
+							}
+							break;
+							
+							case ESubjectType.Invoice:
+							{
+								if (field.INFOTYPECODE == (long)EDetailInfoTypes.InvoiceInfo)
+									newRec.Surname = prevRec[infodesccode];
+
+							}
+							break;
+
+							case ESubjectType.All:
+							{
+								if (field.INFOTYPECODE == (long)EDetailInfoTypes.ConnectionName) 								
+									newRec.Surname = prevRec[infodesccode];								
+							}
+							break;
+						}
+
+					}
+					// Incrementing applies only to fields for all subject types or for this
+					// record's type. Copying has no such check, and it runs first, so a field that
+					// was just copied is no longer empty and is not incremented.
+					if (field.SUBJECTTYPE == (long)ESubjectType.All || field.SUBJECTTYPE == (long)subjecttype)
+						if (CopyModeOn && field.INCREMENT && !(field.IsRepeatingField && fieldset.Page > 0) && !IsSpecial && string.IsNullOrEmpty(newRec[infodesccode].ToString()))                        
+							newRec[infodesccode] = IncrementStringValue(prevRec[infodesccode].ToString());						                    
+				}
+
+			}
+			((ExpandoVM)newRec).CopyFlag = false;
+        }
+
+     
+    }
+}

@@ -1,0 +1,669 @@
+using Fenvalix.Common;
+using Fenvalix.DataAccess;
+using Fenvalix.Models;
+using Dapper;
+using Devart.Data.SQLite;
+using Newtonsoft.Json;
+using System;
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.Windows;
+using System.Windows.Controls;
+using Fenvalix.AccessSupport;
+using DevExpress.Mvvm.Native;
+
+
+namespace Fenvalix.DataService
+{
+    public partial class SQLiteDataService : IDataService
+    {
+        public string Current_BackupFilePath = "";
+
+        /// <summary>
+        /// The NEW prefix keeps this table apart from the live PROJECT table, which other
+        /// definitions here reference by its final name. string.Format gets no arguments, so the
+        /// SQL passes through unchanged, but a single literal brace added to it would throw
+        /// FormatException. INTEGER PRIMARY KEY makes PROJECTID the SQLite rowid, so inserting NULL
+        /// assigns the next id and explicit ids are kept as given.
+        /// </summary>
+        private string createProjectSQL = (string.Format(
+"CREATE TABLE [NEWPROJECT]( " +
+"[PROJECTID] INTEGER PRIMARY KEY, " +
+"[TITLE] TEXT NOT NULL DEFAULT '', " +
+"[ALTERNATEID] TEXT NOT NULL DEFAULT '', " +
+"[PURPOSE] TEXT NOT NULL DEFAULT '', " +
+"[DESCRIPTION] TEXT NOT NULL DEFAULT '', " +
+"[COMMENTS] TEXT NOT NULL DEFAULT '', " +
+"[USERRATING] INTEGER , " +
+"[STATUSNOTE] TEXT NOT NULL DEFAULT '', " +
+"[PRIORITY] INTEGER NOT NULL DEFAULT 0, " +
+"[COMPLETED] SMALLINT NOT NULL DEFAULT 0 , " +
+"[HIDDEN] SMALLINT NOT NULL DEFAULT 0 , " +
+"[URL] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        /// <summary>
+        /// These names must each match a column in the CREATE statement above. Any SELECT or INSERT
+        /// built from this string gets the columns in this order, not the order of the table
+        /// definition.
+        /// </summary>
+        private string colsProject = "PROJECTID, TITLE, ALTERNATEID, PURPOSE, DESCRIPTION, COMMENTS, USERRATING, STATUSNOTE, PRIORITY, COMPLETED, HIDDEN, URL, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+
+        private string createResearchObjectiveSQL = (string.Format(
+"CREATE TABLE [NEWOBJ]( " +
+"[RESEARCHOBJECTIVEID] INTEGER PRIMARY KEY, " +
+"[PROJECTID] INTEGER REFERENCES [PROJECT]([PROJECTID]) ON DELETE CASCADE ON UPDATE RESTRICT, " +
+"[ALTERNATEID] TEXT NOT NULL DEFAULT '', " +
+"[TITLE] TEXT NOT NULL DEFAULT '', " +
+"[OBJECTIVE] TEXT NOT NULL DEFAULT '', " +
+"[KNOWNINFORMATION] TEXT NOT NULL DEFAULT '', " +
+"[HYPOTHESIS] TEXT NOT NULL DEFAULT '', " +
+"[CONCLUSION] TEXT NOT NULL DEFAULT '', " +
+"[PRIORITY] INTEGER NOT NULL DEFAULT 0, " +
+"[USERRATING] INTEGER , " +
+"[COMMENTS] TEXT NOT NULL DEFAULT '', " +
+"[STATUSNOTE] TEXT NOT NULL DEFAULT '', " +
+"[COMPLETED] SMALLINT NOT NULL DEFAULT 0 , " +
+"[HIDDEN] SMALLINT NOT NULL DEFAULT 0 , " +
+"[URL] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsObjective = "RESEARCHOBJECTIVEID, PROJECTID, ALTERNATEID, TITLE, OBJECTIVE, KNOWNINFORMATION, HYPOTHESIS, CONCLUSION, PRIORITY, USERRATING, COMMENTS, STATUSNOTE, COMPLETED, HIDDEN, URL, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// Deleting an objective also deletes its activities. Deleting a source or repository only
+        /// clears the link to NULL. A researcher cannot be deleted while any activity still names
+        /// them.
+        /// </summary>
+        private string createActivitySQL = (string.Format(
+"CREATE TABLE [NEWACT]( " +
+"[ACTIVITYID] INTEGER PRIMARY KEY, " +
+"[TITLE] TEXT NOT NULL DEFAULT '', " +
+"[ALTERNATEID] TEXT NOT NULL DEFAULT '', " +
+"[ACTIVITYTYPE] INTEGER NOT NULL DEFAULT 0, " +
+"[RESEARCHOBJECTIVEID] INTEGER REFERENCES [RESEARCHOBJECTIVE] ([RESEARCHOBJECTIVEID]) ON DELETE CASCADE ON UPDATE CASCADE, " +
+"[SOURCEID] INTEGER REFERENCES [SOURCE] ([SOURCEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[REPOSITORYID] INTEGER REFERENCES [REPOSITORY] ([REPOSITORYID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[RESEARCHERID] INTEGER  REFERENCES [RESEARCHER]([RESEARCHERID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[STARTDATE] INTEGER , " +
+"[COMPLETIONDATE] INTEGER , " +
+"[DESCRIPTION] TEXT NOT NULL DEFAULT '' , " +
+"[SEARCHPARAMETERS] TEXT NOT NULL DEFAULT '' , " +
+"[RESULTS] TEXT NOT NULL DEFAULT '' , " +
+"[PRIORITY] INTEGER NOT NULL DEFAULT 0 , " +
+"[COMMENTS] TEXT NOT NULL DEFAULT '' , " +
+"[USERRATING] INTEGER , " +
+"[STATUSNOTE] TEXT NOT NULL DEFAULT '' , " +
+"[COMPLETED] SMALLINT NOT NULL DEFAULT 0 , " +
+"[HIDDEN] SMALLINT NOT NULL DEFAULT 0 , " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        /// <summary>
+        /// This list orders DESCRIPTION, RESULTS, PRIORITY and COMPLETED differently from the
+        /// CREATE statement. It is only safe where columns are matched by name, not by position.
+        /// </summary>
+        private string colsActivity = "ACTIVITYID, TITLE, ALTERNATEID, ACTIVITYTYPE, RESEARCHOBJECTIVEID, SOURCEID, REPOSITORYID, RESEARCHERID, STARTDATE, COMPLETIONDATE, SEARCHPARAMETERS, COMMENTS, USERRATING, STATUSNOTE, HIDDEN, DESCRIPTION, RESULTS, PRIORITY, COMPLETED, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// This table uses the same foreign-key rules as the activity table above: cascade from the
+        /// objective, SET NULL for source and repository, RESTRICT for researcher.
+        /// </summary>
+        private string createResearchTaskSQL = (string.Format(
+"CREATE TABLE [NEWTASK]( " +
+"[TASKID] INTEGER PRIMARY KEY, " +
+"[TITLE] TEXT NOT NULL DEFAULT '', " +
+"[ALTERNATEID] TEXT NOT NULL DEFAULT '', " +
+"[TASKTYPE] INTEGER NOT NULL DEFAULT 0, " +
+"[RESEARCHOBJECTIVEID] INTEGER REFERENCES [RESEARCHOBJECTIVE] ([RESEARCHOBJECTIVEID]) ON DELETE CASCADE ON UPDATE CASCADE, " +
+"[SOURCEID] INTEGER REFERENCES [SOURCE] ([SOURCEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[REPOSITORYID] INTEGER REFERENCES [REPOSITORY] ([REPOSITORYID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[RESEARCHERID] INTEGER  REFERENCES [RESEARCHER]([RESEARCHERID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[STARTDATE] INTEGER , " +
+"[COMPLETIONDATE] INTEGER , " +
+"[DESCRIPTION] TEXT NOT NULL DEFAULT '' , " +
+"[SEARCHPARAMETERS] TEXT NOT NULL DEFAULT '' , " +
+"[RESULTS] TEXT NOT NULL DEFAULT '' , " +
+"[PRIORITY] INTEGER NOT NULL DEFAULT 0 , " +
+"[COMMENTS] TEXT NOT NULL DEFAULT '' , " +
+"[USERRATING] INTEGER , " +
+"[STATUSNOTE] TEXT NOT NULL DEFAULT '' , " +
+"[COMPLETED] SMALLINT NOT NULL DEFAULT 0 , " +
+"[HIDDEN] SMALLINT NOT NULL DEFAULT 0 , " +
+"[URL] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsTask = "TASKID, TITLE, TITLE2, ALTERNATEID, TASKTYPE, RESEARCHOBJECTIVEID, SOURCEID, REPOSITORYID, RESEARCHERID, STARTDATE, COMPLETIONDATE, SEARCHPARAMETERS, COMMENTS, USERRATING, STATUSNOTE, HIDDEN, DESCRIPTION, RESULTS, PRIORITY, COMPLETED, URL, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// HIGHEREVENTID points back into EVENT, so events form a tree. Deleting a parent event
+        /// sets its children's link to NULL, which makes them top-level events rather than deleting
+        /// them. Deleting the owning document removes all of its events.
+        /// </summary>
+        private string createEventSQL = (string.Format(
+"CREATE TABLE [NEWEVENT]( " +
+"[EVENTID] INTEGER PRIMARY KEY, " +
+"[HIGHEREVENTID] INTEGER REFERENCES [EVENT]([EVENTID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[DOCUMENTID] INTEGER REFERENCES [DOCUMENT]([DOCUMENTID]) ON DELETE CASCADE ON UPDATE CASCADE, " +
+"[EVENTTYPECODE] INTEGER REFERENCES [EVENTTYPELOOKUP]([EVENTTYPECODE]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[TITLE] TEXT NOT NULL DEFAULT '', " +
+"[TITLE2] TEXT NOT NULL DEFAULT '', " +
+"[DATE] TEXT NOT NULL DEFAULT '', " +
+"[SORTDATE] INTEGER NOT NULL DEFAULT 0, " +
+"[LOCATIONLIST] TEXT NOT NULL DEFAULT '', " +
+"[PLACESUMMARY] TEXT NOT NULL DEFAULT '', " +
+"[PLACEDETAIL] TEXT NOT NULL DEFAULT '', " +
+"[ISMAINEVENT] SMALLINT NOT NULL DEFAULT 0 , " +
+"[DESCRIPTION] TEXT NOT NULL DEFAULT '', " +
+"[REMARKS] TEXT NOT NULL DEFAULT '', " +
+"[RATIONALE] TEXT NOT NULL DEFAULT '', " +
+"[INFORMANT] TEXT NOT NULL DEFAULT '', " +
+"[INFORATING] INTEGER , " +
+"[EVIDENCEASSESSMENT] TEXT NOT NULL DEFAULT '', " +
+"[TIP] TEXT NOT NULL DEFAULT '', " +
+"[SEQUENCENO] INTEGER, " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsEvent = "EVENTID, HIGHEREVENTID, DOCUMENTID, EVENTTYPECODE, TITLE, DATE, SORTDATE, LOCATIONLIST, PLACESUMMARY, PLACEDETAIL, ISMAINEVENT, DESCRIPTION, REMARKS, RATIONALE, INFORMANT, INFORATING, EVIDENCEASSESSMENT, TIP, SEQUENCENO, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// HIGHERFAMILYID nests family groups the same way. A deleted parent leaves its children
+        /// unlinked, while a deleted document takes its families with it.
+        /// </summary>
+        private string createFamilyGroupSQL = (string.Format(
+"CREATE TABLE [NEWFAMILY]( " +
+"[FAMILYGROUPID] INTEGER PRIMARY KEY, " +
+"[HIGHERFAMILYID] INTEGER REFERENCES [FAMILYGROUP]([FAMILYGROUPID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[DOCUMENTID] INTEGER REFERENCES [DOCUMENT]([DOCUMENTID]) ON DELETE CASCADE ON UPDATE CASCADE, " +
+"[TITLE] TEXT NOT NULL DEFAULT '', " +
+"[REMARKS] TEXT NOT NULL DEFAULT '', " +
+"[RATIONALE] TEXT NOT NULL DEFAULT '', " +
+"[INFORMANT] TEXT NOT NULL DEFAULT '', " +
+"[INFORATING] INTEGER , " +
+"[EVIDENCEASSESSMENT] TEXT NOT NULL DEFAULT '', " +
+"[TITLELOCKED] SMALLINT NOT NULL DEFAULT 0 , " +
+"[TIP] TEXT NOT NULL DEFAULT '', " +
+"[SEQUENCENO] INTEGER, " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsFamily = "FAMILYGROUPID, HIGHERFAMILYID, DOCUMENTID, TITLE, REMARKS, RATIONALE, INFORMANT, INFORATING, EVIDENCEASSESSMENT, TIP, SEQUENCENO, TITLELOCKED, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// Deleting a group type from GROUPTYPELOOKUP cascades and deletes every group of that
+        /// type. ON UPDATE RESTRICT stops the type code from being renumbered while groups still
+        /// use it.
+        /// </summary>
+        private string createSubjectGroupSQL = (string.Format(
+"CREATE TABLE [NEWGRP]( " +
+"[GROUPID] INTEGER PRIMARY KEY, " +
+"[HIGHERGROUPID] INTEGER REFERENCES [SUBJECTGROUP]([GROUPID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[DOCUMENTID] INTEGER REFERENCES [DOCUMENT]([DOCUMENTID]) ON DELETE CASCADE ON UPDATE CASCADE, " +
+"[GROUPTYPECODE] INTEGER REFERENCES [GROUPTYPELOOKUP]([GROUPTYPECODE]) ON DELETE CASCADE ON UPDATE RESTRICT, " +
+"[TITLE] TEXT NOT NULL DEFAULT '', " +
+"[DATE] TEXT NOT NULL DEFAULT '', " +
+"[SORTDATE] INTEGER NOT NULL DEFAULT 0, " +
+"[REMARKS] TEXT NOT NULL DEFAULT '', " +
+"[TIP] TEXT NOT NULL DEFAULT '', " +
+"[SEQUENCENO] INTEGER, " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsGroup = "GROUPID, HIGHERGROUPID, DOCUMENTID, GROUPTYPECODE, TITLE, DATE, SORTDATE, REMARKS, TIP, SEQUENCENO, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// NAMEID1 to NAMEID4 default to 0 and carry a RESTRICT reference. With foreign keys
+        /// enforced, an insert that leaves them at 0 succeeds only if a row with NAMEID 0 exists in
+        /// the matching lookup table. The EVENTnSORTDATE columns are TEXT, so they sort as text:
+        /// '9' sorts after '10' unless the values are padded to a fixed width.
+        /// </summary>
+        private string createSubjectSQL = (string.Format(
+"CREATE TABLE [NEWSUBJ]( " +
+"[SUBJECTID] INTEGER PRIMARY KEY, " +
+"[SUBJECTTYPE] INTEGER NOT NULL DEFAULT 0, " +
+"[ISCOMPOSITE] SMALLINT NOT NULL DEFAULT 0 , " +
+"[NAMEID1] INTEGER DEFAULT 0 REFERENCES [NAME1LOOKUP]([NAMEID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[NAMEID2] INTEGER DEFAULT 0 REFERENCES [NAME2LOOKUP]([NAMEID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[NAMEID3] INTEGER DEFAULT 0 REFERENCES [NAME3LOOKUP]([NAMEID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[NAMEID4] INTEGER DEFAULT 0 REFERENCES [NAME4LOOKUP]([NAMEID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ALTERNATEID] TEXT NOT NULL DEFAULT '', " +
+"[ALIAS] TEXT NOT NULL DEFAULT '', " +
+"[NICKNAME] TEXT NOT NULL DEFAULT '', " +
+"[ALTFIELD1] TEXT NOT NULL DEFAULT '', " +
+"[ALTFIELD2] TEXT NOT NULL DEFAULT '', " +
+"[EVENT1DATE] TEXT NOT NULL DEFAULT '', " +
+"[EVENT1LOCATION] TEXT NOT NULL DEFAULT '', " +
+"[EVENT1SORTDATE] TEXT NOT NULL DEFAULT '', " +
+"[EVENT2DATE] TEXT NOT NULL DEFAULT '', " +
+"[EVENT2LOCATION] TEXT NOT NULL DEFAULT '', " +
+"[EVENT2SORTDATE] TEXT NOT NULL DEFAULT '', " +
+"[EVENT3DATE] TEXT NOT NULL DEFAULT '', " +
+"[EVENT3LOCATION] TEXT NOT NULL DEFAULT '', " +
+"[EVENT3SORTDATE] TEXT NOT NULL DEFAULT '', " +
+"[ADM0PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM1PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM2PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM3PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM4PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM5PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[PLACELATITUDE] TEXT NOT NULL DEFAULT '', " +
+"[PLACELONGITUDE] TEXT NOT NULL DEFAULT '', " +
+"[OTHERSURNAMES] TEXT NOT NULL DEFAULT '', " +
+"[MARRIEDNAMES] TEXT NOT NULL DEFAULT '', " +
+"[SEX] TEXT NOT NULL DEFAULT '', " +
+"[ISLIVING] SMALLINT NOT NULL DEFAULT 0 , " +
+"[ENTITYTYPEID] INTEGER REFERENCES [LISTVALUELOOKUP]([LISTVALUEID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[DESCRIPTION] TEXT NOT NULL DEFAULT '', " +
+"[REMARKS] TEXT NOT NULL DEFAULT '', " +
+"[UIDLIST] TEXT NOT NULL DEFAULT '', " +
+"[FSFTID] TEXT NOT NULL DEFAULT '', " +
+"[EXTRA1] TEXT NOT NULL DEFAULT '', " +
+"[EXTRA2] TEXT NOT NULL DEFAULT '', " +
+"[EXTRA3] TEXT NOT NULL DEFAULT '', " +
+"[URL] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        /// <summary>
+        /// Within ordering, only the positions of REMARKS, SEX and ISLIVING differ from the table
+        /// definition, so matching must be by name.
+        /// </summary>
+        private string colsSubject = "SUBJECTID, SUBJECTTYPE, ISCOMPOSITE, NAMEID1, NAMEID2, NAMEID3, NAMEID4, ALTERNATEID, ALIAS, NICKNAME, ALTFIELD1, ALTFIELD2, EVENT1DATE, EVENT1LOCATION, EVENT1SORTDATE, EVENT2DATE, EVENT2LOCATION, EVENT2SORTDATE, EVENT3DATE, EVENT3LOCATION, EVENT3SORTDATE, ADM0PLACEPARTID, ADM1PLACEPARTID, ADM2PLACEPARTID, ADM3PLACEPARTID, ADM4PLACEPARTID, ADM5PLACEPARTID, PLACELATITUDE, PLACELONGITUDE, OTHERSURNAMES, MARRIEDNAMES, REMARKS, SEX, ISLIVING, DESCRIPTION, EXTRA1, EXTRA2, EXTRA3, ENTITYTYPEID, UIDLIST, FSFTID, URL, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// REPOSITORYID here has no REFERENCES clause, so deleting a repository leaves this value
+        /// in place. SOURCEID, by contrast, is set to NULL when its source is deleted. Deleting a
+        /// template cascades and removes every document built from it.
+        /// </summary>
+        private string createDocumentSQL = (string.Format(
+"CREATE TABLE [NEWDOC]( " +
+"[DOCUMENTID] INTEGER PRIMARY KEY, " +
+"[TEMPLATECODE] INTEGER REFERENCES [TEMPLATE]([TEMPLATECODE]) ON DELETE CASCADE ON UPDATE CASCADE, " +
+"[REPOSITORYID] INTEGER , " +
+"[SOURCEID] INTEGER REFERENCES [SOURCE]([SOURCEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[DESCRIPTION] TEXT NOT NULL DEFAULT '', " +
+"[USERFILEID] TEXT NOT NULL DEFAULT '', " +
+"[YEAR] TEXT , " +
+"[MONTH] SMALLINT , " +
+"[DAY] TEXT , " +
+"[SORTDATE] TEXT NOT NULL DEFAULT '', " +
+"[EVENTTYPECODE] INTEGER REFERENCES [EVENTTYPELOOKUP]([EVENTTYPECODE]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[SUBEVENTID] INTEGER REFERENCES [LISTVALUELOOKUP]([LISTVALUEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[ADM0PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM1PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM2PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM3PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM4PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[ADM5PLACEPARTID] INTEGER REFERENCES [PLACEPART]([PLACEPARTID]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[PRIMARYMEDIAID] INTEGER REFERENCES [MEDIA]([MEDIAID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[DISPLAYONEDIT] INTEGER REFERENCES [MEDIA]([MEDIAID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[ACCESSDATE] INTEGER , " +
+"[REMARKS] TEXT NOT NULL DEFAULT '', " +
+"[USERRATING] INTEGER , " +
+"[AUTHORED] INTEGER , " +
+"[ORIGINALITY] INTEGER , " +
+"[USERFIELD1] TEXT NOT NULL DEFAULT '', " +
+"[USERFIELD2] TEXT NOT NULL DEFAULT '', " +
+"[PLACESUMMARY] TEXT NOT NULL DEFAULT '', " +
+"[PLACESUMMARYLOCKED] SMALLINT NOT NULL DEFAULT 0 , " +
+"[PLACELATITUDE] TEXT NOT NULL DEFAULT '', " +
+"[PLACELONGITUDE] TEXT NOT NULL DEFAULT '', " +
+"[SUBJECT] TEXT NOT NULL DEFAULT '', " +
+"[INFORMANT] TEXT NOT NULL DEFAULT '', " +
+"[RECIPIENT] TEXT NOT NULL DEFAULT '', " +
+"[FILEPATH] TEXT NOT NULL DEFAULT '', " +
+"[CUSTOMCOLUMNS] TEXT NOT NULL DEFAULT '', " +
+"[VENUENAME1ID] INTEGER REFERENCES [LISTVALUELOOKUP]([LISTVALUEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[VENUENAME2ID] INTEGER REFERENCES [LISTVALUELOOKUP]([LISTVALUEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[URL] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsDocument = "DOCUMENTID, TEMPLATECODE, REPOSITORYID, SOURCEID, DESCRIPTION, USERFILEID, YEAR, MONTH, DAY, SORTDATE, EVENTTYPECODE, SUBEVENTID, ADM0PLACEPARTID, ADM1PLACEPARTID, ADM2PLACEPARTID, ADM3PLACEPARTID, ADM4PLACEPARTID, ADM5PLACEPARTID, PRIMARYMEDIAID, DISPLAYONEDIT, ACCESSDATE, REMARKS, USERRATING, AUTHORED, ORIGINALITY, USERFIELD1, USERFIELD2, SUBJECT, INFORMANT, RECIPIENT, PLACESUMMARY, PLACESUMMARYLOCKED, PLACELATITUDE, PLACELONGITUDE, FILEPATH, CUSTOMCOLUMNS, VENUENAME1ID, VENUENAME2ID, URL, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// Lookup-based columns such as publisher, author and media type fall back to NULL when
+        /// their lookup row is deleted. A source template cannot be deleted while any source uses
+        /// it.
+        /// </summary>
+        private string createSourceSQL = (string.Format(
+"CREATE TABLE [NEWSRC]( " +
+"[SOURCEID] INTEGER PRIMARY KEY, " +
+"[ALTERNATEID] TEXT NOT NULL DEFAULT '', " +
+"[SOURCELABEL] TEXT NOT NULL DEFAULT '', " +
+"[SOURCETITLE] TEXT NOT NULL DEFAULT '', " +
+"[ARTICLETITLE] TEXT NOT NULL DEFAULT '', " +
+"[COLLECTIONNAME] TEXT NOT NULL DEFAULT '', " +
+"[SOURCETEMPLATECODE] INTEGER REFERENCES [SOURCETEMPLATE]([SOURCETEMPLATECODE]) ON DELETE RESTRICT ON UPDATE CASCADE, " +
+"[PUBLISHERID] INTEGER REFERENCES [LISTVALUELOOKUP]([LISTVALUEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[SOURCEAUTHORID] INTEGER REFERENCES [LISTVALUELOOKUP]([LISTVALUEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[WEBSITEOWNERID] INTEGER REFERENCES [LISTVALUELOOKUP]([LISTVALUEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[REPOSITORYID] INTEGER REFERENCES [REPOSITORY]([REPOSITORYID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[URL] TEXT NOT NULL DEFAULT '', " +
+"[QUICKURL] TEXT NOT NULL DEFAULT '', " +
+"[BULKCAPTURE] TEXT NOT NULL DEFAULT '', " +
+"[ACCESSDATE] INTEGER , " +
+"[USERRATING] INTEGER , " +
+"[REMARKS] TEXT NOT NULL DEFAULT '', " +
+"[DISPLAYONEDIT] INTEGER REFERENCES [MEDIA]([MEDIAID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[MEDIATYPEID] INTEGER REFERENCES [LISTVALUELOOKUP]([LISTVALUEID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[SOURCELOCATION] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsSource = "SOURCEID, ALTERNATEID, SOURCELABEL, SOURCETITLE, ARTICLETITLE, COLLECTIONNAME, SOURCETEMPLATECODE, PUBLISHERID, SOURCEAUTHORID, WEBSITEOWNERID, REPOSITORYID, URL, QUICKURL, BULKCAPTURE, ACCESSDATE, USERRATING, REMARKS, DISPLAYONEDIT, SOURCELOCATION, MEDIATYPEID, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// CITYID, STATEID and COUNTRYID carry no reference, so their values are not checked
+        /// against any table.
+        /// </summary>
+        private string createRepositorySQL = (string.Format(
+"CREATE TABLE [NEWREPOS]( " +
+"[REPOSITORYID] INTEGER PRIMARY KEY, " +
+"[REPOSITORYNAME] TEXT NOT NULL DEFAULT '', " +
+"[ALTERNATEID] TEXT NOT NULL DEFAULT '', " +
+"[ADDRESS1] TEXT NOT NULL DEFAULT '', " +
+"[ADDRESS2] TEXT NOT NULL DEFAULT '', " +
+"[CITYID] INTEGER , " +
+"[STATEID] INTEGER , " +
+"[POSTALCODE] TEXT NOT NULL DEFAULT '', " +
+"[COUNTRYID] INTEGER , " +
+"[PHONE1] TEXT NOT NULL DEFAULT '', " +
+"[PHONE2] TEXT NOT NULL DEFAULT '', " +
+"[EMAIL] TEXT NOT NULL DEFAULT '', " +
+"[HOMEPAGEURL] TEXT NOT NULL DEFAULT '', " +
+"[ADDRNOTES] TEXT NOT NULL DEFAULT '', " +
+"[DISPLAYONEDIT] INTEGER REFERENCES [MEDIA]([MEDIAID]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsRepository = "REPOSITORYID, REPOSITORYNAME, ALTERNATEID, ADDRESS1, ADDRESS2, CITYID, STATEID, POSTALCODE, COUNTRYID, PHONE1, PHONE2, EMAIL, HOMEPAGEURL, ADDRNOTES, DISPLAYONEDIT, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        private string createResearcherSQL = (string.Format(
+"CREATE TABLE [NEWRESEARCHER]( " +
+"[RESEARCHERID] INTEGER PRIMARY KEY, " +
+"[NAME] TEXT NOT NULL DEFAULT '', " +
+"[ADDRESS1] TEXT NOT NULL DEFAULT '', " +
+"[ADDRESS2] TEXT NOT NULL DEFAULT '', " +
+"[CITYID] INTEGER , " +
+"[STATEID] INTEGER , " +
+"[POSTALCODE] TEXT NOT NULL DEFAULT '', " +
+"[COUNTRYID] INTEGER , " +
+"[PHONE1] TEXT NOT NULL DEFAULT '', " +
+"[PHONE2] TEXT NOT NULL DEFAULT '', " +
+"[EMAIL] TEXT NOT NULL DEFAULT '', " +
+"[HOMEPAGEURL] TEXT NOT NULL DEFAULT '', " +
+"[ADDRNOTES] TEXT NOT NULL DEFAULT '', " +
+"[COMMENTS] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsResearcher = "RESEARCHERID, NAME, ADDRESS1, ADDRESS2, CITYID, STATEID, POSTALCODE, COUNTRYID, PHONE1, PHONE2, EMAIL, HOMEPAGEURL, ADDRNOTES, COMMENTS, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// THUMBHEIGHT and THUMBWIDTH default to 100 only when the column is left out of the
+        /// insert. An explicit NULL is stored as NULL because these columns are not declared NOT
+        /// NULL.
+        /// </summary>
+        private string createMediaSQL = (string.Format(
+"CREATE TABLE [NEWMEDIA]( " +
+"[MEDIAID] INTEGER PRIMARY KEY, " +
+"[FILEPATH] TEXT NOT NULL DEFAULT '', " +
+"[MEDIATYPE] INTEGER NOT NULL DEFAULT 0, " +
+"[TITLE] TEXT NOT NULL DEFAULT '', " +
+"[TAGS] TEXT NOT NULL DEFAULT '', " +
+"[MADEBY] TEXT NOT NULL DEFAULT '', " +
+"[THUMBNAIL] BLOB , " +
+"[THUMBHEIGHT] INTEGER DEFAULT 100, " +
+"[THUMBWIDTH] INTEGER DEFAULT 100, " +
+"[VIEWSETTINGS] TEXT NOT NULL DEFAULT '', " +
+"[FILINGREF] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER , " +
+"[CREATEDDATE] DATETIME , " +
+"[UPDATEDBYID] INTEGER , " +
+"[UPDATEDDATE] DATETIME)"));
+        private string colsMedia = "MEDIAID, FILEPATH, MEDIATYPE, TITLE, TAGS, MADEBY, THUMBNAIL, THUMBHEIGHT, THUMBWIDTH, VIEWSETTINGS, FILINGREF, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// ID is the rowid. REPORTCODE is a separate UNIQUE key, and it is the column that
+        /// REPORTSETTINGS references.
+        /// </summary>
+        private string createReportSQL = (string.Format(
+"CREATE TABLE [NEWREPORT]( " +
+"[ID] INTEGER PRIMARY KEY, " +                                  
+"[REPORTCODE] INTEGER NOT NULL UNIQUE, " +   
+"[REPORTID] TEXT NOT NULL DEFAULT '', " +
+"[TEMPLATEGROUPCODE] INTEGER  REFERENCES [TEMPLATEGROUP] ([TEMPLATEGROUPCODE]) ON DELETE CASCADE ON UPDATE CASCADE, " +
+"[REPORTNAME] TEXT NOT NULL DEFAULT '', " +
+"[DESCRIPTION] TEXT NOT NULL DEFAULT '', " +
+"[STANDARD] SMALLINT NOT NULL DEFAULT 0, " +
+"[DEFAULT] SMALLINT NOT NULL DEFAULT 0, " +
+"[REPORTTYPE] INTEGER NOT NULL DEFAULT 0, " +
+"[NAVIGATIONCLASS] INTEGER NOT NULL DEFAULT 0, " +
+"[SORTORDER] INTEGER NOT NULL DEFAULT 0, " +
+"[SHOW] SMALLINT NOT NULL DEFAULT 0, " +
+"[LANDSCAPE] SMALLINT NOT NULL DEFAULT 0, " +
+"[PAPERKIND] INTEGER NOT NULL DEFAULT 0, " +
+"[USECACHE] SMALLINT NOT NULL DEFAULT 0, " +
+"[REPX] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER, " +
+"[CREATEDDATE] DATETIME, " +
+"[UPDATEDBYID] INTEGER, " +
+"[UPDATEDDATE] DATETIME);"));
+        private string colsReport = "ID, REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, DEFAULT, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, REPX, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// SQLite needs the parent key REPORT.REPORTCODE to be unique, which the UNIQUE in the
+        /// report table provides. UNIQUE on this table's REPORTCODE allows at most one settings row
+        /// per report, and that row is deleted along with its report.
+        /// </summary>
+        private string createReportSettingsSQL = (string.Format(
+"CREATE TABLE [NEWREPORTSETTINGS]( " +
+"[ID] INTEGER PRIMARY KEY, " +
+"[REPORTCODE] INTEGER NOT NULL UNIQUE REFERENCES [REPORT]([REPORTCODE]) ON DELETE CASCADE ON UPDATE CASCADE, " +
+"[PARAMETERVALUES] TEXT NOT NULL DEFAULT '');"));
+        private string colsReportSettings = "ID, REPORTCODE, PARAMETERVALUES";
+
+        /// <summary>
+        /// A search result is deleted when either its task or its document is deleted.
+        /// </summary>
+        private string createSearchResultLinkSQL = (string.Format(
+"CREATE TABLE [NEWSEARCHRESULT]( " +
+"[SEARCHRESULTID] INTEGER PRIMARY KEY, " +
+"[TASKID] INTEGER REFERENCES [RESEARCHTASK]([TASKID]) ON DELETE CASCADE ON UPDATE CASCADE, " +
+"[DOCUMENTID] INTEGER REFERENCES [DOCUMENT]([DOCUMENTID]) ON DELETE CASCADE ON UPDATE CASCADE)"));
+        /// <summary>
+        /// These two lists line up position for position and differ only in the middle slot,
+        /// ACTIVITYID versus TASKID. Pairing them by position carries ACTIVITYID values into
+        /// TASKID.
+        /// </summary>
+        private string colsSearchResult0 = "SEARCHRESULTID, ACTIVITYID, DOCUMENTID";
+        private string colsSearchResult = "SEARCHRESULTID, TASKID, DOCUMENTID";
+
+        /// <summary>
+        /// This string is not wrapped in string.Format, so literal braces could be added to it
+        /// safely. SHOW has a text default of '1', which SMALLINT type affinity stores as the
+        /// integer 1. C3DOCTYPE defaults to -1.
+        /// </summary>
+        private string createTemplateSQL =
+"CREATE TABLE [NEWTEMPLATE]( " +
+"[ID] INTEGER PRIMARY KEY, " +
+"[TEMPLATECODE] INTEGER UNIQUE NOT NULL, " +
+"[TITLE] TEXT NOT NULL DEFAULT '', " +
+"[EVENTTYPECODE] INTEGER REFERENCES [EVENTTYPELOOKUP]([EVENTTYPECODE]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[FORMATTYPE] INTEGER NOT NULL DEFAULT 0, " +
+"[USERDEFINED] SMALLINT NOT NULL DEFAULT 0, " +
+"[SHORTLABEL] TEXT NOT NULL DEFAULT '', " +
+"[HELPTEXT] TEXT NOT NULL DEFAULT '', " +
+"[SHOW] SMALLINT NOT NULL DEFAULT '1', " +
+"[HEADERROWHEIGHT] INTEGER NOT NULL DEFAULT 40, " +
+"[PAGES] INTEGER NOT NULL DEFAULT 1, " +
+"[SORTORDER] INTEGER NOT NULL DEFAULT 0, " +
+"[PLACEFORMATCODE] INTEGER REFERENCES [PLACEFORMATLOOKUP]([PLACEFORMATCODE]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[TEMPLATEGROUPCODE] INTEGER REFERENCES [TEMPLATEGROUP]([TEMPLATEGROUPCODE]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[C3DOCTYPE] INTEGER NOT NULL DEFAULT (- 1), " +
+"[LANGUAGE] INTEGER NOT NULL DEFAULT 1, " +
+"[ISMULTISUBJTYPE] SMALLINT NOT NULL DEFAULT 0, " +
+"[SUBJECTTYPE] INTEGER NOT NULL DEFAULT 0, " +
+"[BANDHEADERS] TEXT NOT NULL DEFAULT '', " +
+"[CREATEDBYID] INTEGER, " +
+"[CREATEDDATE] DATETIME, " +
+"[UPDATEDBYID] INTEGER, " +
+"[UPDATEDDATE] DATETIME, " +
+"[DEFAULTCITETEMPLATE] INTEGER REFERENCES [SOURCETEMPLATE]([SOURCETEMPLATECODE]) ON DELETE SET NULL ON UPDATE CASCADE, " +
+"[DEFAULTCOLUMNS] TEXT NOT NULL DEFAULT '')";
+
+        /// <summary>
+        /// This index names TEMPLATE, not NEWTEMPLATE, so it can only be run once the table carries
+        /// that name. In SQLite, index names share the schema namespace with tables, and without IF
+        /// NOT EXISTS a second run fails because the index already exists.
+        /// </summary>
+        private string createTemplateIndex = "CREATE UNIQUE INDEX TEMPLATECODE ON TEMPLATE (TEMPLATECODE);";
+
+        private string colsTemplate = "ID, TEMPLATECODE, TITLE, EVENTTYPECODE, FORMATTYPE, USERDEFINED, SHORTLABEL, HEADERROWHEIGHT, PAGES, HELPTEXT, SHOW, SORTORDER, PLACEFORMATCODE, TEMPLATEGROUPCODE, C3DOCTYPE, LANGUAGE, ISMULTISUBJTYPE, SUBJECTTYPE, BANDHEADERS, DEFAULTCITETEMPLATE, DEFAULTCOLUMNS, CREATEDBYID, CREATEDDATE, UPDATEDBYID, UPDATEDDATE";
+
+        /// <summary>
+        /// AUTOINCREMENT stops SQLite from reusing the id of a deleted row, at the cost of a row in
+        /// sqlite_sequence. The table is created under its final name, unlike the NEW tables above.
+        /// </summary>
+        private string createPivotLayoutSQL = (
+"CREATE TABLE [PIVOTLAYOUT]( " +
+"[ID] INTEGER PRIMARY KEY AUTOINCREMENT, " +
+"[TEMPLATEGROUPCODE] INTEGER UNIQUE NOT NULL, " +
+"[GROUPTITLE] TEXT NOT NULL DEFAULT '', " +
+"[SHORTLABEL] TEXT NOT NULL DEFAULT '', " +
+"[HELPTEXT] TEXT NOT NULL DEFAULT '', " +
+"[USERDEFINED] SMALLINT NOT NULL DEFAULT 0, " +
+"[SHOW] SMALLINT NOT NULL DEFAULT '1', " +
+"[NAVIGATIONCLASS] INTEGER NOT NULL DEFAULT 0, " +
+"[IMAGEINDEX] INTEGER, " +
+"[IMAGENAME] TEXT NOT NULL DEFAULT '', " +
+"[LEVEL] INTEGER NOT NULL DEFAULT (- 1), " +
+"[SORTORDER] INTEGER NOT NULL DEFAULT (- 1), " +
+"[PARENTGROUPCODE] INTEGER, " +
+"[GROUPCLASS] INTEGER NOT NULL DEFAULT 0, " +
+"[UPDATEDDATE] DATETIME, " +
+"[DEFAULTCOLUMNS] TEXT NOT NULL DEFAULT '')");
+
+        /// <summary>
+        /// This duplicates the UNIQUE rule already on TEMPLATEGROUPCODE. Because there is no IF NOT
+        /// EXISTS, it must run only against a table that does not already have the index.
+        /// </summary>
+        private string createLayoutIndex = "CREATE UNIQUE INDEX PVTGROUPCODE ON PIVOTLAYOUT (TEMPLATEGROUPCODE);";
+
+        private string colsPivotLayout = "ID, TEMPLATEGROUPCODE, GROUPTITLE, USERDEFINED, SHORTLABEL, HELPTEXT, SHOW, NAVIGATIONCLASS, IMAGEINDEX, IMAGENAME, LEVEL, SORTORDER, PARENTGROUPCODE, GROUPCLASS, DEFAULTCOLUMNS, UPDATEDDATE";
+
+        /// <summary>
+        /// TEMPLATECODE is the primary key, so only one last-used source is stored per template.
+        /// Deleting that source deletes the row instead of leaving a dangling id.
+        /// </summary>
+        private string createLastSourceSQL = (string.Format(
+"CREATE TABLE [LASTSOURCEUSED]( " +
+"[TEMPLATECODE] INTEGER PRIMARY KEY, " +
+"[SOURCEID] INTEGER REFERENCES [SOURCE]([SOURCEID]) ON DELETE CASCADE ON UPDATE CASCADE)"));
+
+        /// <summary>
+        /// GROUPID defaults to 0 and has no reference, so it is never checked against any table.
+        /// Only DOCUMENTID is enforced, and deleting the document removes its links.
+        /// </summary>
+        private string createAlternateTargetSQL = (string.Format(
+"CREATE TABLE [ALTERNATETARGETLINK]( " +
+"[ALTERNATETARGETID] INTEGER PRIMARY KEY, " +
+"[GROUPID] INTEGER  NOT NULL DEFAULT 0, " +
+"[TARGETID] INTEGER, " +
+"[TARGETTYPE] INTEGER NOT NULL DEFAULT 0, " +                                                      // no constraint
+"[DETAILNOTES] TEXT NOT NULL DEFAULT '', " +
+"[DOCUMENTID] INTEGER REFERENCES [DOCUMENT]([DOCUMENTID]) ON DELETE CASCADE ON UPDATE CASCADE)"));
+
+        // MRU files
+
+        /// <summary>
+        /// Most Recent Used Files - current Settings folder
+        /// </summary>
+        private readonly string _MRUFolder = SystemInfo.FenvalixProgDataPath(true);
+       
+        /// <summary>
+        /// Full path and name to MRU file
+        /// </summary>
+        private readonly string _MRUPath = "";
+
+        /// <summary>
+        /// ObservableCollection raises change notifications, so WPF bindings to this list update as
+        /// entries are added or removed.
+        /// </summary>
+        private ObservableCollection<string> _MostRecentFiles = new ObservableCollection<string>();
+
+        /// <summary>
+        /// This stays empty until a database is opened. The constructor resets it to empty as well.
+        /// </summary>
+        private string _DbPath = "";
+
+        private string _PrevDbPath = "";
+
+        /// <summary>
+        /// SpecialFolder.Personal resolves to the user's Documents folder. The subfolder name is
+        /// appended with a backslash, so the path is Windows-style.
+        /// </summary>
+        private string _LastFolder = System.Environment.GetFolderPath(Environment.SpecialFolder.Personal) + @"\Fenvalix Data";
+
+        /// <summary>
+        /// Tracks modification status of databases.
+        /// Key is database path (DbPath), false means unmodified, true means modified.
+        /// </summary>
+        private Dictionary<string, bool> _DatabaseModificationStatus = new Dictionary<string, bool>();
+
+        /// <summary>
+        /// TemplateLib must be created before DataContentLib because DataContentLib takes it as an
+        /// argument. Instance is assigned last, so any code reading it sees a fully initialised
+        /// service.
+        /// </summary>
+        public SQLiteDataService(IFenvalixDialogService dialogService, IConfigService configService, IMediaService mediaService)
+        {
+            // Each instance gets a fresh Guid, so two instances can be told apart even when they
+            // point at the same DbPath.
+            DataSvcGuid = Guid.NewGuid();
+            _DbPath = "";
+            appname = SystemInfo.ApplicationName();
+            _dialogService = dialogService;
+            _configService = configService;
+            _mediaService = mediaService;
+            // This starts out false, so a new service never begins in master-database editing
+            // mode.
+            EditingMasterDB = false;
+
+            // initialize library objects
+            TemplateLib = new TemplateLib(this);
+            ReportLib = new ReportLib(this);
+            DataContentLib = new DataContentLib(this, TemplateLib);
+
+            // _MRUPath is readonly, and the constructor is the only place it can be assigned. The
+            // parts are joined with no separator, so an application name of X gives _MRUFolder
+            // followed directly by mruListX.txt.
+            _MRUPath = _MRUFolder + "mruList" + SystemInfo.ApplicationName() + ".txt";
+
+            Instance = this;
+        }
+
+        /// <summary>
+        /// Track last researcher used.
+        /// </summary>
+        private string prevResearcher = "";
+    }
+}

@@ -1,0 +1,203 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using DevExpress.DataAccess.ObjectBinding;
+using Fenvalix.Common;
+using System.Collections.ObjectModel;
+using System.ComponentModel;
+
+namespace Fenvalix.ReportService
+{
+  #region --- REPOSITORIES LIST DATASOURCE ---
+
+  /// <summary>
+  /// Wrapper class for a list of Repository list items.
+  /// </summary>
+  [DisplayName("Repository List Datasource")]
+  [HighlightedClass]
+  public class RepositoriesListDataSource : BaseFenvalixDataSource
+  {
+    /// <summary>
+    /// List container for all reposiory for list control.
+    /// </summary>
+    private ObservableCollection<ReposListItemModel> RepositoryList;
+    /// <summary>
+    /// Kept across calls: once a non-empty selection is held, later calls never read the report
+    /// service selection again.
+    /// </summary>
+    private long[] _Selections;
+    private bool _ApplyFiltering;
+    private bool _FilterWasApplied;
+    private int _filterMode = 0;
+    /// <summary>
+    /// Starts true, so the full list is used when the report service holds no report spec.
+    /// </summary>
+    private bool _UseFullList = true;
+
+    public RepositoriesListDataSource ()
+    {
+      // Set the TEMPLATECODE property on the object for universal reference
+      TemplateGroupCode = 223458927595998034;
+      ReportDataSourceType = EReportDataSourceTypes.Repositories;
+
+      // If the helper process has set the report spec filter flag ...
+      if (ReportService.Instance.ReportDataSpec != null)
+      {
+        // ... pass the filter flag along to this object instance
+        _FilterWasApplied = ReportService.Instance.ReportDataSpec.ApplyFilter;
+        // With no report spec these stay false, so modes 0 and 1 fall back to the full list.
+        _ApplyFiltering = ReportService.Instance.ReportDataSpec.ApplyFilter;
+        _UseFullList = ReportService.Instance.ReportDataSpec.ForceAllRecords;
+      }
+
+      RepositoryList = new ObservableCollection<ReposListItemModel>();
+
+      // Register current instance of this object as the CurrentDataSource item in the server object
+      ReportService.Instance.CurrentDataSource = this;
+    }
+
+    #region --- GETTER METHODS ---
+    #region - GETR: REPORT RECORD SETS -
+
+    /// <remarks>
+    /// Method called from report designer/viewer/helper to retrieve the list of Repository Models used 
+    /// to render the repositories list report or "document".
+    /// 
+    /// PARAMETERS:
+    /// 
+    /// filterMode: 
+    /// 0 (default) - " Apply to current selections, first; no selections, then 'use' filter."
+    /// 1 - "Apply 'use' filter "
+    /// 2 - "Report on ALL records" 
+    /// </remarks>
+    [DisplayName("Repositories List")]
+    [HighlightedMember]
+    public IEnumerable<ReposListItemModel> GetRecordsList (int filterMode, long templateGroup)
+    {
+      // Stored but not read by the shown code; the templateGroup parameter is never read here
+      // either.
+      _filterMode = filterMode;
+      // If no selections are held yet, take the current selections from the report service
+      if (_Selections == null || _Selections.Length == 0)
+      {
+        _Selections = ReportService.Instance.SelectedRecords;
+      }
+
+      // Modes 1 and 2 ignore any held selection. Mode 0 uses the selection when present, otherwise
+      // acts like mode 1. Any other value acts like mode 2.
+      switch (filterMode)
+      {
+        // case 0: Default state for both Wizard and Report Designer/Viewer
+        case 0:
+          // If there is a selection, use that as the basis for the list
+          if (_Selections != null && _Selections.Length != 0)
+          {
+            _UseFullList = false;
+            _ApplyFiltering = false;
+          }
+          // If there is NO selection, revert to "Use Filter"
+          else
+          {
+            _ApplyFiltering = _FilterWasApplied;
+            _UseFullList = !_FilterWasApplied;
+          }
+          break;
+        // case 1: "Apply the Repositories Filter"
+        case 1:
+          // Use case 1 (Apply the "use" filter") : included here for clarity
+          _ApplyFiltering = _FilterWasApplied;
+          // if the filter is NOT supposed to be applied, set to use the full list:
+          _UseFullList = !_FilterWasApplied;
+          break;
+        // case 2: Use all records,
+        case 2:
+          _ApplyFiltering = false;
+          // Ignore any criteria and print the entire list, period: Force the report to use the full list:
+          _UseFullList = true;
+          break;
+        // default is set to alway use full list.
+        default:
+          _ApplyFiltering = false;
+          // By default, get the whole list
+          _UseFullList = true;
+          break;
+      }
+
+      // Use the framework method to obtain a list of repositories using the selected filter mode
+      if (_DataService != null)
+      {
+        // Load the current repository grid list if the full list is not forced
+        if (!_UseFullList)
+        {
+          // The same grid list getter serves both paths; the forced full list differs only by the
+          // refresh below.
+          RepositoryList = _DataService.GetRepositoryGridList ();
+        }
+        // If the temporary ObservableCollection is still empty...
+        if (RepositoryList == null || RepositoryList.Count == 0)
+        {
+          // ... refresh the grid list before we return it:
+          _DataService.RefreshRepositoryGridList (EListControlTypes.Repository);
+          // The refresh must come before the second read, or the empty or null list would be read
+          // again.
+          RepositoryList = _DataService.GetRepositoryGridList();
+        }
+      }
+      // Now check each row to spot check items that are marked as having a filter match
+      if(RepositoryList != null)
+      {
+        // The body runs lazily on enumeration, so every step above runs when the report enumerates
+        // the result, not when the method is called.
+        foreach (ReposListItemModel ds in RepositoryList)
+        {
+          // Fill the description with the address first
+          ds.FillDescWithAddress ();
+
+          // If the list is based on the current selections ...
+          if (!_ApplyFiltering && !_UseFullList)
+          {
+            // ... we only want to spot check against selections. 
+            // If the record is selected ...
+            if (_Selections.Contains (ds.ID))
+            {
+              // ... indent the record to 'mark' those records:
+              ds.DisplayLevel = 0;
+              // The selection branch is only reached when _Selections is non-empty, so Contains is
+              // never called on null here.
+              yield return ds;
+            }
+          }
+          else
+          {
+            // DisplayLevel records which rule admitted the row: 0 selection, 1 filter match, 2
+            // full list.
+            if (_ApplyFiltering)
+            {
+              // If full list is NOT being forced, and filter IS being applied, match only filtered records.
+              if (ds.IsFilterMatch)
+              {
+                // ... indent the record to 'mark' those records:
+                ds.DisplayLevel = 1;
+                yield return ds;
+              }
+            }
+            else
+            {
+              // Default combination: 
+              // No filter, no matching
+              ds.DisplayLevel = 2;
+              // Every row gets its description filled from the address, including rows that are
+              // then skipped.
+              yield return ds;
+            }
+          }
+        }  // End of foreach loop
+      }
+    }
+
+    #endregion
+    #endregion
+  }
+
+  #endregion
+}

@@ -1,0 +1,309 @@
+using System.Dynamic;
+using System.Windows;
+
+using DevExpress.Mvvm;
+using DevExpress.Xpf.Editors.Validation.Native;
+
+using Fenvalix.Common;
+using Fenvalix.DataService;
+using Fenvalix.DataAccess;
+using Fenvalix.Models;
+using DevExpress.XtraReports.Parameters;
+using System.Windows.Media.Converters;
+
+namespace Fenvalix.MainApp
+{
+    public partial class FormStyleViewModel : FenvalixPanelViewModel
+    {
+        /// <summary>
+        /// Handles one field-change message: stores the raw value in the record, applies subject
+        /// name rules for subject forms, forwards the value to the research or source model for
+        /// other levels, then revalidates if the field has a validation rule.
+        /// </summary>
+        private void PostData(FormFieldChangeMessage ffcMsg)
+        {
+            // A template code of zero means no template is loaded. While fieldValueLoading is set,
+            // values are being pushed into the editors, and posting them back would rewrite the
+            // record with what it already holds.
+            if (_DataService.GetCurrentTemplate().TEMPLATECODE == 0 || fieldValueLoading)
+                return;
+            
+            // Messages are broadcast to every form view model, so only the one whose level and
+            // editor context both match may handle it. Otherwise one edit would be written into
+            // every open form.
+            if (ViewModelLevel != ffcMsg.Level || ViewModelEditorContext != ffcMsg.EditorContext)
+                return;
+
+            // The record is keyed by the field's ID as text, while the switches below key on
+            // InfoType, so a field reaches both places.
+            string fieldNo = ffcMsg.ID.ToString();
+            // The text form is used for name parts and entity type; the record entry itself keeps
+            // the typed value.
+            string txt = _DataService.ObjectToText(ffcMsg.Value, ffcMsg.valueType);
+            ContentDataRecord[fieldNo] = ffcMsg.Value;
+
+            //Dealing with Subject Name in the form style tab
+            if (ViewModelLevel == ETemplateLevelType.Subject)
+            {
+                // Each subject type has its own set of InfoType codes for its name fields. An
+                // unknown subject type or code stores only the raw value and updates no name
+                // parts.
+                switch ((ESubjectType)ContentDataRecord.SubjectType)
+                {
+                    case (ESubjectType.Officer):
+                        switch (ffcMsg.InfoType)
+                        {
+                            // Officer is the only type whose display name is built from all four
+                            // parts. The other types pass only the surname.
+                            case 50922524713815216:
+                                ContentDataRecord.Surname = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, ContentDataRecord.GivenName, ContentDataRecord.Title, ContentDataRecord.Suffix);
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(50922524713815216);
+                                break;
+                                
+                            // After a name part changes, the record is validated again, then the
+                            // matching field model is refreshed so its error state follows the new
+                            // value.
+                            case 50922524713932581:
+                                ContentDataRecord.GivenName = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, ContentDataRecord.GivenName, ContentDataRecord.Title, ContentDataRecord.Suffix);
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(50922524713932581);
+                                break;
+                                
+                            // Suffix and title changes rebuild the name but skip validation here,
+                            // so their error state is refreshed only by the check at the end when
+                            // the message carries a validation rule.
+                            case 50922524721816677:
+                                ContentDataRecord.Suffix = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, ContentDataRecord.GivenName, ContentDataRecord.Title, ContentDataRecord.Suffix);
+                                break;
+                                
+                            case 50922524721962890:
+                                ContentDataRecord.Title = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, ContentDataRecord.GivenName, ContentDataRecord.Title, ContentDataRecord.Suffix);
+                                break;
+
+                            // Sex is handed to the data service and is not stored as a name part.
+                            case 50922524714169122:
+                                _DataService.UpdateSubjectSex(ContentDataRecord, txt);
+                                break;
+                        }
+                        break;
+
+                    case (ESubjectType.Police):
+                        switch (ffcMsg.InfoType)
+                        {
+                            // These two codes write the same surname. Each revalidates the other
+                            // field, so whichever one was edited, the twin's error display stays
+                            // in step with the shared value.
+                            case 50922524721245718:
+                                ContentDataRecord.Surname = txt;
+                                // For single-name subject types the display name is the surname
+                                // alone, and the empty strings keep the other parts out of it.
+                                ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(79695149254341597);
+                                break;
+
+                            case 79695149254341597:
+                                ContentDataRecord.Surname = txt;
+                                ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(50922524721245718);
+                                break;
+
+                            // GivenName is stored, but the rebuilt name still uses only the
+                            // surname, so this edit leaves the display name as it was.
+                            case 50922524721797043:
+                                ContentDataRecord.GivenName = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(50922524721797043);
+                                break;
+
+                            // Entity type is written by column name, with no name rebuild and no
+                            // validation.
+                            case 200729218838089937:
+                                ContentDataRecord["ENTITYTYPE"] = txt;
+                                break;
+                        }
+                        break;
+
+                    case (ESubjectType.Address):
+                        switch(ffcMsg.InfoType)
+                        {
+                            case 50922524721169605:
+                                ContentDataRecord.Surname = txt;
+                                ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(79695149254341597);
+                                break;
+
+                            // The code 79695149254341597 also appears for Police, Alias and
+                            // Company. The outer switch on subject type decides which twin field
+                            // it is paired with.
+                            case 79695149254341597:
+                                ContentDataRecord.Surname = txt;
+                                ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(50922524721169605);
+                                break;
+
+                            case 50922524713732858:
+                                ContentDataRecord.GivenName = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(50922524713732858);
+                                break;
+
+                            // For Address, title and suffix are validated here, unlike the Officer
+                            // branch.
+                            case 50922524714161339:
+                                ContentDataRecord.Title = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(50922524714161339);
+                                break;
+
+                            case 50922524721911197:
+                                ContentDataRecord.Suffix = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(50922524721911197);
+                                break;
+
+                            case 200729335670194580:
+                                ContentDataRecord["ENTITYTYPE"] = txt;
+                                break;
+                        }
+                        break;
+
+                    case (ESubjectType.Alias):
+                        switch(ffcMsg.InfoType)
+                        {
+                            // For Alias and Company, 79695149254341597 is the field edited first
+                            // in its pair. Its revalidation target is the type-specific twin, not
+                            // itself.
+                            case 79695149254341597:
+                                ContentDataRecord.Surname = txt;
+                                ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(256397323669853457);
+                                break;
+
+                            case 256397323669853457:
+                                ContentDataRecord.Surname = txt;
+                                ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(79695149254341597);
+                                break;
+
+                            case 200732512290985530:
+                                ContentDataRecord.GivenName = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(200732512290985530);
+                                break;
+
+                            case 200903824592535146:
+                                ContentDataRecord.Title = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(200903824592535146);
+                                break;
+
+                            case 204042399644568900:
+                                ContentDataRecord.Suffix = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(204042399644568900);
+                                break;
+
+                            case 200729387923433806:
+                                ContentDataRecord["ENTITYTYPE"] = txt;
+                                break;
+                        }
+                        break;
+
+                    case (ESubjectType.Company):
+                        switch(ffcMsg.InfoType)
+                        {
+                            case 79695149254341597:
+                                ContentDataRecord.Surname = txt;
+                                ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(200583198874438432);
+                                break;
+
+                            case 200583198874438432:
+                                ContentDataRecord.Surname = txt;
+                                ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(79695149254341597);
+                                break;
+
+                            case 200732604127353960:
+                                ContentDataRecord.GivenName = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(200732604127353960);
+                                break;
+
+                            case 200732625134553461:
+                                ContentDataRecord.Title = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(200732625134553461);
+                                break;
+
+                            case 200732657043759779:
+                                ContentDataRecord.Suffix = txt;
+                                ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
+                                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                                RevalidateFieldModels(200732657043759779);
+                                break;
+
+                            case 200729414757766841:
+                                ContentDataRecord["ENTITYTYPE"] = txt;
+                                break;
+                        }
+                        break;
+                }
+            }
+
+
+            ////here we are dealing with the research model of research tab
+            switch (ViewModelLevel)
+            {
+                // Research levels forward the raw value and its type, not the text form, together
+                // with the level so the data service knows which research record to update.
+                case (ETemplateLevelType.Reference):
+                    _DataService.PostToResearchModel(ffcMsg.InfoType, ffcMsg.Value, ffcMsg.valueType, ETemplateLevelType.Reference);
+                    break;
+                // Subject is not listed here, so subject fields are kept only in the record and
+                // its name parts.
+                case (ETemplateLevelType.Cases):
+                    _DataService.PostToResearchModel(ffcMsg.InfoType, ffcMsg.Value, ffcMsg.valueType, ETemplateLevelType.Cases);
+                    break;
+                case (ETemplateLevelType.CaseOfficers):
+                    _DataService.PostToResearchModel(ffcMsg.InfoType, ffcMsg.Value, ffcMsg.valueType, ETemplateLevelType.CaseOfficers);
+                    break;
+                // Source values go to the source model, which takes no level argument.
+                case (ETemplateLevelType.Source):
+                    _DataService.PostToSourceModel(ffcMsg.InfoType, ffcMsg.Value, ffcMsg.valueType);
+                    break;
+            };
+            //Refreshing Form Validation
+            if (!string.IsNullOrEmpty(ffcMsg.Validation))
+            {
+                ((ValidatingExpandoVM)ContentDataRecord).Validate();
+                // Every field with a validation rule is checked again after the model update, so
+                // rules that read values just posted see the new state. Name fields may already
+                // have been validated above, which makes this a second pass.
+                RevalidateFieldModels(ffcMsg.InfoType);
+            }
+        }
+    }
+}

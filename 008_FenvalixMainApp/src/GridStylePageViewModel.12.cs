@@ -1,0 +1,8 @@
+using Fenvalix.Common;
+
+namespace Fenvalix.MainApp
+{
+    public partial class GridStylePageViewModel : FenvalixPanelViewModel
+    {
+    }
+}

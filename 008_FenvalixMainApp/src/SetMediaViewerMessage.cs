@@ -1,0 +1,7 @@
+namespace Fenvalix.MainApp
+{
+    // Sent to tell MediaViewer to invoke EnableMediaButtons
+    class SetMediaViewerMessage
+    {
+    }
+}

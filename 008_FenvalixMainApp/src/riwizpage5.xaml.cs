@@ -1,0 +1,15 @@
+using System.Windows.Controls;
+
+namespace Fenvalix.MainApp
+{
+    public partial class RIWizPage5 : UserControl
+    {
+        /// <summary>
+        /// Page with no code-behind logic; its behaviour comes from XAML bindings.
+        /// </summary>
+        public RIWizPage5()
+        {
+            InitializeComponent();
+        }
+    }
+}
