@@ -1,9 +1,6 @@
 using System;
 using System.Collections.Generic;
 
-using Fenvalix.Code.EPiconnectData;
-using Fenvalix.Code.EPiconnectData.Data;
-using Fenvalix.Code.EPiconnectData.Util;
 
 namespace Fenvalix.Common
 {
@@ -291,7 +288,7 @@ namespace Fenvalix.Common
 
                     // Family members pair event 1 with event 3 for locations; other subject types
                     // pair event 1 with event 2.
-                    if (subjectDataModel.SUBJECTTYPE == (long)ESubjectType.FamilyMember)
+                    if (subjectDataModel.SUBJECTTYPE == (long)ESubjectType.Person)
                     {
                         SubjectVitalLocations = StringBuilderHelpers.BuildVitalLocsString(subjectDataModel.EVENT1LOCATION, subjectDataModel.EVENT3LOCATION, (ESubjectType)subjectDataModel.SUBJECTTYPE);
                     }

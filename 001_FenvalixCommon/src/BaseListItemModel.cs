@@ -2,7 +2,6 @@ using DevExpress.Mvvm;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
 
-using Fenvalix.Code.EPiconnectData.Data;
 
 namespace Fenvalix.Common
 {

@@ -1,8 +1,6 @@
 using System;
 using System.Text;
 
-using Fenvalix.Code.EPiconnectData.Util;
-using Fenvalix.Code.EPiconnectData;
 
 namespace Fenvalix.Common
 {

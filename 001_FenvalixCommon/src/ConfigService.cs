@@ -1,4 +1,3 @@
-using Fenvalix.Net;
 using DevExpress.Mvvm;
 using Newtonsoft.Json;
 using System;

@@ -164,7 +164,7 @@ namespace Fenvalix.Common {
 			if (curdocEventType != null && UserDefinedEventType > 0) {
 				switch (FenvalixEventType) {
 					case EFenvalixEventType.Birth:
-						if (curdocEventType == (long)ESEventType.stBirth) {
+						if (curdocEventType == (long)EFenvalixEventType.Birth) {
 							bShow = true;
 						}
 						break;
@@ -177,19 +177,19 @@ namespace Fenvalix.Common {
 						break;
 
 					case EFenvalixEventType.Marriage:
-						if (curdocEventType == (long)ESEventType.stMarriage) {
+						if (curdocEventType == (long)EFenvalixEventType.Marriage) {
 							bShow = true;
 						}
 						break;
 
 					case EFenvalixEventType.Death:
-						if (curdocEventType == (long)ESEventType.stDeath) {
+						if (curdocEventType == (long)EFenvalixEventType.Death) {
 							bShow = true;
 						}
 						break;
 
 					case EFenvalixEventType.SocSecNo:
-						if (curdocEventType == (long)ESEventType.stSocSecNo) {
+						if (curdocEventType == (long)EFenvalixEventType.SocSecNo) {
 							bShow = true;
 						}
 						break;
@@ -197,7 +197,7 @@ namespace Fenvalix.Common {
 					case EFenvalixEventType.Funeral:
 					// Funeral and burial both match the burial document type.
 					case EFenvalixEventType.Burial:
-						if (curdocEventType == (long)ESEventType.stBurial) {
+						if (curdocEventType == (long)EFenvalixEventType.Burial) {
 							bShow = true;
 						}
 						break;
@@ -211,25 +211,25 @@ namespace Fenvalix.Common {
 						break;
 
 					case EFenvalixEventType.Religion:
-						if (curdocEventType == (long)ESEventType.stReligion) {
+						if (curdocEventType == (long)EFenvalixEventType.Religion) {
 							bShow = true;
 						}
 						break;
 
 					case EFenvalixEventType.Residence:
-						if (curdocEventType == (long)ESEventType.stResidence) {
+						if (curdocEventType == (long)EFenvalixEventType.Residence) {
 							bShow = true;
 						}
 						break;
 
 					case EFenvalixEventType.Education:
-						if (curdocEventType == (long)ESEventType.stEducation) {
+						if (curdocEventType == (long)EFenvalixEventType.Education) {
 							bShow = true;
 						}
 						break;
 
 					case EFenvalixEventType.Land:
-						if (curdocEventType == (long)ESEventType.stLand) {
+						if (curdocEventType == (long)EFenvalixEventType.Land) {
 							bShow = true;
 						}
 						break;
@@ -237,13 +237,13 @@ namespace Fenvalix.Common {
 					case EFenvalixEventType.Immigration:
 						// One event kind matches both the emigration and the immigration document
 						// types.
-						if (curdocEventType == (long)ESEventType.stEmigration || curdocEventType == (long)ESEventType.stImmigration) {
+						if (curdocEventType == (long)EFenvalixEventType.Emigration || curdocEventType == (long)EFenvalixEventType.Immigration) {
 							bShow = true;
 						}
 						break;
 
 					case EFenvalixEventType.Naturalization:
-						if (curdocEventType == (long)ESEventType.stNaturalization) {
+						if (curdocEventType == (long)EFenvalixEventType.Naturalization) {
 							bShow = true;
 						}
 						break;
@@ -252,7 +252,7 @@ namespace Fenvalix.Common {
 						bShow = true;
 						break;
 					case EFenvalixEventType.Deed:
-						if (curdocEventType == (long)ESEventType.stDeed) {
+						if (curdocEventType == (long)EFenvalixEventType.Deed) {
 							bShow = true;
 						}
 						break;

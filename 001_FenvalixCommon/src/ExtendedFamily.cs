@@ -3,25 +3,7 @@ using System.Collections.ObjectModel;
 
 namespace Fenvalix.Common;
 
-/// <summary>
-/// Position of a subject within a family group.
-/// </summary>
-public enum EFamilyRole
-{
-	Head,
-	Spouse,
-   Child
-};
-
-/// <summary>
-/// Where a family grouping was drawn from.
-/// </summary>
-public enum EFamilySourceType
-{
-	Subject,
-   Event,
-   Internal
-};
+// EFamilyRole and EFamilySourceType: see EFamilyRole.cs and EFamilySourceType.cs (one definition each).
 public class SubjectInfo
 {
 	public long SubjectID { get; set; }

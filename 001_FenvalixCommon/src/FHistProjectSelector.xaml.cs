@@ -30,7 +30,7 @@ namespace Fenvalix.Common
         public FHistProjectSelector()
         {
             InitializeComponent();
-			_dialogService = new FenvalixDialogService();
+			_dialogService = new FenvalixDialogService(null);
 			double zoomScale = FenvalixGlobal.ZoomScale;
 			((FrameworkElement)Content).LayoutTransform = new ScaleTransform(zoomScale, zoomScale);
 			Height *= zoomScale;

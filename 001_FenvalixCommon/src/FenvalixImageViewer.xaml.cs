@@ -55,7 +55,7 @@ namespace Fenvalix.Common {
 		private bool ZoomProcessInProgress = false;
 
 		private EMediaViewerUseModes _UseMode;
-		private EMediaOwnerType _OwnerType = EMediaOwnerType.NotDefined;
+		private EMediaOwnerType _OwnerType = EMediaOwnerType.NONE;
 
 		private GridLengthConverter glc = new GridLengthConverter();
 		private string _LeftPanelWidth = "0";

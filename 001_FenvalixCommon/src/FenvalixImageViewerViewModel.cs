@@ -1,5 +1,4 @@
 using DevExpress.Mvvm;
-using DevExpress.Xpf.Printing;
 using System.Windows;
 
 namespace Fenvalix.Common

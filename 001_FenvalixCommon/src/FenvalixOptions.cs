@@ -3,8 +3,6 @@ using System.ComponentModel;
 using System.IO;
 using System.Windows;
 using DevExpress.Mvvm;
-using DevExpress.Xpf.Utils;
-using DevExpress.XtraRichEdit.Commands;
 using Microsoft.Win32;
 using Newtonsoft.Json;
 using System.ComponentModel.DataAnnotations;
@@ -1764,20 +1762,20 @@ namespace Fenvalix.Common
                 // Each folder assignment runs the validating setter. A default folder that does
                 // not exist yet prompts the user to create it during construction, and the setter
                 // falls back to Documents if creation fails or is declined.
-                StartingDataFolderPath = SystemInfo.DefaultFenvalixDocsPath(raiseException: true);
-                DefaultRootMediaFolder = SystemInfo.DefaultFenvalixMediaPath(raiseException: true);
-                BackupFolderPath = SystemInfo.DefaultFenvalixBackupPath(raiseException: true);
-                StartingExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(raiseException: true);
-                StartingExcelExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(raiseException: true);
-                StartingJpgExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(raiseException: true);
+                StartingDataFolderPath = SystemInfo.DefaultFenvalixDocsPath(createpath: true);
+                DefaultRootMediaFolder = SystemInfo.DefaultFenvalixMediaPath(createpath: true);
+                BackupFolderPath = SystemInfo.DefaultFenvalixBackupPath(createpath: true);
+                StartingExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(createpath: true);
+                StartingExcelExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(createpath: true);
+                StartingJpgExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(createpath: true);
             }
             else {
-                StartingDataFolderPath = SystemInfo.DefaultFenvalixDocsPath(raiseException: true);
-                DefaultRootMediaFolder = SystemInfo.DefaultFenvalixMediaPath(raiseException: true);
-                BackupFolderPath = SystemInfo.DefaultFenvalixBackupPath(raiseException: true);
-                StartingExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(raiseException: true);
-                StartingExcelExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(raiseException: true);
-                StartingJpgExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(raiseException: true);
+                StartingDataFolderPath = SystemInfo.DefaultFenvalixDocsPath(createpath: true);
+                DefaultRootMediaFolder = SystemInfo.DefaultFenvalixMediaPath(createpath: true);
+                BackupFolderPath = SystemInfo.DefaultFenvalixBackupPath(createpath: true);
+                StartingExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(createpath: true);
+                StartingExcelExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(createpath: true);
+                StartingJpgExportFolderPath = SystemInfo.DefaultFenvalixDocsPath(createpath: true);
             }
 
         }

@@ -1,9 +1,5 @@
 using DevExpress.Xpf.Grid;
 using DevExpress.Mvvm;
-using Fenvalix.Net;
-using DevExpress.Data;
-using DevExpress.Mvvm.UI;
-using DevExpress.Mvvm.POCO;
 
 namespace Fenvalix.Common
 {

@@ -4,7 +4,6 @@ using System.Runtime.InteropServices;
 using System.Collections.Generic;
 using Newtonsoft.Json;
 
-using Fenvalix.Net;
 
 
 namespace Fenvalix.Common

@@ -2,12 +2,7 @@ using System;
 using System.Text;
 using System.Media;
 using System.Collections.Generic;
-using Fenvalix.Data.Model;
-using Fenvalix.Data.Helpers;
-using Fenvalix.Data.Common;
 using System.Linq;
-using DevExpress.Utils;
-using Fenvalix.Common.ViewModel;
 
 namespace Fenvalix.Common {
     /// <summary>

@@ -10,7 +10,12 @@ namespace Fenvalix.Common
         Valid_Expired_Updates,
         Invalid,
         Demonstration,
-        Expired
+        Expired,
+        AppError,
+        VersionSpecific,
+        IncompatibleLink,
+        InTrialPeriod,
+        ObsoleteLink
     }
     public interface ILicenseService
     {

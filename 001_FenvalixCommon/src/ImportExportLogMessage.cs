@@ -1,4 +1,3 @@
-using Fenvalix.Code.EPiconnectData.Util;
 
 namespace Fenvalix.Common
 {

@@ -2,11 +2,7 @@ using System.Collections.Generic;
 using DevExpress.Xpf.Editors.Settings;
 using DevExpress.XtraGrid;
 using System.Windows;
-using Fenvalix.Net;
 using static Fenvalix.Common.FenvalixGlobal;
-using static Fenvalix.Common.Utilities;
-using static Fenvalix.Common.NativeMethods;
-using static Fenvalix.Common.Helper;
 
 
 namespace Fenvalix.Common

@@ -8,7 +8,6 @@ using System.Drawing.Imaging;
 using System.Drawing;
 using System.Runtime.InteropServices;
 using DevExpress.XtraRichEdit;
-using DevExpress.Xpf.Printing;
 using DevExpress.XtraPrinting;
 using DevExpress.Pdf;
 using DevExpress.Spreadsheet;
@@ -572,6 +571,47 @@ namespace Fenvalix.Common
                     image.CreateOptions = BitmapCreateOptions.IgnoreImageCache;
                     image.CacheOption = BitmapCacheOption.OnLoad;
                     image.EndInit();
+                    return image;
+                }
+            }
+        }
+        /// <summary>
+        /// Decodes a picture that WPF cannot read as it is (several planes, or formats left to
+        /// GDI+) through System.Drawing, scaled to size, or with largestEdgeLength above 0 so that
+        /// its longer side has that length. highQuality picks bicubic rather than bilinear scaling.
+        /// </summary>
+        public static BitmapSource GetBitmapSourceFromFile(string path, System.Drawing.Size size, int largestEdgeLength = 0, bool highQuality = true)
+        {
+            using (System.Drawing.Image src = System.Drawing.Image.FromFile(path))
+            {
+                int width = size.Width, height = size.Height;
+                if (largestEdgeLength > 0)
+                {
+                    double scale = Math.Min((double)largestEdgeLength / src.Width, (double)largestEdgeLength / src.Height);
+                    width = (int)Math.Round(src.Width * scale);
+                    height = (int)Math.Round(src.Height * scale);
+                }
+                if (width <= 0 || height <= 0)
+                {
+                    width = src.Width;
+                    height = src.Height;
+                }
+                using (System.Drawing.Bitmap scaled = new System.Drawing.Bitmap(width, height))
+                using (MemoryStream memory = new MemoryStream())
+                {
+                    using (System.Drawing.Graphics g = System.Drawing.Graphics.FromImage(scaled))
+                    {
+                        g.InterpolationMode = highQuality ? System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic : System.Drawing.Drawing2D.InterpolationMode.Bilinear;
+                        g.DrawImage(src, 0, 0, width, height);
+                    }
+                    scaled.Save(memory, ImageFormat.Png);
+                    memory.Position = 0;
+                    BitmapImage image = new BitmapImage();
+                    image.BeginInit();
+                    image.CacheOption = BitmapCacheOption.OnLoad;
+                    image.StreamSource = memory;
+                    image.EndInit();
+                    image.Freeze();
                     return image;
                 }
             }

@@ -118,7 +118,7 @@ namespace Fenvalix.Common {
 		// Calculated property for template,favorite, or group
 		public string? Tag {
 			get {
-				if (ItemID == (long)ETemplateCode.Favorites) {
+				if (ItemID == Constants.FAVORITE_RECS_GROUP) {
 					return "Favorites";
 				}
 				if (IsFavorite) {

@@ -1,10 +1,6 @@
-using DevExpress.Data;
-using DevExpress.XtraReports.UI;
-using DevExpress.Xpf.Printing;
 using DevExpress.XtraPrinting;
 
 using DevExpress.XtraPrintingLinks;
-using DevExpress.Xpf.PrintingLinks;
 
 using DevExpress.Xpf.Grid;
 using DevExpress.Spreadsheet;

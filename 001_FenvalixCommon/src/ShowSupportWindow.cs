@@ -35,7 +35,7 @@ namespace Fenvalix.Common
         private void ExitBtn_Click(object sender, RoutedEventArgs e)
         {
             ShutdownService.UnstableShutdownInProgress = true;
-            ShutdownService.RequestShutdown(isAppShutdown: true);
+            ShutdownService.RequestShutdown(canShutdown: true);
         }
 
         private void ContinueBtn_Click(object sender, RoutedEventArgs e)

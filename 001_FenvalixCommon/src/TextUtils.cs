@@ -126,11 +126,21 @@ namespace Fenvalix.Common
 
 
         /// <summary>
+        /// Packs a date as a number in the given order: Hungarian gives yyyymmdd, so 14 October
+        /// 2008 is 20081014 (081014 with twoDigitYear).
+        /// </summary>
+        public static int MakeDateInt(DateTime date, EDateOrder order, bool twoDigitYear)
+        {
+            int year = twoDigitYear ? date.Year % 100 : date.Year;
+            return year * 10000 + date.Month * 100 + date.Day;
+        }
+
+        /// <summary>
         /// Fix the directory separator of the given path
         /// </summary>
         /// <param name="pathstr"></param>
         /// <param name="bWantIt"></param>
-        public static void FixDirectorySeparator(ref string pathstr, bool bWantIt)
+        public static void FixDirectorySeparator(ref string pathstr, bool bWantIt = true)
         {
             // Only the platform separator is checked, so a path ending in the other slash counts
             // as having none. A null path throws here.

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.ObjectModel;
-using Fenvalix.Code.EPiconnectData.Util;
 
 namespace Fenvalix.Common
 {

@@ -1,4 +1,3 @@
-using Fenvalix.Net;
 using System;
 
 namespace Fenvalix.Common

@@ -69,9 +69,9 @@ Public Class AccessService
     ''' </summary>
     Private Sub MediaMessage(origmsg As Common.MediaErrorMessage)
         Dim NewUpgradeMessage As New Common.UpgradeStatusMessage()
-        NewUpgradeMessage.Action = Common.EConvMsgType.Information
+        NewUpgradeMessage.Action = Common.EConvMsgType.cvLog
         NewUpgradeMessage.Message = origmsg.ErrorMessage
-        NewUpgradeMessage.TypeMessage = Common.ELogPriority.Priority_Information
+        NewUpgradeMessage.TypeMessage = Common.ELogPriority.Information
         NewUpgradeMessage.ExceptionMsg = ""
         Messenger.Default.Send(NewUpgradeMessage)
     End Sub
@@ -83,20 +83,20 @@ Public Class AccessService
     Private Sub ProcessMessage(msg As Common.UpgradeStatusMessage)
 
         Select Case msg.Action
-            Case Common.EConvMsgType.Errors
+            Case Common.EConvMsgType.cvError
                 Select Case msg.TypeMessage
-                    Case Common.ELogPriority.Priority_Warning
+                    Case Common.ELogPriority.Warning
                         WarningFlag = True
-                    Case Common.ELogPriority.Priority_Error
+                    Case Common.ELogPriority.Error
                         ErrorFlag = True
                 End Select
-            Case Common.EConvMsgType.Information
+            Case Common.EConvMsgType.cvLog
                 Select Case msg.TypeMessage
-                    Case Common.ELogPriority.Priority_Error
+                    Case Common.ELogPriority.Error
                         ErrorFlag = True
-                    Case Common.ELogPriority.Priority_Warning
+                    Case Common.ELogPriority.Warning
                         WarningFlag = True
-                    Case Common.ELogPriority.Priority_Information
+                    Case Common.ELogPriority.Information
                         SuccessfulFlag = True
                 End Select
 
@@ -182,12 +182,12 @@ Public Class AccessService
             Catch ex As Exception
                 ' An exception returns before the version stamp is written, so the stored version
                 ' stays at its old value.
-                Dim UpgradeError = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Errors, .Message = "An error occurred during the version 3 portion of the upgrade process.", .ExceptionMsg = ex.Message}
+                Dim UpgradeError = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvError, .Message = "An error occurred during the version 3 portion of the upgrade process.", .ExceptionMsg = ex.Message}
                 Messenger.Default.Send(Of Common.UpgradeStatusMessage)(UpgradeError)
                 Return False
             End Try
         ElseIf upgradeReturn > DbLevelGoal Then 'downgrade not supported, 3.35 or earlier might not work with this version of database
-            Dim UpgradeError = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Errors, .Message = "Database cannot be updated.  From a newer software release.", .ExceptionMsg = ""}
+            Dim UpgradeError = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvError, .Message = "Database cannot be updated.  From a newer software release.", .ExceptionMsg = ""}
             Messenger.Default.Send(Of Common.UpgradeStatusMessage)(UpgradeError)
             Return False
         Else ' already at the latest rev of the DB
@@ -199,7 +199,7 @@ Public Class AccessService
             SystemDBInfoSet("3.48", Now.Date.ToString)
             Return True
         Else
-            Dim UpgradeError = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Information, .Message = "Version 3 database could not be updated to latest version.", .ExceptionMsg = ""}
+            Dim UpgradeError = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvLog, .Message = "Version 3 database could not be updated to latest version.", .ExceptionMsg = ""}
             Messenger.Default.Send(Of Common.UpgradeStatusMessage)(UpgradeError)
             Return False
         End If
@@ -214,10 +214,10 @@ Public Class AccessService
         Dim strLastUpdate As String = ""
         SystemDBInfoGet(strFenvalixVersion, strLastUpdate)
         Dim FenvalixVersion As eFenvalixVersion = ClzVersionParser(strFenvalixVersion)
-        Common.LogUtil.Log($"In UpgradeToV3   Version {FenvalixVersion}", Common.ELogPriority.Priority_Information)
+        Common.LogUtil.Log($"In UpgradeToV3   Version {FenvalixVersion}", Common.ELogPriority.Information)
         ' Sent before any legacy lookup, so every later message from this run goes to the same
         ' log.
-        Dim UpgradeMsg = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.LogName, .Message = "3", .ExceptionMsg = ""}
+        Dim UpgradeMsg = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvBeginConversion, .Message = "3", .ExceptionMsg = ""}
         Messenger.Default.Send(Of Common.UpgradeStatusMessage)(UpgradeMsg)
         If FenvalixVersion < 4 Then ' get legacy database path and open it
             If Not FindAndCheckLegacyDatabase() Then
@@ -225,9 +225,9 @@ Public Class AccessService
                 gstrLegacyDBName = ""
                 ' Legacy state is cleared and connections are closed before Abort is sent.
                 CloseConnections()
-                Dim ConvInfo = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Information, .Message = "Legacy Database was not found.", .ExceptionMsg = "", .Display = True}
+                Dim ConvInfo = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvLog, .Message = "Legacy Database was not found.", .ExceptionMsg = "", .Display = True}
                 Messenger.Default.Send(Of Common.UpgradeStatusMessage)(ConvInfo)
-                Dim ConvCancel = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Abort, .Message = "", .ExceptionMsg = ""}
+                Dim ConvCancel = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvEndConversion, .Message = "", .ExceptionMsg = ""}
                 Messenger.Default.Send(Of Common.UpgradeStatusMessage)(ConvCancel)
                 Return False
             Else
@@ -245,7 +245,7 @@ Public Class AccessService
             If gclsDALegacy IsNot Nothing AndAlso gclsDALegacy.Connection.State <> ConnectionState.Closed Then
                 gclsDALegacy.ConnectionClose()
             End If
-            Dim ConvCancel = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Abort, .Message = "", .ExceptionMsg = ""}
+            Dim ConvCancel = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvEndConversion, .Message = "", .ExceptionMsg = ""}
             Messenger.Default.Send(Of Common.UpgradeStatusMessage)(ConvCancel)
             Return False
         Else
@@ -259,9 +259,9 @@ Public Class AccessService
             ' Releasing the legacy object means the next run creates a fresh one.
             gclsDALegacy = Nothing
             CloseConnections()
-            Dim ConvInfo = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Information, .Message = "Version 3 database is the latest revision.", .ExceptionMsg = "", .Display = True}
+            Dim ConvInfo = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvLog, .Message = "Version 3 database is the latest revision.", .ExceptionMsg = "", .Display = True}
             Messenger.Default.Send(Of Common.UpgradeStatusMessage)(ConvInfo)
-            Common.LogUtil.Log("UpgradeToV3 Completed.", Common.ELogPriority.Priority_Information)
+            Common.LogUtil.Log("UpgradeToV3 Completed.", Common.ELogPriority.Information)
             Return True
 
         End If
@@ -270,7 +270,7 @@ Public Class AccessService
     Private Function StartFenvalix1Upgrade() As Boolean
 
         User_App_Data_Path = Fenvalix.Common.SystemInfo.FenvalixProgDataPath(True)
-        Common.LogUtil.Log($"StartFenvalixUpgrade with AppDataPath  {User_App_Data_Path}", Common.ELogPriority.Priority_Information)
+        Common.LogUtil.Log($"StartFenvalixUpgrade with AppDataPath  {User_App_Data_Path}", Common.ELogPriority.Information)
 
         Try
             ' Case-insensitive and replaces every occurrence, not just the extension:
@@ -299,7 +299,7 @@ Public Class AccessService
             End If
         Catch ex As Exception
             ' Names the type and method where the exception was raised.
-            Dim UpgradeError = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Errors, .Message = "Unable to start file conversion in: " & ex.TargetSite.ReflectedType.Name & "." & ex.TargetSite.Name, .ExceptionMsg = ex.Message}
+            Dim UpgradeError = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvError, .Message = "Unable to start file conversion in: " & ex.TargetSite.ReflectedType.Name & "." & ex.TargetSite.Name, .ExceptionMsg = ex.Message}
             Messenger.Default.Send(Of Common.UpgradeStatusMessage)(UpgradeError)
 
             Return False
@@ -310,7 +310,7 @@ Public Class AccessService
     ' convert fenvalix 1 to 3 
     Public Function ConvertFenvalixVer1DB(dbPath As String, ByRef v3DbPath As String) As Boolean
         Dim blnConversionSuccessful = False
-        Common.LogUtil.Log("ConvertFenvalixVer1DB:   Start", Common.ELogPriority.Priority_Information)
+        Common.LogUtil.Log("ConvertFenvalixVer1DB:   Start", Common.ELogPriority.Information)
         ' Never changed, so a converted version 1 file always records legacy as unused.
         Dim blnUseLegacy As Boolean = False
         gstrFenvalixDBNameToConvert = dbPath
@@ -359,10 +359,10 @@ Public Class AccessService
             End If
             If MessageBox.Show("Continue the database conversion (ignoring errors)?" & Environment.NewLine() & "(Recommended answer: No, and consult with support@vendor.example)", "FENVALIX Database Conversion", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
                 'user wants to continue with the correct information
-                Dim UpgradeStatus = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Information, .Message = "User decided to ignore errors from ver 1.23 conversion and continue the upgrade process.", .TypeMessage = Common.ELogPriority.Priority_Information, .Display = True}
+                Dim UpgradeStatus = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvLog, .Message = "User decided to ignore errors from ver 1.23 conversion and continue the upgrade process.", .TypeMessage = Common.ELogPriority.Information, .Display = True}
                 Messenger.Default.Send(Of Common.UpgradeStatusMessage)(UpgradeStatus)
             Else
-                Dim UpgradeStatus = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Information, .Message = "Database upgrade aborted by user due to errors", .TypeMessage = Common.ELogPriority.Priority_Information, .Display = True}
+                Dim UpgradeStatus = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvLog, .Message = "Database upgrade aborted by user due to errors", .TypeMessage = Common.ELogPriority.Information, .Display = True}
                 Messenger.Default.Send(Of Common.UpgradeStatusMessage)(UpgradeStatus)
                 blnConversionSuccessful = False
                 If Path.GetExtension(gstrFenvalixDBName).ToLower = ".cdbt" And IO.File.Exists(gstrFenvalixDBName) Then
@@ -383,10 +383,10 @@ Public Class AccessService
             End If
             If MessageBox.Show("Continue the database conversion (ignoring warnings)?", "FENVALIX Database Conversion", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
                 'user wants to continue with the correct information
-                Dim UpgradeStatus = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Information, .Message = "User decided to ignore warnings from ver 1.23 conversion and continue the upgrade process.", .TypeMessage = Common.ELogPriority.Priority_Information, .Display = True}
+                Dim UpgradeStatus = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvLog, .Message = "User decided to ignore warnings from ver 1.23 conversion and continue the upgrade process.", .TypeMessage = Common.ELogPriority.Information, .Display = True}
                 Messenger.Default.Send(Of Common.UpgradeStatusMessage)(UpgradeStatus)
             Else
-                Dim UpgradeStatus = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.Information, .Message = "Database upgrade aborted by user due to warnings.", .TypeMessage = Common.ELogPriority.Priority_Information, .Display = True}
+                Dim UpgradeStatus = New Common.UpgradeStatusMessage With {.Action = Common.EConvMsgType.cvLog, .Message = "Database upgrade aborted by user due to warnings.", .TypeMessage = Common.ELogPriority.Information, .Display = True}
                 Messenger.Default.Send(Of Common.UpgradeStatusMessage)(UpgradeStatus)
                 blnConversionSuccessful = False
                 If Path.GetExtension(gstrFenvalixDBName).ToLower = ".cdbt" And IO.File.Exists(gstrFenvalixDBName) Then

@@ -130,7 +130,7 @@ Partial Public Class CBLCensus
         ' A type of 0 or none is read from the stored document instead, which needs LinkFromID to
         ' parse as an Integer. For example "1234" is looked up, while "" or "12a" makes the
         ' function return Nothing rather than an empty DataSet.
-        If DocumentType = 0 Or DocumentType = Common.v3DocTypeEnum.none Then
+        If DocumentType = 0 Or DocumentType = Common.v3DocTypeEnum.dtNothing Then
             Dim clsDoc As New CBLDoc
             Dim intDocumentID As Integer
 
@@ -143,17 +143,18 @@ Partial Public Class CBLCensus
             End If
         End If
 
-        ' This remap runs before the main Select. TiledSourceScanDoc is therefore served by the US
-        ' 1900 branch (query C) and minuteBook by the US 1950wo branch (query A).
+        ' This remap runs before the main Select. dtAllCensusesEveryMember is therefore served by
+        ' the US branch of query C and dtAllCensusesHeadOfHousehold by the branch of query A, the
+        ' tables their entries are kept in.
         Select Case DocumentType
-            Case Common.v3DocTypeEnum.TiledSourceScanDoc
-                DocumentType = Common.v3DocTypeEnum.Census_US_1900
-            Case Common.v3DocTypeEnum.minuteBook
-                DocumentType = Common.v3DocTypeEnum.Census_US_1950wo
+            Case Common.v3DocTypeEnum.dtAllCensusesEveryMember
+                DocumentType = Common.v3DocTypeEnum.dtUS1900Census
+            Case Common.v3DocTypeEnum.dtAllCensusesHeadOfHousehold
+                DocumentType = Common.v3DocTypeEnum.dtUS1840Census
         End Select
 
         Select Case DocumentType
-            Case Common.v3DocTypeEnum.letter, Common.v3DocTypeEnum.minuteBook, Common.v3DocTypeEnum.TiledSourceScanDoc '3, 103, 104
+            Case Common.v3DocTypeEnum.dtAllCensuses, Common.v3DocTypeEnum.dtAllCensusesHeadOfHousehold, Common.v3DocTypeEnum.dtAllCensusesEveryMember '3, 103, 104
 
                 'Return data for all census or substitute record types
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
@@ -175,7 +176,7 @@ Partial Public Class CBLCensus
                 End If
             ' UK census years use the general people file link query, and in Business mode the
             ' shared business file link query.
-            Case Common.v3DocTypeEnum.Census_UK_1801, Common.v3DocTypeEnum.Census_UK_1831, Common.v3DocTypeEnum.Census_UK_1841, Common.v3DocTypeEnum.Census_UK_1851, Common.v3DocTypeEnum.Census_UK_1861, Common.v3DocTypeEnum.Census_UK_1871, Common.v3DocTypeEnum.Census_UK_1881, Common.v3DocTypeEnum.Census_UK_1891, Common.v3DocTypeEnum.Census_UK_1901, Common.v3DocTypeEnum.Census_UK_1911, Common.v3DocTypeEnum.Census_UK_1939, Common.v3DocTypeEnum.Census_UK_900 '11 through 21 and 135
+            Case Common.v3DocTypeEnum.dtGenericDocument, Common.v3DocTypeEnum.dtBirthRecord, Common.v3DocTypeEnum.dtCorrespondence, Common.v3DocTypeEnum.dtDeathRecord, Common.v3DocTypeEnum.dtDeed, Common.v3DocTypeEnum.dtFuneralRecord, Common.v3DocTypeEnum.dtMarriageRecord, Common.v3DocTypeEnum.dtNaturalization, Common.v3DocTypeEnum.dtPassengerListEarly, Common.v3DocTypeEnum.dtPassengerListLater, Common.v3DocTypeEnum.dtSSDI, Common.v3DocTypeEnum.dtResearch '11 through 21 and 135
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -183,7 +184,7 @@ Partial Public Class CBLCensus
                 ElseIf Mode = "Business" Then
                     strCensusSp = GET_SP_BUSINESS_FILE_LINK_BY_DOCUMENT_ID
                 End If
-            Case Common.v3DocTypeEnum.Census_UK_Carnarvon, Common.v3DocTypeEnum.Census_UK_Denbigh, Common.v3DocTypeEnum.Census_UK_Flint, Common.v3DocTypeEnum.Census_UK_Hereford, Common.v3DocTypeEnum.Census_UK_Merioneth, Common.v3DocTypeEnum.Census_UK_Montreal, Common.v3DocTypeEnum.Census_UK_WalesAbergeleYear, Common.v3DocTypeEnum.Census_UK_North_East '22 through 28 and 139
+            Case Common.v3DocTypeEnum.dtUK1841Census, Common.v3DocTypeEnum.dtUK1851Census, Common.v3DocTypeEnum.dtUK1861Census, Common.v3DocTypeEnum.dtUK1871Census, Common.v3DocTypeEnum.dtUK1881Census, Common.v3DocTypeEnum.dtUK1891Census, Common.v3DocTypeEnum.dtUK1901Census, Common.v3DocTypeEnum.dtUK1911Census '22 through 28 and 139
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -191,7 +192,7 @@ Partial Public Class CBLCensus
                 Else
                     strCensusSp = ""
                 End If
-            Case Common.v3DocTypeEnum.Census_FR_Algiers, Common.v3DocTypeEnum.Census_FR_AlgiersWmn, Common.v3DocTypeEnum.Census_FR_Bourganeuf, Common.v3DocTypeEnum.Census_FR_Bourganeuf_Batellerie, Common.v3DocTypeEnum.Census_FR_Brigueil, Common.v3DocTypeEnum.Census_FR_Cernousaille, Common.v3DocTypeEnum.Census_FR_Chateauponsac, Common.v3DocTypeEnum.Census_FR_Chateauponsac_ServiceMilitaire, Common.v3DocTypeEnum.Census_FR_Curzay_Monnaie_Chernac, Common.v3DocTypeEnum.Census_FR_Droux_la_Chapelle_Neuve, Common.v3DocTypeEnum.Census_FR_Janailhac, Common.v3DocTypeEnum.Census_FR_Jouac, Common.v3DocTypeEnum.Census_FR_Lezay, Common.v3DocTypeEnum.Census_FR_Mortemart, Common.v3DocTypeEnum.Census_FR_Nieul 'document type 29 through 43
+            Case Common.v3DocTypeEnum.dtFR1831Census, Common.v3DocTypeEnum.dtFR1836Census, Common.v3DocTypeEnum.dtFR1841Census, Common.v3DocTypeEnum.dtFR1846Census, Common.v3DocTypeEnum.dtFR1851Census, Common.v3DocTypeEnum.dtFR1856Census, Common.v3DocTypeEnum.dtFR1861Census, Common.v3DocTypeEnum.dtFR1866Census, Common.v3DocTypeEnum.dtFR1872Census, Common.v3DocTypeEnum.dtFR1876Census, Common.v3DocTypeEnum.dtFR1881Census, Common.v3DocTypeEnum.dtFR1886Census, Common.v3DocTypeEnum.dtFR1891Census, Common.v3DocTypeEnum.dtFR1896Census, Common.v3DocTypeEnum.dtFR1901Census 'document type 29 through 43
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -199,28 +200,28 @@ Partial Public Class CBLCensus
                 Else
                     strCensusSp = ""
                 End If
-            Case Common.v3DocTypeEnum.Census_FOR_Afton '44
+            Case Common.v3DocTypeEnum.dtGR1819Census '44
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 ' DocTypeIDStart and DocTypeIDEnd give the range of document types for the shared
                 ' FOR query. Here both are Census_FOR_Afton, so start and end are the same type.
-                prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("@DocTypeIDStart"), Common.v3DocTypeEnum.Census_FOR_Afton)
+                prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("@DocTypeIDStart"), Common.v3DocTypeEnum.dtGR1819Census)
                 ParamList.Add(prmAdd)
-                prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("@DocTypeIDEnd"), Common.v3DocTypeEnum.Census_FOR_Afton)
+                prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("@DocTypeIDEnd"), Common.v3DocTypeEnum.dtGR1819Census)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
                     strCensusSp = PFL_FOR_CENSUS_GET_BY_DOC_ID
                 Else
                     strCensusSp = ""
                 End If
-            Case Common.v3DocTypeEnum.Census_FOR_CardiffFromTramfy, Common.v3DocTypeEnum.Census_FOR_Lavernham '45 and 46
+            Case Common.v3DocTypeEnum.dtIR1901Census, Common.v3DocTypeEnum.dtIR1911Census '45 and 46
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 ' The range runs from Census_FOR_CardiffFromTramfy to Census_FOR_Lavernham,
                 ' whichever of the two the document is.
-                prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("@DocTypeIDStart"), Common.v3DocTypeEnum.Census_FOR_CardiffFromTramfy)
+                prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("@DocTypeIDStart"), Common.v3DocTypeEnum.dtIR1901Census)
                 ParamList.Add(prmAdd)
-                prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("@DocTypeIDEnd"), Common.v3DocTypeEnum.Census_FOR_Lavernham)
+                prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("@DocTypeIDEnd"), Common.v3DocTypeEnum.dtIR1911Census)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
                     strCensusSp = PFL_FOR_CENSUS_GET_BY_DOC_ID
@@ -228,7 +229,7 @@ Partial Public Class CBLCensus
                     strCensusSp = ""
                 End If
 
-            Case Common.v3DocTypeEnum.Census_For_VitalRecord_Death_England_1901, Common.v3DocTypeEnum.Census_For_VitalRecord_Death_England_1906, Common.v3DocTypeEnum.Census_For_VitalRecord_Death_England_1862_1901, Common.v3DocTypeEnum.Census_For_VitalRecord_Birth_Marriages_Deaths_Registered_England_1837
+            Case Common.v3DocTypeEnum.dtNRW1801Census, Common.v3DocTypeEnum.dtNRW1865Census, Common.v3DocTypeEnum.dtNRW1875Census, Common.v3DocTypeEnum.dtNRW1900Census
                 'document type 47 through 50
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
@@ -244,7 +245,7 @@ Partial Public Class CBLCensus
                     strCensusSp = ""
                 End If
 
-            Case Common.v3DocTypeEnum.Census_CAN_1825, Common.v3DocTypeEnum.Census_CAN_1834, Common.v3DocTypeEnum.Census_CAN_1851, Common.v3DocTypeEnum.Census_CAN_1861, Common.v3DocTypeEnum.Census_CAN_1871, Common.v3DocTypeEnum.Census_CAN_1881, Common.v3DocTypeEnum.Census_CAN_1891, Common.v3DocTypeEnum.Census_CAN_1901, Common.v3DocTypeEnum.Census_CAN_1911, Common.v3DocTypeEnum.Census_CAN_Indian_1901, Common.v3DocTypeEnum.Census_CAN_1921, Common.v3DocTypeEnum.Census_CAN_1842, Common.v3DocTypeEnum.Census_CAN_1906_Prairie, Common.v3DocTypeEnum.Census_CAN_1916_Prairie, Common.v3DocTypeEnum.Census_CAN_1926_Prairie ' 51 through 60, 65, 68, 126, 138 and 141
+            Case Common.v3DocTypeEnum.dtCAN1836Census, Common.v3DocTypeEnum.dtCAN1851Census, Common.v3DocTypeEnum.dtCAN1861Census, Common.v3DocTypeEnum.dtCAN1871Census, Common.v3DocTypeEnum.dtCAN1881Census, Common.v3DocTypeEnum.dtCAN1891Census, Common.v3DocTypeEnum.dtCAN1901Census, Common.v3DocTypeEnum.dtCAN1921CensusNL, Common.v3DocTypeEnum.dtCAN1935CensusNL, Common.v3DocTypeEnum.dtCAN1945CensusNL, Common.v3DocTypeEnum.dtCAN1871MortCensus, Common.v3DocTypeEnum.dtCAN1906Census, Common.v3DocTypeEnum.dtCAN1911Census, Common.v3DocTypeEnum.dtCAN1916Census, Common.v3DocTypeEnum.dtCAN1921Census ' 51 through 60, 65, 68, 126, 138 and 141
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -253,7 +254,7 @@ Partial Public Class CBLCensus
                     strCensusSp = ""
                 End If
             ' Unlike the CAN types above, this group has a separate Business query.
-            Case Common.v3DocTypeEnum.Census_CAN_1941, Common.v3DocTypeEnum.Census_CAN_1951, Common.v3DocTypeEnum.Census_CAN_1961, Common.v3DocTypeEnum.Census_CAN_1971, Common.v3DocTypeEnum.Census_CAN_Electoral_1935, Common.v3DocTypeEnum.Census_CAN_1931  '61, 62, 63, 64, 66 and 67
+            Case Common.v3DocTypeEnum.dtCAN1871AgCensus, Common.v3DocTypeEnum.dtCAN1871BldgCensus, Common.v3DocTypeEnum.dtCAN1901BldgCensus, Common.v3DocTypeEnum.dtCAN1871IndustrialCensus, Common.v3DocTypeEnum.dtCAN1861AgCensus, Common.v3DocTypeEnum.dtCAN1871ManCensus  '61, 62, 63, 64, 66 and 67
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -262,7 +263,7 @@ Partial Public Class CBLCensus
                     strCensusSp = PFL_CAN_CENSUS_GET_BY_DOC_ID_A_BUS
                 End If
 
-            Case Common.v3DocTypeEnum.Census_US_1776_NewYork_Tax, Common.v3DocTypeEnum.Census_US_1776_NewYork, Common.v3DocTypeEnum.Census_US_1776_NewJersey, Common.v3DocTypeEnum.Census_US_1830, Common.v3DocTypeEnum.Census_US_1850soundex, Common.v3DocTypeEnum.Census_US_1880soundex '69-71, 74, 78, 105
+            Case Common.v3DocTypeEnum.dtUS1790Census, Common.v3DocTypeEnum.dtUS1800Census, Common.v3DocTypeEnum.dtUS1820Census, Common.v3DocTypeEnum.dtUS1850Census, Common.v3DocTypeEnum.dtUS1860Census, Common.v3DocTypeEnum.dtUS1810Census '69-71, 74, 78, 105
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -271,7 +272,7 @@ Partial Public Class CBLCensus
                     strCensusSp = ""
                 End If
 
-            Case Common.v3DocTypeEnum.Census_US_1820, Common.v3DocTypeEnum.Census_US_1950wo '72 and 73
+            Case Common.v3DocTypeEnum.dtUS1830Census, Common.v3DocTypeEnum.dtUS1840Census '72 and 73
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -282,7 +283,7 @@ Partial Public Class CBLCensus
 
             ' In Business mode this group uses the B business query; modes other than People and
             ' Business leave the name empty.
-            Case Common.v3DocTypeEnum.Census_US_1819Revolutionary, Common.v3DocTypeEnum.Census_US_1840, Common.v3DocTypeEnum.Census_US_1850, Common.v3DocTypeEnum.Census_US_1860, Common.v3DocTypeEnum.Census_US_1870, Common.v3DocTypeEnum.Census_US_1880, Common.v3DocTypeEnum.Census_US_1880_CensusExtension, Common.v3DocTypeEnum.Census_US_1900soundex, Common.v3DocTypeEnum.Census_US_1910soundex, Common.v3DocTypeEnum.Census_US_Passenger_Lists '75-77, 79-82, 93, 106 and 107
+            Case Common.v3DocTypeEnum.dtUS1850ManCensus, Common.v3DocTypeEnum.dtUS1850MortCensus, Common.v3DocTypeEnum.dtUS1860AgCensus, Common.v3DocTypeEnum.dtUS1870AgCensus, Common.v3DocTypeEnum.dtUS1870Census, Common.v3DocTypeEnum.dtUS1870ManCensus, Common.v3DocTypeEnum.dtUS1870MortCensus, Common.v3DocTypeEnum.dtUS1850AgCensus, Common.v3DocTypeEnum.dtUS1860ManCensus, Common.v3DocTypeEnum.dtUS1860MortCensus '75-77, 79-82, 93, 106 and 107
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -290,7 +291,7 @@ Partial Public Class CBLCensus
                 ElseIf Mode = "Business" Then
                     strCensusSp = PFL_US_CENSUS_GET_BY_DOC_ID_B_BUS
                 End If
-            Case Common.v3DocTypeEnum.Census_US_1870Mortality, Common.v3DocTypeEnum.Census_US_1880Mortality, Common.v3DocTypeEnum.Census_US_1890Veterans, Common.v3DocTypeEnum.Census_US_1900, Common.v3DocTypeEnum.Census_US_1910, Common.v3DocTypeEnum.Census_US_1920, Common.v3DocTypeEnum.Census_US_1930, Common.v3DocTypeEnum.Census_US_1930_Agriculture, Common.v3DocTypeEnum.Census_US_1940, Common.v3DocTypeEnum.Census_Canada_1906 '85, 87-92, 108, 110 and 140
+            Case Common.v3DocTypeEnum.dtUS1880Census, Common.v3DocTypeEnum.dtUS1880MortCensus, Common.v3DocTypeEnum.dtUS1890Census, Common.v3DocTypeEnum.dtUS1900Census, Common.v3DocTypeEnum.dtUS1910Census, Common.v3DocTypeEnum.dtUS1920Census, Common.v3DocTypeEnum.dtUS1930Census, Common.v3DocTypeEnum.dtUS1885Census, Common.v3DocTypeEnum.dtUS1885MortCensus, Common.v3DocTypeEnum.dtUS1940Census '85, 87-92, 108, 110 and 140
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -298,7 +299,7 @@ Partial Public Class CBLCensus
                 Else
                     strCensusSp = ""
                 End If
-            Case Common.v3DocTypeEnum.Census_US_1950 '84
+            Case Common.v3DocTypeEnum.dtUS1880DDDCensus '84
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -306,7 +307,7 @@ Partial Public Class CBLCensus
                 Else
                     strCensusSp = ""
                 End If
-            Case Common.v3DocTypeEnum.Census_US_1790, Common.v3DocTypeEnum.Census_US_1800, Common.v3DocTypeEnum.Census_US_1810, Common.v3DocTypeEnum.Census_US_Draft_WWI '83,86, 109 and 111
+            Case Common.v3DocTypeEnum.dtUS1880AgCensus, Common.v3DocTypeEnum.dtUS1880ManCensus1, Common.v3DocTypeEnum.dtUS1885ManCensus1, Common.v3DocTypeEnum.dtUS1885AgCensus '83,86, 109 and 111
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -314,7 +315,7 @@ Partial Public Class CBLCensus
                 ElseIf Mode = "Business" Then
                     strCensusSp = PFL_US_CENSUS_GET_BY_DOC_ID_E_BUS
                 End If
-            Case Common.v3DocTypeEnum.Census_US_Church, Common.v3DocTypeEnum.Census_US_WWI_Enlistment_Signups 'document type 112 and 113
+            Case Common.v3DocTypeEnum.dtUS1880ManCensus2, Common.v3DocTypeEnum.dtUS1885ManCensus2 'document type 112 and 113
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -324,7 +325,7 @@ Partial Public Class CBLCensus
                 End If
             ' Person pictures share the census-substitute people query. In Business mode they use
             ' the general business file link query.
-            Case Common.v3DocTypeEnum.Picture_PersonModern, Common.v3DocTypeEnum.Picture_GravesideService, Common.v3DocTypeEnum.Picture_PersonPaper, Common.v3DocTypeEnum.Picture_PersonAlbum, Common.v3DocTypeEnum.Picture_PersonFamilyOrGroup, Common.v3DocTypeEnum.Picture_PersonAlbum_Slide, Common.v3DocTypeEnum.Picture_PersonOnGravestonePhoto, Common.v3DocTypeEnum.Picture_PersonTintype, Common.v3DocTypeEnum.Picture_PersonDaguerreotype, Common.v3DocTypeEnum.Picture_PersonAmbrotype, Common.v3DocTypeEnum.Picture_PersonCabinetCard '6-10, 120-125
+            Case Common.v3DocTypeEnum.dtDirectory, Common.v3DocTypeEnum.dtIrishValuation, Common.v3DocTypeEnum.dtTaxRecord, Common.v3DocTypeEnum.dtIrishTithe, Common.v3DocTypeEnum.dtVotersList, Common.v3DocTypeEnum.dtDirReligious, Common.v3DocTypeEnum.dtDirSchool, Common.v3DocTypeEnum.dtDirPopulation, Common.v3DocTypeEnum.dtDirFarm, Common.v3DocTypeEnum.dtDirBusPopulation, Common.v3DocTypeEnum.dtDirBusFarm '6-10, 120-125
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then
@@ -333,7 +334,7 @@ Partial Public Class CBLCensus
                     strCensusSp = GET_SP_BUSINESS_FILE_LINK_BY_DOCUMENT_ID
                 End If
 
-            Case Common.v3DocTypeEnum.Picture_TM_StoneGravestone, Common.v3DocTypeEnum.Picture_TM_Mausoleum, Common.v3DocTypeEnum.Picture_TM_Plaque, Common.v3DocTypeEnum.Picture_TM_puc  '127-130
+            Case Common.v3DocTypeEnum.dtPhoto, Common.v3DocTypeEnum.dtPhotoBus, Common.v3DocTypeEnum.dtMap, Common.v3DocTypeEnum.dtMapBus  '127-130
                 ' These photo types bind LinkFromID as PhotoFileID rather than DocumentID, so the
                 ' caller's ID is treated as a photo file ID here.
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("PhotoFileID"), LinkFromID)
@@ -346,7 +347,7 @@ Partial Public Class CBLCensus
 
             ' Books and newspapers use the plain file link query for each mode, with no census
             ' detail.
-            Case Common.v3DocTypeEnum.book, Common.v3DocTypeEnum.Newspaper_DateOfEvent, Common.v3DocTypeEnum.Newspaper_DateOfPublication '1, 131 and 132
+            Case Common.v3DocTypeEnum.dtBuilding, Common.v3DocTypeEnum.dtBuildingPeople, Common.v3DocTypeEnum.dtBuildingBusiness '1, 131 and 132
                 prmAdd = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("DocumentID"), LinkFromID)
                 ParamList.Add(prmAdd)
                 If Mode = "People" Then

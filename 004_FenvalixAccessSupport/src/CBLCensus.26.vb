@@ -11,7 +11,7 @@ Partial Public Class CBLCensus
     ''' </summary>
     Public Sub USCensusDetailParametersFill_E2(ByVal Actiontype As enmActionTypes, ByVal USCensus As USCensusDetails_E)
         '19Nov2021
-        With clsDA.mcomCommand.Parameters
+        With gclsDAFenvalix.mcomCommand.Parameters
 
             ' On add, ID is the first parameter, so the insert text must list ID as its first
             ' column.

@@ -51,10 +51,10 @@ Partial Public Class CBLCensus
 
         ' If not supplied, lookup the document type
         Dim strCmd As String = String.Empty
-        ' A type of 0 or dtNONE means the caller did not supply it, so it is read from the
+        ' A type of 0 or dtNothing means the caller did not supply it, so it is read from the
         ' document record named by LinkFromID. A LinkFromID that is not an integer ends the call
         ' here with 0, before any parameter is touched.
-        If DocumentType = 0 OrElse DocumentType = v3DocTypeEnum.dtNONE Then
+        If DocumentType = 0 OrElse DocumentType = v3DocTypeEnum.dtNothing Then
             Dim clsDoc As New CBLDoc()
             Dim lngDocID As Integer
             If Integer.TryParse(LinkFromID, lngDocID) Then
@@ -74,7 +74,7 @@ Partial Public Class CBLCensus
         ' only labels.
         Select Case DocumentType
 
-            Case v3DocTypeEnum.dtALLCENSUS_GB, v3DocTypeEnum.dtALLCENSUS_IR
+            Case v3DocTypeEnum.dtAllCensuses, v3DocTypeEnum.dtAllCensusesHeadOfHousehold, v3DocTypeEnum.dtAllCensusesEveryMember
                 ' The next ID is the table's highest ID plus one; for example, a highest ID of 41
                 ' gives 42. The same rule is used by every Case except US_F.
                 udtPeopleFileLinkAllCensus.ID = MaxIDGet(PFL_ALL_CENSUS_TABLE_NAME, "ID") + 1
@@ -95,8 +95,8 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_ALL_CENSUS_INSERT
 
-            Case v3DocTypeEnum.dtCENSUS_BILL, v3DocTypeEnum.dtCENSUS_BILL_TRAVEL, v3DocTypeEnum.dtCENSUS_EXCISE, v3DocTypeEnum.dtCENSUS_EXCISE_TRAVEL, _
-                 v3DocTypeEnum.dtCENSUS_EXEMSCH, v3DocTypeEnum.dtCENSUS_EXEMSCH_TRAVEL, v3DocTypeEnum.dtCENSUS_HIST, v3DocTypeEnum.dtCENSUS_HIST_TRAVEL, v3DocTypeEnum.dtCENSUS_LIBREC, v3DocTypeEnum.dtCENSUS_LIBREL, v3DocTypeEnum.dtCENSUS_MILITIA, v3DocTypeEnum.dtDOCUMENT_GRABAGE
+            Case v3DocTypeEnum.dtGenericDocument, v3DocTypeEnum.dtBirthRecord, v3DocTypeEnum.dtCorrespondence, v3DocTypeEnum.dtDeathRecord, _
+                 v3DocTypeEnum.dtDeed, v3DocTypeEnum.dtFuneralRecord, v3DocTypeEnum.dtMarriageRecord, v3DocTypeEnum.dtNaturalization, v3DocTypeEnum.dtPassengerListEarly, v3DocTypeEnum.dtPassengerListLater, v3DocTypeEnum.dtSSDI, v3DocTypeEnum.dtResearch
                 udtPeopleFileLinkDocuments.ID = MaxIDGet(PFL_DOCUMENTS_TABLE_NAME, "ID") + 1
                 NewID = udtPeopleFileLinkDocuments.ID
 
@@ -113,7 +113,7 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_DOCUMENTS_INSERT
 
-            Case v3DocTypeEnum.dtCENSUSUK_BAPBURMARR, v3DocTypeEnum.dtCENSUSUK_BILL, v3DocTypeEnum.dtCENSUSUK_DEEDINDVAS, v3DocTypeEnum.dtCENSUSUK_DEEDINDVBARG_P, v3DocTypeEnum.dtCENSUSUK_GRANTNAME, v3DocTypeEnum.dtCENSUSUK_INDIA, v3DocTypeEnum.dtCENSUSUK_IRISH, v3DocTypeEnum.dtCENSUSUK_NEWS
+            Case v3DocTypeEnum.dtUK1841Census, v3DocTypeEnum.dtUK1851Census, v3DocTypeEnum.dtUK1861Census, v3DocTypeEnum.dtUK1871Census, v3DocTypeEnum.dtUK1881Census, v3DocTypeEnum.dtUK1891Census, v3DocTypeEnum.dtUK1901Census, v3DocTypeEnum.dtUK1911Census
                 udtPeopleFileLinkUKCensus.ID = MaxIDGet(PFL_UK_CENSUS_TABLE_NAME, "ID") + 1
                 NewID = udtPeopleFileLinkUKCensus.ID
 
@@ -132,8 +132,8 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_UK_CENSUS_INSERT
 
-            Case v3DocTypeEnum.dtCENSUSFR_ACTECON, v3DocTypeEnum.dtCENSUSFR_ACTENQ, v3DocTypeEnum.dtCENSUSFR_ACTMAR, v3DocTypeEnum.dtCENSUSFR_ACTNAIS, v3DocTypeEnum.dtCENSUSFR_ACTRELIG, v3DocTypeEnum.dtCENSUSFR_DOCETAT, v3DocTypeEnum.dtCENSUSFR_GREFIE, v3DocTypeEnum.dtCENSUSFR_MINU, _
-                 v3DocTypeEnum.dtCENSUSFR_PASS_ARTI, v3DocTypeEnum.dtCENSUSFR_AUTO, v3DocTypeEnum.dtCENSUSFR_MEDA, v3DocTypeEnum.dtCENSUSFR_NOTA, v3DocTypeEnum.dtCENSUSFR_PERI, v3DocTypeEnum.dtCENSUSFR_RUE, v3DocTypeEnum.dtCENSUSFR_TEMOIGNAGE
+            Case v3DocTypeEnum.dtFR1831Census, v3DocTypeEnum.dtFR1836Census, v3DocTypeEnum.dtFR1841Census, v3DocTypeEnum.dtFR1846Census, v3DocTypeEnum.dtFR1851Census, v3DocTypeEnum.dtFR1856Census, v3DocTypeEnum.dtFR1861Census, v3DocTypeEnum.dtFR1866Census, _
+                 v3DocTypeEnum.dtFR1872Census, v3DocTypeEnum.dtFR1876Census, v3DocTypeEnum.dtFR1881Census, v3DocTypeEnum.dtFR1886Census, v3DocTypeEnum.dtFR1891Census, v3DocTypeEnum.dtFR1896Census, v3DocTypeEnum.dtFR1901Census
                 udtPeopleFileLinkFRCensus.ID = MaxIDGet(PFL_FR_CENSUS_TABLE_NAME, "ID") + 1
                 NewID = udtPeopleFileLinkFRCensus.ID
 
@@ -152,7 +152,7 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_FR_CENSUS_INSERT
 
-            Case v3DocTypeEnum.dtCENSUSFOR_BILL
+            Case v3DocTypeEnum.dtGR1819Census
                 ' The three FOR Cases share one table and one insert query, so they draw from a
                 ' single ID sequence.
                 udtPeopleFileLinkFORCensus.ID = MaxIDGet(PFL_FOR_CENSUS_TABLE_NAME, "ID") + 1
@@ -174,7 +174,7 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_FOR_CENSUS_INSERT
 
-            Case v3DocTypeEnum.dtCENSUSFOR_PNG, v3DocTypeEnum.dtCENSUS_FINLAN
+            Case v3DocTypeEnum.dtIR1901Census, v3DocTypeEnum.dtIR1911Census
                 udtPeopleFileLinkFORCensus_A.ID = MaxIDGet(PFL_FOR_CENSUS_TABLE_NAME, "ID") + 1
                 NewID = udtPeopleFileLinkFORCensus_A.ID
 
@@ -194,7 +194,7 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_FOR_CENSUS_INSERT
 
-            Case v3DocTypeEnum.dtCENSUSFOR_ARG, v3DocTypeEnum.dtCENSUS_CHID, v3DocTypeEnum.dtCENSUS_CLOTHING, v3DocTypeEnum.dtCENSUSFOR_URU
+            Case v3DocTypeEnum.dtNRW1801Census, v3DocTypeEnum.dtNRW1865Census, v3DocTypeEnum.dtNRW1875Census, v3DocTypeEnum.dtNRW1900Census
                 udtPeopleFileLinkFORCensus_B.ID = MaxIDGet(PFL_FOR_CENSUS_TABLE_NAME, "ID") + 1
                 NewID = udtPeopleFileLinkFORCensus_B.ID
 
@@ -213,9 +213,9 @@ Partial Public Class CBLCensus
                 strCmd = PFL_FOR_CENSUS_INSERT
 
 
-            Case v3DocTypeEnum.dtCENSUSCAN_1963CENSUS, v3DocTypeEnum.dtCENSUSCAN_1970CENSUS_DRAFT, v3DocTypeEnum.dtCENSUSCAN_1970CENSUS_LAST, v3DocTypeEnum.dtCENSUSCAN_1980CENSUS_MICROF, _
-                v3DocTypeEnum.dtCENSUSCAN_1990CENSUS_MICROF, v3DocTypeEnum.dtCENSUSCAN_1995CENSUS, v3DocTypeEnum.dtCENSUSCAN_CLOTHING, v3DocTypeEnum.dtCENSUSCAN_INDIV_TAXROLL, v3DocTypeEnum.dtCENSUSCAN_IMMIGR, v3DocTypeEnum.dtCENSUSCAN_MARRCERT, v3DocTypeEnum.dtCENSUSCAN_MERCHANT_GIVEAWAY, v3DocTypeEnum.dtCENSUSCAN_PERSONAL, v3DocTypeEnum.dtCENSUSCAN_TAXROLL, _
-                v3DocTypeEnum.dtCENSUSCAN_VOTERSLIST, v3DocTypeEnum.dtCENSUSCAN_LANDGRANT
+            Case v3DocTypeEnum.dtCAN1836Census, v3DocTypeEnum.dtCAN1851Census, v3DocTypeEnum.dtCAN1861Census, v3DocTypeEnum.dtCAN1871Census, _
+                v3DocTypeEnum.dtCAN1881Census, v3DocTypeEnum.dtCAN1891Census, v3DocTypeEnum.dtCAN1901Census, v3DocTypeEnum.dtCAN1921CensusNL, v3DocTypeEnum.dtCAN1935CensusNL, v3DocTypeEnum.dtCAN1945CensusNL, v3DocTypeEnum.dtCAN1871MortCensus, v3DocTypeEnum.dtCAN1906Census, v3DocTypeEnum.dtCAN1911Census, _
+                v3DocTypeEnum.dtCAN1916Census, v3DocTypeEnum.dtCAN1921Census
                 udtPeopleFileLinkCANCensus.ID = MaxIDGet(PFL_CAN_CENSUS_TABLE_NAME, "ID") + 1
                 NewID = udtPeopleFileLinkCANCensus.ID
 
@@ -236,7 +236,7 @@ Partial Public Class CBLCensus
             ' This group can link to a business, as can the US_B, US_E and US_F groups. Their
             ' queries take a business ID as the fourth parameter in place of DocumentTypeID, so
             ' they receive no document type.
-            Case v3DocTypeEnum.dtCENSUSCAN_AUSTRALIA, v3DocTypeEnum.dtCENSUSCAN_AUST_CLOTHING, v3DocTypeEnum.dtCENSUSCAN_EMIG, v3DocTypeEnum.dtCENSUSCAN_HOMESTEADER, v3DocTypeEnum.dtCENSUSCAN_MILITARY, v3DocTypeEnum.dtCENSUSCAN_SA
+            Case v3DocTypeEnum.dtCAN1871AgCensus, v3DocTypeEnum.dtCAN1871BldgCensus, v3DocTypeEnum.dtCAN1901BldgCensus, v3DocTypeEnum.dtCAN1871IndustrialCensus, v3DocTypeEnum.dtCAN1861AgCensus, v3DocTypeEnum.dtCAN1871ManCensus
                 udtPeopleFileLinkCANCensus_A.ID = MaxIDGet(PFL_CAN_CENSUS_TABLE_NAME_A, "ID") + 1
                 NewID = udtPeopleFileLinkCANCensus_A.ID
 
@@ -263,7 +263,7 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_CAN_CENSUS_INSERT_A
 
-            Case v3DocTypeEnum.dtCENSUSUS_NAT_ACQUIST, v3DocTypeEnum.dtCENSUSUS_PNG, v3DocTypeEnum.dtCENSUSUS_PROB_CASE, v3DocTypeEnum.dtCENSUSUS_NEWSPAPER, v3DocTypeEnum.dtCENSUSUS_SERVICEREC, v3DocTypeEnum.dtCENSUS_UNIFORM
+            Case v3DocTypeEnum.dtUS1790Census, v3DocTypeEnum.dtUS1800Census, v3DocTypeEnum.dtUS1820Census, v3DocTypeEnum.dtUS1850Census, v3DocTypeEnum.dtUS1860Census, v3DocTypeEnum.dtUS1810Census
                 udtPeopleFileLinkUSCensus.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME, "ID") + 1
                 NewID = udtPeopleFileLinkUSCensus.ID
 
@@ -282,7 +282,7 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_US_CENSUS_INSERT
 
-            Case v3DocTypeEnum.dtCENSUSUS_BDAY, v3DocTypeEnum.dtCENSUSUS_DIVORCE
+            Case v3DocTypeEnum.dtUS1830Census, v3DocTypeEnum.dtUS1840Census
                 udtPeopleFileLinkUSCensus_A.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_A, "ID") + 1
                 NewID = udtPeopleFileLinkUSCensus_A.ID
 
@@ -301,8 +301,8 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_US_CENSUS_INSERT_A
 
-            Case v3DocTypeEnum.dtCENSUSUSMIL_COURT, v3DocTypeEnum.dtCENSUSUSMIL_LETTER, v3DocTypeEnum.dtCENSUSUSMIL_GEN, v3DocTypeEnum.dtCENSUSUSMIL_1811, v3DocTypeEnum.dtCENSUSUSMIL_OTHER, _
-                                v3DocTypeEnum.dtCENSUS_REGIMENTS, v3DocTypeEnum.dtCENSUSUSMIL_MST, v3DocTypeEnum.dtCENSUSUSMIL_1812, v3DocTypeEnum.dtCENSUSUSMIL_1846, v3DocTypeEnum.dtCENSUSUSMIL_1857_1866
+            Case v3DocTypeEnum.dtUS1850ManCensus, v3DocTypeEnum.dtUS1850MortCensus, v3DocTypeEnum.dtUS1860AgCensus, v3DocTypeEnum.dtUS1870AgCensus, v3DocTypeEnum.dtUS1870Census, _
+                                v3DocTypeEnum.dtUS1870ManCensus, v3DocTypeEnum.dtUS1870MortCensus, v3DocTypeEnum.dtUS1850AgCensus, v3DocTypeEnum.dtUS1860ManCensus, v3DocTypeEnum.dtUS1860MortCensus
                 udtPeopleFileLinkUSCensus_B.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_B, "ID") + 1
                 NewID = udtPeopleFileLinkUSCensus_B.ID
 
@@ -329,8 +329,8 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_US_CENSUS_INSERT_B
 
-            Case v3DocTypeEnum.dtCENSUSUSMIL_1813, v3DocTypeEnum.dtCENSUSUSMIL_1814, v3DocTypeEnum.dtCENSUSUSMIL_1815_1837, v3DocTypeEnum.dtCENSUSUSMIL_1848_56, _
-                v3DocTypeEnum.dtCENSUSUSMIL_1867_68, v3DocTypeEnum.dtCENSUSUSMIL_1869_89, v3DocTypeEnum.dtCENSUSUSMIL_1890_FORWARD, v3DocTypeEnum.dtCENSUSUS_INDIAN_TRADE, v3DocTypeEnum.dtCENSUSUS_1796_1811, v3DocTypeEnum.dtCENSUS_USMILCNCRC
+            Case v3DocTypeEnum.dtUS1880Census, v3DocTypeEnum.dtUS1880MortCensus, v3DocTypeEnum.dtUS1890Census, v3DocTypeEnum.dtUS1900Census, _
+                v3DocTypeEnum.dtUS1910Census, v3DocTypeEnum.dtUS1920Census, v3DocTypeEnum.dtUS1930Census, v3DocTypeEnum.dtUS1885Census, v3DocTypeEnum.dtUS1885MortCensus, v3DocTypeEnum.dtUS1940Census
                 udtPeopleFileLinkUSCensus_C.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_C, "ID") + 1
                 NewID = udtPeopleFileLinkUSCensus_C.ID
 
@@ -349,7 +349,7 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_US_CENSUS_INSERT_C
 
-            Case v3DocTypeEnum.dtCENSUSUS_BILL
+            Case v3DocTypeEnum.dtUS1880DDDCensus
                 udtPeopleFileLinkUSCensus_D.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_D, "ID") + 1
                 NewID = udtPeopleFileLinkUSCensus_D.ID
 
@@ -368,7 +368,7 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_US_CENSUS_INSERT_D
 
-            Case v3DocTypeEnum.dtCENSUSUSMIL_PERHUG, v3DocTypeEnum.dtCENSUSUSMIL_1861_65, v3DocTypeEnum.dtCENSUSUSMIL_GALT, v3DocTypeEnum.dtCENSUS_MILITARY_DRAFT
+            Case v3DocTypeEnum.dtUS1880AgCensus, v3DocTypeEnum.dtUS1880ManCensus1, v3DocTypeEnum.dtUS1885ManCensus1, v3DocTypeEnum.dtUS1885AgCensus
                 udtPeopleFileLinkUSCensus_E.ID = MaxIDGet(PFL_US_CENSUS_TABLE_NAME_E, "ID") + 1
                 NewID = udtPeopleFileLinkUSCensus_E.ID
 
@@ -396,7 +396,7 @@ Partial Public Class CBLCensus
                 End With
                 strCmd = PFL_US_CENSUS_INSERT_E
 
-            Case v3DocTypeEnum.dtCENSUSUSMIL_1872NAMES, v3DocTypeEnum.dtCENSUSUSMIL_1875NAMES
+            Case v3DocTypeEnum.dtUS1880ManCensus2, v3DocTypeEnum.dtUS1885ManCensus2
                 ' This ID is not drawn from a table. It is the last value placed in mintID by a
                 ' US_E link or by CensusUpdate on this instance, or 0 if neither has run. A US_E
                 ' link must therefore come first on the same instance when the two records are
@@ -426,7 +426,7 @@ Partial Public Class CBLCensus
                 strCmd = PFL_US_CENSUS_INSERT_F
 
 
-            Case v3DocTypeEnum.dtCENSUS_SUBST_ANTIQUE, v3DocTypeEnum.dtCENSUS_SUBST_BOOK, v3DocTypeEnum.dtCENSUS_SUBST_DIARY, v3DocTypeEnum.dtCENSUS_SUBST_OBITUARY, v3DocTypeEnum.dtCENSUS_SUBST_PHOTO, v3DocTypeEnum.dtCENSUS_SUBST_HARRIS_LEVEL, v3DocTypeEnum.dtCENSUS_SUBST_ENGLISH_ORIGIN, v3DocTypeEnum.dtCENSUS_SUBST_CHINESE_EXPLOSION, v3DocTypeEnum.dtCENSUS_SUBST_JAPAN_JAGER, v3DocTypeEnum.dtCENSUS_SUBST_OTHER_LANGUAGE, v3DocTypeEnum.dtCENSUS_SUBST_MISC
+            Case v3DocTypeEnum.dtDirectory, v3DocTypeEnum.dtIrishValuation, v3DocTypeEnum.dtTaxRecord, v3DocTypeEnum.dtIrishTithe, v3DocTypeEnum.dtVotersList, v3DocTypeEnum.dtDirReligious, v3DocTypeEnum.dtDirSchool, v3DocTypeEnum.dtDirPopulation, v3DocTypeEnum.dtDirFarm, v3DocTypeEnum.dtDirBusPopulation, v3DocTypeEnum.dtDirBusFarm
                 udtPeopleFileLinkCensusSubs.ID = MaxIDGet(PFL_CENSUS_SUBST_TABLE_NAME, "ID") + 1
                 NewID = udtPeopleFileLinkCensusSubs.ID
 

@@ -25,17 +25,17 @@ Partial Public Class CBLCensus
         ' update query needs its delete and get queries checked there as well.
         Select Case DocumentType
 
-            Case v3DocTypeEnum.cenNewYorkState,
-               v3DocTypeEnum.cenNewYorkCity,
-               v3DocTypeEnum.cenUnitedStates,
-               v3DocTypeEnum.cenMassachusetts,
-               v3DocTypeEnum.cenPennsylvania,
-               v3DocTypeEnum.cenRhodeIsland,
-               v3DocTypeEnum.cenMaine,
-               v3DocTypeEnum.cenNewHampshire,
-               v3DocTypeEnum.cenNewJersey,
-               v3DocTypeEnum.cenWyoming,
-               v3DocTypeEnum.cenNewYorkState_1900
+            Case v3DocTypeEnum.dtGenericDocument,
+               v3DocTypeEnum.dtBirthRecord,
+               v3DocTypeEnum.dtCorrespondence,
+               v3DocTypeEnum.dtDeathRecord,
+               v3DocTypeEnum.dtDeed,
+               v3DocTypeEnum.dtFuneralRecord,
+               v3DocTypeEnum.dtMarriageRecord,
+               v3DocTypeEnum.dtNaturalization,
+               v3DocTypeEnum.dtPassengerListEarly,
+               v3DocTypeEnum.dtPassengerListLater,
+               v3DocTypeEnum.dtSSDI, v3DocTypeEnum.dtResearch
 
                 Dim docDetail As DocumentsDetails = CType(CensusDetail, DocumentsDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
@@ -43,14 +43,14 @@ Partial Public Class CBLCensus
                 strSQL = PFL_DOCUMENTS_UPDATE
                 intPersonID = docDetail.PersonID
 
-            Case v3DocTypeEnum.cenEngEWScotNI,
-                 v3DocTypeEnum.cenIreland,
-                 v3DocTypeEnum.cenEngland,
-                 v3DocTypeEnum.cenSCOTLAND,
-                 v3DocTypeEnum.cenWales,
-                 v3DocTypeEnum.cenNorthernIreland,
-                 v3DocTypeEnum.cenTasmania,
-                 v3DocTypeEnum.cenUKMilitary
+            Case v3DocTypeEnum.dtUK1841Census,
+                 v3DocTypeEnum.dtUK1851Census,
+                 v3DocTypeEnum.dtUK1861Census,
+                 v3DocTypeEnum.dtUK1871Census,
+                 v3DocTypeEnum.dtUK1881Census,
+                 v3DocTypeEnum.dtUK1891Census,
+                 v3DocTypeEnum.dtUK1901Census,
+                 v3DocTypeEnum.dtUK1911Census
 
                 Dim ukDetail As UKCensusDetails = CType(CensusDetail, UKCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
@@ -58,20 +58,20 @@ Partial Public Class CBLCensus
                 strSQL = PFL_UK_CENSUS_UPDATE
                 intPersonID = ukDetail.PersonID
 
-            Case v3DocTypeEnum.cenFRMetropole,
-                 v3DocTypeEnum.cenFRMilitary,
-                 v3DocTypeEnum.cenFRIsraelites,
-                   v3DocTypeEnum.cenFRMaritime,
-                   v3DocTypeEnum.cenFRAlgiers,
-                   v3DocTypeEnum.cenFRColsAmerique,
-                   v3DocTypeEnum.cenFRTunis,
-                   v3DocTypeEnum.cenFRMayotte,
-                   v3DocTypeEnum.cenFRMadagascar,
-                   v3DocTypeEnum.cenFRIndochinois,
-                   v3DocTypeEnum.cenFRAllierPostWWI,
-                   v3DocTypeEnum.cenFRAllierPostWWII,
-                   v3DocTypeEnum.cenFRColClerksPostWWII,
-                   v3DocTypeEnum.cenFRMaritimeCasualties
+            Case v3DocTypeEnum.dtFR1831Census,
+                 v3DocTypeEnum.dtFR1836Census,
+                 v3DocTypeEnum.dtFR1841Census,
+                   v3DocTypeEnum.dtFR1846Census,
+                   v3DocTypeEnum.dtFR1851Census,
+                   v3DocTypeEnum.dtFR1856Census,
+                   v3DocTypeEnum.dtFR1861Census,
+                   v3DocTypeEnum.dtFR1866Census,
+                   v3DocTypeEnum.dtFR1872Census,
+                   v3DocTypeEnum.dtFR1876Census,
+                   v3DocTypeEnum.dtFR1881Census,
+                   v3DocTypeEnum.dtFR1886Census,
+                   v3DocTypeEnum.dtFR1891Census,
+                   v3DocTypeEnum.dtFR1896Census, v3DocTypeEnum.dtFR1901Census
 
                 Dim frDetail As FRCensusDetails = CType(CensusDetail, FRCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
@@ -79,13 +79,13 @@ Partial Public Class CBLCensus
                 strSQL = PFL_FR_CENSUS_UPDATE
                 intPersonID = frDetail.PersonID
 
-            Case v3DocTypeEnum.cenFORFrankfurt,
-                 v3DocTypeEnum.cenFORHeidelberg,
-                 v3DocTypeEnum.cenFORSchillerhohe,
-                 v3DocTypeEnum.cenFORWildflecken,
-                 v3DocTypeEnum.cenFORRemagen,
-                 v3DocTypeEnum.cenFORMunich,
-                 v3DocTypeEnum.cenFORMeerbeck
+            Case v3DocTypeEnum.dtGR1819Census,
+                 v3DocTypeEnum.dtIR1901Census,
+                 v3DocTypeEnum.dtIR1911Census,
+                 v3DocTypeEnum.dtNRW1801Census,
+                 v3DocTypeEnum.dtNRW1865Census,
+                 v3DocTypeEnum.dtNRW1875Census,
+                 v3DocTypeEnum.dtNRW1900Census
 
                 Dim forDetail As FORCensusDetails = CType(CensusDetail, FORCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
@@ -93,14 +93,14 @@ Partial Public Class CBLCensus
                 strSQL = PFL_FOR_CENSUS_UPDATE
                 intPersonID = forDetail.PersonID
 
-            Case v3DocTypeEnum.cenCAN1901,
-                 v3DocTypeEnum.cenCAN1906,
-                 v3DocTypeEnum.cenCAN1911,
-                 v3DocTypeEnum.cenCAN1916,
-                 v3DocTypeEnum.cenCAN1921,
-                 v3DocTypeEnum.cenCAN1926,
-                 v3DocTypeEnum.cenCAN1931,
-                 v3DocTypeEnum.cenCanadianHomeFarms
+            Case v3DocTypeEnum.dtCAN1836Census,
+                 v3DocTypeEnum.dtCAN1851Census,
+                 v3DocTypeEnum.dtCAN1861Census,
+                 v3DocTypeEnum.dtCAN1871Census,
+                 v3DocTypeEnum.dtCAN1881Census,
+                 v3DocTypeEnum.dtCAN1891Census,
+                 v3DocTypeEnum.dtCAN1901Census,
+                 v3DocTypeEnum.dtCAN1871MortCensus
 
                 Dim cnDetail As CANCensusDetails = CType(CensusDetail, CANCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
@@ -112,32 +112,32 @@ Partial Public Class CBLCensus
             ' These types share CANCensusDetails with the Canadian types but use the _2 fill and
             ' query. CensusUnLink deletes them through PFL_CAN_CENSUS_DELETE, the same query used
             ' for the Canadian types.
-            Case v3DocTypeEnum.cenGerOHL,
-                 v3DocTypeEnum.cenGerHeuerhof,
-                 v3DocTypeEnum.cenGerOredein,
-                 v3DocTypeEnum.cenGerV44,
-                 v3DocTypeEnum.cenNZ1945
+            Case v3DocTypeEnum.dtCAN1921CensusNL,
+                 v3DocTypeEnum.dtCAN1935CensusNL,
+                 v3DocTypeEnum.dtCAN1911Census,
+                 v3DocTypeEnum.dtCAN1921Census,
+                 v3DocTypeEnum.dtCAN1945CensusNL
                 Dim cnDetail As CANCensusDetails = CType(CensusDetail, CANCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
                 CANCensusDetailParametersFill_2(enmActionTypes.atUpdate, cnDetail)
                 strSQL = PFL_CAN_CENSUS_UPDATE_2
                 intPersonID = cnDetail.PersonID
 
-            Case v3DocTypeEnum.cenCANMaritimeCasualties
+            Case v3DocTypeEnum.dtCAN1906Census, v3DocTypeEnum.dtCAN1916Census
                 Dim cnDetail As CANCensusDetails = CType(CensusDetail, CANCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
                 CANCensusDetailParametersFill_3(enmActionTypes.atUpdate, cnDetail)
                 strSQL = PFL_CAN_CENSUS_UPDATE_3
                 intPersonID = cnDetail.PersonID
 
-            Case v3DocTypeEnum.cenAT, v3DocTypeEnum.cenPlacesofWorship, v3DocTypeEnum.cenVoterRegistration
+            Case v3DocTypeEnum.dtCAN1871AgCensus, v3DocTypeEnum.dtCAN1871IndustrialCensus, v3DocTypeEnum.dtCAN1861AgCensus
                 Dim cafDetail As CANCensusDetails_A = CType(CensusDetail, CANCensusDetails_A)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
                 CANCensusDetailParametersFill_A1(enmActionTypes.atUpdate, cafDetail)
                 strSQL = PFL_CAN_CENSUS_UPDATE_A1
                 intPersonID = cafDetail.PersonID
 
-            Case v3DocTypeEnum.cenAudD, v3DocTypeEnum.cenMilitary, v3DocTypeEnum.cenYukon
+            Case v3DocTypeEnum.dtCAN1871BldgCensus, v3DocTypeEnum.dtCAN1901BldgCensus, v3DocTypeEnum.dtCAN1871ManCensus
                 Dim cafDetail As CANCensusDetails_A = CType(CensusDetail, CANCensusDetails_A)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
                 CANCensusDetailParametersFill_A2(enmActionTypes.atUpdate, cafDetail)
@@ -147,7 +147,7 @@ Partial Public Class CBLCensus
             ' All US groups below take USCensusDetails, USCensusDetails_E or USCensusDetails_F.
             ' Each group has its own fill routine and query, and they must stay paired: _A fill
             ' with UPDATE_A, and so on.
-            Case v3DocTypeEnum.cenUS1790, v3DocTypeEnum.cenUS1800, v3DocTypeEnum.cenUS1810, v3DocTypeEnum.cenUS1820, v3DocTypeEnum.cenUS1850, v3DocTypeEnum.cenUS1880, v3DocTypeEnum.cenUSIndex
+            Case v3DocTypeEnum.dtUS1790Census, v3DocTypeEnum.dtUS1800Census, v3DocTypeEnum.dtUS1810Census, v3DocTypeEnum.dtUS1820Census, v3DocTypeEnum.dtUS1850Census, v3DocTypeEnum.dtUS1860Census, v3DocTypeEnum.dtUS1860Census
 
                 Dim usDetail As USCensusDetails = CType(CensusDetail, USCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
@@ -155,50 +155,50 @@ Partial Public Class CBLCensus
                 strSQL = PFL_US_CENSUS_UPDATE
                 intPersonID = usDetail.PersonID
 
-            Case v3DocTypeEnum.cenUS1830, v3DocTypeEnum.cenUS1840
+            Case v3DocTypeEnum.dtUS1830Census, v3DocTypeEnum.dtUS1840Census, v3DocTypeEnum.dtAllCensusesHeadOfHousehold
                 Dim usDetail As USCensusDetails = CType(CensusDetail, USCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
                 USCensusDetailParametersFill_A(enmActionTypes.atUpdate, usDetail)
                 strSQL = PFL_US_CENSUS_UPDATE_A
                 intPersonID = usDetail.PersonID
 
-            Case v3DocTypeEnum.cenRevolutionaryWar,
-                 v3DocTypeEnum.cenWar1812,
-                 v3DocTypeEnum.cenUSMindexusa,
-                 v3DocTypeEnum.cenCherokeeRoll,
-                 v3DocTypeEnum.cenUS1930,
-                 v3DocTypeEnum.cenUS1940
+            Case v3DocTypeEnum.dtUS1850ManCensus,
+                 v3DocTypeEnum.dtUS1850MortCensus,
+                 v3DocTypeEnum.dtUS1860AgCensus,
+                 v3DocTypeEnum.dtUS1870AgCensus,
+                 v3DocTypeEnum.dtUS1870Census,
+                 v3DocTypeEnum.dtUS1870ManCensus, v3DocTypeEnum.dtUS1870MortCensus, v3DocTypeEnum.dtUS1850AgCensus, v3DocTypeEnum.dtUS1860ManCensus, v3DocTypeEnum.dtUS1860MortCensus
                 Dim usDetail As USCensusDetails = CType(CensusDetail, USCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
                 USCensusDetailParametersFill_B(enmActionTypes.atUpdate, usDetail)
                 strSQL = PFL_US_CENSUS_UPDATE_B
                 intPersonID = usDetail.PersonID
 
-            Case v3DocTypeEnum.cenMississippiSchedules1860,
-                 v3DocTypeEnum.cenMississippiSchedules1870,
-                 v3DocTypeEnum.cenALSchedules1850,
-                 v3DocTypeEnum.cenSouthAmComputed,
-                 v3DocTypeEnum.cenUS1791,
-                 v3DocTypeEnum.cenUS1792,
-                 v3DocTypeEnum.cenUS1793,
-                 v3DocTypeEnum.cenPension1828,
-                 v3DocTypeEnum.cenUS1838,
-                 v3DocTypeEnum.cenUSPrison,
-                 v3DocTypeEnum.cenAr1900
+            Case v3DocTypeEnum.dtUS1880Census,
+                 v3DocTypeEnum.dtUS1880MortCensus,
+                 v3DocTypeEnum.dtUS1890Census,
+                 v3DocTypeEnum.dtUS1900Census,
+                 v3DocTypeEnum.dtUS1910Census,
+                 v3DocTypeEnum.dtUS1920Census,
+                 v3DocTypeEnum.dtUS1930Census,
+                 v3DocTypeEnum.dtUS1885Census,
+                 v3DocTypeEnum.dtUS1885MortCensus,
+                 v3DocTypeEnum.dtUS1940Census,
+                 v3DocTypeEnum.dtUS1940Census, v3DocTypeEnum.dtAllCensusesEveryMember
                 Dim usDetail As USCensusDetails = CType(CensusDetail, USCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
                 USCensusDetailParametersFill_C(enmActionTypes.atUpdate, usDetail)
                 strSQL = PFL_US_CENSUS_UPDATE_C
                 intPersonID = usDetail.PersonID
 
-            Case v3DocTypeEnum.cenALSchedules1860
+            Case v3DocTypeEnum.dtUS1880DDDCensus
                 Dim usDetail As USCensusDetails = CType(CensusDetail, USCensusDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
                 USCensusDetailParametersFill_D(enmActionTypes.atUpdate, usDetail)
                 strSQL = PFL_US_CENSUS_UPDATE_D
                 intPersonID = usDetail.PersonID
 
-            Case v3DocTypeEnum.censtPH, v3DocTypeEnum.cenUSPH
+            Case v3DocTypeEnum.dtUS1880AgCensus, v3DocTypeEnum.dtUS1885AgCensus
                 Dim usDetail As USCensusDetails_E = CType(CensusDetail, USCensusDetails_E)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
                 USCensusDetailParametersFill_E1(enmActionTypes.atUpdate, usDetail)
@@ -209,7 +209,7 @@ Partial Public Class CBLCensus
             ' outside the Try below, so an OleDbException from it is not reported as a duplicate
             ' record. The second update is only filled here and is executed by the shared call
             ' after End Select.
-            Case v3DocTypeEnum.cenUS1860, v3DocTypeEnum.cenUS
+            Case v3DocTypeEnum.dtUS1880ManCensus1, v3DocTypeEnum.dtUS1885ManCensus1
                 With gclsDAFenvalix
                     Dim usDetail As USCensusDetails_E = CType(CensusDetail, USCensusDetails_E)
                     'update primary census data
@@ -227,9 +227,9 @@ Partial Public Class CBLCensus
                     USCensusDetailParametersFill_E3(enmActionTypes.atUpdate, usDetail)
                     intPersonID = usDetail.PersonID
                 End With
-            ' This case works like the cenUS1860 case above. F1 runs here outside the Try, and the
+            ' This case works like the dtUS1880ManCensus1 case above. F1 runs here outside the Try, and the
             ' count that is returned comes from F2.
-            Case v3DocTypeEnum.cenNYCMA, v3DocTypeEnum.cenPA
+            Case v3DocTypeEnum.dtUS1880ManCensus2, v3DocTypeEnum.dtUS1885ManCensus2
                 With gclsDAFenvalix
                     Dim usDetail As USCensusDetails_F = CType(CensusDetail, USCensusDetails_F)
                     'update primary census data
@@ -246,7 +246,7 @@ Partial Public Class CBLCensus
                     intPersonID = usDetail.PersonID
                 End With
 
-            Case v3DocTypeEnum.cenNewSweden, v3DocTypeEnum.cenNorway, v3DocTypeEnum.cenDenmark, v3DocTypeEnum.cenIceland, v3DocTypeEnum.cenGreenland, v3DocTypeEnum.cenFaroeIslands, v3DocTypeEnum.cenFinland, v3DocTypeEnum.cenISW, v3DocTypeEnum.cenNLDE, v3DocTypeEnum.cenNLNH, v3DocTypeEnum.cenNLGR, v3DocTypeEnum.cenNLDR
+            Case v3DocTypeEnum.dtDirectory, v3DocTypeEnum.dtIrishValuation, v3DocTypeEnum.dtTaxRecord, v3DocTypeEnum.dtIrishTithe, v3DocTypeEnum.dtVotersList, v3DocTypeEnum.dtDirReligious, v3DocTypeEnum.dtDirSchool, v3DocTypeEnum.dtDirPopulation, v3DocTypeEnum.dtDirFarm, v3DocTypeEnum.dtDirBusPopulation, v3DocTypeEnum.dtDirBusFarm, v3DocTypeEnum.dtDirBusFarm
 
                 Dim csDetail As CensusSubstDetails = CType(CensusDetail, CensusSubstDetails)
                 gclsDAFenvalix.mcomCommand.Parameters.Clear()
@@ -291,7 +291,7 @@ Partial Public Class CBLCensus
 
         ' When the caller does not know the type, it is read from the stored document with this
         ' ID. That lookup happens before the type picks the queries below.
-        If DocumentType = v3DocTypeEnum.None OrElse DocumentType = v3DocTypeEnum.None Then
+        If DocumentType = v3DocTypeEnum.dtNothing OrElse DocumentType = v3DocTypeEnum.dtNothing Then
 
             DocumentType = New CBLDoc().DocumentGetType(ID, gclsDAFenvalix)
 
@@ -305,139 +305,139 @@ Partial Public Class CBLCensus
 
         Select Case DocumentType
 
-            ' cenJefferson and cenMadison are handled only here, since CensusUpdate has no branch
-            ' for them. They reuse the US _A and _C delete and get queries.
-            Case v3DocTypeEnum.cenJefferson
+            ' These two types are matched here first; they take the same US _A and _C delete and
+            ' get queries as their groups below.
+            Case v3DocTypeEnum.dtUS1830Census
                 strDelSQL = PFL_US_CENSUS_DELETE_A
                 strGetSQL = PFL_US_CENSUS_GET_BY_ID_A
 
-            Case v3DocTypeEnum.cenMadison
+            Case v3DocTypeEnum.dtUS1880Census
                 strDelSQL = PFL_US_CENSUS_DELETE_C
                 strGetSQL = PFL_US_CENSUS_GET_BY_ID_C
 
-            Case v3DocTypeEnum.cenNewYorkState,
-               v3DocTypeEnum.cenNewYorkCity,
-               v3DocTypeEnum.cenUnitedStates,
-               v3DocTypeEnum.cenMassachusetts,
-               v3DocTypeEnum.cenPennsylvania,
-               v3DocTypeEnum.cenRhodeIsland,
-               v3DocTypeEnum.cenMaine,
-               v3DocTypeEnum.cenNewJersey,
-               v3DocTypeEnum.cenNewHampshire,
-               v3DocTypeEnum.cenWyoming,
-               v3DocTypeEnum.cenNewYorkState_1900
+            Case v3DocTypeEnum.dtGenericDocument,
+               v3DocTypeEnum.dtBirthRecord,
+               v3DocTypeEnum.dtCorrespondence,
+               v3DocTypeEnum.dtDeathRecord,
+               v3DocTypeEnum.dtDeed,
+               v3DocTypeEnum.dtFuneralRecord,
+               v3DocTypeEnum.dtMarriageRecord,
+               v3DocTypeEnum.dtPassengerListEarly,
+               v3DocTypeEnum.dtNaturalization,
+               v3DocTypeEnum.dtPassengerListLater,
+               v3DocTypeEnum.dtSSDI, v3DocTypeEnum.dtResearch
                 strDelSQL = PFL_DOCUMENTS_DELETE
                 strGetSQL = PFL_DOCUMENTS_GET_BY_ID
 
-            Case v3DocTypeEnum.cenEngEWScotNI,
-                 v3DocTypeEnum.cenIreland,
-                 v3DocTypeEnum.cenEngland,
-                 v3DocTypeEnum.cenSCOTLAND,
-                 v3DocTypeEnum.cenWales,
-                 v3DocTypeEnum.cenNorthernIreland,
-                 v3DocTypeEnum.cenTasmania,
-                 v3DocTypeEnum.cenUKMilitary
+            Case v3DocTypeEnum.dtUK1841Census,
+                 v3DocTypeEnum.dtUK1851Census,
+                 v3DocTypeEnum.dtUK1861Census,
+                 v3DocTypeEnum.dtUK1871Census,
+                 v3DocTypeEnum.dtUK1881Census,
+                 v3DocTypeEnum.dtUK1891Census,
+                 v3DocTypeEnum.dtUK1901Census,
+                 v3DocTypeEnum.dtUK1911Census
                 strDelSQL = PFL_UK_CENSUS_DELETE
                 strGetSQL = PFL_UK_CENSUS_GET_BY_ID
 
-            Case v3DocTypeEnum.cenFRMetropole,
-                 v3DocTypeEnum.cenFRMilitary,
-                 v3DocTypeEnum.cenFRIsraelites,
-                   v3DocTypeEnum.cenFRMaritime,
-                   v3DocTypeEnum.cenFRAlgiers,
-                   v3DocTypeEnum.cenFRColsAmerique,
-                   v3DocTypeEnum.cenFRTunis,
-                   v3DocTypeEnum.cenFRMayotte,
-                   v3DocTypeEnum.cenFRMadagascar,
-                   v3DocTypeEnum.cenFRIndochinois,
-                   v3DocTypeEnum.cenFRAllierPostWWI,
-                   v3DocTypeEnum.cenFRAllierPostWWII,
-                   v3DocTypeEnum.cenFRColClerksPostWWII,
-                   v3DocTypeEnum.cenFRMaritimeCasualties
+            Case v3DocTypeEnum.dtFR1831Census,
+                 v3DocTypeEnum.dtFR1836Census,
+                 v3DocTypeEnum.dtFR1841Census,
+                   v3DocTypeEnum.dtFR1846Census,
+                   v3DocTypeEnum.dtFR1851Census,
+                   v3DocTypeEnum.dtFR1856Census,
+                   v3DocTypeEnum.dtFR1861Census,
+                   v3DocTypeEnum.dtFR1866Census,
+                   v3DocTypeEnum.dtFR1872Census,
+                   v3DocTypeEnum.dtFR1876Census,
+                   v3DocTypeEnum.dtFR1881Census,
+                   v3DocTypeEnum.dtFR1886Census,
+                   v3DocTypeEnum.dtFR1891Census,
+                   v3DocTypeEnum.dtFR1896Census, v3DocTypeEnum.dtFR1901Census
 
                 strDelSQL = PFL_FR_CENSUS_DELETE
                 strGetSQL = PFL_FR_CENSUS_GET_BY_ID
 
-            Case v3DocTypeEnum.cenFORFrankfurt,
-                 v3DocTypeEnum.cenFORHeidelberg,
-                 v3DocTypeEnum.cenFORSchillerhohe,
-                 v3DocTypeEnum.cenFORWildflecken,
-                 v3DocTypeEnum.cenFORRemagen,
-                 v3DocTypeEnum.cenFORMunich,
-                 v3DocTypeEnum.cenFORMeerbeck
+            Case v3DocTypeEnum.dtGR1819Census,
+                 v3DocTypeEnum.dtIR1901Census,
+                 v3DocTypeEnum.dtIR1911Census,
+                 v3DocTypeEnum.dtNRW1801Census,
+                 v3DocTypeEnum.dtNRW1865Census,
+                 v3DocTypeEnum.dtNRW1875Census,
+                 v3DocTypeEnum.dtNRW1900Census
 
                 strDelSQL = PFL_FOR_CENSUS_DELETE
                 strGetSQL = PFL_FOR_CENSUS_GET_BY_ID
 
             ' Canadian, German, NZ and Canadian maritime types all share one delete. In
             ' CensusUpdate, however, they are split across three fill routines and update queries.
-            Case v3DocTypeEnum.cenCAN1901,
-                 v3DocTypeEnum.cenCAN1906,
-                 v3DocTypeEnum.cenCAN1911,
-                 v3DocTypeEnum.cenCAN1916,
-                 v3DocTypeEnum.cenCAN1921,
-                 v3DocTypeEnum.cenCAN1926,
-                 v3DocTypeEnum.cenCAN1931,
-                 v3DocTypeEnum.cenCanadianHomeFarms,
-                 v3DocTypeEnum.cenGerOHL,
-                 v3DocTypeEnum.cenGerHeuerhof,
-                 v3DocTypeEnum.cenGerOredein,
-                 v3DocTypeEnum.cenGerV44,
-                 v3DocTypeEnum.cenCANMaritimeCasualties,
-                 v3DocTypeEnum.cenNZ1945
+            Case v3DocTypeEnum.dtCAN1836Census,
+                 v3DocTypeEnum.dtCAN1851Census,
+                 v3DocTypeEnum.dtCAN1861Census,
+                 v3DocTypeEnum.dtCAN1871Census,
+                 v3DocTypeEnum.dtCAN1881Census,
+                 v3DocTypeEnum.dtCAN1891Census,
+                 v3DocTypeEnum.dtCAN1901Census,
+                 v3DocTypeEnum.dtCAN1871MortCensus,
+                 v3DocTypeEnum.dtCAN1921CensusNL,
+                 v3DocTypeEnum.dtCAN1935CensusNL,
+                 v3DocTypeEnum.dtCAN1911Census,
+                 v3DocTypeEnum.dtCAN1921Census,
+                 v3DocTypeEnum.dtCAN1906Census, v3DocTypeEnum.dtCAN1916Census,
+                 v3DocTypeEnum.dtCAN1945CensusNL
                 strDelSQL = PFL_CAN_CENSUS_DELETE
                 strGetSQL = PFL_CAN_CENSUS_GET_BY_ID
 
-            Case v3DocTypeEnum.cenAT, v3DocTypeEnum.cenAudD, v3DocTypeEnum.cenMilitary, v3DocTypeEnum.cenYukon, v3DocTypeEnum.cenPlacesofWorship, v3DocTypeEnum.cenVoterRegistration
+            Case v3DocTypeEnum.dtCAN1871AgCensus, v3DocTypeEnum.dtCAN1871BldgCensus, v3DocTypeEnum.dtCAN1901BldgCensus, v3DocTypeEnum.dtCAN1871ManCensus, v3DocTypeEnum.dtCAN1871IndustrialCensus, v3DocTypeEnum.dtCAN1861AgCensus
                 strDelSQL = PFL_CAN_CENSUS_DELETE_A
                 strGetSQL = PFL_CAN_CENSUS_GET_BY_ID_A
 
-            Case v3DocTypeEnum.cenUS1790, v3DocTypeEnum.cenUS1800, v3DocTypeEnum.cenUS1810, v3DocTypeEnum.cenUS1820, v3DocTypeEnum.cenUS1850, v3DocTypeEnum.cenUS1880, v3DocTypeEnum.cenUSIndex
+            Case v3DocTypeEnum.dtUS1790Census, v3DocTypeEnum.dtUS1800Census, v3DocTypeEnum.dtUS1810Census, v3DocTypeEnum.dtUS1820Census, v3DocTypeEnum.dtUS1850Census, v3DocTypeEnum.dtUS1860Census, v3DocTypeEnum.dtUS1860Census
                 strDelSQL = PFL_US_CENSUS_DELETE
                 strGetSQL = PFL_US_CENSUS_GET_BY_ID
 
-            Case v3DocTypeEnum.cenUS1830, v3DocTypeEnum.cenUS1840
+            Case v3DocTypeEnum.dtUS1830Census, v3DocTypeEnum.dtUS1840Census, v3DocTypeEnum.dtAllCensusesHeadOfHousehold
                 strDelSQL = PFL_US_CENSUS_DELETE_A
                 strGetSQL = PFL_US_CENSUS_GET_BY_ID_A
 
-            Case v3DocTypeEnum.cenRevolutionaryWar,
-                 v3DocTypeEnum.cenWar1812,
-                 v3DocTypeEnum.cenUSMindexusa,
-                 v3DocTypeEnum.cenCherokeeRoll,
-                 v3DocTypeEnum.cenUS1930,
-                 v3DocTypeEnum.cenUS1940
+            Case v3DocTypeEnum.dtUS1850ManCensus,
+                 v3DocTypeEnum.dtUS1850MortCensus,
+                 v3DocTypeEnum.dtUS1860AgCensus,
+                 v3DocTypeEnum.dtUS1870AgCensus,
+                 v3DocTypeEnum.dtUS1870Census,
+                 v3DocTypeEnum.dtUS1870ManCensus, v3DocTypeEnum.dtUS1870MortCensus, v3DocTypeEnum.dtUS1850AgCensus, v3DocTypeEnum.dtUS1860ManCensus, v3DocTypeEnum.dtUS1860MortCensus
                 strDelSQL = PFL_US_CENSUS_DELETE_B
                 strGetSQL = PFL_US_CENSUS_GET_BY_ID_B
 
-            Case v3DocTypeEnum.cenMississippiSchedules1860,
-                 v3DocTypeEnum.cenMississippiSchedules1870,
-                 v3DocTypeEnum.cenALSchedules1850,
-                 v3DocTypeEnum.cenSouthAmComputed,
-                 v3DocTypeEnum.cenUS1791,
-                 v3DocTypeEnum.cenUS1792,
-                 v3DocTypeEnum.cenUS1793,
-                 v3DocTypeEnum.cenPension1828,
-                 v3DocTypeEnum.cenUS1838,
-                 v3DocTypeEnum.cenUSPrison,
-                 v3DocTypeEnum.cenAr1900
+            Case v3DocTypeEnum.dtUS1880Census,
+                 v3DocTypeEnum.dtUS1880MortCensus,
+                 v3DocTypeEnum.dtUS1890Census,
+                 v3DocTypeEnum.dtUS1900Census,
+                 v3DocTypeEnum.dtUS1910Census,
+                 v3DocTypeEnum.dtUS1920Census,
+                 v3DocTypeEnum.dtUS1930Census,
+                 v3DocTypeEnum.dtUS1885Census,
+                 v3DocTypeEnum.dtUS1885MortCensus,
+                 v3DocTypeEnum.dtUS1940Census,
+                 v3DocTypeEnum.dtUS1940Census, v3DocTypeEnum.dtAllCensusesEveryMember
                 strDelSQL = PFL_US_CENSUS_DELETE_C
                 strGetSQL = PFL_US_CENSUS_GET_BY_ID_C
 
-            Case v3DocTypeEnum.cenALSchedules1860
+            Case v3DocTypeEnum.dtUS1880DDDCensus
                 strDelSQL = PFL_US_CENSUS_DELETE_D
                 strGetSQL = PFL_US_CENSUS_GET_BY_ID_D
 
-            ' One delete covers all four E types. In CensusUpdate, censtPH and cenUSPH use E1,
-            ' while cenUS1860 and cenUS use E2 followed by E3.
-            Case v3DocTypeEnum.censtPH, v3DocTypeEnum.cenUSPH, v3DocTypeEnum.cenUS1860, v3DocTypeEnum.cenUS
+            ' One delete covers all four E types. In CensusUpdate, the agriculture types use E1,
+            ' while the first manufacturing types use E2 followed by E3.
+            Case v3DocTypeEnum.dtUS1880AgCensus, v3DocTypeEnum.dtUS1885AgCensus, v3DocTypeEnum.dtUS1880ManCensus1, v3DocTypeEnum.dtUS1885ManCensus1
                 strDelSQL = PFL_US_CENSUS_DELETE_E
                 strGetSQL = PFL_US_CENSUS_GET_BY_ID_E
 
-            Case v3DocTypeEnum.cenNYCMA, v3DocTypeEnum.cenPA
+            Case v3DocTypeEnum.dtUS1880ManCensus2, v3DocTypeEnum.dtUS1885ManCensus2
                 strDelSQL = PFL_US_CENSUS_DELETE_F
                 strGetSQL = PFL_US_CENSUS_GET_BY_ID_F
 
-            Case v3DocTypeEnum.cenNewSweden, v3DocTypeEnum.cenNorway, v3DocTypeEnum.cenDenmark, v3DocTypeEnum.cenIceland, v3DocTypeEnum.cenGreenland, v3DocTypeEnum.cenFaroeIslands, v3DocTypeEnum.cenFinland, v3DocTypeEnum.cenISW, v3DocTypeEnum.cenNLDE, v3DocTypeEnum.cenNLNH, v3DocTypeEnum.cenNLGR, v3DocTypeEnum.cenNLDR
+            Case v3DocTypeEnum.dtDirectory, v3DocTypeEnum.dtIrishValuation, v3DocTypeEnum.dtTaxRecord, v3DocTypeEnum.dtIrishTithe, v3DocTypeEnum.dtVotersList, v3DocTypeEnum.dtDirReligious, v3DocTypeEnum.dtDirSchool, v3DocTypeEnum.dtDirPopulation, v3DocTypeEnum.dtDirFarm, v3DocTypeEnum.dtDirBusPopulation, v3DocTypeEnum.dtDirBusFarm, v3DocTypeEnum.dtDirBusFarm
                 strDelSQL = PFL_CENSUS_SUBST_DELETE
                 strGetSQL = PFL_CENSUS_SUBST_GET_BY_ID
 

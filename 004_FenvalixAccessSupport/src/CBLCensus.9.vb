@@ -28,7 +28,7 @@ Partial Public Class CBLCensus
           objParamParentList = New System.Collections.ArrayList
           ' OLE DB binds parameters by their position, not their name. The ID is placed by its
           ' order in the list, and it is the only entry.
-          objParam = New System.Data.OleDb.OleDbParameter(Common.FieldNameToParamName("ID"), ID)
+          objParam = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("ID"), ID)
           objParamParentList.Add(objParam)
           Dim rsCensus As New DataSet
           rsCensus = daFenvalix.SPExecute(sSQLStr, COLEDBDataAccess.CommandExecuteEnum.enmExecuteQuery, objParamParentList)
@@ -230,11 +230,11 @@ Partial Public Class CBLCensus
             CensusDetails.DeathMonthID = IIf(IsDBNull(.Item("DeathMonthID")), 0, .Item("DeathMonthID"))
             CensusDetails.Married12MonthID = IIf(IsDBNull(.Item("Married12MonthID")), 0, .Item("Married12MonthID"))
 
-            ' IIf evaluates both of its value arguments before choosing one, so Common.GetDefDate
+            ' IIf evaluates both of its value arguments before choosing one, so MCommon.GetDefDate
             ' runs on every call, even when UpdateDate has a value. A null update date becomes
             ' whatever GetDefDate returns, not Nothing. To tell an unset date apart, compare it
-            ' with Common.GetDefDate.
-            CensusDetails.UpdateDate = IIf(IsDBNull(.Item("UpdateDate")), Common.GetDefDate, .Item("UpdateDate"))
+            ' with MCommon.GetDefDate.
+            CensusDetails.UpdateDate = IIf(IsDBNull(.Item("UpdateDate")), MCommon.GetDefDate, .Item("UpdateDate"))
             CensusDetails.UpdatedBy = IIf(IsDBNull(.Item("UpdatedBy")), "", .Item("UpdatedBy"))
 
             ' MilSvc and WhereEmployed are read through the PFL_CAN_CENSUS_ constants. The result
@@ -269,7 +269,7 @@ Partial Public Class CBLCensus
           objParamParentList = New System.Collections.ArrayList
           ' The ID is the only parameter. With OLE DB, its position in the list decides which
           ' placeholder it fills.
-          objParam = New System.Data.OleDb.OleDbParameter(Common.FieldNameToParamName("ID"), ID)
+          objParam = New System.Data.OleDb.OleDbParameter(MCommon.FieldNameToParamName("ID"), ID)
           objParamParentList.Add(objParam)
           sSQL = PFL_CAN_CENSUS_GET_BY_ID_A
           Dim rsCensus As New DataSet
@@ -561,9 +561,9 @@ Partial Public Class CBLCensus
 
             CensusDetails.OtherTimber = IIf(IsDBNull(.Item("OtherTimber")), "", .Item("OtherTimber"))
 
-            ' Common.GetDefDate is evaluated on every call here too, because IIf computes both
+            ' MCommon.GetDefDate is evaluated on every call here too, because IIf computes both
             ' arguments. A null date comes back as that default date, not Nothing.
-            CensusDetails.UpdateDate = IIf(IsDBNull(.Item("UpdateDate")), Common.GetDefDate, .Item("UpdateDate"))
+            CensusDetails.UpdateDate = IIf(IsDBNull(.Item("UpdateDate")), MCommon.GetDefDate, .Item("UpdateDate"))
             CensusDetails.UpdatedBy = IIf(IsDBNull(.Item("UpdatedBy")), "", .Item("UpdatedBy"))
 
             CensusDetails.Company = IIf(IsDBNull(.Item("Company")), "", .Item("Company"))

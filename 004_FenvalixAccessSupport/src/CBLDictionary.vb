@@ -398,7 +398,7 @@ Public Class CBLDictionary
     ''' insert queries that take one and is ignored by the SQL text branches. Database errors are
     ''' rethrown to the caller.
     ''' </summary>
-    Public Function DictionaryDataAdd(ByVal DictionaryMode As DictionaryModesEnum, ByVal ID As Integer, ByVal NewValue() As String) As Integer
+    Public Function DictionaryDataAdd(ByVal DictionaryMode As DictionaryModesEnum, ByVal ID As Integer, ByVal ParamArray NewValue() As String) As Integer
         Dim lngRecordsAffected As Integer
 
         Dim arlParams As New ArrayList

@@ -121,9 +121,9 @@ Partial Public Class CBLDoc
                     ' RetVal is a Long. It is narrowed to Integer when returned.
                     RetVal = gclsDAFenvalix.SPExecute(SPName, COLEDBDataAccess.CommandExecuteEnum.enmExecuteNonQuery, Nothing)
 
-                ' Obituaries use exactly the same query and parameter list as deeds and tax
+                ' Funeral and death records use exactly the same query and parameter list as deeds and tax
                 ' records. A change to one branch has to be made in both.
-                Case v3DocTypeEnum.dtObituary, v3DocTypeEnum.dtObit
+                Case v3DocTypeEnum.dtFuneralRecord, v3DocTypeEnum.dtDeathRecord
                     Dim biPFLDoc As BusinessDocumentDetail = CType(iBusinessDocumentDetail, BusinessDocumentDetail)
                     Dim clsBLLI As New CBLDoc
                     SPName = PFL_BUSINESS_UPDATE

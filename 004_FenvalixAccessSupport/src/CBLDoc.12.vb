@@ -163,4 +163,13 @@ Partial Public Class CBLDoc
         dtResearchBusiness = 137 'search records, then business
     End Enum
 
+    ''' <summary>
+    ''' Which of the two parameter groups of a people file link document DocumentsDetailParametersFill
+    ''' adds: the first for qryPeopleFileLinkDocumentUpdate1, the second for ...Update2.
+    ''' </summary>
+    Public Enum enmLinkDocumentsType
+        ldtPFLDocuments_All = 1
+        ldtPFLDocuments_All_2 = 2
+    End Enum
+
 End Class

@@ -26,7 +26,7 @@ Partial Public Class CBLDoc
             ' The procedure is run as a query, and its result is cast to a DataSet. Only the first
             ' table and its first row are read.
             Dim dsData As DataSet = CType(gclsDAFenvalix.SPExecute(DOCUMENT_SP_GET_BY_ID, _
-                                              enmExecuteQuery, pcolParms), DataSet)
+                                              COLEDBDataAccess.CommandExecuteEnum.enmExecuteQuery, pcolParms), DataSet)
 
             'Read the row, construct
             Dim objThis As New Document

@@ -44,7 +44,7 @@ Partial Public Class CBLDoc
         Try
             ' The command is shared, so parameters from an earlier call must not reach this query.
             gclsDAFenvalix.mcomCommand.Parameters.Clear()
-            ds = gclsDAFenvalix.SPExecute(FENVALIX_SOURCE_SP_GET_MAX_ID, enmExecuteQuery, Nothing)
+            ds = gclsDAFenvalix.SPExecute(FENVALIX_SOURCE_SP_GET_MAX_ID, COLEDBDataAccess.CommandExecuteEnum.enmExecuteQuery, Nothing)
             ' Clearing again keeps this call's state from leaking into the next user of the shared
             ' command.
             gclsDAFenvalix.mcomCommand.Parameters.Clear()
@@ -62,7 +62,7 @@ Partial Public Class CBLDoc
         End If
         Try
             gclsDAFenvalix.mcomCommand.Parameters.Clear()
-            ds = gclsDAFenvalix.SPExecute("qryDocumentsGetMaxID", enmExecuteQuery, Nothing)
+            ds = gclsDAFenvalix.SPExecute("qryDocumentsGetMaxID", COLEDBDataAccess.CommandExecuteEnum.enmExecuteQuery, Nothing)
             gclsDAFenvalix.mcomCommand.Parameters.Clear()
             MaxDocIDGet = IIf(IsDBNull(ds.Tables(0).Rows(0).Item(0)), 0, ds.Tables(0).Rows(0).Item(0))
         Catch ex As Exception

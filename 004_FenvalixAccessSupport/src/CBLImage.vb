@@ -179,9 +179,9 @@ Public Class CBLImage
             pars.Add(par)
             Dim ds As DataSet = Nothing
             Select Case DocumentType
-                Case v3DocTypeEnum.clsPeople, v3DocTypeEnum.clsFacts
+                Case v3DocTypeEnum.dtPhoto, v3DocTypeEnum.dtMap
                     ds = CType(MCommon.gclsDAFenvalix.SPExecute("qryPeoplePhotoLinkGetByID", COLEDBDataAccess.CommandExecuteEnum.enmExecuteQuery, pars), DataSet)
-                Case v3DocTypeEnum.clsBusinesses, v3DocTypeEnum.clsBusinessFacts
+                Case v3DocTypeEnum.dtPhotoBus, v3DocTypeEnum.dtMapBus
                     ds = CType(MCommon.gclsDAFenvalix.SPExecute("qryBusinessPhotoLinkGetByID", COLEDBDataAccess.CommandExecuteEnum.enmExecuteQuery, pars), DataSet)
             End Select
 
@@ -191,9 +191,9 @@ Public Class CBLImage
                 ' Only the owner column of the queried link table is read. The other owner ID
                 ' stays 0.
                 Select Case DocumentType
-                    Case v3DocTypeEnum.clsPeople, v3DocTypeEnum.clsFacts
+                    Case v3DocTypeEnum.dtPhoto, v3DocTypeEnum.dtMap
                         est.PersonID = IIf(IsDBNull(.Item("PersonID")), 0, .Item("PersonID"))
-                    Case v3DocTypeEnum.clsBusinesses, v3DocTypeEnum.clsBusinessFacts
+                    Case v3DocTypeEnum.dtPhotoBus, v3DocTypeEnum.dtMapBus
                         est.BusinessID = IIf(IsDBNull(.Item("BusinessID")), 0, .Item("BusinessID"))
                 End Select
                 est.PhotoFileID = IIf(IsDBNull(.Item("PhotoFileID")), 0, .Item("PhotoFileID"))
@@ -238,11 +238,11 @@ Public Class CBLImage
         ' facts, and @ID comes last.
         With MCommon.gclsDAFenvalix.mcomCommand.Parameters
             Select Case DocumentType
-                Case v3DocTypeEnum.clsPeople, v3DocTypeEnum.clsFacts
+                Case v3DocTypeEnum.dtPhoto, v3DocTypeEnum.dtMap
                     ' An Integer equal to Nothing is 0, so this IIf passes the value unchanged. A
                     ' 0 ID is sent as 0, not as NULL.
                     .AddWithValue("@PersonID", IIf(ImageDetail.PersonID = Nothing, 0, ImageDetail.PersonID))
-                Case v3DocTypeEnum.clsBusinesses, v3DocTypeEnum.clsBusinessFacts
+                Case v3DocTypeEnum.dtPhotoBus, v3DocTypeEnum.dtMapBus
                     .AddWithValue("@BusinessID", IIf(ImageDetail.BusinessID = Nothing, 0, ImageDetail.BusinessID))
             End Select
 
@@ -259,7 +259,7 @@ Public Class CBLImage
             .AddWithValue("@CountryID", IIf(ImageDetail.CountryID = Nothing, 0, ImageDetail.CountryID))
             .AddWithValue("@PlaceID", IIf(ImageDetail.PlaceID = Nothing, 0, ImageDetail.PlaceID))
             .AddWithValue("@RoleID", IIf(ImageDetail.RoleID = Nothing, 0, ImageDetail.RoleID))
-            If DocumentType = v3DocTypeEnum.clsFacts Or DocumentType = v3DocTypeEnum.clsPeople Then .AddWithValue("@Age", IIf(ImageDetail.Age = Nothing, DBNull.Value, ImageDetail.Age))
+            If DocumentType = v3DocTypeEnum.dtMap Or DocumentType = v3DocTypeEnum.dtPhoto Then .AddWithValue("@Age", IIf(ImageDetail.Age = Nothing, DBNull.Value, ImageDetail.Age))
             ' A String compares equal to Nothing both when it is Nothing and when it is empty, so
             ' blank text fields are stored as NULL. For example, Range = "" sends DBNull.Value.
             .AddWithValue("@Range", IIf(ImageDetail.Range = Nothing, DBNull.Value, ImageDetail.Range))
@@ -282,12 +282,12 @@ Public Class CBLImage
         ' Any other document type runs no query and returns 0, but the parameters are still
         ' cleared below.
         Select Case DocumentType
-            Case v3DocTypeEnum.clsPeople, v3DocTypeEnum.clsFacts
+            Case v3DocTypeEnum.dtPhoto, v3DocTypeEnum.dtMap
                 ImageDetailUpdate = CType(MCommon.gclsDAFenvalix.SPExecute("qryPeoplePhotoLinkUpdate", COLEDBDataAccess.CommandExecuteEnum.enmExecuteNonQuery, Nothing), Integer)
                 ' Alternate surnames are refreshed only after a people or facts update, and not
                 ' when PersonID is -1.
                 If ImageDetail.PersonID <> -1 Then MCommon.UpdateAltSurnames(ImageDetail.PersonID)
-            Case v3DocTypeEnum.clsBusinesses, v3DocTypeEnum.clsBusinessFacts
+            Case v3DocTypeEnum.dtPhotoBus, v3DocTypeEnum.dtMapBus
                 ImageDetailUpdate = CType(MCommon.gclsDAFenvalix.SPExecute("qryBusinessPhotoLinkUpdate", COLEDBDataAccess.CommandExecuteEnum.enmExecuteNonQuery, Nothing), Integer)
         End Select
 
@@ -400,9 +400,9 @@ Public Class CBLImage
         par = New OleDb.OleDbParameter(FieldNameToParamName("PhotoFileID"), LinkFromID)
         pars.Add(par)
         Select Case DocumentType
-            Case v3DocTypeEnum.clsPeople, v3DocTypeEnum.clsFacts
+            Case v3DocTypeEnum.dtPhoto, v3DocTypeEnum.dtMap
                 sSPName = "qryPeoplePhotoLinkGetByPhotoFileID"
-            Case v3DocTypeEnum.clsBusinesses, v3DocTypeEnum.clsBusinessFacts
+            Case v3DocTypeEnum.dtPhotoBus, v3DocTypeEnum.dtMapBus
                 sSPName = "qryBusinessPhotoLinkGetByPhotoFileID"
         End Select
         If sSPName <> String.Empty Then
@@ -428,7 +428,7 @@ Public Class CBLImage
         Dim newLink As ImageDetail
 
         Select Case DocumentType
-            Case v3DocTypeEnum.clsPeople, v3DocTypeEnum.clsFacts
+            Case v3DocTypeEnum.dtPhoto, v3DocTypeEnum.dtMap
                 ' The new ID is the current maximum plus one, read just before the insert. For
                 ' example, a maximum of 41 gives 42.
                 newLink.ID = MCommon.MaxIDGet("tblPeoplePhotoLink", "ID") + 1
@@ -447,7 +447,7 @@ Public Class CBLImage
                     sSPName = "qryPeoplePhotoLinkInsert"
                 End With
 
-            Case v3DocTypeEnum.clsBusinesses, v3DocTypeEnum.clsBusinessFacts
+            Case v3DocTypeEnum.dtPhotoBus, v3DocTypeEnum.dtMapBus
                 newLink.ID = MCommon.MaxIDGet("tblBusinessPhotoLink", "ID") + 1
                 newLink.PhotoFileID = CInt(LinkFromID)
                 newLink.BusinessID = CInt(LinkToID)
@@ -493,9 +493,9 @@ Public Class CBLImage
 
 
         Select Case DocumentType
-            Case v3DocTypeEnum.clsPeople, v3DocTypeEnum.clsFacts
+            Case v3DocTypeEnum.dtPhoto, v3DocTypeEnum.dtMap
                 sSPName = "qryPeoplePhotoLinkDeleteByID"
-            Case v3DocTypeEnum.clsBusinesses, v3DocTypeEnum.clsBusinessFacts
+            Case v3DocTypeEnum.dtPhotoBus, v3DocTypeEnum.dtMapBus
                 sSPName = "qryBusinessPhotoLinkDeleteByID"
         End Select
         Return CInt(CType(gclsDAFenvalix.SPExecute(sSPName, COLEDBDataAccess.CommandExecuteEnum.enmExecuteNonQuery, Pars), Long))

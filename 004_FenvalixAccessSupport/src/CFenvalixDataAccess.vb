@@ -707,14 +707,14 @@ Public Class cFenvalixDataAccess
                 ' and the loop goes on with the next row. Exceptions outside the Try, such as a
                 ' list table missing from the opened file, leave SetupLists and skip every list
                 ' after it.
-                WriteToLog(String.Format("Error processing city list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing city list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
         ' Records Processed counts every row read, including rows with ID 0 or blank text, so it
         ' can exceed matches plus additions. Ten rows with one blank give, for example, "10,
         ' including 6 matches and 3 additions".
-        WriteToLog(String.Format("City list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("City list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         ' Progress runs as one PeopleRowConverted per list, against the total of 23 given in
         ' PeopleStart. PeopleEnd(23) closes it after the repositories.
         RaiseEvent PeopleRowConverted(1)
@@ -749,7 +749,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblCountry", "CountryID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmCountry, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding country list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding country list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transCountry.Add(iOldID, iNewID)
@@ -762,11 +762,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing country list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing country list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Country list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Country list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(2)
 
         RecommandListData.CommandText = "SELECT * FROM tblCounty"
@@ -798,7 +798,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblCounty", "CountyID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmCounty, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding county list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding county list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transCounty.Add(iOldID, iNewID)
@@ -811,11 +811,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing county list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing county list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("County list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("County list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(3)
 
         RecommandListData.CommandText = "SELECT * FROM tblDistrict"
@@ -847,7 +847,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblDistrict", "DistrictID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmDistrict, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding district list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding district list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transDistrict.Add(iOldID, iNewID)
@@ -860,11 +860,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing district list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing district list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("District list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("District list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(4)
 
         RecommandListData.CommandText = "SELECT * FROM tblEstablishment"
@@ -896,7 +896,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblEstablishment", "EstablishmentID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmEstablishment, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding establishment list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding establishment list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transEstab.Add(iOldID, iNewID)
@@ -909,11 +909,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing establishment list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing establishment list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Establishment list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Establishment list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(5)
 
         RecommandListData.CommandText = "SELECT * FROM tblFarm"
@@ -945,7 +945,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblFarm", "FarmID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmFarm, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding farm list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding farm list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transFarm.Add(iOldID, iNewID)
@@ -958,11 +958,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing farm list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing farm list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Farm list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Farm list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(6)
 
         RecommandListData.CommandText = "SELECT * FROM tblGiven"
@@ -996,7 +996,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblGiven", "GivenID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmGiven, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding given names list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding given names list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transGiven.Add(iOldID, iNewID)
@@ -1009,11 +1009,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing given names list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing given names list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Given names list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Given names list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(7)
 
         RecommandListData.CommandText = "SELECT * FROM tblName"
@@ -1045,7 +1045,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblName", "NameID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmName, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding name list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding name list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transName.Add(iOldID, iNewID)
@@ -1058,11 +1058,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing name list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing name list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Name list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Name list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(8)
 
         RecommandListData.CommandText = "SELECT * FROM tblNationality"
@@ -1094,7 +1094,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblNationality", "NationalityID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmNationality, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding nationality list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding nationality list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transNationality.Add(iOldID, iNewID)
@@ -1107,11 +1107,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing nationality list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing nationality list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Nationality list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Nationality list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(9)
 
         RecommandListData.CommandText = "SELECT * FROM tblOccupation"
@@ -1143,7 +1143,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblOccupation", "OccupationID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmOccupation, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding occupation list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding occupation list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transOccupation.Add(iOldID, iNewID)
@@ -1156,11 +1156,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing occupation list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing occupation list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Occupation list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Occupation list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(10)
 
         RecommandListData.CommandText = "SELECT * FROM tblParish"
@@ -1192,7 +1192,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblParish", "ParishID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmParish, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding parish list record: {0}; '{1}.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding parish list record: {0}; '{1}.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transParish.Add(iOldID, iNewID)
@@ -1205,11 +1205,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing parish list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing parish list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Parish list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Parish list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(11)
 
         RecommandListData.CommandText = "SELECT * FROM tblPlace"
@@ -1241,7 +1241,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblPlace", "PlaceID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmPlace, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding place list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding place list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transPlace.Add(iOldID, iNewID)
@@ -1254,11 +1254,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing place list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing place list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Place list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Place list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(12)
 
         RecommandListData.CommandText = "SELECT * FROM tblReligion"
@@ -1290,7 +1290,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblReligion", "ReligionID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmReligion, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding religion list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding religion list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transReligion.Add(iOldID, iNewID)
@@ -1303,11 +1303,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing religion list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing religion list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Religion list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Religion list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(13)
 
         RecommandListData.CommandText = "SELECT * FROM tblRelation"
@@ -1338,7 +1338,7 @@ Public Class cFenvalixDataAccess
                         If drRows.Length = 0 Then
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmRelationship, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding Relation list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding Relation list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             Else
                                 ' The relation's mapped ID is read back with FenvalixIdentityGet
@@ -1356,11 +1356,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing Relation list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing Relation list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Relation list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Relation list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(14)
 
         RecommandListData.CommandText = "SELECT * FROM tblRole"
@@ -1392,7 +1392,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblRole", "RoleID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmRole, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding role list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding role list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transRole.Add(iOldID, iNewID)
@@ -1405,11 +1405,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing role list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing role list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Role list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Role list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(14)
 
         RecommandListData.CommandText = "SELECT * FROM tblState"
@@ -1441,7 +1441,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblState", "StateID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmState, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding state list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding state list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transState.Add(iOldID, iNewID)
@@ -1454,11 +1454,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing state list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing state list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("State list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("State list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(15)
 
         RecommandListData.CommandText = "SELECT * FROM tblStreet"
@@ -1497,7 +1497,7 @@ Public Class cFenvalixDataAccess
                             ' FormerStreetName differ.
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmStreet, iNewID, New String() {strStreetNo, strData, strFormerStreetName}) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding street name list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding street name list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transStreet.Add(iOldID, iNewID)
@@ -1510,11 +1510,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing street name list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing street name list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Street name list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Street name list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(16)
 
         RecommandListData.CommandText = "SELECT * FROM tblSubject"
@@ -1546,7 +1546,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblSubject", "SubjectID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmSubject, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding subject list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding subject list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transSubject.Add(iOldID, iNewID)
@@ -1559,11 +1559,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing subject list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing subject list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Subject list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Subject list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(17)
 
         RecommandListData.CommandText = "SELECT * FROM tblSurname"
@@ -1595,7 +1595,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblSurname", "SurnameID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmSurname, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding surname list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding surname list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transSurname.Add(iOldID, iNewID)
@@ -1608,11 +1608,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing surname list record: {0}; '{1}'. ", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing surname list record: {0}; '{1}'. ", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Surname list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Surname list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(18)
 
         RecommandListData.CommandText = "SELECT * FROM tblTownship"
@@ -1644,7 +1644,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblTownship", "TownshipID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmTownship, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding township list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding township list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transTownship.Add(iOldID, iNewID)
@@ -1657,11 +1657,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing township list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing township list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Township list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Township list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(19)
 
         RecommandListData.CommandText = "SELECT * FROM tblVillage"
@@ -1693,7 +1693,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblVillage", "VillageID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmVillage, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding village list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding village list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transVillage.Add(iOldID, iNewID)
@@ -1706,11 +1706,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing village list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing village list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Village list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Village list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(20)
 
 
@@ -1744,7 +1744,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblItemType", "ID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmItemType, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding ItemType list record: {0}; '{1}.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding ItemType list record: {0}; '{1}.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transItemType.Add(iOldID, iNewID)
@@ -1757,11 +1757,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing ItemType list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing ItemType list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("ItemType list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("ItemType list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(11)
 
 
@@ -1796,7 +1796,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblMediaType", "ID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmMediaType, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding MediaType list record: {0}; '{1}.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding MediaType list record: {0}; '{1}.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transMediaType.Add(iOldID, iNewID)
@@ -1809,11 +1809,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing MediaType list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing MediaType list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("MediaType list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("MediaType list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(11)
 
         ' tblType fills transBuildingType and its new values are added as dmType.
@@ -1847,7 +1847,7 @@ Public Class cFenvalixDataAccess
                             iNewID = CBLCommon.MaxIDGet("tblType", "TypeID") + 1
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmType, iNewID, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding Building Type list record: {0}; '{1}.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding Building Type list record: {0}; '{1}.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             End If
                             transBuildingType.Add(iOldID, iNewID)
@@ -1860,11 +1860,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing Building Type list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing Building Type list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Building Type list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Building Type list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(11)
 
 
@@ -1901,7 +1901,7 @@ Public Class cFenvalixDataAccess
                             ' MaxIDGet.
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmEvent, 0, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding event list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding event list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             Else
                                 iNewID = MCommon.FenvalixIdentityGet()
@@ -1916,12 +1916,12 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing event list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing event list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
         RaiseEvent PeopleRowConverted(21)
-        WriteToLog(String.Format("Event list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Event list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
 
         ' tblLR is keyed on IDLR, matched on Location, and feeds transLocations.
         RecommandListData.CommandText = "SELECT * FROM tblLR"
@@ -1955,7 +1955,7 @@ Public Class cFenvalixDataAccess
                             ' read back with FenvalixIdentityGet after a successful add.
                             If dict.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmLocation, 0, strData) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding location list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding location list record: {0}; '{1}'.", strID, strData), "Unknown dictionary issue.", ELogPriority.Error)
                                 iNewID = 0
                             Else
                                 iNewID = MCommon.FenvalixIdentityGet()
@@ -1970,11 +1970,11 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing locations list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing locations list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
-        WriteToLog(String.Format("Location list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Location list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         RaiseEvent PeopleRowConverted(22)
 
         ' repositories 
@@ -2028,7 +2028,7 @@ Public Class cFenvalixDataAccess
                         If oldRepos.IDAR = 0 Then
                             If newDoc.ReposManage(MCommon.enmActionTypes.atAdd, newRepos) < 1 Then
                                 strID = iOldID.ToString
-                                WriteToLog(String.Format("Error adding repository list record: {0}; '{1}'.", strID, strData), "Repository table issue", ELogPriority.lpError)
+                                WriteToLog(String.Format("Error adding repository list record: {0}; '{1}'.", strID, strData), "Repository table issue", ELogPriority.Error)
                                 iNewID = 0
                             Else
                                 ' The mapped ID is what FenvalixIdentityGet returns after the add. A
@@ -2106,14 +2106,14 @@ Public Class cFenvalixDataAccess
                 End If
             Catch ex As Exception
                 strID = iOldID.ToString
-                WriteToLog(String.Format("Error processing repository list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.lpError)
+                WriteToLog(String.Format("Error processing repository list record: {0}; '{1}'.", strID, strData), ex.Message, ELogPriority.Error)
             End Try
         End While
         drtResults.Close()
         ' This closes the progress that PeopleStart opened with a total of 23. It is raised before
         ' the repository summary is logged.
         RaiseEvent PeopleEnd(23)
-        WriteToLog(String.Format("Repository list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.lpInfo)
+        WriteToLog(String.Format("Repository list transfer completed. Records Processed: {0}, including {1} matches and {2} additions", lTotalRecs, lExists, lAdded), "", ELogPriority.Information)
         dtrListDataAdapter.Dispose()
 
 
@@ -2157,7 +2157,7 @@ Public Class cFenvalixDataAccess
         Try
             SetID = transroutine(newid)
         Catch ex As Exception
-            WriteToLog(String.Format("Missing value for new ID: {0} from {1}", newid, stranstype), "", ELogPriority.lpWarning)
+            WriteToLog(String.Format("Missing value for new ID: {0} from {1}", newid, stranstype), "", ELogPriority.Warning)
             Return 0
         End Try
     End Function
@@ -2170,12 +2170,12 @@ Public Class cFenvalixDataAccess
     Private Sub WriteToLog(ByVal FullString As String, ByVal [Error] As String, ByVal e As ELogPriority)
         MCommon.OutputToLog(FullString, [Error], e, "Transfer.txt")
 
-        If e = ELogPriority.lpInfo Then
-            RaiseEvent LogMessage(FullString, ELogPriority.lpInfo)
-        ElseIf e = ELogPriority.lpError Then
-            RaiseEvent LogMessage([Error], ELogPriority.lpError)
-        ElseIf e = ELogPriority.lpWarning Then
-            RaiseEvent LogMessage(FullString, ELogPriority.lpWarning)
+        If e = ELogPriority.Information Then
+            RaiseEvent LogMessage(FullString, ELogPriority.Information)
+        ElseIf e = ELogPriority.Error Then
+            RaiseEvent LogMessage([Error], ELogPriority.Error)
+        ElseIf e = ELogPriority.Warning Then
+            RaiseEvent LogMessage(FullString, ELogPriority.Warning)
         End If
     End Sub
 

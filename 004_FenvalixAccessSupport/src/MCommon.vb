@@ -12,6 +12,7 @@ Public Module MCommon
 
     Friend Const PROJECT_NAME As String = "FENVALIX."
     Public Const PROJECT_NAME_TITLE As String = "Project Name: "
+    Public Const MODULE_NAME_TITLE As String = "Module Name: "
     Public Const SOURCE_TITLE As String = "Source: "
     Public Const DESC_TITLE As String = "Description: "
     Public Const ERROR_TITLE As String = "Error"

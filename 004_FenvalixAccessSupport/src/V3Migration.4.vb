@@ -271,7 +271,7 @@ Partial Public Class V3Migration
                                         If Not newItem.ContainsKey(fieldNames(indx)) Then
                                             newItem.Add(fieldNames(indx), strValue)
                                         Else
-                                            LogUtil.Log("Duplicate key while building Document Details: {0}", fieldNames(indx), ELogPriority.Normal, Nothing)
+                                            LogUtil.Log("Duplicate key while building Document Details: {0}", fieldNames(indx), ELogPriority.Information, Nothing)
                                         End If
                                     End If
                                 End If
@@ -557,7 +557,7 @@ Partial Public Class V3Migration
                             If Not newItem.ContainsKey(fieldNames(indx)) Then
                                 newItem.Add(fieldNames(indx), val)
                             Else
-                                LogUtil.Log("Duplicate key while building Document Details: {0}", fieldNames(indx), ELogPriority.Normal, Nothing)
+                                LogUtil.Log("Duplicate key while building Document Details: {0}", fieldNames(indx), ELogPriority.Information, Nothing)
                             End If
                         End If
 
@@ -681,7 +681,7 @@ Partial Public Class V3Migration
                             If Not newItem.ContainsKey(fieldNames(indx)) Then
                                 newItem.Add(fieldNames(indx), strVal)
                             Else
-                                LogUtil.Log("Duplicate key while building Document Details: {0}", fieldNames(indx), ELogPriority.Normal, Nothing)
+                                LogUtil.Log("Duplicate key while building Document Details: {0}", fieldNames(indx), ELogPriority.Information, Nothing)
                             End If
                         End If
 

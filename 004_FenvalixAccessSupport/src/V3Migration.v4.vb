@@ -286,7 +286,7 @@ Partial Public Class V3Migration
             ' A "Website" entry is not a local file, so its type is set directly instead of being
             ' detected from the file path.
             If media.FileType = "Website" Then
-                mediaType = EMediaType.WebSite
+                mediaType = EMediaType.URL
             Else
                 mediaType = _MediaSvc.DetermineMediaType(media.File)
             End If

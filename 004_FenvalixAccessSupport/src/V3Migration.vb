@@ -159,7 +159,7 @@ Partial Public Class V3Migration
 	''' </summary>
 	Public Sub EndRowConversion(rowIndex As Integer)
 		Dim msg As New UpgradeStatusMessage With {
-	   .Action = EConvMsgType.UpdateProgressBtn,
+	   .Action = EConvMsgType.cvEndItem,
 	   .RowIndex = rowIndex}
 		Messenger.Default.Send(msg)
 	End Sub
@@ -169,7 +169,7 @@ Partial Public Class V3Migration
 	''' </summary>
 	Public Sub BeginConversionTask(message As String, maxValue As Integer)
 		Dim msg As New UpgradeStatusMessage With {
-	   .Action = EConvMsgType.NewProgress,
+	   .Action = EConvMsgType.cvBeginTask,
 	   .Message = message,
 	   .Rows = maxValue}
 		Messenger.Default.Send(msg)
@@ -177,7 +177,7 @@ Partial Public Class V3Migration
 
 	Public Sub EndConversionTask()
 		Dim msg As New UpgradeStatusMessage With {
-	   .Action = EConvMsgType.EndProgress}
+	   .Action = EConvMsgType.cvEndTask}
 		Messenger.Default.Send(msg)
 	End Sub
 	''' <summary>
@@ -186,11 +186,11 @@ Partial Public Class V3Migration
 	Public Sub SetMemClean(vis As Boolean)
 		If vis Then
 			Dim msg1 As New UpgradeStatusMessage With {
-				.Action = EConvMsgType.EnableMemCleanup}
+				.Action = EConvMsgType.cvBeginMemClear}
 			Messenger.Default.Send(msg1)
 		Else
 			Dim msg2 As New UpgradeStatusMessage With {
-				.Action = EConvMsgType.DisableMemCleanup}
+				.Action = EConvMsgType.cvEndMemClear}
 			Messenger.Default.Send(msg2)
 		End If
 	End Sub

@@ -33,18 +33,17 @@ Partial Public Class cDB3Upgrade
     End Property
 
     ''' <summary>
-    ''' This only ever raises flags and never clears them. INFO and any other priority leave all
-    ''' three flags unchanged.
+    ''' This only ever raises flags and never clears them. Information marks success.
     ''' </summary>
     Private Sub SetStatusFlag(ByVal TypeMessage As ELogPriority)
 
         ' Nothing in this file resets ErrorFlag or WarningFlag, so once either is raised it stays
         ' raised for the life of this object.
-        If TypeMessage = ELogPriority.SUCCESS Then
+        If TypeMessage = ELogPriority.Information Then
             SuccessfulFlag = True
-        ElseIf TypeMessage = ELogPriority.ERROR Then
+        ElseIf TypeMessage = ELogPriority.Error Then
             ErrorFlag = True
-        ElseIf TypeMessage = ELogPriority.WARNING Then
+        ElseIf TypeMessage = ELogPriority.Warning Then
             WarningFlag = True
         End If
 
@@ -57,7 +56,7 @@ Partial Public Class cDB3Upgrade
     Public Sub ErrorConversion(ByVal Message As String, ByVal ExMsg As String, ByVal TypeMessage As ELogPriority)
 
         Dim upgradeMsg As New UpgradeStatusMessage()
-        upgradeMsg.Action = EConvMsgType.ConversionErrorMsg
+        upgradeMsg.Action = EConvMsgType.cvError
         upgradeMsg.Message = Message
 
         MCommon.OutputToLog(Message, ExMsg, TypeMessage, "DB_Upgrade.txt")
@@ -74,7 +73,7 @@ Partial Public Class cDB3Upgrade
             ByVal TypeMessage As ELogPriority, Optional ByVal Display As Boolean = False)
 
         Dim upgradeMsg As New UpgradeStatusMessage()
-        upgradeMsg.Action = EConvMsgType.LogMsg
+        upgradeMsg.Action = EConvMsgType.cvLog
         upgradeMsg.Message = message
         upgradeMsg.TypeMessage = TypeMessage
         upgradeMsg.Display = Display
@@ -94,7 +93,7 @@ Partial Public Class cDB3Upgrade
     Public Sub BeginConversionTask(ByVal Message As String, ByVal MaxValue As Integer)
 
         Dim upgradeMsg As New UpgradeStatusMessage()
-        upgradeMsg.Action = EConvMsgType.BeginProgressTask
+        upgradeMsg.Action = EConvMsgType.cvBeginTask
         upgradeMsg.Message = Message
         upgradeMsg.Rows = MaxValue
 
@@ -105,14 +104,14 @@ Partial Public Class cDB3Upgrade
     Public Sub EndConversionTask()
 
         Dim upgradeMsg As New UpgradeStatusMessage()
-        upgradeMsg.Action = EConvMsgType.EndProgressTask
+        upgradeMsg.Action = EConvMsgType.cvEndTask
         DevExpress.Mvvm.Messenger.Default.Send(upgradeMsg)
 
     End Sub
 
     Public Sub EndItemConversion(ByVal index As Integer)
         Dim upgradeMsg As New UpgradeStatusMessage()
-        upgradeMsg.Action = EConvMsgType.EndTaskItem
+        upgradeMsg.Action = EConvMsgType.cvEndItem
         upgradeMsg.RowIndex = index
         DevExpress.Mvvm.Messenger.Default.Send(upgradeMsg)
     End Sub
@@ -120,7 +119,7 @@ Partial Public Class cDB3Upgrade
     Public Sub ImageFileError(ByVal RowIndex As Integer, ByVal Message As String)
 
         Dim upgradeMsg As New UpgradeStatusMessage()
-        upgradeMsg.Action = EConvMsgType.ReportImageError
+        upgradeMsg.Action = EConvMsgType.cvImageError
         upgradeMsg.RowIndex = RowIndex
         upgradeMsg.Message = Message
 
@@ -179,12 +178,12 @@ Partial Public Class cDB3Upgrade
                 System.IO.File.Delete(User_App_Data_Path & "\DB_Upgrade.txt")
             End If
 
-            ConversionLogMessage("---------Version 3 Update started " & Date.Now & " ---------------------", "", ELogPriority.SUCCESS, True)
-            ConversionLogMessage(String.Format("Updating Fenvalix database: {0}  to rev 3.0.47 (latest for version 3).", gstrFenvalixDBName), "", ELogPriority.INFO, True)
+            ConversionLogMessage("---------Version 3 Update started " & Date.Now & " ---------------------", "", ELogPriority.Information, True)
+            ConversionLogMessage(String.Format("Updating Fenvalix database: {0}  to rev 3.0.47 (latest for version 3).", gstrFenvalixDBName), "", ELogPriority.Information, True)
 
             'Close open connections
             If gCancelDBUpgrade Then
-                ConversionLogMessage("Upgrade cancelled by user.", "", ELogPriority.INFO, True)
+                ConversionLogMessage("Upgrade cancelled by user.", "", ELogPriority.Information, True)
                 Return False
             End If
             ' The connection is closed before File.Copy, so the copy is taken from a database that
@@ -203,7 +202,7 @@ Partial Public Class cDB3Upgrade
             ' From here on, the global name points at the copy, so CreateConnections opens the
             ' copy and every upgrade step writes to it.
             gstrFenvalixDBName = strTempFile
-            ConversionLogMessage("A temporary file has been created for the version 3 update process.  Original file untouched.", "", ELogPriority.INFO, True)
+            ConversionLogMessage("A temporary file has been created for the version 3 update process.  Original file untouched.", "", ELogPriority.Information, True)
 
             'Reopen connections
             CreateConnections(False)
@@ -211,7 +210,7 @@ Partial Public Class cDB3Upgrade
             ExecuteUpgrade()
 
             If gCancelDBUpgrade Then
-                ConversionLogMessage("Upgrade cancelled by user.", "", ELogPriority.INFO, True)
+                ConversionLogMessage("Upgrade cancelled by user.", "", ELogPriority.Information, True)
                 SuccessfulFlag = False
                 gclsDAFenvalix.Connection.Close()
                 ' The extension test ensures only the .cdbt copy is ever deleted, never the user's
@@ -229,13 +228,13 @@ Partial Public Class cDB3Upgrade
             'Decide to restore or keep
             If pErrorFlag Then
                 SuccessfulFlag = False
-                ConversionLogMessage("The preliminary Fenvalix database upgrade completed with errors.", "", ELogPriority.SUCCESS)
+                ConversionLogMessage("The preliminary Fenvalix database upgrade completed with errors.", "", ELogPriority.Information)
                 If MessageBox.Show("The preliminary upgrade of your Fenvalix database to the lastest version 3 format had some errors." & vbCrLf & _
             "Do you want to view the upgrade log?", "FENVALIX Database Upgrade", MessageBoxButton.YesNo, MessageBoxImage.Error) = MessageBoxResult.Yes Then
                     ' This opens the log with whatever program Windows associates with .txt files.
                     System.Diagnostics.Process.Start(User_App_Data_Path & "\DB_Upgrade.txt")
                 End If
-                ConversionLogMessage("The database upgrade is being cancelled due to errors.", "", ELogPriority.SUCCESS, True)
+                ConversionLogMessage("The database upgrade is being cancelled due to errors.", "", ELogPriority.Information, True)
                 gclsDAFenvalix.Connection.Close()
                 If Path.GetExtension(gstrFenvalixDBName).ToLower = ".cdbt" Then
                     GC.Collect()
@@ -244,7 +243,7 @@ Partial Public Class cDB3Upgrade
                 End If
 
             ElseIf pWarningFlag Then
-                ConversionLogMessage("Fenvalix database upgrade completed with warnings.", "", ELogPriority.SUCCESS)
+                ConversionLogMessage("Fenvalix database upgrade completed with warnings.", "", ELogPriority.Information)
 
                 If MessageBox.Show("The preliminary upgrade of your Fenvalix database to the version 3 format had some warnings." & vbCrLf & _
                 "Do you want to view the upgrade log?", "FENVALIX Database Upgrade", MessageBoxButton.YesNo, MessageBoxImage.Warning) = MessageBoxResult.Yes Then
@@ -262,17 +261,17 @@ Partial Public Class cDB3Upgrade
                         GC.WaitForPendingFinalizers()
                         File.Delete(gstrFenvalixDBName)
                     End If
-                    ConversionLogMessage("Upgrade being terminated per user selection due to warnings.", "", ELogPriority.SUCCESS, True)
+                    ConversionLogMessage("Upgrade being terminated per user selection due to warnings.", "", ELogPriority.Information, True)
                     SuccessfulFlag = False
                 Else
-                    ConversionLogMessage("User determined warnings were acceptable, and is proceeding with the upgrade.", "", ELogPriority.SUCCESS, True)
+                    ConversionLogMessage("User determined warnings were acceptable, and is proceeding with the upgrade.", "", ELogPriority.Information, True)
                     SuccessfulFlag = True
                 End If
 
                 'Successful
             ElseIf pSuccessfulFlag Then
                 SuccessfulFlag = True
-                ConversionLogMessage("Fenvalix database update to the last revision for Fenvalix 3 was successfully completed.", "", ELogPriority.SUCCESS, True)
+                ConversionLogMessage("Fenvalix database update to the last revision for Fenvalix 3 was successfully completed.", "", ELogPriority.Information, True)
             End If
 
         Catch ex As Exception
@@ -499,8 +498,8 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.AddQuery("qryReportCensusNRW", "[@DocumentTypeID] INT, [@DocumentID] INT", qryReportCensusNRW)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while upgrading to version 2.1 format, step 2.1.0.", ex.Message, ELogPriority.ERROR)
-            SetStatusFlag(ELogPriority.ERROR)
+            ConversionLogMessage("Error while upgrading to version 2.1 format, step 2.1.0.", ex.Message, ELogPriority.Error)
+            SetStatusFlag(ELogPriority.Error)
         End Try
     End Sub
 

@@ -2,11 +2,6 @@ Imports System.IO
 Imports Fenvalix.Common
 
 Partial Public Class cDB3Upgrade
-    ''' <summary>
-    ''' This class runs the 3.x upgrade steps through cDBUpgrade. Each step logs its outcome and
-    ''' sets the status flag on failure.
-    ''' </summary>
-    Private Property clsDBUpgrade As cDBUpgrade
 
     ''' <summary>
     ''' From here down the fields are Shared, so one copy of each query text serves every instance.
@@ -62,8 +57,8 @@ Partial Public Class cDB3Upgrade
                     Chr(13) + Chr(10) + "and upgrade that file instead." &
                     Chr(13) + Chr(10) + "********************************"
 
-                ConversionLogMessage("Warning while performing database upgrade." + Chr(13) + Chr(10) + sMsg, "", ELogPriority.WARNING, False)
-                SetStatusFlag(ELogPriority.WARNING)
+                ConversionLogMessage("Warning while performing database upgrade." + Chr(13) + Chr(10) + sMsg, "", ELogPriority.Warning, False)
+                SetStatusFlag(ELogPriority.Warning)
             End Try
 
             'eliminate any extraneous columns
@@ -157,15 +152,15 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.AddQuery("qryDocumentsGetCANCensuses", "", Me.qryDocumentsGetCANCensuses)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while perform upgrade step 3.0.1.", ex.Message, ELogPriority.ERROR, False)
-            SetStatusFlag(ELogPriority.ERROR)
+            ConversionLogMessage("Error while perform upgrade step 3.0.1.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
 
         End Try
 
         ' This is reached only when no exception escaped to the outer Catch. A warning from the
         ' MilSvc probe does not prevent it.
-        ConversionLogMessage("Database upgrade step 3.0.1 completed successfully.", "", ELogPriority.INFO, False)
+        ConversionLogMessage("Database upgrade step 3.0.1 completed successfully.", "", ELogPriority.Information, False)
 
     End Sub
 
@@ -235,12 +230,12 @@ Partial Public Class cDB3Upgrade
             MCommon.gclsDAFenvalix.SQLExecuteNoQuery(Me.qryDocRegUpdate)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while performing upgrade step 3.0.2.", ex.Message, ELogPriority.ERROR, False)
-            SetStatusFlag(ELogPriority.ERROR)
+            ConversionLogMessage("Error while performing upgrade step 3.0.2.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.2 completed successfully.", "", ELogPriority.INFO, False)
+        ConversionLogMessage("Database upgrade step 3.0.2 completed successfully.", "", ELogPriority.Information, False)
     End Sub
 
     ''' -------------------------------------------------------------------------------------------
@@ -317,8 +312,8 @@ Partial Public Class cDB3Upgrade
                 clsDBUpgrade.AddColumn("tblSource", "MediaTypeID", cDBUpgrade.ColumnType.INT, -1, True)
 
             Catch ex As Exception
-                ConversionLogMessage("Error while performing upgrade step 3.0.3. (column additions)", ex.Message, ELogPriority.ERROR, False)
-                SetStatusFlag(ELogPriority.ERROR)
+                ConversionLogMessage("Error while performing upgrade step 3.0.3. (column additions)", ex.Message, ELogPriority.Error, False)
+                SetStatusFlag(ELogPriority.Error)
                 Exit Sub
             End Try
 
@@ -343,8 +338,8 @@ Partial Public Class cDB3Upgrade
                 ' with an error. DeleteTable has already run, so after a tolerated failure
                 ' tblPersonaNames may not exist.
                 If Not mUserFenvalixDbVersion = modVersionInfo.eFenvalixVersion.v302 Then
-                    ConversionLogMessage("Error while performing upgrade step 3.0.3. (tblPersonaNames)", ex.Message, ELogPriority.ERROR, False)
-                    SetStatusFlag(ELogPriority.ERROR)
+                    ConversionLogMessage("Error while performing upgrade step 3.0.3. (tblPersonaNames)", ex.Message, ELogPriority.Error, False)
+                    SetStatusFlag(ELogPriority.Error)
                     Exit Sub
                 End If
             End Try
@@ -369,8 +364,8 @@ Partial Public Class cDB3Upgrade
                 ' The same v302 rule applies here. If CREATE TABLE succeeds but the index fails, a
                 ' v302 database keeps tblDocPhotoLink without the ByReference index.
                 If Not mUserFenvalixDbVersion = modVersionInfo.eFenvalixVersion.v302 Then
-                    ConversionLogMessage("Error while performing upgrade step 3.0.3. (tblDocPhotoLink)", ex.Message, ELogPriority.ERROR, False)
-                    SetStatusFlag(ELogPriority.ERROR)
+                    ConversionLogMessage("Error while performing upgrade step 3.0.3. (tblDocPhotoLink)", ex.Message, ELogPriority.Error, False)
+                    SetStatusFlag(ELogPriority.Error)
                     Exit Sub
                 End If
             End Try
@@ -468,21 +463,21 @@ Partial Public Class cDB3Upgrade
 
 
             Catch ex As Exception
-                ConversionLogMessage("Error while performing upgrade step 3.0.3.", ex.Message, ELogPriority.ERROR, False)
-                SetStatusFlag(ELogPriority.ERROR)
+                ConversionLogMessage("Error while performing upgrade step 3.0.3.", ex.Message, ELogPriority.Error, False)
+                SetStatusFlag(ELogPriority.Error)
                 Exit Sub
             End Try
 
         Catch ex As Exception
-            ConversionLogMessage("Error while performing upgrade step 3.0.3.", ex.Message, ELogPriority.ERROR, False)
-            SetStatusFlag(ELogPriority.ERROR)
+            ConversionLogMessage("Error while performing upgrade step 3.0.3.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.3 completed successfully.", "", ELogPriority.INFO, False)
-        ' INFO is set right after the success message. The initializations below can still set
-        ' WARNING or ERROR, so a logged success does not mean the final status stays INFO.
-        SetStatusFlag(ELogPriority.INFO)
+        ConversionLogMessage("Database upgrade step 3.0.3 completed successfully.", "", ELogPriority.Information, False)
+        ' Success is set right after the success message. The initializations below can still set
+        ' Warning or Error, so a logged success does not mean the final status stays success.
+        SetStatusFlag(ELogPriority.Information)
 
 
         'PP-nemo-741 Prepare the Other Surnames Upgrade which needs almost everything.
@@ -491,20 +486,20 @@ Partial Public Class cDB3Upgrade
             ' path before it exits the Sub. A false result here is only a warning, and
             ' AbsorbLegacyLists still runs.
             If Not clsDBUpgrade.InitializeOtherSurnames(MCommon.eTypeOperation.Upgrade) Then
-                SetStatusFlag(ELogPriority.WARNING)
+                SetStatusFlag(ELogPriority.Warning)
             End If
             'PP-nemo-811 Absorb if missed
             If Not clsDBUpgrade.AbsorbLegacyLists() Then
                 ' A false result from AbsorbLegacyLists counts as an error, one grade above a
                 ' false result from InitializeOtherSurnames. Neither case logs a message here.
-                SetStatusFlag(ELogPriority.ERROR)
+                SetStatusFlag(ELogPriority.Error)
             End If
 
         Catch ex As Exception
             ' Exceptions from either initialization land here, after the 3.0.3 success message has
             ' already been logged.
-            ConversionLogMessage("Unhandled Error while performing initializations in step 3.0.3.", ex.Message, ELogPriority.ERROR, False)
-            SetStatusFlag(ELogPriority.ERROR)
+            ConversionLogMessage("Unhandled Error while performing initializations in step 3.0.3.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
         End Try
 
 

@@ -136,14 +136,14 @@ Partial Public Class cDB3Upgrade
             ' On failure the step logs Fatal, sets the status flag and returns before the success
             ' message, so a step never reports both outcomes. Every later step follows this
             ' pattern.
-            ConversionLogMessage("Error while performing upgrade step 3.0.4.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing upgrade step 3.0.4.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.4 completed successfully.", "", ELogPriority.NormalResult, False)
+        ConversionLogMessage("Database upgrade step 3.0.4 completed successfully.", "", ELogPriority.Information, False)
         ' The status flag is always set with the same priority as the message just logged.
-        SetStatusFlag(ELogPriority.NormalResult)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
     Public Sub Upgrade305()
@@ -162,13 +162,13 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.DeleteQuery("qrySyncCountByFile")
             clsDBUpgrade.AddQuery("qrySyncCountByFile", "", qrySyncCountByFile)
         Catch ex As Exception
-            ConversionLogMessage("Error while performing upgrade step 3.0.5.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing upgrade step 3.0.5.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.5 completed successfully.", "", ELogPriority.NormalResult, False)
-        SetStatusFlag(ELogPriority.NormalResult)
+        ConversionLogMessage("Database upgrade step 3.0.5 completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     Public Sub Upgrade306()
@@ -247,13 +247,13 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.SQLExecute(strSQL)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while performing upgrade step 3.0.6.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing upgrade step 3.0.6.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.6 completed successfully.", "", ELogPriority.NormalResult, False)
-        SetStatusFlag(ELogPriority.NormalResult)
+        ConversionLogMessage("Database upgrade step 3.0.6 completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
     Public Sub Upgrade307()
@@ -299,13 +299,13 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.AddQuery("qryPeopleFileLinkUSCensusGetByDocID_E", "[@DocumentID] INT", qryPeopleFileLinkUSCensusGetByDocID_E)
             clsDBUpgrade.AddQuery("qryPeopleFileLinkUSCensusGetByDocID_E_Business", "[@DocumentID] INT", qryPeopleFileLinkUSCensusGetByDocID_E_Business)
         Catch ex As Exception
-            ConversionLogMessage("Error while performing upgrade step 3.0.7.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing upgrade step 3.0.7.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.7 completed successfully.", "", ELogPriority.NormalResult, False)
-        SetStatusFlag(ELogPriority.NormalResult)
+        ConversionLogMessage("Database upgrade step 3.0.7 completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
     Public Sub Upgrade308()
@@ -318,13 +318,13 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.AddQuery("qryBusinessFileLinkGetByDocumentID", "[@DocumentID] INT", qryBusinessFileLinkGetByDocumentID)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while performing upgrade step 3.0.8.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing upgrade step 3.0.8.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.8 completed successfully.", "", ELogPriority.NormalResult, False)
-        SetStatusFlag(ELogPriority.NormalResult)
+        ConversionLogMessage("Database upgrade step 3.0.8 completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -337,8 +337,8 @@ Partial Public Class cDB3Upgrade
             ' step 3.0.10.
             clsDBUpgrade.ChangeColumn("tblPhotoFiles", "File", cDBUpgrade.ColumnType.MEMO, -1, True)
         Catch ex As Exception
-            ConversionLogMessage("Error while performing PhotoFiles upgrade step 3.0.9.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing PhotoFiles upgrade step 3.0.9.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
@@ -347,13 +347,13 @@ Partial Public Class cDB3Upgrade
         Try
             clsDBUpgrade.MoveAttachedFiles()
         Catch ex As Exception
-            ConversionLogMessage("Error while moving attached files in upgrade step 3.0.9.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while moving attached files in upgrade step 3.0.9.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.9 completed successfully.", "", ELogPriority.NormalResult, False)
-        SetStatusFlag(ELogPriority.NormalResult)
+        ConversionLogMessage("Database upgrade step 3.0.9 completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -366,8 +366,8 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.DeleteQuery("qryPhotoFilesGetAll")
             clsDBUpgrade.AddQuery("qryPhotoFilesGetAll", "", qryPhotoFilesGetAll)
         Catch ex As Exception
-            ConversionLogMessage("Error while performing upgrade step 3.0.10.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing upgrade step 3.0.10.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
@@ -398,14 +398,14 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.AddIndex("tblPhotoFiles", "PhotoFileID", "PhotoFileID", False, False)
             clsDBUpgrade.AddIndex("tblPhotoFiles", "File", "File", False, False)
         Catch ex As Exception
-            ConversionLogMessage("Error while performing Photo table upgrade step 3.0.10.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing Photo table upgrade step 3.0.10.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
 
-        ConversionLogMessage("Database upgrade step 3.0.10 completed successfully.", "", ELogPriority.NormalResult, False)
-        SetStatusFlag(ELogPriority.NormalResult)
+        ConversionLogMessage("Database upgrade step 3.0.10 completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
     Public Sub Upgrade311()
@@ -417,13 +417,13 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.AddQuery("qryBasePersonExtLinksTab", "[@PersonID] INT", qryBasePersonExtLinksTab)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while performing upgrade step 3.0.11.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing upgrade step 3.0.11.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.11 completed successfully.", "", ELogPriority.NormalResult, False)
-        SetStatusFlag(ELogPriority.NormalResult)
+        ConversionLogMessage("Database upgrade step 3.0.11 completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -436,13 +436,13 @@ Partial Public Class cDB3Upgrade
             ' Running it again changes nothing, since Age already equals Ages.
             clsDBUpgrade.SQLExecute("UPDATE tblPeopleFileLinkUSCensus_C SET Age = iif(Ages IS NULL,Age,Ages) WHERE DocumentTypeID=89")
         Catch ex As Exception
-            ConversionLogMessage("Error while performing 1900 Census correction, step 3.0.12.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while performing 1900 Census correction, step 3.0.12.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.12 (1900 Census correction) completed successfully.", "", ELogPriority.NormalResult, False)
-        SetStatusFlag(ELogPriority.NormalResult)
+        ConversionLogMessage("Database upgrade step 3.0.12 (1900 Census correction) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -454,13 +454,13 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.ChangeColumn("tblSource", "EditionNumber", cDBUpgrade.ColumnType.TEXT, 100, True)
             clsDBUpgrade.ChangeColumn("tblSource", "VolumeNumber", cDBUpgrade.ColumnType.TEXT, 50, True)
         Catch ex As Exception
-            ConversionLogMessage("Error while enlarging source fields, step 3.0.14.", ex.Message, ELogPriority.Fatal, False)
-            SetStatusFlag(ELogPriority.Fatal)
+            ConversionLogMessage("Error while enlarging source fields, step 3.0.14.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.14 (Source field modification) completed successfully.", "", ELogPriority.NormalResult, False)
-        SetStatusFlag(ELogPriority.NormalResult)
+        ConversionLogMessage("Database upgrade step 3.0.14 (Source field modification) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 #End Region

@@ -75,8 +75,8 @@ Public Partial Class cDB3Upgrade
         Catch ex As Exception
             ' Any formatting failure aborts the whole step before any relationship schema change.
             ' Tables updated earlier in the loops keep their new format.
-            ConversionLogMessage("Error while formatting page/line values, step 3.0.15.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while formatting page/line values, step 3.0.15.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
@@ -112,8 +112,8 @@ Public Partial Class cDB3Upgrade
             clsDBUpgrade.AddColumn("tblPeopleFileLinkUSCensus_C", "RelationID", cDBUpgrade.ColumnType.INT, -1, True)
             clsDBUpgrade.AddColumn("tblPeopleFileLinkUSCensus_D", "RelationID", cDBUpgrade.ColumnType.INT, -1, True)
         Catch ex As Exception
-            ConversionLogMessage("Error while adding relationship columns, step 3.0.15.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while adding relationship columns, step 3.0.15.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
@@ -124,8 +124,8 @@ Public Partial Class cDB3Upgrade
             clsDBUpgrade.AddIndex("tblRelation", "RelationID", "RelationID", False, False)
             clsDBUpgrade.AddIndex("tblRelation", "Relation", "Relation", False, False)
         Catch ex As Exception
-            ConversionLogMessage("Error while creating tblRelation, step 3.0.15", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while creating tblRelation, step 3.0.15", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
@@ -148,8 +148,8 @@ Public Partial Class cDB3Upgrade
             clsDBUpgrade.AddQuery("qryPeopleFileLinkFRCensusUpdate", "", qryPeopleFileLinkFRCensusUpdate)
             clsDBUpgrade.AddQuery("qryPeopleFileLinkFORCensusUpdate", "", qryPeopleFileLinkFORCensusUpdate)
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries, step 3.0.15.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while updating queries, step 3.0.15.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
@@ -157,15 +157,15 @@ Public Partial Class cDB3Upgrade
             'Add a one-time-only relationship list setup (Available relationships set here)
             clsDBUpgrade.SetupRelationshipList()
         Catch ex As Exception
-            ConversionLogMessage("Error while initializing the relationship list, step 3.0.15.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while initializing the relationship list, step 3.0.15.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
         ' Success is logged only when every guarded block completed. Each failing block logs its
         ' own error, sets the error flag and returns early.
-        ConversionLogMessage("Database upgrade step 3.0.15 (Page/Line field modification) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.15 (Page/Line field modification) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 #End Region
@@ -182,17 +182,17 @@ Public Partial Class cDB3Upgrade
             If mUserFenvalixDbVersion = eFenvalixVersion.v315 Then
                 clsDBUpgrade.DeleteQuery("qryPeopleFileLinkDocumentGetByDocID")
                 clsDBUpgrade.AddQuery("qryPeopleFileLinkDocumentGetByDocID", "[@DocumentID] INT", qryPeopleFileLinkDocumentGetByDocID)
-                ConversionLogMessage("Database upgrade step 3.0.16 (Query Patch) completed successfully.", "", ELogPriority.lpNone, False)
+                ConversionLogMessage("Database upgrade step 3.0.16 (Query Patch) completed successfully.", "", ELogPriority.Information, False)
             Else
-                ConversionLogMessage("Database upgrade step 3.0.16 (Query Patch) not required.", "", ELogPriority.lpNone, False)
+                ConversionLogMessage("Database upgrade step 3.0.16 (Query Patch) not required.", "", ELogPriority.Information, False)
             End If
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries, step 3.0.16.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while updating queries, step 3.0.16.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
         ' The status is cleared on the "not required" path as well as after the patch.
-        SetStatusFlag(ELogPriority.lpNone)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 #End Region
@@ -269,13 +269,13 @@ Public Partial Class cDB3Upgrade
             clsDBUpgrade.AddQuery("qryReportCensusUS1880ManRest", "", qryReportCensusUS1880ManRest)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries and tables, step 3.0.17.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while updating queries and tables, step 3.0.17.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.17 (query and table updates) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.17 (query and table updates) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 #End Region
 
@@ -301,13 +301,13 @@ Public Partial Class cDB3Upgrade
             clsDBUpgrade.AddQuery("qryBasePersonResearchTab", "[@PersonID] INT", qryBasePersonResearchTab)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries and tables, step 3.0.18.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while updating queries and tables, step 3.0.18.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.18 (query updates) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.18 (query updates) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 #End Region
 
@@ -326,13 +326,13 @@ Public Partial Class cDB3Upgrade
                 clsDBUpgrade.AddQuery("qryPeopleFileLinkUSCensusUpdate_B", "", qryPeopleFileLinkUSCensusUpdate_B)
             End If
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries and tables, step 3.0.19.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while updating queries and tables, step 3.0.19.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.19 (query update) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.19 (query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 #End Region
 
@@ -369,14 +369,14 @@ Public Partial Class cDB3Upgrade
             'Add qryDistrictDeleteByID
             clsDBUpgrade.AddQuery("qryDistrictDeleteByID", "[@DistrictID] INT", qryDistrictDeleteByID)
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries, step 3.0.20.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while updating queries, step 3.0.20.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
 
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.20 (query updates) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.20 (query updates) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 #End Region
 
@@ -388,14 +388,14 @@ Public Partial Class cDB3Upgrade
             clsDBUpgrade.DeleteQuery("qryReportDoc")
             clsDBUpgrade.AddQuery("qryReportDoc", "", qryReportDoc)
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries, step 3.0.21.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while updating queries, step 3.0.21.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
 
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.21 (query updates) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.21 (query updates) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 #End Region
 
@@ -405,8 +405,8 @@ Public Partial Class cDB3Upgrade
     ''' </summary>
     Public Sub Upgrade322()
 
-        ConversionLogMessage("Database upgrade step 3.0.22 (query update) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.22 (query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 #End Region
 
@@ -440,14 +440,14 @@ Public Partial Class cDB3Upgrade
             clsDBUpgrade.FillSortedDates(eTypeOperation.Upgrade)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while adding sorted dates, updating queries, step 3.0.23.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while adding sorted dates, updating queries, step 3.0.23.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
 
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.23 (query updates; sorting of dates) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.23 (query updates; sorting of dates) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 #End Region
 
@@ -469,12 +469,12 @@ Public Partial Class cDB3Upgrade
             'Add index on PersonalFileID
             clsDBUpgrade.AddIndex("tblDocuments", "PersonalFileID", "PersonalFileID", False, False)
         Catch ex As Exception
-            ConversionLogMessage("Error while changing index parameters, step 3.0.24.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while changing index parameters, step 3.0.24.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
-        ConversionLogMessage("Database upgrade step 3.0.24 (modify indexing) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.24 (modify indexing) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 #End Region
@@ -488,12 +488,12 @@ Public Partial Class cDB3Upgrade
         Try
             clsDBUpgrade.ChangeColumn("tblPeople", "MarriageYear", cDBUpgrade.ColumnType.TEXT, 255, True)
         Catch ex As Exception
-            ConversionLogMessage("Error while changing index parameters, step 3.0.25.", ex.Message, ELogPriority.lpError, False)
-            SetStatusFlag(ELogPriority.lpError)
+            ConversionLogMessage("Error while changing index parameters, step 3.0.25.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
-        ConversionLogMessage("Database upgrade step 3.0.25 (modify marriage column size) completed successfully.", "", ELogPriority.lpNone, False)
-        SetStatusFlag(ELogPriority.lpNone)
+        ConversionLogMessage("Database upgrade step 3.0.25 (modify marriage column size) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 #End Region
 

@@ -79,8 +79,8 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.AddColumn("tblSyncRecLink", "SyncID4", cDBUpgrade.ColumnType.TEXT, 50, True)
             clsDBUpgrade.AddColumn("tblSyncFile", "SyncIDType", cDBUpgrade.ColumnType.INT, -1, True)
         Catch ex As Exception
-            ConversionLogMessage("Error while modifying source, sync, and census table fields, step 3.0.26.", ex.Message, ELogPriority.ERR, False)
-            SetStatusFlag(ELogPriority.ERR)
+            ConversionLogMessage("Error while modifying source, sync, and census table fields, step 3.0.26.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
@@ -98,13 +98,13 @@ Partial Public Class cDB3Upgrade
             stSQL = "UPDATE tblPeopleFileLinkUSCensus_C SET [Relatinship] = [Relationship] WHERE ([Relatinship] IS NULL) AND ([Relationship] IS NOT NULL);"
             clsDBUpgrade.SQLExecute(stSQL)
         Catch ex As Exception
-            ConversionLogMessage("Error while updating data content, step 3.26.", ex.Message, ELogPriority.ERR, False)
-            SetStatusFlag(ELogPriority.ERR)
+            ConversionLogMessage("Error while updating data content, step 3.26.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.26 (source, sync, and census field mods) completed successfully.", "", ELogPriority.SUCCESS, False)
-        SetStatusFlag(ELogPriority.SUCCESS)
+        ConversionLogMessage("Database upgrade step 3.26 (source, sync, and census field mods) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     ''' <summary>
@@ -155,13 +155,13 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.ChangeColumn("tblSource", "CDCallNumber", cDBUpgrade.ColumnType.TEXT, 100, True)
             clsDBUpgrade.ChangeColumn("tblSource", "CDItemNumber", cDBUpgrade.ColumnType.TEXT, 100, True)
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries, step 3.28.", ex.Message, ELogPriority.ERR, False)
-            SetStatusFlag(ELogPriority.ERR)
+            ConversionLogMessage("Error while updating queries, step 3.28.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.28 (query updates) completed successfully.", "", ELogPriority.SUCCESS, False)
-        SetStatusFlag(ELogPriority.SUCCESS)
+        ConversionLogMessage("Database upgrade step 3.28 (query updates) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -199,8 +199,8 @@ Partial Public Class cDB3Upgrade
             Try
                 clsDBUpgrade.AddColumn("tblPeopleFileLinkUKCensus", "Folio", cDBUpgrade.ColumnType.TEXT, 50, True)
             Catch ex As Exception
-                ConversionLogMessage("Error while adding folio column to UK census PFL, step 3.29.", ex.Message, ELogPriority.ERR, False)
-                SetStatusFlag(ELogPriority.ERR)
+                ConversionLogMessage("Error while adding folio column to UK census PFL, step 3.29.", ex.Message, ELogPriority.Error, False)
+                SetStatusFlag(ELogPriority.Error)
                 Exit Sub
             End Try
 
@@ -217,8 +217,8 @@ Partial Public Class cDB3Upgrade
                 clsDBUpgrade.SQLExecute(stSQL)
 
             Catch ex As Exception
-                ConversionLogMessage("Error while updating Folio values, step 3.29.", ex.Message, ELogPriority.ERR, False)
-                SetStatusFlag(ELogPriority.ERR)
+                ConversionLogMessage("Error while updating Folio values, step 3.29.", ex.Message, ELogPriority.Error, False)
+                SetStatusFlag(ELogPriority.Error)
                 Exit Sub
             End Try
 
@@ -249,8 +249,8 @@ Partial Public Class cDB3Upgrade
                 clsDBUpgrade.DeleteQuery("qryDocumentsGetUKCensuses")
                 clsDBUpgrade.AddQuery("qryDocumentsGetUKCensuses", "", qryDocumentsGetUKCensuses)
             Catch ex As Exception
-                ConversionLogMessage("Error while updating UK Census queries, step 3.29.", ex.Message, ELogPriority.ERR, False)
-                SetStatusFlag(ELogPriority.ERR)
+                ConversionLogMessage("Error while updating UK Census queries, step 3.29.", ex.Message, ELogPriority.Error, False)
+                SetStatusFlag(ELogPriority.Error)
             End Try
 
             'finally, add in new doctype and template values!
@@ -276,13 +276,13 @@ Partial Public Class cDB3Upgrade
             clsDBUpgrade.AddQuery("qryAllCensusGet", "", qryAllCensusGet)
 
         Catch ex As Exception
-            ConversionLogMessage("Error while updating tables and queries, step 3.29.", ex.Message, ELogPriority.ERR, False)
-            SetStatusFlag(ELogPriority.ERR)
+            ConversionLogMessage("Error while updating tables and queries, step 3.29.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.29 (doctype table update and all census query update) completed successfully.", "", ELogPriority.SUCCESS, False)
-        SetStatusFlag(ELogPriority.SUCCESS)
+        ConversionLogMessage("Database upgrade step 3.29 (doctype table update and all census query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     ''' <summary>
@@ -301,18 +301,18 @@ Partial Public Class cDB3Upgrade
             Try
                 clsDBUpgrade.AddQuery("qryReportCensus", "", qryReportCensus)
             Catch ex As Exception
-                ConversionLogMessage("Error while updating report Census query, step 3.30.", ex.Message, ELogPriority.ERR, False)
-                SetStatusFlag(ELogPriority.ERR)
+                ConversionLogMessage("Error while updating report Census query, step 3.30.", ex.Message, ELogPriority.Error, False)
+                SetStatusFlag(ELogPriority.Error)
             End Try
 
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries, step 3.30.", ex.Message, ELogPriority.ERR, False)
-            SetStatusFlag(ELogPriority.ERR)
+            ConversionLogMessage("Error while updating queries, step 3.30.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.30 (Census report query update) completed successfully.", "", ELogPriority.SUCCESS, False)
-        SetStatusFlag(ELogPriority.SUCCESS)
+        ConversionLogMessage("Database upgrade step 3.30 (Census report query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     ''' <summary>
@@ -352,8 +352,8 @@ Partial Public Class cDB3Upgrade
             Try
                 clsDBUpgrade.AddQuery("qryBasePersonCensusTab", "", qryBasePersonCensusTab)
             Catch ex As Exception
-                ConversionLogMessage("Error while updating Base Person Census query, step 3.31.", ex.Message, ELogPriority.ERR, False)
-                SetStatusFlag(ELogPriority.ERR)
+                ConversionLogMessage("Error while updating Base Person Census query, step 3.31.", ex.Message, ELogPriority.Error, False)
+                SetStatusFlag(ELogPriority.Error)
             End Try
             ' The adds in this block stop at the first failure. Queries listed after it are not
             ' re-created, even though all of them were deleted above.
@@ -382,18 +382,18 @@ Partial Public Class cDB3Upgrade
                 clsDBUpgrade.AddQuery("qryAllBusinessByImage", "[@PhotoFileID] INT", qryAllBusinessByImage)
                 clsDBUpgrade.AddQuery("qryPFLSyncByDocID", "[@DocumentID] INT, [@FileID] INT, [@FenvalixRecType] INT", qryPFLSyncByDocID)
             Catch ex As Exception
-                ConversionLogMessage("Error while adding new set of queries, step 3.31.", ex.Message, ELogPriority.ERR, False)
-                SetStatusFlag(ELogPriority.ERR)
+                ConversionLogMessage("Error while adding new set of queries, step 3.31.", ex.Message, ELogPriority.Error, False)
+                SetStatusFlag(ELogPriority.Error)
             End Try
 
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries, step 3.31.", ex.Message, ELogPriority.ERR, False)
-            SetStatusFlag(ELogPriority.ERR)
+            ConversionLogMessage("Error while updating queries, step 3.31.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.31 (Census report query update) completed successfully.", "", ELogPriority.SUCCESS, False)
-        SetStatusFlag(ELogPriority.SUCCESS)
+        ConversionLogMessage("Database upgrade step 3.31 (Census report query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     ''' <summary>
@@ -421,18 +421,18 @@ Partial Public Class cDB3Upgrade
                 clsDBUpgrade.AddQuery("qryCountPeopleBusByBuilding", "", qryCountPeopleBusByBuilding)
                 clsDBUpgrade.AddQuery("qryCountPeopleBusByResearch", "", qryCountPeopleBusByResearch)
             Catch ex As Exception
-                ConversionLogMessage("Error while adding new set of queries, step 3.32.", ex.Message, ELogPriority.ERR, False)
-                SetStatusFlag(ELogPriority.ERR)
+                ConversionLogMessage("Error while adding new set of queries, step 3.32.", ex.Message, ELogPriority.Error, False)
+                SetStatusFlag(ELogPriority.Error)
             End Try
 
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries, step 3.32.", ex.Message, ELogPriority.ERR, False)
-            SetStatusFlag(ELogPriority.ERR)
+            ConversionLogMessage("Error while updating queries, step 3.32.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.32 (Census report query update) completed successfully.", "", ELogPriority.SUCCESS, False)
-        SetStatusFlag(ELogPriority.SUCCESS)
+        ConversionLogMessage("Database upgrade step 3.32 (Census report query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     ''' <summary>
@@ -446,13 +446,13 @@ Partial Public Class cDB3Upgrade
             MCommon.gclsDAFenvalix.SQLExecuteNoQuery(qrySourceIDARUpdate)
             MCommon.gclsDAFenvalix.SQLExecuteNoQuery(qryDocTitleIDUpdate)
         Catch ex As Exception
-            ConversionLogMessage("Error while updating queries, step 3.33.", ex.Message, ELogPriority.ERR, False)
-            SetStatusFlag(ELogPriority.ERR)
+            ConversionLogMessage("Error while updating queries, step 3.33.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.33 (Census report query update) completed successfully.", "", ELogPriority.SUCCESS, False)
-        SetStatusFlag(ELogPriority.SUCCESS)
+        ConversionLogMessage("Database upgrade step 3.33 (Census report query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
 End Class

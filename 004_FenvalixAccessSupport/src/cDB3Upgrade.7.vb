@@ -108,8 +108,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.34 (Census report query update) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.34 (Census report query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -125,8 +125,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.35 (Field size change) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.35 (Field size change) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -154,8 +154,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.36 (query update) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.36 (query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     Public Sub Upgrade337()
@@ -170,8 +170,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.37 (query update) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.37 (query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     Public Sub Upgrade338()
@@ -188,8 +188,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.38 (query updates) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.0.38 (query updates) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -206,8 +206,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.39 (jpeg file classifications) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.0.39 (jpeg file classifications) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -312,8 +312,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.40 (Canada census query added) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.0.40 (Canada census query added) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -330,8 +330,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.41 (Source table update) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.41 (Source table update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     ''' <summary>
@@ -367,8 +367,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.42 (Source table update) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.42 (Source table update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     ''' <summary>
@@ -382,8 +382,8 @@ Partial Public Class cDB3Upgrade
         '2.  it would mean moving things around gklsDocMgr and image management code; that thing is an ugly beast already, and I don't want
         '    want to touch it too much.
 
-        ConversionLogMessage("Database upgrade step 3.0.43 was skipped.  Not necessary.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.0.43 was skipped.  Not necessary.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     ''' <summary>
@@ -405,8 +405,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.44 (Query update) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.44 (Query update) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -473,8 +473,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.45 (Correction of UK census dates) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.0.45 (Correction of UK census dates) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -496,8 +496,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.46 (Update of retrieval queries) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.0.46 (Update of retrieval queries) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
     ''' <summary>
@@ -519,8 +519,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.47 (Update of source insert queries) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.0.47 (Update of source insert queries) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
 
     End Sub
 
@@ -545,8 +545,8 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ConversionLogMessage("Database upgrade step 3.0.48 (Update of retrieval query) completed successfully.", "", ELogPriority.Success, False)
-        SetStatusFlag(ELogPriority.Success)
+        ConversionLogMessage("Database upgrade step 3.0.48 (Update of retrieval query) completed successfully.", "", ELogPriority.Information, False)
+        SetStatusFlag(ELogPriority.Information)
     End Sub
 
 

@@ -302,7 +302,7 @@ Partial Public Class cDB3Upgrade
             ' Any exception aborts every remaining step and is logged as fatal instead of being
             ' rethrown, so the caller returns normally.
             ErrorConversion("Unhandled Error while performing database upgrade.", _
-                 ex.Message, ELogPriority.Fatal_Error)
+                 ex.Message, ELogPriority.Error)
         End Try
 
     End Sub
@@ -314,13 +314,13 @@ Partial Public Class cDB3Upgrade
         ' Runs through gclsDAFenvalix, not mconFenvalix, and before the other setup steps.
         gclsDAFenvalix.SQLExecuteNoQuery(qryDocRegUpdate)
 
-        ConversionLogMessage("Initialization: Setting up Other Surnames field.", "", ELogPriority.Medium, True)
+        ConversionLogMessage("Initialization: Setting up Other Surnames field.", "", ELogPriority.Information, True)
         clsDBUpgrade.InitializeOtherSurnames(MCommon.eTypeOperation.Initialize)
 
-        ConversionLogMessage("Initialization: Making adjustments to attached files fields.", "", ELogPriority.Medium, True)
+        ConversionLogMessage("Initialization: Making adjustments to attached files fields.", "", ELogPriority.Information, True)
         clsDBUpgrade.MoveAttachedFiles()
 
-        ConversionLogMessage("Initialization: Filling in date sorting values.", "", ELogPriority.Medium, True)
+        ConversionLogMessage("Initialization: Filling in date sorting values.", "", ELogPriority.Information, True)
         clsDBUpgrade.FillSortedDates(MCommon.eTypeOperation.Initialize)
 
     End Sub

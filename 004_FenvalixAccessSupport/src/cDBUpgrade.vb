@@ -52,7 +52,7 @@ Public Class cDBUpgrade
     ''' <param name="Message">The message.</param>
     Public Sub BeginConversion(ByVal Message As String)
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.BeginConversion,
+            .Action = EConvMsgType.cvBeginConversion,
             .Message = Message
         }
         Messenger.Default.Send(MsgToSend)
@@ -63,7 +63,7 @@ Public Class cDBUpgrade
     ''' </summary>
     Public Sub EndConversion()
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.EndConversion,
+            .Action = EConvMsgType.cvEndConversion,
             .Message = "3"
         }
         Messenger.Default.Send(MsgToSend)
@@ -76,7 +76,7 @@ Public Class cDBUpgrade
     ''' <param name="ExMsg">The ex MSG.</param>
     Public Sub ErrorConversion(Message As String, ExMsg As String)
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.ErrorConversion,
+            .Action = EConvMsgType.cvError,
             .Message = Message
         }
         Messenger.Default.Send(MsgToSend)
@@ -93,7 +93,7 @@ Public Class cDBUpgrade
         ' The message is written to DB_Upgrade.txt before it is sent. WriteToLog calls this after
         ' writing to Conversion.txt, so such entries end up in both files.
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.ConversionLogMessage,
+            .Action = EConvMsgType.cvLog,
             .Message = message,
             .TypeMessage = TypeMessage,
             .Display = Display
@@ -110,7 +110,7 @@ Public Class cDBUpgrade
     ''' <param name="Rows">The rows.</param>
     Public Sub BeginTableConversion(ByVal TableNameConvertionFrom As String, ByVal TableNameConvertionTo As String, ByVal Rows As Integer)
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.BeginTableConversion,
+            .Action = EConvMsgType.cvBeginTask,
             .TableNameConversionFrom = TableNameConvertionFrom,
             .TableNameConversionTo = TableNameConvertionTo,
             .Rows = Rows
@@ -126,7 +126,7 @@ Public Class cDBUpgrade
     ''' <param name="Rows">The rows.</param>
     Public Sub EndTableConversion(ByVal TableNameConvertionFrom As String, ByVal TableNameConvertionTo As String, ByVal Rows As Integer)
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.EndTableConversion,
+            .Action = EConvMsgType.cvEndTask,
             .TableNameConversionFrom = TableNameConvertionFrom,
             .TableNameConversionTo = TableNameConvertionTo,
             .Rows = Rows
@@ -143,7 +143,7 @@ Public Class cDBUpgrade
         ' This sends the same action as BeginInitialization. Listeners take Rows as the bar's
         ' maximum and get no table names here.
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.BeginTableConversion,
+            .Action = EConvMsgType.cvBeginTask,
             .Message = Message,
             .Rows = MaxValue
         }
@@ -157,7 +157,7 @@ Public Class cDBUpgrade
         ' This sends the same EndTableConversion action as EndInitialization, so listeners cannot
         ' tell the two apart.
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.EndTableConversion
+            .Action = EConvMsgType.cvEndTask
         }
         Messenger.Default.Send(MsgToSend)
     End Sub
@@ -168,7 +168,7 @@ Public Class cDBUpgrade
     ''' <param name="RowIndex">Index of the row.</param>
     Public Sub BeginRowConversion(ByVal RowIndex As Integer)
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.BeginRowConversion,
+            .Action = EConvMsgType.cvBeginItem,
             .RowIndex = RowIndex
         }
         Messenger.Default.Send(MsgToSend)
@@ -180,7 +180,7 @@ Public Class cDBUpgrade
     ''' <param name="RowIndex">Index of the row.</param>
     Public Sub EndRowConversion(ByVal RowIndex As Integer)
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.EndRowConversion,
+            .Action = EConvMsgType.cvEndItem,
             .RowIndex = RowIndex
         }
         Messenger.Default.Send(MsgToSend)
@@ -193,7 +193,7 @@ Public Class cDBUpgrade
     ''' <param name="Message">The message.</param>
     Public Sub ImageFileError(ByVal RowIndex As Integer, ByVal Message As String)
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.ImageFileError,
+            .Action = EConvMsgType.cvImageError,
             .RowIndex = RowIndex,
             .Message = Message
         }
@@ -207,7 +207,7 @@ Public Class cDBUpgrade
     ''' <param name="MaxValue">The max value.</param>
     Public Sub BeginInitialization(ByVal Title As String, ByVal MaxValue As Integer)
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.BeginTableConversion,
+            .Action = EConvMsgType.cvBeginTask,
             .Message = Title,
             .Rows = MaxValue
         }
@@ -219,7 +219,7 @@ Public Class cDBUpgrade
     ''' </summary>
     Public Sub EndInitialization()
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.EndTableConversion
+            .Action = EConvMsgType.cvEndTask
         }
         Messenger.Default.Send(MsgToSend)
     End Sub
@@ -232,7 +232,7 @@ Public Class cDBUpgrade
         ' RowIndex carries the absolute position, not an increment; callers pass a running count
         ' or a fixed value such as 40.
         Dim MsgToSend As New UpgradeStatusMessage() With {
-            .Action = EConvMsgType.EndRowConversion,
+            .Action = EConvMsgType.cvEndItem,
             .RowIndex = value
         }
         Messenger.Default.Send(MsgToSend)

@@ -683,7 +683,7 @@ Public Class cLegacyImport
                     Try
                         comAdd.ExecuteNonQuery()
                     Catch ex As Exception
-                        WriteToLog(String.Format("Repairing Media Records.  SQL String: {0}", sSQLstring), ex.Message, ELogPriority.Critical)
+                        WriteToLog(String.Format("Repairing Media Records.  SQL String: {0}", sSQLstring), ex.Message, ELogPriority.Error)
                         ' A failed update is logged and rethrown, which stops the rest of the
                         ' repair.
                         Throw ex
@@ -1222,7 +1222,7 @@ Public Class cLegacyImport
         Dim cblText As New CBLDoc
         'Get composite source title
         Select Case Src.DocumentTypeID
-            Case v3DocTypeEnum.UN '"Published Works" - 96
+            Case v3DocTypeEnum.dtSourcesCertificate '"Published Works" - 96
                 If Not String.IsNullOrEmpty(Src.PersonName) Then
                     Src.SourceTitle = String.Format("{0}, {1}", Src.SourceTitle, Src.PersonName)
                 End If
@@ -1233,19 +1233,19 @@ Public Class cLegacyImport
                 If Src.IDAR > 0 Then
                     Src.LegacySrcAuthor = CType(cblText.ReposGet(Src.IDAR), CBLDoc.Repository).AddrName
                 End If
-            Case v3DocTypeEnum.UP '"Published Articles" - 99
+            Case v3DocTypeEnum.dtSourcesJournal '"Published Articles" - 99
                 If Not String.IsNullOrEmpty(Src.ArticleTitle) Then
                     Src.SourceTitle = String.Format("{0}, {1}", Src.ArticleTitle, Src.SourceTitle)
                 End If
-            Case v3DocTypeEnum.UC '"Published Collections" - 100
+            Case v3DocTypeEnum.dtSourcesNewspaper '"Published Collections" - 100
                 If Not String.IsNullOrEmpty(Src.ArticleTitle) Then
                     Src.SourceTitle = String.Format("{0}, {1}", Src.ArticleTitle, Src.SourceTitle)
                 End If
-            Case v3DocTypeEnum.UE '"Online Text or Image Database" - 102
+            Case v3DocTypeEnum.dtSourcesWebsite '"Online Text or Image Database" - 102
                 If Not String.IsNullOrEmpty(Src.ArticleTitle) Then
                     Src.SourceTitle = String.Format("{0}, {1}", Src.SourceTitle, Src.ArticleTitle)
                 End If
-            Case v3DocTypeEnum.U2 '"Published" - 95
+            Case v3DocTypeEnum.dtSourcesBook '"Published" - 95
                 'Skip
         End Select
         Return Src.SourceTitle
@@ -1273,7 +1273,7 @@ Public Class cLegacyImport
         Dim strLocation As String
         Dim strDataInfo As String
         Select Case Src.DocumentTypeID
-            Case v3DocTypeEnum.U2 '"Published" - 95
+            Case v3DocTypeEnum.dtSourcesBook '"Published" - 95
                 Dim strEditN As String = ""
                 'Edition number? ... Number of volumes? ... Reprint year?...
                 Dim strLoc As String = mcblDict.GetDictString(Src.IDLR, CBLDictionary.DictionaryModesEnum.dmLocation)
@@ -1305,9 +1305,9 @@ Public Class cLegacyImport
                 If strEditN.Length > 0 Then
                     strPubl = String.Format("{0}({1}) ", strPubl, strEditN)
                 End If
-            Case v3DocTypeEnum.UN '"Published Works" - 96
+            Case v3DocTypeEnum.dtSourcesCertificate '"Published Works" - 96
                 strPubl = ""
-            Case v3DocTypeEnum.UO, v3DocTypeEnum.UI, v3DocTypeEnum.UR '"Original Documents", "Interview (with person)", "Referral to Unpub Work
+            Case v3DocTypeEnum.dtSourcesDocument, v3DocTypeEnum.dtSourcesImage, v3DocTypeEnum.dtSourcesRegister '"Original Documents", "Interview (with person)", "Referral to Unpub Work
                 strPubl = Src.FileOrCollectionName
                 ' For example, "Box A", item "5" and file "3" give "Box A, item: 5, file: 3".
                 If Src.ItemNumber.Length > 0 Then
@@ -1319,7 +1319,7 @@ Public Class cLegacyImport
                 If Src.CollectionNumber.Length > 0 Then
                     strPubl = String.Format("{0}, collection: {1}", strPubl, Src.CollectionNumber)
                 End If
-            Case v3DocTypeEnum.UP '"Published Articles" - 99
+            Case v3DocTypeEnum.dtSourcesJournal '"Published Articles" - 99
                 'In Publisher field, holds Volume number if given.
                 If Src.VolumeNumber.Length > 0 Then
                     strPubl = String.Format("volume {0} ", Src.VolumeNumber)
@@ -1340,7 +1340,7 @@ Public Class cLegacyImport
                 ' With neither month nor year, the "():" is removed and "volume 4 " is left.
                 strPubl = String.Format("{0}({1}):", strPubl, strTemp)
                 strPubl = strPubl.Replace("():", "")
-            Case v3DocTypeEnum.UC   '"Published Collections" - 100
+            Case v3DocTypeEnum.dtSourcesNewspaper   '"Published Collections" - 100
                 'In Publisher field, holds Volume number if given.
                 If Src.VolumeNumber.Length > 0 Then
                     strPubl = String.Format("volume {0} ", Src.VolumeNumber)
@@ -1389,7 +1389,7 @@ Public Class cLegacyImport
                 End If
             ' For example, "online <url>, accessed 12 March, 2010 ". The CD information string is
             ' not added for this type.
-            Case v3DocTypeEnum.UE '"Online Text or Image Database" - 102
+            Case v3DocTypeEnum.dtSourcesWebsite '"Online Text or Image Database" - 102
                 'Publication info is in URL and PublDay, PublMonth, PublYear.
                 'Create publication info and Add it to end of bibliography
                 strPubl = "online"
@@ -1454,7 +1454,7 @@ Public Class cLegacyImport
         ' The format always gives at least "(: , )", so the length test that follows is always
         ' true and only the document type decides whether the string is added.
         DataInfoString = String.Format("({0}: {1}, {2})", CDLocationString, CDPublisher, Src.CDPublYear)
-        If DataInfoString.Length > 0 And Src.DocumentTypeID <> v3DocTypeEnum.UE Then
+        If DataInfoString.Length > 0 And Src.DocumentTypeID <> v3DocTypeEnum.dtSourcesWebsite Then
             strPubl = String.Format("{0} {1}", strPubl, DataInfoString)
         End If
         ' These replacements run in order to clear empty parts. For example, "(: , )" becomes "(,
@@ -1524,12 +1524,12 @@ Public Class cLegacyImport
         MCommon.OutputToLog(FullString, [Error], e, "Transfer.txt")
 
         'Also raise log message event so that client is notified on firehose
-        If e = ELogPriority.cInfo Then
-            RaiseEvent LogMessage(FullString, ELogPriority.cInfo)
-        ElseIf e = ELogPriority.Critical Then
-            RaiseEvent LogMessage([Error], ELogPriority.Critical)
-        ElseIf e = ELogPriority.Warn Then
-            RaiseEvent LogMessage(FullString, ELogPriority.Warn)
+        If e = ELogPriority.Information Then
+            RaiseEvent LogMessage(FullString, ELogPriority.Information)
+        ElseIf e = ELogPriority.Error Then
+            RaiseEvent LogMessage([Error], ELogPriority.Error)
+        ElseIf e = ELogPriority.Warning Then
+            RaiseEvent LogMessage(FullString, ELogPriority.Warning)
         End If
     End Sub
 
@@ -1577,7 +1577,7 @@ Public Class cLegacyImport
             mbExportError = True
             MCommon.OutputToLog(String.Format("Error checking file path list ({0}) in Legacy.", PicPath), _
                                 ex.Message, _
-                                ELogPriority.Critical, _
+                                ELogPriority.Error, _
                                 logfilename)
         End Try
 
@@ -1637,7 +1637,7 @@ Public Class cLegacyImport
             mbExportError = True
             MCommon.OutputToLog(String.Format("GetSourceTypeIndex, SQL String: {0}", SQLString), _
                         ex.Message, _
-                        ELogPriority.Critical, _
+                        ELogPriority.Error, _
                         logfilename)
             Throw ex
         End Try
@@ -1669,7 +1669,7 @@ Public Class cLegacyImport
             mbExportError = True
             MCommon.OutputToLog(String.Format("AddSourceType, SQL String: {0}", sSQLstring), _
                         ex.Message, _
-                        ELogPriority.Critical, _
+                        ELogPriority.Error, _
                         logfilename)
             Throw ex
         End Try
@@ -1679,7 +1679,7 @@ Public Class cLegacyImport
         If mbDocumentExportInProgress Then
             MCommon.OutputToLog(String.Format("Source type added: {0}", sType), _
                         "", _
-                        ELogPriority.cInfo, _
+                        ELogPriority.Information, _
                         logfilename)
         End If
 
@@ -1741,7 +1741,7 @@ Public Class cLegacyImport
             mbExportError = True
             MCommon.OutputToLog(String.Format("GetEventTypeIndex, SQL String: {0}", sSQLstring), _
                         ex.Message, _
-                        ELogPriority.Critical, _
+                        ELogPriority.Error, _
                         logfilename)
             Throw ex
         End Try
@@ -1773,7 +1773,7 @@ Public Class cLegacyImport
             mbExportError = True
             MCommon.OutputToLog(String.Format("Adding event type.  SQL String: {0}", sSQLstring), _
                         ex.Message, _
-                        ELogPriority.Critical, _
+                        ELogPriority.Error, _
                         logfilename)
             Throw ex
         End Try
@@ -1781,7 +1781,7 @@ Public Class cLegacyImport
         If mbDocumentExportInProgress Then
             MCommon.OutputToLog(String.Format("Event Type added: {0}", sType), _
                         "", _
-                        ELogPriority.cInfo, _
+                        ELogPriority.Information, _
                         logfilename)
         End If
 
@@ -1881,7 +1881,7 @@ Public Class cLegacyImport
             mbExportError = True
             MCommon.OutputToLog("Error checking child-parent count in Legacy.", _
                                 ex.Message, _
-                                ELogPriority.Critical, _
+                                ELogPriority.Error, _
                                 logfilename)
         End Try
         Return crcount
@@ -1906,7 +1906,7 @@ Public Class cLegacyImport
             mbExportError = True
             MCommon.OutputToLog("Error checking marriage count in Legacy.", _
                                 ex.Message, _
-                                ELogPriority.Critical, _
+                                ELogPriority.Error, _
                                 logfilename)
         End Try
         Return crcount
@@ -1953,12 +1953,12 @@ Public Class cLegacyImport
         Try
             comUpdate.ExecuteNonQuery()
             MCommon.OutputToLog(String.Format("Marriage record updated for MRIN {0}  ({1}/{2}).", mrin, ptype, idir), _
-                        "", ELogPriority.cInfo, logfilename)
+                        "", ELogPriority.Information, logfilename)
         Catch ex As Exception
             mbExportError = True
             MCommon.OutputToLog(String.Format("Updating Indiv Vital event, SQL: {0}", sSQLstring), _
                         ex.Message, _
-                        ELogPriority.Critical, _
+                        ELogPriority.Error, _
                         logfilename)
             Throw ex
         End Try
@@ -2139,7 +2139,7 @@ Public Class cLegacyImport
             mbExportError = True
             MCommon.OutputToLog(String.Format("Get Location ID Error... SQL String: {0}", sSQLstring), _
                         ex.Message, _
-                        ELogPriority.Critical, _
+                        ELogPriority.Error, _
                         logfilename)
             ID = 0
         End Try
@@ -2179,7 +2179,7 @@ Public Class cLegacyImport
             mbExportError = True
             MCommon.OutputToLog(String.Format("Adding Location.  SQL String: {0}", sSQLstring), _
                         ex.Message, _
-                        ELogPriority.Critical, _
+                        ELogPriority.Error, _
                         logfilename)
             ID = 1
         End Try

@@ -9,16 +9,16 @@ Partial Public Class clsConversion
     ''' </summary>
     Private Sub WriteToLog(ByVal FullString As String, ByVal [Error] As String, ByVal e As Common.ELogPriority, Optional ByVal Display As Boolean = False)
         MCommon.OutputToLog(FullString, [Error], e, "Conversion.txt")
-        If e = Common.ELogPriority.Info Then
-            ConversionLogMessage(FullString, Common.ELogPriority.Info, Display)
+        If e = Common.ELogPriority.Information Then
+            ConversionLogMessage(FullString, Common.ELogPriority.Information, Display)
             ' The Error text is shown as a separate line, and only when it is not empty.
-            If String.IsNullOrEmpty([Error]) = False Then ConversionLogMessage([Error], Common.ELogPriority.Info, Display)
-        ElseIf e = Common.ELogPriority.Image Then
+            If String.IsNullOrEmpty([Error]) = False Then ConversionLogMessage([Error], Common.ELogPriority.Information, Display)
+        ElseIf e = Common.ELogPriority.Information Then
             ' Image entries whose text begins with "Image" stay in the file only. Others are shown
             ' along with their Error text, even when that text is empty.
             If FullString.StartsWith("Image") = False Then
-                ConversionLogMessage(FullString, Common.ELogPriority.Image, True)
-                ConversionLogMessage([Error], Common.ELogPriority.Image, True)
+                ConversionLogMessage(FullString, Common.ELogPriority.Information, True)
+                ConversionLogMessage([Error], Common.ELogPriority.Information, True)
             End If
         ElseIf e = Common.ELogPriority.Warning Then
             ConversionLogMessage(FullString, Common.ELogPriority.Warning, True)
@@ -32,7 +32,7 @@ Partial Public Class clsConversion
     Private Function AddNewSource(ByVal Source As Common.SourceDataStruct, ByVal Year As String, ByVal CountryID As Object, ByVal Description As String, ByVal Type As Common.v3DocTypeEnum, Optional ByVal RepositoryID As Integer = 0, Optional ByVal SourceNumber As Integer = -1) As Integer
         Dim SourceTitle As String
         Dim CBLDocObj As CBLDoc
-        If Type = Common.v3DocTypeEnum.adtCensus Then
+        If Type = Common.v3DocTypeEnum.dtAllCensuses Then
             Dim Country As String
             ' The country name comes from the old database. A DBNull, zero or negative CountryID
             ' leaves it empty, which gives a title like "1851  Census".
@@ -52,7 +52,7 @@ Partial Public Class clsConversion
             Else
                 SourceTitle = Year & " " & Country & " Census"
             End If
-        ElseIf Type = Common.v3DocTypeEnum.adtOther Then
+        ElseIf Type = Common.v3DocTypeEnum.dtPhoto Then
             ' Titles of other sources are limited to the first 100 characters of the description.
             If Description.Length > 100 Then
                 SourceTitle = Description.Substring(0, 100)
@@ -145,44 +145,44 @@ Partial Public Class clsConversion
             ' The year is cut to the width of tblDocuments.Year. Any cut is logged.
             Year = IsValidSizeValue(GetYearByExtra1(Row.Item("Extra1")), Row("PersonalFileID"), "Year", Row.Table.TableName, "Year", "tblDocuments")
         ElseIf CType(Row.Item("Directory"), Boolean) Then
-            DocInfoGet = Common.v3DocTypeEnum.adtDirectory
+            DocInfoGet = Common.v3DocTypeEnum.dtDirectory
         ElseIf CType(Row.Item("Document"), Boolean) And Not IsDBNull(Row.Item("EventID")) Then
             Dim EventName As String = GetEventName(dsEvent, Row.Item("EventID"))
             If EventName = "Death" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtDeathCertificate
+                DocInfoGet = Common.v3DocTypeEnum.dtDeathRecord
             ElseIf EventName = "Burial" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtBurial
+                DocInfoGet = Common.v3DocTypeEnum.dtFuneralRecord
             ElseIf EventName = "Correspondence" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtCorrespondence
+                DocInfoGet = Common.v3DocTypeEnum.dtCorrespondence
             ElseIf EventName = "Tax" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtTax
+                DocInfoGet = Common.v3DocTypeEnum.dtTaxRecord
             ElseIf EventName = "Birth" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtBirth
+                DocInfoGet = Common.v3DocTypeEnum.dtBirthRecord
             ElseIf EventName = "Marriage" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtMarriage
+                DocInfoGet = Common.v3DocTypeEnum.dtMarriageRecord
             ElseIf EventName = "Naturalization" Or EventName = "Naturalize" Or EventName = "Citizenship" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtNaturalization
+                DocInfoGet = Common.v3DocTypeEnum.dtNaturalization
             ElseIf EventName = "Passenger List" Or EventName = "Ship Passenger List" Or EventName = "Customs List" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtPassengerList
+                DocInfoGet = Common.v3DocTypeEnum.dtPassengerListEarly
             ElseIf EventName = "SSDI" Or EventName = "Social Security Death Index" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtSSDI
+                DocInfoGet = Common.v3DocTypeEnum.dtSSDI
             ElseIf EventName.StartsWith("Vot") Or EventName = "Poll" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtBallot
+                DocInfoGet = Common.v3DocTypeEnum.dtVotersList
             ElseIf EventName = "Deed" Or EventName = "Land purchase" Or EventName = "Land sale" Or EventName = "Land" Or EventName = "Public Sale of Land" Or _
                 EventName = "Land Contract" Or EventName = "Mortgage" Or EventName = "Mortgage Satisfaction" Or EventName = "Land Purchase/Sale" Or _
                 EventName = "Contract for Deed" Or EventName = "Lease" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtDeed
+                DocInfoGet = Common.v3DocTypeEnum.dtDeed
             Else
-                DocInfoGet = Common.v3DocTypeEnum.adtOtherIntellectual
+                DocInfoGet = Common.v3DocTypeEnum.dtGenericDocument
             End If
         ElseIf CType(Row.Item("Document"), Boolean) Then
-            DocInfoGet = Common.v3DocTypeEnum.adtOtherIntellectual
+            DocInfoGet = Common.v3DocTypeEnum.dtGenericDocument
         ElseIf CType(Row.Item("Valuation"), Boolean) Then
             Dim EventName As String = GetEventName(dsEvent, Row.Item("EventID"))
             If EventName = "Valuation" Then
-                DocInfoGet = Common.v3DocTypeEnum.adtSlaveValuationList
+                DocInfoGet = Common.v3DocTypeEnum.dtIrishValuation
             Else
-                DocInfoGet = Common.v3DocTypeEnum.adtOtherIntellectual
+                DocInfoGet = Common.v3DocTypeEnum.dtGenericDocument
             End If
         End If
     End Function

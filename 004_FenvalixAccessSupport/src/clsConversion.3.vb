@@ -88,7 +88,7 @@ Partial Public Class clsConversion
             '-----------------END NEW CODE INSERT----------------------------------------
         Catch e As Exception
             WriteToLog("InputTable=" & st.InputTableName & "; OutputTable=" & st.OutputTableName,
-                    e.Message, ELogPriority.High, False)
+                    e.Message, ELogPriority.Error, False)
             Throw e
         End Try
     End Function

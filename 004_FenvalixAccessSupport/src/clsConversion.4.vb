@@ -111,7 +111,7 @@ Partial Public Class clsConversion
                     intRepoID = transET.Item(intEventID)
                 Else
                     If intEventID > 0 Then
-                        WriteToLog("InputTable=" & st.InputTableName & "; OutputTable=" & st.OutputTableName & String.Format(" Event not found for old eventID: {0}.", intEventID), "", ELogPriority.Normal, False)
+                        WriteToLog("InputTable=" & st.InputTableName & "; OutputTable=" & st.OutputTableName & String.Format(" Event not found for old eventID: {0}.", intEventID), "", ELogPriority.Information, False)
                     End If
 
                     intRepoID = 0
@@ -186,11 +186,11 @@ Partial Public Class clsConversion
                         buf = cDBImage.CreateThumbnailBytes(strImagePath, 100)
                     Catch ex As Exception
                         ImageFileError(di, "Image file '" & strFile & "' is inaccessible or wrong format. Can not create thumbnail.")
-                        WriteToLog("Image file '" & strFile & "' is inaccessible or wrong format. Can not create thumbnail.", "", ELogPriority.Normal, False)
+                        WriteToLog("Image file '" & strFile & "' is inaccessible or wrong format. Can not create thumbnail.", "", ELogPriority.Information, False)
                     End Try
                 Else
                     ImageFileError(di, "Image file '" & strFile & "' is not found. Can not create thumbnail.")
-                    WriteToLog("Image file '" & strFile & "' is not found. Can not create thumbnail.", "", ELogPriority.Normal, False)
+                    WriteToLog("Image file '" & strFile & "' is not found. Can not create thumbnail.", "", ELogPriority.Information, False)
                 End If
             End If
 
@@ -210,7 +210,7 @@ Partial Public Class clsConversion
             ' to Extra1 and strExtra2 to Extra2.
             Select Case typDocType
                 ' 1.1.7.6 Add Immigration docs
-                Case v3DocTypeEnum.AlienRegister, v3DocTypeEnum.Immigration, v3DocTypeEnum.Manifest, v3DocTypeEnum.Passport, v3DocTypeEnum.Petition, v3DocTypeEnum.Oath, v3DocTypeEnum.Naturalization, v3DocTypeEnum.CensusOwner
+                Case v3DocTypeEnum.dtNaturalization, v3DocTypeEnum.dtNaturalization, v3DocTypeEnum.dtPassengerListEarly, v3DocTypeEnum.dtPassengerListLater, v3DocTypeEnum.dtNaturalization, v3DocTypeEnum.dtNaturalization, v3DocTypeEnum.dtNaturalization, v3DocTypeEnum.dtDirectory
 
                     ' 1.1.7.6 Change Call to Call#
                     strCallNum = r("Call#")
@@ -285,7 +285,7 @@ Partial Public Class clsConversion
                     ' End District & Suburb IDs use new table
 
                     ' 1.1.7.0 Change App/Cohab/Divorce SD for old public data from 'Pub Yr' to ED to make queries easier
-                Case v3DocTypeEnum.Appointment, v3DocTypeEnum.Cohabitation, v3DocTypeEnum.Divorce, v3DocTypeEnum.Marriage, v3DocTypeEnum.Separation, v3DocTypeEnum.Annulment, v3DocTypeEnum.Lease
+                Case v3DocTypeEnum.dtCorrespondence, v3DocTypeEnum.dtMarriageRecord, v3DocTypeEnum.dtMarriageRecord, v3DocTypeEnum.dtMarriageRecord, v3DocTypeEnum.dtMarriageRecord, v3DocTypeEnum.dtMarriageRecord, v3DocTypeEnum.dtDeed
 
                     ' For these types ED fills both the ED and Extra2 columns.
                     strCallNum = r("ED")
@@ -294,13 +294,13 @@ Partial Public Class clsConversion
                     strOwnership = r("SD")
                     strExtra2 = r("ED")
 
-                Case v3DocTypeEnum.Description
+                Case v3DocTypeEnum.dtGenericDocument
 
                     strStateID = r("StateID")
                     strOwnership = r("SD")
                     strExtra2 = r("ED")
 
-                Case v3DocTypeEnum.PropertyLocation
+                Case v3DocTypeEnum.dtTaxRecord
                     If Not IsDBNull(r("EventID")) Then
 
                         If transET.ContainsKey(r("EventID")) Then
@@ -308,7 +308,7 @@ Partial Public Class clsConversion
                         Else
                             intRepoID = 0
 
-                            If r("EventID") > 0 Then WriteToLog("Table=" & st.InputTableName & " to " & st.OutputTableName, String.Format(" Event Not found for old EventID:  {0}.", r("EventID")), ELogPriority.Normal, False)
+                            If r("EventID") > 0 Then WriteToLog("Table=" & st.InputTableName & " to " & st.OutputTableName, String.Format(" Event Not found for old EventID:  {0}.", r("EventID")), ELogPriority.Information, False)
                         End If
                     Else
                         intRepoID = 0
@@ -337,7 +337,7 @@ Partial Public Class clsConversion
                 If transAR.ContainsKey(intRepoIDSource) Then
                     intRepoIDSource = transAR.Item(intRepoIDSource)
                 Else
-                    If intRepoIDSource > 0 Then WriteToLog("Table=" & st.InputTableName & " to " & st.OutputTableName, String.Format(" Repository not found for old RepositoryID: {0}.", intRepoIDSource), ELogPriority.Normal, False)
+                    If intRepoIDSource > 0 Then WriteToLog("Table=" & st.InputTableName & " to " & st.OutputTableName, String.Format(" Repository not found for old RepositoryID: {0}.", intRepoIDSource), ELogPriority.Information, False)
                     intRepoIDSource = 0
                 End If
             Else
@@ -405,14 +405,14 @@ Partial Public Class clsConversion
                         If transAR.ContainsKey(srcrepo) Then
                             srcrepo = transAR.Item(srcrepo)
                         Else
-                            If srcrepo > 0 Then WriteToLog("Table=" & st.InputTableName & " to " & st.OutputTableName, String.Format(" Repository not found for old RepositoryID: {0}.", srcrepo), ELogPriority.Normal, False)
+                            If srcrepo > 0 Then WriteToLog("Table=" & st.InputTableName & " to " & st.OutputTableName, String.Format(" Repository not found for old RepositoryID: {0}.", srcrepo), ELogPriority.Information, False)
                             srcrepo = 0
                         End If
                     Else
                         srcrepo = 0
                     End If
 
-                    Dim srcTitleID As Integer = AddNewSource(rd, strOriginalText & "", r("CountryID"), "", v3DocTypeEnum.FTMSource, srcrepo, iTitleId)
+                    Dim srcTitleID As Integer = AddNewSource(rd, strOriginalText & "", r("CountryID"), "", v3DocTypeEnum.dtAllCensuses, srcrepo, iTitleId)
                     Dim strSQL As String
                     strSQL = "Update tblDocuments SET TitleID=" & srcTitleID & " WHERE DocumentID=" & di
                     odcInsert.CommandText = strSQL

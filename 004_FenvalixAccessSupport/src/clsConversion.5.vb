@@ -76,7 +76,7 @@ Partial Public Class clsConversion
                 oParams.IDST = 0
                 oParams.PublisherID = GetDictID(CBLDictionary.DictionaryModesEnum.dmName, oRow.Item("Publisher"))
                 oParams.AuthorID = GetDictID(CBLDictionary.DictionaryModesEnum.dmName, oRow.Item("Author"))
-                oParams.DocumentTypeID = v3DocTypeEnum.SourceDoc 'in the old version there was only source documents
+                oParams.DocumentTypeID = v3DocTypeEnum.dtSourcesDocument 'in the old version there was only source documents
                 oParams.Year = oRow.Item("YearPub") & ""
                 oParams.ItemNumber = oRow.Item("Item") & ""
 
@@ -320,7 +320,7 @@ Partial Public Class clsConversion
             ' A separate PhotoDoc source is created for each photo. It is then tied to the photo
             ' through SourceID, which is why this must run after ImageManage has added the photo
             ' row.
-            intSourceID = AddNewSource(New SourceDataStruct, "", 0, oRow.Item("Description") & "", v3DocTypeEnum.PhotoDoc, intRepositoryID, -1)
+            intSourceID = AddNewSource(New SourceDataStruct, "", 0, oRow.Item("Description") & "", v3DocTypeEnum.dtPhoto, intRepositoryID, -1)
             Dim strUpdateSQL As String = "Update tblPhotoFiles SET SourceID=" & intSourceID & " WHERE PhotoFileID=" & oParams.PhotoFileID
             Dim commandInsert As OleDbCommand = New OleDbCommand(strUpdateSQL, oNewFenvalixConnect)
             commandInsert.ExecuteNonQuery()
@@ -368,7 +368,7 @@ Partial Public Class clsConversion
                     oParamsLink.UpdatedBy = ""
                 End If
                 oCBO2.Link(127, oParams.PhotoFileID, oParamsLink.PersonID)
-                oCBO2.ImageDetailUpdate(v3DocTypeEnum.PeoplePhotoLink, oParamsLink)
+                oCBO2.ImageDetailUpdate(v3DocTypeEnum.dtPhoto, oParamsLink)
             Next
             EndRowConversion(i)
             DoEvents()
@@ -424,9 +424,9 @@ Partial Public Class clsConversion
                 ' The type depends only on the Document row, so every child of one parent gets the
                 ' same result.
                 Dim bt As v3DocTypeEnum = DocInfoGet(oRow, mdsEvent, "", "") 'determine object record type
-                ' This relies on the enum order: every value from LocationDoc through SourceDoc
-                ' passes, plus PeopleDoc. Reordering the enum changes which documents are copied.
-                If (bt >= v3DocTypeEnum.LocationDoc AndAlso bt <= v3DocTypeEnum.SourceDoc) OrElse bt = v3DocTypeEnum.PeopleDoc Then
+                ' This relies on the enum order: every value from dtGenericDocument through dtSSDI
+                ' passes, plus dtResearch. Reordering the enum changes which documents are copied.
+                If (bt >= v3DocTypeEnum.dtGenericDocument AndAlso bt <= v3DocTypeEnum.dtSSDI) OrElse bt = v3DocTypeEnum.dtResearch Then
                     BeginRowConversion(oRow, i)
                     ' i counts only added links, and i + 1 is passed as the number of the link
                     ' being added. A skipped or rejected link does not advance the count.

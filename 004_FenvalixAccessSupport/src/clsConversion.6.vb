@@ -48,10 +48,10 @@ Partial Public Class clsConversion
             End If
             ' Fill in specific fields
             Select Case DocType
-                Case v3DocTypeEnum.Discharge
+                Case v3DocTypeEnum.dtGenericDocument
                     .Sex = OldRowPFL("Sex") & ""
                     .Age = OldRowPFL("Age") & ""
-                Case v3DocTypeEnum.Residence
+                Case v3DocTypeEnum.dtFuneralRecord
                     .Day = OldRowPFL("Day") & ""
                     ' The old row stores the month as a name; the new record stores its number.
                     .MonthID = GetMonthNumberByName(OldRowPFL("Month"))
@@ -109,7 +109,7 @@ Partial Public Class clsConversion
                     .SSN = OldRowPFL("Extra18") & ""
                     .Primary = IIf(IsDBNull(OldRowPFL("Extra20")), False, OldRowPFL("Extra20"))
 
-                Case v3DocTypeEnum.Embarkation
+                Case v3DocTypeEnum.dtDeathRecord
                     .Day = OldRowPFL("Day") & ""
                     .MonthID = GetMonthNumberByName(OldRowPFL("Month"))
                     .Year = OldRowPFL("Year") & ""
@@ -154,8 +154,8 @@ Partial Public Class clsConversion
 
                 ' These types share one mapping. The location fills PlaceID here, where the types
                 ' above fill BurialID.
-                Case v3DocTypeEnum.WWBurial, v3DocTypeEnum.WWService, v3DocTypeEnum.Draft, _
-                    v3DocTypeEnum.HomecomingQty, v3DocTypeEnum.Hospitalization, v3DocTypeEnum.MilitaryHearse
+                Case v3DocTypeEnum.dtBirthRecord, v3DocTypeEnum.dtMarriageRecord, v3DocTypeEnum.dtNaturalization, _
+                    v3DocTypeEnum.dtPassengerListEarly, v3DocTypeEnum.dtPassengerListLater, v3DocTypeEnum.dtDeed
                     .Day = OldRowPFL("Day") & ""
                     .MonthID = GetMonthNumberByName(OldRowPFL("Month"))
                     .Year = OldRowPFL("Year") & ""
@@ -187,7 +187,7 @@ Partial Public Class clsConversion
                     End If
                     .Primary = IIf(IsDBNull(OldRowPFL("Extra20")), False, OldRowPFL("Extra20"))
 
-                Case v3DocTypeEnum.Certification
+                Case v3DocTypeEnum.dtSSDI
                     ' p is declared outside the LocationID branch so that the remarks line can
                     ' read it on both paths.
                     Dim p As String = ""
@@ -231,9 +231,9 @@ Partial Public Class clsConversion
 
             Try
                 Dim oNewPFLDoc As New CBLDoc
-                ' The save is always of type PeopleLink. The record's own type travels in
+                ' The save is always of type dtGenericDocument (11, the document link branch). The record's own type travels in
                 ' DocumentTypeID.
-                oNewPFLDoc.DocumentUpdate(v3DocTypeEnum.PeopleLink, oPFL)
+                oNewPFLDoc.DocumentUpdate(v3DocTypeEnum.dtGenericDocument, oPFL)
             Catch ex As Exception
                 ' Only the message text is carried on, prefixed with the old PersonalFileID, so
                 ' the caller can report which old row failed.

@@ -49,10 +49,10 @@ Partial Public Class clsConversion
         For Each rowOld In DR.ParentTable.Rows
             For Each rowOldPFL In rowold.GetChildRows("rlDocument")
                 DocType = DocInfoGet(rowOld, mdsEvent)
-                If DocType = v3DocTypeEnum.CensusSubstitution Or _
-              DocType = v3DocTypeEnum.Immigration Or _
-              DocType = v3DocTypeEnum.PreVoterList Or _
-              DocType = v3DocTypeEnum.Occupation Then
+                If DocType = v3DocTypeEnum.dtIrishValuation Or _
+              DocType = v3DocTypeEnum.dtTaxRecord Or _
+              DocType = v3DocTypeEnum.dtVotersList Or _
+              DocType = v3DocTypeEnum.dtDirectory Then
                     BeginRowConversion(rowOld, i)
                     ' i counts only rows that returned True, so i + 1 is the ordinal of the row
                     ' about to be written. Failures throw instead of returning False, which stops
@@ -133,7 +133,7 @@ Partial Public Class clsConversion
 
 
             Select Case DocType
-                Case v3DocTypeEnum.CensusSubstitution 'added 4/18/07
+                Case v3DocTypeEnum.dtIrishValuation 'added 4/18/07
 
                     .ImmedLessorsID = GetDictID(CBLDictionary.DictionaryModesEnum.dmName, OldRowPFL!PensionerName)
                     ' Reference and Description are only read when their flags are set. Otherwise
@@ -176,7 +176,7 @@ Partial Public Class clsConversion
                     ' Census-substitution rows always get CountryID 2, whatever the old row holds.
                     .CountryID = 2
 
-                Case v3DocTypeEnum.Occupation 'no location for the person 'added 4/18/07
+                Case v3DocTypeEnum.dtDirectory 'no location for the person 'added 4/18/07
 
                     .Employed = OldRowPFL!Industry & ""
                     .OccupationID = IIf(IsDBNull(OldRowPFL!OccupationID), 0, OldRowPFL!OccupationID)

@@ -81,21 +81,21 @@ Partial Public Class clsConversion
 #Region "Conversion Log Report"
     Public Sub BeginConversion(ByVal Message As String)
         Dim bm As New Common.UpgradeStatusMessage
-        bm.Action = Common.EConvMsgType.BeginConversion
+        bm.Action = Common.EConvMsgType.cvBeginConversion
         bm.Message = Message
         Messenger.Default.Send(bm)
     End Sub
 
     Public Sub EndConversion()
         Dim bm As New Common.UpgradeStatusMessage
-        bm.Action = Common.EConvMsgType.EndConversion
+        bm.Action = Common.EConvMsgType.cvEndConversion
         bm.Message = "1.23"
         Messenger.Default.Send(bm)
     End Sub
 
     Public Sub ErrorConversion(ByVal Message As String, ByVal ExMsg As String)
         Dim bm As New Common.UpgradeStatusMessage
-        bm.Action = Common.EConvMsgType.ErrorConversion
+        bm.Action = Common.EConvMsgType.cvError
         bm.Message = Message
         Messenger.Default.Send(bm)
     End Sub
@@ -106,7 +106,7 @@ Partial Public Class clsConversion
     ''' </summary>
     Public Sub ConversionLogMessage(ByVal message As String, ByVal TypeMessage As Common.ELogPriority, Optional ByVal Display As Boolean = False)
         Dim bm As New Common.UpgradeStatusMessage
-        bm.Action = Common.EConvMsgType.ConversionLogMessage
+        bm.Action = Common.EConvMsgType.cvLog
         bm.Message = message
         bm.TypeMessage = TypeMessage
         bm.Display = Display
@@ -115,7 +115,7 @@ Partial Public Class clsConversion
 
     Public Sub BeginTableConversion(ByVal TableNameConvertionFrom As String, ByVal TableNameConvertionTo As String, ByVal Rows As Integer)
         Dim bm As New Common.UpgradeStatusMessage
-        bm.Action = Common.EConvMsgType.BeginTableConversion
+        bm.Action = Common.EConvMsgType.cvBeginTask
         bm.TableNameConversionFrom = TableNameConvertionFrom
         bm.TableNameConversionTo = TableNameConvertionTo
         bm.Rows = Rows
@@ -124,7 +124,7 @@ Partial Public Class clsConversion
 
     Public Sub EndTableConversion(ByVal TableNameConvertionFrom As String, ByVal TableNameConvertionTo As String, ByVal Rows As Integer)
         Dim bm As New Common.UpgradeStatusMessage
-        bm.Action = Common.EConvMsgType.EndTableConversion
+        bm.Action = Common.EConvMsgType.cvEndTask
         bm.TableNameConversionFrom = TableNameConvertionFrom
         bm.TableNameConversionTo = TableNameConvertionTo
         bm.Rows = Rows
@@ -133,7 +133,7 @@ Partial Public Class clsConversion
 
     Public Sub BeginRowConversion(ByVal DataRow As DataRow, ByVal RowIndex As Integer)
         Dim bm As New Common.UpgradeStatusMessage
-        bm.Action = Common.EConvMsgType.BeginRowConversion
+        bm.Action = Common.EConvMsgType.cvBeginItem
         bm.DataRow = DataRow
         bm.RowIndex = RowIndex
         Messenger.Default.Send(bm)
@@ -141,14 +141,14 @@ Partial Public Class clsConversion
 
     Public Sub EndRowConversion(ByVal RowIndex As Integer)
         Dim bm As New Common.UpgradeStatusMessage
-        bm.Action = Common.EConvMsgType.EndRowConversion
+        bm.Action = Common.EConvMsgType.cvEndItem
         bm.RowIndex = RowIndex
         Messenger.Default.Send(bm)
     End Sub
 
     Public Sub ImageFileError(ByVal RowIndex As Integer, ByVal Message As String)
         Dim bm As New Common.UpgradeStatusMessage
-        bm.Action = Common.EConvMsgType.PhotoFilesError
+        bm.Action = Common.EConvMsgType.cvImageError
         bm.RowIndex = RowIndex
         bm.Message = Message
         Messenger.Default.Send(bm)
@@ -242,8 +242,8 @@ Partial Public Class clsConversion
                 File.Delete(User_App_Data_Path & "\Conversion.txt")
             End If
 
-            WriteToLog("----------Version 1.23 Upgrade starting " & Date.Now & " ---------------------", "", ELogPriority.Info, True)
-            WriteToLog("Converting from '" & pInputDBName & "' to '" & pFenvalixDBName & "'", "", ELogPriority.Info, True)
+            WriteToLog("----------Version 1.23 Upgrade starting " & Date.Now & " ---------------------", "", ELogPriority.Information, True)
+            WriteToLog("Converting from '" & pInputDBName & "' to '" & pFenvalixDBName & "'", "", ELogPriority.Information, True)
 
             ' EventID/Event pairs are read from the old database once, before any table is
             ' converted, and stay in mdsEvent for the rest of the run.
@@ -321,7 +321,7 @@ Partial Public Class clsConversion
                                 End Select
                         End Select
                     End If
-                    WriteToLog("Conversion successful for: InputTable " & stNewTable.InputTableName & " to " & stNewTable.OutputTableName & "; CountRows=" & intRowsInTable, "", ELogPriority.Info, True)
+                    WriteToLog("Conversion successful for: InputTable " & stNewTable.InputTableName & " to " & stNewTable.OutputTableName & "; CountRows=" & intRowsInTable, "", ELogPriority.Information, True)
                     EndTableConversion(stNewTable.InputTableName, stNewTable.OutputTableName, intRowsInTable)
 
                     DoEvents()
@@ -334,13 +334,13 @@ Partial Public Class clsConversion
                         oOldFenvalixConnect = Nothing
                         oNewFenvalixConnect.Close()
                         oNewFenvalixConnect = Nothing
-                        ConversionLogMessage("Database upgrade cancelled by user.", ELogPriority.Info, False)
+                        ConversionLogMessage("Database upgrade cancelled by user.", ELogPriority.Information, False)
                         EndConversion()
 
                         Return False
                     End If
                 Catch ex As Exception
-                    WriteToLog("An error occurred converting table " & stNewTable.InputTableName & " to " & stNewTable.OutputTableName, ex.Message, ELogPriority.ErrorMsg, False)
+                    WriteToLog("An error occurred converting table " & stNewTable.InputTableName & " to " & stNewTable.OutputTableName, ex.Message, ELogPriority.Error, False)
                     ErrorConversion("Error converting table " & stNewTable.InputTableName & " to " & stNewTable.OutputTableName, ex.Message)
                 End Try
             Next
@@ -358,16 +358,16 @@ Partial Public Class clsConversion
             oOldFenvalixConnect = Nothing
             oNewFenvalixConnect.Close()
             oNewFenvalixConnect = Nothing
-            WriteToLog("--------Version 1.23 to 3 portion completed " & Date.Now & " ---------------------", "", ELogPriority.Info, False)
-            ConversionLogMessage("Initial step of converting version 1.23 data to version 3 has been completed.", ELogPriority.Info, True)
+            WriteToLog("--------Version 1.23 to 3 portion completed " & Date.Now & " ---------------------", "", ELogPriority.Information, False)
+            ConversionLogMessage("Initial step of converting version 1.23 data to version 3 has been completed.", ELogPriority.Information, True)
             Return True
         Catch ex As ThreadAbortException
-            WriteToLog("An error occurred converting table " & stNewTable.InputTableName & " to " & stNewTable.OutputTableName, ex.Message, ELogPriority.ErrorMsg, False)
+            WriteToLog("An error occurred converting table " & stNewTable.InputTableName & " to " & stNewTable.OutputTableName, ex.Message, ELogPriority.Error, False)
             oOldFenvalixConnect.Close()
             oNewFenvalixConnect.Close()
             Return False
         Catch ex As Exception
-            WriteToLog("An Error occurred converting table " & stNewTable.InputTableName & " To " & stNewTable.OutputTableName, ex.Message, ELogPriority.ErrorMsg, False)
+            WriteToLog("An Error occurred converting table " & stNewTable.InputTableName & " To " & stNewTable.OutputTableName, ex.Message, ELogPriority.Error, False)
             oOldFenvalixConnect.Close()
             oNewFenvalixConnect.Close()
             ErrorConversion("Error converting table " & stNewTable.InputTableName & " To " & stNewTable.OutputTableName, ex.Message)

@@ -138,7 +138,7 @@ Partial Public Class clsConversion
             & PR([Year]) & ", " _
             & PR(Remarks) & ", " _
             & PR(DW) & ", " _
-            & PR(Fam, eEnumTypeData.IsNumber) & ", " _
+            & PR(Fam, eEnumTypeData.IsOriginal) & ", " _
             & PR(Color) & ", " _
             & PR(Sex) & ", " _
             & PR(Age) & ", " _
@@ -156,7 +156,7 @@ Partial Public Class clsConversion
             & PR(OccupationID) & ", " _
             & PR(Males21) & ", " _
             & PR(MalesNoVote) & ", " _
-            & PR(Line, eEnumTypeData.IsNumber) & ", " _
+            & PR(Line, eEnumTypeData.IsOriginal) & ", " _
             & PR([Entered]) & ", " _
             & PR(UpdatedBy) & ")"
 

@@ -14,7 +14,6 @@ Public Module modDateRoutines
     Dim dday, dmonth, dyear As Long
     Public DayPeriod_ As Integer
     Public MonthLen_ As Integer
-    Public rptWord_ As String()
 
     ''' <summary>
     ''' Only the first occurrence is replaced. The range word together with both surrounding spaces

@@ -74,9 +74,10 @@ Partial Public Module modDateRoutines
     Public UseDatePrep_ As Integer
     Public Gender_ As Integer
     Public Dave_ As Boolean
+    Public Welvavel_ As Integer
     Public QUOTE As String
-    Public mc As Integer, dt1 As Integer, dt2 As Integer, dt3 As Integer, dt4 As Integer, dt5 As Integer, dt6 As Integer, dt7 As Integer, dt8 As Integer, dt9 As Integer, dt10 As Integer,
-        dt11 As Integer, dt12 As Integer, dt13 As Integer, dt14 As Integer, dt15 As Integer, dt16 As Integer, dt17 As Integer, dTmp_ As Integer
+    Public mc As Integer,
+        dt15 As Integer, dt16 As Integer, dt17 As Integer, dTmp_ As Integer
 
     Public IDM_ As Integer
 

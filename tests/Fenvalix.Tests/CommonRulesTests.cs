@@ -1,4 +1,13 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using CommonServiceLocator;
+using DevExpress.Mvvm;
 using Fenvalix.Common;
+using Fenvalix.Common.Ioc;
+using Fenvalix.DataService;
 using Xunit;
 
 namespace Fenvalix.Tests
@@ -10,6 +19,193 @@ namespace Fenvalix.Tests
         {
             Assert.True(CensusHelpers.IsEarlyCensus(50922030587953652));
             Assert.False(CensusHelpers.IsEarlyCensus(50922030587953653));
+        }
+
+        [Fact]
+        public void FormattedGuidsGetHyphensInTheEightFourFourFourTwelveLayout()
+        {
+            Assert.Equal("01234567-89AB-CDEF-0123-456789ABCDEF", UIDUtils.GetFormattedGUIDs("0123456789ABCDEF0123456789ABCDEF", true));
+        }
+
+        // A service and two view models registered and resolved the way ViewModelLocator does it.
+        public interface IGreetingService { string Greet(); }
+        public class GreetingService : IGreetingService { public string Greet() { return "hello"; } }
+        public class GreetingViewModel
+        {
+            public IGreetingService Service { get; }
+            public GreetingViewModel(IGreetingService service) { Service = service; }
+        }
+        public class TwoConstructorViewModel
+        {
+            public IGreetingService Service { get; }
+            public TwoConstructorViewModel() { }
+            [PreferredConstructor]
+            public TwoConstructorViewModel(IGreetingService service) { Service = service; }
+        }
+
+        [Fact]
+        public void SimpleIocCreatesViewModelsWithTheirServicesThroughTheServiceLocator()
+        {
+            SimpleIoc ioc = new SimpleIoc();
+            ServiceLocator.SetLocatorProvider(() => ioc);
+            ioc.Register<IGreetingService, GreetingService>();
+            ioc.Register<IGreetingService, GreetingService>();
+            ioc.Register<GreetingViewModel>();
+            ioc.Register<TwoConstructorViewModel>();
+
+            GreetingViewModel vm = ServiceLocator.Current.GetInstance<GreetingViewModel>();
+            Assert.Same(vm, ServiceLocator.Current.GetInstance<GreetingViewModel>());
+            Assert.Same(ioc.GetInstance<IGreetingService>(), vm.Service);
+            Assert.Same(vm.Service, ioc.GetInstance<TwoConstructorViewModel>().Service);
+
+            // One instance per key; forgetting one makes its key build a new one.
+            GreetingViewModel keyed = ioc.GetInstance<GreetingViewModel>("KeyDocument");
+            Assert.NotSame(vm, keyed);
+            Assert.Equal(2, ioc.GetAllCreatedInstances<GreetingViewModel>().Count());
+            ioc.Unregister(keyed);
+            Assert.NotSame(keyed, ioc.GetInstance<GreetingViewModel>("KeyDocument"));
+
+            // Unregistering the type leaves nothing to resolve until it is registered again.
+            ioc.Unregister<GreetingViewModel>();
+            Assert.Throws<ActivationException>(() => ServiceLocator.Current.GetInstance<GreetingViewModel>());
+            ioc.Register<GreetingViewModel>();
+            Assert.NotSame(vm, ServiceLocator.Current.GetInstance<GreetingViewModel>());
+            Assert.Throws<InvalidOperationException>(() => ioc.Register<IGreetingService, OtherGreetingService>());
+        }
+        public class OtherGreetingService : IGreetingService { public string Greet() { return "hi"; } }
+
+        [Fact]
+        public void BackupServiceZipsAFileAndRestoresIt()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "fenvalix-backup-" + Guid.NewGuid().ToString("N"));
+            string restoreDir = Path.Combine(dir, "restore");
+            Directory.CreateDirectory(restoreDir);
+            string src = Path.Combine(dir, "Family.fdb");
+            File.WriteAllText(src, "family data");
+            string zip = Path.Combine(dir, "Family.zip");
+            BackupSvcResultMessage result = null;
+            AutoResetEvent done = new AutoResetEvent(false);
+            object recipient = new object();
+            Messenger.Default.Register<BackupSvcResultMessage>(recipient, m => { result = m; done.Set(); });
+            try
+            {
+                BackupService backup = new BackupService(null);
+                backup.StartZipAction(src, zip);
+                Assert.True(done.WaitOne(20000));
+                Assert.True(result.IsSuccessful, result.Exception?.ToString());
+                Assert.Equal(zip, result.ResultingFilePath);
+                Assert.Equal(new[] { "Family.fdb" }, backup.GetArchiveFileName(zip));
+                Assert.Equal(EBackupSvcOperation.None, backup.GetCurrentBackupOperation());
+
+                backup.StartUnZipAction(zip, restoreDir, true);
+                Assert.True(done.WaitOne(20000));
+                Assert.True(result.IsSuccessful, result.Exception?.ToString());
+                Assert.Equal(Path.Combine(restoreDir, "Family.fdb"), result.ResultingFilePath);
+                Assert.Equal("family data", File.ReadAllText(result.ResultingFilePath));
+            }
+            finally
+            {
+                Messenger.Default.Unregister<BackupSvcResultMessage>(recipient);
+                Directory.Delete(dir, true);
+            }
+        }
+
+        [Fact]
+        public void BackupCountKeepsTheNewestStampedBackupsOfTheFileOnly()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "fenvalix-prune-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            try
+            {
+                BackupService backup = new BackupService(null);
+                string[] stamped = { "Family 2024-01-01 100000.zip", "Family 2024-01-02 100000.zip", "Family 2024-01-03 100000.zip" };
+                for (int i = 0; i < stamped.Length; i++)
+                {
+                    string path = Path.Combine(dir, stamped[i]);
+                    File.WriteAllText(path, "");
+                    File.SetLastWriteTime(path, new DateTime(2024, 1, i + 1));
+                }
+                File.WriteAllText(Path.Combine(dir, "Family.zip"), "");
+                File.WriteAllText(Path.Combine(dir, "Other 2024-01-01 100000.zip"), "");
+                int tsLen = backup.StampFilename("Family").Length - "Family".Length + ".zip".Length;
+
+                // Room is made for the backup about to be written: with 2 allowed, one stays.
+                backup.CheckBackupCount(2, dir, "Family", tsLen, ".zip");
+
+                Assert.Equal(new[] { "Family 2024-01-03 100000.zip", "Family.zip", "Other 2024-01-01 100000.zip" },
+                    Directory.GetFiles(dir).Select(Path.GetFileName).OrderBy(n => n, StringComparer.Ordinal).ToArray());
+                Assert.True(backup.BackupExists("Family.fdb", dir));
+                Assert.False(backup.BackupExists("Smith.fdb", dir));
+            }
+            finally
+            {
+                Directory.Delete(dir, true);
+            }
+        }
+
+        [Fact]
+        public void FileAccessErrorsAreClassifiedByLengthThenWin32Code()
+        {
+            string path = Path.Combine(Path.GetTempPath(), "fenvalix-missing-" + Guid.NewGuid().ToString("N"));
+            Assert.Equal(FileAccessErrorType.Unknown, FileAccessErrorClassifier.Classify(null, path));
+            Assert.Equal(FileAccessErrorType.AccessDenied, FileAccessErrorClassifier.Classify(new UnauthorizedAccessException(), path));
+            Assert.Equal(FileAccessErrorType.NotFound, FileAccessErrorClassifier.Classify(new FileNotFoundException(), path));
+            Assert.Equal(FileAccessErrorType.PathTooLong, FileAccessErrorClassifier.Classify(new UnauthorizedAccessException(), path + new string('x', 260)));
+        }
+
+        [Fact]
+        public void CheckingATransferRuleChecksItsParentsAndUncheckingClearsItsChildren()
+        {
+            RecordRule subjects = new RecordRule { Text = "Subjects" };
+            RecordRule events = new RecordRule { Text = "Events", ParentRule = subjects };
+            RecordRule media = new RecordRule { Text = "Media", ParentRule = events };
+            subjects.SubRules.Add(events);
+            events.SubRules.Add(media);
+
+            media.IsChecked = true;
+            Assert.True(events.IsChecked);
+            Assert.True(subjects.IsChecked);
+            Assert.Equal(3, media.Level);
+
+            subjects.IsChecked = false;
+            Assert.False(events.IsChecked);
+            Assert.False(media.IsChecked);
+        }
+
+        [Fact]
+        public void ExportHasMediaOnlyForIncludedMediaOfIncludedOwners()
+        {
+            CSyncExport export = new CSyncExport { People = new List<CPerson> { new CPerson { IncMedia = false, Media = new List<MediaRecModel> { new MediaRecModel() } } } };
+            export.SourceMedia = new List<MediaRecModel> { new MediaRecModel { Include = false } };
+            export.IncSourceMedia = true;
+            Assert.False(export.HasMedia());
+
+            export.People[0].IncMedia = true;
+            Assert.True(export.HasMedia());
+            export.People[0].IncMedia = false;
+            export.SourceMedia[0].Include = true;
+            Assert.True(export.HasMedia());
+        }
+
+        [Fact]
+        public void ShutdownIsRefusedWhileAScreenOrARunningBackupObjects()
+        {
+            object editor = new object(), backupScreen = new object();
+            bool editorHasChanges = true;
+            Messenger.Default.Register<Action<bool>>(editor, "CONFIRMING SHUTDOWN", reply => reply(editorHasChanges));
+            Messenger.Default.Register<Action<bool>>(backupScreen, "DELAY SHUTDOWN FOR BACKUP", reply => reply(true));
+            try
+            {
+                Assert.False(ShutdownService.RequestShutdown(canShutdown: false));
+                editorHasChanges = false;
+                Assert.True(ShutdownService.RequestShutdown(canShutdown: false));
+                Assert.False(ShutdownService.RequestShutdown(canShutdown: false, requestBackup: true));
+            }
+            finally
+            {
+                Messenger.Default.Unregister(editor);
+                Messenger.Default.Unregister(backupScreen);
+            }
         }
     }
 }

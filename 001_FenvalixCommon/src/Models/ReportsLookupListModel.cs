@@ -1,5 +1,4 @@
 using Fenvalix;
-using Fenvalix.Net;
 
 
 namespace Fenvalix.Common.Models

@@ -1,0 +1,10 @@
+namespace Fenvalix.Common
+{
+    /// <summary>
+    /// A short text for the main window's status bar.
+    /// </summary>
+    public class UserMessage
+    {
+        public string Message { get; set; }
+    }
+}

@@ -1,0 +1,653 @@
+// Stands in for DevExpress WPF editors, bars, docking, accordion and other controls (not served here): WPF base classes with the members the views use.
+using System;
+using System.Collections.ObjectModel;
+using System.ComponentModel;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Input;
+using System.Windows.Markup;
+
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/editors", "DevExpress.Xpf.Editors")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/editors", "DevExpress.Xpf.Editors.Settings")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/bars", "DevExpress.Xpf.Bars")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/accordion", "DevExpress.Xpf.Accordion")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/controls", "DevExpress.Xpf.Controls")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/docking", "DevExpress.Xpf.Docking")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/pdf", "DevExpress.Xpf.PdfViewer")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/pivotgrid", "DevExpress.Xpf.PivotGrid")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/printing", "DevExpress.Xpf.Printing")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/propertygrid", "DevExpress.Xpf.PropertyGrid")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/richedit", "DevExpress.Xpf.RichEdit")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/spreadsheet", "DevExpress.Xpf.Spreadsheet")]
+[assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/reports/userdesigner", "DevExpress.Xpf.Reports.UserDesigner")]
+
+namespace DevExpress.Xpf.Editors
+{
+    static class P
+    {
+        internal static DependencyProperty Register<TOwner, T>(string name) => DependencyProperty.Register(name, typeof(T), typeof(TOwner));
+    }
+
+    public interface IBaseEdit { }
+
+    public class BaseEdit : Control, IBaseEdit
+    {
+        public static readonly DependencyProperty EditValueProperty = P.Register<BaseEdit, object>("EditValue");
+        public static readonly DependencyProperty IsReadOnlyProperty = P.Register<BaseEdit, bool>("IsReadOnly");
+        public object EditValue { get => GetValue(EditValueProperty); set => SetValue(EditValueProperty, value); }
+        public bool IsReadOnly { get => (bool)GetValue(IsReadOnlyProperty); set => SetValue(IsReadOnlyProperty, value); }
+        public FrameworkElement EditCore { get; protected set; }
+        protected virtual void OnEditCoreAssigned() { }
+        protected virtual EditStrategy.EditStrategyBase CreateEditStrategy() => new EditStrategy.EditStrategyBase(this);
+        public event EventHandler<EditValueChangedEventArgs> EditValueChanged;
+        public event EventHandler<ValidationEventArgs> Validate;
+    }
+
+    public class TextEditBase : BaseEdit
+    {
+        public string Text { get; set; }
+        public int SelectionStart { get; set; }
+        public int SelectionLength { get; set; }
+        public int CaretIndex { get; set; }
+        public TextWrapping TextWrapping { get; set; }
+        protected virtual void Paste(object sender, ExecutedRoutedEventArgs e) { }
+    }
+
+    public class TextEdit : TextEditBase
+    {
+        public string NullText { get; set; }
+        public bool ShowNullText { get; set; }
+    }
+
+    public class ButtonEdit : TextEdit
+    {
+        public event RoutedEventHandler DefaultButtonClick;
+    }
+
+    public class PopupBaseEdit : ButtonEdit
+    {
+        public bool IsPopupOpen { get; set; }
+        protected Popups.EditorPopupBase Popup { get; set; }
+        protected FrameworkElement PopupElement { get; set; }
+        protected virtual void OnPopupOpened() { }
+        protected virtual void OnPopupClosed() { }
+    }
+
+    public class LookUpEditBase : PopupBaseEdit
+    {
+        public static readonly DependencyProperty ItemsSourceProperty = P.Register<LookUpEditBase, object>("ItemsSource");
+        public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
+        public string DisplayMember { get; set; }
+        public string ValueMember { get; set; }
+    }
+
+    public class ComboBoxEdit : LookUpEditBase
+    {
+        public string SeparatorString { get; set; }
+    }
+    public class DateEdit : PopupBaseEdit { }
+    public class MemoEdit : PopupBaseEdit { }
+    public class AutoSuggestEdit : TextEdit { }
+    public class ListBoxEdit : BaseEdit { }
+    public class SearchControl : Control { }
+    public class CheckEdit : CheckBox { }
+
+    public enum RatingPrecision { Full, Half, Exact }
+
+    public class RatingControl : Control
+    {
+        public string ToolTipStringFormat { get; set; }
+        public bool AllowHover { get; set; }
+    }
+
+    public class RatingEdit : BaseEdit
+    {
+        public static readonly DependencyProperty ItemsCountProperty = P.Register<RatingEdit, int>("ItemsCount");
+        public static readonly DependencyProperty PrecisionProperty = P.Register<RatingEdit, RatingPrecision>("Precision");
+        public int ItemsCount { get => (int)GetValue(ItemsCountProperty); set => SetValue(ItemsCountProperty, value); }
+        public RatingPrecision Precision { get => (RatingPrecision)GetValue(PrecisionProperty); set => SetValue(PrecisionProperty, value); }
+    }
+
+    public class EditValueChangedEventArgs : RoutedEventArgs
+    {
+        public object OldValue { get; set; }
+        public object NewValue { get; set; }
+    }
+
+    public class ValidationEventArgs : RoutedEventArgs
+    {
+        public object Value { get; set; }
+        public bool IsValid { get; set; } = true;
+        public object ErrorContent { get; set; }
+        public XtraEditors.DXErrorProvider.ErrorType ErrorType { get; set; }
+    }
+
+    public class CustomDisplayTextEventArgs : RoutedEventArgs
+    {
+        public object EditValue { get; set; }
+        public string DisplayText { get; set; }
+    }
+}
+
+namespace DevExpress.XtraEditors.DXErrorProvider
+{
+    public enum ErrorType { None, Default, Information, Warning, Critical }
+}
+
+namespace DevExpress.Xpf.Editors.EditStrategy
+{
+    public class EditStrategyBase
+    {
+        public EditStrategyBase(BaseEdit editor) { }
+        public virtual void UpdateDisplayText() { }
+    }
+
+    public class TextEditStrategy : EditStrategyBase
+    {
+        public TextEditStrategy(TextEdit editor) : base(editor) { }
+    }
+
+    public class ComboBoxEditStrategy : TextEditStrategy
+    {
+        public ComboBoxEditStrategy(ComboBoxEdit editor) : base(editor) { }
+    }
+}
+
+namespace DevExpress.Xpf.Editors.Popups
+{
+    public class EditorPopupBase : System.Windows.Controls.Primitives.Popup { }
+    public class PopupListBox : ListBox { }
+}
+
+namespace DevExpress.Xpf.Editors.Settings
+{
+    public enum EditSettingsHorizontalAlignment { Default, Left, Right, Center, Stretch }
+
+    public class BaseEditSettings : DependencyObject
+    {
+        public EditSettingsHorizontalAlignment HorizontalContentAlignment { get; set; }
+    }
+
+    public class TextEditSettings : BaseEditSettings
+    {
+        public TextTrimming TextTrimming { get; set; }
+        public bool ShowTooltipForTrimmedText { get; set; }
+        public bool AcceptsReturn { get; set; }
+        public bool ValidateOnEnterKeyPressed { get; set; }
+        public bool ValidateOnTextInput { get; set; }
+    }
+
+    public class ComboBoxEditSettings : TextEditSettings
+    {
+        public static readonly DependencyProperty ItemsSourceProperty = DependencyProperty.Register("ItemsSource", typeof(object), typeof(ComboBoxEditSettings));
+        public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
+        public string DisplayMember { get; set; }
+        public string ValueMember { get; set; }
+    }
+
+    public class CheckEditSettings : BaseEditSettings { }
+
+    public class RatingEditSettings : BaseEditSettings
+    {
+        protected virtual void AssignToEditCore(IBaseEdit edit) { }
+    }
+}
+
+namespace DevExpress.Xpf.Bars
+{
+    public interface IBarManagerControllerAction { }
+
+    public class BarManagerActionCollection : ObservableCollection<IBarManagerControllerAction> { }
+
+    public class RemoveAction : IBarManagerControllerAction
+    {
+        public string ElementName { get; set; }
+    }
+
+    public class BarItemLinkSeparator : FrameworkContentElement, IBarManagerControllerAction { }
+
+    public class BarItem : FrameworkContentElement, IBarManagerControllerAction
+    {
+        public bool IsVisible { get; set; } = true;
+        public bool ShowKeyGesture { get; set; }
+        public KeyGesture KeyGesture { get; set; }
+        public static readonly DependencyProperty CommandProperty = DependencyProperty.Register("Command", typeof(ICommand), typeof(BarItem));
+        public ICommand Command { get => (ICommand)GetValue(CommandProperty); set => SetValue(CommandProperty, value); }
+        public object Content { get; set; }
+        public event EventHandler<ItemClickEventArgs> ItemClick;
+    }
+
+    public class BarButtonItem : BarItem { }
+    public class BarCheckItem : BarItem { }
+    public class BarSplitButtonItem : BarItem { }
+    public class BarItemSeparator : BarItem { }
+
+    public class BarEditItem : BarItem
+    {
+        public Editors.Settings.BaseEditSettings EditSettings { get; set; }
+        public DataTemplate EditTemplate { get; set; }
+    }
+
+    public class BarItemLink : FrameworkContentElement, IBarManagerControllerAction
+    {
+        public string BarItemName { get; set; }
+    }
+
+    public class BarButtonItemLink : BarItemLink { }
+    public class BarCheckItemLink : BarItemLink { }
+
+    [ContentProperty("Items")]
+    public class PopupMenu : ContextMenu
+    {
+        public new Collection<object> Items { get; } = new Collection<object>();
+        public Collection<object> ItemLinks { get; } = new Collection<object>();
+    }
+
+    public static class BarManager
+    {
+        public static readonly DependencyProperty DXContextMenuProperty = DependencyProperty.RegisterAttached("DXContextMenu", typeof(PopupMenu), typeof(BarManager));
+        public static PopupMenu GetDXContextMenu(DependencyObject d) => (PopupMenu)d.GetValue(DXContextMenuProperty);
+        public static void SetDXContextMenu(DependencyObject d, PopupMenu value) => d.SetValue(DXContextMenuProperty, value);
+    }
+
+    [ContentProperty("Items")]
+    public class ToolBarControl : Control
+    {
+        public Collection<object> Items { get; } = new Collection<object>();
+        public bool AllowCustomizationMenu { get; set; }
+        public bool AllowQuickCustomization { get; set; }
+        public bool ShowDragWidget { get; set; }
+    }
+
+    [ContentProperty("Gallery")]
+    public class GalleryControl : Control
+    {
+        public Gallery Gallery { get; set; }
+    }
+
+    public class Gallery : DependencyObject
+    {
+        public GalleryItemGroupCollection Groups { get; } = new GalleryItemGroupCollection();
+        public event EventHandler<GalleryItemEventArgs> ItemClick;
+    }
+
+    public class GalleryItemCollection : ObservableCollection<GalleryItem>
+    {
+        public bool IsValidIndex(int index) => index >= 0 && index < Count;
+    }
+
+    public class GalleryItemGroup : DependencyObject
+    {
+        public Gallery Gallery { get; set; }
+        public GalleryItemCollection Items { get; } = new GalleryItemCollection();
+    }
+
+    public class GalleryItemGroupCollection : ObservableCollection<GalleryItemGroup> { }
+
+    public class GalleryItem : DependencyObject
+    {
+        public GalleryItemGroup Group { get; set; }
+        public object Caption { get; set; }
+        public object Description { get; set; }
+        public System.Windows.Media.ImageSource Glyph { get; set; }
+    }
+
+    public class ItemClickEventArgs : RoutedEventArgs
+    {
+        public BarItem Item { get; set; }
+    }
+
+    public class GalleryItemEventArgs : RoutedEventArgs
+    {
+        public GalleryItem Item { get; set; }
+    }
+}
+
+namespace DevExpress.Xpf.Accordion
+{
+    public class AccordionControl : ItemsControl
+    {
+        public static readonly DependencyProperty IsExpandedProperty = DependencyProperty.Register("IsExpanded", typeof(bool), typeof(AccordionControl), new PropertyMetadata(true));
+        public bool IsExpanded { get => (bool)GetValue(IsExpandedProperty); set => SetValue(IsExpandedProperty, value); }
+        public void BringItemIntoView(object item) { }
+        public void ClosePopup() { }
+        public event EventHandler<AccordionCustomItemFilterEventArgs> CustomItemFilter;
+        public event EventHandler<AccordionItemExpandedEventArgs> ItemExpanded;
+    }
+
+    public class AccordionCustomItemFilterEventArgs : EventArgs
+    {
+        public object Item { get; set; }
+        public string SearchText { get; set; }
+        public bool? Accepted { get; set; }
+        public bool Handled { get; set; }
+    }
+
+    public class AccordionItemExpandedEventArgs : RoutedEventArgs
+    {
+        public object Item { get; set; }
+    }
+}
+
+namespace DevExpress.Xpf.Controls
+{
+    public interface IChildSelector
+    {
+        System.Collections.IEnumerable SelectChildren(object item);
+    }
+
+    public class Wizard : ItemsControl
+    {
+        public event CancelEventHandler Cancel;
+        public event CancelEventHandler Finish;
+        public event CancelEventHandler Next;
+    }
+
+    public class BreadcrumbControl : Control
+    {
+        public event EventHandler<BreadcrumbCustomDisplayTextEventArgs> CustomDisplayText;
+        public event EventHandler<BreadcrumbCustomImageEventArgs> CustomImage;
+        public event EventHandler<BreadcrumbQueryPathEventArgs> QueryPath;
+    }
+
+    public class BreadcrumbCustomDisplayTextEventArgs : EventArgs
+    {
+        public object Item { get; set; }
+        public string DisplayText { get; set; }
+    }
+
+    public class BreadcrumbCustomImageEventArgs : EventArgs
+    {
+        public object Item { get; set; }
+        public System.Windows.Media.ImageSource Image { get; set; }
+    }
+
+    public class BreadcrumbQueryPathEventArgs : EventArgs
+    {
+        public string[] Path { get; set; } = new string[0];
+        public string PathSeparator { get; set; } = "\\";
+        public System.Collections.Generic.IEnumerable<object> Breadcrumbs { get; set; }
+    }
+}
+
+namespace DevExpress.Xpf.Docking
+{
+    public class BaseLayoutItem : ContentControl
+    {
+        public bool AllowClose { get; set; } = true;
+        public bool ShowCaption { get; set; } = true;
+    }
+
+    public class LayoutPanel : BaseLayoutItem { }
+
+    [ContentProperty("Items")]
+    public class LayoutGroup : BaseLayoutItem
+    {
+        public Collection<BaseLayoutItem> Items { get; } = new Collection<BaseLayoutItem>();
+        public Orientation Orientation { get; set; }
+    }
+
+    public class DocumentGroup : LayoutGroup
+    {
+        public static readonly DependencyProperty ItemsSourceProperty = DependencyProperty.Register("ItemsSource", typeof(object), typeof(DocumentGroup));
+        public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
+    }
+
+    [ContentProperty("LayoutRoot")]
+    public class DockLayoutManager : Control
+    {
+        public LayoutGroup LayoutRoot { get; set; }
+        public event EventHandler<Base.ItemCancelEventArgs> DockItemClosing;
+    }
+}
+
+namespace DevExpress.Xpf.Docking.Base
+{
+    public class ItemCancelEventArgs : CancelEventArgs
+    {
+        public BaseLayoutItem Item { get; set; }
+    }
+}
+
+namespace DevExpress.Xpf.PdfViewer
+{
+    public class PdfViewerControl : Control
+    {
+        public DocumentViewer.ZoomMode ZoomMode { get; set; }
+        public DocumentViewer.PageDisplayMode PageDisplayMode { get; set; }
+        public event EventHandler<ExceptionMessageEventArgs> ExceptionMessage;
+    }
+
+    public class ExceptionMessageEventArgs : EventArgs
+    {
+        public string Message { get; set; }
+    }
+}
+
+namespace DevExpress.Xpf.PivotGrid
+{
+    public enum FieldArea { RowArea, ColumnArea, FilterArea, DataArea }
+    [Flags]
+    public enum FieldAllowedAreas { RowArea = 1, ColumnArea = 2, FilterArea = 4, DataArea = 8, All = 15 }
+    public enum FieldSummaryType { Count, Sum, Min, Max, Average, StdDev, StdDevp, Var, Varp, Custom }
+
+    public abstract class DataBindingBase : DependencyObject { }
+
+    public class DataSourceColumnBinding : DataBindingBase
+    {
+        public DataSourceColumnBinding(string columnName) { ColumnName = columnName; }
+        public string ColumnName { get; set; }
+    }
+
+    public class ExpressionDataBinding : DataBindingBase
+    {
+        public ExpressionDataBinding(string expression) { Expression = expression; }
+        public string Expression { get; set; }
+    }
+
+    public class PivotGridField : DependencyObject
+    {
+        public string Name { get; set; }
+        public string Caption { get; set; }
+        public DataBindingBase DataBinding { get; set; }
+        public FieldArea Area { get; set; }
+        public int AreaIndex { get; set; }
+        public FieldAllowedAreas AllowedAreas { get; set; } = FieldAllowedAreas.All;
+        public bool Visible { get; set; } = true;
+        public double Width { get; set; }
+        public FieldSummaryType SummaryType { get; set; }
+        public bool ShowGrandTotal { get; set; } = true;
+        public bool ImmediateUpdateExcelStyleFilter { get; set; } = true;
+    }
+
+    public class FieldValueInfo
+    {
+        public PivotGridField Field { get; set; }
+    }
+
+    public class CellInfo
+    {
+        public System.Collections.IEnumerable DrillDownDataSource { get; set; }
+        public PivotGridField DataField { get; set; }
+        public FieldValueInfo ColumnValueInfo { get; set; } = new FieldValueInfo();
+    }
+    public class FormatCondition : DependencyObject { }
+
+    public class PivotFieldEventArgs : RoutedEventArgs
+    {
+        public PivotGridField Field { get; set; }
+    }
+
+    public class PivotGridControl : Control
+    {
+        public ObservableCollection<PivotGridField> Fields { get; } = new ObservableCollection<PivotGridField>();
+        public CellInfo SelectedCellInfo { get; set; }
+        public Collection<FormatCondition> FormatConditions { get; } = new Collection<FormatCondition>();
+        public event EventHandler<PivotFieldEventArgs> FieldAreaChanged;
+        public event EventHandler<PivotFieldEventArgs> FieldAreaIndexChanged;
+        public event EventHandler<PivotFieldEventArgs> FieldFilterChanged;
+        public event EventHandler<PivotFieldEventArgs> FieldValueCollapsed;
+        public event EventHandler<PivotFieldEventArgs> FieldValueExpanded;
+        public event EventHandler<PivotFieldEventArgs> FieldVisibleChanged;
+        public event RoutedEventHandler FocusedCellChanged;
+        public event RoutedEventHandler GridLayout;
+    }
+}
+
+namespace DevExpress.Xpf.Printing
+{
+    public static class PrintHelper
+    {
+        public static void ShowPrintPreviewDialog(Window owner, object source) => throw new NotSupportedException("Print preview is not available in this build");
+    }
+
+    public class DocumentPreviewControl : Control
+    {
+        public object DocumentSource { get; set; }
+    }
+}
+
+namespace DevExpress.Xpf.PropertyGrid
+{
+    public class PropertyDefinition : FrameworkContentElement
+    {
+        public DataTemplate ContentTemplate { get; set; }
+        public event EventHandler<ValidateCellEventArgs> ValidateCell;
+    }
+
+    [ContentProperty("PropertyDefinitions")]
+    public class PropertyGridControl : Control
+    {
+        public Collection<PropertyDefinition> PropertyDefinitions { get; } = new Collection<PropertyDefinition>();
+        public string SelectedPropertyPath { get; set; }
+        public void SetRowValueByRowPath(string rowPath, object value) { }
+        public event EventHandler<CellValueChangedEventArgs> CellValueChanged;
+        public event EventHandler<CustomExpandEventArgs> CustomExpand;
+    }
+
+    public class CellValueChangedEventArgs : RoutedEventArgs
+    {
+        public object NewValue { get; set; }
+        public object OldValue { get; set; }
+    }
+
+    public class CustomExpandEventArgs : EventArgs
+    {
+        public bool IsExpanded { get; set; }
+        public bool IsInitializing { get; set; }
+    }
+
+    public class ValidateCellEventArgs : EventArgs
+    {
+        public object NewValue { get; set; }
+        public bool IsValid { get; set; } = true;
+        public object ErrorContent { get; set; }
+        public XtraEditors.DXErrorProvider.ErrorType ErrorType { get; set; }
+    }
+}
+
+namespace DevExpress.Xpf.RichEdit
+{
+    public class RichEditControl : Control
+    {
+        public event EventHandler<PopupMenuShowingEventArgs> PopupMenuShowing;
+        public event EventHandler<XtraRichEdit.RichEditUnhandledExceptionEventArgs> UnhandledException;
+    }
+
+    public class PopupMenuShowingEventArgs : EventArgs
+    {
+        public Bars.PopupMenu Menu { get; set; }
+    }
+}
+
+namespace DevExpress.Xpf.Spreadsheet
+{
+    public class OptionsBehavior : DependencyObject
+    {
+        public bool ShowPrintOptionsGroup { get; set; }
+        public bool ShowQuickAccessToolBar { get; set; }
+        public bool ShowRowAndColumnHeadings { get; set; }
+        public bool ShowTabs { get; set; }
+    }
+
+    public class SpreadsheetControl : Control
+    {
+        public DevExpress.Spreadsheet.IWorkbook Document { get; } = new DevExpress.Spreadsheet.Workbook();
+        public OptionsBehavior OptionsBehavior { get; set; } = new OptionsBehavior();
+        public event EventHandler<Menu.PopupMenuShowingEventArgs> PopupMenuShowing;
+    }
+}
+
+namespace DevExpress.Xpf.Spreadsheet.Menu
+{
+    public class PopupMenuShowingEventArgs : EventArgs
+    {
+        public Bars.PopupMenu Menu { get; set; }
+        public Bars.BarManagerActionCollection Customizations { get; } = new Bars.BarManagerActionCollection();
+    }
+}
+
+namespace DevExpress.Xpf.Reports.UserDesigner
+{
+    public interface IReportDesignerUI { }
+    public interface IReportSerializer { }
+
+    public interface IReportProvider
+    {
+        XtraReports.UI.XtraReport GetReport();
+    }
+
+    public interface IReportStorage
+    {
+        bool CanCreateNew();
+        bool CanOpen();
+        XtraReports.UI.XtraReport CreateNew();
+        XtraReports.UI.XtraReport CreateNewSubreport();
+        string GetErrorMessage(Exception exception);
+        XtraReports.UI.XtraReport Load(string reportID, IReportSerializer designerReportSerializer);
+        string Open(IReportDesignerUI designer);
+        string Save(string reportID, IReportProvider reportProvider, bool saveAs, string reportTitle, IReportDesignerUI designer);
+    }
+
+    public class ReportDesigner : Control
+    {
+        public static void RegisterControl<T>() where T : XtraReports.UI.XRControl { }
+        public IReportStorage ReportStorage { get; set; }
+        public event EventHandler<ReportDesignerDocumentEventArgs> DocumentClosed;
+    }
+
+    public class ReportDesignerDocumentEventArgs : EventArgs { }
+}
+
+namespace DevExpress.Xpf.Reports.UserDesigner.Native
+{
+    public class XRScrollViewer : ScrollViewer { }
+
+    public static class ExceptionHelper
+    {
+        public static string GetInnerErrorMessage(Exception exception)
+        {
+            while (exception?.InnerException != null) exception = exception.InnerException;
+            return exception?.Message;
+        }
+    }
+}
+
+namespace DevExpress.Xpf.DocumentViewer
+{
+    public enum ZoomMode { Custom, ActualSize, FitToWidth, FitToVisible, WholePage, PageLevel }
+    public enum PageDisplayMode { Single, Columns, Wrap }
+}
+
+namespace DevExpress.Xpf.Charts
+{
+    public class SeriesPoint : DependencyObject
+    {
+        public SeriesPoint() { }
+        public SeriesPoint(string argument, double value) { Argument = argument; Value = value; }
+        public string Argument { get; set; }
+        public double Value { get; set; }
+    }
+
+    public class LineSeries2D : Control { }
+}

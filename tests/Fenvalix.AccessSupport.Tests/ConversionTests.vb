@@ -1,0 +1,17 @@
+Imports Fenvalix.AccessSupport
+Imports Xunit
+
+' The version 1 conversion writes its rows as SQL text built by PR.
+Public Class ConversionTests
+    <Fact>
+    Public Sub ValuesBecomeSqlLiterals()
+        Dim conv As New clsConversion("old.mdb", "new.cdbt")
+        Assert.Equal("'O''Brien'", conv.PR("O'Brien"))
+        Assert.Equal("Null", conv.PR(DBNull.Value))
+        Assert.Equal("5", conv.PR(5))
+        Assert.Equal("''", conv.PR(DBNull.Value, clsConversion.eEnumTypeData.IsString))
+        Assert.Equal("False", conv.PR(Nothing, clsConversion.eEnumTypeData.IsBoolen))
+        Assert.Equal("True", conv.PR(-1, clsConversion.eEnumTypeData.IsBoolen))
+        Assert.Equal("Null", conv.PR("x", clsConversion.eEnumTypeData.IsBoolen))
+    End Sub
+End Class

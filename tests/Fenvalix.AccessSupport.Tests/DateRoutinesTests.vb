@@ -1,0 +1,50 @@
+Imports Fenvalix.AccessSupport
+Imports Xunit
+
+' The legacy date job as the data service joins it (GetStoredDate): ParseDate checks the text
+' (-2), builds the stored code (1), and FormatDate turns the code into display text and sort key.
+Public Class DateRoutinesTests
+    Private Shared Function Store(text As String, ByRef code As String, ByRef sortKey As Long) As String
+        modDateRoutines.InitPublics()
+        modDateRoutines.EnglishDates_ = 0
+        modParseDate.ParseDate(text, code, -2, 0)
+        If modDateRoutines.BadDateFlag_ = 0 Then modParseDate.ParseDate(text, code, 1, 0)
+        Dim display As String = Nothing
+        modDateRoutines.FormatDate(code, display, sortKey)
+        Return display
+    End Function
+
+    <Fact>
+    Public Sub LegacyDateIsStoredShownAndSorted()
+        Dim code As String = Nothing, sortKey As Long
+        Assert.Equal("12 Mar 1850", Store("12 Mar 1850", code, sortKey))
+        Assert.Equal("001203185000000000", code)
+        Assert.Equal(18500312L, sortKey)
+        Assert.Equal("12 Mar 1850", modDateRoutines.DisplayDate(code))
+    End Sub
+
+    <Fact>
+    Public Sub QualifiedPartialAndBCDatesSortWhereTheyBelong()
+        Dim code As String = Nothing, sortKey As Long
+        Assert.Equal("Bef 12 Mar 1850", Store("bef 12 Mar 1850", code, sortKey))
+        Assert.Equal(18500311L, sortKey)
+        Store("Mar 1850", code, sortKey)
+        Assert.Equal(18500315L, sortKey)
+        Assert.Equal("Abt 1850", Store("abt 1850", code, sortKey))
+        Assert.Equal(18500701L, sortKey)
+        Assert.Equal("1 Jan 100 B.C.", Store("1 Jan 100 BC", code, sortKey))
+        Assert.True(sortKey < 0)
+    End Sub
+
+    <Fact>
+    Public Sub UnreadableDateIsFlaggedKeptAsTextAndSortsFirst()
+        modDateRoutines.InitPublics()
+        Dim code As String = Nothing, display As String = Nothing, sortKey As Long
+        modParseDate.ParseDate("31 Feb 1850", code, -2, 0)
+        Assert.Equal(-1, modDateRoutines.BadDateFlag_)
+        modParseDate.ParseDate("31 Feb 1850", code, 1, 0)
+        modDateRoutines.FormatDate(code, display, sortKey)
+        Assert.Equal("31 Feb 1850", display)
+        Assert.Equal(-99999999L, sortKey)
+    End Sub
+End Class
