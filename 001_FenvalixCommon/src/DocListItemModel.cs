@@ -6,6 +6,8 @@ namespace Fenvalix.Common {
 	/// query that fills it.
 	/// </summary>
 	public class DocListItemModel : BaseListItemModel {
+		/// <summary>Report template group of information-record reports (as the report service names it).</summary>
+		public const long RECORD_TEMPLATE_GROUP = 222189675071699035L;
 		public long DOCUMENTID {
 			get; set;
 		}

@@ -14,7 +14,23 @@ namespace Fenvalix.Common
         Merged,
         Cloned,
         Imported,
-        Exported
+        Exported,
+        Add,
+        ADDED_DOC,
+        ADDED_INFOREC,
+        CHANGED_1,
+        CONVERTED_DOC,
+        Delete,
+        DELETED_DOC,
+        INSERT,
+        Linked,
+        MERGECOMPLETED,
+        MODIFIED_DOC,
+        SAVE,
+        UPDATE_TEXT_ITEMS,
+        Update,
+        aaClose,
+        aaOpen
     }
 
 }

@@ -9,5 +9,18 @@ namespace Fenvalix.Common
         [EnumLabel("User/Reference ID")]            UserID,
         [EnumLabel("Ancestral File Number (AFN)")]  AFN,
         [EnumLabel("FamilySearch Family Tree ID")]  FSFTID,
+        AltIDToAFN,
+        AltIDToFSID,
+        AltIDToRefNo,
+        FSID,
+        FamilySearchID,
+        FullID,
+        Sibling,
+        UNASSIGNED,
+        UseCAFormat,
+        UseIDOnly,
+        export_primary_fstreeid,
+        export_primary_person_afn,
+        export_primary_person_id
     }
 }

@@ -10,5 +10,10 @@ namespace Fenvalix.Common
         [EnumLabel("Subject-IR Pivot")] SubjIRPivot,
         [EnumLabel("Events Pivot")]     EventsPivot,
         [EnumLabel("Families Pivot")]   FamiliesPivot,
+        EVENTINFORECS,
+        FAMILYINFORECS,
+        INFORECS,
+        NONE,
+        SUBJECTINFORECS
     }
 }

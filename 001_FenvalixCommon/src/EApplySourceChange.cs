@@ -8,5 +8,7 @@ namespace Fenvalix.Common
         Cancel = 0,
         All,
         Current_Doc,
+        Continue,
+        DefaultSource
     }
 }

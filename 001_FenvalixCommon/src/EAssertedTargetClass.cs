@@ -10,5 +10,17 @@ namespace Fenvalix.Common
         Events,
         Families,
         Groups,
+        DocSummary,
+        Document,
+        EVENTTYPE,
+        Event,
+        Family,
+        Group,
+        Person,
+        Place,
+        Placename,
+        SOURCE,
+        Subject,
+        Thing
     }
 }

@@ -8,5 +8,9 @@ namespace Fenvalix.Common
         Event = 0,
         Family,
         Group,
+        Cemetery,
+        Individual,
+        PersonGroup,
+        SUBJECT
     }
 }

@@ -14,5 +14,7 @@ namespace Fenvalix.Common
         PartialImportBackup,
         FullImportBackup,
         ImportBackup,
+        ZipWithDOWN,
+        ZipWithUpDown
     }
 }

@@ -15,6 +15,7 @@ namespace Fenvalix.Common
         /// <summary>
         /// Takes its value from the text box instead of a record field.
         /// </summary>
-        [EnumLabel("Fixed value (entered in the text box)")] Fixed
+        [EnumLabel("Fixed value (entered in the text box)")] Fixed,
+        Default
     }
 }

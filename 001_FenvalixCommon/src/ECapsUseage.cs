@@ -8,5 +8,12 @@ namespace Fenvalix.Common
         Mixed = 0,
         Upper,
         Lower,
+        AllCaps,
+        Always,
+        FirstLettersCaps,
+        Never,
+        NoCaps,
+        None,
+        ProperName
     }
 }

@@ -7,6 +7,7 @@ namespace Fenvalix.Common
     {
         FreeWhite = 0,
         FreeColored,
-        Slaves
+        Slaves,
+        OtherFree
     }
 }

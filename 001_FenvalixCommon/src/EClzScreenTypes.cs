@@ -20,6 +20,22 @@ namespace Fenvalix.Common
         /// Matches the implicit count after TemplateEditor = 10, so EventListEditor is 12.
         /// </summary>
         DrillDown = 11,
-        EventListEditor
+        EventListEditor,
+        MEDIALIST,
+        NoteBook,
+        SentDetailView,
+        Undefined,
+        ctCTRecord,
+        sctFiles,
+        sctNone,
+        sctPositions,
+        sctSections,
+        DOCUMENTLIST,
+        DocumentTree,
+        EventInfoAsCover,
+        ListData,
+        RepositoryManagement,
+        SourceManagement,
+        SubjectManagement
     }
 }

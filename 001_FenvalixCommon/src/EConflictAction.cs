@@ -8,6 +8,10 @@ namespace Fenvalix.Common
         askEach = 0,
         lastUpdated,
         overwriteExisting,
-        skipImport
+        skipImport,
+        OverwriteAll,
+        OverwriteNewerOnly,
+        OverwriteNone,
+        Unset
     }
 }

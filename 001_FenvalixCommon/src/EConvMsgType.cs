@@ -20,6 +20,26 @@ namespace Fenvalix.Common
         cvEndMemClear,
         cvBeginLongDoc,
         cvLongDocStatus,
-        cvEndLongDoc
+        cvEndLongDoc,
+        COUNT,
+        DOCLINKTICKER,
+        METHODBEGIN,
+        METHODEND,
+        ROW,
+        TABLEBEGIN,
+        TABLEEND,
+        Begin,
+        BeginRow,
+        BeginTable,
+        End,
+        EndRow,
+        EndTable,
+        LogMessage,
+        LongDocBegin,
+        LongDocEnd,
+        LongDocIncr,
+        StartSweep,
+        StopSweep,
+        UpdateCountMessage
     }
 }

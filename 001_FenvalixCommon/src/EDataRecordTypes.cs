@@ -18,5 +18,10 @@ namespace Fenvalix.Common
         [EnumLabel("Information Record")]
         InfoRecord,
         Report,
+        Document,
+        File,
+        Media,
+        MediaLinks,
+        MediaTrans
     }
 }

@@ -20,5 +20,8 @@ namespace Fenvalix.Common
         [EnumLabel("Family Historian")] FHistorian,
         [EnumLabel("GEDCOM")] GEDCOM,
         [EnumLabel("GEDCOM (FTM)")] FTMGedcom,
+        NotSpecified,
+        NONE,
+        v2db
     }
 }

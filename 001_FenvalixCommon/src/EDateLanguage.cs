@@ -13,6 +13,7 @@ namespace Fenvalix.Common
         dlGerman,
         dlDanish,
         dlFinnish,
-        dlSwedish
+        dlSwedish,
+        English_US
     }
 }

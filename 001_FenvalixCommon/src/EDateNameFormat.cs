@@ -6,6 +6,12 @@ namespace Fenvalix.Common
     public enum EDateNameFormat
     {
         Full,
-        Abbreviated
+        Abbreviated,
+        DateFormat,
+        Default,
+        FullName,
+        NoHyphen,
+        SHORT,
+        Spelled
     }
 }

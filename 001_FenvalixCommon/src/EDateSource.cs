@@ -14,6 +14,7 @@ namespace Fenvalix.Common
         dsLegacy,   //   3          imported from Legacy export
         dsRM,       //   4          imported from RootsMagic
         dsFH,       //   5          imported from FamilyHistorian
-        dsFTM       //   6          imported from FamilyTreeMaker
+        dsFTM,      //   6          imported from FamilyTreeMaker
+        None
     }
 }

@@ -12,6 +12,23 @@ namespace Fenvalix.Common
         dtRange,
         dtPhrase,
         dtQuarter,
-        dtConflict
+        dtConflict,
+        Approximate,
+        BetweenInclusive,
+        Blank,
+        Either,
+        Expanded,
+        Fuzzy,
+        Hidden,
+        Literal,
+        Phrase,
+        Range,
+        Range_Fuzzy,
+        Range_Strict,
+        Recurring,
+        Strict,
+        TimeSpan,
+        Undetermined,
+        Unknown
     }
 }

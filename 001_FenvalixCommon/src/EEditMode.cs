@@ -7,6 +7,8 @@ namespace Fenvalix.Common
     {
         Normal,
         Merge,
-        Clone
+        Clone,
+        Add,
+        Update
     }
 }

@@ -7,6 +7,9 @@ namespace Fenvalix.Common
     {
         FamilyGroup,
         External,
-        InfoRecLinks
+        InfoRecLinks,
+        ASSOCIATE,
+        FAMILYACT,
+        RELSYNC
     }
 }

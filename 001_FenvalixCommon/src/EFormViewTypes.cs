@@ -6,6 +6,7 @@ namespace Fenvalix.Common
     public enum EFormViewTypes
     {
         CommonForm,
-        DetailsForm
+        DetailsForm,
+        New
     }
 }

@@ -8,6 +8,7 @@ namespace Fenvalix.Common
         [EnumLabel("Generic")]
         Generic,
         [EnumLabel("FamilyTreeMaker")]
-        FamilyTreeMaker
+        FamilyTreeMaker,
+        ExcelXML
     }
 }

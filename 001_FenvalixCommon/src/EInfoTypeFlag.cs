@@ -8,6 +8,9 @@ namespace Fenvalix.Common
         itNone,
         itPlacePart,
         itSourceDetail,
-        itSourceField
+        itSourceField,
+        Places,
+        SourceDefiningOrPrimaryRole,
+        m_bIsPlace
     }
 }

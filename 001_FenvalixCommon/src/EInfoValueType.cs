@@ -14,6 +14,43 @@ namespace Fenvalix.Common
         Label,     // [ ]	Not User enterable (read only value or currently unused)
         LookupIndex,   //**	Singlevalue managed/required validated from a lookup ID field
         DateTime
-        , Button // Trigger function from user interface click
+        , Button, // Trigger function from user interface click
+        AlphaNumeric,
+        Code,
+        Description,
+        INTDATE,
+        ISODATE,
+        Bool,
+        ChildType,
+        DYNLIBPICKER,
+        Edt_Date,
+        Edt_LongText,
+        Edt_Text,
+        InfoTypeIndex,
+        Lookup,
+        Long,
+        LookupId,
+        LookupTable,
+        LookupValue,
+        MultiSelect,
+        Num,
+        OWNERTYPE,
+        ShortText,
+        Text,
+        TextType,
+        YesNo,
+        Year,
+        YesNoOption,
+        eEmail,
+        eLongText,
+        Memo,
+        ePhone,
+        infoValueRef,
+        integerValue,
+        Decimal,
+        IntType64,
+        FloatType,
+        DoubleType,
+        PersonOrganizationList
     }
 }

@@ -7,6 +7,11 @@ namespace Fenvalix.Common
     {
         DocumentSubject,  // Document to Subject (doc is already open)
         ObjectiveSubject,
-        SubjectSubject
+        SubjectSubject,
+        External,
+        Multi,
+        Single,
+        ToRO,
+        ToROStatus
     }
 }

@@ -16,6 +16,19 @@ namespace Fenvalix.Common
         [EnumLabel("Report")]
         Report,
         [EnumLabel("Pivot Grid")]
-        PivotGrid
+        PivotGrid,
+        B1List,
+        DocIRListControl,
+        DoubleClickOpensDocument,
+        EResultList,
+        Editor,
+        FullList,
+        InfoWebPageTab,
+        Parent,
+        PlanningList,
+        SubjectPanel,
+        Tabs,
+        e_NoClip,
+        status
     }
 }

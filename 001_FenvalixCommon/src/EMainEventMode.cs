@@ -10,6 +10,13 @@ namespace Fenvalix.Common
         AllInEvent,
         AllAsPrimary,
         NormalPrimary,
-        MultiplePrimary
+        MultiplePrimary,
+        ALLPRIMARIESAREEVENT,
+        CreateMultipleMainEvents,
+        CreateMultipleMainEventsForPrimaryPersonsOnly,
+        CreateSingleMainEvent,
+        CreateSingleMainEventForPrimaryPersonsOnly,
+        OVERRIDESASSOCIATED,
+        SkipMainEvents
     }
 }

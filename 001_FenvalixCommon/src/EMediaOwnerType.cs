@@ -11,6 +11,27 @@ namespace Fenvalix.Common
         REPOSITORY,
         SUBJECT,
         SOURCEPANEL,
-        MEDIAGALLERY
+        MEDIAGALLERY,
+        Group,
+        ObjectMedia,
+        medpACTIVITY,
+        medpFILE,
+        medpPOSITION,
+        medpSECTION,
+        Family,
+        Individual,
+        OWNER_MARRIAGE,
+        OWNER_PERSON,
+        OWNER_SOURCE,
+        Repos,
+        ResearchTarget,
+        cMediaIndividual,
+        cMediaMarriage,
+        cMediaRepository,
+        eInfoRecord,
+        eMediaOwnerTypeDocument,
+        Credentials,
+        Asset,
+        Medical
     }
 }

@@ -7,6 +7,7 @@ namespace Fenvalix.Common
         /// </summary>
         Folder = 1,
         File = 2,
-        Server = 3
+        Server = 3,
+        Network
     }
 }

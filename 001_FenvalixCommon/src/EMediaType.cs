@@ -12,6 +12,22 @@ namespace Fenvalix.Common
         EXCEL,
         Audio,
         Video,
-        Other
+        Other,
+        RichText,
+        Transcript,
+        Word,
+        Document,
+        Html,
+        Image,
+        MSOFFICE,
+        MUSIC,
+        Text_OCR,
+        Text_Transcript,
+        Uri,
+        Wave,
+        emtForm,
+        emtLetter,
+        emtMovie,
+        emtVital
     }
 }

@@ -10,6 +10,10 @@ namespace Fenvalix.Common
         [EnumLabel("Always start documents with external viewer")]
         External,
         [EnumLabel("Display viewer as with last document")]
-        AsLast
+        AsLast,
+        AllMaximized,
+        AlwaysCloseOnEscape,
+        MediaDisabled,
+        PreConfigure
     }
 }

@@ -8,6 +8,8 @@ namespace Fenvalix.Common
         Standalone,
         Internal,
         External,
-        GalleryPopup
+        GalleryPopup,
+        FloatWithDock,
+        FloatWithoutDock
     }
 }

@@ -33,6 +33,15 @@ namespace Fenvalix.Common
         [EnumLabel("Data Transfer Mgr Fenvalix Grid")]
         ncDTMClzGrid,
         [EnumLabel("Media Explorer Grid")]
-        ncMediaExplrGrid
+        ncMediaExplrGrid,
+        Source,
+        SourceReposSelection,
+        SpecialColumns,
+        ViewNavigation,
+        Census,
+        ClassExternal,
+        Template_Group,
+        eNavSourceTemplate,
+        eNavUser
     }
 }

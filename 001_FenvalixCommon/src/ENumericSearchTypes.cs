@@ -11,6 +11,7 @@ namespace Fenvalix.Common
         [EnumLabel("Greater Than")]
         GreaterThan,
         [EnumLabel("Not Equals")]
-        NotEquals
+        NotEquals,
+        BETWEEN
     }
 }

@@ -12,6 +12,9 @@ namespace Fenvalix.Common
         ExpandRoots,
         ExpandParents,
         SaveScrollLocation,
-        RestoreScrollLocation
+        RestoreScrollLocation,
+        HighlightMissingFile,
+        OpenFolder,
+        UpdateExpandedState
     }
 }

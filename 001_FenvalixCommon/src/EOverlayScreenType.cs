@@ -14,6 +14,8 @@ namespace Fenvalix.Common
         Task,
         Links,
         Report,
-        Analysis
+        Analysis,
+        Activity,
+        eEventMgt
     }
 }

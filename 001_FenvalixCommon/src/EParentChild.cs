@@ -7,6 +7,8 @@ namespace Fenvalix.Common
         /// </summary>
         Other,
         Parent,
-        Child
+        Child,
+        Neither,
+        Unknow
     }
 }

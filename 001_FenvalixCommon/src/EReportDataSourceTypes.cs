@@ -25,6 +25,8 @@ namespace Fenvalix.Common
         Events,
         Families,
         ExternalFile,
-        ExternalFiles
+        ExternalFiles,
+        MediaItemBasic,
+        ExternalFileBasic
     }
 }

@@ -7,6 +7,7 @@ namespace Fenvalix.Common
         /// </summary>
         FormStyle,
         TableStyle,
-        PdfStyle
+        PdfStyle,
+        NarrowPage
     }
 }

@@ -12,6 +12,9 @@ namespace Fenvalix.Common
         [EnumLabel("List/Table Report")]
         Table,
         [EnumLabel("Special Report")]
-        Special
+        Special,
+        RANGE,
+        dashboardList,
+        detailrec
     }
 }

@@ -7,6 +7,7 @@ namespace Fenvalix.Common
         /// </summary>
         Search,
         Analysis,
-        Other
+        Other,
+        Primary
     }
 }

@@ -21,6 +21,31 @@ namespace Fenvalix.Common
         FileSysItemType,    // Section folders to the top, with files and then other stuff.
         FileSysFileType,    // Order items by file extension
         FileSysDate,        // Order by file modified date/time
-        FileSysSize         // Order items by file size; folders showed first, with items
+        FileSysSize,        // Order items by file size; folders showed first, with items
+        Alpha,
+        AlphaNumeric,
+        AlphaNumericString,
+        AlphabeticalDisplayText,
+        Article,
+        Default,
+        DocumentIdentifier,
+        IndividualIdentifier,
+        Lookup,
+        MappedNumericText,
+        None,
+        NumericCommaDecimalText,
+        NumericDotDecimalText,
+        NumericString,
+        NumericStrings,
+        NumericThousandCommaDecimalText,
+        SCompE1E2E3Date,
+        SCompEsfDates,
+        SCompLocRin,
+        SCompRINAF,
+        SubjectFolder,
+        TextA,
+        TextU,
+        NUMERICTEXT,
+        STRING
     }
 }

@@ -12,6 +12,18 @@ namespace Fenvalix.Common
         [EnumLabel("Leading Digits")]
         stLeadingDigits,
         [EnumLabel("DateTime")]
-        stDateTime
+        stDateTime,
+        Ascending,
+        ByPosition,
+        Descending,
+        NoSort,
+        SortByData,
+        SortByDescCode,
+        SortByText,
+        Birthdate,
+        DateSort,
+        Numeric,
+        eNumberSort,
+        eStringSort
     }
 }

@@ -7,6 +7,8 @@ namespace Fenvalix.Common
         /// </summary>
         PlainText,
         Html,
-        RichText
+        RichText,
+        CITATION,
+        Spaces
     }
 }

@@ -7,6 +7,19 @@ namespace Fenvalix.Common
         /// Chooses which column holds the formal title.
         /// </summary>
         SourceTitle,         // SOURCE_TITLE is formal title of source        
-        SourceLabel          // SOURCE_NAME is the formal title of Source
+        SourceLabel,         // SOURCE_NAME is the formal title of Source
+        CITESTYLE,
+        Complex,
+        EntrySequence,
+        Full,
+        Hybrid,
+        MODSTYLE,
+        ShowTitle,
+        Title,
+        TitleFirst,
+        TitleThenLabel,
+        TitlingAsNormal,
+        cByLabel,
+        eUseTitle
     }
 }

@@ -9,6 +9,7 @@ namespace Fenvalix.Common
         StartsWith,
         Contains,
         [EnumLabel("Ends With")]
-        EndsWith
+        EndsWith,
+        EQUALS
     }
 }

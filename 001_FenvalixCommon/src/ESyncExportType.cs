@@ -9,6 +9,11 @@ namespace Fenvalix.Common
         Image,
         Person,
         Source,
-        Repository
+        Repository,
+        EventsExportOnly,
+        SourcesExportOnly,
+        SubjectsExport,
+        SubjectsExportOnly,
+        SubjectsWithSourceReposExport
     }
 }

@@ -6,6 +6,15 @@ namespace Fenvalix.Common
         /// Form is the zero default.
         /// </summary>
         Form,
-        Spreadsheet
+        Spreadsheet,
+        DotNetCore,
+        System,
+        licon,
+        Document,
+        DocumentInfo,
+        Document_Detail,
+        Evidential,
+        MPE,
+        Standard
     }
 }

@@ -18,6 +18,17 @@ namespace Fenvalix.Common
         [EnumLabel("Event Analysis")]
         EventAnlys,
         [EnumLabel("Family Analysis")]
-        FamilyAnlys
+        FamilyAnlys,
+        ClassLib,
+        Directory,
+        Document,
+        Group,
+        Insurance,
+        LEO,
+        Military,
+        Org,
+        Register,
+        SSArchive,
+        Vital
     }
 }

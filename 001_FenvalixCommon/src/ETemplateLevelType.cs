@@ -11,6 +11,20 @@ namespace Fenvalix.Common
         Project,
         Objective,
         Task,
-        Repository
+        Repository,
+        CaseOfficers,
+        Cases,
+        Common,
+        Location,
+        None,
+        Reference,
+        ResearchEvent,
+        Detail,
+        InnerLevel2,
+        Investigation,
+        InvestigationReport,
+        Journal,
+        ObjectReference,
+        ResearchTask
     }
 }

@@ -7,6 +7,16 @@ namespace Fenvalix.Common
         /// </summary>
         Undefined,
         AssertedTargetModel,
-        MediaLinkModel
+        MediaLinkModel,
+        ATM,
+        EventTree,
+        Family,
+        Fenvalix,
+        Media,
+        MediaLink,
+        None,
+        Research,
+        SubjectBeh,
+        Table
     }
 }

@@ -7,6 +7,7 @@ namespace Fenvalix.Common
         /// </summary>
         Normal,
         General,
-        Remark
+        Remark,
+        ExtendedValue
     }
 }

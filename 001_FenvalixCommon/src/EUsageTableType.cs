@@ -10,6 +10,9 @@ namespace Fenvalix.Common
         [EnumLabel("Info Rec")]
         INFO_REC,
         [EnumLabel("Source")]
-        SOURCE
+        SOURCE,
+        AttributeDetail,
+        COMMON,
+        Usage
     }
 }

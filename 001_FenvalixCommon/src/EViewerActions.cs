@@ -8,6 +8,12 @@ namespace Fenvalix.Common
         HideViewer,
         ShowViewer,
         FloatViewer,
-        DockViewer
+        DockViewer,
+        Deflate,
+        MinimizeExternal,
+        NoRecord,
+        SetToCacheMediaMode,
+        ViewerBusy,
+        ViewerIdle
     }
 }

@@ -8,8 +8,9 @@ namespace Fenvalix.Common
         /// <summary>
         /// Gives the label from EnumLabelAttribute, or the member name when there is none. The
         /// value must be a declared member, or no field is found.
+        /// Not an extension: EnumBindingExt.GetLabel is the extension (two would be ambiguous).
         /// </summary>
-        public static string GetLabel(this System.Enum @enum)
+        public static string GetLabel(System.Enum @enum)
         {
             string descr = null;
             var field = @enum.GetType().GetField(@enum.ToString());

@@ -27,4 +27,35 @@ namespace Fenvalix.Common {
         public EMediaOwnerType EditorType { get; set; }
         public EViewerActions ViewerAction { get; set; }
     }
+
+    /// <summary>Sent by the data service when the open database changes; empty when none is open.</summary>
+    public class DbPathChangeMessage {
+        public string DbPath { get; set; }
+    }
+
+    /// <summary>Sent when the user changes a form field, so the views of that level and context can follow.</summary>
+    public class FormFieldChangeMessage {
+        public long ID { get; set; }
+        public object Value { get; set; }
+        public ETemplateLevelType Level { get; set; }
+        public EEditorContext EditorContext { get; set; }
+        public long InfoType { get; set; }
+        public EInfoValueType valueType { get; set; }
+        public bool ResetAsCopySource { get; set; }
+        public string Validation { get; set; }
+    }
+
+    /// <summary>Asks the documents view to offer the subjects that a deletion left without links.</summary>
+    public class CheckOrphansSubjectsMessage {
+        public long? DocumentID { get; set; }
+        public ESubjectType SubjectType { get; set; }
+        public bool DocumentDeleted { get; set; }
+        public bool AllowDelete { get; set; }
+        public System.Collections.Generic.List<long> RemovedSubjectIDs { get; set; }
+    }
+
+    public class ViewerUseModeMessage {
+        public EMediaOwnerType OwnerType { get; set; }
+        public EMediaViewerUseModes ViewerUseMode { get; set; }
+    }
 }

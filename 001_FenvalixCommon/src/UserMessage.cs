@@ -6,5 +6,7 @@ namespace Fenvalix.Common
     public class UserMessage
     {
         public string Message { get; set; }
+        /// <summary>Lets the window process pending UI work so the text shows at once.</summary>
+        public bool IncludeEventRefresh { get; set; }
     }
 }

@@ -11,9 +11,8 @@ using Devart.Data.SQLite;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _ClzConnection;
 
         public IEnumerable<BaseListItemModel> GetDrillDownFamiliesByDocument(BaseListItemModel document)
         {

@@ -1,7 +1,5 @@
 using Fenvalix.Common;
 using Fenvalix.Models;
-using Fenvalix.Models.Common;
-using Fenvalix.Models.Enums;
 using Dapper;
 using Devart.Data.SQLite;
 using System;
@@ -46,7 +44,7 @@ SourceListItemModel
 item.ID = t.SOURCEID;
 item.Parent = repository;
 item.Level = repository.Level + 1;
-item.ModelType = (long)ModelTypes.SourceListItem;
+item.ModelType = (long)EListModelType.source;
 item.SOURCEID = t.SOURCEID ?? 0;
 item.ALTERNATEID = t.ALTERNATEID;
 // Sources with this template code keep their site name here and get a composed title below; all

@@ -34,7 +34,7 @@ namespace Fenvalix.DataAccess {
 			IEnumerable<ListEditorTreeModel> retval = _ClzConnection.Query(query).Select(t => new ListEditorTreeModel {
 				InfoTypeCode = t.INFOTYPECODE,
 				Text = t.LABEL,
-				ListTableType = EContentListTable.None,
+				ListTableType = EContentListTable.NONE,
 			});
 			return retval;
 		}
@@ -67,13 +67,13 @@ namespace Fenvalix.DataAccess {
 					LookupID = -99L,
 					Text = t.VALUE,
 					ParentID = t.SOURCEID,
-					ParentType = EUsageTableType.REPORTINGTYPE,
+					ParentType = EUsageTableType.SOURCE,
 					InfoTypeCode = infoTypeCode,
 					InfoTypeLabel = InfoType.LABEL,
 					ReportingLabel = InfoType.REPORTINGLABEL,
 					ReportingPriority = InfoType.REPORTINGPRIORITY,
 					IsLookupTableType = false,
-					TableType = EContentListTable.Source,
+					TableType = EContentListTable.SOURCE,
 					UseCount = t.UseCount
 				});
 				return retval;
@@ -91,13 +91,13 @@ namespace Fenvalix.DataAccess {
 					LookupID = -99L,
 					Text = t.VALUE,
 					ParentID = t.SOURCEID,
-					ParentType = EUsageTableType.REPORTINGTYPE,
+					ParentType = EUsageTableType.SOURCE,
 					InfoTypeCode = infoTypeCode,
 					InfoTypeLabel = InfoType.LABEL,
 					ReportingLabel = InfoType.REPORTINGLABEL,
 					ReportingPriority = InfoType.REPORTINGPRIORITY,
 					IsLookupTableType = false,
-					TableType = EContentListTable.Source,
+					TableType = EContentListTable.SOURCE,
 					UseCount = t.UseCount
 				});
 				return retval;
@@ -118,7 +118,7 @@ namespace Fenvalix.DataAccess {
 					InfoTypeCode = t.INFOTYPECODE ?? 0,
 					InfoTypeLabel = t.LABEL ?? "",
 					IsLookupTableType = false,
-					TableType = EContentListTable.Source,
+					TableType = EContentListTable.SOURCE,
 					UseCount = null
 				}).ToList();
 			return retval;

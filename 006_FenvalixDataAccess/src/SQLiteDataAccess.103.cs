@@ -11,24 +11,8 @@ using System.Windows;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
-
-        private IFenvalixDialogService _DialogService;
-
-        private string _DbPath;
-        private string _ConnString;
-        private SQLiteConnection _ClzConnection;
-        private SQLiteConnection _ClzConnectionAsync;
-        private SQLiteTransaction _ClzTransaction;
-
-        private string _MasterConnString;
-        private SQLiteConnection _MasterConnection;
-
-        private UniqueIDFunction _UniqueIdFunction;
-
-        private DBModificationMonitor _dbMonitorFunction;
-
         /// <summary>
         /// Changes every row of the given info type whose value matches exactly, and returns the
         /// number of rows changed. This runs on the main connection without passing the active
@@ -50,7 +34,6 @@ namespace Fenvalix.DataAccess
                          });
         }
 
-        private bool _dbModified;
         public bool DbModified
         {
             get { return this._dbModified; }
@@ -67,7 +50,7 @@ namespace Fenvalix.DataAccess
             _ClzConnectionAsync = null;
             _DialogService = dialogService;
 
-            LogUtil.Log("DataAccess: SQLiteDataAccess creation for ", filePath, ELogPriority.Debug);
+            LogUtil.Log("DataAccess: SQLiteDataAccess creation for ", filePath, ELogPriority.Information);
 
             // Dapper.SimpleCRUD keeps its dialect globally, so this setting affects every
             // SimpleCRUD call in the process.
@@ -80,7 +63,7 @@ namespace Fenvalix.DataAccess
             }
             else
             {
-                LogUtil.Log("DataAccess: File does not exist.", ELogPriority.Critical);
+                LogUtil.Log("DataAccess: File does not exist.", ELogPriority.Error);
                 // An empty path marks "no database"; no connection is opened in this case, so
                 // _ClzConnection stays null.
                 _DbPath = "";
@@ -192,8 +175,8 @@ namespace Fenvalix.DataAccess
                             {
                                 // Give the user the option to try a few more times
                                 bRetry = _DialogService.ShowYesNoMessage(string.Format("The Fenvalix database ({0}) appears to be in use by another program or backup process." + Environment.NewLine + Environment.NewLine + "Try to open again?", 
-                                                                         sDBName), "Fenvalix Database Opening Issue", MessageBoxButtonDefault.BtnYes, null);
-                                LogUtil.Log(string.Format("The Fenvalix database ({0}) could not be opened.  Error Code: {1}", sDBName, nStatus.ToString()), ELogPriority.Critical);
+                                                                         sDBName), "Fenvalix Database Opening Issue", MessageBoxButtonDefault.Yes, null);
+                                LogUtil.Log(string.Format("The Fenvalix database ({0}) could not be opened.  Error Code: {1}", sDBName, nStatus.ToString()), ELogPriority.Error);
                             }
                             else
                             {
@@ -211,7 +194,7 @@ namespace Fenvalix.DataAccess
                         bRetry = false;
                         break;
                 }
-                LogUtil.Log(string.Format("SQLiteDataAccess: OpenConnection - RetryAttempt: {0}    Status: {1}", nRetryAttempt.ToString(), nStatus.ToString()), ELogPriority.Debug);
+                LogUtil.Log(string.Format("SQLiteDataAccess: OpenConnection - RetryAttempt: {0}    Status: {1}", nRetryAttempt.ToString(), nStatus.ToString()), ELogPriority.Information);
             }
             return (nStatus == SQLiteErrorCode.OK);
         }
@@ -348,7 +331,7 @@ namespace Fenvalix.DataAccess
             bool bStatus = false;
             try
             {
-                LogUtil.Log("SQLiteDataAccess.CloseDirectConnection   Closing Fenvalix DB", ELogPriority.Debug);
+                LogUtil.Log("SQLiteDataAccess.CloseDirectConnection   Closing Fenvalix DB", ELogPriority.Information);
                 if ((_ClzConnection != null) && (_ClzConnection.State != ConnectionState.Closed))
                 {
                     // CloseTransaction defaults to commit, so closing the database keeps pending
@@ -424,7 +407,7 @@ namespace Fenvalix.DataAccess
             }
             else
             {
-                LogUtil.Log("Attempted to begin transaction while existing transaction still active or file not open.", ELogPriority.Debug);
+                LogUtil.Log("Attempted to begin transaction while existing transaction still active or file not open.", ELogPriority.Information);
             }
         }
 
@@ -453,7 +436,7 @@ namespace Fenvalix.DataAccess
             }
             else
             {
-                LogUtil.Log("Attempt to close transaction without open file and existing transaction.", ELogPriority.Debug);
+                LogUtil.Log("Attempt to close transaction without open file and existing transaction.", ELogPriority.Information);
             }
             if (_ClzTransaction != null)
                 _ClzTransaction.Dispose();
@@ -517,7 +500,7 @@ namespace Fenvalix.DataAccess
                     _MasterConnection.Dispose();
                 _MasterConnection = null;
 
-                LogUtil.Log("Master connection closed.", ELogPriority.Debug);
+                LogUtil.Log("Master connection closed.", ELogPriority.Information);
             }
             catch (Exception e)
             {
@@ -565,7 +548,7 @@ namespace Fenvalix.DataAccess
             {
                 string sConnStr = "DETACH MasterDB;";
                 SqlMapper.Execute(_ClzConnection, sConnStr);
-                LogUtil.Log("Master database detached.", ELogPriority.Debug);
+                LogUtil.Log("Master database detached.", ELogPriority.Information);
             }
             catch (Exception e)
             {
@@ -647,14 +630,14 @@ namespace Fenvalix.DataAccess
             this.LastRecordType = typeof(T).ToString(); // Provide if there is an SQLException
 
             int nCount = HasTransaction() ? SimpleCRUD.Delete<T>(this._ClzConnection, recId, this._ClzTransaction) : SimpleCRUD.Delete<T>(this._ClzConnection, recId);
-            LogUtil.Log(string.Format("Deleted {0} rows from {1}", nCount, typeof(T).Name), ELogPriority.Debug);
+            LogUtil.Log(string.Format("Deleted {0} rows from {1}", nCount, typeof(T).Name), ELogPriority.Information);
             this.LastRecordType = "";
         }
 
         public void DeleteRecords<T>(string whereCondition, object parameters = null)
         {
             int nCount = HasTransaction() ? _ClzConnection.DeleteList<T>(whereCondition, parameters, this._ClzTransaction) : _ClzConnection.DeleteList<T>(whereCondition, parameters);
-            LogUtil.Log(string.Format("Deleted {0} rows from {1}", nCount, typeof(T).Name), ELogPriority.Debug);
+            LogUtil.Log(string.Format("Deleted {0} rows from {1}", nCount, typeof(T).Name), ELogPriority.Information);
         }
 
         /// <summary>
@@ -667,7 +650,7 @@ namespace Fenvalix.DataAccess
             object parameters = null;
 
             nCount = HasTransaction() ? _ClzConnection.DeleteList<T>(whereCondition, parameters, this._ClzTransaction) : _ClzConnection.DeleteList<T>(whereCondition, parameters);
-            LogUtil.Log(string.Format("Deleted {0} rows from {1}", nCount, typeof(T).Name), ELogPriority.Debug);
+            LogUtil.Log(string.Format("Deleted {0} rows from {1}", nCount, typeof(T).Name), ELogPriority.Information);
             return nCount;
         }
 
@@ -677,7 +660,7 @@ namespace Fenvalix.DataAccess
         public void DeleteAll<T>()
         {
             int nCount = HasTransaction() ? SimpleCRUD.DeleteAll<T>(this._ClzConnection, this._ClzTransaction) : SimpleCRUD.DeleteAll<T>(this._ClzConnection);
-            LogUtil.Log(string.Format("Deleted {0} rows from {1}", nCount, typeof(T).Name), ELogPriority.Debug);
+            LogUtil.Log(string.Format("Deleted {0} rows from {1}", nCount, typeof(T).Name), ELogPriority.Information);
         }
 
         /// <summary>

@@ -27,7 +27,7 @@ namespace Fenvalix.DataAccess
             // Only places join PLACEPART. Every other kind selects empty-string literals as PName0
             // to PName5, so both queries return the same column set and the mapping below can read
             // subj.PName0 to subj.PName5 for any kind.
-            if (subjectType == (int)ESubjectType.Place)
+            if (subjectType == (int)ESubjectType.Building)
                 sqlStr = @"SELECT SUBJ.*, N1.NAMETEXT AS Name1, N2.NAMETEXT AS Name2, N3.NAMETEXT AS Name3, N4.NAMETEXT AS Name4, " +
                             "LV.VALUE AS ENTTYPE, pp0.PLACENAME AS PName0, pp1.PLACENAME AS PName1, pp2.PLACENAME as PName2, pp3.PLACENAME AS PName3, pp4.PLACENAME AS PName4, pp5.PLACENAME as PName5, " +
                             "rschr1.NAME as CrByName, rschr2.NAME as UpdByName, COUNT(sd.SUBJECTDOCUMENTID) as SDCount " +
@@ -70,7 +70,7 @@ namespace Fenvalix.DataAccess
                     ID = subj.SUBJECTID,
                     Parent = null,
                     Level = 1,
-                    ModelType = (long)EModeltype.Subject,
+                    ModelType = (long)EListModelType.subject,
                     SUBJECTID = subj.SUBJECTID ?? 0,
                     SUBJECTTYPE = subj.SUBJECTTYPE,
                     Name1 = (subj.NAMEID1 != null) ? subj.Name1 : "",

@@ -4,7 +4,7 @@ using System.ComponentModel.Design;
 
 namespace Fenvalix.DataAccess
 {
-         public class SQLiteDataAccess
+         public partial class SQLiteDataAccess
         {
 
         /// <summary>

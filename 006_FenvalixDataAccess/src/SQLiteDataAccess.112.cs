@@ -5,10 +5,8 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Linq;
-using ClzExtension;
 using System.Windows;
 using Devart.Data.SQLite;
-using Fenvalix.Services;
 
 namespace Fenvalix.DataAccess
 {
@@ -137,7 +135,7 @@ namespace Fenvalix.DataAccess
 					Level = document.Level + 1, //subject is one more level down than document (folder->document->subject) - does not apply to document grid?
 					SUBJECTID = subj.SUBJECTID ?? 0,
 					SUBJECTTYPE = subj.SUBJECTTYPE ?? 0,
-					ModelType = (long)EModelType.SUBJECT,
+					ModelType = (long)EListModelType.subject,
 					Name1 = subj.NAMEID1 != null ? subj.Name1 : "",
 					Name2 = subj.NAMEID2 != null ? subj.Name2 : "",
 					Name3 = subj.NAMEID3 != null ? subj.Name3 : "",

@@ -60,13 +60,13 @@ namespace Fenvalix.DataAccess
                 LookupID = -99,
                 Text = t.VALUE,
                 ParentID = t.DOCUMENTID,
-                ParentType = EUsageTableType.DocumentTable,
+                ParentType = EUsageTableType.INFO_REC,
                 InfoTypeCode = InfoType.INFOTYPECODE,
                 InfoTypeLabel = InfoType.LABEL,
                 ReportingLabel = InfoType.REPORTINGLABEL,
                 ReportingPriority = InfoType.REPORTINGPRIORITY,
                 IsLookupTableType = false,
-                TableType = EContentListTable.DocumentDetailsTable,
+                TableType = EContentListTable.DOCUMENTDETAILSCONTENT,
                 UseCount = t.UseCount
             }).ToList();
             if(lst == null)
@@ -89,13 +89,13 @@ namespace Fenvalix.DataAccess
                 LookupID = -99,
                 Text = t.Sex,
                 ParentID = t.SubjId,
-                ParentType = EUsageTableType.PersonTable,
+                ParentType = EUsageTableType.SUBJECT,
                 InfoTypeCode = InfoType.INFOTYPECODE,
                 InfoTypeLabel = InfoType.LABEL,
                 ReportingLabel = InfoType.REPORTINGLABEL,
                 ReportingPriority = InfoType.REPORTINGPRIORITY,
                 IsLookupTableType = false,
-                TableType = EContentListTable.DocumentDetailsTable,
+                TableType = EContentListTable.DOCUMENTDETAILSCONTENT,
                 UseCount = t.UseCount
             }).ToList();
             if (lst2 != null && lst2.Count > 0)
@@ -225,7 +225,7 @@ namespace Fenvalix.DataAccess
                     }
                     else
                     {
-                        LogUtil.Log("Invalid database version number: ", dbVersion, ELogPriority.ERROR);
+                        LogUtil.Log("Invalid database version number: ", dbVersion, ELogPriority.Error);
                         return -1;
                     }
                 }
@@ -237,9 +237,9 @@ namespace Fenvalix.DataAccess
                     // returned.
                     if (retryCnt <= 5)
                     {
-                        LogUtil.Log(string.Format("DBVersion check Exception Type: {0}", ex.GetType().ToString()), ELogPriority.DEBUG_MESSAGE);
+                        LogUtil.Log(string.Format("DBVersion check Exception Type: {0}", ex.GetType().ToString()), ELogPriority.Information);
                         // Logs the retry number counting from 0.
-                        LogUtil.Log(ex.Message, (retryCnt - 1), ELogPriority.ERROR);
+                        LogUtil.Log(ex.Message, (retryCnt - 1), ELogPriority.Error);
                         System.Threading.Thread.Sleep(1000);
                     }
                     else
@@ -422,7 +422,7 @@ namespace Fenvalix.DataAccess
             }
             else
             {
-                LogUtil.Log("Invalid Primary External file ID number: ", sv, ELogPriority.ERROR);
+                LogUtil.Log("Invalid Primary External file ID number: ", sv, ELogPriority.Error);
                 return null;
             }
         }
@@ -447,7 +447,7 @@ namespace Fenvalix.DataAccess
             }
             else
             {
-                LogUtil.Log("Invalid External file ID number for last transfer: ", sv, ELogPriority.ERROR);
+                LogUtil.Log("Invalid External file ID number for last transfer: ", sv, ELogPriority.Error);
                 return null;
             }
         }
@@ -462,13 +462,13 @@ namespace Fenvalix.DataAccess
             string sv = GetSystemValue("IMPORT_ALTID");
             if (string.IsNullOrEmpty(sv))
             {
-                return EAltIDHandling.SetByFenvalix;
+                return EAltIDHandling.None;
             }
             if (long.TryParse(sv, out long intValue))
             {
                 if (intValue <= 0)
                 {
-                    return EAltIDHandling.SetByFenvalix;
+                    return EAltIDHandling.None;
                 }
                 else
                 {
@@ -477,8 +477,8 @@ namespace Fenvalix.DataAccess
             }
             else
             {
-                LogUtil.Log("Invalid Import AltID value: ", sv, ELogPriority.ERROR);
-                return EAltIDHandling.SetByFenvalix;
+                LogUtil.Log("Invalid Import AltID value: ", sv, ELogPriority.Error);
+                return EAltIDHandling.None;
             }
         }
 
@@ -487,13 +487,13 @@ namespace Fenvalix.DataAccess
             string sv = GetSystemValue("EXPORT_ALTID");
             if (string.IsNullOrEmpty(sv))
             {
-                return EAltIDHandling.SetByFenvalix;
+                return EAltIDHandling.None;
             }
             if (long.TryParse(sv, out long intValue))
             {
                 if (intValue <= 0)
                 {
-                    return EAltIDHandling.SetByFenvalix;
+                    return EAltIDHandling.None;
                 }
                 else
                 {
@@ -502,8 +502,8 @@ namespace Fenvalix.DataAccess
             }
             else
             {
-                LogUtil.Log("Invalid External file ID number for last transfer: ", sv, ELogPriority.ERROR);
-                return EAltIDHandling.SetByFenvalix;
+                LogUtil.Log("Invalid External file ID number for last transfer: ", sv, ELogPriority.Error);
+                return EAltIDHandling.None;
             }
         }
 
@@ -547,7 +547,7 @@ namespace Fenvalix.DataAccess
             }
             else
             {
-                LogUtil.Log("Invalid Last Info Record ID number: ", sv, ELogPriority.ERROR);
+                LogUtil.Log("Invalid Last Info Record ID number: ", sv, ELogPriority.Error);
                 return null;
             }
         }
@@ -574,7 +574,7 @@ namespace Fenvalix.DataAccess
             if (sv.Length < 10)
             {
                 _DialogService.ShowErrorMessage("Invalid database date found.", "Update Failure", null);
-                LogUtil.Log("Invalid database date found: ", sv, ELogPriority.ERROR);
+                LogUtil.Log("Invalid database date found: ", sv, ELogPriority.Error);
                 return new DateTime(2000, 1, 1);
             }
             int nYear = int.Parse(sv.Substring(0, 4));
@@ -587,7 +587,7 @@ namespace Fenvalix.DataAccess
         {
             // Fixed format that GetDBDate parses by position, so both must change together.
             string modDate = dateTime.ToString("yyyy-MM-dd");
-            LogUtil.Log("Database version dated as " + modDate, ELogPriority.DEBUG_MESSAGE);
+            LogUtil.Log("Database version dated as " + modDate, ELogPriority.Information);
             SetSystemValue("DB_DATE", modDate);
         }
 

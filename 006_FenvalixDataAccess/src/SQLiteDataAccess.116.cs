@@ -294,7 +294,7 @@ namespace Fenvalix.DataAccess
             string sql = $"ALTER TABLE {tableName} ADD COLUMN {columnDef}";
             _CynetraConnection.Execute(sql);
             string[] parms = columnDef.Split(new char[] { ' ' });
-            Fenvalix.Common.LogUtil.Log($"Column {parms[0]} added to table {tableName}", ELogPriority.INFO);
+            Fenvalix.Common.LogUtil.Log($"Column {parms[0]} added to table {tableName}", ELogPriority.Information);
         }
 
         public bool TableExists(string tablename)
@@ -318,7 +318,7 @@ namespace Fenvalix.DataAccess
             // sample  ALTER TABLE CONTACT RENAME COLUMN NEWCOLUMN TO TEST
             string sql = $"ALTER TABLE {tableName} RENAME COLUMN {oldColumn} TO {newColumn}";
             _CynetraConnection.Execute(sql);
-            Fenvalix.Common.LogUtil.Log($"Column {oldColumn} in table {tableName} renamed to {newColumn}", ELogPriority.INFO);
+            Fenvalix.Common.LogUtil.Log($"Column {oldColumn} in table {tableName} renamed to {newColumn}", ELogPriority.Information);
         }
 
         public void DropColumn(string tableName, string column)
@@ -326,7 +326,7 @@ namespace Fenvalix.DataAccess
             //  Example =>>>(ALTER TABLE table_name DROP COLUMN column_name;)
             string sql = $"ALTER TABLE {tableName} DROP COLUMN {column}";
             _CynetraConnection.Execute(sql);
-            Fenvalix.Common.LogUtil.Log($"Column {column} dropped from table {tableName}", ELogPriority.INFO);
+            Fenvalix.Common.LogUtil.Log($"Column {column} dropped from table {tableName}", ELogPriority.Information);
 
         }
 
@@ -349,7 +349,7 @@ namespace Fenvalix.DataAccess
             {
                 wip = wip.Substring(0, wip.IndexOf(" ("));
             }
-            Fenvalix.Common.LogUtil.Log($"Added table {wip}", ELogPriority.INFO);
+            Fenvalix.Common.LogUtil.Log($"Added table {wip}", ELogPriority.Information);
         }
 
         public void RenameTable(string oldName, string newName)
@@ -357,7 +357,7 @@ namespace Fenvalix.DataAccess
             // SQLite or Postgresql - ALTER TABLE table_name RENAME TO new_table_name; ----- sample --> (ALTER TABLE CONTACTS1 RENAME TO CONTACTS2;)
             string sql = $"ALTER TABLE {oldName} RENAME TO {newName};";
             _CynetraConnection.Execute(sql);
-            Fenvalix.Common.LogUtil.Log($"Named table {oldName} to {newName}", ELogPriority.INFO);
+            Fenvalix.Common.LogUtil.Log($"Named table {oldName} to {newName}", ELogPriority.Information);
         }
 
         /// <summary>
@@ -369,7 +369,7 @@ namespace Fenvalix.DataAccess
             // SQLite or Postgresql           Example->> DROP TABLE cities;
             string sql = $"DROP TABLE {tableName};";
             _CynetraConnection.Execute(sql);
-            Fenvalix.Common.LogUtil.Log($"Dropped table {tableName}.", ELogPriority.INFO);
+            Fenvalix.Common.LogUtil.Log($"Dropped table {tableName}.", ELogPriority.Information);
         }
 
         public void AddIndex(string indexName, string tableName, string columnDefs, bool isUnique)
@@ -388,7 +388,7 @@ namespace Fenvalix.DataAccess
                 sql = $"CREATE INDEX IF NOT EXISTS {indexName} ON {tableName} ({columnDefs});";
             }
             _CynetraConnection.Execute(sql);
-            Fenvalix.Common.LogUtil.Log($"Added index ({indexName}) to table {tableName}", ELogPriority.INFO);
+            Fenvalix.Common.LogUtil.Log($"Added index ({indexName}) to table {tableName}", ELogPriority.Information);
         }
 
         /// <summary>
@@ -399,7 +399,7 @@ namespace Fenvalix.DataAccess
             // SQLite - DROP INDEX index_name;
             string sql = $"DROP INDEX {indexName};";
             _CynetraConnection.Execute(sql);
-            Fenvalix.Common.LogUtil.Log($"Dropped index {indexName}", ELogPriority.INFO);
+            Fenvalix.Common.LogUtil.Log($"Dropped index {indexName}", ELogPriority.Information);
         }
 
     }

@@ -51,7 +51,7 @@ namespace Fenvalix.DataAccess
                 COLUMN3 = "",
                 Parent = subj,
                 Level = subj.Level + 1,
-                ModelType = (long)Common.dataType.Family,
+                ModelType = 12,
                 SUBJECTID = subj.ID,
                 DocID = subj.DocID,
                 SOURCEID = -1,

@@ -1,9 +1,7 @@
 using Fenvalix.Common;
 using Fenvalix.Models;
-using Fenvalix.Models.ManagementModel;
 using Dapper;
 
-using Fenvalix.Models.UtilityModel;
 
 namespace Fenvalix.DataAccess
 {

@@ -4,7 +4,6 @@ namespace Fenvalix.DataAccess;
 
 public partial class SQLiteDataAccess
 {
-    private IFenvalixDialogService _DialogService;
 
     /// <summary>
     /// Returns the id of the stored name. Returns 0 for an empty name, and null if the lookup
@@ -78,7 +77,7 @@ public partial class SQLiteDataAccess
                     // nameId is still null here, so an invalid table number gives null after
                     // logging.
                     default:
-                        LogUtil.Log("Dataservice.AddNewName: Invalid name table index value.", ELogPriority.ERR);
+                        LogUtil.Log("Dataservice.AddNewName: Invalid name table index value.", ELogPriority.Error);
                         break;
                 }
             }

@@ -2,7 +2,6 @@ namespace Fenvalix.DataAccess
 {
     using System;
     using Dapper;
-    using Fenvalix.Common.File;
 
     public partial class SQLiteDataAccess
     {
@@ -27,7 +26,7 @@ namespace Fenvalix.DataAccess
                         // The last argument tells the lookup which name column it came from. When
                         // no id comes back, the original text stays in the field and is saved as
                         // is.
-                        long? businessActualLookupId = AddActualToNameLookups(subBusinessLink1, Convert.ToInt32(ActualToNameLookupsTypeEnum.SUBJECTS), Convert.ToInt32(SubjectDocumentLinkEnum.ACTUALNAME1));
+                        long? businessActualLookupId = AddActualToNameLookups(subBusinessLink1, (int)Fenvalix.Common.ESubjectType.Business, 1);
                         if (businessActualLookupId != null)
                         {
                             subDocLink.ACTUALNAME1 = businessActualLookupId.ToString();
@@ -36,7 +35,7 @@ namespace Fenvalix.DataAccess
 
                     if (!string.IsNullOrEmpty(subBusinessLink2))
                     {
-                        long? businessActualLookupId = AddActualToNameLookups(subBusinessLink2, Convert.ToInt32(ActualToNameLookupsTypeEnum.SUBJECTS), Convert.ToInt32(SubjectDocumentLinkEnum.ACTUALNAME2));
+                        long? businessActualLookupId = AddActualToNameLookups(subBusinessLink2, (int)Fenvalix.Common.ESubjectType.Business, 2);
                         if (businessActualLookupId != null)
                         {
                             subDocLink.ACTUALNAME2 = businessActualLookupId.ToString();
@@ -45,7 +44,7 @@ namespace Fenvalix.DataAccess
 
                     if (!string.IsNullOrEmpty(subBusinessLink3))
                     {
-                        long? businessActualLookupId = AddActualToNameLookups(subBusinessLink3, Convert.ToInt32(ActualToNameLookupsTypeEnum.SUBJECTS), Convert.ToInt32(SubjectDocumentLinkEnum.ACTUALNAME3));
+                        long? businessActualLookupId = AddActualToNameLookups(subBusinessLink3, (int)Fenvalix.Common.ESubjectType.Business, 3);
                         if (businessActualLookupId != null)
                         {
                             subDocLink.ACTUALNAME3 = businessActualLookupId.ToString();

@@ -32,7 +32,7 @@ namespace Fenvalix.DataAccess
                     if (!string.IsNullOrEmpty(substr))
                     {
                         // because the address field didn't exist before 5.2 we need to add all address strings for building to the address lookup
-                        var newId = AddActualToNameLookups(substr, (int)SubjectType.Building, 1);
+                        var newId = AddActualToNameLookups(substr, (int)ESubjectType.Building, 1);
                         // If no lookup id comes back, the original text stays in ACTUALNAME1.
                         if (newId.HasValue) link.ACTUALNAME1 = newId.ToString();
                     }

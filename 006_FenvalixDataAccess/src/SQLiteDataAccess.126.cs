@@ -1,8 +1,6 @@
 using System.Data.Common;
 using Fenvalix.Common;
-using Fenvalix.Models.Subjects;
 using Dapper;
-using Fenvalix.Models.SubjectDocumentLinks;
 
 
 namespace Fenvalix.DataAccess
@@ -34,7 +32,7 @@ namespace Fenvalix.DataAccess
                     {
                         // The last argument is the slot number 1 to 4. When the lookup returns
                         // null, the original name is kept unchanged in that column.
-                        var objectIdEntry1 = AddActualToNameLookups(actualName1, SubjectType.Location, 1);
+                        var objectIdEntry1 = AddActualToNameLookups(actualName1, (int)ESubjectType.Artifact, 1);
                         if(objectIdEntry1 != null)
                         {
                             dynamicCasedLinkArtifacts.ACTUALNAME1 = objectIdEntry1.ToString();
@@ -42,7 +40,7 @@ namespace Fenvalix.DataAccess
                     }
                     if(string.IsNullOrEmpty(actualName2) == false)
                     {
-                        var objectIdEntry2 = AddActualToNameLookups( actualName2, SubjectType.Location, 2 );
+                        var objectIdEntry2 = AddActualToNameLookups( actualName2, (int)ESubjectType.Artifact, 2 );
                         if ( objectIdEntry2 != null )
                         {
                             dynamicCasedLinkArtifacts.ACTUALNAME2 = objectIdEntry2.ToString();
@@ -50,7 +48,7 @@ namespace Fenvalix.DataAccess
                     }
                     if(string.IsNullOrEmpty(actualName3) == false)
                     {
-                        var objectIdEntry3 = AddActualToNameLookups( actualName3, SubjectType.Location, 3 );
+                        var objectIdEntry3 = AddActualToNameLookups( actualName3, (int)ESubjectType.Artifact, 3 );
                         if ( objectIdEntry3 != null )
                         {
                             dynamicCasedLinkArtifacts.ACTUALNAME3 = objectIdEntry3.ToString();
@@ -58,7 +56,7 @@ namespace Fenvalix.DataAccess
                     }
                     if(string.IsNullOrEmpty(actualName4) == false)
                     {
-                        var objectIdEntry4 = AddActualToNameLookups( actualName4, SubjectType.Location, 4 );
+                        var objectIdEntry4 = AddActualToNameLookups( actualName4, (int)ESubjectType.Artifact, 4 );
                         if ( objectIdEntry4 != null )
                         {
                             dynamicCasedLinkArtifacts.ACTUALNAME4 = objectIdEntry4.ToString();

@@ -1,6 +1,5 @@
 using Fenvalix.Common;
 using Fenvalix.Models;
-using Fenvalix.Models.EventArgs;
 using Dapper;
 using Devart.Data.SQLite;
 using System;

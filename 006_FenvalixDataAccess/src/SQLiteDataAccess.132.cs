@@ -80,7 +80,7 @@ namespace Fenvalix.DataAccess
                     {
                         // Sound files and web addresses are skipped, so an error from them never
                         // sets the warning flag.
-                        if (me.MEDIATYPE != (long)EMediaType.Sound && !me.FILEPATH.ToLower().StartsWith("http"))
+                        if (me.MEDIATYPE != (long)EMediaType.Audio && !me.FILEPATH.ToLower().StartsWith("http"))
                         {
                             try
                             {

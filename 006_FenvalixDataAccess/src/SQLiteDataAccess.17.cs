@@ -119,7 +119,7 @@ namespace Fenvalix.DataAccess
                 ID = subj.SUBJECTID ?? 0,
                 Parent = family,
                 Level = family.Level + 1,
-                ModelType = (long)EModelTypes.Subject,
+                ModelType = (long)EListModelType.subject,
                 SUBJECTID = subj.SUBJECTID ?? 0,
                 SOURCEID = -1,                // not the source record.
                 USERRATING = subj.USERRATING ?? 0,

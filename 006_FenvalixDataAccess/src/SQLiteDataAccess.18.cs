@@ -6,9 +6,8 @@ using Fenvalix.Models;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _ClzConnection;
 
         /// <summary>
         /// Links with no matching event assertion are absent from the result (inner join), so

@@ -7,9 +7,8 @@ using System.ComponentModel.DataAnnotations;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _ClzConnection;
 
         /// <summary>
         /// Returns a dictionary which holds a list of all 

@@ -1,4 +1,3 @@
-using Fenvalix.Common.Helpers;
 using Fenvalix.Models;
 using Dapper;
 using Devart.Data.SQLite;
@@ -8,10 +7,9 @@ using System.Windows.Documents;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
 
-        private SQLiteConnection _ClzConnection;
 
         /// <summary>
         /// Returns document ID to its event IDs; documents with no events are absent because of the

@@ -5,9 +5,9 @@ using System.Collections.Generic;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _CynetraConnection;
+        private SQLiteConnection _CynetraConnection => _ClzConnection;
 
         
         /// <summary>
@@ -21,7 +21,7 @@ namespace Fenvalix.DataAccess
             string sqlStmt = string.Empty;
             switch (datasetType)
             {
-                case EAnalysisDataSourceTypes.EMAIL_DATASET:
+                case EAnalysisDataSourceTypes.SrcIRPivot:
                     sqlStmt = "SELECT doc.DOCUMENTID as ID, f.FAMILYGROUPID FROM DOCUMENT doc INNER JOIN FAMILYGROUP f ON doc.DOCUMENTID = f.DOCUMENTID; ";
 
                     // Rows come back as dynamic, so ID and FAMILYGROUPID are only resolved at run
@@ -47,7 +47,7 @@ namespace Fenvalix.DataAccess
                     break;
 
 
-                case EAnalysisDataSourceTypes.TSEF_DATASET:
+                case EAnalysisDataSourceTypes.SubjIRPivot:
                     sqlStmt = "SELECT s.SUBJECTID as ID, f.FAMILYGROUPID FROM SUBJECT s INNER JOIN FAMILYASSERTION f ON f.SUBJECTID = s.SUBJECTID; ";
 
                     foreach (var trans in _CynetraConnection.Query(sqlStmt))

@@ -25,7 +25,7 @@ namespace Fenvalix.DataAccess
 
             switch (datasetType)
             {
-                case EAnalysisDataSourceTypes.Document:
+                case EAnalysisDataSourceTypes.SrcIRPivot:
                     // No ORDER BY here, so the order of subjects within a document's list follows
                     // whatever order SQLite returns.
                     sSQL = ("SELECT doc.DOCUMENTID as ID, sdl.SUBJECTID FROM DOCUMENT doc INNER JOIN SUBJECTDOCUMENTLINK sdl ON doc.DOCUMENTID = sdl.DOCUMENTID; ");
@@ -50,7 +50,7 @@ namespace Fenvalix.DataAccess
                     }
 
                     break; 
-                case EAnalysisDataSourceTypes.Event:
+                case EAnalysisDataSourceTypes.EventsPivot:
                     // Rows come sorted by SEQUENCENO across all events, so each event's list keeps
                     // assertion order. A subject asserted twice on one event appears twice in its
                     // list.
@@ -74,7 +74,7 @@ namespace Fenvalix.DataAccess
 
                     break;
 
-                case EAnalysisDataSourceTypes.Family:
+                case EAnalysisDataSourceTypes.FamiliesPivot:
 
                     // Sorted by SEQUENCENO like events, so each family group's list follows its
                     // assertion order.

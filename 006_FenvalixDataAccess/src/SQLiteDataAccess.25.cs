@@ -105,13 +105,6 @@ namespace Fenvalix.DataAccess
             _ClzConnection.Execute(sql: sqlStatement);
         }
 
-        private static string QuoteIdentifier(string name)
-        {
-            // Embedded double quotes are doubled, so a"b becomes "a""b". A null name becomes an
-            // empty quoted identifier.
-            return "\"" + (name ?? string.Empty).Replace("\"", "\"\"") + "\"";
-        }
-
         /// <summary>
         /// Builds a view to get Subject->InfoRec links and create a sort date
         /// for sorting panels.

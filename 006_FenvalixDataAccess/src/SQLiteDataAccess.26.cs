@@ -11,10 +11,9 @@ namespace Fenvalix.DataAccess
     /// <summary>
     /// Queries go through _ClzConnection, which must be open before any query method is called.
     /// </summary>
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
         //-----------------------------------------------------------
-        private SQLiteConnection _ClzConnection;
 
 
         //---------------------------------------

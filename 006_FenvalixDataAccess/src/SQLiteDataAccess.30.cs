@@ -43,7 +43,7 @@ namespace Fenvalix.DataAccess
                Name = StringBuilderHelpers.BuildExtdNameStr(s.Name1, s.Name2, s.Name3, s.Name4,
                   s.EVENT1SORTDATE, s.EVENT2SORTDATE, s.EVENT3SORTDATE, s.SUBJECTID ?? 0, s.SUBJECTTYPE),
                InfoRecYr = s.SortDate ?? string.Empty,
-               FamilyRole = s.PARENTCHILD == 1? EFamilyRole.eParent : EFamilyRole.eChild,
+               FamilyRole = s.PARENTCHILD == 1? EFamilyRole.Parent : EFamilyRole.Child,
                RoleDesc = string.Empty
             };
 

@@ -10,11 +10,10 @@ using Devart.Data.SQLite;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
         #region properties
 
-        private SQLiteConnection _ClzConnection;
 
         #endregion
 
@@ -44,7 +43,7 @@ namespace Fenvalix.DataAccess
                 Name = StringBuilderHelpers.BuildExtdNameStr(s.Name1, s.Name2, s.Name3, s.Name4, s.EVENT1SORTDATE, s.EVENT2SORTDATE, s.EVENT3SORTDATE, s.SUBJECTID ?? 0, s.SUBJECTTYPE),
                 InfoRecYr = s.SortDate ?? string.Empty,
                 RoleDesc = "Associated Subject",
-                FamilyRole = EFamilyRole.AssociatedSubject
+                FamilyRole = EFamilyRole.Associate
             }).ToList();
         }
 
@@ -116,16 +115,16 @@ namespace Fenvalix.DataAccess
         {
             switch (targetType)
             {
-                case EAssertionSubjType.EventSubject:
+                case EAssertionSubjType.Event:
                     // Counts the rows whose HIGHEREVENTID equals the parent, which are its direct
                     // children only, not grandchildren. The rows are read into memory and counted
                     // on the client, not with COUNT(*).
                     const string strEVSQLCmd = "SELECT HIGHEREVENTID AS ITEMID FROM EVENT WHERE HIGHEREVENTID = @ParentId";
                     return _ClzConnection.Query(strEVSQLCmd, new { ParentId = parentid }).Count();
-                case EAssertionSubjType.FamilySubject:
+                case EAssertionSubjType.Family:
                     const string strFGSQLCmd = "SELECT HIGHERFAMILYID AS ITEMID FROM FAMILY WHERE HIGHERFAMILYID = @ParentId";
                     return _ClzConnection.Query(strFGSQLCmd, new { ParentId = parentid }).Count();
-                case EAssertionSubjType.SubjectGroupSubject:
+                case EAssertionSubjType.Group:
                     // GROUP is a reserved word in SQLite, and this table name is not quoted,
                     // unlike [ROLELOOKUP] in GetAssociatedSubjectsList.
                     const string strSGSQLCmd = "SELECT HIGHERGROUPID AS ITEMID FROM GROUP WHERE HIGHERGROUPID = @ParentId";

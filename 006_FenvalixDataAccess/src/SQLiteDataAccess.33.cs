@@ -29,7 +29,7 @@ namespace Fenvalix.DataAccess
                 return (from t in ret
                         select new ContentUsageModel
                         {
-                            RecType = EUsageTableType.Subject,
+                            RecType = EUsageTableType.SUBJECT,
                             ID = t.SUBJECTID,
                             UserLabel = t.ALTERNATEID,
                             Type = ((ESubjectType)t.SUBJECTTYPE).ToString(),

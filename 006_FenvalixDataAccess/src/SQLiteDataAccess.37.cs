@@ -14,7 +14,6 @@ namespace Fenvalix.DataAccess
 {
     public partial class SQLiteDataAccess
     {
-        SQLiteConnection _ClzConnection = null;
 
         #region ADMIN SUPPORT
         #region Roles

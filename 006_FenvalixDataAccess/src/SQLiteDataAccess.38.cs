@@ -4,10 +4,8 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Fenvalix.Common;
-using static Fenvalix.Common.ClzCommon;
 using static Fenvalix.Common.StringBuilderHelpers;
 using Devart.Data.SQLite;
-using static Fenvalix.DataAccess.DataModelTools;
 using Dapper;
 
 namespace Fenvalix.DataAccess
@@ -124,7 +122,7 @@ namespace Fenvalix.DataAccess
                 if (!string.IsNullOrEmpty(docRec.PLACESUMMARY))
                     docDesc = docRec.DESCRIPTION + "; (" + docRec.PLACESUMMARY + ")";
 
-                return new ContentUsageModel() { RecType = EUsageTableType.Document, ID = docRec.DOCUMENTID.GetValueOrDefault(), UserLabel = docRec.USERFILEID,
+                return new ContentUsageModel() { RecType = EUsageTableType.INFO_REC, ID = docRec.DOCUMENTID.GetValueOrDefault(), UserLabel = docRec.USERFILEID,
                                                         Type = eventName, Year = docRec.YEAR, Desc = docDesc };
             }
             else // Something's gone wrong!!
@@ -133,7 +131,7 @@ namespace Fenvalix.DataAccess
                 // bracketed, even when empty. An empty description gives just "(summary)".
                 eventName = "";
                 return new ContentUsageModel()
-                { RecType = EUsageTableType.Document, ID = docRec.DOCUMENTID.GetValueOrDefault(), UserLabel = docRec.USERFILEID,
+                { RecType = EUsageTableType.INFO_REC, ID = docRec.DOCUMENTID.GetValueOrDefault(), UserLabel = docRec.USERFILEID,
                         Type = eventName, Year = docRec.YEAR, Desc = ((docRec.DESCRIPTION == null || docRec.DESCRIPTION == "") ? "(" + docRec.PLACESUMMARY + ")" : docRec.DESCRIPTION + "; (" + docRec.PLACESUMMARY + ")")
                 }; 
             }
@@ -176,13 +174,13 @@ namespace Fenvalix.DataAccess
                 // Desc prefers the source label and falls back to the title when the label is null
                 // or empty.
                 return new ContentUsageModel()
-                { RecType = EUsageTableType.Source, ID = srcRec.SOURCEID.GetValueOrDefault(), UserLabel = "", Type = srcTemplateRec.SOURCETEMPLATENAME, Year = yearValue,
+                { RecType = EUsageTableType.SOURCE, ID = srcRec.SOURCEID.GetValueOrDefault(), UserLabel = "", Type = srcTemplateRec.SOURCETEMPLATENAME, Year = yearValue,
                         Desc = string.IsNullOrEmpty(srcRec.SOURCELABEL) ? srcRec.SOURCETITLE : srcRec.SOURCELABEL
                 };
             }
             else /// Something's gone wrong...
                 return new ContentUsageModel()
-                { RecType = EUsageTableType.Source, ID = srcRec.SOURCEID.GetValueOrDefault(), UserLabel = "", Type = "", Year = yearValue,
+                { RecType = EUsageTableType.SOURCE, ID = srcRec.SOURCEID.GetValueOrDefault(), UserLabel = "", Type = "", Year = yearValue,
                         Desc = string.IsNullOrEmpty(srcRec.SOURCELABEL) ? srcRec.SOURCETITLE : srcRec.SOURCELABEL
                 };
         }
@@ -203,7 +201,7 @@ namespace Fenvalix.DataAccess
             string subjType = ((ESubjectType)subjRec.SUBJECTTYPE).GetLabel();
             return new ContentUsageModel()
             {
-                RecType = EUsageTableType.Subject,
+                RecType = EUsageTableType.SUBJECT,
                 ID = subjRec.SUBJECTID.GetValueOrDefault(),
                 UserLabel = subjRec.ALTERNATEID.ToString(),
                 Type = subjType,
@@ -231,7 +229,7 @@ namespace Fenvalix.DataAccess
             string nameStr = BuildNameStr(name1, name2, name3, name4, (long)subjectType);
             // Only the second event date is blanked for a group; the first and third are still
             // passed on.
-            if (subjectType == ESubjectType.Group) // Events not applicable for Group type
+            if (subjectType == ESubjectType.Building) // Events not applicable for Group type
                 event2date = "";
             string datesStr = BuildVitalDatesString(event1date, event2date, event3date, (ESubjectType)subjectType).Trim();
             string otherSurNameStr = BuildOtherSubjectNames(name2, othrSurnames, (long)subjectType);

@@ -3,7 +3,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
-using InBox = Fenvalix.Models.InBox;
 
 namespace Fenvalix.DataAccess
 {

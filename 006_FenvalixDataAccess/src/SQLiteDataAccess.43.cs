@@ -165,7 +165,7 @@ namespace Fenvalix.DataAccess
                     VenueName1 = t.VenueName1 ?? string.Empty,
                     VenueName2 = t.VenueName2 ?? string.Empty,
 
-                    DISPLAYNAME = GetDocumentTitle(this, t.DOCUMENTID.ToString(), (t.USERFILEID ?? "").ToString(), (t.YEAR ?? "").ToString(), (t.TEMPLATETITLE ?? "").ToString().Trim(), (t.EVENTTYPENAME ?? "").ToString(), (t.SubEventName ?? "").ToString(), (t.PLACESUMMARY ?? "").ToString()),
+                    DISPLAYNAME = GetDocumentTitle(t.DOCUMENTID.ToString(), (t.USERFILEID ?? "").ToString(), (t.YEAR ?? "").ToString(), (t.TEMPLATETITLE ?? "").ToString().Trim(), (t.EVENTTYPENAME ?? "").ToString(), (t.SubEventName ?? "").ToString(), (t.PLACESUMMARY ?? "").ToString()),
 
                     ExportDate = t.ExpDate,
                     ExportDateStr = DateTimeUtils.DateTimeString(t.ExpDate),

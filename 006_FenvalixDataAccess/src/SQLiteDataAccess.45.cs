@@ -63,7 +63,7 @@ namespace Fenvalix.DataAccess
                 DESCRIPTION = TrimtoFirstLine((string)t.DESCRIPTION),
                 YEAR = t.YEAR,
                 DAY = t.DAY,
-                MonthName = (t.MONTH != null && t.MONTH > 0)? ClzDateResources.GetMonthAbbr(t.MONTH, EDateLanguage.English) : String.Empty,
+                MonthName = (t.MONTH != null && t.MONTH > 0)? ClzDateResources.GetMonthAbbr(t.MONTH, EDateLanguage.dlEnglish) : String.Empty,
                 DocumentDate = TextUtils.BuildDateStr(t.YEAR, t.MONTH, t.DAY), 
                 SORTDATE = t.SORTDATE,
                 EventType = t.EVENTTYPENAME ?? String.Empty,

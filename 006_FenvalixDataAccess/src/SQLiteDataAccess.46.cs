@@ -1,5 +1,4 @@
 using Fenvalix.Models;
-using Fenvalix.Services;
 
 using System;
 
@@ -17,12 +16,8 @@ using System.Windows;
 
 using Fenvalix.Common;
 using Dapper;
-using UText = Fenvalix.Common.Utilities.Text;
-using UFolder = Fenvalix.Common.Utilities.Folder;
 
-using UWin = Fenvalix.Common.Utilities.Win;
 
-using UDate = Fenvalix.Common.Utilities.DateTime;
 using Devart.Data.SQLite;
 
 namespace Fenvalix.DataAccess

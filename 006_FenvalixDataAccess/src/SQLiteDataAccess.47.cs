@@ -86,7 +86,7 @@ namespace Fenvalix.DataAccess
                 DESCRIPTION = TrimtoFirstLine((string)t.DESCRIPTION),
                 YEAR = t.YEAR,
                 DAY = t.DAY,
-                MonthName = t.MONTH != null && t.MONTH > 0 ? ClzDateResources.GetMonthAbbr(t.MONTH, EDateLanguage.English) : string.Empty,
+                MonthName = t.MONTH != null && t.MONTH > 0 ? ClzDateResources.GetMonthAbbr(t.MONTH, EDateLanguage.dlEnglish) : string.Empty,
                 DocumentDate = TextUtils.BuildDateStr(t.YEAR, t.MONTH, t.DAY),
                 SORTDATE = t.SORTDATE,
                 EventType = t.EVENTTYPENAME ?? string.Empty,

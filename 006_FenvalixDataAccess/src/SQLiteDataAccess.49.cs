@@ -1,9 +1,5 @@
 using Fenvalix.Common;
-using Fenvalix.Common.Settings;
-using Fenvalix.DataAccess.Entity;
 using Fenvalix.Models;
-using Fenvalix.Models.SubModels;
-using Fenvalix.Models.WebApiModels;
 using Dapper;
 using Devart.Data.SQLite;
 using System.Linq;

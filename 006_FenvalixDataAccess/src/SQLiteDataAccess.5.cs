@@ -1,6 +1,4 @@
 using Fenvalix.Common;
-using Fenvalix.Common.Local;
-using Fenvalix.Common.Local.Models;
 using Fenvalix.Common.Models;
 using Dapper;
 using Devart.Data.SQLite;

@@ -50,7 +50,7 @@ namespace Fenvalix.DataAccess
                     DESCRIPTION = TrimtoFirstLine(t.DESCRIPTION),
                     YEAR = t.YEAR,
                     DAY =  t.DAY,
-                    MonthName = t.MONTH != null && t.MONTH > 0 ? ClzDateResources.GetMonthAbbr(t.MONTH, EDateLanguage.EN) : "",
+                    MonthName = t.MONTH != null && t.MONTH > 0 ? ClzDateResources.GetMonthAbbr(t.MONTH, EDateLanguage.dlEnglish) : "",
                     DocumentDate = TextUtils.BuildDateStr(t.YEAR , t.MONTH, t.DAY),
                     SORTDATE = t.SORTDATE,
                     EventType = t.EVENTTYPENAME ?? string.Empty,

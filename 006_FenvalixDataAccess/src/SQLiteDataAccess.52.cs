@@ -11,7 +11,6 @@ namespace Fenvalix.DataAccess
 {
     public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _ClzConnection;
 
         #region Common Procedure Calls
         #region GetPersFileIDCount
@@ -60,13 +59,13 @@ namespace Fenvalix.DataAccess
                         LookupID = -99,
                         Text = t.VALUE,
                         ParentID = t.DOCUMENTID,
-                        ParentType = EUsageTableType.Content, // This is so we can count usage, since this is not a content table
+                        ParentType = EUsageTableType.INFO_REC, // This is so we can count usage, since this is not a content table
                         InfoTypeCode = infoTypeCode,
                         InfoTypeLabel = InfoType.LABEL,
                         ReportingLabel = InfoType.REPORTINGLABEL,
                         ReportingPriority = InfoType.REPORTINGPRIORITY,
                         IsLookupTableType = false,
-                        TableType = EContentListTable.DS_CommonContent,
+                        TableType = EContentListTable.DOCUMENTCOMMONCONTENT,
                         UseCount = t.UseCount
                     });
             }
@@ -91,7 +90,7 @@ namespace Fenvalix.DataAccess
                     InfoTypeCode = 79347745612503560,
                     InfoTypeLabel = "Media Subject",
                     IsLookupTableType = false,
-                    TableType = EContentListTable.DS_MediaSubject,
+                    TableType = EContentListTable.DOCUMENT,
                     UseCount = t.UseCount
                 });
         }
@@ -110,7 +109,7 @@ namespace Fenvalix.DataAccess
                     InfoTypeCode = 79347745612503560,
                     InfoTypeLabel = "Media Subject",
                     IsLookupTableType = false,
-                    TableType = EContentListTable.DS_MediaSubject,
+                    TableType = EContentListTable.DOCUMENT,
                     UseCount = null
                 });           
         }
@@ -139,13 +138,13 @@ namespace Fenvalix.DataAccess
                         LookupID = -99,
                         Text = t.VALUE,
                         ParentID = t.DOCUMENTID,
-                        ParentType = EUsageTableType.Content, // This is so we can count usage, since this is not a content table
+                        ParentType = EUsageTableType.INFO_REC, // This is so we can count usage, since this is not a content table
                         InfoTypeCode = infoTypeCode,
                         InfoTypeLabel = InfoType.LABEL,
                         ReportingLabel = InfoType.REPORTINGLABEL,
                         ReportingPriority = InfoType.REPORTINGPRIORITY,
                         IsLookupTableType = false,
-                        TableType = EContentListTable.DS_DetailsContent,
+                        TableType = EContentListTable.DOCUMENTDETAILSCONTENT,
                         UseCount = t.UseCount
                     });
             }

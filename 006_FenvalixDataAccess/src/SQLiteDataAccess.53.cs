@@ -9,9 +9,8 @@ using Fenvalix.Models;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _ClzConnection;
 
 
         public List<ListItemContentModel> SearchCommonContent(string searchText)
@@ -30,7 +29,7 @@ namespace Fenvalix.DataAccess
                 InfoTypeCode = t.INFOTYPECODE,
                 InfoTypeLabel = t.LABEL,
                 IsLookupTableType = false,
-                TableType = EContentListTable.UP_InformationTypeCommonContent,
+                TableType = EContentListTable.DOCUMENTCOMMONCONTENT,
                 UseCount = null
 
             });
@@ -49,7 +48,7 @@ namespace Fenvalix.DataAccess
                 InfoTypeCode = t.INFOTYPECODE,
                 InfoTypeLabel = t.LABEL,
                 IsLookupTableType = false,
-                TableType = EContentListTable.UP_InformationTypeDetailsContent,
+                TableType = EContentListTable.DOCUMENTDETAILSCONTENT,
                 UseCount = null
 
             });

@@ -175,7 +175,7 @@ namespace Fenvalix.DataAccess
                 InfoTypeCode = 0,
                 InfoTypeLabel = "Event Type",
                 IsLookupTableType = true,
-                TableType = EContentListTable.LT_EventType,
+                TableType = EContentListTable.EVENTTYPELOOKUP,
                 UseCount = null
                 
             }).ToList();

@@ -8,9 +8,8 @@ using Fenvalix.Common;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _ClzConnection;
 
         public IEnumerable<ListItemContentModel> GetEventTypeContentList(int userDefined, int hidden)
         {

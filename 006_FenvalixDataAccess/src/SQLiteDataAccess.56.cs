@@ -18,7 +18,7 @@ namespace Fenvalix.DataAccess
         /// match. The type is compared as its integer value, so enum values must match the stored
         /// CLOOZRECTYPE numbers.
         /// </summary>
-        public List<EXTERNALSYNC> GetSyncsByFenvalixID(ESyncType syncType, long fenvalixID)
+        public List<Fenvalix.Models.EXTERNALSYNC> GetSyncsByFenvalixID(ESyncType syncType, long fenvalixID)
         {
             // LEFT JOIN keeps sync records that have no linked file; their SYNCFILEPATH and
             // SYNCFILETYPE come back null.
@@ -28,7 +28,7 @@ namespace Fenvalix.DataAccess
             var rows = _ClzConnection.Query(sql, new { CID = fenvalixID, CRT = (int)syncType });
             // Rows are dynamic, so a null SYNCID becomes 0, and the explicit casts on the string
             // and CLOOZID columns fix the member types.
-            return rows.Select(L => new EXTERNALSYNC
+            return rows.Select(L => new Fenvalix.Models.EXTERNALSYNC
             {
                 SYNCID = L.SYNCID ?? 0,
                 SYNCFILEID = L.SYNCFILEID,

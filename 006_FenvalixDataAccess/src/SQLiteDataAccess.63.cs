@@ -9,7 +9,6 @@ namespace Fenvalix.DataAccess
 {
     public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _ClzConnection;
 
         public IEnumerable<ListEditorTreeModel> GetClassFieldTypes(long classCode, int tablenameID)
         {

@@ -5,9 +5,7 @@ using Devart.Data.SQLite;
 using DapperSimple = Dapper.SimpleCRUD;
 using Dapper;
 using Fenvalix.Common;
-using static Fenvalix.Common.Tables;
 using Fenvalix.Models;
-using Region = Fenvalix.Models.Region;
 
 namespace Fenvalix.DataAccess
 {

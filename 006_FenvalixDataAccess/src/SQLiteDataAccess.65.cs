@@ -81,7 +81,7 @@ namespace Fenvalix.DataAccess
                     ReportingLabel = InfoType.REPORTINGLABEL ?? "",
                     ReportingPriority = InfoType.REPORTINGPRIORITY,
                     IsLookupTableType = true,
-                    TableType = EContentListTable.FieldValues,
+                    TableType = EContentListTable.LISTVALUELOOKUP,
                     UseCount = t.UseCount,
                 });
             }
@@ -108,7 +108,7 @@ namespace Fenvalix.DataAccess
                 InfoTypeCode = t.INFOTYPECODE,
                 InfoTypeLabel = t.LABEL,
                 IsLookupTableType = true,
-                TableType = EContentListTable.FieldValues,
+                TableType = EContentListTable.LISTVALUELOOKUP,
                 UseCount = null,
             }).ToList();
         }

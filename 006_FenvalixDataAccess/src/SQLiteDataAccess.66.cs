@@ -46,7 +46,7 @@ namespace Fenvalix.DataAccess
                 // primary flag must be set by the caller.
                 MediaLinkModel link1 = new MediaLinkModel
                 {
-                    MediaLink = new OWNERMEDIALINK
+                    MediaLink = new Fenvalix.Models.OWNERMEDIALINK
                     {
                         LINKID = (long)row.LINKID,
                         ATTACHID = (long?)row.ATTACHID,
@@ -59,7 +59,7 @@ namespace Fenvalix.DataAccess
                         UPDATEDBYID = (long?)row.UPDATEDBYID,
                         UPDATEDDATE = (DateTime?)row.UPDATEDDATE
                     },
-                    Media = new MEDIA
+                    Media = new Fenvalix.Models.MEDIA
                     {
                         MEDIAID = (long)row.MMEDIAID,
                         FILEPATH = (string)row.FILEPATH ?? "",

@@ -12,9 +12,8 @@ namespace Fenvalix.DataAccess
     /// Data access for media records and their owner links, run over one SQLite connection held in
     /// _ClzConnection.
     /// </summary>
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _ClzConnection;
 
 
         public long GetMediaIDByPath(string filePath)

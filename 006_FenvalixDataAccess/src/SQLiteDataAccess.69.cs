@@ -7,9 +7,8 @@ using Devart.Data.SQLite;
 
 namespace Fenvalix.DataAccess
 {
-    public class SQLiteDataAccess
+    public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _ClzConnection = null;
 
         /// <summary>
         /// Returns every link row matching the media, attachment and owner kind, or null when the

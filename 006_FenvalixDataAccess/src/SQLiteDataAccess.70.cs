@@ -39,7 +39,7 @@ namespace Fenvalix.DataAccess {
                     // is 1, so a type 1 item always opens externally. Null text columns become
                     // empty strings, and a missing thumbnail size becomes 0.
                     var ml = new MediaLinkModel {
-                        MediaLink = new OWNERMEDIALINK {
+                        MediaLink = new Fenvalix.Models.OWNERMEDIALINK {
                             LINKID = (long)mediaLink.LINKID,
                             ATTACHID = (long?)mediaLink.ATTACHID,
                             ATTACHTYPE = (long)mediaLink.ATTACHTYPE,
@@ -52,7 +52,7 @@ namespace Fenvalix.DataAccess {
                             UPDATEDDATE = (DateTime?)mediaLink.UPDATEDDATE,
                         },
 
-                        Media = new MEDIA {
+                        Media = new Fenvalix.Models.MEDIA {
                             MEDIAID = (long)mediaLink.MMEDIAID,
                             FILEPATH = (string)mediaLink.FILEPATH ?? "",
                             MEDIATYPE = (int)mediaLink.MEDIATYPE,

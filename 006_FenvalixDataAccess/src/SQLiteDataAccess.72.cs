@@ -1,5 +1,4 @@
 using Fenvalix.Common;
-using Fenvalix.Common.DataTypes;
 using Fenvalix.Models;
 using Devart.Data.SQLite;
 using Dapper;

@@ -118,7 +118,7 @@ namespace Fenvalix.DataAccess
 			ESubjectType subjectType = (ESubjectType)subjType;
 			switch (subjectType)
 			{
-				case ESubjectType.None:
+				case ESubjectType.ALL:
 					{
 						return 0;
 					}
@@ -130,7 +130,7 @@ namespace Fenvalix.DataAccess
 					{
 						return 2;
 					}
-				case ESubjectType.Place:
+				case ESubjectType.Building:
 					{
 						return 3;
 					}

@@ -127,7 +127,7 @@ namespace Fenvalix.DataAccess
                                     ReportingLabel = InfoType.REPORTINGLABEL ?? "",
                                     ReportingPriority = InfoType.REPORTINGPRIORITY,
                                     IsLookupTableType = true,
-                                    TableType = EContentListTable.PlacePart,
+                                    TableType = EContentListTable.PLACEPART,
                                     UseCount = null
                                 }).ToList();
             }
@@ -160,7 +160,7 @@ namespace Fenvalix.DataAccess
                             {
                                 InfoTypeCode = t.INFOTYPECODE,
                                 Text = t.LABEL,
-                                ListTableType = (t.TABLENAMEID == 1 ? EContentListTable.OrganizationType : EContentListTable.PlacePart)
+                                ListTableType = (t.TABLENAMEID == 1 ? EContentListTable.LISTVALUELOOKUP : EContentListTable.PLACEPART)
                             });
         }
 

@@ -51,7 +51,7 @@ namespace Fenvalix.DataAccess
                     IsLookupTableType = true,
                     ReportingLabel = InfoType.REPORTINGLABEL ?? "",
                     ReportingPriority = InfoType.REPORTINGPRIORITY,
-                    TableType = EContentListTable.Places,
+                    TableType = EContentListTable.PLACEPART,
                     UseCount = t.UseCount
                 });
                 // The query runs lazily through LINQ, so each enumeration of the result goes back
@@ -78,7 +78,7 @@ namespace Fenvalix.DataAccess
                     InfoTypeCode = t.INFOTYPECODE,
                     InfoTypeLabel = t.LABEL,
                     IsLookupTableType = true,
-                    TableType = EContentListTable.Places,
+                    TableType = EContentListTable.PLACEPART,
                     UseCount = null
                 }).ToList();
             return result;

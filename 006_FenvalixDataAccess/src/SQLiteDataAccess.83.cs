@@ -61,7 +61,7 @@ namespace Fenvalix.DataAccess
                 Text = (string)t.REPOSITORYNAME,
                 InfoTypeCode = 77447014846768789L,
                 IsLookupTableType = false,
-                TableType = EContentListTable.Repository,
+                TableType = EContentListTable.REPOSITORY,
                 UseCount = null
             });
         }

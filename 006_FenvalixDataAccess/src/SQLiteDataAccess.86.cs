@@ -17,7 +17,7 @@ namespace Fenvalix.DataAccess
         /// last-editor names, the linked source, and that source's repository. Returns an empty
         /// list when no task matches.
         /// </summary>
-        public List<RESEARCHTASK> GetTasksForResearchObjective(long rschObjID)
+        public List<Fenvalix.Models.RESEARCHTASK> GetTasksForResearchObjective(long rschObjID)
         {
             string sql = string.Empty;
             // LEFT JOINs keep a task whose creator, editor, source or repository row is missing;
@@ -37,7 +37,7 @@ namespace Fenvalix.DataAccess
             // a value outside the enum prints as its number.
             return _ClzConnection.Query(sql, new { rObjID = rschObjID })
              .Select(t =>
-             new RESEARCHTASK
+             new Fenvalix.Models.RESEARCHTASK
              {
                  TASKID = t.TASKID ?? 0,
                  ALTERNATEID = t.ALTERNATEID,
@@ -68,8 +68,8 @@ namespace Fenvalix.DataAccess
                  CreatedDateStr = DateTimeUtils.DateTimeString(t.CREATEDDATE),
                  UpdatedBy = (t.UpdByName ?? string.Empty),
                  UpdatedDateStr = DateTimeUtils.DateTimeString(t.UPDATEDDATE),
-                 StartDateStr = DateTimeUtils.DateStringFromLong((long?)t.STARTDATE, withTime: true),
-                 CompletionDateStr = DateTimeUtils.DateStringFromLong((long?)t.COMPLETIONDATE, withTime: true),
+                 StartDateStr = DateTimeUtils.DateStringFromLong((long?)t.STARTDATE, abbrv: true),
+                 CompletionDateStr = DateTimeUtils.DateStringFromLong((long?)t.COMPLETIONDATE, abbrv: true),
                  TaskTypeStr = ((EResearchTaskType)(t.TASKTYPE)).ToString(),
                  RepositoryName = (t.RepositoryName ?? ""),
                  SourceName = (t.SourceName ?? ""),

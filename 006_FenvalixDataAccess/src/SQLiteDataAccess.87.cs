@@ -17,7 +17,7 @@ namespace Fenvalix.DataAccess
         /// Returns an empty list when the project has no objectives; Tasks and ResearchTargets
         /// always start empty.
         /// </summary>
-        public List<RESEARCHOBJECTIVE> GetResearchObjectivesForProject(long projectID)
+        public List<Fenvalix.Models.RESEARCHOBJECTIVE> GetResearchObjectivesForProject(long projectID)
         {
             var sqlRObj = string.Empty;
 
@@ -33,7 +33,7 @@ namespace Fenvalix.DataAccess
             // column name yields null rather than a compile error. Priority is read from the
             // PRIORITY column into PRIORITYRATING.
             return _ClzConnection.Query(sqlRObj, new { ProjID = projectID })
-                .Select(t => new RESEARCHOBJECTIVE
+                .Select(t => new Fenvalix.Models.RESEARCHOBJECTIVE
                 {
                     RESEARCHOBJECTIVEID = t.RESEARCHOBJECTIVEID ?? 0,
                     PROJECTID = t.PROJECTID,
@@ -58,8 +58,8 @@ namespace Fenvalix.DataAccess
                     CreatedDateStr = Fenvalix.Common.DateTimeUtils.DateTimeString(t.CREATEDDATE),
                     UpdatedBy = t.UpdByName ?? string.Empty,
                     UpdatedDateStr = Fenvalix.Common.DateTimeUtils.DateTimeString(t.UPDATEDDATE),
-                    Tasks = new List<RESEARCHTASK>(),
-                    ResearchTargets = new List<RESEARCHTARGETLINK>()
+                    Tasks = new List<Fenvalix.Models.RESEARCHTASK>(),
+                    ResearchTargets = new List<Fenvalix.Models.RESEARCHTARGETLINK>()
                 }).ToList();
         }
 

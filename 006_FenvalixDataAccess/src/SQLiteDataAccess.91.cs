@@ -40,7 +40,7 @@ namespace Fenvalix.DataAccess
                 ID = t.RESEARCHOBJECTIVEID ?? 0,
                 Parent = null,
                 Level = 1,
-                ModelType = ModelTypes.ResearchObjective,
+                ModelType = (long)EListModelType.researchobj,
                 DESCRIPTION = t.DESCRIPTION,
                 ALTERNATEID = t.ALTERNATEID ?? "",
                 RIN = "",

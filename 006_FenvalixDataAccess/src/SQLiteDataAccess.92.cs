@@ -45,7 +45,7 @@ namespace Fenvalix.DataAccess
                 ID = t.TASKID ?? 0,
                 Parent = null,
                 Level = (int)1,
-                ModelType = (int)EModelType.Task,
+                ModelType = (int)EListModelType.task,
                 DESCRIPTION = (string)(t.DESCRIPTION ?? ""),
                 ALTERNATEID = (string)(t.ALTERNATEID ?? ""),
                 RIN = "",

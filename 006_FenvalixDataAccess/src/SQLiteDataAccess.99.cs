@@ -27,7 +27,7 @@ namespace Fenvalix.DataAccess
             // Build Sql string
             string sql = string.Empty;
             // Return sources of a specific type
-            if (sourceTemplateCode != null && sourceTemplateCode != SourceModel.TempType.ALL)
+            if (sourceTemplateCode != null && sourceTemplateCode != 96511117867637844L)
             {
                 // SY.* follows src.*, so the sync table's columns with the same names may replace
                 // the source's values in the dynamic row. The source's own dates are therefore not
@@ -80,11 +80,11 @@ namespace Fenvalix.DataAccess
                     ID = t.SOURCEID,
                     Parent = null,
                     Level = 1,
-                    ModelType = (long)ItemModelType.Source,
+                    ModelType = (long)EListModelType.source,
                     SOURCEID = t.SOURCEID ?? 0,
                     ALTERNATEID = t.ALTERNATEID,
-                    WEBSITENAME = t.SOURCETEMPLATECODE == SourceModel.TempType.WEB ? t.SOURCETITLE : string.Empty,
-                    SOURCETITLE = t.SOURCETEMPLATECODE == SourceModel.TempType.WEB ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                    WEBSITENAME = t.SOURCETEMPLATECODE == 77765383651985061L ? t.SOURCETITLE : string.Empty,
+                    SOURCETITLE = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                     SOURCELABEL = t.SOURCELABEL,
                     SOURCETEMPLATECODE = t.SOURCETEMPLATECODE,
                     SOURCETEMPLATENAME = t.SOURCETEMPLATENAME,
@@ -117,7 +117,7 @@ namespace Fenvalix.DataAccess
                     CHILDCOUNT = t.DocCount ?? 0,
                     REMARKS = t.REMARKS ?? string.Empty,
                     COLUMN0 = (t.SOURCEID).ToString("F0", System.Globalization.CultureInfo.InvariantCulture),
-                    COLUMN1 = t.SOURCETEMPLATECODE == SourceModel.TempType.WEB ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                    COLUMN1 = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                     COLUMN2 = t.AUTHORNAME ?? string.Empty,
                     COLUMN3 = t.SOURCELABEL,
                 });
@@ -156,11 +156,11 @@ namespace Fenvalix.DataAccess
                     ID = t.SOURCEID,
                     Parent = null,
                     Level = 1,
-                    ModelType = (long)ItemModelType.Source,
+                    ModelType = (long)EListModelType.source,
                     SOURCEID = t.SOURCEID ?? 0,
                     ALTERNATEID = t.ALTERNATEID,
-                    WEBSITENAME = t.SOURCETEMPLATECODE == SourceModel.TempType.WEB ? t.SOURCETITLE : string.Empty,
-                    SOURCETITLE = t.SOURCETEMPLATECODE == SourceModel.TempType.WEB ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                    WEBSITENAME = t.SOURCETEMPLATECODE == 77765383651985061L ? t.SOURCETITLE : string.Empty,
+                    SOURCETITLE = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                     SOURCELABEL = t.SOURCELABEL,
                     SOURCETEMPLATECODE = t.SOURCETEMPLATECODE,
                     SOURCETEMPLATENAME = t.SOURCETEMPLATENAME,
@@ -193,7 +193,7 @@ namespace Fenvalix.DataAccess
                     CHILDCOUNT = t.DocCount ?? 0,
                     REMARKS = t.REMARKS ?? string.Empty,
                     COLUMN0 = (t.SOURCEID).ToString("F0", System.Globalization.CultureInfo.InvariantCulture),
-                    COLUMN1 = t.SOURCETEMPLATECODE == SourceModel.TempType.WEB ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                    COLUMN1 = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                     COLUMN2 = t.AUTHORNAME ?? string.Empty,
                     COLUMN3 = t.SOURCELABEL,
                 });

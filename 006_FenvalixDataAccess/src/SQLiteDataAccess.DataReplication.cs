@@ -46,7 +46,7 @@ namespace Fenvalix.DataAccess
         {
             // Each flag filters on its own 0/1 column of INFORMATIONTYPE; any flag not handled
             // here gets an empty list, not all types.
-            if (itFlag == EInfoTypeFlag.All)
+            if (itFlag == EInfoTypeFlag.itNone)
             {
                 string sql = @"SELECT INFOTYPECODE, LABEL FROM INFORMATIONTYPE ORDER BY LABEL";
 
@@ -59,7 +59,7 @@ namespace Fenvalix.DataAccess
 
                 return new ObservableCollection<IndexedNameListItem>(result);
             }
-            else if (itFlag == EInfoTypeFlag.PlaceType)
+            else if (itFlag == EInfoTypeFlag.itPlacePart)
             {
                 string sql = @"SELECT INFOTYPECODE, LABEL FROM INFORMATIONTYPE WHERE ISPLACETYPE = @IsPT ORDER BY LABEL";
 
@@ -72,7 +72,7 @@ namespace Fenvalix.DataAccess
 
                 return new ObservableCollection<IndexedNameListItem>(result);
             }
-            else if (itFlag == EInfoTypeFlag.SourceDetailType)
+            else if (itFlag == EInfoTypeFlag.itSourceDetail)
             {
                 string sql = @"SELECT INFOTYPECODE, LABEL FROM INFORMATIONTYPE WHERE ISSOURCEDETAIL = @IsSD ORDER BY LABEL";
 
@@ -85,7 +85,7 @@ namespace Fenvalix.DataAccess
 
                 return new ObservableCollection<IndexedNameListItem>(result);
             }
-            else if (itFlag == EInfoTypeFlag.SourceField)
+            else if (itFlag == EInfoTypeFlag.itSourceField)
             {
                 string sql = @"SELECT INFOTYPECODE, LABEL FROM INFORMATIONTYPE WHERE ISSOURCEFIELD = @IsSF ORDER BY LABEL";
 

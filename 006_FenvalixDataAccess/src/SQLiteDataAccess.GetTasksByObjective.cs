@@ -49,7 +49,7 @@ namespace Fenvalix.DataAccess
                     // Tasks sit one level below their objective in the planning tree.
                     taskItem.Level = parentObjective.Level + 1;
 
-                    taskItem.ModelType = (long)EntityState.RESEARCHTASK;
+                    taskItem.ModelType = (long)EListModelType.task;
 
                     taskItem.DESCRIPTION = t.DESCRIPTION ?? "";
 

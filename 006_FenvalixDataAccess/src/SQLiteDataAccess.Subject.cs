@@ -85,7 +85,7 @@ namespace Fenvalix.DataAccess
                 // SOURCEID is always set to -1 for rows built here.
                 subject.SOURCEID = -1;
                 subject.SUBJECTTYPE = subj.SUBJECTTYPE;
-                subject.ModelType = (Int32)EFenvalixTreeLevelModelType.BaseListItemModelType;
+                subject.ModelType = (Int32)EListModelType.subject;
                 subject.TEMPLATECODE = subj.TEMPLATECODE ?? 0;
                 subject.ALTERNATEID = subj.ALTERNATEID ?? "";
                 subject.ALTFIELD1 = subj.ALTFIELD1 ?? string.Empty;

@@ -18,6 +18,7 @@ namespace Fenvalix.DataAccess
             ExtractFromListLookup, // Removed row from ListLookup.  Need to query if current ITCount is greater than max ListItemSequence.
             AddtoListLookup, // Added row to ListLookup.  add a new ListItem/join.
             AddtoRoleLookup, // Added row to RoleLookup.  add a new role to the ValueItem()
+            Enumeration,     // Change to or from an enumeration type: not handled yet (UpdateDetailsInfoTypeCodeInDescriptor stops on it).
         }
     }
 

@@ -4,6 +4,7 @@ using Devart.Data.SQLite;
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.ComponentModel.DataAnnotations;
 using System.Data;
 using System.Linq;
 using System.Reflection;
@@ -81,18 +82,18 @@ namespace Fenvalix.DataAccess
             {
                 // Organization, People and any other type have no list-based detail to convert, so
                 // the method returns without changes.
-                case ESubjectType.Organization: return;    // none
-                case ESubjectType.People: return;    // none
-                case ESubjectType.Place: infoType = 200729218838089937; break;
+                case ESubjectType.ALL: return;    // none
+                case ESubjectType.Person: return;    // none
+                case ESubjectType.Building: infoType = 200729218838089937; break;
                 // Thing converts two info types: this one first, then the one set below, which is
                 // converted after the switch.
-                case ESubjectType.Thing: // list of named thingTypes
+                case ESubjectType.Artifact: // list of named thingTypes
                     infoType = 200729335670194580;
                     ChangeDetailtoListLink(infoType);
                     infoType = 256430139743633605;
                     break;
-                case ESubjectType.Event: infoType = 200729387923433806; break;
-                case ESubjectType.Recurring: infoType = 200729414757766841; break;
+                case ESubjectType.Business: infoType = 200729387923433806; break;
+                case ESubjectType.Ship: infoType = 200729414757766841; break;
                 default: return;
             }
             // Runs a second time on data already converted would look up the stored ids as values
@@ -113,10 +114,10 @@ namespace Fenvalix.DataAccess
                 // at a list entry; other types are skipped.
                 switch ((ESubjectType)subjectType)
                 {
-                    case ESubjectType.Place:
-                    case ESubjectType.Thing:
-                    case ESubjectType.Event:
-                    case ESubjectType.Recurring:
+                    case ESubjectType.Building:
+                    case ESubjectType.Artifact:
+                    case ESubjectType.Business:
+                    case ESubjectType.Ship:
                         if (sub.ENTITYTYPEID.HasValue)
                         {
                             var valueType = sub.ENTITYTYPEID.Value;

@@ -40,7 +40,7 @@ namespace Fenvalix.DataAccess {
 
             sList.Add(item: fileName);
             sList.Add(item: String.Empty);
-            MEDIA media = GetRecord<MEDIA>(id: mediaID);
+            MEDIA media = GetRecord<MEDIA>(recId: mediaID);
 
             // An unknown or absent ID still yields the path and blank line, with a null thumbnail.
             if (media == null) {

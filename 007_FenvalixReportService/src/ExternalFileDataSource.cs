@@ -53,7 +53,7 @@ namespace Fenvalix.ReportService
         public ExternalFileDataSource()
         {
             TemplateGroupCode = 222189896813385245L;
-            ReportDataSourceType = EReportDataSourceTypes.ExtFile_19;
+            ReportDataSourceType = EReportDataSourceTypes.ExternalFile;
         }
 
 
@@ -61,7 +61,7 @@ namespace Fenvalix.ReportService
         public ExternalFileDataSource(bool showLinks)
         {
             TemplateGroupCode = 222189896813385245L;
-            ReportDataSourceType = EReportDataSourceTypes.ExtFile_19;
+            ReportDataSourceType = EReportDataSourceTypes.ExternalFile;
             this.showLinks = showLinks;
         }
 

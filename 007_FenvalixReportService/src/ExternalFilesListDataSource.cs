@@ -50,7 +50,7 @@ namespace Fenvalix.ReportService
         public ExternalFilesListDataSource() : base()
         {
             TemplateGroupCode = 223459552308998883L;
-            ReportDataSourceType = EReportDataSourceTypes.ExtFileList_20;
+            ReportDataSourceType = EReportDataSourceTypes.ExternalFiles;
 
             // The filter flags are read once at construction, so changes to ReportDataSpec made
             // later are not seen.

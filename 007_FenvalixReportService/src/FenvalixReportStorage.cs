@@ -271,7 +271,7 @@ namespace Fenvalix.ReportService {
                     _fenvalixDialogService.ShowWarningMessage("Report could not be saved.  Missing data type designation.", "Report Not Saved");
                 }
             } catch (Exception ex) {
-                LogUtil.Log(string.Format("Report SetData: ID:{0}   {1} ", reportID, reportTitle), ELogPriority.critical);
+                LogUtil.Log(string.Format("Report SetData: ID:{0}   {1} ", reportID, reportTitle), ELogPriority.Error);
                 LogUtil.LogException(ex);
                 _fenvalixDialogService.ShowExceptionMessage("An error occured while saving the report layout data.", "Contact Fenvalix Support", ex);
             }

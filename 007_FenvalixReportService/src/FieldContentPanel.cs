@@ -5,9 +5,7 @@ using DevExpress.Utils;
 using DevExpress.XtraPrinting;
 using DevExpress.XtraPrinting.Drawing;
 using DevExpress.XtraReports.UI;
-using DevExpress.XtraPrinting.Native;
 using DevExpress.XtraPrinting.NativeBricks;
-using DevExpress.XtraPrinting.Native.Borders;
 using Fenvalix.Common;
 
 namespace Fenvalix.ReportService {
@@ -62,7 +60,7 @@ namespace Fenvalix.ReportService {
 			// not listed fall back to a plain value with an underline.
 			switch(field.InfoValueType)
 			{
-				case EInfoValueType.NUMBER:
+				case EInfoValueType.Integer:
 					switch(field.InfoTypeCode)
 					{
 						case 124451996257303595: //rating
@@ -75,10 +73,10 @@ namespace Fenvalix.ReportService {
 							break;
 					}
 					break;
-				case EInfoValueType.BOOLEAN:
+				case EInfoValueType.Boolean:
 					AddXRCheckbox(field);
 					break;
-				case EInfoValueType.TEXT:
+				case EInfoValueType.String:
 					switch(field.InfoTypeCode)
 					{
 						case 62454807022302365: //memo field

@@ -29,7 +29,7 @@ namespace Fenvalix.ReportService {
 
         public InfoRecListDataSource() : base() {
             TemplateGroupCode = 223458184393465657; // For Filtering  IR List
-            ReportDataSourceType = EReportDataSourceTypes.LabelledControlDatasource;
+            ReportDataSourceType = EReportDataSourceTypes.InfoRecords;
 
             if (ReportService.Instance.ReportDataSpec != null) {
                 // The filter state from the time of construction is kept, so each call can restore
@@ -106,7 +106,7 @@ namespace Fenvalix.ReportService {
                     // is built.
                     if (templateGroup == 0)
                         templateGroup = SubjectOccurrenceGroupCode;
-                    InfoRecordList = _DataService.BuildDocumentsList(EListControlTypes.InformationRecord, templateGroup, 0);
+                    InfoRecordList = _DataService.BuildDocumentsList(EListControlTypes.Report, templateGroup, 0);
                 }
             }
 
@@ -197,7 +197,7 @@ namespace Fenvalix.ReportService {
                         if (InfoRecordList == null || InfoRecordList.Count == 0) {
                             if (templateGroup == 0)
                                 templateGroup = SubjectOccurrenceGroupCode;
-                            InfoRecordList = _DataService.BuildDocumentsList(EListControlTypes.InformationRecord, templateGroup, 0);
+                            InfoRecordList = _DataService.BuildDocumentsList(EListControlTypes.Report, templateGroup, 0);
                         }
 
                     }

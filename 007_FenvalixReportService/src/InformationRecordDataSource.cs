@@ -114,11 +114,11 @@ namespace Fenvalix.ReportService
                             DISPLAYNAME = doc.GetDocumentTitle(_DataService, true)
                         });
                     else
-                        retVal = _DataService.BuildDocumentsList(EListControlTypes.FENVALIX_LIST_CONTROL, 82927114939883488L, 0);
+                        retVal = _DataService.BuildDocumentsList(EListControlTypes.Report, 82927114939883488L, 0);
                 }
                 catch (System.Exception ex)
                 {
-                    LogUtil.Log("InformationRecordDataSource - Suppress DocumentsList exception", ELogPriority.High);
+                    LogUtil.Log("InformationRecordDataSource - Suppress DocumentsList exception", ELogPriority.Warning);
                     LogUtil.LogException(ex);
                 }
             }
@@ -136,7 +136,7 @@ namespace Fenvalix.ReportService
             // The two constructors use different template group codes. Keep each code paired with
             // its constructor.
             TemplateGroupCode = 223457996854470768L;
-            ReportDataSourceType = EReportDataSourceTypes.InformationRecord_3;
+            ReportDataSourceType = EReportDataSourceTypes.InfoRecord;
         }
 
         //  constructor used in report (for control over dataset details) and context provider for SourceRecordExtractor and AccessionRecordExtractor
@@ -145,7 +145,7 @@ namespace Fenvalix.ReportService
             bool showExtFileLinks, bool showTasks, bool includeBlankFields, bool combinePlaceFields)
         {
             TemplateGroupCode = 222189675071699035L;
-            ReportDataSourceType = EReportDataSourceTypes.InformationRecord_3;
+            ReportDataSourceType = EReportDataSourceTypes.InfoRecord;
             this.showInfoRecSubjects = showInfoRecSubjects;
             this.showMedia = showMedia;
             this.showEvents = showEvents;
@@ -190,7 +190,7 @@ namespace Fenvalix.ReportService
 
             template.FieldSetModelVM = _DataService.GetCurrentCommonLayout();
             template.FieldPagesSetModelVM = _DataService.GetCurrentDetailsLayout();
-            LogUtil.Log($"Building InfoRec Model: DocID {doc.DocumentID.ToString()}   ThumbSize {largestImageSide.ToString()}   Memory {SystemInfo.GetMappedPhysicalMem()}  Template {doc.TEMPLATECODE.ToString()}", ELogPriority.Normal);
+            LogUtil.Log($"Building InfoRec Model: DocID {doc.DocumentID.ToString()}   ThumbSize {largestImageSide.ToString()}   Memory {SystemInfo.GetMappedPhysicalMem()}  Template {doc.TEMPLATECODE.ToString()}", ELogPriority.Information);
 
             RptImage infoRecImage = null;
             // Thumbnails are built only for a positive size.
@@ -250,7 +250,7 @@ namespace Fenvalix.ReportService
         /// </summary>
         private RptImage BuildReportImage(int largestSide, MEDIAVM mediaItem, EMediaType mediaType)
         {
-            long preloadMemory = SystemInfo.GetMappedPhysicalMem();
+            string preloadMemory = SystemInfo.GetMappedPhysicalMem();
             string filePath = mediaItem.FILEPATH;
             RptImage rptImage = new RptImage { Image = null, ImageHeight = 0, ImageWidth = 0 };
 
@@ -267,20 +267,20 @@ namespace Fenvalix.ReportService
                 // The target is capped at 500. For image files it is the smaller of 500 and the
                 // longest side, so a 300 x 200 image gets 300. Other media types use 500.
                 int targetDimension = 500;
-                if (mediaType == EMediaType.ImageFile)
+                if (mediaType == EMediaType.Picture)
                 {
                     double Pwidth = 0, Pheight = 0;
                     int iBitsPerPixel = 0;
                     bool altPic = false;
                     string imageFormat = null;
                     int speedUps = 0;
-                    var dimensions = MediaService.GetImageDimensions(filePath, ref Pwidth, ref Pheight, ref iBitsPerPixel, ref altPic, ref imageFormat, ref speedUps, MediaService.Get_DialogService());
+                    var dimensions = MediaService.GetImageDimensions(filePath, out Pwidth, out Pheight, out iBitsPerPixel, out altPic, out imageFormat, out speedUps, MediaService.Get_DialogService());
                     targetDimension = Math.Min(500, Math.Max(dimensions.Width, dimensions.Height));
-                    long postloadMemory = SystemInfo.GetMappedPhysicalMem();
+                    string postloadMemory = SystemInfo.GetMappedPhysicalMem();
                     if (altPic == true)
-                        LogUtil.Log($"Alt Picture: start {preloadMemory}  end {postloadMemory}  ({dimensions.Width} x {dimensions.Height})   {filePath}", ELogPriority.Normal);
+                        LogUtil.Log($"Alt Picture: start {preloadMemory}  end {postloadMemory}  ({dimensions.Width} x {dimensions.Height})   {filePath}", ELogPriority.Information);
                     else
-                        LogUtil.Log($"Picture: start {preloadMemory}  end {postloadMemory}  ({dimensions.Width} x {dimensions.Height})   {filePath}", ELogPriority.Normal);
+                        LogUtil.Log($"Picture: start {preloadMemory}  end {postloadMemory}  ({dimensions.Width} x {dimensions.Height})   {filePath}", ELogPriority.Information);
                 }
 
                 // A target of 0 here can only come from an image reported as 0 x 0.
@@ -300,16 +300,16 @@ namespace Fenvalix.ReportService
                         // height comes back through the out parameter.
                         rptImage.ImageWidth = MediaService.CalcThumbnailWidth(new System.Drawing.Size(mediaWidth, mediaHeight), largestSide, out mediaHeight);
                         rptImage.ImageHeight = mediaHeight;
-                        long postloadMemory = SystemInfo.GetMappedPhysicalMem();
-                        LogUtil.Log($"Byte Array Length: {rptImage.Image.GetLongLength(0).ToString()}", ELogPriority.Normal);
-                        LogUtil.Log($"Image: start {preloadMemory}  end {postloadMemory} (Img{imgWidth} x {imgHeight})  (Thumb{rptImage.ImageWidth} x {rptImage.ImageHeight})   {filePath}", ELogPriority.Normal);
+                        string postloadMemory = SystemInfo.GetMappedPhysicalMem();
+                        LogUtil.Log($"Byte Array Length: {rptImage.Image.GetLongLength(0).ToString()}", ELogPriority.Information);
+                        LogUtil.Log($"Image: start {preloadMemory}  end {postloadMemory} (Img{imgWidth} x {imgHeight})  (Thumb{rptImage.ImageWidth} x {rptImage.ImageHeight})   {filePath}", ELogPriority.Information);
                     }
                     else
-                        LogUtil.Log($"Image processing had errors   {filePath}", ELogPriority.Normal);
+                        LogUtil.Log($"Image processing had errors   {filePath}", ELogPriority.Information);
                 }
                 else
                 {
-                    LogUtil.Log($"Image processing had errors   {filePath}", ELogPriority.Normal);
+                    LogUtil.Log($"Image processing had errors   {filePath}", ELogPriority.Information);
                 }
             }
             else if (mediaItem.THUMBNAIL != null) //file doesn't exist, use thumbnail if available
@@ -320,7 +320,7 @@ namespace Fenvalix.ReportService
             }
             else
             {
-                LogUtil.Log($"File does not exist, empty image provided   {filePath}", ELogPriority.Normal);
+                LogUtil.Log($"File does not exist, empty image provided   {filePath}", ELogPriority.Information);
             }
 
             return rptImage;

@@ -26,24 +26,24 @@ namespace Fenvalix.ReportService
             int idx = 0;
             switch (subjectType)
             {
-                case (Fenvalix.Common.ESubjectType.Subject):
+                case (Fenvalix.Common.ESubjectType.Person):
                     idx = 0;
                     break;
-                case (Fenvalix.Common.ESubjectType.Enterprise):
+                case (Fenvalix.Common.ESubjectType.Business):
                     idx = 1;
                     break;
-                case (Fenvalix.Common.ESubjectType.Location):
+                case (Fenvalix.Common.ESubjectType.Building):
                     idx = 2;
                     break;
-                case (Fenvalix.Common.ESubjectType.Event):
+                case (Fenvalix.Common.ESubjectType.Ship):
                     idx = 3;
                     break;
-                case (Fenvalix.Common.ESubjectType.Asset):
+                case (Fenvalix.Common.ESubjectType.Artifact):
                     idx = 4;
                     break;
                 // Undefined and any unmapped type share slot 0 with Subject, so they overwrite
                 // each other.
-                case (Fenvalix.Common.ESubjectType.Undefined):
+                case (Fenvalix.Common.ESubjectType.ALL):
                 default:
                     idx = 0;
                     break;

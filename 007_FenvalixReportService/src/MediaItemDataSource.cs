@@ -55,7 +55,7 @@ namespace Fenvalix.ReportService
         {
             // This uses the same template group code as ExternalFileDataSource.
             TemplateGroupCode = 222189896813385245L;
-            ReportDataSourceType = EReportDataSourceTypes.MediaItem_15;
+            ReportDataSourceType = EReportDataSourceTypes.MediaItem;
 
             showMediaLinks = false;
             showSubjects = false;
@@ -67,7 +67,7 @@ namespace Fenvalix.ReportService
         public MediaItemDataSource(bool showMediaLinks, bool showSubjects)
         {
             TemplateGroupCode = 222189896813385245L;
-            ReportDataSourceType = EReportDataSourceTypes.MediaItem_15;
+            ReportDataSourceType = EReportDataSourceTypes.MediaItem;
             this.showMediaLinks = showMediaLinks;
             this.showSubjects = showSubjects;
         }

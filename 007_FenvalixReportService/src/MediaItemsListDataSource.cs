@@ -49,7 +49,7 @@ namespace Fenvalix.ReportService
         public MediaItemsListDataSource() : base()
         {
             TemplateGroupCode = 223459804901736673L;
-            ReportDataSourceType = EReportDataSourceTypes.MediaItemList_16;
+            ReportDataSourceType = EReportDataSourceTypes.MediaList;
 
             // The filter settings are captured once, when the object is built.
             if (ReportService.Instance.ReportDataSpec != null)

@@ -61,7 +61,7 @@ namespace Fenvalix.ReportService
                         DISPLAYNAME = $"{proj.PROJECTID.ToString()} - {(proj.TITLE != null ? proj.TITLE : "").ToString()}"
                     });
                 else
-                    retVal = _DataService.GetReportPlanningListItems(EListModelType.PROJECT);
+                    retVal = _DataService.GetReportPlanningListItems(EListModelType.project);
             }
             return retVal;
         }
@@ -71,14 +71,14 @@ namespace Fenvalix.ReportService
         public ProjectDataSource()
         {
             TemplateGroupCode = 223459036385755448L;
-            ReportDataSourceType = EReportDataSourceTypes.Project1_9;
+            ReportDataSourceType = EReportDataSourceTypes.Project;
         }
 
         //  constructor used in report, controlling dataset columns with Fields that have absolute values
         public ProjectDataSource(bool showObjectives, bool showTasks, bool includeBlankFields)
         {
             TemplateGroupCode = 223459036385755448L;
-            ReportDataSourceType = EReportDataSourceTypes.Project1_9;
+            ReportDataSourceType = EReportDataSourceTypes.Project;
             this.includeBlankFields = includeBlankFields;
             this.showObjectives = showObjectives;
             this.showTasks = showTasks;
@@ -114,7 +114,7 @@ namespace Fenvalix.ReportService
                 // This overwrites the shared current template's code, and the change stays when
                 // the project was already open.
                 template.TEMPLATECODE = 130148875943155461L;
-                template.FieldSetModelVM = _DataService.GetCurrentResearchLayout(ETemplateLevelType.PROJECT_DETAILS);
+                template.FieldSetModelVM = _DataService.GetCurrentResearchLayout(ETemplateLevelType.Project);
                 // The layout fields are filled from the project before the model reads them, so
                 // this must come before the RptRootResearchProject constructor.
                 _DataService.SetupProjectContent(template.FieldSetModelVM.Fields, project);

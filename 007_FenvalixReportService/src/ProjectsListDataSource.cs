@@ -140,7 +140,7 @@ namespace Fenvalix.ReportService
         if (ProjectList == null || ProjectList.Count == 0)
         {
           // ... load the report list items before we return it:
-          ProjectList = _DataService.GetReportPlanningListItems (EListModelType.Planning);
+          ProjectList = _DataService.GetReportPlanningListItems (EListModelType.project);
         }
       }
       // Now check each row to spot check items that are marked as having a filter match

@@ -16,6 +16,6 @@ namespace Fenvalix.ReportService
         public bool Visible;
         public bool? Enabled;
         public bool Use;
-        public CynetraParamType CynetraParamType;
+        public ClzParamType ClzParamType;
     }
 }

@@ -7,12 +7,9 @@ using DevExpress.Pdf;
 using Fenvalix.Common;
 using Fenvalix.Models;
 using DevExpress.Spreadsheet;
-using DevExpress.Xpo.DB;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 
-using static Fenvalix.Common.Common;
-using static Fenvalix.ReportService.Defs;
 
 namespace Fenvalix.ReportService
 {
@@ -240,9 +237,9 @@ namespace Fenvalix.ReportService
 
                 switch (formField.InfoValueType)
                 {
-                    case EInfoValueType.ComboBox:
+                    case EInfoValueType.LookupIndex:
                     case EInfoValueType.PersonOrganizationList:
-                    case EInfoValueType.TextBox:
+                    case EInfoValueType.String:
                         {
                             formField.Checked = true;
                             DrawTextField(formField, graph);
@@ -336,7 +333,7 @@ namespace Fenvalix.ReportService
                 string defName = $"_xlnm.Print_Area";
                 worksheet.DefinedNames.Add(defName, $"{worksheet.Name}!{range}");
 
-                worksheet.ActiveView.PaperKind = kind;
+                worksheet.ActiveView.PaperKind = (DevExpress.Drawing.Printing.DXPaperKind)kind;
 
                 worksheetsWidth[iW] += worksheet.ActiveView.Margins.Left + worksheet.ActiveView.Margins.Right;
 

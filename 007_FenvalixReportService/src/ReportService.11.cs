@@ -5,11 +5,9 @@ using System.Linq;
 using System.IO;
 using System.Windows;
 using System.Xml;
-using DevExpress.DataAccess.Sql;
-using DevExpress.Printing;
 using DevExpress.Spreadsheet;
+using Formatting = DevExpress.Spreadsheet.Formatting;
 using DevExpress.XtraPrinting;
-using DevExpress.XtraPrinting.Export.Text;
 using DevExpress.XtraReports.UI;
 
 using Fenvalix.Common;

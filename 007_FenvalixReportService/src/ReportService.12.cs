@@ -202,19 +202,19 @@ namespace Fenvalix.ReportService
             string subjectTypeStr = string.Empty;
             switch (subject.SUBJECT.SUBJECTTYPE)
             {
-                case (int)ESubjectType.ePerson:
+                case (int)ESubjectType.Person:
                     subjectTypeStr = "Person";
                     break;
-                case (int)ESubjectType.eBusiness:
+                case (int)ESubjectType.Business:
                     subjectTypeStr = "Business";
                     break;
-                case (int)ESubjectType.eRealEstate:
+                case (int)ESubjectType.Building:
                     subjectTypeStr = "Real Estate / Building";
                     break;
-                case (int)ESubjectType.eShip:
+                case (int)ESubjectType.Ship:
                     subjectTypeStr = "Ship / Vessel";
                     break;
-                case (int)ESubjectType.eArtifact:
+                case (int)ESubjectType.Artifact:
                     subjectTypeStr = "Artifact";
                     break;
                 default:
@@ -264,7 +264,7 @@ namespace Fenvalix.ReportService
             // else.
             switch ((ESubjectType)subject.SUBJECT.SUBJECTTYPE)
             {
-                case (ESubjectType.ePerson):
+                case (ESubjectType.Person):
                     // General
                     nextRow = AddRow(worksheet, nextRow, "Fenvalix ID", subject.SUBJECT.SUBJECTID.ToString());
                     nextRow = AddRow(worksheet, nextRow, "Alternate ID", subject.SUBJECT.ALTERNATEID);
@@ -310,7 +310,7 @@ namespace Fenvalix.ReportService
 
                     break;
 
-                case (ESubjectType.eBusiness):
+                case (ESubjectType.Business):
                     // General
                     nextRow = AddRow(worksheet, nextRow, "Fenvalix ID", subject.SUBJECT.SUBJECTID.ToString());
                     nextRow = AddRow(worksheet, nextRow, "Alternate ID", subject.SUBJECT.ALTERNATEID);
@@ -336,7 +336,7 @@ namespace Fenvalix.ReportService
                     nextRow = AddRow(worksheet, nextRow, "Remarks", subject.SUBJECT.REMARKS);
                     break;
 
-                case (ESubjectType.eRealEstate):
+                case (ESubjectType.Building):
                     // General
                     nextRow = AddRow(worksheet, nextRow, "Fenvalix ID", subject.SUBJECT.SUBJECTID.ToString());
                     nextRow = AddRow(worksheet, nextRow, "Alternate ID", subject.SUBJECT.ALTERNATEID);
@@ -375,7 +375,7 @@ namespace Fenvalix.ReportService
                     nextRow = AddRow(worksheet, nextRow, "Remarks", subject.SUBJECT.REMARKS);
                     break;
 
-                case (ESubjectType.eShip):
+                case (ESubjectType.Ship):
                     // General
                     nextRow = AddRow(worksheet, nextRow, "Fenvalix ID", subject.SUBJECT.SUBJECTID.ToString());
                     nextRow = AddRow(worksheet, nextRow, "Alternate ID", subject.SUBJECT.ALTERNATEID);
@@ -400,7 +400,7 @@ namespace Fenvalix.ReportService
                     nextRow = AddRow(worksheet, nextRow, "Remarks", subject.SUBJECT.REMARKS);
                     break;
 
-                case (ESubjectType.eArtifact):
+                case (ESubjectType.Artifact):
                     // General
                     nextRow = AddRow(worksheet, nextRow, "Fenvalix ID", subject.SUBJECT.SUBJECTID.ToString());
                     nextRow = AddRow(worksheet, nextRow, "Alternate ID", subject.SUBJECT.ALTERNATEID);

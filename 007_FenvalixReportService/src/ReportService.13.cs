@@ -4,11 +4,9 @@ using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.DataService.XpoData.Updatable_Queries;
 using Fenvalix.Models;
 using DevExpress.Spreadsheet;
 using DevExpress.XtraPrinting;
-using DevExpress.XtraPrinting.Preview;
 using DevExpress.XtraReports.UI;
 
 namespace Fenvalix.ReportService

@@ -4,21 +4,15 @@ using System.Windows.Media;
 using Fenvalix.DataService;
 using Fenvalix.Common;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.DataService.Adapters;
-using Fenvalix.DataService.Utilities;
 using DevExpress.Data;
 using DevExpress.XtraReports.UI;
 using DevExpress.XtraReports.Parameters;
-using DevExpress.XtraReports.UserDesigner;
-using DevExpress.Xpf.Printing.PreviewControl;
-using DevExpress.XtraPrinting.Preview;
 using DevExpress.Xpf.Editors;
 using System.IO;
 using System.Linq;
 using DevExpress.Spreadsheet;
 using DevExpress.Xpf.Grid;
 using DevExpress.Utils;
-using DevExpress.Xpo;
 using System.Windows;
 using System.Windows.Input;
 using System.Windows.Markup;
@@ -126,7 +120,7 @@ namespace Fenvalix.ReportService
                 TaskWorksheet = workbook.Worksheets[0];
             }
             TaskWorksheet.Name = "Research Task";
-            ChangeTrackingCollection<FieldModelVM> fields = _dataService.GetCurrentResearchLayout(ETemplateLevelType.TASK).Fields;
+            ChangeTrackingCollection<FieldModelVM> fields = _dataService.GetCurrentResearchLayout(ETemplateLevelType.Task).Fields;
 
             double LabelWidth = 200d;
             double ControlWidth = 200d;
@@ -314,7 +308,7 @@ namespace Fenvalix.ReportService
                 {
                     BuildSourceMediaLinksWorksheet(sourceWorkbook, source);
                 }
-                BuildSyncLinksWorksheet(sourceWorkbook, source.SOURCEID, ESyncType.SOURCE);
+                BuildSyncLinksWorksheet(sourceWorkbook, source.SOURCEID, ESyncType.Source);
 
                 sourceWorkbook.Worksheets.ActiveWorksheet = sourceWorkbook.Worksheets[0];
             }
@@ -345,7 +339,7 @@ namespace Fenvalix.ReportService
             {
                 repositoryWorkbook.Unit = DevExpress.Office.DocumentUnit.Inch;
                 BuildRepositoryWorksheet(repositoryWorkbook, repository);
-                BuildSyncLinksWorksheet(repositoryWorkbook, repository.REPOSITORYID, ESyncType.REPOSITORY);
+                BuildSyncLinksWorksheet(repositoryWorkbook, repository.REPOSITORYID, ESyncType.Repository);
 
                 repositoryWorkbook.Worksheets.ActiveWorksheet = repositoryWorkbook.Worksheets[0];
             }
@@ -414,7 +408,7 @@ namespace Fenvalix.ReportService
                 BuildCommonWorksheet(infoRecWorkbook, infoRec, template, headerPage);
                 // Form templates are laid out from the first page of the details layout; other
                 // templates are written as a grid using the template's band headers.
-                if (template.FORMATTYPE == (long)TemplateFormatType.FORM)
+                if (template.FORMATTYPE == (long)ETemplateFormatType.Form)
                 {
                     pages = _dataService.GetCurrentDetailsLayout();
                     BuildWorkbookFromDocDetailsForm(infoRecWorkbook, detailContent, pages.Pages[0]);

@@ -1,6 +1,5 @@
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
-using Fenvalix.Report;
 using DevExpress.DataAccess.ObjectBinding;
 using DevExpress.XtraReports.Parameters;
 using DevExpress.XtraReports.UI;

@@ -13,22 +13,13 @@ namespace Fenvalix.ReportService
     using Fenvalix;
     using DevExpress.Data.Filtering;
     using Microsoft.Win32;
-    using Fenvalix.DataAccess.LocalAccess.Model;
     using Fenvalix.Common;
     using Fenvalix.DataService;
-    using Fenvalix.ReportService.ReportModels.Base;
     using System.ComponentModel.Design;
-    using Fenvalix.ReportService.ReportModels.Layout;
-    using Fenvalix.ReportService.ReportModels.WizardSupport;
     using System.Drawing;
-    using Fenvalix.ReportService.ReportModels.Bands;
-    using Fenvalix.ReportService.ReportModels;
     using DevExpress.DataAccess.ObjectBinding;
-    using Fenvalix.ReportService.ReportModels.RepositoryItems;
     using System.Xml.Serialization;
-    using DevExpress.XtraPivotGrid;
     using DevExpress.Utils;
-    using DevExpress.XtraReports.Serialization;
     using DevExpress.Xpf.Grid;
     using System.Windows.Data;
     using Binding = System.Windows.Data.Binding;
@@ -37,7 +28,6 @@ namespace Fenvalix.ReportService
     using System.Resources;
     using System.Reflection;
     using Image = System.Windows.Controls.Image;
-    using DevExpress.DataAccess.Native.Data;
 
     public partial class ReportService : IReportService
     {
@@ -565,7 +555,7 @@ namespace Fenvalix.ReportService
         public DevExpress.XtraReports.UI.XtraReport LoadExistingReport(long reportID)
         {
             // Reports are stored under their numeric ID converted to a string.
-            var rpt = ReportStorageManager.Load(reportID.ToString());
+            var rpt = ReportStorageManager.Load(reportID.ToString(), null);
             return rpt;
         }
 
@@ -748,7 +738,7 @@ namespace Fenvalix.ReportService
             // Codes of zero or below are treated as undefined and never passed on for lookup.
             if (templateGroupCode <= 0)
             {
-                return EReportDataSourceTypes.UNDEFINED;
+                return EReportDataSourceTypes.Unspecified;
             }
 
             return GetDataSourceType(templateGroupCode);

@@ -3,7 +3,6 @@ using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using DevExpress.Mvvm;
-using DevExpress.Mvvm.POCO;
 using DevExpress.XtraPrinting;
 using DevExpress.XtraPrinting.Caching;
 using DevExpress.XtraReports.Parameters;
@@ -29,43 +28,43 @@ namespace Fenvalix.ReportService
             switch (templateGroupCode)
             {
                 case 223457779808357841L:
-                    return EReportDataSourceTypes.SubjectDetail;
+                    return EReportDataSourceTypes.Subject;
                 case 223457817010915066L:
-                    return EReportDataSourceTypes.SubjectDetailPaged;
+                    return EReportDataSourceTypes.Subjects;
                 case 223457996854470768L:
-                    return EReportDataSourceTypes.InformationRecordDetail;
+                    return EReportDataSourceTypes.InfoRecord;
                 case 223458184393465657L:
-                    return EReportDataSourceTypes.InformationRecordDetailPaged;
+                    return EReportDataSourceTypes.InfoRecords;
                 case 223458837172730157L:
-                    return EReportDataSourceTypes.SourceDetail;
+                    return EReportDataSourceTypes.Source;
                 case 223458848489601616L:
-                    return EReportDataSourceTypes.SourceDetailPaged;
+                    return EReportDataSourceTypes.Sources;
                 case 223458912287023746L:
-                    return EReportDataSourceTypes.RepositoryDetail;
+                    return EReportDataSourceTypes.Repository;
                 case 223458927595998034L:
-                    return EReportDataSourceTypes.RepositoryDetailPaged;
+                    return EReportDataSourceTypes.Repositories;
                 case 223459036385755448L:
-                    return EReportDataSourceTypes.ProjectDetail;
+                    return EReportDataSourceTypes.Project;
                 case 223459049951370593L:
-                    return EReportDataSourceTypes.ProjectDetailPaged;
+                    return EReportDataSourceTypes.Projects;
                 case 223459075632221701L:
-                    return EReportDataSourceTypes.ResearchObjectiveDetail;
+                    return EReportDataSourceTypes.Objective;
                 case 223459089547281081L:
-                    return EReportDataSourceTypes.ResearchObjectiveDetailPaged;
+                    return EReportDataSourceTypes.Objectives;
                 case 223459222455182307L:
-                    return EReportDataSourceTypes.ResearchTaskDetail;
+                    return EReportDataSourceTypes.Task;
                 case 223459303811382814L:
-                    return EReportDataSourceTypes.ResearchTaskDetailPaged;
+                    return EReportDataSourceTypes.Tasks;
                 case 223459518108962065L:
-                    return EReportDataSourceTypes.ExternalFileDetail;
+                    return EReportDataSourceTypes.ExternalFile;
                 case 223459552308998883L:
-                    return EReportDataSourceTypes.ExternalFileDetailPaged;
+                    return EReportDataSourceTypes.ExternalFiles;
                 case 223459778015198384L:
-                    return EReportDataSourceTypes.MediaItemDetail;
+                    return EReportDataSourceTypes.MediaItem;
                 case 223459804901736673L:
-                    return EReportDataSourceTypes.MediaItemDetailPaged;
+                    return EReportDataSourceTypes.MediaList;
                 default:
-                    return EReportDataSourceTypes.None;
+                    return EReportDataSourceTypes.Unspecified;
             }
         }
 
@@ -81,9 +80,9 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Basic: return 222189675071699035L;
-                    case (long)EReportTypes.Detail: return 223457996854470768L;
-                    case (long)EReportTypes.DetailPaged: return 223458184393465657L;
+                    case (long)EReportTypes.Special: return 222189675071699035L;
+                    case (long)EReportTypes.Record: return 223457996854470768L;
+                    case (long)EReportTypes.Table: return 223458184393465657L;
                     default: return 222189675071699035L;
                 }
             }
@@ -92,9 +91,9 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Basic: return 222189547906090553L;
-                    case (long)EReportTypes.Detail: return 223457779808357841L;
-                    case (long)EReportTypes.DetailPaged: return 223457817010915066L;
+                    case (long)EReportTypes.Special: return 222189547906090553L;
+                    case (long)EReportTypes.Record: return 223457779808357841L;
+                    case (long)EReportTypes.Table: return 223457817010915066L;
                     default: return 222189547906090553L;
                 }
             }
@@ -103,9 +102,9 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Basic: return 222189724222748428L;
-                    case (long)EReportTypes.Detail: return 223458837172730157L;
-                    case (long)EReportTypes.DetailPaged: return 223458848489601616L;
+                    case (long)EReportTypes.Special: return 222189724222748428L;
+                    case (long)EReportTypes.Record: return 223458837172730157L;
+                    case (long)EReportTypes.Table: return 223458848489601616L;
                     default: return 222189724222748428L;
                 }
             }
@@ -114,9 +113,9 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Basic: return 222189833739529908L;
-                    case (long)EReportTypes.Detail: return 223458912287023746L;
-                    case (long)EReportTypes.DetailPaged: return 223458927595998034L;
+                    case (long)EReportTypes.Special: return 222189833739529908L;
+                    case (long)EReportTypes.Record: return 223458912287023746L;
+                    case (long)EReportTypes.Table: return 223458927595998034L;
                     default: return 222189833739529908L;
                 }
             }
@@ -125,9 +124,9 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Basic: return 222189144048679426L;
-                    case (long)EReportTypes.Detail: return 223459222455182307L;
-                    case (long)EReportTypes.DetailPaged: return 223459303811382814L;
+                    case (long)EReportTypes.Special: return 222189144048679426L;
+                    case (long)EReportTypes.Record: return 223459222455182307L;
+                    case (long)EReportTypes.Table: return 223459303811382814L;
                     default: return 222189144048679426L;
                 }
             }
@@ -136,9 +135,9 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Basic: return 222188919774534357L;
-                    case (long)EReportTypes.Detail: return 223459075632221701L;
-                    case (long)EReportTypes.DetailPaged: return 223459089547281081L;
+                    case (long)EReportTypes.Special: return 222188919774534357L;
+                    case (long)EReportTypes.Record: return 223459075632221701L;
+                    case (long)EReportTypes.Table: return 223459089547281081L;
                     default: return 222188919774534357L;
                 }
             }
@@ -147,9 +146,9 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Basic: return 222188855211987091L;
-                    case (long)EReportTypes.Detail: return 223459036385755448L;
-                    case (long)EReportTypes.DetailPaged: return 223459049951370593L;
+                    case (long)EReportTypes.Special: return 222188855211987091L;
+                    case (long)EReportTypes.Record: return 223459036385755448L;
+                    case (long)EReportTypes.Table: return 223459049951370593L;
                     default: return 222188855211987091L;
                 }
             }
@@ -158,9 +157,9 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Basic: return 223459395275022184L;
-                    case (long)EReportTypes.Detail: return 223459778015198384L;
-                    case (long)EReportTypes.DetailPaged: return 223459804901736673L;
+                    case (long)EReportTypes.Special: return 223459395275022184L;
+                    case (long)EReportTypes.Record: return 223459778015198384L;
+                    case (long)EReportTypes.Table: return 223459804901736673L;
                     default: return 223459395275022184L;
                 }
             }
@@ -169,9 +168,9 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Basic: return 223459478187491773L;
-                    case (long)EReportTypes.Detail: return 223459518108962065L;
-                    case (long)EReportTypes.DetailPaged: return 223459552308998883L;
+                    case (long)EReportTypes.Special: return 223459478187491773L;
+                    case (long)EReportTypes.Record: return 223459518108962065L;
+                    case (long)EReportTypes.Table: return 223459552308998883L;
                     default: return 223459478187491773L;
                 }
             }
@@ -185,40 +184,40 @@ namespace Fenvalix.ReportService
         public EReportTypes GetReportType(long templateGroupCode)
         {
             if (templateGroupCode <= 0)
-                return EReportTypes.None;
+                return EReportTypes.Unspecified;
 
             switch (GetDataSourceType(templateGroupCode))
             {
-                case EReportDataSourceTypes.None:
-                    return EReportTypes.None;
-                case EReportDataSourceTypes.SubjectDetail:
-                case EReportDataSourceTypes.InformationRecordDetail:
-                case EReportDataSourceTypes.SourceDetail:
-                case EReportDataSourceTypes.RepositoryDetail:
-                case EReportDataSourceTypes.ProjectDetail:
-                case EReportDataSourceTypes.ResearchObjectiveDetail:
-                case EReportDataSourceTypes.ResearchTaskDetail:
-                case EReportDataSourceTypes.MediaItemDetail:
-                    return EReportTypes.Detail;
-                case EReportDataSourceTypes.SubjectDetailPaged:
-                case EReportDataSourceTypes.InformationRecordDetailPaged:
-                case EReportDataSourceTypes.SourceDetailPaged:
-                case EReportDataSourceTypes.RepositoryDetailPaged:
-                case EReportDataSourceTypes.ProjectDetailPaged:
-                case EReportDataSourceTypes.ResearchObjectiveDetailPaged:
-                case EReportDataSourceTypes.ResearchTaskDetailPaged:
-                case EReportDataSourceTypes.MediaItemDetailPaged:
+                case EReportDataSourceTypes.Unspecified:
+                    return EReportTypes.Unspecified;
+                case EReportDataSourceTypes.Subject:
+                case EReportDataSourceTypes.InfoRecord:
+                case EReportDataSourceTypes.Source:
+                case EReportDataSourceTypes.Repository:
+                case EReportDataSourceTypes.Project:
+                case EReportDataSourceTypes.Objective:
+                case EReportDataSourceTypes.Task:
+                case EReportDataSourceTypes.MediaItem:
+                    return EReportTypes.Record;
+                case EReportDataSourceTypes.Subjects:
+                case EReportDataSourceTypes.InfoRecords:
+                case EReportDataSourceTypes.Sources:
+                case EReportDataSourceTypes.Repositories:
+                case EReportDataSourceTypes.Projects:
+                case EReportDataSourceTypes.Objectives:
+                case EReportDataSourceTypes.Tasks:
+                case EReportDataSourceTypes.MediaList:
                 // MediaItemBasic and ExternalFileBasic are listed as DetailPaged, and
                 // ExternalFileDetail kinds as Basic; GetDataSourceType never returns the two Basic
                 // kinds.
                 case EReportDataSourceTypes.MediaItemBasic:
                 case EReportDataSourceTypes.ExternalFileBasic:
-                    return EReportTypes.DetailPaged;
-                case EReportDataSourceTypes.ExternalFileDetail:
-                case EReportDataSourceTypes.ExternalFileDetailPaged:
-                    return EReportTypes.Basic;
+                    return EReportTypes.Table;
+                case EReportDataSourceTypes.ExternalFile:
+                case EReportDataSourceTypes.ExternalFiles:
+                    return EReportTypes.Special;
                 default:
-                    return EReportTypes.None;
+                    return EReportTypes.Unspecified;
             }            
         }
 

@@ -35,69 +35,69 @@ namespace Fenvalix.ReportService
             bool RegistersOnly = false;
             switch (reportDataType)
             {
-                case EReportDataSourceTypes.DocumentList:
+                case EReportDataSourceTypes.Subject:
                     SetupSubjectReportParameters(report, objDataSource);
                     break;
 
-                case EReportDataSourceTypes.DocumentListAll:
+                case EReportDataSourceTypes.Subjects:
                     SetupListReportParameters( report, objDataSource, "SubjectsDS");
                     break;
 
-                case EReportDataSourceTypes.SourceList:
+                case EReportDataSourceTypes.Source:
                     SetupSourceReportParameters(report, objDataSource);
                     break;
 
-                case EReportDataSourceTypes.SourceListAll:
+                case EReportDataSourceTypes.Sources:
                     SetupListReportParameters(report, objDataSource, "SourcesDS");
                     break;
 
-                case EReportDataSourceTypes.InformationRecordList:
+                case EReportDataSourceTypes.InfoRecord:
                     SetupInfoRecReportParameters(report, objDataSource, RegistersOnly);
                     break;
 
-                case EReportDataSourceTypes.InformationRecordListAll:
+                case EReportDataSourceTypes.InfoRecords:
                     SetupListReportParameters(report, objDataSource, "InformationRecordsDS");
                     break;
 
-                case EReportDataSourceTypes.RepositoryRecordList:
+                case EReportDataSourceTypes.Repository:
                     SetupRepositoryReportParameters(report, objDataSource);
                     break;
 
-                case EReportDataSourceTypes.RepositoryRecordListAll:
+                case EReportDataSourceTypes.Repositories:
                     SetupListReportParameters(report, objDataSource, "RepositoryRecordsDS");
                     break;
 
-                case EReportDataSourceTypes.ProjectList:
+                case EReportDataSourceTypes.Project:
                     SetupProjectReportParameters(report, objDataSource);
                     break;
 
-                case EReportDataSourceTypes.ProjectListAll:
+                case EReportDataSourceTypes.Projects:
                     SetupListReportParameters(report, objDataSource, "ProjectsDS");
                     break;
 
-                case EReportDataSourceTypes.ObjectiveList:
+                case EReportDataSourceTypes.Objective:
                     SetupResearchObjReportParameters(report, objDataSource);
                     break;
 
-                case EReportDataSourceTypes.ObjectiveListAll:
+                case EReportDataSourceTypes.Objectives:
                     SetupListReportParameters(report, objDataSource, "ObjectivesDS");
                     break;
 
-                case EReportDataSourceTypes.ResearchTaskList:
+                case EReportDataSourceTypes.Task:
                     SetupResearchTaskReportParameters(report, objDataSource);
                     break;
 
-                case EReportDataSourceTypes.ResearchTaskListAll:
+                case EReportDataSourceTypes.Tasks:
                     SetupListReportParameters(report, objDataSource, "ResearchTasksDS");
                     break;
 
-                case EReportDataSourceTypes.MediaItemList:
+                case EReportDataSourceTypes.MediaItem:
                     SetupMediaItemReportParameters(report, objDataSource);
                     break;
                 // Unlike the other "All" cases, media items are bound inline. The source is filled
                 // through GetRecordsList with a parameterless constructor, and parameter prompting
                 // is turned off because this list takes no filters.
-                case EReportDataSourceTypes.MediaItemListAll:
+                case EReportDataSourceTypes.MediaList:
                     objDataSource.Name = "MediaItemsDS";
                     objDataSource.DataSource = typeof(MediaItemsListDataSource);
                     objDataSource.DataMember = "GetRecordsList";
@@ -108,11 +108,11 @@ namespace Fenvalix.ReportService
                     report.RequestParameters = false;
                     break;
 
-                case EReportDataSourceTypes.ExternalFileList:
+                case EReportDataSourceTypes.ExternalFile:
                     SetupExternalFileReportParameters( report, objDataSource);
                     break;
 
-                case EReportDataSourceTypes.ExternalFileListAll:
+                case EReportDataSourceTypes.ExternalFiles:
                     SetupListReportParameters(report, objDataSource, "ExternalFilesDS");
                     break;
             }
@@ -127,14 +127,14 @@ namespace Fenvalix.ReportService
         }
 
         /// <summary>
-        /// Only Boolean definitions become report parameters. Other kinds in ParamDefList are
-        /// skipped.
+        /// Only FilterParam definitions (the generic true/false options) become report
+        /// parameters. Other kinds in ParamDefList are skipped.
         /// </summary>
         private void AddAdditionalParameters(XtraReport report)
         {
             foreach (var prm in ParamDefList)
             {
-                if(prm.ClzParamType == ClzParamType.Boolean)
+                if(prm.ClzParamType == ClzParamType.FilterParam)
                 {
                     // A null Enabled becomes false, and null is not allowed as a value, so each
                     // filter starts from prm.Use.

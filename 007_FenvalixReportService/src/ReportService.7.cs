@@ -2,11 +2,6 @@ using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.Models.Models;
-using DevExpress.DataAccess.Excel;
-using DevExpress.DataAccess.Native;
-using DevExpress.DataAccess.Native.Sql;
-using DevExpress.Office.Utils;
 using DevExpress.Spreadsheet;
 using DevExpress.XtraReports.UI;
 using System;
@@ -26,18 +21,18 @@ namespace Fenvalix.ReportService
             // with no subject type are always exported. Other types are exported only when at
             // least one record has that type.
             Dictionary<ESubjectType, bool> subjectTypeUsage = new Dictionary<ESubjectType, bool>();
-            subjectTypeUsage.Add(ESubjectType.None, true);
-            subjectTypeUsage.Add(ESubjectType.Client, false);
-            subjectTypeUsage.Add(ESubjectType.Provider, false);
-            subjectTypeUsage.Add(ESubjectType.AuthRep, false);
-            subjectTypeUsage.Add(ESubjectType.Designee, false);
-            subjectTypeUsage.Add(ESubjectType.Provider2, false);
+            subjectTypeUsage.Add(ESubjectType.ALL, true);
+            subjectTypeUsage.Add(ESubjectType.Person, false);
+            subjectTypeUsage.Add(ESubjectType.Business, false);
+            subjectTypeUsage.Add(ESubjectType.Building, false);
+            subjectTypeUsage.Add(ESubjectType.Ship, false);
+            subjectTypeUsage.Add(ESubjectType.Artifact, false);
             foreach (dynamic d in detailsData.Records)
             {
                 // The record holds the subject type as a long, so it is unboxed to long before the
                 // enum cast.
                 ESubjectType subjectType = (ESubjectType)((long)d.SubjectType);
-                if (subjectType > ESubjectType.None)
+                if (subjectType > ESubjectType.ALL)
                 {
                     subjectTypeUsage[subjectType] = true;
                 }
@@ -60,7 +55,7 @@ namespace Fenvalix.ReportService
                             // and ComboBox all share "TFN".
                             worksheet.Columns[fieldTracker].Name = "SFN" + infoDescCode;
                             break;
-                        case EInfoValueType.Int:
+                        case EInfoValueType.Integer:
                             worksheet.Columns[fieldTracker].Name = "IFN" + infoDescCode;
                             break;
                         case EInfoValueType.Decimal:
@@ -72,10 +67,10 @@ namespace Fenvalix.ReportService
                         case EInfoValueType.Date:
                             worksheet.Columns[fieldTracker].Name = "TFN" + infoDescCode;
                             break;
-                        case EInfoValueType.Time:
+                        case EInfoValueType.DateTime:
                             worksheet.Columns[fieldTracker].Name = "TFN" + infoDescCode;
                             break;
-                        case EInfoValueType.ComboBox:
+                        case EInfoValueType.LookupIndex:
                             worksheet.Columns[fieldTracker].Name = "TFN" + infoDescCode;
                             break;
                         case EInfoValueType.Memo:
@@ -103,10 +98,10 @@ namespace Fenvalix.ReportService
                     switch (fields[fieldIndex].VALUETYPE)
                     {
                         case EInfoValueType.String:
-                        case EInfoValueType.Int:
+                        case EInfoValueType.Integer:
                         case EInfoValueType.Decimal:
                         case EInfoValueType.Date:
-                        case EInfoValueType.ComboBox:
+                        case EInfoValueType.LookupIndex:
                             worksheet.Cells[dataRowCount, fieldIndex].Value = item[fieldName].ToString();
                             break;
                         case EInfoValueType.Boolean:
@@ -136,7 +131,7 @@ namespace Fenvalix.ReportService
 
                             worksheet.Cells[dataRowCount, fieldIndex].Value = tempValue;
                             break;
-                        case EInfoValueType.Time:
+                        case EInfoValueType.DateTime:
                             // Time values are written as DateTime, not text, so the cell keeps a
                             // date-time value.
                             worksheet.Cells[dataRowCount, fieldIndex].Value = (DateTime)item[fieldName];
@@ -257,7 +252,7 @@ namespace Fenvalix.ReportService
                         case EInfoValueType.String:
                             worksheet.Columns[colIndex].Name = "SFN" + childColumn.FieldName;
                             break;
-                        case EInfoValueType.Int:
+                        case EInfoValueType.Integer:
                             worksheet.Columns[colIndex].Name = "IFN" + childColumn.FieldName;
                             break;
                         case EInfoValueType.Decimal:
@@ -269,10 +264,10 @@ namespace Fenvalix.ReportService
                         case EInfoValueType.Date:
                             worksheet.Columns[colIndex].Name = "TFN" + childColumn.FieldName;
                             break;
-                        case EInfoValueType.Time:
+                        case EInfoValueType.DateTime:
                             worksheet.Columns[colIndex].Name = "TFN" + childColumn.FieldName;
                             break;
-                        case EInfoValueType.ComboBox:
+                        case EInfoValueType.LookupIndex:
                             worksheet.Columns[colIndex].Name = "TFN" + childColumn.FieldName;
                             break;
                         case EInfoValueType.Memo:

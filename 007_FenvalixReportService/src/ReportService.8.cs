@@ -15,7 +15,6 @@ using DevExpress.XtraReports.UI;
 using System.Diagnostics.Eventing.Reader;
 using System.Windows.Media.Animation;
 using System.Windows.Controls;
-using DevExpress.DataAccess.Native.Sql.QueryBuilder;
 
 #endregion
 
@@ -27,7 +26,6 @@ namespace Fenvalix.ReportService
     {
         #region Fields
 
-        private IDataService _dataService;
 
         #endregion
 
@@ -101,22 +99,22 @@ namespace Fenvalix.ReportService
                     string dswhichfield = ((CellRange)worksheet.Columns[i]).Name.Substring(3);
                     switch (pageLeaves[i].ValueType)
                     {
-                        case EInfoValueType.StringType:
-                        case EInfoValueType.IntType:
+                        case EInfoValueType.String:
+                        case EInfoValueType.Integer:
                         case EInfoValueType.IntType64:
                         case EInfoValueType.FloatType:
                         case EInfoValueType.DoubleType:
                             ((CellRange)worksheet.Cells)[rowCnt, i].Value = rec[dswhichfield].ToString();
                             break;
-                        case EInfoValueType.BoolType:
+                        case EInfoValueType.Boolean:
                             ((CellRange)worksheet.Cells)[rowCnt, i].Value = (((bool?)rec[dswhichfield]) == true) ? "X" : "";
                             break;
-                        case EInfoValueType.DateTimeType:
+                        case EInfoValueType.DateTime:
                             ((CellRange)worksheet.Cells)[rowCnt, i].Value = (DateTime)rec[dswhichfield];
                             break;
                         // Control columns get an empty cell, so the column still exists and stays
                         // aligned with its header.
-                        case EInfoValueType.ControlType: //Control Columns
+                        case EInfoValueType.Button: //Control Columns
                             ((CellRange)((CellRange)worksheet.Cells)[rowCnt, i]).Value = "";
                             break;
                         default:

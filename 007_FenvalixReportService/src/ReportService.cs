@@ -7,7 +7,6 @@ using System.Windows;
 using DevExpress.Pdf;
 using DevExpress.Utils;
 using DevExpress.XtraPrinting;
-using DevExpress.XtraPrinting.Export.Pdf;
 using DevExpress.XtraPrinting.Caching;
 using DevExpress.XtraReports.UI;
 using Fenvalix.Common;
@@ -223,14 +222,14 @@ namespace Fenvalix.ReportService
                             , Visible = false
                             , Enabled = false
                             , Use = false
-                            , ClzParamType = ClzParamType.None
+                            , ClzParamType = ClzParamType.Other
                         });
                         continue;
-                    case ReportParameterTypes.ShowCompletedItems: //17
+                    case ReportParameterTypes.Completed: //17
                         // Break, not continue: this value gets the generic Filter definition added
                         // after the switch.
                         break;
-                    case ReportParameterTypes.ShowArchivedHiddenItems: //18
+                    case ReportParameterTypes.Hidden: //18
                         break;
                     case ReportParameterTypes.ImageSize: //19
                         ParamDefDict.Add(type, new ReportParameterDef()
@@ -242,7 +241,7 @@ namespace Fenvalix.ReportService
                             , Visible = false
                             , Enabled = false
                             , Use = false
-                            , ClzParamType = ClzParamType.Custom
+                            , ClzParamType = ClzParamType.OptionParam
                         });
                         continue;
                     case ReportParameterTypes.SubjectDetailFormat: //20
@@ -255,7 +254,7 @@ namespace Fenvalix.ReportService
                             , Visible = false
                             , Enabled = false
                             , Use = false
-                            , ClzParamType = ClzParamType.Custom
+                            , ClzParamType = ClzParamType.OptionParam
                         });
                         continue;
                     case ReportParameterTypes.UserField1Name: //26
@@ -269,7 +268,7 @@ namespace Fenvalix.ReportService
                             , Visible = false
                             , Enabled = false
                             , Use = false
-                            , ClzParamType = ClzParamType.None
+                            , ClzParamType = ClzParamType.Other
                         });
                         continue;
                     case ReportParameterTypes.UserField2Name: //27
@@ -283,11 +282,11 @@ namespace Fenvalix.ReportService
                             , Visible = false
                             , Enabled = false
                             , Use = false
-                            , ClzParamType = ClzParamType.None
+                            , ClzParamType = ClzParamType.Other
                         });
                         continue;
                     // Break, not continue: UseCache is also given the generic Filter definition.
-                    case ReportParameterTypes.UseCache: //28
+                    case ReportParameterTypes.UseCachedStorage: //28
                         break;
                     case ReportParameterTypes.ShowPFID: //29
                         ParamDefDict.Add(type, new ReportParameterDef()
@@ -300,7 +299,7 @@ namespace Fenvalix.ReportService
                             , Visible = false
                             , Enabled = false
                             , Use = false
-                            , ClzParamType = ClzParamType.None
+                            , ClzParamType = ClzParamType.Other
                         });
                         continue;
                     default:
@@ -318,7 +317,7 @@ namespace Fenvalix.ReportService
                     , Visible = false
                     , Enabled = null
                     , Use = false
-                    , ClzParamType = ClzParamType.Filter
+                    , ClzParamType = ClzParamType.FilterParam
                 });
             }
         }
@@ -358,7 +357,7 @@ namespace Fenvalix.ReportService
                     , Visible = false
                     , Enabled = false
                     , Use = false
-                    , ClzParamType = ClzParamType.None
+                    , ClzParamType = ClzParamType.Other
                     , Filter = string.Empty
                 };
             }
@@ -389,34 +388,34 @@ namespace Fenvalix.ReportService
             Dictionary<ReportParameterTypes, string> desciptionDict = new Dictionary<ReportParameterTypes, string>
             {
                 { ReportParameterTypes.None, "None" }//0
-                , { ReportParameterTypes.SubjectDetails, "Subject Details" }//1
-                , { ReportParameterTypes.InfoRecsPerson1, "Information Records" }//2
-                , { ReportParameterTypes.EventsPerson1, "Events" }//3
-                , { ReportParameterTypes.EventPersonsPerson1, "Event Participants" }//4
-                , { ReportParameterTypes.FamiliesPerson1, "Families" }//5
-                , { ReportParameterTypes.FamilyMembersPerson1, "Family Members" }//6
-                , { ReportParameterTypes.MediaLinks, "Media Links" }//7
-                , { ReportParameterTypes.LinkedRecordPerson1, "Linked Records" }//8
-                , { ReportParameterTypes.Source, "Sources" }//9
-                , { ReportParameterTypes.Repository, "Repositories" }//10
-                , { ReportParameterTypes.Project, "Projects" }//11
-                , { ReportParameterTypes.ResearchObjective, "Research Objectives" }//12
-                , { ReportParameterTypes.TargetedSubjectsPerson1, "Targeted Subjects" }//13
-                , { ReportParameterTypes.ResearchTask, "Research Tasks" }//14
-                , { ReportParameterTypes.ExternalFileLink, "External File Links" }//15
+                , { ReportParameterTypes.InfoRecSubjects, "Subject Details" }//1
+                , { ReportParameterTypes.InfoRecs, "Information Records" }//2
+                , { ReportParameterTypes.Events, "Events" }//3
+                , { ReportParameterTypes.Participants, "Event Participants" }//4
+                , { ReportParameterTypes.Families, "Families" }//5
+                , { ReportParameterTypes.Members, "Family Members" }//6
+                , { ReportParameterTypes.Media, "Media Links" }//7
+                , { ReportParameterTypes.Links, "Linked Records" }//8
+                , { ReportParameterTypes.Sources, "Sources" }//9
+                , { ReportParameterTypes.Respositories, "Repositories" }//10
+                , { ReportParameterTypes.Projects, "Projects" }//11
+                , { ReportParameterTypes.Objectives, "Research Objectives" }//12
+                , { ReportParameterTypes.Targets, "Targeted Subjects" }//13
+                , { ReportParameterTypes.Tasks, "Research Tasks" }//14
+                , { ReportParameterTypes.ExtLinks, "External File Links" }//15
                 , { ReportParameterTypes.SelectedRecords, "Selected Records" }//16
-                , { ReportParameterTypes.ShowCompletedItems, "Show Completed Items" }//17
-                , { ReportParameterTypes.ShowArchivedHiddenItems, "Show Archived/Hidden Items" }//18
+                , { ReportParameterTypes.Completed, "Show Completed Items" }//17
+                , { ReportParameterTypes.Hidden, "Show Archived/Hidden Items" }//18
                 , { ReportParameterTypes.ImageSize, "Thumbnail Size (largest side)" }//19
                 , { ReportParameterTypes.SubjectDetailFormat, "Subject Details Format" }//20
-                , { ReportParameterTypes.IncludeBlankDetailFields, "Include blank detail fields" }//21
-                , { ReportParameterTypes.CombinePlaceFieldsDetailsOnly, "Combine place fields (details)" }//22
-                , { ReportParameterTypes.ShowInputsPerGroup, "Input records only from this templategroup" }//23
-                , { ReportParameterTypes.DataInputOptions, "Data input options (0-Selected, 1-Filtered, 2-All)" }//24
-                , { ReportParameterTypes.PrimaryInputPerson1OnlyInputsListed, "Only events and information records where person was Primary" }//25
+                , { ReportParameterTypes.IncludeBlankFields, "Include blank detail fields" }//21
+                , { ReportParameterTypes.CombinePlaceFields, "Combine place fields (details)" }//22
+                , { ReportParameterTypes.SpecialTemplateCode, "Input records only from this templategroup" }//23
+                , { ReportParameterTypes.FilterMode, "Data input options (0-Selected, 1-Filtered, 2-All)" }//24
+                , { ReportParameterTypes.PrimaryPersonOnly, "Only events and information records where person was Primary" }//25
                 , { ReportParameterTypes.UserField1Name, "Name user specified for UserField1" }//26
                 , { ReportParameterTypes.UserField2Name, "Name user specified for UserField2" }//27
-                , { ReportParameterTypes.UseCache, "Use cached storage" }//28
+                , { ReportParameterTypes.UseCachedStorage, "Use cached storage" }//28
                 , { ReportParameterTypes.ShowPFID, "Show Personal File IDs" }//29
             };
 
@@ -424,118 +423,118 @@ namespace Fenvalix.ReportService
             {
                 // Arguments after the description are use, visible, enabled. Here only the
                 // information-record option is on by default.
-                case EReportDataSourceTypes.clzPerson:
+                case EReportDataSourceTypes.Subject:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.InfoRecsPerson1, desciptionDict[ReportParameterTypes.InfoRecsPerson1], true, true, true);
-                    SetDefaultSettings(ReportParameterTypes.PrimaryInputPerson1OnlyInputsListed, desciptionDict[ReportParameterTypes.PrimaryInputPerson1OnlyInputsListed], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.EventsPerson1, desciptionDict[ReportParameterTypes.EventsPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.EventPersonsPerson1, desciptionDict[ReportParameterTypes.EventPersonsPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.FamiliesPerson1, desciptionDict[ReportParameterTypes.FamiliesPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.FamilyMembersPerson1, desciptionDict[ReportParameterTypes.FamilyMembersPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.MediaLinks, desciptionDict[ReportParameterTypes.MediaLinks], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ResearchObjective, desciptionDict[ReportParameterTypes.ResearchObjective], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ExternalFileLink, desciptionDict[ReportParameterTypes.ExternalFileLink], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.InfoRecs, desciptionDict[ReportParameterTypes.InfoRecs], true, true, true);
+                    SetDefaultSettings(ReportParameterTypes.PrimaryPersonOnly, desciptionDict[ReportParameterTypes.PrimaryPersonOnly], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Events, desciptionDict[ReportParameterTypes.Events], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Participants, desciptionDict[ReportParameterTypes.Participants], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Families, desciptionDict[ReportParameterTypes.Families], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Members, desciptionDict[ReportParameterTypes.Members], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Media, desciptionDict[ReportParameterTypes.Media], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Objectives, desciptionDict[ReportParameterTypes.Objectives], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.ExtLinks, desciptionDict[ReportParameterTypes.ExtLinks], false, true, true);
                     // Label and cache options are enabled but hidden, so they take part in the
                     // report without being shown as choices.
                     SetDefaultSettings(ReportParameterTypes.UserField1Name, desciptionDict[ReportParameterTypes.UserField1Name], false, false, true);
                     SetDefaultSettings(ReportParameterTypes.UserField2Name, desciptionDict[ReportParameterTypes.UserField2Name], false, false, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     SetDefaultSettings(ReportParameterTypes.ShowPFID, desciptionDict[ReportParameterTypes.ShowPFID], false, true, true);
                     break;
-                case EReportDataSourceTypes.clzEvent:
+                case EReportDataSourceTypes.InfoRecord:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, true, true);
                     SetDefaultSettings(ReportParameterTypes.ImageSize, desciptionDict[ReportParameterTypes.ImageSize], false, true, true);
                     SetDefaultSettings(ReportParameterTypes.SubjectDetailFormat, desciptionDict[ReportParameterTypes.SubjectDetailFormat], false, true, true);
                     // Subject details, blank detail fields and combined place fields start
                     // switched on for events.
-                    SetDefaultSettings(ReportParameterTypes.SubjectDetails, desciptionDict[ReportParameterTypes.SubjectDetails], true, true, true);
-                    SetDefaultSettings(ReportParameterTypes.MediaLinks, desciptionDict[ReportParameterTypes.MediaLinks], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.EventsPerson1, desciptionDict[ReportParameterTypes.EventsPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.EventPersonsPerson1, desciptionDict[ReportParameterTypes.EventPersonsPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.FamiliesPerson1, desciptionDict[ReportParameterTypes.FamiliesPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.FamilyMembersPerson1, desciptionDict[ReportParameterTypes.FamilyMembersPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ExternalFileLink, desciptionDict[ReportParameterTypes.ExternalFileLink], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ResearchTask, desciptionDict[ReportParameterTypes.ResearchTask], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.IncludeBlankDetailFields, desciptionDict[ReportParameterTypes.IncludeBlankDetailFields], true, true, true);
-                    SetDefaultSettings(ReportParameterTypes.CombinePlaceFieldsDetailsOnly, desciptionDict[ReportParameterTypes.CombinePlaceFieldsDetailsOnly], true, true, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.InfoRecSubjects, desciptionDict[ReportParameterTypes.InfoRecSubjects], true, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Media, desciptionDict[ReportParameterTypes.Media], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Events, desciptionDict[ReportParameterTypes.Events], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Participants, desciptionDict[ReportParameterTypes.Participants], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Families, desciptionDict[ReportParameterTypes.Families], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Members, desciptionDict[ReportParameterTypes.Members], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.ExtLinks, desciptionDict[ReportParameterTypes.ExtLinks], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Tasks, desciptionDict[ReportParameterTypes.Tasks], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.IncludeBlankFields, desciptionDict[ReportParameterTypes.IncludeBlankFields], true, true, true);
+                    SetDefaultSettings(ReportParameterTypes.CombinePlaceFields, desciptionDict[ReportParameterTypes.CombinePlaceFields], true, true, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     break;
-                case EReportDataSourceTypes.clzDocument:
+                case EReportDataSourceTypes.Source:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.InfoRecsPerson1, desciptionDict[ReportParameterTypes.InfoRecsPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.MediaLinks, desciptionDict[ReportParameterTypes.MediaLinks], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ExternalFileLink, desciptionDict[ReportParameterTypes.ExternalFileLink], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ResearchTask, desciptionDict[ReportParameterTypes.ResearchTask], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.IncludeBlankDetailFields, desciptionDict[ReportParameterTypes.IncludeBlankDetailFields], true, true, true);
+                    SetDefaultSettings(ReportParameterTypes.InfoRecs, desciptionDict[ReportParameterTypes.InfoRecs], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Media, desciptionDict[ReportParameterTypes.Media], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.ExtLinks, desciptionDict[ReportParameterTypes.ExtLinks], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Tasks, desciptionDict[ReportParameterTypes.Tasks], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.IncludeBlankFields, desciptionDict[ReportParameterTypes.IncludeBlankFields], true, true, true);
                     SetDefaultSettings(ReportParameterTypes.ShowPFID, desciptionDict[ReportParameterTypes.ShowPFID], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     break;
-                case EReportDataSourceTypes.clzMedia:
+                case EReportDataSourceTypes.Repository:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.MediaLinks, desciptionDict[ReportParameterTypes.MediaLinks], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.Source, desciptionDict[ReportParameterTypes.Source], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ResearchTask, desciptionDict[ReportParameterTypes.ResearchTask], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ExternalFileLink, desciptionDict[ReportParameterTypes.ExternalFileLink], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.IncludeBlankDetailFields, desciptionDict[ReportParameterTypes.IncludeBlankDetailFields], true, true, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.Media, desciptionDict[ReportParameterTypes.Media], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Sources, desciptionDict[ReportParameterTypes.Sources], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Tasks, desciptionDict[ReportParameterTypes.Tasks], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.ExtLinks, desciptionDict[ReportParameterTypes.ExtLinks], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.IncludeBlankFields, desciptionDict[ReportParameterTypes.IncludeBlankFields], true, true, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     break;
-                case EReportDataSourceTypes.clzSource:
+                case EReportDataSourceTypes.Project:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ResearchObjective, desciptionDict[ReportParameterTypes.ResearchObjective], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ResearchTask, desciptionDict[ReportParameterTypes.ResearchTask], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.IncludeBlankDetailFields, desciptionDict[ReportParameterTypes.IncludeBlankDetailFields], true, true, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.Objectives, desciptionDict[ReportParameterTypes.Objectives], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Tasks, desciptionDict[ReportParameterTypes.Tasks], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.IncludeBlankFields, desciptionDict[ReportParameterTypes.IncludeBlankFields], true, true, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     break;
-                case EReportDataSourceTypes.clzProject:
+                case EReportDataSourceTypes.Objective:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ResearchTask, desciptionDict[ReportParameterTypes.ResearchTask], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.TargetedSubjectsPerson1, desciptionDict[ReportParameterTypes.TargetedSubjectsPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.IncludeBlankDetailFields, desciptionDict[ReportParameterTypes.IncludeBlankDetailFields], true, true, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.Tasks, desciptionDict[ReportParameterTypes.Tasks], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.Targets, desciptionDict[ReportParameterTypes.Targets], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.IncludeBlankFields, desciptionDict[ReportParameterTypes.IncludeBlankFields], true, true, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     break;
-                case EReportDataSourceTypes.clzTemplate:
+                case EReportDataSourceTypes.Task:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.InfoRecsPerson1, desciptionDict[ReportParameterTypes.InfoRecsPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.IncludeBlankDetailFields, desciptionDict[ReportParameterTypes.IncludeBlankDetailFields], true, true, true);
+                    SetDefaultSettings(ReportParameterTypes.InfoRecs, desciptionDict[ReportParameterTypes.InfoRecs], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.IncludeBlankFields, desciptionDict[ReportParameterTypes.IncludeBlankFields], true, true, true);
                     SetDefaultSettings(ReportParameterTypes.ShowPFID, desciptionDict[ReportParameterTypes.ShowPFID], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     break;
-                case EReportDataSourceTypes.FileFolderExternalPath:
+                case EReportDataSourceTypes.MediaItem:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.LinkedRecordPerson1, desciptionDict[ReportParameterTypes.LinkedRecordPerson1], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.SubjectDetails, desciptionDict[ReportParameterTypes.SubjectDetails], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.Links, desciptionDict[ReportParameterTypes.Links], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.InfoRecSubjects, desciptionDict[ReportParameterTypes.InfoRecSubjects], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     break;
                 // Only two options apply. UseCache is not set up, so it keeps its generic
                 // definition and stays out of ParamDefList.
-                case EReportDataSourceTypes.clzExternalFile:
+                case EReportDataSourceTypes.ExternalFile:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.ExternalFileLink, desciptionDict[ReportParameterTypes.ExternalFileLink], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.ExtLinks, desciptionDict[ReportParameterTypes.ExtLinks], false, true, true);
                     break;
-                case EReportDataSourceTypes.ExportToXRTable:
+                case EReportDataSourceTypes.Subjects:
                     // For table exports the record selection is hidden. Only the data-input choice
                     // (0 = Selected, 1 = Filtered, 2 = All) is shown.
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, false, true);
-                    SetDefaultSettings(ReportParameterTypes.ShowInputsPerGroup, desciptionDict[ReportParameterTypes.ShowInputsPerGroup], false, false, true);
-                    SetDefaultSettings(ReportParameterTypes.DataInputOptions, desciptionDict[ReportParameterTypes.DataInputOptions], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.SpecialTemplateCode, desciptionDict[ReportParameterTypes.SpecialTemplateCode], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.FilterMode, desciptionDict[ReportParameterTypes.FilterMode], false, true, true);
                     SetDefaultSettings(ReportParameterTypes.UserField1Name, desciptionDict[ReportParameterTypes.UserField1Name], false, false, true);
                     SetDefaultSettings(ReportParameterTypes.UserField2Name, desciptionDict[ReportParameterTypes.UserField2Name], false, false, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     break;
                 // All these export kinds share one option set. It is the same as ExportToXRTable
                 // without the two user-field labels.
-                case EReportDataSourceTypes.ExportEventToXRTable:
-                case EReportDataSourceTypes.ExportDocumentToXRTable:
-                case EReportDataSourceTypes.ExportMediaToXRTable:
-                case EReportDataSourceTypes.ExportSourceToXRTable:
-                case EReportDataSourceTypes.ExportProjectToXRTable:
-                case EReportDataSourceTypes.ExportTemplateToXRTable:
-                case EReportDataSourceTypes.ExportFileFolderToXRTable:
-                case EReportDataSourceTypes.ExportExternalFileToXRTable:
+                case EReportDataSourceTypes.InfoRecords:
+                case EReportDataSourceTypes.Sources:
+                case EReportDataSourceTypes.Repositories:
+                case EReportDataSourceTypes.Projects:
+                case EReportDataSourceTypes.Objectives:
+                case EReportDataSourceTypes.Tasks:
+                case EReportDataSourceTypes.MediaList:
+                case EReportDataSourceTypes.ExternalFiles:
                     SetDefaultSettings(ReportParameterTypes.SelectedRecords, desciptionDict[ReportParameterTypes.SelectedRecords], false, false, true);
-                    SetDefaultSettings(ReportParameterTypes.ShowInputsPerGroup, desciptionDict[ReportParameterTypes.ShowInputsPerGroup], false, false, true);
-                    SetDefaultSettings(ReportParameterTypes.DataInputOptions, desciptionDict[ReportParameterTypes.DataInputOptions], false, true, true);
-                    SetDefaultSettings(ReportParameterTypes.UseCache, desciptionDict[ReportParameterTypes.UseCache], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.SpecialTemplateCode, desciptionDict[ReportParameterTypes.SpecialTemplateCode], false, false, true);
+                    SetDefaultSettings(ReportParameterTypes.FilterMode, desciptionDict[ReportParameterTypes.FilterMode], false, true, true);
+                    SetDefaultSettings(ReportParameterTypes.UseCachedStorage, desciptionDict[ReportParameterTypes.UseCachedStorage], false, false, true);
                     break;
                 default:
                     break;

@@ -137,7 +137,7 @@ namespace Fenvalix.ReportService
         if (RepositoryList == null || RepositoryList.Count == 0)
         {
           // ... refresh the grid list before we return it:
-          _DataService.RefreshRepositoryGridList (EListControlTypes.Repository);
+          _DataService.RefreshRepositoryGridList (EListControlTypes.Report);
           // The refresh must come before the second read, or the empty or null list would be read
           // again.
           RepositoryList = _DataService.GetRepositoryGridList();

@@ -125,7 +125,7 @@ namespace Fenvalix.ReportService
           // Only a null list triggers the refresh; an empty list is returned as is.
           if (masterList == null)
           {
-            _DataService.RefreshRepositoryGridList(EListControlTypes.Default);
+            _DataService.RefreshRepositoryGridList(EListControlTypes.Report);
             masterList = _DataService.GetRepositoryGridList();
           }
         }

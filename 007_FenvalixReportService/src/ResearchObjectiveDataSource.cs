@@ -27,14 +27,14 @@ namespace Fenvalix.ReportService
     {
       // Set the TEMPLATECODE property on the object for universal reference
       TemplateGroupCode = 223459075632221701;
-      ReportDataSourceType = EReportDataSourceTypes.ResearchObjective;
+      ReportDataSourceType = EReportDataSourceTypes.Objective;
     }
 
     public ResearchObjectiveDataSource (bool showTasks, bool showTargets, bool includeBlankFields)
     {
       // Set the TEMPLATECODE property on the object for universal reference
       TemplateGroupCode = 223459075632221701;
-      ReportDataSourceType = EReportDataSourceTypes.ResearchObjective;
+      ReportDataSourceType = EReportDataSourceTypes.Objective;
       this.includeBlankFields = includeBlankFields;
       this.showTasks = showTasks;
       this.showTargets = showTargets;
@@ -105,7 +105,7 @@ namespace Fenvalix.ReportService
         }
         else
         {
-          masterList = _DataService.GetReportPlanningListItems (EListModelType.ResearchObjective);
+          masterList = _DataService.GetReportPlanningListItems (EListModelType.researchobj);
         }
       }
 
@@ -148,7 +148,7 @@ namespace Fenvalix.ReportService
         // The template's code and field set are overwritten here, so the current template is
         // changed even when it was not loaded by this method.
         template.TEMPLATECODE = 130148875943155461; // Research Objective
-        template.FieldSetModelVM = _DataService.GetCurrentResearchLayout (ETemplateLevelType.ObjectiveDefFields);
+        template.FieldSetModelVM = _DataService.GetCurrentResearchLayout (ETemplateLevelType.Objective);
 
         _DataService.SetupObjectiveContent (template.FieldSetModelVM.Fields, viewmodel);
       }

@@ -142,7 +142,7 @@ namespace Fenvalix.ReportService
         if (ObjectiveList == null || ObjectiveList.Count == 0)
         {
           // ... load the report list items before we return it:
-          ObjectiveList = _DataService.GetReportPlanningListItems (EListModelType.ResearchObjective);
+          ObjectiveList = _DataService.GetReportPlanningListItems (EListModelType.researchobj);
         }
       }
       // Now check each row to spot check items that are marked as having a filter match

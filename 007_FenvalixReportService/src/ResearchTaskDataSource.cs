@@ -26,14 +26,14 @@ namespace Fenvalix.ReportService
     {
       // Set the TEMPLATECODE property on the object for universal reference
       TemplateGroupCode = 223459222455182307;
-      ReportDataSourceType = EReportDataSourceTypes.ResearchTask;
+      ReportDataSourceType = EReportDataSourceTypes.Task;
     }
 
     public ResearchTaskDataSource (bool showInfoRecs, bool includeBlankFields)
     {
       // Set the TEMPLATECODE property on the object for universal reference
       TemplateGroupCode = 223459222455182307;
-      ReportDataSourceType = EReportDataSourceTypes.ResearchTask;
+      ReportDataSourceType = EReportDataSourceTypes.Task;
       this.includeBlankFields = includeBlankFields;
       this.showInfoRecs = showInfoRecs;
 
@@ -107,7 +107,7 @@ namespace Fenvalix.ReportService
         }
         else
         {
-          masterList = _DataService.GetReportPlanningListItems (EListModelType.ResearchTask);
+          masterList = _DataService.GetReportPlanningListItems (EListModelType.task);
         }
       }
 
@@ -150,7 +150,7 @@ namespace Fenvalix.ReportService
         // The template's code and field set are overwritten here, so the current template is
         // changed even when it was not loaded by this method.
         template.TEMPLATECODE = 130151962444383733; // Research Task
-        template.FieldSetModelVM = _DataService.GetCurrentResearchLayout (ETemplateLevelType.TaskDefFields);
+        template.FieldSetModelVM = _DataService.GetCurrentResearchLayout (ETemplateLevelType.Task);
 
         _DataService.SetupTaskContent (template.FieldSetModelVM.Fields, viewmodel);
       }

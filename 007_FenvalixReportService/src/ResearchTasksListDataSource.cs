@@ -143,7 +143,7 @@ namespace Fenvalix.ReportService
         if (TaskList == null || TaskList.Count == 0)
         {
           // ... load the report list items before we return it:
-          TaskList = _DataService.GetReportPlanningListItems (EListModelType.ResearchTask);
+          TaskList = _DataService.GetReportPlanningListItems (EListModelType.task);
         }
       }
       // Now check each row to spot check items that are marked as having a filter match

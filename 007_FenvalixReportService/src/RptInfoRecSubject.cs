@@ -188,7 +188,7 @@ namespace Fenvalix.ReportService
             // The content set is keyed by document, subject and template, and receives both
             // blank-field and place-combining options, so the same subject can give different form
             // content under another template or record.
-            ContentSet = new TemplatedContentSet(EReportContentSetTypes.Subject, docDataModelVM.DocumentID, docsubj.Subject.SUBJECTID, templateVM.TEMPLATECODE, subjectIndex, string.Empty, null, includeBlankFields, combinePlaceFields, datasvc);
+            ContentSet = new TemplatedContentSet(EReportContentSetTypes.InformationRecordDetails, docDataModelVM.DocumentID, docsubj.Subject.SUBJECTID, templateVM.TEMPLATECODE, subjectIndex, string.Empty, null, includeBlankFields, combinePlaceFields, datasvc);
             // Form fields load after every plain field is set, and they are filtered by subject
             // type and event type.
             ContentSet.LoadFormFields(docDataModelVM, templateVM, (ESubjectType)docsubj.Subject.SUBJECTTYPE, eventType);

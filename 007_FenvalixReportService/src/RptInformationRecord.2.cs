@@ -134,9 +134,9 @@ namespace Fenvalix.ReportService
                             int iniThumbSizeWithBorderOnly = 0;
                             
                             // obtain an initial thumbnail width from the media itself, if possible
-                            if (mediaType == EMediaType.IMAGE)
+                            if (mediaType == EMediaType.Picture)
                             {
-                                System.Drawing.Size mediaSize = MediaService.GetImageDimensions(mediaFilename, ref imgDimValue1, ref imgDimValue2, ref imgDimValue3, ref imgDimFlag, ref imgDimText, ref iniThumbSizeWithBorderOnly, MediaService.Get_DialogService());
+                                System.Drawing.Size mediaSize = MediaService.GetImageDimensions(mediaFilename, out imgDimValue1, out imgDimValue2, out imgDimValue3, out imgDimFlag, out imgDimText, out iniThumbSizeWithBorderOnly, MediaService.Get_DialogService());
 
                                 if ((mediaSize.Width > 0) || (mediaSize.Height > 0))
                                 {
@@ -173,7 +173,7 @@ namespace Fenvalix.ReportService
                         }
                         catch (Exception)
                         {
-                            LogUtil.Log("Error processing media item in RptRootInfoRec", ELogPriority.Demand);
+                            LogUtil.Log("Error processing media item in RptRootInfoRec", ELogPriority.Information);
                         }
                     }
                     Media.Add(new RptLinkedMedia(mlvm, dataService));
@@ -226,15 +226,15 @@ namespace Fenvalix.ReportService
             // and the same blank-field and place preferences.
             LoadGeneralContent(docDataModelVM, templateVM, rptImage);
             
-            if (subjDetailFormat == EReportSubjDetailFormat.COLUMNS && showDocSubjects)
+            if (subjDetailFormat == EReportSubjDetailFormat.TableStyle && showDocSubjects)
             {
                 // Load Table Column Layout
                 TableColumnLayouts = new MasterContentSets();
-                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.COLUMNS, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.PERSON);
-                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.COLUMNS, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.ORGANIZATION);
-                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.COLUMNS, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.LOCATION);
-                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.COLUMNS, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.SOURCE);
-                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.COLUMNS, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.ANY);
+                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.InformationRecordDetailHeaders, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.Person);
+                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.InformationRecordDetailHeaders, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.Business);
+                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.InformationRecordDetailHeaders, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.Building);
+                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.InformationRecordDetailHeaders, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.Ship);
+                TableColumnLayouts.SetContentSet(new TemplatedContentSet(EReportContentSetTypes.InformationRecordDetailHeaders, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, rptImage, IncludeBlankFields, CombinePlaceFields, dataService), ESubjectType.ALL);
             }
         }
 
@@ -244,9 +244,9 @@ namespace Fenvalix.ReportService
         /// </summary>
         private void LoadGeneralContent(DocumentDataModelVM docDataModelVM, TEMPLATEVM templateVM, RptImage thumb)
         {
-            ContentSet = new TemplatedContentSet(EReportContentSetTypes.INFORMATION, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, thumb, IncludeBlankFields, CombinePlaceFields, _DataService);
+            ContentSet = new TemplatedContentSet(EReportContentSetTypes.InformationRecordGeneral, docDataModelVM.DocumentID, 0, templateVM.TEMPLATECODE, 0, InfoRecTitle, thumb, IncludeBlankFields, CombinePlaceFields, _DataService);
 
-            ContentSet.LoadFormFields(docDataModelVM, templateVM, ESubjectType.NONE, base.EventType, thumb);
+            ContentSet.LoadFormFields(docDataModelVM, templateVM, ESubjectType.ALL, base.EventType, thumb);
         }
 
         /// <summary>
@@ -278,7 +278,7 @@ namespace Fenvalix.ReportService
                 List<FormField> subjectDetailsList = new List<FormField>();
 
                 string subjNameLine = $"{infoRecSubject.SubjectName} [{infoRecSubject.SubjectID}]";
-                FormField fnField = new FormField(0, 0, subjNameLine, "Subject Name", EReportPriority.ROW_HEADER_COLUMN, "Subject Name");
+                FormField fnField = new FormField(0, 0, subjNameLine, "Subject Name", EReportPriority.High, "Subject Name");
                 fnField.LabelFont = (System.Drawing.Font)headerStyle.Font;
                 fnField.TextFont = (System.Drawing.Font)normalStyle.Font;
                 fnField.LabelBrush = (System.Drawing.SolidBrush)System.Drawing.Brushes.Black;

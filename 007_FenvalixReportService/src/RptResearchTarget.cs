@@ -33,11 +33,11 @@ namespace Fenvalix.ReportService
         {
             // Only these target types point at a subject record, so only they get a full subject
             // row; for other types TargetSubject stays null.
-            if (targetLink.TARGETTYPE == EResearchTargetType.Individual
-                || targetLink.TARGETTYPE == EResearchTargetType.Representative
-                || targetLink.TARGETTYPE == EResearchTargetType.Unit
-                || targetLink.TARGETTYPE == EResearchTargetType.SupervisoryLevels
-                || targetLink.TARGETTYPE == EResearchTargetType.SubordinateLevels )
+            if (targetLink.TARGETTYPE == EResearchTargetType.Person
+                || targetLink.TARGETTYPE == EResearchTargetType.Business
+                || targetLink.TARGETTYPE == EResearchTargetType.Building
+                || targetLink.TARGETTYPE == EResearchTargetType.Ship
+                || targetLink.TARGETTYPE == EResearchTargetType.Artifact )
             {
                 TargetSubject = new RptSubject(dsvc.GetSubject(targetLink.TARGETID, 0), dsvc);
             }

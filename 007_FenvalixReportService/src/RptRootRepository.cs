@@ -96,8 +96,8 @@ namespace Fenvalix.ReportService
                             double dOriginalWidth = 0.0;
                             int iBitsPerPixel = 0;
 
-                            Size baseImageSize = MediaService.GetImageDimensions(mediaFile, ref dOriginalWidth, ref dOriginalHeight,
-                                                                                      ref iBitsPerPixel, ref moreThanOnePage, ref sErrMsg, ref iPgNumber,
+                            Size baseImageSize = MediaService.GetImageDimensions(mediaFile, out dOriginalWidth, out dOriginalHeight,
+                                                                                      out iBitsPerPixel, out moreThanOnePage, out sErrMsg, out iPgNumber,
                                                                                       MediaService.Get_DialogService());
 
                             // A zero size means the dimensions could not be read; scaling is
@@ -167,7 +167,7 @@ namespace Fenvalix.ReportService
                     {
                         // Each source is loaded in full by its ID, one data service call per
                         // source in the list.
-                        SOURCEVM sourceVM = dataService.GetSource(item.SOURCEID, null, EEditorContext.ReposEdit);
+                        SOURCEVM sourceVM = dataService.GetSource(item.SOURCEID, null, EEditorContext.Repository);
 
                         Sources.Add(new RptSource(sourceVM, dataService, srcSvc));
                     }
@@ -179,7 +179,7 @@ namespace Fenvalix.ReportService
             {
                 // Each task panel row yields a task with default values only; no fields are copied
                 // from taskPanel.
-                List<TaskPanelRecord> outList = dataService.GetTaskPanelData(REPOSITORYID, EEditorContext.Repository, EResearchTargetType.Repository);
+                List<TaskPanelRecord> outList = dataService.GetTaskPanelData(REPOSITORYID, EEditorContext.Repository, EResearchTargetType.Unspecified);
 
                 if (outList != null)
                 {

@@ -107,7 +107,7 @@ namespace Fenvalix.ReportService
                         int dimension;
                         
                         int width = 0;
-                        if (mediaType == EMediaType.Image)
+                        if (mediaType == EMediaType.Picture)
                         {
 #pragma warning disable 0219 //unused variables
                             double imageWidthIn = 0;
@@ -185,7 +185,7 @@ namespace Fenvalix.ReportService
                         false /* CombinePlaceFields */,
                         _DataService);
 
-            ContentSet.LoadFormFields(srcVM, templateVM, ESubjectType.General, string.Empty, null);
+            ContentSet.LoadFormFields(srcVM, templateVM, ESubjectType.ALL, string.Empty, null);
         } //LoadGeneralContent()
     }
 }

@@ -325,7 +325,7 @@ namespace Fenvalix.ReportService
 
                 // Property uses all three extra name slots for address parts and never sets
                 // OwnersName, which therefore stays null for property rows.
-                case ESubjectType.Property:
+                case ESubjectType.Building:
                     StreetNumber = subject.Name2;
                     CurrentStreet = subject.Name3;
                     FormerStreet = subject.Name4;

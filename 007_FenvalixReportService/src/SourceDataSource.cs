@@ -2,7 +2,6 @@ using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using DevExpress.DataAccess.ObjectBinding;
-using DevExpress.Office.Services;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
@@ -68,12 +67,12 @@ namespace Fenvalix.ReportService {
 		public SourceDataSource() : base() {
 			// The two constructors use different template group codes.
 			this.TemplateGroupCode = 223458837172730157;
-			this.ReportDataSourceType = EReportDataSourceTypes.SourceRecord;
+			this.ReportDataSourceType = EReportDataSourceTypes.Source;
 		}
 
 		public SourceDataSource(bool showInfoRecs, bool showMedia, bool showTasks, bool showExtFileLinks, bool includeBlankFields) : base() {
 			this.TemplateGroupCode = 222189724222748428;
-			this.ReportDataSourceType = EReportDataSourceTypes.SourceRecord;
+			this.ReportDataSourceType = EReportDataSourceTypes.Source;
 
 			this.showInfoRecs = showInfoRecs;
 			this.showMediaLinks = showMedia;

@@ -29,7 +29,7 @@ namespace Fenvalix.ReportService
         public SourcesListDataSource()
         {
             TemplateGroupCode = 223458848489601616;
-            ReportDataSourceType = EReportDataSourceTypes.SOURCELIST;
+            ReportDataSourceType = EReportDataSourceTypes.Sources;
             // Without a data spec the defaults stand: full list, no filtering.
             if (ReportService.Instance.ReportDataSpec != null)
             {

@@ -42,7 +42,7 @@ namespace Fenvalix.ReportService
             // The parameterless constructor leaves every show flag false and does not register as
             // current data source, unlike the full constructor.
             TemplateGroupCode = 223457779808357841;
-            ReportDataSourceType = EReportDataSourceTypes.SUBJECT;
+            ReportDataSourceType = EReportDataSourceTypes.Subject;
         }
 
         /// <summary>
@@ -59,7 +59,7 @@ namespace Fenvalix.ReportService
         {
             // This constructor uses a different template group code from the parameterless one.
             TemplateGroupCode = 222189547906090553;
-            ReportDataSourceType = EReportDataSourceTypes.SUBJECT;
+            ReportDataSourceType = EReportDataSourceTypes.Subject;
 
             this.showInfoRecs = showInfoRecs;
             this.showEvents = showEvents;

@@ -31,7 +31,7 @@ namespace Fenvalix.ReportService
         {
             TemplateGroupCode = 223457817010915066;
 
-            ReportDataSourceType = EReportDataSourceTypes.SUBJLIST;
+            ReportDataSourceType = EReportDataSourceTypes.Subjects;
             if (ReportService.Instance.ReportDataSpec != null)
             {
                 // Filter state at construction is kept so mode switches can restore

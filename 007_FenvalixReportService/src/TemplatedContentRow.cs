@@ -28,7 +28,7 @@ namespace Fenvalix.ReportService {
         public TemplatedContentRow(int rownum, int setIndex, Fenvalix.Common.EReportContentSetTypes contentType, float maxWidth) {
             this.SetIndex = setIndex;
             this.RowNum = rownum;
-            this.IsDetail = contentType == Fenvalix.Common.EReportContentSetTypes.Detail ? true : false;
+            this.IsDetail = contentType == Fenvalix.Common.EReportContentSetTypes.InformationRecordDetails ? true : false;
             this.IsContinued = false;
             this.RowFields = new List<FormField>();
             this.MaxRowWidth = maxWidth;
@@ -77,7 +77,7 @@ namespace Fenvalix.ReportService {
                     } else {
                         // Fields with a priority below LOW are dropped and never added to the row
                         // or to the overflow.
-                        if (frmFld.ReportPriority >= FormFieldReportDisplayPriorityEnum.LOW) {
+                        if (frmFld.ReportPriority >= Fenvalix.Common.EReportPriority.Low) {
 
                             if ((IsContinued == false) && ((frmFld.FieldWidth + this.HorizontalSpacing + this.WidthF) < MaxRowWidth)) {
                                 frmFld.FieldDisplayOrder = this.RowFields.Count;

@@ -3,7 +3,6 @@ using Fenvalix.DataAccess;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
-using DevExpress.Xpo;
 using DevExpress.XtraReports.UI;
 using System;
 using System.Collections.Generic;
@@ -189,7 +188,7 @@ public class TemplatedContentSet
 
   //*****************************************************************************************
   //*****************************************************************************************
-  public void LoadFormFields(dynamic dataModelVM, TEMPLATEVM templateVM, ESubjectType detailSubjType, string eventType, RptImage rptImage = null)
+  public void LoadFormFields(dynamic dataModelVM, TEMPLATEVM templateVM, ESubjectType detailSubjType = default(ESubjectType), string eventType = null, RptImage rptImage = null)
   {
     // Only ContentRows is cleared. RowFieldsList keeps growing if this is called again on the same
     // set.
@@ -210,7 +209,7 @@ public class TemplatedContentSet
 
     switch (this.ContentSetType)
     {
-      case EReportContentSetTypes.Header:
+      case EReportContentSetTypes.InformationRecordGeneral:
         {
           var hdrModelVM = (DocumentDataModelVM)dataModelVM;
 
@@ -220,7 +219,7 @@ public class TemplatedContentSet
           {
             CONTROLTYPE = EInfoControlType.Label,
             HEADERLABEL = "Fenvalix ID",
-            VALUETYPE = EInfoValueType.Text,
+            VALUETYPE = EInfoValueType.String,
             CONTENTTYPE = 0,
             LABEL = "Fenvalix ID",
             CONTROLWIDTH = 75,
@@ -246,7 +245,7 @@ public class TemplatedContentSet
           }
           break;
         }
-      case EReportContentSetTypes.Subject:
+      case EReportContentSetTypes.InformationRecordDetails:
         {
           var hdrModelVM = (DocumentDataModelVM)dataModelVM;
 
@@ -319,7 +318,7 @@ public class TemplatedContentSet
           }
           break;
         }
-      case EReportContentSetTypes.Project:
+      case EReportContentSetTypes.ResearchProject:
         {
           var hdrModelVM = (PROJECTVM)dataModelVM;
 
@@ -636,14 +635,14 @@ public class TemplatedContentSet
           ff.MinWidth = 75;
           break;
 
-        case EInfoValueType.Number:
+        case EInfoValueType.Integer:
 
           ff.TextBoxHeight = 18;
           columnWidth = Math.Max(labelSize.Width, 18);
           ff.MinWidth = 18;
           break;
 
-        case EInfoValueType.Text:
+        case EInfoValueType.String:
           switch (ff.InfoTypeCode)
           {
             case 50922524714162516: // Record Layout
@@ -919,14 +918,14 @@ public class TemplatedContentSet
         }
         break;
 
-      case EInfoValueType.Number:
+      case EInfoValueType.Integer:
         field.TextBoxHeight = 18;
         field.FieldWidth = 18;
         field.MinWidth = 18;
         field.ColumnWidth = Math.Max(labelSize.Width, field.FieldWidth);
         break;
 
-      case EInfoValueType.Text:
+      case EInfoValueType.String:
         switch (field.InfoTypeCode)
         {
           case 50922524714162516: // Record Layout
@@ -1136,7 +1135,7 @@ public class TemplatedContentSet
 
     // The citation row is a "Source:" label cell followed by the citation text, offset 15 to its
     // right. The text width is what is left after the label, less 15 and a further 20.
-    FormField ff = new FormField(0, 0, "", "Source:", EReportPriority.Required, string.Empty);
+    FormField ff = new FormField(0, 0, "", "Source:", EReportPriority.High, string.Empty);
 
     ff.LabelFont = (Font)labelStyle.Font;
     ff.TextFont = (Font)valueStyle.Font;
@@ -1167,7 +1166,7 @@ public class TemplatedContentSet
     trow.WidthF += ff.FieldWidth;
     trow.RowFields.Add(ff);
 
-    FormField source2 = new FormField(0, 0, source.SourceCitation, "", EReportPriority.Required, string.Empty);
+    FormField source2 = new FormField(0, 0, source.SourceCitation, "", EReportPriority.High, string.Empty);
 
     source2.LabelFont = (Font)labelStyle.Font;
     source2.TextFont = (Font)valueStyle.Font;
@@ -1211,7 +1210,7 @@ public class TemplatedContentSet
     // Retries the layout with a rising priority cutoff until the required width fits or the cutoff
     // reaches Required. The cutoff is post-incremented, so each pass uses the value before the
     // step: the first retry still uses Full, and Required itself is never passed.
-    for (var priorityCutoff = EReportPriority.Full; requiredWidth > availableWidth && priorityCutoff < EReportPriority.Required; requiredWidth = SetupTableRowLayout(RowFieldsList[0], availableWidth, true, priorityCutoff++))
+    for (var priorityCutoff = EReportPriority.None; requiredWidth > availableWidth && priorityCutoff < EReportPriority.High; requiredWidth = SetupTableRowLayout(RowFieldsList[0], availableWidth, true, priorityCutoff++))
     {
     }
   }
@@ -1225,10 +1224,10 @@ public class TemplatedContentSet
       case EInfoValueType.Boolean:
         return false;
 
-      case EInfoValueType.Number:
+      case EInfoValueType.Integer:
         return false;
 
-      case EInfoValueType.Text:
+      case EInfoValueType.String:
         switch (field.InfoTypeCode)
         {
           case 50922524714162516: // Record Layout
@@ -1272,7 +1271,7 @@ public class TemplatedContentSet
 
   //*****************************************************************************************
   //*****************************************************************************************
-  private float SetupTableRowLayout(List<FormField> fieldRow, float availableWidth, bool applyIncludeRules = true, EReportPriority priorityDropLimit = EReportPriority.Full)
+  private float SetupTableRowLayout(List<FormField> fieldRow, float availableWidth, bool applyIncludeRules = true, EReportPriority priorityDropLimit = EReportPriority.None)
   {
     int rowNum = 0;
 

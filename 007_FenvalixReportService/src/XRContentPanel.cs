@@ -5,13 +5,11 @@ using DevExpress.XtraPrinting.Drawing;
 using DevExpress.XtraReports;
 using DevExpress.XtraReports.Expressions;
 using DevExpress.XtraReports.UI;
-using DevExpress.XtraReports.UserDesigner;
 using System;
 using System.ComponentModel;
 using Fenvalix.Common;
 using ContentSetType = Fenvalix.Common.EReportContentSetTypes;
 using SubjDetailFormat = Fenvalix.Common.EReportSubjDetailFormat;
-using CellAlignment = Fenvalix.Common.EReportCellAlignment;
 using System.Drawing;
 
 namespace Fenvalix.ReportService
@@ -300,7 +298,7 @@ namespace Fenvalix.ReportService
             // Children are kept only for an embedded templated set that is not banded text. Every
             // other combination starts from an empty panel, so repeated prints do not stack old
             // rows.
-            if ((ContentSetType == ContentSetType.EmbeddedTemplatedContentSet && SubjectDetailFormat != SubjDetailFormat.BandedText) == false)
+            if ((ContentSetType == ContentSetType.InformationRecordDetails && SubjectDetailFormat != SubjDetailFormat.FormStyle) == false)
                 Controls.Clear();
 
             // Data sources come from the root report even when this panel sits inside a detail
@@ -325,17 +323,17 @@ namespace Fenvalix.ReportService
                             {
                                 rptInfoRec_Cur = rptIR;
                             }
-                            if (this.ContentSetType == EReportContentSetTypes.ReportInfoRecHeader)
+                            if (this.ContentSetType == EReportContentSetTypes.HeaderBand)
                             {
                                 DrawInfoRecHeaderContent();
                             }
-                            else if (this.ContentSetType == EReportContentSetTypes.ReportInfoRecFooter)
+                            else if (this.ContentSetType == EReportContentSetTypes.InformationRecordGeneral)
                             {
                                 var cur_Row = (RptRootInformationRecord)Report.GetCurrentRow();
                                 if (cur_Row != null)
                                 {
                                     var cur_ContentSet = cur_Row.ContentSet;
-                                    if (cur_ContentSet.ContentSetType == EReportContentSetTypes.ReportInfoRecFooter)
+                                    if (cur_ContentSet.ContentSetType == EReportContentSetTypes.InformationRecordGeneral)
                                     {
                                         bool appendMediaItem = true;
                                         // The thumbnail is placed first so that its rectangle can
@@ -372,7 +370,7 @@ namespace Fenvalix.ReportService
                                     }
                                 }
                             }
-                            else if (ContentSetType == EReportContentSetTypes.EmbeddedTemplatedContentSet && SubjectDetailFormat == SubjDetailFormat.BandedText && rptInfoRec_Cur.TableColumnLayouts == null)
+                            else if (ContentSetType == EReportContentSetTypes.InformationRecordDetails && SubjectDetailFormat == SubjDetailFormat.FormStyle && rptInfoRec_Cur.TableColumnLayouts == null)
                             {
                                 this.Visible = true;
                                 DrawTemplatedContent();
@@ -385,7 +383,7 @@ namespace Fenvalix.ReportService
                             if (cur_Source == null)
                                 continue;
                             var cur_Src_ContentSet = cur_Source.ContentSet;
-                            if (this.ContentSetType == EReportContentSetTypes.SrcContentSet)
+                            if (this.ContentSetType == EReportContentSetTypes.Source)
                             {
                                 bool appendMediaItem = true;
                                 var i_Adjusted = AddMediaItemToBand((cur_Source as RptRootSource).ContentSet.Thumbnail);
@@ -406,7 +404,7 @@ namespace Fenvalix.ReportService
                             if (cur_Project == null)
                                 continue;
                             var cur_Prj_ContentSet = cur_Project.ContentSet;
-                            if (this.ContentSetType == EReportContentSetTypes.PrjContentSet)
+                            if (this.ContentSetType == EReportContentSetTypes.ResearchProject)
                             {
                                 bool appendMediaItem = true;
                                 var i_Adjusted = AddMediaItemToBand((cur_Project as RptRootResearchProject).ContentSet.Thumbnail);
@@ -427,7 +425,7 @@ namespace Fenvalix.ReportService
                             if (cur_Objective == null)
                                 continue;
                             var cur_Obj_ContentSet = cur_Objective.ContentSet;
-                            if (this.ContentSetType == EReportContentSetTypes.ObjContentSet)
+                            if (this.ContentSetType == EReportContentSetTypes.ResearchObjective)
                             {
                                 bool appendMediaItem = true;
                                 var i_Adjusted = AddMediaItemToBand((cur_Objective as RptRootResearchObjective).ContentSet.Thumbnail);
@@ -448,7 +446,7 @@ namespace Fenvalix.ReportService
                             if (cur_Task == null)
                                 continue;
                             var cur_Tsk_ContentSet = cur_Task.ContentSet;
-                            if (this.ContentSetType == EReportContentSetTypes.TskContentSet)
+                            if (this.ContentSetType == EReportContentSetTypes.ResearchTask)
                             {
                                 bool appendMediaItem = true;
                                 var i_Adjusted = AddMediaItemToBand((cur_Task as RptRootResearchTask).ContentSet.Thumbnail);

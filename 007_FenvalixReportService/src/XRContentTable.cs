@@ -11,7 +11,6 @@ using DevExpress.Utils.Serializing;
 using System.Xml.Serialization;
 using DevExpress.XtraReports;
 using DevExpress.Drawing;
-using DevExpress.XtraReports.UserDesigner;
 using System.Collections.Generic;
 using DevExpress.Utils.Design;
 using DevExpress.XtraReports.Expressions;
@@ -32,11 +31,11 @@ namespace Fenvalix.ReportService
         protected IReportService _ReportService;
         [XtraSerializableProperty, DefaultValue(150F)]
         public float MaxFieldWidth { get; set; }
-        [XtraSerializableProperty, DefaultValue(EReportContentSetTypes.Info)]
+        [XtraSerializableProperty, DefaultValue(EReportContentSetTypes.InformationRecordGeneral)]
         public EReportContentSetTypes ContentSetType { get; set; }
         [XtraSerializableProperty, DefaultValue(default(EReportSubjDetailFormat))]
         public EReportSubjDetailFormat SubjectDetailFormat { get; set; }
-        [XtraSerializableProperty, DefaultValue(ESubjectType.BaseRecipient)]
+        [XtraSerializableProperty, DefaultValue(ESubjectType.Person)]
         public ESubjectType SubjectType { get; set; }
         protected bool _AddDefaultText = true;
         #region Ctor
@@ -119,7 +118,7 @@ namespace Fenvalix.ReportService
                             if (currentSubject.InformationRecordID == r.InformationRecordID)
                             {
                                 // table layout
-                                if (ContentSetType == EReportContentSetTypes.IntakeHeader && SubjectDetailFormat == EReportSubjDetailFormat.Table)
+                                if (ContentSetType == EReportContentSetTypes.InformationRecordDetailHeaders && SubjectDetailFormat == EReportSubjDetailFormat.TableStyle)
                                 {
                                     if (r.TableColumnLayouts.GetContentSet(SubjectType) != null)
                                     {
@@ -141,7 +140,7 @@ namespace Fenvalix.ReportService
                                         this.Rows.Clear();
                                     }
                                 }
-                                else if (ContentSetType == EReportContentSetTypes.Intake && SubjectDetailFormat == EReportSubjDetailFormat.Table)
+                                else if (ContentSetType == EReportContentSetTypes.InformationRecordDetails && SubjectDetailFormat == EReportSubjDetailFormat.TableStyle)
                                 {
                                     if (r.TableColumnLayouts.GetContentSet(SubjectType) != null)
                                     {
@@ -169,11 +168,11 @@ namespace Fenvalix.ReportService
         {
             var currentSubject = (RptInfoRecSubject)this.Report.GetCurrentRow();
             TemplatedContentSet contentSet = currentSubject.ContentSet;
-            contentSet.SubjectDetailFormat = EReportSubjDetailFormat.Table;
+            contentSet.SubjectDetailFormat = EReportSubjDetailFormat.TableStyle;
             Rows.Clear();
             this.CalcAvailableRowWidth();
             this.BeginInit();
-            if (contentSet.ContentSetType == EReportContentSetTypes.Intake)
+            if (contentSet.ContentSetType == EReportContentSetTypes.InformationRecordDetails)
             {
                 foreach (TemplatedContentRow row in contentSet.ContentRows)
                 {
@@ -226,12 +225,12 @@ namespace Fenvalix.ReportService
         {
             var currentSubject = (RptInfoRecSubject)this.Report.GetCurrentRow();
             TemplatedContentSet contentSet = currentSubject.ContentSet;
-            contentSet.SubjectDetailFormat = EReportSubjDetailFormat.Table;
+            contentSet.SubjectDetailFormat = EReportSubjDetailFormat.TableStyle;
             float width = this.CalcAvailableRowWidth();
 
             
             this.BeginInit();
-            if (contentSet.ContentSetType == EReportContentSetTypes.Intake)
+            if (contentSet.ContentSetType == EReportContentSetTypes.InformationRecordDetails)
             {
                 Rows.Clear();
                 // A row is created for every content row before any field is placed, because
@@ -318,7 +317,7 @@ namespace Fenvalix.ReportService
                                             break;
                                         }
 
-                                    case EInfoValueType.Checkbox:
+                                    case EInfoValueType.Boolean:
                                         {
                                             var cell = new XRTableCell();
                                             cell.CanGrow = true;
@@ -373,7 +372,7 @@ namespace Fenvalix.ReportService
                                     ((XRLabel)cell).AllowMarkupText = true;
                                     cell.StyleName = "Overflow";
                                     cell.TextAlignment = TextAlignment.MiddleLeft;
-                                    if (field.InfoValueType == EInfoValueType.Checkbox)
+                                    if (field.InfoValueType == EInfoValueType.Boolean)
                                     {
                                         // An unchecked checkbox or an empty value adds nothing to
                                         // the overflow row.
@@ -394,7 +393,7 @@ namespace Fenvalix.ReportService
                                 else
                                 {
                                     cell = Rows[field.Row].Cells[0];
-                                    if (field.InfoValueType == EInfoValueType.Checkbox)
+                                    if (field.InfoValueType == EInfoValueType.Boolean)
                                     {
                                         if (string.Compare(field.Text, "true", true) == 0)
                                         {

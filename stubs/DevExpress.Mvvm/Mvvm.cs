@@ -63,6 +63,7 @@ namespace DevExpress.Mvvm
         public static void Send<TMessage>(this IMessenger messenger, TMessage message, object token) => messenger.Send(message, null, token);
         public static void Unregister<TMessage>(this IMessenger messenger, object recipient) => messenger.Unregister<TMessage>(recipient, null, null);
         public static void Unregister<TMessage>(this IMessenger messenger, object recipient, Action<TMessage> action) => messenger.Unregister(recipient, null, action);
+        public static void Unregister<TMessage>(this IMessenger messenger, object recipient, object token) => messenger.Unregister<TMessage>(recipient, token, null);
     }
 
     public abstract class BindableBase : INotifyPropertyChanged
@@ -164,6 +165,8 @@ namespace DevExpress.Mvvm.Gantt
 {
     public class GanttTask : BindableBase
     {
+        public object Id { get => GetValue<object>(); set => SetValue(value); }
+        public object ParentId { get => GetValue<object>(); set => SetValue(value); }
         public string Name { get => GetValue<string>(); set => SetValue(value); }
         public DateTime? StartDate { get => GetValue<DateTime?>(); set => SetValue(value); }
         public DateTime? FinishDate { get => GetValue<DateTime?>(); set => SetValue(value); }

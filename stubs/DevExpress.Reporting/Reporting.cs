@@ -250,6 +250,8 @@ namespace DevExpress.Spreadsheet
         public Comment Add(CellRange cell, string author, string text) { var c = new Comment(); Add(c); return c; }
     }
 
+    public enum BuiltInTableStyleId { TableStyleLight1, TableStyleMedium2, TableStyleMedium4, TableStyleDark1 }
+
     public class ThemeColorScheme
     {
         public Color Accent1 { get; set; } = Color.FromArgb(0x44, 0x72, 0xC4);
@@ -410,4 +412,14 @@ namespace DevExpress.Export.Xl
     {
         public XlTableStyleInfo Style { get; } = new XlTableStyleInfo();
     }
+}
+
+namespace DevExpress.Data
+{
+    public enum ColumnSortOrder { None, Ascending, Descending }
+}
+
+namespace DevExpress.XtraSpreadsheet.Commands
+{
+    public enum SpreadsheetCommandId { None, CutSelection, CopySelection, PasteSelection, InsertHyperlinkContextMenuItem }
 }

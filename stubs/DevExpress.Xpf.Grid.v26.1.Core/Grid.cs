@@ -24,7 +24,7 @@ namespace DevExpress.Xpf.Grid
     public enum TreeDerivationMode { Selfreference, HierarchicalDataTemplate, ChildNodesSelector }
     public enum BestFitMode { Default, AllRows, VisibleRows, DistinctValues, Smart }
     public enum GridMenuType { None, Column, GroupPanel, RowCell, TotalSummary, GroupFooter, FixedTotalSummary, Band }
-    public enum ActivationAction { None, ClickEdit, MouseLeftButtonDown, MouseLeftButtonUp, KeyDown, CollapseRowAction, ExpandRowAction }
+    public enum ActivationAction { SingleClick, DoubleClick, ClickEdit, KeyEdit, ShowEditor, Focus, FocusTabbing, TabbingWithoutFocus, ExpandRowAction, CollapseRowAction }
 
     public class GridViewHitInfoBase
     {
@@ -104,6 +104,7 @@ namespace DevExpress.Xpf.Grid
         public double MaxWidth { get; set; }
         public bool Visible { get; set; } = true;
         public XtraGrid.ColumnSortMode SortMode { get; set; }
+        public Data.ColumnSortOrder SortOrder { get; set; }
         public object EditSettings { get; set; }
     }
 
@@ -294,6 +295,8 @@ namespace DevExpress.Xpf.Grid
         public bool MoveNext() => ++i < all.Count;
         public void Reset() => i = -1;
     }
+
+    public class RowControl : Control { }
 
     public class TreeListRowData : RowData
     {

@@ -41,7 +41,11 @@ namespace DevExpress.Xpf.Editors
         protected virtual EditStrategy.EditStrategyBase CreateEditStrategy() => new EditStrategy.EditStrategyBase(this);
         public event EventHandler<EditValueChangedEventArgs> EditValueChanged;
         public event EventHandler<ValidationEventArgs> Validate;
+        public static readonly RoutedEvent CustomDisplayTextEvent = EventManager.RegisterRoutedEvent("CustomDisplayText", RoutingStrategy.Direct, typeof(CustomDisplayTextEventHandler), typeof(BaseEdit));
+        public event CustomDisplayTextEventHandler CustomDisplayText { add => AddHandler(CustomDisplayTextEvent, value); remove => RemoveHandler(CustomDisplayTextEvent, value); }
     }
+
+    public delegate void CustomDisplayTextEventHandler(object sender, CustomDisplayTextEventArgs e);
 
     public class TextEditBase : BaseEdit
     {
@@ -187,6 +191,26 @@ namespace DevExpress.Xpf.Editors.Settings
 
     public class CheckEditSettings : BaseEditSettings { }
 
+    public enum ShowMenuMode { Hover, Always }
+
+    public class ImageEditSettings : BaseEditSettings
+    {
+        public bool AllowNullInput { get; set; }
+        public bool ShowMenu { get; set; } = true;
+        public ShowMenuMode ShowMenuMode { get; set; }
+        public double MaxWidth { get; set; }
+    }
+
+    public delegate IBaseEdit CreateEditorMethod();
+    public delegate BaseEditSettings CreateEditorSettingsMethod();
+
+    public class EditorSettingsProvider
+    {
+        readonly System.Collections.Generic.Dictionary<Type, CreateEditorSettingsMethod> editors = new System.Collections.Generic.Dictionary<Type, CreateEditorSettingsMethod>();
+        public static EditorSettingsProvider Default { get; } = new EditorSettingsProvider();
+        public void RegisterUserEditor(Type editorType, Type editSettingsType, CreateEditorMethod createEditor, CreateEditorSettingsMethod createEditorSettings) => editors[editorType] = createEditorSettings;
+    }
+
     public class RatingEditSettings : BaseEditSettings
     {
         protected virtual void AssignToEditCore(IBaseEdit edit) { }
@@ -205,6 +229,12 @@ namespace DevExpress.Xpf.Bars
     }
 
     public class BarItemLinkSeparator : FrameworkContentElement, IBarManagerControllerAction { }
+
+    public static class BarItemLinkActionBase
+    {
+        public static readonly DependencyProperty ItemLinkIndexProperty = DependencyProperty.RegisterAttached("ItemLinkIndex", typeof(int), typeof(BarItemLinkActionBase), new PropertyMetadata(-1));
+        public static void SetItemLinkIndex(DependencyObject d, int value) => d.SetValue(ItemLinkIndexProperty, value);
+    }
 
     public class BarItem : FrameworkContentElement, IBarManagerControllerAction
     {
@@ -478,8 +508,12 @@ namespace DevExpress.Xpf.PivotGrid
         public PivotGridField Field { get; set; }
     }
 
+    [Flags]
+    public enum FieldBestFitArea { None = 0, FieldValue = 1, FieldHeader = 2, Cell = 4, All = 7 }
+
     public class PivotGridControl : Control
     {
+        public FieldBestFitArea BestFitArea { get; set; }
         public ObservableCollection<PivotGridField> Fields { get; } = new ObservableCollection<PivotGridField>();
         public CellInfo SelectedCellInfo { get; set; }
         public Collection<FormatCondition> FormatConditions { get; } = new Collection<FormatCondition>();
@@ -580,6 +614,11 @@ namespace DevExpress.Xpf.Spreadsheet
 
 namespace DevExpress.Xpf.Spreadsheet.Menu
 {
+    public class RemoveSpreadsheetCommandAction : Bars.IBarManagerControllerAction
+    {
+        public XtraSpreadsheet.Commands.SpreadsheetCommandId Id { get; set; }
+    }
+
     public class PopupMenuShowingEventArgs : EventArgs
     {
         public Bars.PopupMenu Menu { get; set; }

@@ -41,6 +41,7 @@ namespace DevExpress.Xpf.Core
 
     public class DXTabControl : TabControl
     {
+        public TabContentCacheMode TabContentCacheMode { get; set; }
         public new event EventHandler<TabControlSelectionChangedEventArgs> SelectionChanged;
         public event EventHandler<TabControlTabHiddenEventArgs> TabHidden;
     }
@@ -58,7 +59,14 @@ namespace DevExpress.Xpf.Core
         public object Item { get; set; }
     }
 
-    public enum SplashScreenState { Closed, Showing, Shown, Closing }
+    public enum SplashScreenState { Closed, Showing, Shown, Closing, Active, ActivePipelining }
+    public enum TabContentCacheMode { None, CacheAllTabs, CacheTabsOnSelecting }
+    public enum ScrollBarMode { Standard, TouchOverlap }
+
+    public static class ScrollBarExtensions
+    {
+        public static readonly DependencyProperty ScrollBarModeProperty = DependencyProperty.RegisterAttached("ScrollBarMode", typeof(ScrollBarMode), typeof(ScrollBarExtensions));
+    }
     public enum InputBlockMode { None, Window, WindowContent, Owner }
 
     public class SplashScreenManager
