@@ -15,12 +15,10 @@ namespace Fenvalix.Common
         Cloned,
         Imported,
         Exported,
-        Add,
         ADDED_DOC,
         ADDED_INFOREC,
         CHANGED_1,
         CONVERTED_DOC,
-        Delete,
         DELETED_DOC,
         INSERT,
         Linked,
@@ -28,9 +26,7 @@ namespace Fenvalix.Common
         MODIFIED_DOC,
         SAVE,
         UPDATE_TEXT_ITEMS,
-        Update,
-        aaClose,
-        aaOpen
+        Update
     }
 
 }

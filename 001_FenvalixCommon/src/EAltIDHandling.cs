@@ -1,3 +1,4 @@
+using System.ComponentModel;
 namespace Fenvalix.Common
 {
     /// <summary>
@@ -9,18 +10,18 @@ namespace Fenvalix.Common
         [EnumLabel("User/Reference ID")]            UserID,
         [EnumLabel("Ancestral File Number (AFN)")]  AFN,
         [EnumLabel("FamilySearch Family Tree ID")]  FSFTID,
-        AltIDToAFN,
-        AltIDToFSID,
-        AltIDToRefNo,
-        FSID,
-        FamilySearchID,
-        FullID,
-        Sibling,
-        UNASSIGNED,
-        UseCAFormat,
-        UseIDOnly,
-        export_primary_fstreeid,
-        export_primary_person_afn,
-        export_primary_person_id
+        [Browsable(false)] AltIDToAFN,
+        [Browsable(false)] AltIDToFSID,
+        [Browsable(false)] AltIDToRefNo,
+        [Browsable(false)] FSID,
+        [Browsable(false)] FamilySearchID,
+        [Browsable(false)] FullID,
+        [Browsable(false)] Sibling,
+        [Browsable(false)] UNASSIGNED,
+        [Browsable(false)] UseCAFormat,
+        [Browsable(false)] UseIDOnly,
+        [Browsable(false)] export_primary_fstreeid,
+        [Browsable(false)] export_primary_person_afn,
+        [Browsable(false)] export_primary_person_id
     }
 }

@@ -1,3 +1,4 @@
+using System.ComponentModel;
 namespace Fenvalix.Common
 {
     /// <summary>
@@ -16,6 +17,6 @@ namespace Fenvalix.Common
         /// Takes its value from the text box instead of a record field.
         /// </summary>
         [EnumLabel("Fixed value (entered in the text box)")] Fixed,
-        Default
+        [Browsable(false)] Default
     }
 }

@@ -69,11 +69,6 @@ namespace Fenvalix.Common
         TemplateDocumentList,
         WorkspaceDocumentsList,
         WorkspaceSubjectsList,
-        Census,
-        Communication,
-        Directory,
-        Families,
-        Image,
         Person
     }
 }

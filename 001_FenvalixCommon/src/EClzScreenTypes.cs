@@ -36,6 +36,7 @@ namespace Fenvalix.Common
         ListData,
         RepositoryManagement,
         SourceManagement,
-        SubjectManagement
+        SubjectManagement,
+        sctSources
     }
 }

@@ -21,14 +21,11 @@ namespace Fenvalix.Common
         Fuzzy,
         Hidden,
         Literal,
-        Phrase,
-        Range,
         Range_Fuzzy,
         Range_Strict,
         Recurring,
         Strict,
         TimeSpan,
-        Undetermined,
-        Unknown
+        Undetermined
     }
 }

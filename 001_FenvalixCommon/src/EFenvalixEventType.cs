@@ -83,8 +83,6 @@ namespace Fenvalix.Common
         BuildingDestroyed = 84550614959679256,
         BuildingHistory = 92010092700004715,
         Banns = 117686970429055639,
-        Baptism,
-        Christening,
         Common,
         Consanguinity,
         Coroners,

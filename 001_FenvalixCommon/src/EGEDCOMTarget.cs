@@ -1,3 +1,4 @@
+using System.ComponentModel;
 namespace Fenvalix.Common
 {
     /// <summary>
@@ -9,6 +10,6 @@ namespace Fenvalix.Common
         Generic,
         [EnumLabel("FamilyTreeMaker")]
         FamilyTreeMaker,
-        ExcelXML
+        [Browsable(false)] ExcelXML
     }
 }

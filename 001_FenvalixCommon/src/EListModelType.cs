@@ -49,15 +49,10 @@ namespace Fenvalix.Common
         SourceTaskGridView,
         SubjTaskGridView,
         Subj_InfoRec,
-        OBJECTIVE,
         ObjectiveList,
         ProjectListList,
         RECANALYSISBUILD,
-        RECANALYSISEVENT,
         RECANALYSISEVENTSUBJECT,
-        RECANALYSISFAMILY,
-        RECANALYSISSUBJECT,
-        SEARCHRESULT,
         TaskList
     }
 }

@@ -1,3 +1,4 @@
+using System.ComponentModel;
 namespace Fenvalix.Common
 {
     public enum ENavigation_Class
@@ -34,14 +35,14 @@ namespace Fenvalix.Common
         ncDTMClzGrid,
         [EnumLabel("Media Explorer Grid")]
         ncMediaExplrGrid,
-        Source,
-        SourceReposSelection,
-        SpecialColumns,
-        ViewNavigation,
-        Census,
-        ClassExternal,
-        Template_Group,
-        eNavSourceTemplate,
-        eNavUser
+        [Browsable(false)] Source,
+        [Browsable(false)] SourceReposSelection,
+        [Browsable(false)] SpecialColumns,
+        [Browsable(false)] ViewNavigation,
+        [Browsable(false)] Census,
+        [Browsable(false)] ClassExternal,
+        [Browsable(false)] Template_Group,
+        [Browsable(false)] eNavSourceTemplate,
+        [Browsable(false)] eNavUser
     }
 }

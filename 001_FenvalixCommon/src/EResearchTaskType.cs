@@ -1,3 +1,4 @@
+using System.ComponentModel;
 namespace Fenvalix.Common
 {
     public enum EResearchTaskType
@@ -8,6 +9,6 @@ namespace Fenvalix.Common
         Search,
         Analysis,
         Other,
-        Primary
+        [Browsable(false)] Primary
     }
 }

@@ -1,3 +1,4 @@
+using System.ComponentModel;
 namespace Fenvalix.Common
 {
     public enum ESortType
@@ -13,17 +14,17 @@ namespace Fenvalix.Common
         stLeadingDigits,
         [EnumLabel("DateTime")]
         stDateTime,
-        Ascending,
-        ByPosition,
-        Descending,
-        NoSort,
-        SortByData,
-        SortByDescCode,
-        SortByText,
-        Birthdate,
-        DateSort,
-        Numeric,
-        eNumberSort,
-        eStringSort
+        [Browsable(false)] Ascending,
+        [Browsable(false)] ByPosition,
+        [Browsable(false)] Descending,
+        [Browsable(false)] NoSort,
+        [Browsable(false)] SortByData,
+        [Browsable(false)] SortByDescCode,
+        [Browsable(false)] SortByText,
+        [Browsable(false)] Birthdate,
+        [Browsable(false)] DateSort,
+        [Browsable(false)] Numeric,
+        [Browsable(false)] eNumberSort,
+        [Browsable(false)] eStringSort
     }
 }

@@ -15,7 +15,6 @@ namespace Fenvalix.Common
         Hybrid,
         MODSTYLE,
         ShowTitle,
-        Title,
         TitleFirst,
         TitleThenLabel,
         TitlingAsNormal,

@@ -50,7 +50,6 @@ namespace Fenvalix.Common
         ObjectiveType,
         Person,
         ProjectType,
-        REPOS,
         RepositoriesType,
         RepositoryType,
         SourceType,
@@ -58,8 +57,6 @@ namespace Fenvalix.Common
         SubjectType,
         SubjectsType,
         SyncSubject,
-        TaskType,
-        eInfo,
-        eSrc
+        TaskType
     }
 }

@@ -1,3 +1,4 @@
+using System.ComponentModel;
 namespace Fenvalix.Common
 {
     public enum ETemplateFormatType
@@ -7,14 +8,14 @@ namespace Fenvalix.Common
         /// </summary>
         Form,
         Spreadsheet,
-        DotNetCore,
-        System,
-        licon,
-        Document,
-        DocumentInfo,
-        Document_Detail,
-        Evidential,
-        MPE,
-        Standard
+        [Browsable(false)] DotNetCore,
+        [Browsable(false)] System,
+        [Browsable(false)] licon,
+        [Browsable(false)] Document,
+        [Browsable(false)] DocumentInfo,
+        [Browsable(false)] Document_Detail,
+        [Browsable(false)] Evidential,
+        [Browsable(false)] MPE,
+        [Browsable(false)] Standard
     }
 }

@@ -1,3 +1,4 @@
+using System.ComponentModel;
 namespace Fenvalix.Common
 {
     public enum ETemplateGroupClass
@@ -19,16 +20,16 @@ namespace Fenvalix.Common
         EventAnlys,
         [EnumLabel("Family Analysis")]
         FamilyAnlys,
-        ClassLib,
-        Directory,
-        Document,
-        Group,
-        Insurance,
-        LEO,
-        Military,
-        Org,
-        Register,
-        SSArchive,
-        Vital
+        [Browsable(false)] ClassLib,
+        [Browsable(false)] Directory,
+        [Browsable(false)] Document,
+        [Browsable(false)] Group,
+        [Browsable(false)] Insurance,
+        [Browsable(false)] LEO,
+        [Browsable(false)] Military,
+        [Browsable(false)] Org,
+        [Browsable(false)] Register,
+        [Browsable(false)] SSArchive,
+        [Browsable(false)] Vital
     }
 }

@@ -19,7 +19,6 @@ namespace Fenvalix.Common
         None,
         Reference,
         ResearchEvent,
-        Detail,
         InnerLevel2,
         Investigation,
         InvestigationReport,

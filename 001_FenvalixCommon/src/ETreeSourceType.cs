@@ -13,7 +13,6 @@ namespace Fenvalix.Common
         Family,
         Fenvalix,
         Media,
-        MediaLink,
         None,
         Research,
         SubjectBeh,

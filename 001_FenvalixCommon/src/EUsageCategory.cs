@@ -1,3 +1,4 @@
+using System.ComponentModel;
 namespace Fenvalix.Common
 {
     public enum EUsageCategory
@@ -8,6 +9,6 @@ namespace Fenvalix.Common
         Normal,
         General,
         Remark,
-        ExtendedValue
+        [Browsable(false)] ExtendedValue
     }
 }

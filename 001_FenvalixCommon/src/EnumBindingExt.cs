@@ -29,6 +29,16 @@ namespace Fenvalix.Common
 
         }
         /// <summary>
+        /// Members marked [Browsable(false)] are names other parts switch on, not values a user
+        /// picks, so the pick lists below leave them out.
+        /// </summary>
+        private static bool IsListed(Enum value)
+        {
+            var field = value.GetType().GetField(value.ToString());
+            return field == null || !field.IsDefined(typeof(System.ComponentModel.BrowsableAttribute), false);
+        }
+
+        /// <summary>
         /// Returns the enum's members sorted by label for display, or null when T is a struct but
         /// not an enum.
         /// </summary>
@@ -39,7 +49,7 @@ namespace Fenvalix.Common
             {
                 // Convert.ToInt64 widens any underlying type to long. Members sharing a value are
                 // listed once for each value.
-                return System.Enum.GetValues(enumType).Cast<System.Enum>().Select((value) => new EnumLabelBinder()
+                return System.Enum.GetValues(enumType).Cast<System.Enum>().Where(IsListed).Select((value) => new EnumLabelBinder()
                 {
                     IntValue = Convert.ToInt64(value),
                     Desc = GetLabel(value),
@@ -61,7 +71,7 @@ namespace Fenvalix.Common
             Type enumType = typeof(T);
             if (enumType.IsEnum)
             {
-                return System.Enum.GetValues(enumType).Cast<System.Enum>().Select((value) => new EnumLabelBinder()
+                return System.Enum.GetValues(enumType).Cast<System.Enum>().Where(IsListed).Select((value) => new EnumLabelBinder()
                 {
                     IntValue = Convert.ToInt64(value),
                     Desc = GetLabel(value),

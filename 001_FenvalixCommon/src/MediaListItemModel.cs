@@ -8,6 +8,8 @@ namespace Fenvalix.Common;
 /// </summary>
 public class MediaListItemModel
 {
+    /// <summary>Report template group of media reports.</summary>
+    public const long MEDIA_TEMPLATE_GROUP = 223459395275022184L;
     public long MEDIAID { get; set; }
     public string FILENAME { get; set; }
     public string FILEPATH { get; set; }

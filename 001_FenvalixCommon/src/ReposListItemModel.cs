@@ -12,6 +12,8 @@ namespace Fenvalix.Common
     /// </summary>
     public class ReposListItemModel: BaseListItemModel
     {
+        /// <summary>Report template group of repository reports.</summary>
+        public const long REPOS_TEMPLATE_GROUP = 222189833739529908L;
     
         #region Public
 

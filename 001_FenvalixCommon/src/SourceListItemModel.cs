@@ -11,6 +11,8 @@ namespace Fenvalix.Common
     /// </summary>
     public class SourceListItemModel: BaseListItemModel
     {
+        /// <summary>Report template group of source reports.</summary>
+        public const long SOURCE_TEMPLATE_GROUP = 222189724222748428L;
     
         #region Public
 

@@ -9,6 +9,9 @@ namespace Fenvalix.Common
     /// </summary>
     public class SubjListItemModel : BaseListItemModel
     {
+        /// <summary>Report template group of subject reports; people and businesses share it.</summary>
+        public const long PERSON_TEMPLATE_GROUP = 222189547906090553L;
+        public const long CORP_TEMPLATE_GROUP = PERSON_TEMPLATE_GROUP;
 
         #region Props
 

@@ -49,7 +49,7 @@ namespace Fenvalix.Common
         /// Null and DBNull both map to 0, as does any value whose text is not an int. Callers
         /// therefore cannot tell a missing or unparsable value from a real 0.
         /// </summary>
-        public static int ObjectToInt(object svalue)
+        public static int ObjectToInt(this object svalue)
         {
             if (Convert.IsDBNull(svalue) || (svalue == null))
                 return 0;
@@ -88,7 +88,7 @@ namespace Fenvalix.Common
             return 0;
         }
 
-        public static string ObjectToString(object val)
+        public static string ObjectToString(this object val)
         {
             if (Convert.IsDBNull(val) || (val == null))
                 return "";
@@ -99,7 +99,7 @@ namespace Fenvalix.Common
         /// Doubles each double quote so the text can sit inside a double-quoted string, e.g. a"b
         /// becomes a""b. Null or empty gives "".
         /// </summary>
-        public static string QuoteDoubler(string astr)
+        public static string QuoteDoubler(this string astr)
         {
             if (!string.IsNullOrEmpty(astr))
                 return astr.Replace("\"", "\"\"");

@@ -8,6 +8,10 @@ using System.Collections.ObjectModel;
 using System.Linq;
 using System.Text;
 using System.Windows;
+using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
+using FAMILYASSERTION = Fenvalix.Models.FAMILYASSERTION;
+using INFORMATIONTYPE = Fenvalix.DataAccess.INFORMATIONTYPE;
+using SUBJECTDOCUMENTLINK = Fenvalix.Models.SUBJECTDOCUMENTLINK;
 
 namespace Fenvalix.DataService
 {
@@ -2669,7 +2673,7 @@ namespace Fenvalix.DataService
                         if (subj.SUBJECT1ID != null && subj.SUBJECT1ID <= 0)
                         {
                             long rinId = subj.RIN;
-                            EXTERNALSYNC sy = _dataService.GetDataAccess().GetSyncRecByLinkedID(ESyncType.SUBJECT, rinId.ToString(), PrimaryExtFileID.GetValueOrDefault(), "SYNCID1");
+                            EXTERNALSYNC sy = _dataService.GetDataAccess().GetSyncRecByLinkedID(ESyncType.Subject, rinId.ToString(), PrimaryExtFileID.GetValueOrDefault(), "SYNCID1");
                             if (sy != null)
                             {
                                 subj.SUBJECT1ID = sy.CLOOZID;
@@ -2698,7 +2702,7 @@ namespace Fenvalix.DataService
                     EFamilyRole ownRole = fe.Subjects[extendedFamily.PrimarySubjectID].FamilyRole;
                     // This changes the SubjectInfo stored in the group itself, so the group's own
                     // entry also reads PARTNER afterwards.
-                    fe.Subjects[extendedFamily.PrimarySubjectID].FamilyRole = EFamilyRole.PARTNER;
+                    fe.Subjects[extendedFamily.PrimarySubjectID].FamilyRole = EFamilyRole.Partner;
                     foreach (var sInfo in fe.Subjects)
                     {
                         // A subject already in the composite keeps its first entry and label.
@@ -2709,25 +2713,25 @@ namespace Fenvalix.DataService
                             extendedFamily.CompositeFamily.Subjects.Add(sInfo.Key, sInfo.Value);
                             switch (sInfo.Value.FamilyRole)
                             {
-                                case EFamilyRole.PARTNER:
+                                case EFamilyRole.Partner:
                                     sInfo.Value.RoleDesc = "Self";
                                     break;
-                                case EFamilyRole.PARENT:
-                                    if (ownRole == EFamilyRole.PARENT)
+                                case EFamilyRole.Parent:
+                                    if (ownRole == EFamilyRole.Parent)
                                     {
                                         sInfo.Value.RoleDesc = "Partner";
                                     }
-                                    else if (ownRole == EFamilyRole.CHILD)
+                                    else if (ownRole == EFamilyRole.Child)
                                     {
                                         sInfo.Value.RoleDesc = "Parent";
                                     }
                                     break;
-                                case EFamilyRole.CHILD:
-                                    if (ownRole == EFamilyRole.PARENT)
+                                case EFamilyRole.Child:
+                                    if (ownRole == EFamilyRole.Parent)
                                     {
                                         sInfo.Value.RoleDesc = "Child";
                                     }
-                                    else if (ownRole == EFamilyRole.CHILD)
+                                    else if (ownRole == EFamilyRole.Child)
                                     {
                                         sInfo.Value.RoleDesc = "Sibling";
                                     }
@@ -2749,10 +2753,10 @@ namespace Fenvalix.DataService
         private bool SetupExternalData(long? PrimaryExternalFileID)
         {
             // check on having an external file designated
-            EFileInterfaceType externalType = EFileInterfaceType.NONE;
+            EFileInterfaceType externalType = EFileInterfaceType.None;
             string externalPath = "No primary external file is designated!";
 
-            if ((PrimaryExternalFileID == null) && (externalType == EFileInterfaceType.NONE))
+            if ((PrimaryExternalFileID == null) && (externalType == EFileInterfaceType.None))
             {
                 LogUtil.Log("External family load aborted, no Primary external file.", ELogPriority.INFO, null);
                 return false;
@@ -2769,7 +2773,7 @@ namespace Fenvalix.DataService
                 this._dialogService.ShowExceptionMessage("An error occurred while trying to retrieve information about the external file.",
                     "Contact support@helpdesk.example", ex, true, null);
                 PrimaryExternalFileID = null;
-                externalType = EFileInterfaceType.NONE;
+                externalType = EFileInterfaceType.None;
                 return false;
             }
 
@@ -2787,7 +2791,7 @@ namespace Fenvalix.DataService
             {
                 LogUtil.Log(String.Format("ExtTrfrVM.InitExternalDataService: ExtDataService.Initialize failed. Type: {0}  File: {1}", externalType.ToString(), externalPath), ELogPriority.INFO, null);
                 PrimaryExternalFileID = null;
-                externalType = EFileInterfaceType.NONE;
+                externalType = EFileInterfaceType.None;
                 return false;
             }
             _ExtDBAccess = this._ExtDBService.GetExtOtherDataAccess();
@@ -2813,7 +2817,7 @@ namespace Fenvalix.DataService
                     {
                         if (!extFamMembers.ContainsKey(item.Key))
                         {
-                            EXTERNALSYNC link = _dataService.GetDataAccess().GetSyncsByIDandFile(ESyncType.SUBJECT, item.Key, PrimaryExtFileID.GetValueOrDefault());
+                            EXTERNALSYNC link = _dataService.GetDataAccess().GetSyncsByIDandFile(ESyncType.Subject, item.Key, PrimaryExtFileID.GetValueOrDefault());
                             if (link != null)
                             {
                                 extFamMembers.Add(item.Key, link.SYNCID1);
@@ -2846,7 +2850,7 @@ namespace Fenvalix.DataService
             foreach (Fenvalix.DataService.Wrappers.AssertedTargetModelVM member in familyTarget.SubGroups)
             {
                 SubjectInfo info = new SubjectInfo();
-                info.FamilyRole = (member.PARENTCHILD == EParentChild.PARENT) ? EFamilyRole.PARENT : EFamilyRole.CHILD;
+                info.FamilyRole = (member.PARENTCHILD == EParentChild.Parent) ? EFamilyRole.Parent : EFamilyRole.Child;
                 info.RoleDesc = member.Role1;
                 info.Name = $"{member.SubjectName} ({member.BMD})";
                 info.SubjectID = member.SUBJECT1ID == null ? 0 : (long)member.SUBJECT1ID;

@@ -1,6 +1,5 @@
 namespace Fenvalix.DataService
 {
-    using DevExpress.Utils.Zip;
     using System;
     using System.Windows;
     using System.Windows.Controls;
@@ -10,14 +9,9 @@ namespace Fenvalix.DataService
 
     using Fenvalix.Common;
 
-    using Fenvalix.DataAccess.Database.Managers;
     using Fenvalix.DataService.Wrappers;
-    using Fenvalix.DataAccess.Database.Models;
-    using DevExpress.Data.Linq;
-    using Fenvalix.Common.Utils;
     using Fenvalix.DataAccess;
     using Fenvalix.AccessSupport;
-    using Fenvalix.Models.DatabaseDefinition.Models;
     using DevExpress.Xpf.Printing;
     using DevExpress.XtraReports.UI;
 
@@ -31,7 +25,7 @@ namespace Fenvalix.DataService
         public void PrepareDetailData(bool IsLink, bool CopyModeOn, dynamic prevRec, dynamic newRec)
         {
             long subjType = 0;
-            ESubjectType subjecttype = ESubjectType.All;
+            ESubjectType subjecttype = ESubjectType.ALL;
             // A missing or non-numeric SUBJECTTYPE leaves the type as All, so the All rules below
             // apply.
             if (Int64.TryParse(newRec["SUBJECTTYPE"].ToString(), out subjType))
@@ -116,7 +110,7 @@ namespace Fenvalix.DataService
 							}
 							break;
 
-							case ESubjectType.All:
+							case ESubjectType.ALL:
 							{
 								if (field.INFOTYPECODE == (long)EDetailInfoTypes.ConnectionName) 								
 									newRec.Surname = prevRec[infodesccode];								
@@ -128,7 +122,7 @@ namespace Fenvalix.DataService
 					// Incrementing applies only to fields for all subject types or for this
 					// record's type. Copying has no such check, and it runs first, so a field that
 					// was just copied is no longer empty and is not incremented.
-					if (field.SUBJECTTYPE == (long)ESubjectType.All || field.SUBJECTTYPE == (long)subjecttype)
+					if (field.SUBJECTTYPE == (long)ESubjectType.ALL || field.SUBJECTTYPE == (long)subjecttype)
 						if (CopyModeOn && field.INCREMENT && !(field.IsRepeatingField && fieldset.Page > 0) && !IsSpecial && string.IsNullOrEmpty(newRec[infodesccode].ToString()))                        
 							newRec[infodesccode] = IncrementStringValue(prevRec[infodesccode].ToString());						                    
 				}

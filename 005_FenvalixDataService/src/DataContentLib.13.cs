@@ -7,12 +7,9 @@ using Fenvalix.AccessSupport;
 using Fenvalix.Common;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
-using Fenvalix.Models.Filters;
-using Key = Fenvalix.Models.PAGELAYOUT;
-using Fenvalix.DataService.Wrappers.AuditFlow;
-using Fenvalix.Models.Auditing;
-using Fenvalix.Models.Search;
-using static Fenvalix.Models.SEARCHPARM;
+using DOCUMENTDETAILSCONTENT = Fenvalix.Models.DOCUMENTDETAILSCONTENT;
+using SUBJECT = Fenvalix.Models.SUBJECT;
+using SUBJECTDOCUMENTLINK = Fenvalix.Models.SUBJECTDOCUMENTLINK;
 namespace Fenvalix.DataService
 {
     public partial class DataContentLib

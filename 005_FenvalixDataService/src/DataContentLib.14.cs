@@ -1,6 +1,5 @@
 namespace Fenvalix.DataService
 {
-    using Fenvalix.AccessSupport.QueryFilter;
     using Fenvalix.Common;
     using Fenvalix.DataAccess;
     using Fenvalix.DataService.Wrappers;
@@ -9,6 +8,9 @@ namespace Fenvalix.DataService
     using System;
     using System.Collections.Generic;
     using System.Windows;
+    using DOCUMENTDETAILSCONTENT = Fenvalix.Models.DOCUMENTDETAILSCONTENT;
+    using SUBJECT = Fenvalix.Models.SUBJECT;
+    using SUBJECTDOCUMENTLINK = Fenvalix.Models.SUBJECTDOCUMENTLINK;
 
     public partial class DataContentLib
     {

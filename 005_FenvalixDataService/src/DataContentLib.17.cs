@@ -15,6 +15,7 @@ namespace Fenvalix.DataService
     using Fenvalix.DataService.Wrappers;
     using Fenvalix.AccessSupport;
     using Fenvalix.Models;
+    using DOCUMENTCOMMONCONTENT = Fenvalix.Models.DOCUMENTCOMMONCONTENT;
 
     public partial class DataContentLib
     {

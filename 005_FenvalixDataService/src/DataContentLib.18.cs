@@ -7,6 +7,8 @@ using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.DataAccess;
 using LogUtil = Fenvalix.Common.LogUtil;
+using DOCUMENTCOMMONCONTENT = Fenvalix.Models.DOCUMENTCOMMONCONTENT;
+using PLACEFORMATINFOTYPELINK = Fenvalix.Models.PLACEFORMATINFOTYPELINK;
 
 namespace Fenvalix.DataService
 {

@@ -6,6 +6,8 @@ using Fenvalix.Common;
 using Fenvalix.Models;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService.Wrappers;
+using DOCUMENTCOMMONCONTENT = Fenvalix.Models.DOCUMENTCOMMONCONTENT;
+using PLACEFORMATINFOTYPELINK = Fenvalix.Models.PLACEFORMATINFOTYPELINK;
 
 namespace Fenvalix.DataService
 {

@@ -5,6 +5,12 @@ using Fenvalix.Models;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using EVENT = Fenvalix.DataAccess.EVENT;
+using EVENTASSERTION = Fenvalix.DataAccess.EVENTASSERTION;
+using FAMILYASSERTION = Fenvalix.DataAccess.FAMILYASSERTION;
+using FAMILYGROUP = Fenvalix.DataAccess.FAMILYGROUP;
+using SUBJECTGROUP = Fenvalix.DataAccess.SUBJECTGROUP;
+using SUBJECTGROUPASSERTION = Fenvalix.DataAccess.SUBJECTGROUPASSERTION;
 
 namespace Fenvalix.DataService
 {

@@ -9,6 +9,9 @@ using Fenvalix.DataAccess;
 using Fenvalix.AccessSupport;
 using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
+using DOCUMENTDETAILSCONTENT = Fenvalix.Models.DOCUMENTDETAILSCONTENT;
+using LISTVALUELOOKUP = Fenvalix.Models.LISTVALUELOOKUP;
+using PLACEPART = Fenvalix.Models.PLACEPART;
 
 
 namespace Fenvalix.DataService

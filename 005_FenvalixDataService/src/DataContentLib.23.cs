@@ -7,6 +7,11 @@ namespace Fenvalix.DataService
     using System;
     using System.Collections.Generic;
     using System.Linq;
+    using SOURCE = Fenvalix.Models.SOURCE;
+    using SOURCEFIELDCONTENT = Fenvalix.Models.SOURCEFIELDCONTENT;
+    using DOCUMENTDETAILSCONTENT = Fenvalix.Models.DOCUMENTDETAILSCONTENT;
+    using LISTVALUELOOKUP = Fenvalix.Models.LISTVALUELOOKUP;
+    using PLACEPART = Fenvalix.Models.PLACEPART;
   
     /// <summary>
     /// <strong>DataService.DataContentLib</strong> is a library class used for all document actions including managing unsaved document content.
@@ -446,10 +451,10 @@ namespace Fenvalix.DataService
 
                 switch (editorContext)
                 {
-                    case EEditorContext.DOCUMENT:
+                    case EEditorContext.Document:
                         CurrentDocumentVM.SOURCE = newSourceVM;
                         break;
-                    case EEditorContext.SOURCE:
+                    case EEditorContext.Source:
                     case EEditorContext.STANDALONE:
                         // In source and standalone editing the current source is replaced only
                         // when one is open; with none open the new VM is still returned to the

@@ -14,7 +14,6 @@ namespace Fenvalix.DataService
     public partial class DataContentLib
     {
 
-        private IDataService DataSvc { get; set; }
 
         //---------------------------------------------------------
         // Get the source content text values for a portion of the source content fields

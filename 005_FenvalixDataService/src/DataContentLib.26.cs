@@ -8,8 +8,9 @@ using System.Windows;
 using DevExpress.Mvvm;
 using System;
 using System.Linq;
-using DevExpress.Xpf.Core.Native;
 using System.Globalization;
+using REPOSITORY = Fenvalix.Models.REPOSITORY;
+using SOURCE = Fenvalix.Models.SOURCE;
 
 namespace Fenvalix.DataService
 {
@@ -372,7 +373,7 @@ namespace Fenvalix.DataService
                 foreach (AssertedTargetModel atModel in subModel.Families)
                 {                    
                     // A missing DOCUMENTID is looked up as 0, which finds no document media.
-                    atModel.MediaLinks = GetMediaLinks(atModel.DOCUMENTID ?? 0, EMediaOwnerType.Document);
+                    atModel.MediaLinks = GetMediaLinks(atModel.DOCUMENTID ?? 0, EMediaOwnerType.DOCUMENT);
                     atModel.CreatedBy = this.GetResearcher(atModel.CREATEDBYID).NAME;
                     atModel.UpdatedBy = this.GetResearcher(atModel.UPDATEDBYID).NAME;
 
@@ -654,15 +655,15 @@ namespace Fenvalix.DataService
 
         private void FillMediaLinks(DocumentDataModel docModel)
         {
-            docModel.MediaLinks = GetMediaLinks(docModel.DocumentID, EMediaOwnerType.Document);
+            docModel.MediaLinks = GetMediaLinks(docModel.DocumentID, EMediaOwnerType.DOCUMENT);
         }
         private void FillMediaLinks(SOURCE srcModel)
         {
-            srcModel.SourceMediaLinks = GetMediaLinks(srcModel.SOURCEID, EMediaOwnerType.Source);
+            srcModel.SourceMediaLinks = GetMediaLinks(srcModel.SOURCEID, EMediaOwnerType.SOURCE);
         }
         private void FillMediaLinks(REPOSITORY reposModel)
         {
-            reposModel.ReposMediaLinks = GetMediaLinks(reposModel.REPOSITORYID, EMediaOwnerType.Repository);
+            reposModel.ReposMediaLinks = GetMediaLinks(reposModel.REPOSITORYID, EMediaOwnerType.REPOSITORY);
         }
 
         private List<MediaLinkModel> GetMediaLinks(long attachID, EMediaOwnerType attachType)

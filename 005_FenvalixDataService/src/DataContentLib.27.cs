@@ -329,7 +329,7 @@ namespace Fenvalix.DataService
             // checked, so duplicates are allowed there.
             switch (hosttype)
             {
-                case EMediaOwnerType.Document:
+                case EMediaOwnerType.DOCUMENT:
                     msg = "This file is already linked to this document.";
                     foreach (MediaLinkModelVM item in mediaLinks)
                     {
@@ -352,7 +352,7 @@ namespace Fenvalix.DataService
                         }
                     }
                     break;
-                case EMediaOwnerType.Source:
+                case EMediaOwnerType.SOURCE:
                     msg = "This file is already linked to this source.";
                     foreach (MediaLinkModelVM item in mediaLinks)
                     {
@@ -375,7 +375,7 @@ namespace Fenvalix.DataService
                         }
                     }
                     break;
-                case EMediaOwnerType.Repository:
+                case EMediaOwnerType.REPOSITORY:
                     msg = "This file is already linked to this repository.";
                     foreach (MediaLinkModelVM item in mediaLinks)
                     {

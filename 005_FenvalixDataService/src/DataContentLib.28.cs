@@ -14,6 +14,9 @@ using System.Text;
 using System.Collections.ObjectModel;
 using System.ComponentModel.DataAnnotations;
 using System.Diagnostics.CodeAnalysis;
+using FAMILYASSERTION = Fenvalix.Models.FAMILYASSERTION;
+using FAMILYGROUP = Fenvalix.DataAccess.FAMILYGROUP;
+using SUBJECT = Fenvalix.DataAccess.SUBJECT;
 
 namespace Fenvalix.DataService {
     /* Supporting methods used for managing Fenvalix database contents.

@@ -7,6 +7,13 @@ using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
+using EVENT = Fenvalix.DataAccess.EVENT;
+using EVENTASSERTION = Fenvalix.DataAccess.EVENTASSERTION;
+using FAMILYASSERTION = Fenvalix.DataAccess.FAMILYASSERTION;
+using FAMILYGROUP = Fenvalix.DataAccess.FAMILYGROUP;
+using ROLELOOKUP = Fenvalix.Models.ROLELOOKUP;
+using SUBJECTGROUP = Fenvalix.DataAccess.SUBJECTGROUP;
+using SUBJECTGROUPASSERTION = Fenvalix.DataAccess.SUBJECTGROUPASSERTION;
 
 
 namespace Fenvalix.DataService

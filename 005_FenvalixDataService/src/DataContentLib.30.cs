@@ -139,7 +139,7 @@ namespace Fenvalix.DataService
 
         // This runs with -1 for new repositories, so task and media data are also requested for
         // unsaved ones.
-        modelReposyront.Tasks = GetTaskPanelData(modelReposyront.REPOSITORYID, EEditorContext.repository, EResearchTargetType.repository);
+        modelReposyront.Tasks = GetTaskPanelData(modelReposyront.REPOSITORYID, EEditorContext.Repository, EResearchTargetType.repository);
 
         FillMediaLinks(modelReposyront);
 
@@ -301,7 +301,7 @@ namespace Fenvalix.DataService
             // any step stops the remaining steps and shows the missing-record message.
             DataSvc.GetDataAccess().DeleteRecord<DataAccess.REPOSITORY>(reposVM.REPOSITORYID);
             DeleteMediaLinks(reposVM.ReposMediaLinks);
-            ClearSyncLinks(reposVM.REPOSITORYID, ESyncType.repository);
+            ClearSyncLinks(reposVM.REPOSITORYID, ESyncType.Repository);
             }
         catch (Exception e)
             {
@@ -496,7 +496,7 @@ namespace Fenvalix.DataService
              else 
                 {
                 Messenger.Default.Send<UserMessage>(new UserMessage { Message = "" });
-                LogUtil.Log("DataService.SaveCurrentResearchObjective: CurrentResearchObjective was null.", ELogPriority.error);
+                LogUtil.Log("DataService.SaveCurrentResearchObjective: CurrentResearchObjective was null.", ELogPriority.Error);
                 }
            }
         catch (Exception e)

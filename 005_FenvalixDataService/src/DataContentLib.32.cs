@@ -5,15 +5,11 @@ using System.Data.Common;
 using System.Linq;
 using System.Windows;
 using Fenvalix.Common;
-using Fenvalix.DataService.WindowService;
 using Fenvalix.DataAccess;
 using System.Windows.Controls;
 
-using FENVALIX.FileSys;
 using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.Templates;
-using FENVALIX.DataSys;
 using Fenvalix.AccessSupport;
 using System.Linq.Expressions;
 using DevExpress.Mvvm;

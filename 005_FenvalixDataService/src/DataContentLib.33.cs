@@ -11,7 +11,9 @@ namespace Fenvalix.DataService
     using System.Linq;
     using System.Data;
     using System.Windows;
-    using DevExpress.XtraCharts;
+    using SOURCECATEGORYLOOKUP = Fenvalix.Models.SOURCECATEGORYLOOKUP;
+    using SOURCEFIELDCONTENT = Fenvalix.Models.SOURCEFIELDCONTENT;
+    using SOURCETEMPLATE = Fenvalix.Models.SOURCETEMPLATE;
 
     public partial class DataContentLib
     {

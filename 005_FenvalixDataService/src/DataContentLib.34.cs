@@ -16,9 +16,8 @@ using SOURCETYPELOOKUP = Fenvalix.Models.SOURCETYPELOOKUP;
 
 namespace Fenvalix.DataService
 {
-    public class DataContentLib
+    public partial class DataContentLib
     {
-        IDataService DataSvc { get; set; }
 
        
 

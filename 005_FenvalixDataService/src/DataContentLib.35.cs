@@ -6,6 +6,7 @@ using Fenvalix.DataService.Wrappers;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using SOURCEFIELDDESCRIPTOR = Fenvalix.Models.SOURCEFIELDDESCRIPTOR;
 
 namespace Fenvalix.DataService
 {

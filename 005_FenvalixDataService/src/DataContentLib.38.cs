@@ -104,7 +104,7 @@ namespace Fenvalix.DataService
 
                 // Media links are looked up with the document as owner type, so links owned by the
                 // subject are not included here.
-                doc.MediaLinks = DataSvc.GetMediaLinksForOwner(doc.DOCUMENTID.GetValueOrDefault(), EMediaOwnerType.Document);
+                doc.MediaLinks = DataSvc.GetMediaLinksForOwner(doc.DOCUMENTID.GetValueOrDefault(), EMediaOwnerType.DOCUMENT);
                 docs.Add(doc);
             }
             return docs;

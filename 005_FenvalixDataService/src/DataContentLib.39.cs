@@ -15,6 +15,7 @@ using System.Linq;
 using System.Runtime.Remoting.Channels;
 using System.Windows;
 using System.Windows.Documents;
+using SUBJECT = Fenvalix.Models.SUBJECT;
 
 namespace Fenvalix.DataService
 {

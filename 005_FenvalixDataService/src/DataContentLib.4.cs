@@ -12,6 +12,12 @@ using Fenvalix.Common;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
+using EVENT = Fenvalix.Models.EVENT;
+using EVENTASSERTION = Fenvalix.Models.EVENTASSERTION;
+using FAMILYASSERTION = Fenvalix.Models.FAMILYASSERTION;
+using FAMILYGROUP = Fenvalix.Models.FAMILYGROUP;
+using SUBJECTGROUP = Fenvalix.Models.SUBJECTGROUP;
+using SUBJECTGROUPASSERTION = Fenvalix.Models.SUBJECTGROUPASSERTION;
 
 namespace Fenvalix.DataService
 {

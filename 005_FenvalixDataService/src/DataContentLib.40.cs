@@ -8,6 +8,7 @@ using Fenvalix.DataAccess;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using DevExpress.XtraPrinting;
+using SUBJECTDOCUMENTLINK = Fenvalix.DataAccess.SUBJECTDOCUMENTLINK;
 
 namespace Fenvalix.DataService
 {

@@ -1,7 +1,6 @@
 using Fenvalix.Common;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
-using DevExpress.Data.Linq.Helpers;
 using DevExpress.Mvvm;
 using System;
 using System.Collections.Generic;

@@ -1,10 +1,10 @@
-using Fenvalix.DataService.BLLs;
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
 using System.Collections.Generic;
 using System.Linq;
 using Fenvalix.Common;
 using Fenvalix.DataService.Wrappers;
+using SEARCHRESULTLINK = Fenvalix.Models.SEARCHRESULTLINK;
 
 namespace Fenvalix.DataService
 {

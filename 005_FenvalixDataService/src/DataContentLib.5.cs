@@ -7,6 +7,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Linq;
 using Fenvalix.DataService.Wrappers;
+using SOURCE = Fenvalix.Models.SOURCE;
 
 namespace Fenvalix.DataService
 {

@@ -2,14 +2,8 @@
 using Fenvalix.AccessSupport;
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
-using Fenvalix.DataService.DataModels;
-using Fenvalix.DataService.Helpers;
-using Fenvalix.DataService.StatementLib.Core;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
-using DevExpress.Export.Xl;
-using DevExpress.Mvvm.POCO;
-using DevExpress.XtraPivotGrid.Data;
 using Newtonsoft.Json;
 using System;
 using System.Collections.Generic;
@@ -17,6 +11,9 @@ using System.Diagnostics.CodeAnalysis;
 using System.Linq;
 using System.Windows;
 using System.Windows.Threading;
+using DOCUMENT = Fenvalix.DataAccess.DOCUMENT;
+using DOCUMENTCOMMONCONTENT = Fenvalix.Models.DOCUMENTCOMMONCONTENT;
+using TEMPLATE = Fenvalix.DataAccess.TEMPLATE;
 
 namespace Fenvalix.DataService
 {
@@ -113,7 +110,7 @@ namespace Fenvalix.DataService
         if (!doc.EVENTTYPECODE.HasValue)
           doc.EVENTTYPECODE = this._TemplateLib.GetTemplateVM().EVENTTYPECODE;
         doc.CUSTOMCOLUMNS = "";
-        doc.Tasks = DataContentLib.GetTaskPanelData(doc.DocumentID, EEditorContext.DETAIL, EResearchTargetType.NA);
+        doc.Tasks = this.GetTaskPanelData(doc.DocumentID, EEditorContext.DETAIL, EResearchTargetType.NA);
         this.NewCommonContent(doc, commonContent);
       }
       else
@@ -270,7 +267,7 @@ namespace Fenvalix.DataService
         doc.DISPLAYONEDIT = displayOnEditId;
         this.FillDocEvents(doc);
         this.FillDocFamilies(doc);
-        doc.Tasks = DataContentLib.GetTaskPanelData(doc.DocumentID, EEditorContext.DETAIL, EResearchTargetType.NA);
+        doc.Tasks = this.GetTaskPanelData(doc.DocumentID, EEditorContext.DETAIL, EResearchTargetType.NA);
       }
       DocumentDataModelVM documentModel = new DocumentDataModelVM(doc)
       {
@@ -306,54 +303,54 @@ namespace Fenvalix.DataService
       // Overwrites the detail rows and subject models for the current subject with its live
       // values. Edits made to that subject elsewhere then show here, even if the stored document
       // copy is older.
-      if (DataContentLib.CurrentSubjectVM != null)
+      if (this.CurrentSubjectVM != null)
       {
-        string cstr = TextUtils.BuildFullName(DataContentLib.CurrentSubjectVM.SUBJECT.Name1, DataContentLib.CurrentSubjectVM.SUBJECT.Name2, DataContentLib.CurrentSubjectVM.SUBJECT.Name3, DataContentLib.CurrentSubjectVM.SUBJECT.Name4, (ESubjectType) DataContentLib.CurrentSubjectVM.SUBJECT.SUBJECTTYPE);
-        string altIDstr = DataContentLib.CurrentSubjectVM.SUBJECT.SUBJECTID.ToString();
+        string cstr = TextUtils.BuildFullName(this.CurrentSubjectVM.SUBJECT.Name1, this.CurrentSubjectVM.SUBJECT.Name2, this.CurrentSubjectVM.SUBJECT.Name3, this.CurrentSubjectVM.SUBJECT.Name4, (ESubjectType) this.CurrentSubjectVM.SUBJECT.SUBJECTTYPE);
+        string altIDstr = this.CurrentSubjectVM.SUBJECT.SUBJECTID.ToString();
         foreach (dynamic detailRec in documentModel.DetailContent.Records)
         {
           // Detail rows hold SUBJECTID as text, so the match is by ordinal string comparison
           // against the id's ToString form.
           if (string.Compare(detailRec["SUBJECTID"], altIDstr) == 0)
           {
-            detailRec["ALTERNATEID"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ALTERNATEID);
-            detailRec["NAME"] = DataContentLib.TextToObject(cstr);
-            detailRec["Name1"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.Name1);
-            detailRec["Name2"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.Name2);
-            detailRec["Name3"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.Name3);
-            detailRec["Name4"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.Name4);
-            detailRec["ALIAS"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ALIAS);
-            detailRec["NICKNAME"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.NICKNAME);
-            detailRec["ALTFIELD1"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ALTFIELD1);
-            detailRec["ALTFIELD2"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ALTFIELD2);
-            detailRec["EVENT1DATE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.EVENT1DATE);
-            detailRec["EVENT1LOCATION"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.EVENT1LOCATION);
-            detailRec["EVENT2DATE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.EVENT2DATE);
-            detailRec["EVENT2LOCATION"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.EVENT2LOCATION);
-            detailRec["EVENT3DATE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.EVENT3DATE);
-            detailRec["EVENT3LOCATION"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.EVENT3LOCATION);
-            detailRec["ADM0PLACE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ADM0PLACE);
-            detailRec["ADM1PLACE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ADM1PLACE);
-            detailRec["ADM2PLACE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ADM2PLACE);
-            detailRec["ADM3PLACE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ADM3PLACE);
-            detailRec["ADM4PLACE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ADM4PLACE);
-            detailRec["ADM5PLACE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ADM5PLACE);
-            detailRec["PLACELATITUDE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.PLACELATITUDE);
-            detailRec["PLACELONGITUDE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.PLACELONGITUDE);
-            detailRec["EXTRA1"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.EXTRA1);
-            detailRec["EXTRA2"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.EXTRA2);
-            detailRec["EXTRA3"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.EXTRA3);
-            detailRec["ENTITYTYPE"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ENTITYTYPE);
-            detailRec["DESCRIPTION"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.DESCRIPTION);
-            detailRec["OTHERSURNAMES"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.OTHERSURNAMES);
-            detailRec["MARRIEDNAMES"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.MARRIEDNAMES);
-            detailRec["SEX"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.SEX);
+            detailRec["ALTERNATEID"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ALTERNATEID);
+            detailRec["NAME"] = this.TextToObject(cstr);
+            detailRec["Name1"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.Name1);
+            detailRec["Name2"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.Name2);
+            detailRec["Name3"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.Name3);
+            detailRec["Name4"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.Name4);
+            detailRec["ALIAS"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ALIAS);
+            detailRec["NICKNAME"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.NICKNAME);
+            detailRec["ALTFIELD1"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ALTFIELD1);
+            detailRec["ALTFIELD2"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ALTFIELD2);
+            detailRec["EVENT1DATE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.EVENT1DATE);
+            detailRec["EVENT1LOCATION"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.EVENT1LOCATION);
+            detailRec["EVENT2DATE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.EVENT2DATE);
+            detailRec["EVENT2LOCATION"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.EVENT2LOCATION);
+            detailRec["EVENT3DATE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.EVENT3DATE);
+            detailRec["EVENT3LOCATION"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.EVENT3LOCATION);
+            detailRec["ADM0PLACE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ADM0PLACE);
+            detailRec["ADM1PLACE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ADM1PLACE);
+            detailRec["ADM2PLACE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ADM2PLACE);
+            detailRec["ADM3PLACE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ADM3PLACE);
+            detailRec["ADM4PLACE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ADM4PLACE);
+            detailRec["ADM5PLACE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ADM5PLACE);
+            detailRec["PLACELATITUDE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.PLACELATITUDE);
+            detailRec["PLACELONGITUDE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.PLACELONGITUDE);
+            detailRec["EXTRA1"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.EXTRA1);
+            detailRec["EXTRA2"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.EXTRA2);
+            detailRec["EXTRA3"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.EXTRA3);
+            detailRec["ENTITYTYPE"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ENTITYTYPE);
+            detailRec["DESCRIPTION"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.DESCRIPTION);
+            detailRec["OTHERSURNAMES"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.OTHERSURNAMES);
+            detailRec["MARRIEDNAMES"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.MARRIEDNAMES);
+            detailRec["SEX"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.SEX);
             // ISLIVING is stored as "1" or "0" for the picker value type rather than as a bool.
-            detailRec["ISLIVING"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.ISLIVING ? "1" : "0", EInfoValueType.DYNLIBPICKER);
-            detailRec["REMARKS"] = DataContentLib.TextToObject(DataContentLib.CurrentSubjectVM.SUBJECT.REMARKS);
+            detailRec["ISLIVING"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.ISLIVING ? "1" : "0", EInfoValueType.DYNLIBPICKER);
+            detailRec["REMARKS"] = this.TextToObject(this.CurrentSubjectVM.SUBJECT.REMARKS);
             // Example: a full name "Smith, John" with id 42 gives the header "Smith, John  [42]",
             // with two spaces before the bracket.
-            detailRec["ROWHEADER"] = DataContentLib.TextToObject($"{cstr}  [{altIDstr}]");
+            detailRec["ROWHEADER"] = this.TextToObject($"{cstr}  [{altIDstr}]");
             // These rows were just refreshed from the subject itself, so copy-from-source is
             // turned off for them.
             detailRec["COPYSOURCE"] = false;
@@ -372,45 +369,45 @@ namespace Fenvalix.DataService
         // The subject models get the sort dates as well, which the detail rows above do not carry.
         foreach (DocumentSubjectModelVM docSubject in documentModel.DocSubjects)
         {
-          if (docSubject.Subject.SUBJECTID == DataContentLib.CurrentSubjectVM.SUBJECT.SUBJECTID)
+          if (docSubject.Subject.SUBJECTID == this.CurrentSubjectVM.SUBJECT.SUBJECTID)
           {
             docSubject.NAME = cstr;
-            docSubject.Subject.Name1 = DataContentLib.CurrentSubjectVM.SUBJECT.Name1;
-            docSubject.Subject.Name2 = DataContentLib.CurrentSubjectVM.SUBJECT.Name2;
-            docSubject.Subject.Name3 = DataContentLib.CurrentSubjectVM.SUBJECT.Name3;
-            docSubject.Subject.Name4 = DataContentLib.CurrentSubjectVM.SUBJECT.Name4;
-            docSubject.Subject.ALTERNATEID = DataContentLib.CurrentSubjectVM.SUBJECT.ALTERNATEID;
-            docSubject.Subject.ALIAS = DataContentLib.CurrentSubjectVM.SUBJECT.ALIAS;
-            docSubject.Subject.NICKNAME = DataContentLib.CurrentSubjectVM.SUBJECT.NICKNAME;
-            docSubject.Subject.ALTFIELD1 = DataContentLib.CurrentSubjectVM.SUBJECT.ALTFIELD1;
-            docSubject.Subject.ALTFIELD2 = DataContentLib.CurrentSubjectVM.SUBJECT.ALTFIELD2;
-            docSubject.Subject.EVENT1DATE = DataContentLib.CurrentSubjectVM.SUBJECT.EVENT1DATE;
-            docSubject.Subject.EVENT1LOCATION = DataContentLib.CurrentSubjectVM.SUBJECT.EVENT1LOCATION;
-            docSubject.Subject.EVENT1SORTDATE = DataContentLib.CurrentSubjectVM.SUBJECT.EVENT1SORTDATE;
-            docSubject.Subject.EVENT2DATE = DataContentLib.CurrentSubjectVM.SUBJECT.EVENT2DATE;
-            docSubject.Subject.EVENT2LOCATION = DataContentLib.CurrentSubjectVM.SUBJECT.EVENT2LOCATION;
-            docSubject.Subject.EVENT2SORTDATE = DataContentLib.CurrentSubjectVM.SUBJECT.EVENT2SORTDATE;
-            docSubject.Subject.EVENT3DATE = DataContentLib.CurrentSubjectVM.SUBJECT.EVENT3DATE;
-            docSubject.Subject.EVENT3LOCATION = DataContentLib.CurrentSubjectVM.SUBJECT.EVENT3LOCATION;
-            docSubject.Subject.EVENT3SORTDATE = DataContentLib.CurrentSubjectVM.SUBJECT.EVENT3SORTDATE;
-            docSubject.Subject.PLACELATITUDE = DataContentLib.CurrentSubjectVM.SUBJECT.PLACELATITUDE;
-            docSubject.Subject.PLACELONGITUDE = DataContentLib.CurrentSubjectVM.SUBJECT.PLACELONGITUDE;
-            docSubject.Subject.ADM0PLACE = DataContentLib.CurrentSubjectVM.SUBJECT.ADM0PLACE;
-            docSubject.Subject.ADM1PLACE = DataContentLib.CurrentSubjectVM.SUBJECT.ADM1PLACE;
-            docSubject.Subject.ADM2PLACE = DataContentLib.CurrentSubjectVM.SUBJECT.ADM2PLACE;
-            docSubject.Subject.ADM3PLACE = DataContentLib.CurrentSubjectVM.SUBJECT.ADM3PLACE;
-            docSubject.Subject.ADM4PLACE = DataContentLib.CurrentSubjectVM.SUBJECT.ADM4PLACE;
-            docSubject.Subject.ADM5PLACE = DataContentLib.CurrentSubjectVM.SUBJECT.ADM5PLACE;
-            docSubject.Subject.OTHERSURNAMES = DataContentLib.CurrentSubjectVM.SUBJECT.OTHERSURNAMES;
-            docSubject.Subject.MARRIEDNAMES = DataContentLib.CurrentSubjectVM.SUBJECT.MARRIEDNAMES;
-            docSubject.Subject.SEX = DataContentLib.CurrentSubjectVM.SUBJECT.SEX;
-            docSubject.Subject.ISLIVING = DataContentLib.CurrentSubjectVM.SUBJECT.ISLIVING;
-            docSubject.Subject.REMARKS = DataContentLib.CurrentSubjectVM.SUBJECT.REMARKS;
-            docSubject.Subject.EXTRA1 = DataContentLib.CurrentSubjectVM.SUBJECT.EXTRA1;
-            docSubject.Subject.EXTRA2 = DataContentLib.CurrentSubjectVM.SUBJECT.EXTRA2;
-            docSubject.Subject.EXTRA3 = DataContentLib.CurrentSubjectVM.SUBJECT.EXTRA3;
-            docSubject.Subject.DESCRIPTION = DataContentLib.CurrentSubjectVM.SUBJECT.DESCRIPTION;
-            docSubject.Subject.ENTITYTYPE = DataContentLib.CurrentSubjectVM.SUBJECT.ENTITYTYPE;
+            docSubject.Subject.Name1 = this.CurrentSubjectVM.SUBJECT.Name1;
+            docSubject.Subject.Name2 = this.CurrentSubjectVM.SUBJECT.Name2;
+            docSubject.Subject.Name3 = this.CurrentSubjectVM.SUBJECT.Name3;
+            docSubject.Subject.Name4 = this.CurrentSubjectVM.SUBJECT.Name4;
+            docSubject.Subject.ALTERNATEID = this.CurrentSubjectVM.SUBJECT.ALTERNATEID;
+            docSubject.Subject.ALIAS = this.CurrentSubjectVM.SUBJECT.ALIAS;
+            docSubject.Subject.NICKNAME = this.CurrentSubjectVM.SUBJECT.NICKNAME;
+            docSubject.Subject.ALTFIELD1 = this.CurrentSubjectVM.SUBJECT.ALTFIELD1;
+            docSubject.Subject.ALTFIELD2 = this.CurrentSubjectVM.SUBJECT.ALTFIELD2;
+            docSubject.Subject.EVENT1DATE = this.CurrentSubjectVM.SUBJECT.EVENT1DATE;
+            docSubject.Subject.EVENT1LOCATION = this.CurrentSubjectVM.SUBJECT.EVENT1LOCATION;
+            docSubject.Subject.EVENT1SORTDATE = this.CurrentSubjectVM.SUBJECT.EVENT1SORTDATE;
+            docSubject.Subject.EVENT2DATE = this.CurrentSubjectVM.SUBJECT.EVENT2DATE;
+            docSubject.Subject.EVENT2LOCATION = this.CurrentSubjectVM.SUBJECT.EVENT2LOCATION;
+            docSubject.Subject.EVENT2SORTDATE = this.CurrentSubjectVM.SUBJECT.EVENT2SORTDATE;
+            docSubject.Subject.EVENT3DATE = this.CurrentSubjectVM.SUBJECT.EVENT3DATE;
+            docSubject.Subject.EVENT3LOCATION = this.CurrentSubjectVM.SUBJECT.EVENT3LOCATION;
+            docSubject.Subject.EVENT3SORTDATE = this.CurrentSubjectVM.SUBJECT.EVENT3SORTDATE;
+            docSubject.Subject.PLACELATITUDE = this.CurrentSubjectVM.SUBJECT.PLACELATITUDE;
+            docSubject.Subject.PLACELONGITUDE = this.CurrentSubjectVM.SUBJECT.PLACELONGITUDE;
+            docSubject.Subject.ADM0PLACE = this.CurrentSubjectVM.SUBJECT.ADM0PLACE;
+            docSubject.Subject.ADM1PLACE = this.CurrentSubjectVM.SUBJECT.ADM1PLACE;
+            docSubject.Subject.ADM2PLACE = this.CurrentSubjectVM.SUBJECT.ADM2PLACE;
+            docSubject.Subject.ADM3PLACE = this.CurrentSubjectVM.SUBJECT.ADM3PLACE;
+            docSubject.Subject.ADM4PLACE = this.CurrentSubjectVM.SUBJECT.ADM4PLACE;
+            docSubject.Subject.ADM5PLACE = this.CurrentSubjectVM.SUBJECT.ADM5PLACE;
+            docSubject.Subject.OTHERSURNAMES = this.CurrentSubjectVM.SUBJECT.OTHERSURNAMES;
+            docSubject.Subject.MARRIEDNAMES = this.CurrentSubjectVM.SUBJECT.MARRIEDNAMES;
+            docSubject.Subject.SEX = this.CurrentSubjectVM.SUBJECT.SEX;
+            docSubject.Subject.ISLIVING = this.CurrentSubjectVM.SUBJECT.ISLIVING;
+            docSubject.Subject.REMARKS = this.CurrentSubjectVM.SUBJECT.REMARKS;
+            docSubject.Subject.EXTRA1 = this.CurrentSubjectVM.SUBJECT.EXTRA1;
+            docSubject.Subject.EXTRA2 = this.CurrentSubjectVM.SUBJECT.EXTRA2;
+            docSubject.Subject.EXTRA3 = this.CurrentSubjectVM.SUBJECT.EXTRA3;
+            docSubject.Subject.DESCRIPTION = this.CurrentSubjectVM.SUBJECT.DESCRIPTION;
+            docSubject.Subject.ENTITYTYPE = this.CurrentSubjectVM.SUBJECT.ENTITYTYPE;
           }
         }
       }

@@ -1,7 +1,6 @@
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService;
-using Fenvalix.DataService.Converters;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using DevExpress.Mvvm;

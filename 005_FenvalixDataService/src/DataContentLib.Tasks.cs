@@ -2,7 +2,6 @@ using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
-using Fenvalix.Models.DynamicObjects;
 using DevExpress.Mvvm;
 using System;
 using System.Collections.Generic;
@@ -10,6 +9,7 @@ using System.Linq;
 using System.Windows;
 using RESEARCHTASK = Fenvalix.Models.RESEARCHTASK;
 using ROLELOOKUP = Fenvalix.Models.ROLELOOKUP;
+using SEARCHRESULTLINK = Fenvalix.Models.SEARCHRESULTLINK;
 
 namespace Fenvalix.DataService
 {

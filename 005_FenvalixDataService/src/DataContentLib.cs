@@ -11,14 +11,14 @@ namespace Fenvalix.DataService
     {
         private ITemplateLib _TemplateLib;
         private DateField dateHelper;
-        private Fenvalix.DataService.Wrappers.PROJECTVM _currentProject = new Fenvalix.DataService.Wrappers.PROJECTVM();
-        private Fenvalix.DataService.Wrappers.RESEARCHOBJECTIVEVM _currentResearchObjective = new Fenvalix.DataService.Wrappers.RESEARCHOBJECTIVEVM();
-        private Fenvalix.DataService.Wrappers.RESEARCHTASKVM _currentResearchTask = new Fenvalix.DataService.Wrappers.RESEARCHTASKVM();
-        private Fenvalix.DataService.Wrappers.SEARCHRESULTLINKVM _currentSearchResult = new Fenvalix.DataService.Wrappers.SEARCHRESULTLINKVM();
-        protected Wrappers.DocumentDataModelVM CurrentDocumentVM = new Wrappers.DocumentDataModelVM();
-        protected Wrappers.SOURCEVM CurrentSourceVM = new Wrappers.SOURCEVM();
-        protected Wrappers.REPOSITORYVM CurrentRepositoryVM = new Wrappers.REPOSITORYVM();
-        protected Wrappers.SubjectDataModelVM CurrentSubjectVM = new Wrappers.SubjectDataModelVM() { Name = "" };
+        private Fenvalix.DataService.Wrappers.PROJECTVM _currentProject;
+        private Fenvalix.DataService.Wrappers.RESEARCHOBJECTIVEVM _currentResearchObjective;
+        private Fenvalix.DataService.Wrappers.RESEARCHTASKVM _currentResearchTask;
+        private Fenvalix.DataService.Wrappers.SEARCHRESULTLINKVM _currentSearchResult;
+        protected Wrappers.DocumentDataModelVM CurrentDocumentVM;
+        protected Wrappers.SOURCEVM CurrentSourceVM;
+        protected Wrappers.REPOSITORYVM CurrentRepositoryVM;
+        protected Wrappers.SubjectDataModelVM CurrentSubjectVM;
         private List<string> _nameInfoDescs;
         private string  _sexInfoDesc;
 
@@ -45,7 +45,7 @@ namespace Fenvalix.DataService
                             {
                                 // Every row overwrites the same fields, so when a subject has
                                 // several names in the document, the last row returned wins.
-                                foreach (var item in subjectNames)
+                                foreach (dynamic item in subjectNames)
                                 {
                                     // Null name parts become empty strings before the full name is
                                     // built, and the subject type decides how the parts are

@@ -5,11 +5,33 @@ using Fenvalix.DataService.Wrappers;
 using Fenvalix.DataService;
 using Fenvalix.DataAccess;
 using Fenvalix.AccessSupport;
-using Fenvalix.Models.ClassExtensions;
 using Fenvalix.Models;
 using System;
 using System.Linq;
 using System.ComponentModel;
+using C3DOCTYPE = Fenvalix.Models.C3DOCTYPE;
+using EVENTTYPELOOKUP = Fenvalix.Models.EVENTTYPELOOKUP;
+using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
+using EXTERNALSYNCFILE = Fenvalix.Models.EXTERNALSYNCFILE;
+using INFOCLASSLOOKUP = Fenvalix.Models.INFOCLASSLOOKUP;
+using INFORMATIONTYPE = Fenvalix.Models.INFORMATIONTYPE;
+using LISTVALUELOOKUP = Fenvalix.Models.LISTVALUELOOKUP;
+using MEDIA = Fenvalix.Models.MEDIA;
+using PLACEFORMATINFOTYPELINK = Fenvalix.Models.PLACEFORMATINFOTYPELINK;
+using PLACEFORMATLOOKUP = Fenvalix.Models.PLACEFORMATLOOKUP;
+using PROJECT = Fenvalix.Models.PROJECT;
+using RESEARCHER = Fenvalix.Models.RESEARCHER;
+using RESEARCHOBJECTIVE = Fenvalix.Models.RESEARCHOBJECTIVE;
+using RESEARCHTASK = Fenvalix.Models.RESEARCHTASK;
+using ROLELOOKUP = Fenvalix.Models.ROLELOOKUP;
+using SOURCECATEGORYFORMLOOKUP = Fenvalix.Models.SOURCECATEGORYFORMLOOKUP;
+using SOURCECATEGORYLOOKUP = Fenvalix.Models.SOURCECATEGORYLOOKUP;
+using SOURCEFIELDDESCRIPTOR = Fenvalix.Models.SOURCEFIELDDESCRIPTOR;
+using SOURCETEMPLATE = Fenvalix.Models.SOURCETEMPLATE;
+using SOURCETYPELOOKUP = Fenvalix.Models.SOURCETYPELOOKUP;
+using SUBJECT = Fenvalix.Models.SUBJECT;
+using TABLENAMELOOKUP = Fenvalix.Models.TABLENAMELOOKUP;
+using REPOSITORY = Fenvalix.Models.REPOSITORY;
 
 namespace Fenvalix.DataService
 {

@@ -1,7 +1,4 @@
 using DevExpress.Data.Filtering;
-using DevExpress.DataProcessing.Criteria;
-using DevExpress.DataAccess.ExpressionEditor;
-using DevExpress.Data;
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;

@@ -1,5 +1,4 @@
 using Fenvalix.Common;
-using Fenvalix.Data;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;

@@ -1,5 +1,4 @@
 using Fenvalix.Common;
-using Fenvalix.DataAccess.Providers;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using DevExpress.Mvvm.Native;

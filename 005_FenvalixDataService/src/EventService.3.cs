@@ -7,7 +7,8 @@ using System.Text;
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.DataService.Exports;
+using EVENTTYPELOOKUP = Fenvalix.Models.EVENTTYPELOOKUP;
+using ROLELOOKUP = Fenvalix.Models.ROLELOOKUP;
 
 namespace Fenvalix.DataService
 {

@@ -6,13 +6,10 @@ using System.Linq;
 using System.Text;
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
-using DevExpress.Mvvm.DataAnnotations;
 using Fenvalix.AccessSupport;
 using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
 using System.IO;
-using Fenvalix.DataService.Utility;
-using Fenvalix.Common.Utility;
 
 namespace Fenvalix.DataService
 {

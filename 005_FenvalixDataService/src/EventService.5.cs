@@ -13,7 +13,6 @@ using System.Security.Cryptography;
 using System.Text;
 using System.Windows;
 using System.Windows.Documents;
-using static Fenvalix.DataAccess.DataProvider;
 using static Fenvalix.DataService.Wrappers.TreeGridRecordVM;
 
 namespace Fenvalix.DataService

@@ -7,6 +7,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Text;
+using EVENTTYPELOOKUP = Fenvalix.Models.EVENTTYPELOOKUP;
 
 /** @file
  *  @brief Service that supports parts of the application that are related 

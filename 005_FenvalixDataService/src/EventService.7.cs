@@ -5,7 +5,6 @@ using System.Text;
 using System.Diagnostics;
 using System.Windows;
 using DevExpress.Data.Filtering;
-using DevExpress.Data.Filtering.Exceptions;
 using System.Windows.Media.Effects;
 using DevExpress.Xpf.Core;
 using DevExpress.Mvvm;

@@ -48,7 +48,7 @@ namespace Fenvalix.DataService
                     if (ContentDir.NeedsReset)
                     {
                         ContentDir = new DocContentDir();
-                        ContentDir.BuildContentDirectory(ESubjectType.PERSON, docSubj, _DocDataVM);
+                        ContentDir.BuildContentDirectory(ESubjectType.Person, docSubj, _DocDataVM);
                     }
                     ContentDir.NeedsReset = true;
                     if (docSubj.SUBJDOCLINK.ISPRINCIPALSUBJECT)
@@ -682,7 +682,7 @@ namespace Fenvalix.DataService
             if (ContentDir == null || ContentDir.NeedsReset == true)
             {
                 ContentDir = new DocContentDir();
-                ContentDir.BuildContentDirectory(ESubjectType.PERSON, docSubj, _DocDataVM);
+                ContentDir.BuildContentDirectory(ESubjectType.Person, docSubj, _DocDataVM);
             }
             string ageStr = "";
 

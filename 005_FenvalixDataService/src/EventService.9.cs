@@ -8,9 +8,7 @@ using System.Windows;
 using Document = Fenvalix.DataService.Wrappers.DOCUMENTVM;
 using DevExpress.Xpf.Grid;
 using Dapper;
-using Fenvalix.DataService.Utilities;
 using System.Data.Common;
-using Fenvalix.DataService.Interfaces;
 namespace Fenvalix.DataService
 {
     /// <summary>
@@ -481,7 +479,7 @@ namespace Fenvalix.DataService
         /// estate, ship and artifact subjects are only described in the event's DESCRIPTION. Every
         /// non-person kind returns null.
         /// </summary>
-        private AssertedTargetModelVM ApplyPersonToEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM aEvent, bool userDefined)
+        private AssertedTargetModelVM ApplyPersonToEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM aEvent, bool userDefined = false)
         {
             switch ((ESubjectType)docSubj.Subject.SUBJECTTYPE)
             {

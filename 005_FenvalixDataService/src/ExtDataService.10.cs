@@ -1,4 +1,3 @@
-using Fenvalix.AccessSupport.Data;
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
@@ -7,6 +6,14 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
+using EVENT = Fenvalix.Models.EVENT;
+using EVENTTYPELOOKUP = Fenvalix.DataAccess.EVENTTYPELOOKUP;
+using FAMILYGROUP = Fenvalix.Models.FAMILYGROUP;
+using GROUPTYPELOOKUP = Fenvalix.DataAccess.GROUPTYPELOOKUP;
+using LISTVALUELOOKUP = Fenvalix.DataAccess.LISTVALUELOOKUP;
+using PLACEPART = Fenvalix.DataAccess.PLACEPART;
+using ROLELOOKUP = Fenvalix.DataAccess.ROLELOOKUP;
+using SUBJECTGROUP = Fenvalix.Models.SUBJECTGROUP;
 
 namespace Fenvalix.DataService
 {

@@ -1,11 +1,9 @@
-using DevExpress.XtraPrinting.Drawing;
 using System;
 using System.Linq;
 using System.Security.Cryptography;
 using System.Windows;
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
-using Fenvalix.DataService.ClassDataModels;
 using Fenvalix.DataService.Wrappers;
 
 
@@ -257,7 +255,7 @@ namespace Fenvalix.DataService
 				{
 					subject.SUBJECTID = (long)existingID;
 					_dataService.UpdateFenvalixEntity(subject);
-					_dataService.UpdateExternalLinkInList(ExternalLinkModelVM, (long)existingID, ESyncType.SUBJECT, pSource.UniqueID, ID.ToString(), pSource.RefNo, pSource.AFN, pSource.FSID, pSource.UID);
+					_dataService.UpdateExternalLinkInList(ExternalLinkModelVM, (long)existingID, ESyncType.Subject, pSource.UniqueID, ID.ToString(), pSource.RefNo, pSource.AFN, pSource.FSID, pSource.UID);
 				}
 				else
 				{
@@ -265,7 +263,7 @@ namespace Fenvalix.DataService
 					subject.SUBJECTID = null;
 					existingID = _dataService.AddFenvalixEntity(subject);
 					if (existingID != null)
-						_subjectTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.SUBJECT, pSource.UniqueID, ID.ToString(), pSource.RefNo, pSource.AFN, pSource.FSID, pSource.UID));
+						_subjectTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.Subject, pSource.UniqueID, ID.ToString(), pSource.RefNo, pSource.AFN, pSource.FSID, pSource.UID));
 				}
 				// Set even after an update, so that the other list will not save this subject
 				// again.
@@ -367,7 +365,7 @@ namespace Fenvalix.DataService
 						rep.REPOSITORYID = null;
 						existingID = _dataService.AddFenvalixEntity(rep);
 						if (existingID != null)
-							_repositoryTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.REPOSITORY, ID.ToString(), ID.ToString(), "", "", "", ""));
+							_repositoryTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.Repository, ID.ToString(), ID.ToString(), "", "", "", ""));
 					}
 				}
 				savedTransferObj.WasSaved = true;

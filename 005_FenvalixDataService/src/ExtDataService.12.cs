@@ -5,10 +5,7 @@ using System.Security;
 using System.Windows;
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
-using Fenvalix.DataAccess.Models;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.DataService.Enums;
-using Fenvalix.DataService.Interfaces;
 using Devart.Data.SQLite;
 using Dapper;
 

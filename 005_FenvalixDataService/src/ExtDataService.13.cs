@@ -5,6 +5,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Devart.Data.SQLite;
+using RESEARCHTARGETLINK = Fenvalix.DataAccess.RESEARCHTARGETLINK;
 
 namespace Fenvalix.DataService
 {
@@ -114,7 +115,7 @@ namespace Fenvalix.DataService
                 {
                     project.PROJECTID = null;
                     existingID = _dataService.AddFenvalixEntity(project);
-                    if (existingID != null) _projectTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.PROJECT, ID.ToString(), ID.ToString()));
+                    if (existingID != null) _projectTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.Project, ID.ToString(), ID.ToString()));
                 }
                 tObj.WasSaved = true;
                 return existingID;
@@ -153,7 +154,7 @@ namespace Fenvalix.DataService
                 {
                     researchObjective.RESEARCHOBJECTIVEID = null;
                     existingID = _dataService.AddFenvalixEntity(researchObjective);
-                    if (existingID != null) _objectiveTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.OBJECTIVE, ID.ToString(), ID.ToString()));
+                    if (existingID != null) _objectiveTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.Objective, ID.ToString(), ID.ToString()));
                 }
                 tObj.WasSaved = true;
                 return existingID;
@@ -195,7 +196,7 @@ namespace Fenvalix.DataService
                 {
                     researchTask.TASKID = null;
                     existingID = _dataService.AddFenvalixEntity(researchTask);
-                    if (existingID != null) _taskTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.TASK, ID.ToString(), ID.ToString()));
+                    if (existingID != null) _taskTransfers.UpdateID(ID, AddNewExtSyncLink((long)existingID, ESyncType.Task, ID.ToString(), ID.ToString()));
                 }
                 tObj.WasSaved = true;
                 return existingID;

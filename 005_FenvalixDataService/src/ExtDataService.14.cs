@@ -8,7 +8,6 @@ using System.Threading.Tasks;
 
 using Dapper;
 using DevExpress.Mvvm;
-using DevExpress.Mvvm.DataAnnotations;
 using Microsoft.Win32;
 using Newtonsoft.Json;
 
@@ -16,9 +15,18 @@ using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
 using Fenvalix.DataService;
-using Fenvalix.DataService.Params;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.AccessSupport;
+using RESEARCHTARGETLINK = Fenvalix.Models.RESEARCHTARGETLINK;
+using DOCUMENTCOMMONCONTENT = Fenvalix.DataAccess.DOCUMENTCOMMONCONTENT;
+using DOCUMENTDETAILSCONTENT = Fenvalix.DataAccess.DOCUMENTDETAILSCONTENT;
+using EVENT = Fenvalix.DataAccess.EVENT;
+using FAMILYGROUP = Fenvalix.DataAccess.FAMILYGROUP;
+using INFORMATIONTYPE = Fenvalix.Models.INFORMATIONTYPE;
+using RESEARCHTASK = Fenvalix.DataAccess.RESEARCHTASK;
+using SEARCHRESULTLINK = Fenvalix.DataAccess.SEARCHRESULTLINK;
+using SOURCEFIELDCONTENT = Fenvalix.DataAccess.SOURCEFIELDCONTENT;
+using SUBJECTGROUP = Fenvalix.DataAccess.SUBJECTGROUP;
 
 namespace Fenvalix.DataService
 {

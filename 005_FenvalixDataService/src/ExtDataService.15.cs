@@ -7,11 +7,20 @@ using System.Windows;
 using System.Windows.Input;
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
-using Fenvalix.DataService.FtsSearch;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
-using Fenvalix.Models.Common;
 using DevExpress.Mvvm;
+using DOCUMENT = Fenvalix.Models.DOCUMENT;
+using EXTERNALSYNC = Fenvalix.DataAccess.EXTERNALSYNC;
+using MEDIA = Fenvalix.Models.MEDIA;
+using OWNERMEDIALINK = Fenvalix.DataAccess.OWNERMEDIALINK;
+using PROJECT = Fenvalix.Models.PROJECT;
+using REPOSITORY = Fenvalix.Models.REPOSITORY;
+using RESEARCHOBJECTIVE = Fenvalix.Models.RESEARCHOBJECTIVE;
+using RESEARCHTASK = Fenvalix.Models.RESEARCHTASK;
+using SOURCE = Fenvalix.Models.SOURCE;
+using SUBJECT = Fenvalix.Models.SUBJECT;
+using SUBJECTDOCUMENTLINK = Fenvalix.DataAccess.SUBJECTDOCUMENTLINK;
 
 namespace Fenvalix.DataService
 {
@@ -40,7 +49,7 @@ namespace Fenvalix.DataService
             {
                 long? MediaId;
                 long addedSubjectId = currentID;
-                List<MediaRecModel> Medias = _ExtDBAccess.GetMediaLinks(extID, EMediaOwnerType.Subject);
+                List<MediaRecModel> Medias = _ExtDBAccess.GetMediaLinks(extID, EMediaOwnerType.SUBJECT);
                 foreach (MediaRecModel selMedia in Medias)
                 {
                     string MediaFilePath = selMedia.FilePath;
@@ -87,11 +96,11 @@ namespace Fenvalix.DataService
                                 long existDocId = selDoc.DOCUMENTID;
                                 // The media must already be attached to this document; otherwise
                                 // the next document is tried.
-                                List<OwnerMediaLink_View> OMLinks = _dataService.GetOwnerLinksForMedia(existMediaID, existDocId, EMediaOwnerType.Document);
+                                List<MediaOwnerListModel> OMLinks = _dataService.GetOwnerLinksForMedia(existMediaID, existDocId, EMediaOwnerType.DOCUMENT);
                                 if (OMLinks.Count > 0)
                                 {
                                     // the SubjDoc IS linked to the found media in this db, now check to see if the Subject is linked to the SubjDoc
-                                    List<SubjectDocumentLinkRec_View> SubjDocLinks = _dataService.GetSubjDocLinkList(addedSubjectId, existDocId);
+                                    List<Fenvalix.DataAccess.SUBJECTDOCUMENTLINK> SubjDocLinks = _dataService.GetSubjDocLinkList(addedSubjectId, existDocId);
                                     if (SubjDocLinks.Count > 0)
                                     {
                                         LinkedDocExists = true;
@@ -260,7 +269,7 @@ namespace Fenvalix.DataService
             return Ret;
         }
 
-        public string FillTokens(string origStr, string srcName)
+        public string FillTokens(string origStr, string srcName = null)
         {
             // Null or empty input yields "" rather than null.
             if (string.IsNullOrEmpty(origStr))

@@ -6,11 +6,8 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using Fenvalix.Common;
-using Fenvalix.Common.FenvalixProject;
-using Fenvalix.Data;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService.Wrappers;
-using DevExpress.Mvvm.POCO;
 
 namespace Fenvalix.DataService
 {
@@ -51,7 +48,7 @@ namespace Fenvalix.DataService
                 // here.
                 switch ((ESubjectType)extSubject.SUBJECTTYPE)
                 {
-                    case ESubjectType.PERSON:
+                    case ESubjectType.Person:
                         Conflicts.Add(new Conflict() { FieldName = "Birth date", SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         Conflicts.Add(new Conflict() { FieldName = "Birth location", SourceValue = extSubject.EVENT1LOCATION, TargetValue = fenvalixSubject.EVENT1LOCATION });
                         break;
@@ -59,7 +56,7 @@ namespace Fenvalix.DataService
                         Conflicts.Add(new Conflict() { FieldName = "Opening date", SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         Conflicts.Add(new Conflict() { FieldName = "Opening location", SourceValue = extSubject.EVENT1LOCATION, TargetValue = fenvalixSubject.EVENT1LOCATION });
                         break;
-                    case ESubjectType.BUILDING:
+                    case ESubjectType.Building:
                         Conflicts.Add(new Conflict() { FieldName = "Date built", SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         Conflicts.Add(new Conflict() { FieldName = "Location" , SourceValue = extSubject.EVENT1LOCATION, TargetValue = fenvalixSubject.EVENT1LOCATION });
                         break;
@@ -79,7 +76,7 @@ namespace Fenvalix.DataService
                 // add only a date row.
                 switch ((ESubjectType)extSubject.SUBJECTTYPE)
                 {
-                    case ESubjectType.PERSON:
+                    case ESubjectType.Person:
                         Conflicts.Add(new Conflict() { FieldName = "Marriage date(s)",	SourceValue = extSubject.EVENT2DATE	,   TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         Conflicts.Add(new Conflict() { FieldName = "Marriage location(s)",	SourceValue = extSubject.EVENT2LOCATION,    TargetValue = fenvalixSubject.EVENT2LOCATION	});
                         break;
@@ -87,7 +84,7 @@ namespace Fenvalix.DataService
                         Conflicts.Add(new Conflict() { FieldName = "Date closed",	        SourceValue = extSubject.EVENT2DATE,	    TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         Conflicts.Add(new Conflict() { FieldName = "Final location(s)",		SourceValue = extSubject.EVENT2LOCATION,    TargetValue = fenvalixSubject.EVENT2LOCATION	});
                         break;
-                    case ESubjectType.BUILDING:
+                    case ESubjectType.Building:
                         Conflicts.Add(new Conflict() { FieldName = "Date destroyed",	    SourceValue = extSubject.EVENT2DATE	,       TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         break;
                     case ESubjectType.VESSEL:
@@ -103,7 +100,7 @@ namespace Fenvalix.DataService
                 }
 
                 // Only people have a third event (death). For other types these rows are left out.
-                if(extSubject.SUBJECTTYPE == (long)ESubjectType.PERSON)
+                if(extSubject.SUBJECTTYPE == (long)ESubjectType.Person)
                 {
                     Conflicts.Add(new Conflict() { FieldName = "Death date", 		SourceValue = extSubject.EVENT3DATE,	   TargetValue = fenvalixSubject.EVENT3DATE	}); //Row 4 data
                     Conflicts.Add(new Conflict() { FieldName = "Death location", 	SourceValue = extSubject.EVENT3LOCATION,   TargetValue = fenvalixSubject.EVENT3LOCATION	});
@@ -146,7 +143,7 @@ namespace Fenvalix.DataService
                     return Conflicts;
                 }
                 
-                var extFullName = _dataService.BuildFullName(extSubject.Surname, extSubject.Given, extSubject.Prefix, extSubject.Suffix, ESubjectType.PERSON);
+                var extFullName = _dataService.BuildFullName(extSubject.Surname, extSubject.Given, extSubject.Prefix, extSubject.Suffix, ESubjectType.Person);
                 var fenvalixSubjName = _dataService.BuildFullName(fenvalixSubject.Name1, fenvalixSubject.Name2, fenvalixSubject.Name3, fenvalixSubject.Name4, (ESubjectType)fenvalixSubject.SUBJECTTYPE);
 
                 int nameSimilarity = 0;

@@ -1,8 +1,6 @@
 using Fenvalix.Common;
-using Fenvalix.Common.Services;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.Models.POCO;
 using DevExpress.Mvvm;
 using Newtonsoft.Json;
 using System;

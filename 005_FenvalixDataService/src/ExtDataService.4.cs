@@ -8,7 +8,6 @@ using Microsoft.Win32;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using static Fenvalix.AccessSupport.ExcelBase;
 
 namespace Fenvalix.DataService
 {
@@ -117,7 +116,7 @@ namespace Fenvalix.DataService
                     Description = "An error occurred while transferring Common Content records.",
                     TechInfo = "",
                     exception = ex,
-                    TransferMode = EDataTransferType.IMPORT
+                    TransferMode = EDataTransferType.Import
                 });
                 LogUtil.LogException(ex);
                 return false;
@@ -184,7 +183,7 @@ namespace Fenvalix.DataService
                     Description = "An error occurred while transferring Group records.",
                     TechInfo = "",
                     exception = ex,
-                    TransferMode = EDataTransferType.IMPORT
+                    TransferMode = EDataTransferType.Import
                 });
                 LogUtil.LogException(ex);
                 return false;
@@ -232,7 +231,7 @@ namespace Fenvalix.DataService
                     Description = "An error occurred while transferring Family records.",
                     TechInfo = "",
                     exception = ex,
-                    TransferMode = EDataTransferType.IMPORT
+                    TransferMode = EDataTransferType.Import
                 });
                 LogUtil.LogException(ex);
                 return false;
@@ -291,7 +290,7 @@ namespace Fenvalix.DataService
                     Description = "An error occurred while transferring Event records.",
                     TechInfo = "",
                     exception = ex,
-                    TransferMode = EDataTransferType.IMPORT
+                    TransferMode = EDataTransferType.Import
                 });
                 LogUtil.LogException(ex);
                 return false;
@@ -344,7 +343,7 @@ namespace Fenvalix.DataService
                     Description = "An error occurred while transferring Search Result records.",
                     TechInfo = "",
                     exception = ex,
-                    TransferMode = EDataTransferType.IMPORT
+                    TransferMode = EDataTransferType.Import
                 });
                 LogUtil.LogException(ex);
                 return false;
@@ -488,7 +487,7 @@ namespace Fenvalix.DataService
                     Description = "An error occurred while transferring Subject-InfoRec Link records.",
                     TechInfo = "",
                     exception = ex,
-                    TransferMode = EDataTransferType.IMPORT
+                    TransferMode = EDataTransferType.Import
                 });
                 LogUtil.LogException(ex);
                 return false;
@@ -599,7 +598,7 @@ namespace Fenvalix.DataService
                     Description = "An error occurred while transferring Content Detail records.",
                     TechInfo = "",
                     exception = ex,
-                    TransferMode = EDataTransferType.IMPORT
+                    TransferMode = EDataTransferType.Import
                 });
                 LogUtil.LogException(ex);
                 return false;

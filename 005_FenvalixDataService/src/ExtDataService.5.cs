@@ -98,7 +98,7 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send(new ImportExportLogMessage
                 {
-                    Priority = ELogPriority.ERROR,
+                    Priority = ELogPriority.Error,
                     Description = "An error occurred while transferring Research Target records.",
                     TechInfo = "",
                     exception = eAll,
@@ -156,7 +156,7 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send(new ImportExportLogMessage
                 {
-                    Priority = ELogPriority.ERROR,
+                    Priority = ELogPriority.Error,
                     Description = "An error occurred while transferring Group Assertion records.",
                     TechInfo = "",
                     exception = eAll,
@@ -209,7 +209,7 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send(new ImportExportLogMessage
                 {
-                    Priority = ELogPriority.ERROR,
+                    Priority = ELogPriority.Error,
                     Description = "An error occurred while transferring Family Assertion records.",
                     TechInfo = "",
                     exception = eAll,
@@ -262,7 +262,7 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send(new ImportExportLogMessage
                 {
-                    Priority = ELogPriority.ERROR,
+                    Priority = ELogPriority.Error,
                     Description = "An error occurred while transferring Event Assertion records.",
                     TechInfo = "",
                     exception = eAll,
@@ -306,10 +306,10 @@ namespace Fenvalix.DataService
                             switch((EMediaOwnerType)entity.ATTACHTYPE)
                             {
                                 // Subject attachments keep their old ATTACHID unchanged.
-                                case EMediaOwnerType.Subject: break;
-                                case EMediaOwnerType.Document: entity.ATTACHID = _documentTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
-                                case EMediaOwnerType.Source: entity.ATTACHID = _sourceTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
-                                case EMediaOwnerType.Repository: entity.ATTACHID = _repositoryTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
+                                case EMediaOwnerType.SUBJECT: break;
+                                case EMediaOwnerType.DOCUMENT: entity.ATTACHID = _documentTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
+                                case EMediaOwnerType.SOURCE: entity.ATTACHID = _sourceTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
+                                case EMediaOwnerType.REPOSITORY: entity.ATTACHID = _repositoryTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
                                 // A ResearchTarget owner is remapped through _subjectTransfers,
                                 // not ResearchTargetDict.
                                 case EMediaOwnerType.ResearchTarget: 
@@ -339,7 +339,7 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send(new ImportExportLogMessage
                 {
-                    Priority = ELogPriority.ERROR,
+                    Priority = ELogPriority.Error,
                     Description = "An error occurred while transferring Media Link records.",
                     TechInfo = "",
                     exception = eAll,
@@ -398,7 +398,7 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send(new ImportExportLogMessage
                 {
-                    Priority = ELogPriority.ERROR,
+                    Priority = ELogPriority.Error,
                     Description = "An error occurred while transferring External Sync records.",
                     TechInfo = "",
                     exception = eAll,

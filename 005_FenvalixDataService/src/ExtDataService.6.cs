@@ -13,6 +13,10 @@ using DevExpress.Mvvm;
 using System.Windows;
 using System.Windows.Input;
 using System.IO;
+using MEDIA = Fenvalix.Models.MEDIA;
+using OWNERMEDIALINK = Fenvalix.Models.OWNERMEDIALINK;
+using RESEARCHTARGETLINK = Fenvalix.Models.RESEARCHTARGETLINK;
+using SOURCE = Fenvalix.Models.SOURCE;
 
 namespace Fenvalix.DataService
 {

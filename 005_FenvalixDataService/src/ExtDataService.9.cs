@@ -740,7 +740,7 @@ namespace Fenvalix.DataService {
                 }
                 if (rules.AlwaysIncludeMedia) {
                     if ((transferObj.IsNew || transferObj.NeedsUpdate) && lastXfer.HasValue && lastXfer > 0) {
-                        XferInOwnerMediaLinks(sourceId, lastXfer.Value, transferObj.IsNew, EMediaOwnerType.Source);
+                        XferInOwnerMediaLinks(sourceId, lastXfer.Value, transferObj.IsNew, EMediaOwnerType.SOURCE);
                     }
 
                 }

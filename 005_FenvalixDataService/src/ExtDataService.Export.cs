@@ -827,7 +827,7 @@ namespace Fenvalix.DataService
                     {
                         // A null externalID becomes 0 here, unlike the repository path, which uses
                         // -1 for the same case.
-                        ownerMedias = GetOwnerMediaLinks(fenvalixID, (long)(externalID ?? 0), clzObj.IsNew, EMediaOwnerType.Source);
+                        ownerMedias = GetOwnerMediaLinks(fenvalixID, (long)(externalID ?? 0), clzObj.IsNew, EMediaOwnerType.SOURCE);
                         // sometimes if the dialog has to be shown, it will return to the app with the wrong cursor (or if the user 
                         // cancels, it will show the spinner permanently. This prevents it. So the Overriding cursor has to be reset each time
                         // the dialog is shown in a process of iterated dialog shows.
@@ -923,7 +923,7 @@ namespace Fenvalix.DataService
 
                 if (rules.AlwaysIncludeMedia)
                 {
-                    ownerMedias = GetOwnerMediaLinks(fenvalixID, (long)(externalID ?? -1), clzObj.IsNew, EMediaOwnerType.Repository);
+                    ownerMedias = GetOwnerMediaLinks(fenvalixID, (long)(externalID ?? -1), clzObj.IsNew, EMediaOwnerType.REPOSITORY);
                     if (ownerMedias != null && ownerMedias.Count > 0)
                     {
                         if (_mediaService.MediaCopyAction == null)

@@ -121,7 +121,7 @@ namespace Fenvalix.DataService
                                 // still reports ready, so a connection that has already gone is
                                 // not touched.
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 // -1 is outside 0..100, so SendStatusMessage hides the progress
                                 // bar while still sending the new error count.
@@ -138,7 +138,7 @@ namespace Fenvalix.DataService
                         if (!ProcessEventTypes())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -149,7 +149,7 @@ namespace Fenvalix.DataService
                         if (!ProcessRoles())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -160,16 +160,16 @@ namespace Fenvalix.DataService
                         if (!ProcessGroupTypes())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
 
-                        // The success path closes with rollback: true, and every failure path
-                        // above uses rollback: false. Keep the two flags as they are paired here
+                        // The success path closes with canCommit: true, and every failure path
+                        // above uses canCommit: false. Keep the two flags as they are paired here
                         // when adding a stage.
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 3;
                         SendStatusMessage(actionText, barValue);
@@ -182,12 +182,12 @@ namespace Fenvalix.DataService
                         if (!ProcessListValues())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 3;
                         SendStatusMessage(actionText, barValue);
@@ -204,7 +204,7 @@ namespace Fenvalix.DataService
                                 if (!ProcessNames(i))
                                 {
                                         if (_dataService.FenvalixDBReady())
-                                                _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                                _dataService.GetDataAccess().CloseTransaction(canCommit: false);
 
                                         _errorCount++;
                                         SendStatusMessage(actionText, -1);
@@ -213,7 +213,7 @@ namespace Fenvalix.DataService
                         } //next name table
 
 
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 5;
                         SendStatusMessage(actionText, barValue);
@@ -224,7 +224,7 @@ namespace Fenvalix.DataService
                         if (!ProcessResearchers())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
 
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
@@ -235,7 +235,7 @@ namespace Fenvalix.DataService
                         if (!ProcessMedia())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
 
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
@@ -246,13 +246,13 @@ namespace Fenvalix.DataService
                         if (!ProcessProjects())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
 
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 3;
                         SendStatusMessage(actionText, barValue);
@@ -262,7 +262,7 @@ namespace Fenvalix.DataService
                         if (!ProcessSubjects())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
 
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
@@ -273,13 +273,13 @@ namespace Fenvalix.DataService
                         if (!ProcessRepositories())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
 
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
                         barValue += 3;
                         SendStatusMessage(actionText, barValue);
 
@@ -288,7 +288,7 @@ namespace Fenvalix.DataService
                         if (!ProcessResearchObjectives())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
 
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
@@ -299,13 +299,13 @@ namespace Fenvalix.DataService
                         if (!ProcessSources())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
 
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 3;
                         SendStatusMessage(actionText, barValue);
@@ -314,12 +314,12 @@ namespace Fenvalix.DataService
                         if (!ProcessInfoRecs())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 4;
                         SendStatusMessage(actionText, barValue);
@@ -329,7 +329,7 @@ namespace Fenvalix.DataService
                         if (!ProcessResearchTasks())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -340,7 +340,7 @@ namespace Fenvalix.DataService
                         if (!ProcessSourceContent())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -350,13 +350,13 @@ namespace Fenvalix.DataService
                         if (!ProcessCommonContent())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
 
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 3;
                         SendStatusMessage(actionText, barValue);
@@ -367,7 +367,7 @@ namespace Fenvalix.DataService
                         if (!ProcessGroups())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -378,7 +378,7 @@ namespace Fenvalix.DataService
                         if (!ProcessFamilies())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -389,7 +389,7 @@ namespace Fenvalix.DataService
                         if (!ProcessEvents())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -400,12 +400,12 @@ namespace Fenvalix.DataService
                         if (!ProcessSearchResults())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 3;
                         SendStatusMessage(actionText, barValue);
@@ -416,12 +416,12 @@ namespace Fenvalix.DataService
                         if (!ProcessSubjDocLinks())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 4;
                         SendStatusMessage(actionText, barValue);
@@ -431,12 +431,12 @@ namespace Fenvalix.DataService
                         if (!ProcessDetailContent())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
                         };
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
                         barValue += 4;
                         SendStatusMessage(actionText, barValue);
@@ -447,7 +447,7 @@ namespace Fenvalix.DataService
                         if (!ProcessResearchTargets())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -457,7 +457,7 @@ namespace Fenvalix.DataService
                         if (!ProcessGroupAssertions())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -467,7 +467,7 @@ namespace Fenvalix.DataService
                         if (!ProcessFamilyAssertions())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -477,7 +477,7 @@ namespace Fenvalix.DataService
                         if (!ProcessEventAssertions())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -487,7 +487,7 @@ namespace Fenvalix.DataService
                         if (!ProcessOwnerMediaLinks())
                         {
                                 if (_dataService.FenvalixDBReady())
-                                        _dataService.GetDataAccess().CloseTransaction(rollback: false);
+                                        _dataService.GetDataAccess().CloseTransaction(canCommit: false);
                                 _errorCount++;
                                 SendStatusMessage(actionText, -1);
                                 return false;
@@ -497,7 +497,7 @@ namespace Fenvalix.DataService
                         // model is saved only after every stage succeeded.
                         _dataService.SaveExternalLinkModel(ExternalLinkModelVM);
 
-                        _dataService.GetDataAccess().CloseTransaction(rollback: true);
+                        _dataService.GetDataAccess().CloseTransaction(canCommit: true);
 
 
                         // -1 hides the bar when the merge completes.

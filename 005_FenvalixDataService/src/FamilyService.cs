@@ -10,6 +10,7 @@ using Fenvalix.DataAccess;
 using Fenvalix.Models;
 using Fenvalix.Common;
 using Fenvalix.DataService.Wrappers;
+using FAMILYGROUP = Fenvalix.Models.FAMILYGROUP;
 
 namespace Fenvalix.DataService
 {
@@ -711,7 +712,7 @@ namespace Fenvalix.DataService
             famModel.RecType = ETreeRecordType.EventWrapper;
             famModel.ExportTypeCode = 11;
             famModel.Level = parentFGM.Level + 1;
-            famModel.ControlType = EInfoControlType.ComboBox;
+            famModel.ControlType = EInfoControlType.Combobox;
             famModel.SourceType = parentFGM.SourceType;
             famModel.IsExisting = assertedSubject.IsExisting;
 

@@ -100,8 +100,8 @@ namespace Fenvalix.DataService
                 switch (transferDataType)
                 {
                     case ESyncType.PERSON: attributetype = "subject"; break;
-                    case ESyncType.SOURCE: attributetype = "source"; break;
-                    case ESyncType.REPOSITORY: attributetype = "repository"; break;
+                    case ESyncType.Source: attributetype = "source"; break;
+                    case ESyncType.Repository: attributetype = "repository"; break;
                     default: break;
                 }
                 if (!String.IsNullOrEmpty(attributetype))

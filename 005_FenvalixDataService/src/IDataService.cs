@@ -8,6 +8,28 @@ using Fenvalix.DataAccess;
 using Fenvalix.Models;
 using Fenvalix.AccessSupport;
 using Fenvalix.DataService.Wrappers;
+using C3DOCTYPE = Fenvalix.Models.C3DOCTYPE;
+using EVENTTYPELOOKUP = Fenvalix.Models.EVENTTYPELOOKUP;
+using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
+using EXTERNALSYNCFILE = Fenvalix.Models.EXTERNALSYNCFILE;
+using INFOCLASSLOOKUP = Fenvalix.Models.INFOCLASSLOOKUP;
+using INFORMATIONTYPE = Fenvalix.Models.INFORMATIONTYPE;
+using LISTVALUELOOKUP = Fenvalix.Models.LISTVALUELOOKUP;
+using MEDIA = Fenvalix.Models.MEDIA;
+using PLACEFORMATINFOTYPELINK = Fenvalix.Models.PLACEFORMATINFOTYPELINK;
+using PLACEFORMATLOOKUP = Fenvalix.Models.PLACEFORMATLOOKUP;
+using PROJECT = Fenvalix.Models.PROJECT;
+using RESEARCHER = Fenvalix.Models.RESEARCHER;
+using RESEARCHOBJECTIVE = Fenvalix.Models.RESEARCHOBJECTIVE;
+using RESEARCHTASK = Fenvalix.Models.RESEARCHTASK;
+using ROLELOOKUP = Fenvalix.Models.ROLELOOKUP;
+using SOURCECATEGORYFORMLOOKUP = Fenvalix.Models.SOURCECATEGORYFORMLOOKUP;
+using SOURCECATEGORYLOOKUP = Fenvalix.Models.SOURCECATEGORYLOOKUP;
+using SOURCEFIELDDESCRIPTOR = Fenvalix.Models.SOURCEFIELDDESCRIPTOR;
+using SOURCETEMPLATE = Fenvalix.Models.SOURCETEMPLATE;
+using SOURCETYPELOOKUP = Fenvalix.Models.SOURCETYPELOOKUP;
+using SUBJECT = Fenvalix.Models.SUBJECT;
+using TABLENAMELOOKUP = Fenvalix.Models.TABLENAMELOOKUP;
 
 namespace Fenvalix.DataService {
     /// <summary>
@@ -449,7 +471,7 @@ namespace Fenvalix.DataService {
 
         #region Subject
         //******** SUBJECT HANDLING *************************
-        SUBJECTVM GetSubject(long? subjectID, int subjectType);
+        SUBJECTVM GetSubject(long? subjectID, int subjectType = 0);
         void SaveSubject(SUBJECTVM subjectVM);
         bool FindDocSubjSex(object subjectDetail, out string docSex);
         void UpdateSubjectSex(object contentRecord, string newValue = "");
@@ -805,9 +827,9 @@ namespace Fenvalix.DataService {
         #region Content List Handling
         ObservableCollection<IndexedNameListItem> GetAutoCompletionSource(long infoTypeCode, EValueLookupTable LUTable, bool isDetail, bool isSource);
         /// <summary>
-        /// Omitting the flag passes EInfoTypeFlag.NONE.
+        /// Omitting the flag passes EInfoTypeFlag.itNone.
         /// </summary>
-        ObservableCollection<IndexedNameListItem> InfoTypeList(EInfoTypeFlag itFlag = EInfoTypeFlag.NONE);
+        ObservableCollection<IndexedNameListItem> InfoTypeList(EInfoTypeFlag itFlag = EInfoTypeFlag.itNone);
         ObservableCollection<IndexedNameListItem> C3FieldList();
         ObservableCollection<IndexedNameListItem> C3TablenameList();
         List<TABLENAMELOOKUP> GetTableNameList();

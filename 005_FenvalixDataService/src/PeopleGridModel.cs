@@ -43,7 +43,7 @@ namespace Fenvalix.DataService
             this.RecType = ETreeRecordType.Grid;
 
             this.ExportTypeCode = 0;
-            this.ControlType = EInfoControlType.CheckBox;
+            this.ControlType = EInfoControlType.Checkbox;
             this.TargetID = 0;
             this.SubjectID = 0;
             this.MediaID = 0;

@@ -1,13 +1,8 @@
 using Fenvalix.AccessSupport;
 using Fenvalix.Common;
-using Fenvalix.DataAccess.DataModels;
-using Fenvalix.DataService.EventArgs;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using Dapper;
-using DevExpress.DataAccess.ConnectionParameters;
-using DevExpress.DataAccess.Native.Sql;
-using DevExpress.DataAccess.Sql;
 using DevExpress.Export;
 using DevExpress.XtraReports.UI;
 using Microsoft.Win32;
@@ -19,7 +14,6 @@ using System.Data;
 using System.Dynamic;
 using System.Linq;
 using System.Windows;
-using static Fenvalix.Common.EnumsNConsts;
 
 namespace Fenvalix.DataService
 {

@@ -17,21 +17,17 @@ using Fenvalix.Common;
 using DVOC = Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using EXTERNALSYNCFILE = Fenvalix.Models.EXTERNALSYNCFILE;
+using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
 
 
 
 namespace Fenvalix.DataService
 {
-	public class SQLiteDataService : IDataService
+	public partial class SQLiteDataService : IDataService
     {
 
-        public ObservableCollection<DocListItemModel> DocGridListItems;    //public property accessed from the documentgrid to open a document
 
-        private readonly DataContentLib DataContentLib;
-        private IFenvalixDialogService _dialogService;
-        private SQLiteDataAccess _SQLiteDataAccess;
 
-        private long? _CurrentExtFileID = null;
 
 		// creates the property for the call back method as a delegate
 		public event EventHandler<ListRefreshEventArgs> ListDataUpdated = null;
@@ -439,25 +435,25 @@ namespace Fenvalix.DataService
             // GetRecord may return null for an unknown ID. The link lists are still queried, and
             // the type check below guards the null file.
             extLinkModel.ExternalFile = GetDataAccess().GetRecord<EXTERNALSYNCFILE>(extFileID);
-            extLinkModel.ExternalSubjectLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.SUBJECT, extFileID);
-            extLinkModel.ExternalSourceLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.SOURCE, extFileID);
-            extLinkModel.ExternalEventTypeLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.EVENTTYPE, extFileID);
+            extLinkModel.ExternalSubjectLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Subject, extFileID);
+            extLinkModel.ExternalSourceLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Source, extFileID);
+            extLinkModel.ExternalEventTypeLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.EventType, extFileID);
             extLinkModel.ExternalDocumentLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.DOCUMENT, extFileID);
-            extLinkModel.ExternalRepositoryLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.REPOSITORY, extFileID);
+            extLinkModel.ExternalRepositoryLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Repository, extFileID);
             // Media, event, family, group, project, objective, task and researcher links are only
             // loaded for PEOPLE_PLACE_TIME files. For other file types those lists stay empty from
             // NewExternalLinkModel.
             if (extLinkModel.ExternalFile != null && (EFileInterfaceType)extLinkModel.ExternalFile.SYNCFILETYPE == EFileInterfaceType.PEOPLE_PLACE_TIME)
             {
-                extLinkModel.ExternalMediaLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.MEDIA, extFileID);
-                extLinkModel.ExternalEventLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.EVENT, extFileID);
-                extLinkModel.ExternalFamilyLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.FAMILY, extFileID);
-                extLinkModel.ExternalGroupLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.GROUP, extFileID);
+                extLinkModel.ExternalMediaLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Media, extFileID);
+                extLinkModel.ExternalEventLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Event, extFileID);
+                extLinkModel.ExternalFamilyLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Family, extFileID);
+                extLinkModel.ExternalGroupLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Group, extFileID);
 
-                extLinkModel.ExternalProjectLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.PROJECT, extFileID);
-                extLinkModel.ExternalObjectiveLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.OBJECTIVE, extFileID);
-                extLinkModel.ExternalTaskLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.TASK, extFileID);
-                extLinkModel.ExternalResearcherLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.RESEARCHER, extFileID);
+                extLinkModel.ExternalProjectLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Project, extFileID);
+                extLinkModel.ExternalObjectiveLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Objective, extFileID);
+                extLinkModel.ExternalTaskLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Task, extFileID);
+                extLinkModel.ExternalResearcherLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Researcher, extFileID);
             }
             return extLinkModel;
         }
@@ -470,19 +466,19 @@ namespace Fenvalix.DataService
             switch (syncType)
             {
                 // create a new link object with the syncfile ID
-                case ESyncType.SUBJECT:
+                case ESyncType.Subject:
                     // The link carries the file's current SYNCFILEID, which is -1 for an unsaved
                     // file. SaveExternalLinks re-points it on save.
                     addObject = new DVOC.EXTERNALSYNCVM(NewExternalLink(extLinkModel.ExternalFile.SYNCFILEID));
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalSubjectLinks.Add(addObject);
                     break;
-                case ESyncType.SOURCE:
+                case ESyncType.Source:
                     addObject = new DVOC.EXTERNALSYNCVM(NewExternalLink(extLinkModel.ExternalFile.SYNCFILEID));
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalSourceLinks.Add(addObject);
                     break;
-                case ESyncType.EVENTTYPE:
+                case ESyncType.EventType:
                     addObject = new DVOC.EXTERNALSYNCVM(NewExternalLink(extLinkModel.ExternalFile.SYNCFILEID));
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalEventTypeLinks.Add(addObject);
@@ -492,22 +488,22 @@ namespace Fenvalix.DataService
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalDocumentLinks.Add(addObject);
                     break;
-                case ESyncType.REPOSITORY:
+                case ESyncType.Repository:
                     addObject = new DVOC.EXTERNALSYNCVM(NewExternalLink(extLinkModel.ExternalFile.SYNCFILEID));
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalRepositoryLinks.Add(addObject);
                     break;
-                case ESyncType.PROJECT:
+                case ESyncType.Project:
                     addObject = new DVOC.EXTERNALSYNCVM(NewExternalLink(extLinkModel.ExternalFile.SYNCFILEID));
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalProjectLinks.Add(addObject);
                     break;
-                case ESyncType.OBJECTIVE:
+                case ESyncType.Objective:
                     addObject = new DVOC.EXTERNALSYNCVM(NewExternalLink(extLinkModel.ExternalFile.SYNCFILEID));
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalObjectiveLinks.Add(addObject);
                     break;
-                case ESyncType.TASK:
+                case ESyncType.Task:
                     addObject = new DVOC.EXTERNALSYNCVM(NewExternalLink(extLinkModel.ExternalFile.SYNCFILEID));
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalTaskLinks.Add(addObject);
@@ -522,7 +518,7 @@ namespace Fenvalix.DataService
         {
             switch (syncType)
             {
-                case ESyncType.SUBJECT:
+                case ESyncType.Subject:
                     try { 
                         // SingleOrDefault throws when more than one link matches fenvalixID. The
                         // catch reports that as a conflict and leaves every link unchanged. A
@@ -549,7 +545,7 @@ namespace Fenvalix.DataService
                     }
 
                     break;
-                case ESyncType.SOURCE:
+                case ESyncType.Source:
                     try
                     {
                         DVOC.EXTERNALSYNCVM modifiedObject = extLinkModel.ExternalSourceLinks.SingleOrDefault(e => (e.CLOOZID == fenvalixID));
@@ -570,7 +566,7 @@ namespace Fenvalix.DataService
                         LogUtil.LogException(ee);
                     }
                     break;
-                case ESyncType.REPOSITORY:
+                case ESyncType.Repository:
                     try
                     {
                         DVOC.EXTERNALSYNCVM modifiedObject = extLinkModel.ExternalRepositoryLinks.SingleOrDefault(e => (e.CLOOZID == fenvalixID));
@@ -663,7 +659,7 @@ namespace Fenvalix.DataService
                 // The record is read before the delete so the activity entry can name the file. If
                 // the ID is unknown, EXT is null and this throws before anything is deleted.
                 DataAccess.EXTERNALSYNCFILE EXT = GetDataAccess().GetRecord<DataAccess.EXTERNALSYNCFILE>(extFileId);
-                AddActivity(EActivityAction.DELETED
+                AddActivity(EActivityAction.Deleted
                     , Path.GetFileName(EXT.SYNCFILEPATH)
                     , (EFileInterfaceType)EXT.SYNCFILETYPE);
 

@@ -1,6 +1,5 @@
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
-using Fenvalix.DataService.Interfaces;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using System;
@@ -12,6 +11,13 @@ using System.Text;
 using System.Windows;
 using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
 using EXTERNALSYNCFILE = Fenvalix.DataAccess.EXTERNALSYNCFILE;
+using EVENTTYPELOOKUP = Fenvalix.Models.EVENTTYPELOOKUP;
+using INFOCLASSLOOKUP = Fenvalix.Models.INFOCLASSLOOKUP;
+using LISTVALUELOOKUP = Fenvalix.Models.LISTVALUELOOKUP;
+using MEDIA = Fenvalix.DataAccess.MEDIA;
+using PLACEPART = Fenvalix.Models.PLACEPART;
+using RESEARCHER = Fenvalix.DataAccess.RESEARCHER;
+using ROLELOOKUP = Fenvalix.DataAccess.ROLELOOKUP;
 
 namespace Fenvalix.DataService
 {

@@ -7,6 +7,11 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
 using System.Windows;
+using EVENTTYPELOOKUP = Fenvalix.DataAccess.EVENTTYPELOOKUP;
+using GROUPTYPELOOKUP = Fenvalix.Models.GROUPTYPELOOKUP;
+using LISTVALUELOOKUP = Fenvalix.Models.LISTVALUELOOKUP;
+using PLACEPART = Fenvalix.Models.PLACEPART;
+using ROLELOOKUP = Fenvalix.DataAccess.ROLELOOKUP;
 
 namespace Fenvalix.DataService
 {
@@ -119,7 +124,7 @@ namespace Fenvalix.DataService
                                                 record5.VALUE = keyText;
                                                 _SQLiteDataAccess.UpdateRecord<LISTVALUELOOKUP>(record5);
                                                 continue;
-                                            case EContentListTable.PlacePart:
+                                            case EContentListTable.PLACEPART:
                                                 PLACEPART record6 = _SQLiteDataAccess.GetRecord<PLACEPART>((object)mergeItem.LookupID);
                                                 record6.PLACENAME = keyText;
                                                 _SQLiteDataAccess.UpdateRecord<PLACEPART>(record6);
@@ -184,7 +189,7 @@ namespace Fenvalix.DataService
                                             UpdateContentRecords(mergeItem.LookupID.ToString(), targetLookupID.ToString(), mergeItem.InfoTypeCode, sortValue);
                                             _SQLiteDataAccess.DeleteRecord<LISTVALUELOOKUP>((object)mergeItem.LookupID);
                                             continue;
-                                        case EContentListTable.PlacePart:
+                                        case EContentListTable.PLACEPART:
                                             // A place part can sit in any of slots 0 to 5 on both
                                             // documents and subjects. All twelve combinations are
                                             // repointed so that no slot keeps the old id.
@@ -239,7 +244,7 @@ namespace Fenvalix.DataService
                                 // is deleted.
                                 switch (key)
                                 {
-                                    case EContentListTable.None:
+                                    case EContentListTable.NONE:
                                         // Usage items rewrite content records. For this one
                                         // information type code, the subject's sex field is also
                                         // rewritten, both for usage and for attribute-detail
@@ -266,7 +271,7 @@ namespace Fenvalix.DataService
                                     case EContentListTable.SortName:
                                         UpdateContentRecords(mergeItem.Text, keyText, mergeItem.InfoTypeCode, sortValue);
                                         continue;
-                                    case EContentListTable.Document:
+                                    case EContentListTable.DOCUMENT:
                                         // Each of these three information type codes maps to one
                                         // document flex field, numbered 1 to 3. Any other code
                                         // changes nothing.
@@ -340,7 +345,7 @@ namespace Fenvalix.DataService
                             case EContentListTable.ListValue:
                                 _SQLiteDataAccess.DeleteRecord<LISTVALUELOOKUP>((object)lookupId);
                                 break;
-                            case EContentListTable.PlacePart:
+                            case EContentListTable.PLACEPART:
                                 _SQLiteDataAccess.DeleteRecord<PLACEPART>((object)lookupId);
                                 break;
                             case EContentListTable.Role:
@@ -419,7 +424,7 @@ namespace Fenvalix.DataService
                             // becomes the result.
                             ID = new long?(GetDataAccess().InsertRecord<LISTVALUELOOKUP>(record1));
                             break;
-                        case EContentListTable.PlacePart:
+                        case EContentListTable.PLACEPART:
                             PLACEPART record2 = new PLACEPART()
                             {
                                 PLACENAME = text,

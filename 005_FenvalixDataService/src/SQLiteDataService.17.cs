@@ -8,6 +8,11 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
 using System.Windows;
+using EVENTTYPELOOKUP = Fenvalix.DataAccess.EVENTTYPELOOKUP;
+using GROUPTYPELOOKUP = Fenvalix.Models.GROUPTYPELOOKUP;
+using LISTVALUELOOKUP = Fenvalix.DataAccess.LISTVALUELOOKUP;
+using PLACEPART = Fenvalix.DataAccess.PLACEPART;
+using ROLELOOKUP = Fenvalix.Models.ROLELOOKUP;
 
 namespace Fenvalix.DataService
 {
@@ -352,10 +357,10 @@ namespace Fenvalix.DataService
 
             if (peopleIncl)
             {
-                autofillList.Add(SetupLookupList(50922524713815216L, EValueLookupTable.NONE, false, false));
-                autofillList.Add(SetupLookupList(50922524713932581L, EValueLookupTable.NONE, false, false));
-                autofillList.Add(SetupLookupList(50922524721962890L, EValueLookupTable.NONE, false, false));
-                autofillList.Add(SetupLookupList(50922524721816677L, EValueLookupTable.NONE, false, false));
+                autofillList.Add(SetupLookupList(50922524713815216L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(50922524713932581L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(50922524721962890L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(50922524721816677L, EValueLookupTable.None, false, false));
             }
             else
             {
@@ -369,7 +374,7 @@ namespace Fenvalix.DataService
 
             if (placesIncl)
             {
-                autofillList.Add(SetupLookupList(50922524721797043L, EValueLookupTable.NONE, false, false));
+                autofillList.Add(SetupLookupList(50922524721797043L, EValueLookupTable.None, false, false));
                 autofillList.Add(SetupLookupList(200729218838089937L, EValueLookupTable.LISTVALUE, false, false));
             }
             else
@@ -380,8 +385,8 @@ namespace Fenvalix.DataService
 
             if (eventInclLegacy)
             {
-                autofillList.Add(SetupLookupList(50922524714161339L, EValueLookupTable.NONE, false, false));
-                autofillList.Add(SetupLookupList(50922524721911197L, EValueLookupTable.NONE, false, false));
+                autofillList.Add(SetupLookupList(50922524714161339L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(50922524721911197L, EValueLookupTable.None, false, false));
                 autofillList.Add(SetupLookupList(50922524710717917L, EValueLookupTable.PLACEPARTS, false, false));
                 autofillList.Add(SetupLookupList(50922524721441076L, EValueLookupTable.PLACEPARTS, false, false));
                 autofillList.Add(SetupLookupList(50922524721093122L, EValueLookupTable.PLACEPARTS, false, false));
@@ -408,7 +413,7 @@ namespace Fenvalix.DataService
 
             if (groupIncl)
             {
-                autofillList.Add(SetupLookupList(200732512290985530L, EValueLookupTable.NONE, false, false));
+                autofillList.Add(SetupLookupList(200732512290985530L, EValueLookupTable.None, false, false));
                 autofillList.Add(SetupLookupList(200729387923433806L, EValueLookupTable.LISTVALUE, false, false));
             }
             else
@@ -419,9 +424,9 @@ namespace Fenvalix.DataService
 
             if (ideasIncl)
             {
-                autofillList.Add(SetupLookupList(200732604127353960L, EValueLookupTable.NONE, false, false));
-                autofillList.Add(SetupLookupList(200732625134553461L, EValueLookupTable.NONE, false, false));
-                autofillList.Add(SetupLookupList(200732657043759779L, EValueLookupTable.NONE, false, false));
+                autofillList.Add(SetupLookupList(200732604127353960L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(200732625134553461L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(200732657043759779L, EValueLookupTable.None, false, false));
                 autofillList.Add(SetupLookupList(200729414757766841L, EValueLookupTable.LISTVALUE, false, false));
             }
             else
@@ -436,7 +441,7 @@ namespace Fenvalix.DataService
             // first group block without shifting the topic indexes.
             if (groupIncl)
             {
-                autofillList.Add(SetupLookupList(204042399644568900L, EValueLookupTable.NONE, false, false));
+                autofillList.Add(SetupLookupList(204042399644568900L, EValueLookupTable.None, false, false));
             }
             else
             {
@@ -447,7 +452,7 @@ namespace Fenvalix.DataService
             // than a name table.
             if (peopleIncl)
             {
-                autofillList.Add(SetupLookupList(50922524714169122L, EValueLookupTable.NONE, false, false));
+                autofillList.Add(SetupLookupList(50922524714169122L, EValueLookupTable.None, false, false));
             }
             else
             {
@@ -458,7 +463,7 @@ namespace Fenvalix.DataService
             {
                 // This is the only list built with isDetail true, so it comes from detail content
                 // rather than common content.
-                autofillList.Add(SetupLookupList(256430139743633605L, EValueLookupTable.NONE, true, false));
+                autofillList.Add(SetupLookupList(256430139743633605L, EValueLookupTable.None, true, false));
             }
             else
             {
@@ -497,7 +502,7 @@ namespace Fenvalix.DataService
             ESubjectType subjectType = ESubjectType.ALL;
             switch (LUTable)
             {
-                case EValueLookupTable.NONE:
+                case EValueLookupTable.None:
                 case EValueLookupTable.NAMEOSLIST1:
                 case EValueLookupTable.NAMEOSLIST2:
                 case EValueLookupTable.NAMEOSLIST3:
@@ -593,7 +598,7 @@ namespace Fenvalix.DataService
                         // suggestions is off. The name list then also includes the actual values
                         // entered for that field.
                         Int64 SubjectId = 0;
-                        if (LUTable == EValueLookupTable.NONE & isDetail && !_configService.GetOptions().LimitActualNameSuggestions)
+                        if (LUTable == EValueLookupTable.None & isDetail && !_configService.GetOptions().LimitActualNameSuggestions)
                             SubjectId = infoTypeCode;
 
                         result = GetNameList(((int)subjectType), nameListTable, SubjectId);

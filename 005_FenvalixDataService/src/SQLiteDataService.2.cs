@@ -11,6 +11,10 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Linq;
+using RESEARCHER = Fenvalix.Models.RESEARCHER;
+using RESEARCHOBJECTIVE = Fenvalix.Models.RESEARCHOBJECTIVE;
+using RESEARCHTARGETLINK = Fenvalix.Models.RESEARCHTARGETLINK;
+using RESEARCHTASK = Fenvalix.Models.RESEARCHTASK;
 
 namespace Fenvalix.DataService
 {
@@ -621,13 +625,13 @@ namespace Fenvalix.DataService
             // Any other level value is ignored and nothing is posted.
             switch(level)
             {
-                case ETemplateLevelType.PROJECT:
+                case ETemplateLevelType.Project:
                     DataContentLib3.PostToProjectModel(infoTypeCode, value, valueType);
                     break;
-                case ETemplateLevelType.OBJECTIVE:
+                case ETemplateLevelType.Objective:
                     DataContentLib3.PostToObjectiveModel(infoTypeCode, value, valueType);
                     break;
-                case ETemplateLevelType.TASK:
+                case ETemplateLevelType.Task:
                     DataContentLib3.PostToTaskModel(infoTypeCode, value, valueType);
                     break;
             }
@@ -647,7 +651,7 @@ namespace Fenvalix.DataService
             // the last-project name and logs an activity.
             switch ((EListModelType)planningListItem.ModelType)
             {
-                case EListModelType.PROJECT:
+                case EListModelType.project:
                     // The record is read before deleting so its title and the activity entry are
                     // still available.
                     Fenvalix.DataAccess.PROJECT project = GetDataAccess().GetRecord<Fenvalix.DataAccess.PROJECT>(planningListItem.ID);
@@ -658,7 +662,7 @@ namespace Fenvalix.DataService
                 case EListModelType.OBJECTIVE:
                     DataContentLib.DeleteResearchObjective(planningListItem.ID);
                     break;
-                case EListModelType.TASK:
+                case EListModelType.task:
                     DataContentLib.DeleteTask(planningListItem.ID);
                     break;
                 case EListModelType.SEARCHRESULT:
@@ -911,7 +915,7 @@ namespace Fenvalix.DataService
             // the reload does not count as an edit. A null list from the data layer leaves the
             // panel empty.
             docVM.Tasks.Clear();
-            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(docVM.DocumentID, EEditorContext.DOCUMENT, EResearchTargetType.NONE);
+            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(docVM.DocumentID, EEditorContext.Document, EResearchTargetType.NONE);
             if (list != null)
                 foreach (TaskPanelRecord tpr in list)
                 {
@@ -930,7 +934,7 @@ namespace Fenvalix.DataService
             if (sourceVM == null)
                 return;
             sourceVM.Tasks.Clear();
-            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(sourceVM.SOURCEID, EEditorContext.SOURCE, EResearchTargetType.NONE);
+            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(sourceVM.SOURCEID, EEditorContext.Source, EResearchTargetType.NONE);
             if (list != null)
                 foreach (TaskPanelRecord tpr in list)
                 {
@@ -945,7 +949,7 @@ namespace Fenvalix.DataService
             if (reposVM == null)
                 return;
             reposVM.Tasks.Clear();
-            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(reposVM.REPOSITORYID, EEditorContext.REPOSITORY, EResearchTargetType.NONE);
+            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(reposVM.REPOSITORYID, EEditorContext.Repository, EResearchTargetType.NONE);
             if (list != null)
                 foreach (TaskPanelRecord tpr in list)
                 {
@@ -978,7 +982,7 @@ namespace Fenvalix.DataService
                     targetType = EResearchTargetType.SUBJECT;
                     break;
                 case (long)ESubjectType.EVENT:
-                    targetType = EResearchTargetType.EVENT;
+                    targetType = EResearchTargetType.Event;
                     break;
                 case (long)ESubjectType.INITIATIVE:
                     targetType = EResearchTargetType.INITIATIVE;
@@ -990,7 +994,7 @@ namespace Fenvalix.DataService
                     targetType = EResearchTargetType.UNIT;
                     break;
             }
-            List <TaskPanelRecord> list = DataContentLib.GetTaskPanelData(subjectVM.SUBJECT.SUBJECTID, EEditorContext.SUBJECT,
+            List <TaskPanelRecord> list = DataContentLib.GetTaskPanelData(subjectVM.SUBJECT.SUBJECTID, EEditorContext.Subject,
                 targetType);
             if (list != null)
                 foreach (TaskPanelRecord tpr in list)

@@ -137,7 +137,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.CreateNewDocument: Database not available. ", ELogPriority.WARNING);
+                LogUtil.Log("DataService.CreateNewDocument: Database not available. ", ELogPriority.Warning);
             }
             return newDocVM;
         }
@@ -151,7 +151,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.LoadCurrentDocument: Database not available. ", ELogPriority.WARNING);
+                LogUtil.Log("DataService.LoadCurrentDocument: Database not available. ", ELogPriority.Warning);
             }
             return docVM;
         }
@@ -301,7 +301,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.AddNewMediaLink: Database not available. ", ELogPriority.WARNING);
+                LogUtil.Log("DataService.AddNewMediaLink: Database not available. ", ELogPriority.Warning);
             }
             return isAdded;
         }
@@ -325,7 +325,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.NewSubjDocument: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.NewSubjDocument: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return docSubjModelVM;
         }
@@ -339,7 +339,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.LinkSubjDocument: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.LinkSubjDocument: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return docSubjModelVM;
         }
@@ -395,7 +395,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.DeleteSubject: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.DeleteSubject: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
         }
 
@@ -407,7 +407,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.DeleteSubject: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.DeleteSubject: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
         }
 
@@ -422,7 +422,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.DeleteSubject: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.DeleteSubject: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
         }
 
@@ -438,7 +438,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.GetEventTypes: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.GetEventTypes: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return ViewModel;
         }
@@ -519,7 +519,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.GetPlaceFormat: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.GetPlaceFormat: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return pflookup;
         }
@@ -532,7 +532,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.CreateNewDocument: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.CreateNewDocument: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
         }
 
@@ -550,7 +550,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.GetPlaceFormats: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.GetPlaceFormats: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return PlaceFormatsModel;
         }
@@ -565,7 +565,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.FillPlaceFormatLevel: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.FillPlaceFormatLevel: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
         }
 
@@ -578,7 +578,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.GetPlaceTypeLinks: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.GetPlaceTypeLinks: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return PlaceTypeLinksModel;
         }
@@ -592,7 +592,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.GetPlaceFormatList: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.GetPlaceFormatList: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return PLaceFormatlist;
         }
@@ -613,7 +613,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.SavePlaceTypeLinks: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.SavePlaceTypeLinks: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
         }
 
@@ -625,7 +625,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.SavePlaceTypeLink: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.SavePlaceTypeLink: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
         }
 
@@ -638,7 +638,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.GetPlaceTypeLink: Database not available. ", GetDbPath(), ELogPriority.WARNING);
+                LogUtil.Log("DataService.GetPlaceTypeLink: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return item;
         }

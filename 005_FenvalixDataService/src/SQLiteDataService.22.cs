@@ -13,6 +13,11 @@ using Fenvalix.DataService.Wrappers;
 using NavTreeModelItem = Fenvalix.Common.NavTreeModel;
 using Newtonsoft.Json.Serialization;
 using Newtonsoft.Json;
+using EVENTTYPELOOKUP = Fenvalix.Models.EVENTTYPELOOKUP;
+using INFORMATIONTYPE = Fenvalix.Models.INFORMATIONTYPE;
+using LISTVALUELOOKUP = Fenvalix.Models.LISTVALUELOOKUP;
+using ROLELOOKUP = Fenvalix.Models.ROLELOOKUP;
+using PLACEFORMATINFOTYPELINK = Fenvalix.Models.PLACEFORMATINFOTYPELINK;
 
 namespace Fenvalix.DataService
 {

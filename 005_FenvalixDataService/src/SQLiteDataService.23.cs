@@ -374,7 +374,7 @@ namespace Fenvalix.DataService
         /// On any error this logs, shows a dialog and returns an empty collection, so callers
         /// always get a non-null list.
         /// </summary>
-        public ObservableCollection<IndexedNameListItem> InfoTypeList(EInfoTypeFlag itFlag = EInfoTypeFlag.NoFlag)
+        public ObservableCollection<IndexedNameListItem> InfoTypeList(EInfoTypeFlag itFlag = EInfoTypeFlag.itNone)
         {
             if (FenvalixDBReady())
             {

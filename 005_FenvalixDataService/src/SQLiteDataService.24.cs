@@ -8,6 +8,9 @@ using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
+using DOCUMENTDETAILSCONTENT = Fenvalix.Models.DOCUMENTDETAILSCONTENT;
+using SUBJECT = Fenvalix.Models.SUBJECT;
+using SUBJECTDOCUMENTLINK = Fenvalix.Models.SUBJECTDOCUMENTLINK;
 
 namespace Fenvalix.DataService
 {
@@ -272,7 +275,7 @@ namespace Fenvalix.DataService
         public bool RelinkSourceLinks(long oldSourceID, long newSourceID)
         {
             // Relink media links, document-source links & transcriptions, and external syncs
-            bool okSrcLinks = _SQLiteDataAccess.RelinkMediaLinks(oldSourceID, newSourceID, EMediaOwnerType.Source);
+            bool okSrcLinks = _SQLiteDataAccess.RelinkMediaLinks(oldSourceID, newSourceID, EMediaOwnerType.SOURCE);
             if (okSrcLinks)
                 okSrcLinks &= _SQLiteDataAccess.RelinkDocumentSourceLinks(oldSourceID, newSourceID);
             if (okSrcLinks)
@@ -289,14 +292,14 @@ namespace Fenvalix.DataService
             if (OkDocLinks)
                 OkDocLinks &= _SQLiteDataAccess.RelinkDocSearchResultLinks(oldDocumentID, newDocumentID);
             if (OkDocLinks)
-                OkDocLinks &= _SQLiteDataAccess.RelinkMediaLinks(oldDocumentID, newDocumentID, EMediaOwnerType.Document);
+                OkDocLinks &= _SQLiteDataAccess.RelinkMediaLinks(oldDocumentID, newDocumentID, EMediaOwnerType.DOCUMENT);
             return OkDocLinks;
         }
 
         public bool RelinkReposLinks(long oldReposID, long newReposID)
         {
             // Relink the repeatable elements in a repository.
-            bool okReposLinks = _SQLiteDataAccess.RelinkMediaLinks(oldReposID, newReposID, EMediaOwnerType.Repository);
+            bool okReposLinks = _SQLiteDataAccess.RelinkMediaLinks(oldReposID, newReposID, EMediaOwnerType.REPOSITORY);
             if (okReposLinks)
                 okReposLinks &= _SQLiteDataAccess.RelinkSourceReposLinks(oldReposID, newReposID);
             if (okReposLinks)

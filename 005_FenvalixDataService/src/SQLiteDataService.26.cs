@@ -6,6 +6,7 @@ using Fenvalix.DataAccess;
 using Fenvalix.Common;
 using Fenvalix.Models;
 using DevExpress.Mvvm;
+using RESEARCHER = Fenvalix.Models.RESEARCHER;
 
 namespace Fenvalix.DataService
 {

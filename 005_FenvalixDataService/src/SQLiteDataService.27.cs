@@ -8,6 +8,21 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Runtime;
+using SUBJECT = Fenvalix.Models.SUBJECT;
+using DOCUMENT = Fenvalix.Models.DOCUMENT;
+using DOCUMENTCOMMONCONTENT = Fenvalix.Models.DOCUMENTCOMMONCONTENT;
+using DOCUMENTDETAILSCONTENT = Fenvalix.Models.DOCUMENTDETAILSCONTENT;
+using EVENT = Fenvalix.Models.EVENT;
+using EVENTASSERTION = Fenvalix.Models.EVENTASSERTION;
+using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
+using FAMILYASSERTION = Fenvalix.Models.FAMILYASSERTION;
+using FAMILYGROUP = Fenvalix.Models.FAMILYGROUP;
+using OWNERMEDIALINK = Fenvalix.Models.OWNERMEDIALINK;
+using RESEARCHOBJECTIVE = Fenvalix.Models.RESEARCHOBJECTIVE;
+using RESEARCHTARGETLINK = Fenvalix.Models.RESEARCHTARGETLINK;
+using RESEARCHTASK = Fenvalix.Models.RESEARCHTASK;
+using SEARCHRESULTLINK = Fenvalix.Models.SEARCHRESULTLINK;
+using SUBJECTDOCUMENTLINK = Fenvalix.Models.SUBJECTDOCUMENTLINK;
 
 namespace Fenvalix.DataService
 {

@@ -9,6 +9,8 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using System.Windows;
+using MEDIA = Fenvalix.Models.MEDIA;
+using REPOSITORY = Fenvalix.Models.REPOSITORY;
 
 namespace Fenvalix.DataService
 {
@@ -203,13 +205,13 @@ namespace Fenvalix.DataService
                         // new building link. With 2 people links, for example, linkIndex is 2.
                         int linkIndex = doc.DocSubjects.Count;
                         long v4BldgID = XRefBuildingSubjects[v3BuildingId];
-                        doc.DocSubjects.Add(DataContentLib.NewSubjDocument(linkIndex, (int)ESubjectType.building, doc));
+                        doc.DocSubjects.Add(DataContentLib.NewSubjDocument(linkIndex, (int)ESubjectType.Building, doc));
                         doc.DocSubjects[linkIndex].SUBJDOCLINK.SUBJECTID = v4BldgID;
                         // the subject itself also needs the building's subject ID
                         doc.DocSubjects[linkIndex].Subject.SUBJECTID = (long)v4BldgID;
                         doc.DocSubjects[linkIndex].Subject.AcceptChanges();
                         index++;
-                        BuildDynDetails(buildingInfo, index, doc, ESubjectType.building, templateFields);
+                        BuildDynDetails(buildingInfo, index, doc, ESubjectType.Building, templateFields);
                         // The building link and its details are added before the save, so one save
                         // stores the document with all of its subject links.
                         DataContentLib.SaveDocumentModel(doc, false);

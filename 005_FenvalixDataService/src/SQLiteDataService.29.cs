@@ -9,6 +9,8 @@ using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
+using OWNERMEDIALINK = Fenvalix.DataAccess.OWNERMEDIALINK;
+using TEMPLATE = Fenvalix.DataAccess.TEMPLATE;
 
 namespace Fenvalix.DataService
 {
@@ -160,13 +162,13 @@ namespace Fenvalix.DataService
                                 {
                                     index++;
                                     ProcessDocSubjLink(record, index, XRefPeople[v3_personid], doc,
-                                        ESubjectType.PERSON, photoDescriptors);
+                                        ESubjectType.Person, photoDescriptors);
                                 }
                                 else if (media.DocumentTypeID == mapDocType)
                                 {
                                     index++;
                                     ProcessDocSubjLink(record, index, XRefPeople[v3_personid], doc,
-                                        ESubjectType.PERSON, mapDescriptors);
+                                        ESubjectType.Person, mapDescriptors);
                                 }
                             }
                             else
@@ -199,13 +201,13 @@ namespace Fenvalix.DataService
                                     {
                                         index++;
                                         ProcessDocSubjLink(record, index, XRefBusinesses[v3_businessid], doc,
-                                            ESubjectType.BUSINESS, photoDescriptors);
+                                            ESubjectType.Business, photoDescriptors);
                                     }
                                     else if (media.DocumentTypeID == mapDocType)
                                     {
                                         index++;
                                         ProcessDocSubjLink(record, index, XRefBusinesses[v3_businessid], doc,
-                                            ESubjectType.BUSINESS, mapDescriptors);
+                                            ESubjectType.Business, mapDescriptors);
                                     }
                                 }
                                 else
@@ -278,9 +280,9 @@ namespace Fenvalix.DataService
                         // type, including unrecognised ones, uses the external viewer (1).
                         switch (MediaService().DetermineMediaType(path))
                         {
-                            case EMediaType.AUDIO:
-                            case EMediaType.VIDEO:
-                            case EMediaType.TEXT:
+                            case EMediaType.Audio:
+                            case EMediaType.Video:
+                            case EMediaType.Text:
                                 useViewer = 0;
                                 break;
 
@@ -288,7 +290,7 @@ namespace Fenvalix.DataService
                             case EMediaType.MUSIC:
                             case EMediaType.MSOFFICE:
                             case EMediaType.PDF:
-                            case EMediaType.OTHER:
+                            case EMediaType.Other:
                                 useViewer = 1;
                                 break;
                             default:
@@ -374,9 +376,9 @@ namespace Fenvalix.DataService
                     EMediaType docMediaType = MediaService().DetermineMediaType(path);
                     switch (docMediaType)
                     {
-                        case EMediaType.AUDIO:
-                        case EMediaType.VIDEO:
-                        case EMediaType.TEXT:
+                        case EMediaType.Audio:
+                        case EMediaType.Video:
+                        case EMediaType.Text:
                             useViewer = 0;
                             break;
 
@@ -384,7 +386,7 @@ namespace Fenvalix.DataService
                         case EMediaType.MUSIC:
                         case EMediaType.MSOFFICE:
                         case EMediaType.PDF:
-                        case EMediaType.OTHER:
+                        case EMediaType.Other:
                             useViewer = 1;
                             break;
                         default:
@@ -549,7 +551,7 @@ namespace Fenvalix.DataService
                 {
                     // The cast throws if TextToObject returns null for unreadable date text,
                     // because a null cannot be unboxed to DateTime.
-                    update = (DateTime)DataContentLib.TextToObject(dict["UpdateDate"], EInfoValueType.DATETIME);
+                    update = (DateTime)DataContentLib.TextToObject(dict["UpdateDate"], EInfoValueType.DateTime);
                 }
                 SOURCEVM source = DataContentLib.CreateNewSource(GetSrcTemplCode(v3DocumentTypeID));
                 source.V3SourceID = v3SourceID;         // Used for linking sources

@@ -1,4 +1,3 @@
-using DevExpress.Mvvm.DataAnnotations;
 using System.Windows;
 using System.Collections.ObjectModel;
 using System;
@@ -12,6 +11,13 @@ using DevExpress.Mvvm;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.AccessSupport;
 using DevExpress.XtraPrinting;
+using RESEARCHTARGETLINK = Fenvalix.DataAccess.RESEARCHTARGETLINK;
+using SOURCECATEGORYFORMLOOKUP = Fenvalix.Models.SOURCECATEGORYFORMLOOKUP;
+using SOURCECATEGORYLOOKUP = Fenvalix.Models.SOURCECATEGORYLOOKUP;
+using SOURCEFIELDDESCRIPTOR = Fenvalix.Models.SOURCEFIELDDESCRIPTOR;
+using SOURCETEMPLATE = Fenvalix.Models.SOURCETEMPLATE;
+using SOURCETYPELOOKUP = Fenvalix.Models.SOURCETYPELOOKUP;
+using SUBJECT = Fenvalix.Models.SUBJECT;
 
 namespace Fenvalix.DataService
 {
@@ -446,7 +452,7 @@ namespace Fenvalix.DataService
             Messenger.Default.Send("REFRESH THE SUBJECTS LIST");
         }
 
-        public SUBJECTVM GetSubject(long? subjectID, int subjectType)
+        public SUBJECTVM GetSubject(long? subjectID, int subjectType = 0)
         {
             return new SUBJECTVM(DataContentLib.GetSubject(subjectID,subjectType));
         }

@@ -11,7 +11,6 @@ namespace Fenvalix.DataService
     using Fenvalix.AccessSupport;
     using Fenvalix.Common;
     using Fenvalix.DataAccess;
-    using Fenvalix.DataService.Models;
     using Fenvalix.DataService.Wrappers;
 
     #endregion

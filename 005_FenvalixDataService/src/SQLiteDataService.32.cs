@@ -5,16 +5,9 @@ using System.Data.SqlClient;
 using Fenvalix.DataAccess;
 using Devart.Data.SQLite;
 using Newtonsoft.Json;
-using static Fenvalix.DataService.SQLiteDataFunc;
-using static Fenvalix.CommonLib.SQLiteStorage.Helper;
 using Fenvalix.DataService.Wrappers;
-using DevExpress.Print.Internal;
-using Fenvalix.Common.DataModel;
 using DevExpress.Mvvm.Native;
-using Fenvalix.CommonLib.SQLiteStorage;
-using Fenvalix.DataAccess.Helper;
 using System.Windows;
-using static Fenvalix.Common.EnumCommon;
 
 namespace Fenvalix.DataService
 {

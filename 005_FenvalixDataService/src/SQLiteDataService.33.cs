@@ -110,7 +110,7 @@ namespace Fenvalix.DataService
 
 
             EndConversionTask();
-            ConversionLogMessage($"Conversion of {XRefMedia.Count} external file links completed.", ELogPriority.INFORMATION, true);
+            ConversionLogMessage($"Conversion of {XRefMedia.Count} external file links completed.", ELogPriority.Information, true);
         }
         #endregion
     }

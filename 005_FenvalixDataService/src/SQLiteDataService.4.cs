@@ -1,6 +1,5 @@
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
-using Fenvalix.DataAccess.SQLite;
 using Fenvalix.Models;
 using Dapper;
 

@@ -21,6 +21,9 @@ using Microsoft.Win32;
 using System.Windows.Input;
 using DevExpress.Mvvm;
 using System.Threading;
+using DOCUMENT = Fenvalix.Models.DOCUMENT;
+using SOURCE = Fenvalix.Models.SOURCE;
+using SUBJECT = Fenvalix.Models.SUBJECT;
 
 namespace Fenvalix.DataService
 {

@@ -7,8 +7,6 @@ using Fenvalix.DataService.Wrappers;
 using Dapper;
 using System.Windows;
 using System.Windows.Documents;
-using Fenvalix.DataService.Reporting;
-using Fenvalix.DataService.Reporting.SpecificReports;
 
 namespace Fenvalix.DataService
 {

@@ -1,4 +1,3 @@
-using Fenvalix.DataAccess.EFModels;
 using System;
 using System.Linq;
 using Fenvalix.Common;
@@ -30,7 +29,7 @@ namespace Fenvalix.DataService
                         TheValue = newValue;
                     }
                     switch ((ESubjectType)contentRecord.SubjectType) {
-                        case ESubjectType.PERSON:
+                        case ESubjectType.Person:
                             if (!string.IsNullOrEmpty(TheValue)) {
                                 contentRecord.Sex = TheValue;
                             }

@@ -1,7 +1,6 @@
 using Fenvalix.DataAccess;
 using Fenvalix.Common;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.Common.WindowServices;
 using Fenvalix.Models;
 using DevExpress.Mvvm;
 using DevExpress.XtraReports.UI;
@@ -14,9 +13,9 @@ using System.IO;
 using System.Windows;
 using System.Data.Common;
 using DevExpress.XtraReports.Parameters;
-using Fenvalix.DataAccess.Support;
 using System.Windows.Controls;
 using Fenvalix.AccessSupport;
+using TEMPLATE = Fenvalix.DataAccess.TEMPLATE;
 
 namespace Fenvalix.DataService
 {
@@ -541,7 +540,7 @@ namespace Fenvalix.DataService
                 {
                     _activityTracker.Add(new ActivityItemModel()
                     { DateTime = DateTime.Now, Action = action.GetLabel(), 
-                        RecordType = EDataRecordTypes.DataBase.GetLabel(), Description 
+                        RecordType = EDataRecordTypes.Database.GetLabel(), Description 
                         = Path.GetFileName(_SQLiteDataAccess.GetDbPath()) });
                     GetDataAccess().PostActivity(_activityTracker[_activityTracker.Count - 1]);
                     _activitiesChanged = true;
@@ -588,10 +587,10 @@ namespace Fenvalix.DataService
                 string pre;
                 // Imports read "From ...", exports read "To ...", and any other action gets no
                 // prefix.
-                if(action == EActivityAction.IMPORTED)
+                if(action == EActivityAction.Imported)
                 {
                     pre = "From ";
-                }else if(action == EActivityAction.EXPORTED)
+                }else if(action == EActivityAction.Exported)
                 {
                     pre = "To ";
                 }else
@@ -862,7 +861,7 @@ namespace Fenvalix.DataService
         {
             // The activity is recorded before deletion while the current repository and its name
             // can still be read.
-            AddActivity(EActivityAction.DELETED, GetCurrentRepository());
+            AddActivity(EActivityAction.Deleted, GetCurrentRepository());
             DataContentLib.DeleteCurrentRepository();
         }
 

@@ -14,7 +14,6 @@ using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
 using System.Windows.Markup;
 using System.Linq;
-using DevExpress.Xpf.Core.Native;
 using DevExpress.Xpf.Grid;
 
 using Newtonsoft.Json.Linq;

@@ -8,6 +8,9 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using static Dapper.SqlMapper;
+using INFORMATIONDESCRIPTOR = Fenvalix.DataAccess.INFORMATIONDESCRIPTOR;
+using INFORMATIONTYPE = Fenvalix.DataAccess.INFORMATIONTYPE;
+using TEMPLATE = Fenvalix.Models.TEMPLATE;
 
 namespace Fenvalix.DataService
 {

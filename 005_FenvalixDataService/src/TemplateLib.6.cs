@@ -9,6 +9,8 @@ namespace Fenvalix.DataService
     using System.Windows;
 	using Fenvalix.DataAccess;
 	using System.Data.Common;
+	using INFORMATIONDESCRIPTOR = Fenvalix.DataAccess.INFORMATIONDESCRIPTOR;
+	using SOURCEFIELDDESCRIPTOR = Fenvalix.DataAccess.SOURCEFIELDDESCRIPTOR;
 
 	public partial class TemplateLib : ITemplateLib
 	{

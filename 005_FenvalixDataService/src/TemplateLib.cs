@@ -7,7 +7,6 @@ using Fenvalix.Models;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService.Wrappers;
 using System.Windows.Media.TextFormatting;
-using Fenvalix.Models.BaseTypes;
 
 namespace Fenvalix.DataService
 {
@@ -537,14 +536,14 @@ namespace Fenvalix.DataService
                 else
                 {
                     DataSvc.DialogService().ShowErrorMessage("Invalid page number.", "Failed attempt to find header band.", null);
-                    LogUtil.Log($"TemplateLib.FindHeaderBand:  Invalid page number found -   {pageno}", ELogPriority.ERROR);
+                    LogUtil.Log($"TemplateLib.FindHeaderBand:  Invalid page number found -   {pageno}", ELogPriority.Error);
                     return false;
                 }
             }
             else
             {
                 DataSvc.DialogService().ShowErrorMessage("No templete pages exist.", "Failed attempt to find header band.", null);
-                LogUtil.Log($"TemplateLib.FindHeaderBand:  No template pages exist.", ELogPriority.ERROR);
+                LogUtil.Log($"TemplateLib.FindHeaderBand:  No template pages exist.", ELogPriority.Error);
                 return false;
             }
         }
@@ -780,7 +779,7 @@ namespace Fenvalix.DataService
                 if(parentBand.ChildColumns.Count > 0)
                 {
                     DataSvc.DialogService().ShowAlertMessage("Band header not found at target depth.", "Adding Child Band Issue", null);
-                    LogUtil.Log($"Problem while adding new child band below targetDepth: {targetDepth}  looking at depth: {startingDepth - 1}  Found column header", ELogPriority.ERROR);
+                    LogUtil.Log($"Problem while adding new child band below targetDepth: {targetDepth}  looking at depth: {startingDepth - 1}  Found column header", ELogPriority.Error);
                     return;
                 }
 

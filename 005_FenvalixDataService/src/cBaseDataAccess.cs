@@ -22,6 +22,7 @@ using DevExpress.Xpf.Grid;
 using Microsoft.SqlServer.Server;
 
 using Newtonsoft.Json;
+using REPOSITORY = Fenvalix.Models.REPOSITORY;
 
 
 namespace Fenvalix.DataService {
@@ -163,7 +164,7 @@ namespace Fenvalix.DataService {
             switch (rootType) {
                 case ESyncType.PERSON:
                     return new ChangeTrackingCollection<DTMGridModelVM>(BuildDTMSubjects());
-                case ESyncType.SOURCE:
+                case ESyncType.Source:
                     return new ChangeTrackingCollection<DTMGridModelVM>(BuildDTMSources());
                 case ESyncType.REPOS:
                     return new ChangeTrackingCollection<DTMGridModelVM>(BuildDTMRepositories());

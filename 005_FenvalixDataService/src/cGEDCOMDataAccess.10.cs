@@ -7,7 +7,7 @@ namespace Fenvalix.DataService
     public partial class cGEDCOMDataAccess : cBaseDataAccess, IExtDataAccess
     {
 
-        public class OBJE
+        public partial class OBJE
         {
             public long MEDIAID { get; set; }
             public string XREF { get; set; }

@@ -11,19 +11,9 @@ using System.Xml;
 
 namespace Fenvalix.DataService
 {
-    public class cGEDCOMDataAccess : cBaseDataAccess, IExtDataAccess
+    public partial class cGEDCOMDataAccess : cBaseDataAccess, IExtDataAccess
     {
         #region Variable declarations
-        protected GedcomReader gedcomReader;        
-        protected Dictionary<Int64, string> dictINDIXREF;
-        protected List<CPerson> People;
-        protected List<familyChildLink> ChildLinks;
-        protected List<familySpouseLink> SpouseLinks;
-        protected Dictionary<string, bool> dictNewFAM;
-        protected Dictionary <string, bool> dictModifiedFAM;
-        protected Dictionary<string, string> dictOBJE;
-        protected cGEDHeader ExistingHeader;
-        protected cGEDFile GEDFile;
         #endregion
 
         /// <summary>

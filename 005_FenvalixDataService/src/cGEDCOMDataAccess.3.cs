@@ -391,7 +391,7 @@ namespace Fenvalix.DataService
                         if (pEvent.Shareable)
                         {
                             // Witness export applies only to LEGACY and FENVALIX targets.
-                            if ((this.ExtFileType == EFileInterfaceType.LEGACY) | (this.ExtFileType == EFileInterfaceType.FENVALIX))
+                            if ((this.ExtFileType == EFileInterfaceType.Legacy) | (this.ExtFileType == EFileInterfaceType.Fenvalix))
                             {
                                 long lPersonID;
                                 long lPersonID2;

@@ -4,7 +4,6 @@ using System.Windows;
 
 using DevExpress.Mvvm.Native;
 using DevExpress.Xpf.Core;
-using DevExpress.Xpf.Core.Native;
 using Fenvalix.Common;
 
 namespace Fenvalix.DataService

@@ -88,12 +88,6 @@ namespace Fenvalix.DataService
 
         public partial class OBJE
         {
-            public long MEDIAID { get; set; }
-            public string XREF { get; set; }
-            public long XrefID { get; set; }
-            public string FILE { get; set; }
-            public string FORM { get; set; }
-            public string TITL { get; set; }
         }
                  
         #endregion

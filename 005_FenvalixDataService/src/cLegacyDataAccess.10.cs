@@ -657,7 +657,7 @@ namespace Fenvalix.DataService
                 case EMediaOwnerType.Family:
                     idType = 70;
                     break;
-                case EMediaOwnerType.Source:
+                case EMediaOwnerType.SOURCE:
                     idType = 0;
                     break;
                 // Owner types other than individual, family and source return an empty list
@@ -675,7 +675,7 @@ namespace Fenvalix.DataService
                 // ID is used here as a tblSX.IDSR value.
                 InputMediaLinks(extID, idType, ref mediaLinks);
             }
-            if (attachType == EMediaOwnerType.Source)
+            if (attachType == EMediaOwnerType.SOURCE)
             {
                 idType = 1;
                 InputMediaLinks(extID, idType, ref mediaLinks);

@@ -11,23 +11,13 @@ using Fenvalix.Common;
 
 namespace Fenvalix.DataService
 {
-    public class cLegacyDataAccess : cBaseDataAccess, IExtDataAccess
+    public partial class cLegacyDataAccess : cBaseDataAccess, IExtDataAccess
     {
-        private OleDbConnection conMain;
 
-        public OleDbConnection Connection { get; set; }
 
-        private COLEDBDataAccess mDALegacy;
 
-        private Int32 mDBVersion;
-        private Int32 mDBMajorVersion;
-        private String mDBMinorVersion;
 
-        private Dictionary<string, string> mLegacyHROptions;
-        private bool mbLegacyUseBaptism;
-        private bool mbLegacyReuseRIN;
 
-        public const int IDERTYPE_INDIV_EVENTS = 30;
 
 
         private List<string> GetSrcTypeList(ref List<int> idList)

@@ -1,12 +1,10 @@
 using Fenvalix.Common;
-using Fenvalix.DataAccess.Repositories;
 using Fenvalix.DataService.Properties;
 using DevExpress.Mvvm;
 using System;
 using System.Collections.Generic;
 using System.Windows;
 
-using Fenvalix.DataAccess.Models;
 
 namespace Fenvalix.DataService
 {

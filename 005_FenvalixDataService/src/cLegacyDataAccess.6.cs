@@ -6,7 +6,6 @@ namespace Fenvalix.DataService
     using System;
     using System.Data.Common;
     using System.Linq;
-    using static Fenvalix.Common.CUserAlerts;
 
     public partial class cLegacyDataAccess : cBaseDataAccess, IExtDataAccess
     {
@@ -653,7 +652,7 @@ namespace Fenvalix.DataService
                         // file.
                         EXTERNALSYNCVM ExternalSource = _parentService.GetExternalLinkModelVM().ExternalSourceLinks.Where(x =>
                         x.CLOOZID == udtSource.SourceID &&
-                        x.CLOOZRECTYPE == (long)Common.RecType.Source &&
+                        x.CLOOZRECTYPE == (long)ESyncType.Source &&
                         x.SYNCFILEID == SyncFileID).FirstOrDefault();
 
                         if(ExternalSource is null)

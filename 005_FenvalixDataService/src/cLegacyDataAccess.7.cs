@@ -1,5 +1,4 @@
 using Fenvalix.Common;
-using Fenvalix.DataAccess.Dapper;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using DevExpress.Mvvm;
@@ -534,7 +533,7 @@ namespace Fenvalix.DataService
                 // fails instead of using a partial order.
                 Messenger.Default.Send(new ImportExportLogMessage
                 {
-                    Priority = ELogPriority.ERROR,
+                    Priority = ELogPriority.Error,
                     Description = string.Format("Error getting or updating event order, SQL: {0}", cmd.CommandText),
                     TechInfo = "",
                     exception = ex,
@@ -644,7 +643,7 @@ namespace Fenvalix.DataService
                                 {
                                     Messenger.Default.Send(new ImportExportLogMessage
                                     {
-                                        Priority = ELogPriority.ERROR,
+                                        Priority = ELogPriority.Error,
                                         Description = "Export of event failed because event type could not be matched to Legacy.",
                                         TechInfo = "",
                                         exception = null,
@@ -667,7 +666,7 @@ namespace Fenvalix.DataService
                             default:
                                 Messenger.Default.Send(new ImportExportLogMessage
                                 {
-                                    Priority = ELogPriority.ERROR,
+                                    Priority = ELogPriority.Error,
                                     Description = String.Format("Export of {0} event failed.", evt.EventTypeName),
                                     TechInfo = "Event Type picker form gave unknown response.",
                                     exception = null,
@@ -765,7 +764,7 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send(new ImportExportLogMessage
                 {
-                    Priority = ELogPriority.ERROR,
+                    Priority = ELogPriority.Error,
                     Description = "Error retrieving event type from Legacy.",
                     TechInfo = string.Format("GetEventTypeIndex, SQL String: {0}", sSQL),
                     exception = ex,

@@ -7,16 +7,12 @@ using System.Windows;
 using Fenvalix;
 using Fenvalix.AccessSupport;
 using Fenvalix.Common;
-using Fenvalix.DataLayer;
-using Fenvalix.DataLayer.Legacy;
 
 using DevExpress.Mvvm;
 using DevExpress.XtraPrinting;
 using DevExpress.XtraReports.Parameters;
-using DevExpress.XtraReports.Serialization;
 using DevExpress.XtraReports.UI;
 
-using static Fenvalix.DataAccess.DataAccessCore;
 namespace Fenvalix.DataService
 {
     public partial class cLegacyDataAccess : cBaseDataAccess, IExtDataAccess

@@ -2969,13 +2969,13 @@ namespace Fenvalix.DataService
 
             switch (attachType)
             {
-                case EMediaOwnerType.Source:
+                case EMediaOwnerType.SOURCE:
                     usedType = ERMOwnerType.Source;
                     usedID = attachedID;
                     break;
-                case EMediaOwnerType.Repository:
+                case EMediaOwnerType.REPOSITORY:
                     return mediaLinks;
-                case EMediaOwnerType.Subject:
+                case EMediaOwnerType.SUBJECT:
                     usedID = attachedID;
                     usedType = ERMOwnerType.Person;
                     break;
@@ -2987,7 +2987,7 @@ namespace Fenvalix.DataService
             InputMediaLinks(usedID, usedType, mediaLinks);
 
             // If the source is selected, also process citation (event) based media 
-            if (attachType == EMediaOwnerType.Source)
+            if (attachType == EMediaOwnerType.SOURCE)
             {
                 foreach (long citationID in CitationsFromSourceID(attachedID))
                 {
@@ -2995,7 +2995,7 @@ namespace Fenvalix.DataService
                 }
             }
             //If the person is selected, also process certain media in families and events
-            if (attachType == EMediaOwnerType.Subject)
+            if (attachType == EMediaOwnerType.SUBJECT)
             {
                 foreach (long familyID in FamiliesFromPersonID(attachedID))
                 {
@@ -3577,7 +3577,7 @@ namespace Fenvalix.DataService
                 {
                     rmVersion = (int)ERMVersion.RM8;
                 }
-                ExtFileType = EFileInterfaceType.Rootsmagic;
+                ExtFileType = EFileInterfaceType.RootsMagic;
                 // Open a connection to the datafile
                 var _result = ConnectionOpen(ConnectionString(FilePath));
                 //Get the rootsmagic version - if fail, continue with default

@@ -171,7 +171,7 @@ namespace Fenvalix.MainApp
                 case EFileInterfaceType.V551:
                 case EFileInterfaceType.V60:
                 case EFileInterfaceType.GrampsXml:
-                case EFileInterfaceType.FTMFmt:
+                case EFileInterfaceType.FTM:
                     // Advanced handling is offered only when the stored option is above None, so a
                     // stored None hides the option for these types as well.
                     _AdvancedAltIDImportActive = _importAltID > EAltIDHandling.None;
@@ -276,7 +276,7 @@ namespace Fenvalix.MainApp
                 case EFileInterfaceType.V60:
                     eu_def = _ConfigService.GetOptions().ExportUIDTargets.FamilyHistorian;
                     break;
-                case EFileInterfaceType.FTMFmt:
+                case EFileInterfaceType.FTM:
                     eu_def = _ConfigService.GetOptions().ExportUIDTargets.FamilyTreeMaker;
                     break;
             }
@@ -294,7 +294,7 @@ namespace Fenvalix.MainApp
             // when a handling above None was chosen, not just when the option was shown.
             Messenger.Default.Send(new UpdateAdvanceOptionsMessage { ImportActive = impt, ImportAltID = uimpt, ExportActive = expt, ExportAltID = uout, ExportUID = ExportUIDs, ExportUIDActive = eu_ac });
 
-            LogUtil.Log(string.Format("AdvancedOptionsView SetAdv: _AdvAltID Export = {0}  {1}   _AdvAltID Import = {2} {3}     {4}", _AdvancedAltIDExportActive.ToString(), uout.ToString(), _AdvancedAltIDImportActive.ToString(), uimpt.ToString(), eu_ac.ToString()), ELogPriority.Debug, null);
+            LogUtil.Log(string.Format("AdvancedOptionsView SetAdv: _AdvAltID Export = {0}  {1}   _AdvAltID Import = {2} {3}     {4}", _AdvancedAltIDExportActive.ToString(), uout.ToString(), _AdvancedAltIDImportActive.ToString(), uimpt.ToString(), eu_ac.ToString()), ELogPriority.Information, null);
         }
     }
 }

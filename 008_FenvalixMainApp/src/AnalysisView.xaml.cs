@@ -126,15 +126,15 @@ namespace Fenvalix.MainApp
             //Has to put InvokeAsync at imediately usercontrol_loaded event, or else, IsContentPrepared property (in UserControl) would be required to be set at Dispatcher.Invoke(...) in .VM,
             //unforunately IsContentPrepared is a View property unknown to the VM. So we choose the cleaner way by InvokeAsync at here.
 
-            LogUtil.Log("AnalysisView usercontrol Loaded", ELogPriority.EMedium_2_Trace);
+            LogUtil.Log("AnalysisView usercontrol Loaded", ELogPriority.Information);
             // When content is not yet prepared, nothing is queued and the tree keeps its current
             // selection.
             if (((AnalysisViewModel)this.DataContext).IsContentPrepared)
             {
-                LogUtil.Log("AnalysisView InvokeAsync ResetNavTreeSelection.", ELogPriority.EMedium_2_Trace); 
+                LogUtil.Log("AnalysisView InvokeAsync ResetNavTreeSelection.", ELogPriority.Information); 
                 this.Dispatcher.InvokeAsync(() => { ((AnalysisViewModel)this.DataContext).ResetNavTreeSelection(); }, DispatcherPriority.Input);
             }
-            LogUtil.Log("AnalysisView usercontrol Loaded Completed.", ELogPriority.EMedium_2_Trace);
+            LogUtil.Log("AnalysisView usercontrol Loaded Completed.", ELogPriority.Information);
 
         }
         #endregion

@@ -341,9 +341,9 @@ namespace Fenvalix.MainApp
 				IConfigService configService, IMediaService mediaService, IReportService reportService, IAnalysisService analysisService)
 				: base(dataService, dialogService, configService, mediaService, reportService)
 		{
-			_ThisViewDataType = EClzScreenTypes.AnalysisPivot;
-			_CurrentListType = EListControlTypes.ListObjects;
-			NavClass = ENavigation_Class.ANALYSES;
+			_ThisViewDataType = EClzScreenTypes.Analysis;
+			_CurrentListType = EListControlTypes.PivotGrid;
+			NavClass = ENavigation_Class.ncAnalysis;
 
 			NavTreeTitle = "Analyses";
 
@@ -387,7 +387,7 @@ namespace Fenvalix.MainApp
 		protected override void SetupSupportedViews()
 		{
 			SupportedViews.Add(new ViewVM() { View = new PivotGridView(), ViewDisplay = "AnalysisPivotView", ViewType = typeof(PivotGridView), ViewModelType = typeof(AnalysisViewModel) });
-			SupportedViews.Add(new ViewVM() { View = new DrillDownView(EAnalysisFieldType.RecordCount), ViewDisplay = "DrillDownView", ViewType = typeof(DrillDownView), ViewModelType = typeof(AnalysisViewModel) });
+			SupportedViews.Add(new ViewVM() { View = new DrillDownView(EAnalysisFieldType.Qty), ViewDisplay = "DrillDownView", ViewType = typeof(DrillDownView), ViewModelType = typeof(AnalysisViewModel) });
 			SetContextMenuItems();
 		}
 
@@ -397,7 +397,7 @@ namespace Fenvalix.MainApp
 
 			// The pivot view is the first supported view and is shown first.
 			SupportedViews[0].NavigateExecute();
-			_CurrentListType = EListControlTypes.ListObjects;
+			_CurrentListType = EListControlTypes.PivotGrid;
 
 			Mouse.OverrideCursor = null;
 			_SearchParamsChanged = true;
@@ -413,7 +413,7 @@ namespace Fenvalix.MainApp
 				return;
 			switch (_SelectedTreeItem.GroupClass)
 			{
-				case ETemplateGroupClass.Repositories:
+				case ETemplateGroupClass.SourceAnlys:
 					// The source analysis also reacts to repository and source changes, because
 					// its rows include repository and source fields.
 					if (action == "REFRESH THE ANALYSIS GRID"
@@ -432,9 +432,9 @@ namespace Fenvalix.MainApp
 					}
 					break;
 
-				case ETemplateGroupClass.Subjects:
-				case ETemplateGroupClass.Events:
-				case ETemplateGroupClass.Families:
+				case ETemplateGroupClass.SubjAnlys:
+				case ETemplateGroupClass.EventAnlys:
+				case ETemplateGroupClass.FamilyAnlys:
 					if (action == "REFRESH THE ANALYSIS GRID"
 							|| action == "REFRESH THE DOCUMENTS LIST"
 								|| action == "REFRESH THE SUBJECTS LIST")
@@ -700,7 +700,7 @@ namespace Fenvalix.MainApp
 
 		public void RefreshPivotData()
 		{
-			LogUtil.Log("AnalysisViewModel: Refresh Pivot Data", ELogPriority.Debug);
+			LogUtil.Log("AnalysisViewModel: Refresh Pivot Data", ELogPriority.Information);
 			if (_SelectedTreeItem != null)
 			{
 				// Data is fetched again only when the analysis type changed or a refresh message
@@ -751,8 +751,8 @@ namespace Fenvalix.MainApp
 
 		protected override void DbPathChange(DbPathChangeMessage msg)
 		{
-			CurrentDataSourceType = ETemplateGroupClass.NotSet;
-			CurrentDrillDownFieldType = EAnalysisFieldType.RecordCount;
+			CurrentDataSourceType = ETemplateGroupClass.Undetermined;
+			CurrentDrillDownFieldType = EAnalysisFieldType.Qty;
 
 			DrillDownItemsSet = new ObservableCollection<BaseListItemModel>();
 			_drillDownSelections.Clear();
@@ -765,7 +765,7 @@ namespace Fenvalix.MainApp
 			_FullNavTree = null;
 
 			// NotSet forces the next RefreshPivotData to fetch again, whatever analysis is chosen.
-			_currentDataSourceType = ETemplateGroupClass.NotSet;
+			_currentDataSourceType = ETemplateGroupClass.Undetermined;
 
 			base.DbPathChange(msg);
 		}
@@ -774,13 +774,13 @@ namespace Fenvalix.MainApp
 		{
 			try
 			{
-				LogUtil.Log(string.Format("NavViewModel {0},  RefreshDisplay   TreeItemSelected: {1}", _ThisViewDataType.ToString(), _IsTreeItemSelected.ToString()), ELogPriority.Debug);
+				LogUtil.Log(string.Format("NavViewModel {0},  RefreshDisplay   TreeItemSelected: {1}", _ThisViewDataType.ToString(), _IsTreeItemSelected.ToString()), ELogPriority.Information);
 				if (_IsTreeItemSelected)
 				{
 					// Safeguard here.  Should never no selected subfile index.
 					if (_SelectedTreeItem == null)
 					{
-						LogUtil.Log("No Selected Tree Item.   RefreshDisplay ", ELogPriority.Debug);
+						LogUtil.Log("No Selected Tree Item.   RefreshDisplay ", ELogPriority.Information);
 						return;
 					}
 					OverlayTextVisible = false;
@@ -814,7 +814,7 @@ namespace Fenvalix.MainApp
 					{
 						if (_SelectedTreeItem.DefaultGridColumns == null || _SelectedTreeItem.DefaultGridColumns == "")
 						{
-							LogUtil.Log(string.Format("Initializing CustomGridColumns via code for analysis selection: {0}.", _SelectedTreeItem.Caption), ELogPriority.Info);
+							LogUtil.Log(string.Format("Initializing CustomGridColumns via code for analysis selection: {0}.", _SelectedTreeItem.Caption), ELogPriority.Information);
 							FieldsSource = GetFields(_SelectedTreeItem.GroupClass);
 
 							if (SupportedViews.Count > 0 && dataView != null)
@@ -884,7 +884,7 @@ namespace Fenvalix.MainApp
 					}
 					else
 					{
-						LogUtil.Log(string.Format("There are no column settings available for this analysis selection: {0}.", _SelectedTreeItem.Caption), ELogPriority.Info);
+						LogUtil.Log(string.Format("There are no column settings available for this analysis selection: {0}.", _SelectedTreeItem.Caption), ELogPriority.Information);
 						_DialogService.ShowErrorMessage("There are no column settings available for this analysis selection.", "Display Error", null);
 					}
 
@@ -953,7 +953,7 @@ namespace Fenvalix.MainApp
 
 		public override void ResetNavTreeSelection()
 		{
-			LogUtil.Log(string.Format("NavViewModel {0},  ResetNavTreeSelection   TreeItemSelected: {1}", _ThisViewDataType.ToString(), _IsTreeItemSelected.ToString()), ELogPriority.Debug);
+			LogUtil.Log(string.Format("NavViewModel {0},  ResetNavTreeSelection   TreeItemSelected: {1}", _ThisViewDataType.ToString(), _IsTreeItemSelected.ToString()), ELogPriority.Information);
 			if (_HasDirtyData == true)
 			{
 				RefreshDisplay(true);
@@ -969,7 +969,7 @@ namespace Fenvalix.MainApp
 
 		protected override void SetupGridColumns()
 		{
-			LogUtil.Log(string.Format("SetupGridColumns - {0} SupportedViews", this.SupportedViews.Count), ELogPriority.Debug);
+			LogUtil.Log(string.Format("SetupGridColumns - {0} SupportedViews", this.SupportedViews.Count), ELogPriority.Information);
 
 			if (SupportedViews.Count > 1)
 			{
@@ -1076,7 +1076,7 @@ namespace Fenvalix.MainApp
 			}
 			else
 			{
-				LogUtil.Log("NavigatedViewModel: GetNavData - NavClass out of SubGroup range.", ELogPriority.Debug);
+				LogUtil.Log("NavigatedViewModel: GetNavData - NavClass out of SubGroup range.", ELogPriority.Information);
 			}
 			RaisePropertyChanged("ViewNavigation");
 		}
@@ -1117,7 +1117,7 @@ namespace Fenvalix.MainApp
 
 			switch (groupClass)
 			{
-				case ETemplateGroupClass.Repositories:
+				case ETemplateGroupClass.SourceAnlys:
 					fields.Add(new PivotGridField() { Name = "fieldSOURCEID", DataBinding = new DataSourceColumnBinding("SOURCEID"), Area = FieldArea.FilterArea, Caption = "Source ID", Visible = false, SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 100 });
 					fields.Add(new PivotGridField() { Name = "fieldItemType", DataBinding = new DataSourceColumnBinding("ItemType"), Area = FieldArea.RowArea, AreaIndex = 0, Caption = "Source Type", SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 140 });
 					fields.Add(new PivotGridField() { Name = "fieldItemTitle", DataBinding = new DataSourceColumnBinding("ItemTitle"), AreaIndex = 1, Area = FieldArea.RowArea, Caption = "Source Label", SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 140 });
@@ -1135,7 +1135,7 @@ namespace Fenvalix.MainApp
 					fields.Add(new PivotGridField() { Name = "fieldRecordCount", DataBinding = new DataSourceColumnBinding("RecordCount"), Area = FieldArea.DataArea, Visible = true, Caption = "# Info Records", Width = 100, AllowedAreas = FieldAllowedAreas.DataArea, SummaryType = FieldSummaryType.Count });
 					break;
 
-				case ETemplateGroupClass.Subjects:
+				case ETemplateGroupClass.SubjAnlys:
 					fields.Add(new PivotGridField() { Name = "fieldSUBJECTDOCUMENTLINKID", DataBinding = new DataSourceColumnBinding("SUBJECTDOCUMENTLINKID"), Area = FieldArea.FilterArea, Visible = false, Caption = "Subjec-InfoRec Link ID", SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 140 });
 					fields.Add(new PivotGridField() { Name = "fieldSUBJECTID", DataBinding = new DataSourceColumnBinding("SUBJECTID"), Area = FieldArea.FilterArea, Visible = false, Caption = "Subject ID", SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 140 });
 					fields.Add(new PivotGridField() { Name = "fieldItemType", DataBinding = new DataSourceColumnBinding("ItemType"), Area = FieldArea.RowArea, AreaIndex = 0, Caption = "Subject Type", SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 140 });
@@ -1154,7 +1154,7 @@ namespace Fenvalix.MainApp
 					fields.Add(new PivotGridField() { Name = "fieldFamiliesCount", DataBinding = new ExpressionDataBinding("DistinctItemCount([FamilyIDs])"), Area = FieldArea.DataArea, Caption = "# Family Groups", AllowedAreas = FieldAllowedAreas.DataArea, Width = 100 });
 					fields.Add(new PivotGridField() { Name = "fieldRecordCount", DataBinding = new DataSourceColumnBinding("RecordCount"), Area = FieldArea.DataArea, Visible = true, Caption = "# Subject-Info Links", Width = 100, AllowedAreas = FieldAllowedAreas.DataArea, SummaryType = FieldSummaryType.Count });
 					break;
-				case ETemplateGroupClass.Events:
+				case ETemplateGroupClass.EventAnlys:
 					fields.Add(new PivotGridField() { Name = "fieldEVENTID", DataBinding = new DataSourceColumnBinding("EVENTID"), Area = FieldArea.FilterArea, Visible = false, Caption = "Event ID", SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 140 });
 					fields.Add(new PivotGridField() { Name = "fieldItemType", DataBinding = new DataSourceColumnBinding("ItemType"), Area = FieldArea.RowArea, Caption = "Event Type", SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 140 });
 					fields.Add(new PivotGridField() { Name = "fieldItemTitle", DataBinding = new DataSourceColumnBinding("ItemTitle"), Area = FieldArea.RowArea, Caption = "Event Title", SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 140 });
@@ -1175,7 +1175,7 @@ namespace Fenvalix.MainApp
 					fields.Add(new PivotGridField() { Name = "fieldSubjectsCount", DataBinding = new ExpressionDataBinding("DistinctItemCount([SubjectIDs])"), Area = FieldArea.DataArea, Caption = "# Subjects", AllowedAreas = FieldAllowedAreas.DataArea, Width = 100 });
 					fields.Add(new PivotGridField() { Name = "fieldRecordCount", DataBinding = new DataSourceColumnBinding("RecordCount"), Area = FieldArea.DataArea, Visible = true, Caption = "# Events", Width = 100, AllowedAreas = FieldAllowedAreas.DataArea, SummaryType = FieldSummaryType.Count });
 					break;
-				case ETemplateGroupClass.Families:
+				case ETemplateGroupClass.FamilyAnlys:
 					// Family Grid.
 					fields.Add(new PivotGridField() { Name = "fieldFAMILYID", DataBinding = new DataSourceColumnBinding("FAMILYID"), Area = FieldArea.FilterArea, Visible = false, Caption = "Family ID", AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, SummaryType = FieldSummaryType.Count, Width = 140 });
 					fields.Add(new PivotGridField() { Name = "fieldItemTitle", DataBinding = new DataSourceColumnBinding("ItemTitle"), Area = FieldArea.RowArea, Caption = "Family", SummaryType = FieldSummaryType.Count, AllowedAreas = FieldAllowedAreas.ColumnArea | FieldAllowedAreas.FilterArea | FieldAllowedAreas.RowArea, Width = 140 });
@@ -1195,34 +1195,34 @@ namespace Fenvalix.MainApp
 			if (_SelectedTreeItem == null)
 			{
 				// With no analysis selected, the data source of type NotSet is loaded.
-				GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.NotSet);
+				GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.EmptyDisplay);
 				return;
 			}
 
 			switch (_SelectedTreeItem.GroupClass)
 			{
-				case ETemplateGroupClass.Repositories:
+				case ETemplateGroupClass.SourceAnlys:
 					{
-						GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.IRDataSource);
+						GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.SrcIRPivot);
 						break;
 					}
-				case ETemplateGroupClass.Subjects:
+				case ETemplateGroupClass.SubjAnlys:
 					{
-						GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.SubjectDataSource);
+						GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.SubjIRPivot);
 						break;
 					}
-				case ETemplateGroupClass.Events:
+				case ETemplateGroupClass.EventAnlys:
 					{
-						GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.EventDataSource);
+						GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.EventsPivot);
 						break;
 					}
-				case ETemplateGroupClass.Families:
+				case ETemplateGroupClass.FamilyAnlys:
 					{
-						GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.FamilyDataSource);
+						GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.FamiliesPivot);
 						break;
 					}
 				default:
-					GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.NotSet);
+					GridItemsSet = _AnalysisService.GetAnalysisData(EAnalysisDataSourceTypes.EmptyDisplay);
 					break;
 			}
 		}
@@ -1241,25 +1241,25 @@ namespace Fenvalix.MainApp
 			// Any other group class yields empty column settings.
 			switch(CurrentDataSourceType)
 			{
-				case ETemplateGroupClass.Repositories:
+				case ETemplateGroupClass.SourceAnlys:
 					col0Name = "Source Name" + System.Environment.NewLine + "(Subject Name/Item Title)";
 					col1Name = "Info Rec Date" + System.Environment.NewLine + "(Vital/Event Date)";
 					colpattern = "Source /" + System.Environment.NewLine + "Confidence Rating";
 					break;
-				case ETemplateGroupClass.Subjects:
+				case ETemplateGroupClass.SubjAnlys:
 					col0Name = "Subject Name" + System.Environment.NewLine + "(Name Appearing/Item Title)";
 					col1Name = @"Subject Vital Dates" + System.Environment.NewLine + "(Info Rec/Event Date)";
 					col2Name = @"Vital Event Locations" + System.Environment.NewLine + "(Information Record Details)";
 					col3Name = @"Other Surnames" + System.Environment.NewLine + "(Info Rec/Event Locations)";
 					colpattern = "Confidence Rating";
 					break;
-				case ETemplateGroupClass.Events:
+				case ETemplateGroupClass.EventAnlys:
 					col0Name = "Event Title" + System.Environment.NewLine + "(Subject Name)";
 					col1Name = @"Event Date" + System.Environment.NewLine + "(Subject Vitals)";
 					col3Name = @"Event Location" + System.Environment.NewLine + "(Other Surnames)";
 					colpattern = "Confidence Rating";
 					break;
-				case ETemplateGroupClass.Families:
+				case ETemplateGroupClass.FamilyAnlys:
 					col0Name = "Family Title" + System.Environment.NewLine + "(Subject Name)";
 					col1Name = @"Subject Vital Dates" + System.Environment.NewLine + "(Info Rec/Event Date)";
 					col2Name = @"Vital Event Locations" + System.Environment.NewLine + "(Information Record Details)";
@@ -1274,145 +1274,145 @@ namespace Fenvalix.MainApp
 			// Setting up Default Composite Columns for Lists.
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "COLUMN0", HeaderText = col0Name,
 				Width = 175, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 0, Visible = true, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 0, Visible = true, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 0, PositionIndex = 0, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "COLUMN1", HeaderText = col1Name,
 				Width = 175, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 3, Visible = true, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 3, Visible = true, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 1, PositionIndex = 1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "COLUMN2", HeaderText = col2Name,
 				Width = 300, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 0, Visible = true, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 0, Visible = true, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 2, PositionIndex = 2, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "COLUMN3", HeaderText = col3Name,
 				Width = 300, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 0, Visible = true, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 0, Visible = true, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 3, PositionIndex = 3,
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 
 			// Source columns are added only for the source analysis.
-			if (CurrentDataSourceType == ETemplateGroupClass.Repositories)
+			if (CurrentDataSourceType == ETemplateGroupClass.SourceAnlys)
 			{
 				lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "SOURCETITLE", HeaderText = "Source Title",
 					Width = 350, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = 0,
-					Visible = true, CtrlType = EInfoControlType.InformationLabel, AllowEditing = false, AllowSorting = true,
+					Visible = true, CtrlType = EInfoControlType.Label, AllowEditing = false, AllowSorting = true,
 					ColumnID = 4, PositionIndex = 4, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
 					DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 				lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "SourceAuthor", HeaderText = "Source Author",
 					Width = 250, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = 0,
-					Visible = true, CtrlType = EInfoControlType.InformationLabel, AllowEditing = false, AllowSorting = true,
+					Visible = true, CtrlType = EInfoControlType.Label, AllowEditing = false, AllowSorting = true,
 					ColumnID = 5, PositionIndex = 5, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
 					DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 				lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "ARTICLETITLE", HeaderText = "Article or Web Page Title",
 					Width = 250, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = 0,
-					Visible = false, CtrlType = EInfoControlType.InformationLabel, AllowEditing = false, AllowSorting = true,
+					Visible = false, CtrlType = EInfoControlType.Label, AllowEditing = false, AllowSorting = true,
 					ColumnID = 6, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
 					DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 				lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "COLLECTIONNAME", HeaderText = "Collection Name",
 					Width = 250, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = 0,
-					Visible = false, CtrlType = EInfoControlType.InformationLabel, AllowEditing = false, AllowSorting = true,
+					Visible = false, CtrlType = EInfoControlType.Label, AllowEditing = false, AllowSorting = true,
 					ColumnID = 7, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
 					DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 				lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "RepositoryName", HeaderText = "Repository Name",
 					Width = 250, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = 0,
-					Visible = false, CtrlType = EInfoControlType.InformationLabel, AllowEditing = false, AllowSorting = true,
+					Visible = false, CtrlType = EInfoControlType.Label, AllowEditing = false, AllowSorting = true,
 					ColumnID = 8, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
 					DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 			}
 
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "USERFILEID", HeaderText = "Personal File #",
 				Width = 150, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 1, Visible = true, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 1, Visible = true, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 9, PositionIndex = 6, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "ALTERNATEID", HeaderText = "Alternate ID",
 				Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 1, Visible = true, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 1, Visible = true, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 10, PositionIndex = 7, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "ALTFIELD1", HeaderText = _ConfigService.GetOptions().UserField1Header + System.Environment.NewLine + "(Subject)",
 				Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 1, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 1, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 10, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "ALTFIELD2", HeaderText = _ConfigService.GetOptions().UserField2Header + System.Environment.NewLine + "(Subject)",
 				Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 1, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 1, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 10, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "USERFIELD1", HeaderText = _ConfigService.GetOptions().IRUserField1Header + System.Environment.NewLine + "(Info Record)",
 				Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 1, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 1, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 10, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "USERFIELD2", HeaderText = _ConfigService.GetOptions().UserField2Header + System.Environment.NewLine + "(Info Record)",
 				Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 1, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 1, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 10, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 
 
 			// Page and line columns exist only for subject analyses.
-			if (CurrentDataSourceType == ETemplateGroupClass.Subjects)
+			if (CurrentDataSourceType == ETemplateGroupClass.SubjAnlys)
 			{
 				lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "PAGE", HeaderText = "Page",
 					Width = 65, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-					ToolPanelConditionType = 0, SortComparerType = 6, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+					ToolPanelConditionType = 0, SortComparerType = 6, Visible = false, CtrlType = EInfoControlType.Label,
 					AllowEditing = false, AllowSorting = true, ColumnID = 15, PositionIndex = -1, 
 					SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 				lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "LINE", HeaderText = "Line",
 					Width = 65, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-					ToolPanelConditionType = 0, SortComparerType = 6, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+					ToolPanelConditionType = 0, SortComparerType = 6, Visible = false, CtrlType = EInfoControlType.Label,
 					AllowEditing = false, AllowSorting = true, ColumnID = 16, PositionIndex = -1,
 					SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			}
 
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "ItemInfoRating",HeaderText = colpattern,
 				Width = 100, TextAlignment = TextAlignment.Center, ToolPanelConditionType = 2, SortComparerType = 0,
-				Visible = true, CtrlType = EInfoControlType.DisplayBox, AllowEditing = false, AllowSorting = true,
+				Visible = true, CtrlType = EInfoControlType.Label, AllowEditing = false, AllowSorting = true,
 				ColumnID = 17, PositionIndex = 8, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
 				DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "USERRATING", HeaderText = @"Info Record" + System.Environment.NewLine + "User Rating",
 				Width = 100, TextAlignment = TextAlignment.Center, ToolPanelConditionType = 2, SortComparerType = 0,
-				Visible = true, CtrlType = EInfoControlType.DisplayBox, AllowEditing = false, AllowSorting = true,
+				Visible = true, CtrlType = EInfoControlType.Label, AllowEditing = false, AllowSorting = true,
 				ColumnID = 18, PositionIndex = 9, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
 				DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "RATIONALE", HeaderText = "Rationale",
 				Width = 150, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 19, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "INFORMANT", HeaderText = "Informant",
 				Width = 150, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 20, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "EVIDENCEASSESSMENT", HeaderText = "Evidence Assessment",
 				Width = 200, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 21, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "RIN", HeaderText = "External ID (RIN)",
 				Width = 135, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 2, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 2, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 22, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "USERID", HeaderText = "User ID/ Reference",
 				Width = 135, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 7, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 7, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 23, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "AFN", HeaderText = "Ancestral File No.",
 				Width = 125, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis,
-				ToolPanelConditionType = 0, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.InformationLabel,
+				ToolPanelConditionType = 0, SortComparerType = 0, Visible = false, CtrlType = EInfoControlType.Label,
 				AllowEditing = false, AllowSorting = true, ColumnID = 24, PositionIndex = -1, 
 				SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 			lstGridColumns.Add(new MainGridColumnSettings(){ FieldName = "FSFT", HeaderText = "FamilySearch Family Tree ID",
 				Width = 130, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = 0,
-				Visible = false, CtrlType = EInfoControlType.InformationLabel, AllowEditing = false, AllowSorting = true,
+				Visible = false, CtrlType = EInfoControlType.Label, AllowEditing = false, AllowSorting = true,
 				ColumnID = 25, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
 				DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center});
 
@@ -1537,6 +1537,31 @@ namespace Fenvalix.MainApp
 			RaisePropertiesChanged("DrillDownActive");
 			RaisePropertiesChanged("DrillDownHgt");
 			RaisePropertiesChanged("ShowRowColHighlight");
+		}
+
+		private bool CanExportAnalysis()
+		{
+			return SelectedTreeItem != null && SupportedViews.Count > 0;
+		}
+
+		/// <summary>
+		/// Exports the shown analysis to an Excel workbook the user names, as the view's Export to
+		/// Excel button does.
+		/// </summary>
+		private void ExecuteExportAnalysis()
+		{
+			PivotGridView dataView = SupportedViews[0].View as PivotGridView;
+			if (dataView == null)
+				return;
+			DevExpress.Xpf.Dialogs.DXSaveFileDialog saveDialog = new DevExpress.Xpf.Dialogs.DXSaveFileDialog();
+			saveDialog.AddExtension = true;
+			saveDialog.Title = "Select file to export to Excel:";
+			saveDialog.DefaultExt = "xlsx";
+			saveDialog.OverwritePrompt = true;
+			saveDialog.ValidateNames = true;
+			saveDialog.Filter = "Microsoft Excel Worksheet (*.xlsx)|*.xlsx";
+			if (saveDialog.ShowDialog() == true)
+				dataView.PivotControl.ExportToXlsx(saveDialog.FileName);
 		}
 
 		private bool CanResetDefaultLayout()
@@ -1699,7 +1724,7 @@ namespace Fenvalix.MainApp
 
 			switch (CurrentDataSourceType)
 			{
-				case ETemplateGroupClass.Repositories:
+				case ETemplateGroupClass.SourceAnlys:
 					//REPO-> INFORECITEM -> SUBJECT
 					//REPO-> INFORECITEM -> EVENT
 					//REPO-> INFORECITEM -> FAMILY
@@ -1707,37 +1732,37 @@ namespace Fenvalix.MainApp
 						// Fairly straightforward filter.
 						foreach (AnalysisPivotItemModel item in pivotSourceList)
 						{
-							item.AnalysisDataSourceType = EAnalysisDataSourceTypes.IRDataSource;
+							item.AnalysisDataSourceType = EAnalysisDataSourceTypes.SrcIRPivot;
 							// CHILDCOUNT follows the count column the user drilled from. The
 							// expander and the later child query both use it.
 							switch (CurrentDrillDownFieldType)
 							{
-								case EAnalysisFieldType.RecordCount:
+								case EAnalysisFieldType.Qty:
 									item.CHILDCOUNT = item.RecordCount;
 									break;
-								case EAnalysisFieldType.SubjectCount:
+								case EAnalysisFieldType.Subjects:
 									item.CHILDCOUNT = item.SubjectsCount;
 									break;
-								case EAnalysisFieldType.EventCount:
+								case EAnalysisFieldType.Events:
 									item.CHILDCOUNT = item.EventsCount;
 									break;
-								case EAnalysisFieldType.FamilyCount:
+								case EAnalysisFieldType.Families:
 									item.CHILDCOUNT = item.FamiliesCount;
 									break;
 							}
 
 							switch (CurrentDataSourceType)
 							{
-								case ETemplateGroupClass.Repositories:
-									item.ModelType = (int)EListModelType.Repo_IR;
+								case ETemplateGroupClass.SourceAnlys:
+									item.ModelType = (int)EListModelType.repos;
 									break;
-								case ETemplateGroupClass.Subjects:
+								case ETemplateGroupClass.SubjAnlys:
 									item.ModelType = (int)EListModelType.Subj_InfoRec;
 									break;
-								case ETemplateGroupClass.Events:
+								case ETemplateGroupClass.EventAnlys:
 									item.ModelType = (int)EListModelType.Event_IR;
 									break;
-								case ETemplateGroupClass.Families:
+								case ETemplateGroupClass.FamilyAnlys:
 									item.ModelType = (int)EListModelType.Family_IR;
 									break;
 							}
@@ -1750,7 +1775,7 @@ namespace Fenvalix.MainApp
 
 							// Dates are formatted in English, using the user's month style and
 							// capitals option.
-							item.COLUMN1 = ClzDateResources.FormatSingleDate(item.MONTH, EDateLanguage.English, monthsStyle, capsEnabled, item.DAY, item.YEAR);
+							item.COLUMN1 = ClzDateResources.FormatSingleDate(item.MONTH, EDateLanguage.dlEnglish, monthsStyle, capsEnabled, item.DAY, item.YEAR);
 							item.COLUMN2 = item.FullInfoRecTitle + " [" + item.InfoRecID.ToString("F0", CultureInfo.InvariantCulture) + "]";
 							item.COLUMN3 = item.PLACESUMMARY;
 							item.VitalDatesSort = StringBuilderHelpers.BuildEventsSortDate(item.IRSORTDATE);
@@ -1760,7 +1785,7 @@ namespace Fenvalix.MainApp
 
 					}
 					break;
-				case ETemplateGroupClass.Subjects:
+				case ETemplateGroupClass.SubjAnlys:
 					{
 						// Rows are grouped under one header per subject. The first row seen for a
 						// subject creates the header, and later rows are added as children.
@@ -1769,16 +1794,16 @@ namespace Fenvalix.MainApp
 						//SUBJECT-> INFORECITEM
 						foreach (AnalysisPivotItemModel item in pivotSourceList)
 						{
-							item.AnalysisDataSourceType = EAnalysisDataSourceTypes.SubjectDataSource;
+							item.AnalysisDataSourceType = EAnalysisDataSourceTypes.SubjIRPivot;
 							switch (CurrentDrillDownFieldType)
 							{
-								case EAnalysisFieldType.RecordCount:
+								case EAnalysisFieldType.Qty:
 									item.CHILDCOUNT = item.RecordCount;
 									break;
-								case EAnalysisFieldType.EventCount:
+								case EAnalysisFieldType.Events:
 									item.CHILDCOUNT = item.EventsCount;
 									break;
-								case EAnalysisFieldType.FamilyCount:
+								case EAnalysisFieldType.Families:
 									item.CHILDCOUNT = item.FamiliesCount;
 									break;
 							}
@@ -1787,7 +1812,7 @@ namespace Fenvalix.MainApp
 							item.Level = 1;	// This is to get expander buttons where needed.
 							item.ModelType = (int)EListModelType.Subj_InfoRec;
 							item.COLUMN0 = StringBuilderHelpers.BuildActualNameStr(item.ActualSurname, item.ActualGivenName, item.ActualPrefix, item.ActualSuffix, item.ROLEDESC, GetSubjectAge(item));
-							item.COLUMN1 = ClzDateResources.FormatSingleDate(item.MONTH, EDateLanguage.English, monthsStyle, capsEnabled, item.DAY, item.YEAR);
+							item.COLUMN1 = ClzDateResources.FormatSingleDate(item.MONTH, EDateLanguage.dlEnglish, monthsStyle, capsEnabled, item.DAY, item.YEAR);
 							item.COLUMN2 = item.FullInfoRecTitle + " [" + item.InfoRecID.ToString("F0", CultureInfo.InvariantCulture) + "]";
 							item.COLUMN3 = item.PLACESUMMARY;
 							item.VitalDatesSort = item.IRSORTDATE;
@@ -1804,12 +1829,12 @@ namespace Fenvalix.MainApp
 								newSubItem.ID = item.SUBJECTID;
 								newSubItem.SUBJECTID = item.SUBJECTID;
 								newSubItem.Level = 0;
-								newSubItem.AnalysisDataSourceType = EAnalysisDataSourceTypes.SubjectDataSource;
+								newSubItem.AnalysisDataSourceType = EAnalysisDataSourceTypes.SubjIRPivot;
 
 
 
 
-								newSubItem.ModelType = (int)EListModelType.Subj_Header;
+								newSubItem.ModelType = (int)EListModelType.subject;
 								newSubItem.ALTERNATEID = item.ALTERNATEID != null ? item.ALTERNATEID : "";
 								newSubItem.USERRATING = 0;
 								newSubItem.RIN = item.RIN != null ? item.RIN : "";
@@ -1836,18 +1861,18 @@ namespace Fenvalix.MainApp
 						}
 						break;
 					}
-				case ETemplateGroupClass.Events:
+				case ETemplateGroupClass.EventAnlys:
 					//EVENT-> INFORECITEM -> SUBJECT
 					//EVENT-> INFORECITEM -> FAMILY
 					foreach (AnalysisPivotItemModel item in pivotSourceList)
 					{
-						item.AnalysisDataSourceType = EAnalysisDataSourceTypes.EventDataSource;
+						item.AnalysisDataSourceType = EAnalysisDataSourceTypes.EventsPivot;
 						switch (CurrentDrillDownFieldType)
 						{
-							case EAnalysisFieldType.RecordCount:
+							case EAnalysisFieldType.Qty:
 								item.CHILDCOUNT = item.RecordCount;
 								break;
-							case EAnalysisFieldType.SubjectCount:
+							case EAnalysisFieldType.Subjects:
 								item.CHILDCOUNT = item.SubjectsCount;
 								break;
 
@@ -1862,17 +1887,17 @@ namespace Fenvalix.MainApp
 						listItems.Add(item);
 					}
 					break;
-				case ETemplateGroupClass.Families:
+				case ETemplateGroupClass.FamilyAnlys:
 					{
 						foreach (AnalysisPivotItemModel item in pivotSourceList)
 						{
-							item.AnalysisDataSourceType = EAnalysisDataSourceTypes.FamilyDataSource;
+							item.AnalysisDataSourceType = EAnalysisDataSourceTypes.FamiliesPivot;
 							switch (CurrentDrillDownFieldType)
 							{
-								case EAnalysisFieldType.RecordCount:
+								case EAnalysisFieldType.Qty:
 									item.CHILDCOUNT = item.RecordCount;
 									break;
-								case EAnalysisFieldType.SubjectCount:
+								case EAnalysisFieldType.Subjects:
 									item.CHILDCOUNT = item.SubjectsCount;
 									break;
 
@@ -1881,7 +1906,7 @@ namespace Fenvalix.MainApp
 							item.ModelType = (int)EListModelType.Family_IR;
 							item.Level = 1;    // For expander button.
 							item.COLUMN0 = item.ItemTitle;
-							item.COLUMN1 = ClzDateResources.FormatSingleDate(item.MONTH, EDateLanguage.English, monthsStyle, capsEnabled, item.DAY, item.YEAR);
+							item.COLUMN1 = ClzDateResources.FormatSingleDate(item.MONTH, EDateLanguage.dlEnglish, monthsStyle, capsEnabled, item.DAY, item.YEAR);
 							item.COLUMN2 = item.FullInfoRecTitle + " [" + item.InfoRecID.ToString("F0", CultureInfo.InvariantCulture) + "]";
 							item.COLUMN3 = item.PLACESUMMARY;
 							item.VitalDatesSort = item.IRSORTDATE;
@@ -1990,7 +2015,7 @@ namespace Fenvalix.MainApp
 				tNode.Nodes.Clear();
 
 				BaseListItemModel parentItem = null;
-				EListModelType parentItemType = EListModelType.NOT_SET_CODE;
+				EListModelType parentItemType = EListModelType.none;
 				long parentItemID = 0;
 				if(tNode.ParentNode != null)
 				{
@@ -2043,22 +2068,22 @@ namespace Fenvalix.MainApp
 
 			switch ((EListModelType)(ParentModel.ModelType))
 			{
-				case EListModelType.NOT_SET_CODE:
+				case EListModelType.none:
 					{
 						return new ObservableCollection<BaseListItemModel>();
 					}
-				case EListModelType.Repo_IR:
+				case EListModelType.repos:
 					{
 						// What a source row expands into depends on the count column drilled from.
 						// Record count and subject count both list subjects.
 						switch (_currentDrillDownFieldType)
 						{
-							case EAnalysisFieldType.RecordCount:
-							case EAnalysisFieldType.SubjectCount:
+							case EAnalysisFieldType.Qty:
+							case EAnalysisFieldType.Subjects:
 								return _AnalysisService.GetDrillDownSubjects(ParentModel, extfileID);
-							case EAnalysisFieldType.EventCount:
+							case EAnalysisFieldType.Events:
 								return _AnalysisService.GetDrillDownEventsByDocument(ParentModel);
-							case EAnalysisFieldType.FamilyCount:
+							case EAnalysisFieldType.Families:
 								return _AnalysisService.GetDrillDownFamiliesByDocument(ParentModel);
 						}
 						break;
@@ -2075,7 +2100,7 @@ namespace Fenvalix.MainApp
 					{
 						return _AnalysisService.GetDrillDownSubjects(ParentModel, extfileID);
 					}
-				case EListModelType.Subj_Header:
+				case EListModelType.subject:
 					{
 						// For subject headers built here, the child rows were already gathered, so
 						// they are returned without a query.
@@ -2188,7 +2213,7 @@ namespace Fenvalix.MainApp
 			{
 				Messenger.Default.Send(new EditRecordRequestMessage()
 				{
-					RecordClass = EOverlayScreenType.InformationRecord,
+					RecordClass = EOverlayScreenType.Document,
 					RecordID = SelectedCompItem.DocID,
 					RecordType = SelectedCompItem.TEMPLATECODE,
 					IsNewItem = false

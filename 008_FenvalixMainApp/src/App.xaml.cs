@@ -31,8 +31,8 @@ namespace Fenvalix.MainApp
                 new FrameworkPropertyMetadata(FenvalixMain.DefaultToolTipDuration));
             // InitialDisplay is captured and then cleared in memory; the Save further down
             // persists the cleared value, so it reads true only until the first start that saves.
-            FenvalixMain.InitialDisplay = Fenvalix.Properties.Settings.Default.InitialDisplay;
-            Fenvalix.Properties.Settings.Default.InitialDisplay = false;
+            FenvalixMain.InitialDisplay = Fenvalix.MainApp.Properties.Settings.Default.InitialDisplay;
+            Fenvalix.MainApp.Properties.Settings.Default.InitialDisplay = false;
             // The upgrade check runs before any window settings are read, so placement values
             // carried over from the previous version are the ones used below.
             ApplicationUpdateCheck();
@@ -41,45 +41,45 @@ namespace Fenvalix.MainApp
             double windowLeft = 50;
             double windowWidth = SystemParameters.PrimaryScreenWidth - 100;
             double windowHeight = SystemParameters.PrimaryScreenHeight - 100;
-            WindowState windowState = Fenvalix.Properties.Settings.Default.WindowState;
+            WindowState windowState = Fenvalix.MainApp.Properties.Settings.Default.WindowState;
             try
             {
                 // A saved value of zero or less means never set or unusable, so the default is
                 // used and written back; for example, on a 1920x1080 primary screen an unset
                 // window gets 50,50 with size 1820x980.
-                if (Fenvalix.Properties.Settings.Default.WindowTop > 0)
+                if (Fenvalix.MainApp.Properties.Settings.Default.WindowTop > 0)
                 {
-                    windowTop = Fenvalix.Properties.Settings.Default.WindowTop;
+                    windowTop = Fenvalix.MainApp.Properties.Settings.Default.WindowTop;
                 }
                 else
                 {
-                    Fenvalix.Properties.Settings.Default.WindowTop = windowTop;
+                    Fenvalix.MainApp.Properties.Settings.Default.WindowTop = windowTop;
                 }
-                if (Fenvalix.Properties.Settings.Default.WindowLeft > 0)
+                if (Fenvalix.MainApp.Properties.Settings.Default.WindowLeft > 0)
                 {
-                    windowLeft = Fenvalix.Properties.Settings.Default.WindowLeft;
+                    windowLeft = Fenvalix.MainApp.Properties.Settings.Default.WindowLeft;
                 }
                 else
                 {
-                    Fenvalix.Properties.Settings.Default.WindowLeft = windowLeft;
+                    Fenvalix.MainApp.Properties.Settings.Default.WindowLeft = windowLeft;
                 }
-                if (Fenvalix.Properties.Settings.Default.WindowWidth > 0)
+                if (Fenvalix.MainApp.Properties.Settings.Default.WindowWidth > 0)
                 {
-                    windowWidth = Fenvalix.Properties.Settings.Default.WindowWidth;
+                    windowWidth = Fenvalix.MainApp.Properties.Settings.Default.WindowWidth;
                 }
                 else
                 {
-                    Fenvalix.Properties.Settings.Default.WindowWidth = windowWidth;
+                    Fenvalix.MainApp.Properties.Settings.Default.WindowWidth = windowWidth;
                 }
-                if (Fenvalix.Properties.Settings.Default.WindowHeight > 0)
+                if (Fenvalix.MainApp.Properties.Settings.Default.WindowHeight > 0)
                 {
-                    windowHeight = Fenvalix.Properties.Settings.Default.WindowHeight;
+                    windowHeight = Fenvalix.MainApp.Properties.Settings.Default.WindowHeight;
                 }
                 else
                 {
-                    Fenvalix.Properties.Settings.Default.WindowHeight = windowHeight;
+                    Fenvalix.MainApp.Properties.Settings.Default.WindowHeight = windowHeight;
                 }
-                Fenvalix.Properties.Settings.Default.Save();
+                Fenvalix.MainApp.Properties.Settings.Default.Save();
             }
             catch (Exception)
             {
@@ -103,15 +103,15 @@ namespace Fenvalix.MainApp
             // only when positive.
             if (windowState == WindowState.Maximized)
             {
-                windowLeft = Fenvalix.Properties.Settings.Default.MaxWindowLeft;
-                windowTop = Fenvalix.Properties.Settings.Default.MaxWindowTop;
-                if (Fenvalix.Properties.Settings.Default.MaxWindowHeight > 0)
+                windowLeft = Fenvalix.MainApp.Properties.Settings.Default.MaxWindowLeft;
+                windowTop = Fenvalix.MainApp.Properties.Settings.Default.MaxWindowTop;
+                if (Fenvalix.MainApp.Properties.Settings.Default.MaxWindowHeight > 0)
                 {
-                    windowHeight = Fenvalix.Properties.Settings.Default.MaxWindowHeight;
+                    windowHeight = Fenvalix.MainApp.Properties.Settings.Default.MaxWindowHeight;
                 }
-                if (Fenvalix.Properties.Settings.Default.MaxWindowWidth > 0)
+                if (Fenvalix.MainApp.Properties.Settings.Default.MaxWindowWidth > 0)
                 {
-                    windowWidth = Fenvalix.Properties.Settings.Default.MaxWindowWidth;
+                    windowWidth = Fenvalix.MainApp.Properties.Settings.Default.MaxWindowWidth;
                 }
             }
 
@@ -120,12 +120,12 @@ namespace Fenvalix.MainApp
             // saves the settings later.
             if (windowLeft > SystemParameters.VirtualScreenWidth)
             {
-                Fenvalix.Properties.Settings.Default.WindowLeft = 0;
+                Fenvalix.MainApp.Properties.Settings.Default.WindowLeft = 0;
                 windowLeft = 0;
             }
             if (windowTop > SystemParameters.VirtualScreenHeight)
             {
-                Fenvalix.Properties.Settings.Default.WindowTop = 0;
+                Fenvalix.MainApp.Properties.Settings.Default.WindowTop = 0;
                 windowTop = 0;
             }
 
@@ -173,7 +173,7 @@ namespace Fenvalix.MainApp
             {
                 for (int i = 0; i < strArgs.Length; i++)
                 {
-                    LogUtil.Log(string.Format("app arg[{0}]:  {1}", i, strArgs[i]), ELogPriority.Info);
+                    LogUtil.Log(string.Format("app arg[{0}]:  {1}", i, strArgs[i]), ELogPriority.Information);
                 }
             }
             if (strArgs.Length > 1)
@@ -181,7 +181,7 @@ namespace Fenvalix.MainApp
                 FenvalixMain.CommandParameter = strArgs[1];  // this feels like a hack, but apparently, OnStart is called before argument is read
             }
             MainWindow = mw;
-            LogUtil.Log("Main Window .Show", ELogPriority.Info);
+            LogUtil.Log("Main Window .Show", ELogPriority.Information);
             mw.Show();
 
         }
@@ -209,14 +209,14 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void ApplicationUpdateCheck()
         {
-            if (Fenvalix.Properties.Settings.Default.UpdateRequired == true)
+            if (Fenvalix.MainApp.Properties.Settings.Default.UpdateRequired == true)
             {
                 // Upgrade copies values from the previous version's user.config into this
                 // version's settings; UpdateRequired is saved as false so this runs only on the
                 // first start after an upgrade.
-                Fenvalix.Properties.Settings.Default.Upgrade();
-                Fenvalix.Properties.Settings.Default.UpdateRequired = false;
-                Fenvalix.Properties.Settings.Default.Save();
+                Fenvalix.MainApp.Properties.Settings.Default.Upgrade();
+                Fenvalix.MainApp.Properties.Settings.Default.UpdateRequired = false;
+                Fenvalix.MainApp.Properties.Settings.Default.Save();
                 // Old folders are removed only after Upgrade and Save, because Upgrade reads from
                 // the previous version folder.
                 CleanupObsoleteSettings();

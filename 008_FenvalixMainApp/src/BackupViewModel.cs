@@ -169,7 +169,7 @@ namespace Fenvalix.MainApp
 		{
 			// Existence checks need no follow-up here and must not reset the database status
 			// below.
-			if (obj.OperationType == EBackupSvcOperation.CheckForExistenceOfDB)
+			if (obj.OperationType == EBackupSvcOperation.None)
 			{
 				//do nothing with this type
 				return;
@@ -232,7 +232,7 @@ namespace Fenvalix.MainApp
 							}
 						}
 						break;
-					case EBackupSvcOperation.UnZipAndOpenDB:  //restore
+					case EBackupSvcOperation.Recovery:  //restore
 						if (obj.IsSuccessful)
 						{
 							//notify the user of completion
@@ -706,7 +706,7 @@ namespace Fenvalix.MainApp
 				}
 
 				//start the service which will notify viewmodel when complete
-				_BackupService.StartUnZipAction(_ArchiveFilePath, _extractionFolderPath, overwriteFlag, EBackupSvcOperation.UnZipAndOpenDB);
+				_BackupService.StartUnZipAction(_ArchiveFilePath, _extractionFolderPath, overwriteFlag, EBackupSvcOperation.Recovery);
 
 			}
 			catch (System.Exception ex)

@@ -33,14 +33,14 @@ namespace Fenvalix.MainApp
             // Any other record type leaves every grid visible as laid out in XAML.
             switch (navClass)
             {
-                case ENavigation_Class.Document:
+                case ENavigation_Class.ncDocument:
                     subjGrid.Visibility = Visibility.Collapsed;
                     srcGrid.Visibility = Visibility.Collapsed;
                     docGrid.Visibility= Visibility.Visible;
                     srcIDChkBox.IsChecked = false;
                     pfidChkBox.IsChecked = false;
                     break;
-                case ENavigation_Class.Subject:
+                case ENavigation_Class.ncSubject:
                     docGrid.Visibility = Visibility.Collapsed;
                     srcGrid.Visibility = Visibility.Collapsed;
                     subjGrid.Visibility = Visibility.Visible;

@@ -400,7 +400,7 @@ namespace Fenvalix.MainApp
 
                     break;
 
-                case ENavigation_Class.Subject:
+                case ENavigation_Class.ncSubject:
 
                     ///...build the list of record types we can use to verify valid transitions
                     var recTypes = _DataService.GetBulkRecordTypes();
@@ -456,7 +456,7 @@ namespace Fenvalix.MainApp
                 case ENavigation_Class.Source:
                     HeaderText = string.Format("To change the {0} Information Record(s) you have selected, check the box for each field to be changed and enter the new value: ", RecordCount.ToString());
                     break;
-                case ENavigation_Class.Subject:
+                case ENavigation_Class.ncSubject:
                     HeaderText = string.Format("Copy the value below to each of the {0} subject(s) you selected: ", RecordCount.ToString());
                     break;
                 case ENavigation_Class.SourceReposSelection:
@@ -474,7 +474,7 @@ namespace Fenvalix.MainApp
             var flag = true;
             switch (NavClass)
             {
-                case ENavigation_Class.Subject:
+                case ENavigation_Class.ncSubject:
                     if (_SubjSrcTypeSelection == null || _SubjDestTypeSelection == null)
                     {
                         _DialogService.ShowAlertMessage("Entries are required in the From and To fields.", "Invalid Request");
@@ -550,7 +550,7 @@ namespace Fenvalix.MainApp
                     else
                         RecordID = null;
                    break;
-                case ENavigation_Class.Subject:
+                case ENavigation_Class.ncSubject:
                     ///...if no FromRecordType, just changing the destination
                     IncludeRecordID = true;
                     IncludeUserID = false;

@@ -1,6 +1,5 @@
 using Fenvalix.Common;
 using Fenvalix.DataService;
-using Fenvalix.Localize;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -112,7 +112,7 @@ namespace Fenvalix.MainApp
             }
             catch (System.Exception exc)
             {
-                LogUtil.Log("MainGridView: An error occurred while updating the column Settings from Current.", ELogPriority.Normal);
+                LogUtil.Log("MainGridView: An error occurred while updating the column Settings from Current.", ELogPriority.Information);
                 LogUtil.LogException(exc);
             }
 
@@ -227,7 +227,7 @@ namespace Fenvalix.MainApp
                     sortMode = ColumnSortMode.Custom;
                     break;
 
-                case ESortComparerType.SCompNumericU:
+                case ESortComparerType.NumericTextUID:
                     SortComparers.Add(new SortComparer() { Comparer = new NumericTextUComparer(), PropertyName = FieldName });
                     sortMode = ColumnSortMode.Custom;
                     break;
@@ -260,12 +260,12 @@ namespace Fenvalix.MainApp
                     }
                     break;
 
-                case ESortComparerType.SCompSubjName:
+                case ESortComparerType.SubjectName:
                     SortComparers.Add(new SortComparer() { Comparer = new SubjectNameComparer(), PropertyName = FieldName });
                     sortMode = ColumnSortMode.Custom;
                     break;
 
-                case ESortComparerType.SCompAuditDates:
+                case ESortComparerType.DateTime:
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.CREATE"))
                     {
                         SortComparers.Add(new SortComparer() { Comparer = new CreatedDateComparer(), PropertyName = FieldName });
@@ -283,7 +283,7 @@ namespace Fenvalix.MainApp
                     }
                     break;
 
-                case ESortComparerType.SCompID:
+                case ESortComparerType.NumericTextID:
                     SortComparers.Add(new SortComparer() { Comparer = new NumericTextIDComparer(), PropertyName = FieldName });
                     sortMode = ColumnSortMode.Custom;
                     break;
@@ -293,12 +293,12 @@ namespace Fenvalix.MainApp
                     sortMode = ColumnSortMode.Custom;
                     break;
 
-                case ESortComparerType.SCompPackDate:
+                case ESortComparerType.PackedDate:
                     SortComparers.Add(new SortComparer() { Comparer = new PackedDateComparer(), PropertyName = FieldName });
                     sortMode = ColumnSortMode.Custom;
                     break;
 
-                case ESortComparerType.SCompDefault:
+                case ESortComparerType.Normal:
                 default:
                     // DevExpress handles all the other column types as they expect. No need to add an additional comparer.
                     break;
@@ -373,7 +373,7 @@ namespace Fenvalix.MainApp
             }
             catch (System.Exception exc)
             {
-                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", ELogPriority.Normal);
+                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", ELogPriority.Information);
                 LogUtil.LogException(exc);
             }
         }
@@ -396,7 +396,7 @@ namespace Fenvalix.MainApp
             MaxExpandAllLevel = 99;
 
             // figure out if this is our list
-            if ((msg.ListType != EListControlTypes.TreeList) || (msg.ScreenType != MyScreenType)) 
+            if ((msg.ListType != EListControlTypes.Tree) || (msg.ScreenType != MyScreenType)) 
             {
                 return;
             }

@@ -155,14 +155,14 @@ namespace Fenvalix.MainApp
                 }
                 else
                 {
-                    LogUtil.Log("DataTransferMgrView - Unsuccesful initialization of DTM VM.", ELogPriority.Info);
+                    LogUtil.Log("DataTransferMgrView - Unsuccesful initialization of DTM VM.", ELogPriority.Information);
                 }
 
                 rightGrid.EndInit();
             }
             else
             {
-                LogUtil.Log("DataTransferMgrView - Unsuccesful InitExternalDataService.", ELogPriority.Info);
+                LogUtil.Log("DataTransferMgrView - Unsuccesful InitExternalDataService.", ELogPriority.Information);
             }
 
 
@@ -244,7 +244,7 @@ namespace Fenvalix.MainApp
             // Column widths, visibility and sort order are read from the current grid before any
             // reset replaces its columns, so the user's layout survives a rebuild. Only the
             // subject (Client) layout is saved; other record types use fixed layouts.
-            if (obj.SaveColumns && obj.RootRecordType == ESyncType.Client)
+            if (obj.SaveColumns && obj.RootRecordType == ESyncType.Subject)
             {
                 ((DataTransferMgrViewModel)DataContext).ColumnSettings = UpdateColumnSettingsFromCurrent(((DataTransferMgrViewModel)DataContext).ColumnSettings);
                 ((DataTransferMgrViewModel)DataContext).SortSettings = UpdateCurrentSortSettings();
@@ -253,7 +253,7 @@ namespace Fenvalix.MainApp
             {
                 // Only subjects use the saved column and sort settings. Other record types are
                 // always rebuilt from the fixed definitions below.
-                if (obj.RootRecordType == ESyncType.Client)
+                if (obj.RootRecordType == ESyncType.Subject)
                 {
                     SetFenvalixGridColumns(obj.RootRecordType, obj.FileType, ((DataTransferMgrViewModel)DataContext).ColumnSettings);
                     SetupGridSorting(((DataTransferMgrViewModel)DataContext).SortSettings);
@@ -305,11 +305,11 @@ namespace Fenvalix.MainApp
                 case (ESyncType.LookupTable):
                 case (ESyncType.EventType):
                 case (ESyncType.Place):
-                case (ESyncType.Conclusion):
+                case (ESyncType.Event):
                 case (ESyncType.EntityType):
                     break;
 
-                case (ESyncType.Client):
+                case (ESyncType.Subject):
                     {
                         // The icon column has no FieldName. Its value comes from the Binding on
                         // SYNCFILEID, converted to an image, with the other file's type as
@@ -372,12 +372,12 @@ namespace Fenvalix.MainApp
                                 var sm = ColumnSortMode.Default;
                                 switch ((ESortComparerType)i.SortComparerType)
                                 {
-                                    case ESortComparerType.NumericTextA:
+                                    case ESortComparerType.NumericTextAltID:
                                         GridSortComparers.Add(new SortComparer { Comparer = new NumericTextAComparer(), PropertyName = i.FieldName });
                                         sm = ColumnSortMode.Custom;
                                         break;
 
-                                    case ESortComparerType.NumericTextU:
+                                    case ESortComparerType.NumericTextUID:
                                         GridSortComparers.Add(new SortComparer { Comparer = new NumericTextUComparer(), PropertyName = i.FieldName });
                                         sm = ColumnSortMode.Custom;
                                         break;
@@ -388,7 +388,7 @@ namespace Fenvalix.MainApp
                                         break;
 
                                     case ESortComparerType.Default:
-                                    case ESortComparerType.DatesICU:
+                                    case ESortComparerType.DateTime:
                                     case ESortComparerType.Lookup:
                                         break;
                                 }
@@ -940,11 +940,11 @@ namespace Fenvalix.MainApp
                 case (ESyncType.LookupTable):
                 case (ESyncType.EventType):
                 case (ESyncType.Place):
-                case (ESyncType.Conclusion):
+                case (ESyncType.Event):
                 case (ESyncType.EntityType):
                     break;
 
-                case (ESyncType.Client):
+                case (ESyncType.Subject):
                     {
                         // The linked icon is only meaningful for an external file, so a
                         // Fenvalix-to-Fenvalix transfer omits it. It binds IsLinked, the same flag
@@ -1394,7 +1394,7 @@ namespace Fenvalix.MainApp
         private void DataTransferWindow_ContentRendered(object sender, EventArgs e)
         {
             LogUtil.Log(String.Format("Data Transfer Manager: Content Rendered and Initialized  {0}",
-                ((DataTransferMgrViewModel)DataContext).DTM_Guid.ToString()), ELogPriority.Info);
+                ((DataTransferMgrViewModel)DataContext).DTM_Guid.ToString()), ELogPriority.Information);
 
             if (leftGrid.View == null) LogUtil.Log("DTM Left Grid Null");
             if (rightGrid.View == null) LogUtil.Log("DTM Right Grid Null");
@@ -1461,7 +1461,7 @@ namespace Fenvalix.MainApp
                     {
                         rightSeparator.IsVisible = true;
                         rightAdvancedMenuItem.IsVisible = true;
-                        if (((DataTransferMgrViewModel)DataContext).RootRecordType == ESyncType.Client)
+                        if (((DataTransferMgrViewModel)DataContext).RootRecordType == ESyncType.Subject)
                         {
                             rightAutoMatchMenuItem.IsVisible = true;
                         }
@@ -1482,7 +1482,7 @@ namespace Fenvalix.MainApp
                         case (ESyncType.None):
                             break;
 
-                        case (ESyncType.Client):
+                        case (ESyncType.Subject):
                             rightDeleteMenuItem.Content = "Delete Subject";
                             break;
                         case (ESyncType.Source):
@@ -1535,7 +1535,7 @@ namespace Fenvalix.MainApp
                     if (((DataTransferMgrViewModel)DataContext).OtherFileType != EFileInterfaceType.Fenvalix)
                     {
                         leftSeparator.IsVisible = true;
-                        if (((DataTransferMgrViewModel)DataContext).RootRecordType == ESyncType.Client)
+                        if (((DataTransferMgrViewModel)DataContext).RootRecordType == ESyncType.Subject)
                         {
                             leftAutoMatchMenuItem.IsVisible = true;
                         }
@@ -1604,7 +1604,7 @@ namespace Fenvalix.MainApp
                 }
                 if (reportStatus)
                 {
-                    LogUtil.Log(String.Format("DTM Busy Indicator: {0}   {1}", obj.IsBusy ? "On" : "Off", obj.Header), ELogPriority.Info);
+                    LogUtil.Log(String.Format("DTM Busy Indicator: {0}   {1}", obj.IsBusy ? "On" : "Off", obj.Header), ELogPriority.Information);
                 }
             }
         }
@@ -1721,7 +1721,7 @@ namespace Fenvalix.MainApp
             if (gcs.Count != (colSettings.Count + 2))
             {
                 LogUtil.Log(string.Format("A Mismatch of DTM right grid columns ({0}) and column settings ({1}) occurred.",
-                    gcs.Count.ToString(), colSettings.Count.ToString()), ELogPriority.High);
+                    gcs.Count.ToString(), colSettings.Count.ToString()), ELogPriority.Warning);
             }
 
             foreach (GridColumn gc in gcs)

@@ -191,7 +191,7 @@ namespace Fenvalix.MainApp
 
             // A per-instance id tags log lines so several open managers can be told apart.
             DTM_Guid = Guid.NewGuid();
-            LogUtil.Log(string.Format("Data Transfer Manager: Constructed  {0}", DTM_Guid.ToString()), ELogPriority.DEBUG);
+            LogUtil.Log(string.Format("Data Transfer Manager: Constructed  {0}", DTM_Guid.ToString()), ELogPriority.Information);
 
             // The icon dictionary is shared; it is only assembled when empty so later instances
             // reuse it.
@@ -244,7 +244,7 @@ namespace Fenvalix.MainApp
         {
             try
             {
-                LogUtil.Log("DataTransferMgr.InitExternalDataService  Initializing external data service.", ELogPriority.DEBUG);
+                LogUtil.Log("DataTransferMgr.InitExternalDataService  Initializing external data service.", ELogPriority.Information);
 
                 _ExtDataService = new ExtDataService(_DialogService, _DataService, _ConfigService, _MediaService);
 
@@ -260,7 +260,7 @@ namespace Fenvalix.MainApp
                     // Assigned through the property rather than the field so bindings are
                     // notified; _otherType has no notification here.
                     OtherFilename = _ExtDataService.GetExternalFilePath();
-                    LogUtil.Log(string.Format("DTM.InitExternalDataService: ExtDataService.Initialize failed. Type: {0}  File: {1}", _otherType, _otherFilename), ELogPriority.DEBUG);
+                    LogUtil.Log(string.Format("DTM.InitExternalDataService: ExtDataService.Initialize failed. Type: {0}  File: {1}", _otherType, _otherFilename), ELogPriority.Information);
                     return false;
                 }
                 else
@@ -270,14 +270,14 @@ namespace Fenvalix.MainApp
                     ExportOnlyMode = _ExtDataService.GetExportOnlyMode();
                     _otherType = _ExtDataService.GetExternalFileType();
                     OtherFilename = _ExtDataService.GetExternalFilePath();
-                    LogUtil.Log(string.Format("DTM.InitExternalDataService: ExtDataService.Initialize completed. Export Only: {0}  Type: {1}  File: {2}", ExportOnlyMode.ToString(), _otherType, OtherFilename), ELogPriority.DEBUG);
+                    LogUtil.Log(string.Format("DTM.InitExternalDataService: ExtDataService.Initialize completed. Export Only: {0}  Type: {1}  File: {2}", ExportOnlyMode.ToString(), _otherType, OtherFilename), ELogPriority.Information);
                 }
 
                 return true;
             }
             catch (Exception exp)
             {
-                LogUtil.Log("DTM.InitExternalDataService. An error occurred while initializing the DataTransferMgr viewmodel.", ELogPriority.DEBUG);
+                LogUtil.Log("DTM.InitExternalDataService. An error occurred while initializing the DataTransferMgr viewmodel.", ELogPriority.Information);
                 LogUtil.LogException(exp);
                 _DialogService.ShowExceptionMessage("An error occurred while initializing the transfer manager", "Contact Fenvalix Support.", exp, true, OwnerWindow);
                 return false;

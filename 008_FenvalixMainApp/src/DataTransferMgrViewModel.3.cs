@@ -36,7 +36,7 @@ namespace Fenvalix.MainApp
             {
                 case EFileInterfaceType.GEDCOM:
                 case EFileInterfaceType.FlatFile:
-                case EFileInterfaceType.SQLiteDB:
+                case EFileInterfaceType.Fenvalix:
                     ExportBtnText = "Export";
                     AppendBoxIsVisible = !ExportOnlyMode;
                     // The stored value is read as text, and only a case-insensitive "true" turns
@@ -66,7 +66,7 @@ namespace Fenvalix.MainApp
             try
             {
 
-                LogUtil.Log(string.Format("Data Transfer Manager: Initialize  {0} {1}", DTM_Guid.ToString(), _otherType.ToString()), ELogPriority.DebugOnly);
+                LogUtil.Log(string.Format("Data Transfer Manager: Initialize  {0} {1}", DTM_Guid.ToString(), _otherType.ToString()), ELogPriority.Information);
 
                 ActionIsVisible = false;
                 ActionText = "";
@@ -74,7 +74,7 @@ namespace Fenvalix.MainApp
                 // A fresh collection on each call drops any conflicts left from an earlier run and
                 // replaces the bound instance, so the view rebinds to the empty list.
                 Conflicts = new ObservableCollection<Conflict>();
-                ConflictAction = EConflictAction.ForConflictMethod;
+                ConflictAction = EConflictAction.askEach;
 
                 ProgBarIsVisible = false;
                 ProgBarValue = 0;
@@ -111,7 +111,7 @@ namespace Fenvalix.MainApp
                 if (_otherType == EFileInterfaceType.External)
                 {
                     // Major category for <Export> from Fenvalix->xfile
-                    RecordRule infoRecordRule = new RecordRule { ParentRule = null, InclusionRecordType = ESyncType.Information
+                    RecordRule infoRecordRule = new RecordRule { ParentRule = null, InclusionRecordType = ESyncType.InfoRecord
                                                     , IsChecked = (_ConfigService.GetOptions().IncludeEventsFamsForInfoRecs
                                                         || _ConfigService.GetOptions().ImportSourcesForInfoRecs
                                                         || _ConfigService.GetOptions().IncludeRepositoryForSources)
@@ -137,7 +137,7 @@ namespace Fenvalix.MainApp
                     // option for repository item
                     RecordRule infoChildRepository = new RecordRule { InclusionRecordType = ESyncType.Repository, Text = "Include repository", IsChecked = _ConfigService.GetOptions().IncludeRepositoryForSources,                                                              ToolTip = "Include the repository for sources."
                     };
-                    RecordRule digitalFiles = new RecordRule { InclusionRecordType = ESyncType.DigitalFile, IsChecked = _ConfigService.GetOptions().IncludeDigitalFileLinks,
+                    RecordRule digitalFiles = new RecordRule { InclusionRecordType = ESyncType.Media, IsChecked = _ConfigService.GetOptions().IncludeDigitalFileLinks,
                                                                  ParentRule = null,
                                                                 Text = "Attach digital media files",
                                                                 ToolTip = "Include digital media files when they are attached to the records being transferred."};
@@ -192,7 +192,7 @@ namespace Fenvalix.MainApp
                                                                          ToolTip = "Include the repository for sources."
                                                                          
                     };
-                    RecordRule digitalFilesChild = new RecordRule { InclusionRecordType = ESyncType.DigitalFile, IsChecked = _ConfigService.GetOptions().IncludeDigitalFileLinks,
+                    RecordRule digitalFilesChild = new RecordRule { InclusionRecordType = ESyncType.Media, IsChecked = _ConfigService.GetOptions().IncludeDigitalFileLinks,
                                                                        ParentRule = null,
                         Text = "Attach digital media files",
                             ToolTip = "Include digital media files when they are attached to the records being transferred."
@@ -230,7 +230,7 @@ namespace Fenvalix.MainApp
                     }; // started with only Sources but there are Repositories too in Fenvalix.
                     RecordRule repoDigitalFilesChild = new RecordRule
                     {
-                        InclusionRecordType = ESyncType.DigitalFile,
+                        InclusionRecordType = ESyncType.Media,
                         IsChecked = _ConfigService.GetOptions().IncludeDigitalFileLinks,
                         ParentRule = null,
                         Text = "Attach digital media files",
@@ -252,7 +252,7 @@ namespace Fenvalix.MainApp
                     };
                     RecordRule srcDigitalFiles = new RecordRule
                     {
-                        InclusionRecordType = ESyncType.DigitalFile,
+                        InclusionRecordType = ESyncType.Media,
                         IsChecked = _ConfigService.GetOptions().IncludeDigitalFileLinks,
                         ParentRule = null,
                         Text = "Attach digital media files",
@@ -309,7 +309,7 @@ namespace Fenvalix.MainApp
                     // the records sought under each objective
                     RecordRule infoRecordsUnderTask = new RecordRule
                     {
-                        InclusionRecordType = ESyncType.Information
+                        InclusionRecordType = ESyncType.InfoRecord
                                          ,
                         Text = "Information Records found under each research task.",
                         ToolTip = "Include all of the Information Records found under each research task."
@@ -400,7 +400,7 @@ namespace Fenvalix.MainApp
                     // the records sought under each objective
                     RecordRule implInfoRecsUnderTask = new RecordRule
                     {
-                        InclusionRecordType = ESyncType.Information
+                        InclusionRecordType = ESyncType.InfoRecord
                                          ,
                         Text = "Information Records found under each research task.",
                         ToolTip = "Include all of the Information Records found under each research task."
@@ -471,7 +471,7 @@ namespace Fenvalix.MainApp
                     {
                         // don't assign a parent rule
                         ParentRule = null,
-                        InclusionRecordType = ESyncType.Information
+                        InclusionRecordType = ESyncType.InfoRecord
                                          ,
                         Text = "Information Records found under each research task.",
                         ToolTip = "Include all of the Information Records found under each research task."
@@ -566,7 +566,7 @@ namespace Fenvalix.MainApp
 
                     RecordRule PIDigitalFiles = new RecordRule
                     {
-                    InclusionRecordType = ESyncType.DigitalFile
+                    InclusionRecordType = ESyncType.Media
                                         ,
                     IsChecked = _ConfigService.GetOptions().IncludeDigitalFileLinks,
                     ParentRule = null,
@@ -659,7 +659,7 @@ namespace Fenvalix.MainApp
 
                     RecordRule srcDigitalFiles = new RecordRule
                     {
-                      InclusionRecordType = ESyncType.DigitalFile
+                      InclusionRecordType = ESyncType.Media
                                         ,
                       IsChecked = _ConfigService.GetOptions().IncludeDigitalFileLinks,
                       ParentRule = null,
@@ -698,7 +698,7 @@ namespace Fenvalix.MainApp
                     #region --- Options to further detail inclusion settings of import ---
                     RecordRule srcRepDigitalFiles = new RecordRule
                     {
-                    InclusionRecordType = ESyncType.DigitalFile
+                    InclusionRecordType = ESyncType.Media
                                         ,
                     IsChecked = _ConfigService.GetOptions().IncludeDigitalFileLinks,
                     ParentRule = null,
@@ -838,14 +838,14 @@ namespace Fenvalix.MainApp
                 });
 
                 LogUtil.Log(string.Format("DTM VM: _AdvAltID Export = {0}  _AdvAltID Import = {1}   {2}",
-                    ExportAltID.ToString(), ImportAltID.ToString(), IsExportUIDActive.ToString()), ELogPriority.DebugOnly);
+                    ExportAltID.ToString(), ImportAltID.ToString(), IsExportUIDActive.ToString()), ELogPriority.Information);
 
                 #endregion
                 return true;
             }
             catch (Exception ex)
             {
-                LogUtil.Log("An error occurred while initializing the DataTransferMgr viewmodel.", ELogPriority.DebugOnly);
+                LogUtil.Log("An error occurred while initializing the DataTransferMgr viewmodel.", ELogPriority.Information);
                 LogUtil.LogException(ex);
                 // The final true argument and the owner window are passed to the dialog service.
                 // The method still returns false, so the caller decides whether the screen opens.
@@ -881,7 +881,7 @@ namespace Fenvalix.MainApp
         private void InitConflictProperties(bool IsExport)
         {
             // reset setting for conflicts
-            _ExtDataService.InitDTMConflictAction(EConflictAction.ForConflictMethod);
+            _ExtDataService.InitDTMConflictAction(EConflictAction.askEach);
             string displayText = "";
             // GEDCOM gets a fixed phrase, while every other type uses its enum label. The GEDCOM
             // export tooltip mentions GEDCOM whatever the type is.
@@ -934,7 +934,7 @@ namespace Fenvalix.MainApp
                     case EFileInterfaceType.GEDCOM:
                     case EFileInterfaceType.FlatFile:
                     case EFileInterfaceType.AccessDatabase:
-                    case EFileInterfaceType.SQLiteDB:
+                    case EFileInterfaceType.Fenvalix:
                     case EFileInterfaceType.WorldPerson_2014:
                     case EFileInterfaceType.WorldPerson_2014_15:
                     case EFileInterfaceType.WorldPerson_2016:
@@ -1019,7 +1019,7 @@ namespace Fenvalix.MainApp
             // database.
             InitConflictProperties(false);
 
-            PerformDataTransfer(EDataTransferType.MergeOtherToFenvalix);
+            PerformDataTransfer(EDataTransferType.Import);
         }
 
         /// <summary>

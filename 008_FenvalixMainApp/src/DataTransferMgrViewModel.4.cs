@@ -24,7 +24,7 @@ namespace Fenvalix.MainApp
             // Do a final save of external file info if there was a UID change.
             if (CanSaveExtLinksCommand())
             {
-                _DataService.AddActivity(EActivityAction.File, System.IO.Path.GetFileName(OtherFilename), OtherFileType);
+                _DataService.AddActivity(EActivityAction.Opened, System.IO.Path.GetFileName(OtherFilename), OtherFileType);
                 ExecuteSaveExtLinksCommand();
             }
             // The screen is closed by message, so whatever listens for this exact string must
@@ -94,7 +94,7 @@ namespace Fenvalix.MainApp
             {
                 // GEDCOM 7 exports of only sources or repositories are refused unless this is
                 // export-only mode and at least one person has already been exported.
-                if (OtherFileType == EFileInterfaceType.GEDCOM7 &&
+                if (OtherFileType == EFileInterfaceType.GEDCOM &&
                     (_rootRecordType == ESyncType.Source || _rootRecordType == ESyncType.Repository))
                 {
                     // Outside export-only mode this check always blocks, because people cannot
@@ -230,8 +230,8 @@ namespace Fenvalix.MainApp
                     // one below.
                     Filepath = string.Empty;
                 }
-                else if (_ExtDataService.GetExtOtherDataAccess().ExtFileType == EFileInterfaceType.GEDCOM5 ||
-                         _ExtDataService.GetExtOtherDataAccess().ExtFileType ==  EFileInterfaceType.GEDCOM7)
+                else if (_ExtDataService.GetExtOtherDataAccess().ExtFileType == EFileInterfaceType.GEDCOM ||
+                         _ExtDataService.GetExtOtherDataAccess().ExtFileType ==  EFileInterfaceType.GEDCOM)
                 {
                     if (!ExportOnlyMode)
                     {
@@ -254,7 +254,7 @@ namespace Fenvalix.MainApp
                         Description = "No filename for the GEDCOM output was provided.   Export cancelled.",
                         TechInfo = "",
                         exception = null,
-                        TransferMode = EDataTransferType.InfoEventDocs
+                        TransferMode = EDataTransferType.DocExport
                     });
                     LogUtil.EndXLog("Export command cancelled.");
                     TransferInProgress = false;
@@ -262,8 +262,8 @@ namespace Fenvalix.MainApp
                     return;
                 }
 
-                if (_ExtDataService.GetExtOtherDataAccess().ExtFileType == EFileInterfaceType.GEDCOM5 ||
-                    _ExtDataService.GetExtOtherDataAccess().ExtFileType == EFileInterfaceType.GEDCOM7)
+                if (_ExtDataService.GetExtOtherDataAccess().ExtFileType == EFileInterfaceType.GEDCOM ||
+                    _ExtDataService.GetExtOtherDataAccess().ExtFileType == EFileInterfaceType.GEDCOM)
                 {
                     // Outside export-only mode, the chosen GEDCOM path must equal the currently
                     // open external file, compared case-insensitively; a different file cancels
@@ -276,7 +276,7 @@ namespace Fenvalix.MainApp
                             Description = "Mismatch of output files found.   Export cancelled.",
                             TechInfo = "",
                             exception = null,
-                            TransferMode = EDataTransferType.InfoEventDocs
+                            TransferMode = EDataTransferType.DocExport
                         });
                         LogUtil.EndXLog("Export command cancelled.");
                         TransferInProgress = false;
@@ -298,7 +298,7 @@ namespace Fenvalix.MainApp
                                Description = "Setup of media copying actions was not completed.   Export cancelled.",
                                TechInfo = "",
                                exception = null,
-                               TransferMode = EDataTransferType.InfoEventDocs
+                               TransferMode = EDataTransferType.DocExport
                            });
 
                 // For Legacy we will warn user of highly recommended backup
@@ -685,7 +685,7 @@ namespace Fenvalix.MainApp
                     RShowDetailLinks = false;
                     break;
 
-                case ESyncType.InfoEventDoc:
+                case ESyncType.InfoRecord:
 
                     RDetailRecordsList = _DataService.GetDocumentDetails(record.ID, out Heading);
                     RDetailLinksList = _DataService.GetDocumentLinkDetails(record.ID);
@@ -703,7 +703,7 @@ namespace Fenvalix.MainApp
                     RShowDetailLinks = false;
                     break;
 
-                case ESyncType.RRProject:
+                case ESyncType.Project:
 
                     RDetailRecordsList = _DataService.GetProjectDetails(record.ID, out Heading);
                     RDetailLinksList = _DataService.GetProjectLinkDetails(record.ID);
@@ -712,7 +712,7 @@ namespace Fenvalix.MainApp
                     RShowDetailLinks = true;
                     break;
 
-                case ESyncType.RRObjective:
+                case ESyncType.Objective:
 
                     RDetailRecordsList = _DataService.GetObjectiveDetails(record.ID, out Heading);
                     RDetailLinksList = _DataService.GetObjectiveLinkDetails(record.ID);
@@ -721,7 +721,7 @@ namespace Fenvalix.MainApp
                     RShowDetailLinks = true;
                     break;
 
-                case ESyncType.RRTask:
+                case ESyncType.Task:
 
                     RDetailRecordsList = _DataService.GetTaskDetails(record.ID, out Heading);
                     RDetailLinksList = _DataService.GetTaskLinkDetails(record.ID);
@@ -821,7 +821,7 @@ namespace Fenvalix.MainApp
 
                     break;
 
-                case ESyncType.InfoEventDoc:
+                case ESyncType.InfoRecord:
 
                     // InfoEventDoc and the research types always read through the external Fenvalix
                     // data service, whatever the external file type.
@@ -858,7 +858,7 @@ namespace Fenvalix.MainApp
                     }
                     break;
 
-                case ESyncType.RRProject:
+                case ESyncType.Project:
 
                     LDetailRecordsList = _ExtDataService.GetExtFenvalixDataService().GetProjectDetails(record.ID, out Heading);
                     LDetailLinksList = _ExtDataService.GetExtFenvalixDataService().GetProjectLinkDetails(record.ID);
@@ -867,7 +867,7 @@ namespace Fenvalix.MainApp
                     LShowDetailLinks = true;
                     break;
 
-                case ESyncType.RRObjective:
+                case ESyncType.Objective:
 
                     LDetailRecordsList = _ExtDataService.GetExtFenvalixDataService().GetObjectiveDetails(record.ID, out Heading);
                     LDetailLinksList = _ExtDataService.GetExtFenvalixDataService().GetObjectiveLinkDetails(record.ID);
@@ -876,7 +876,7 @@ namespace Fenvalix.MainApp
                     LShowDetailLinks = true;
                     break;
 
-                case ESyncType.RRTask:
+                case ESyncType.Task:
 
                     LDetailRecordsList = _ExtDataService.GetExtFenvalixDataService().GetTaskDetails(record.ID, out Heading);
                     LDetailLinksList = _ExtDataService.GetExtFenvalixDataService().GetTaskLinkDetails(record.ID);

@@ -32,25 +32,25 @@ namespace Fenvalix.MainApp
 
                     switch (_rootRecordType)
                     {
-                        case ESyncType.SUBJECT:
+                        case ESyncType.Subject:
                             msg = "Are you sure you want to delete these subjects and all links associated with them?";
                             break;
-                        case ESyncType.SOURCE:
+                        case ESyncType.Source:
                             msg = "Are you sure you want to delete these sources?";
                             break;
-                        case ESyncType.DOCUMENT:
+                        case ESyncType.InfoRecord:
                             msg = "Are you sure you want to delete these information records and all links associated with them?";
                             break;
-                        case ESyncType.REPOSITORY:
+                        case ESyncType.Repository:
                             msg = "Are you sure you want to delete these repositories?";
                             break;
-                        case ESyncType.PROJECT:
+                        case ESyncType.Project:
                             msg = "Are you sure you want to delete these projects and all of their objectives/tasks?";
                             break;
-                        case ESyncType.RESEARCHOBJECTIVE:
+                        case ESyncType.Objective:
                             msg = "Are you sure you want to delete these objectives and all of their research tasks?";
                             break;
-                        case ESyncType.RESEARCHTASK:
+                        case ESyncType.Task:
                             msg = "Are you sure you want to delete these research tasks?";
                             break;
                         default:
@@ -62,25 +62,25 @@ namespace Fenvalix.MainApp
                 {
                     switch (_rootRecordType)
                     {
-                        case ESyncType.SUBJECT:
+                        case ESyncType.Subject:
                             msg = "Are you sure you want to delete this subject and all links associated with it?";
                             break;
-                        case ESyncType.SOURCE:
+                        case ESyncType.Source:
                             msg = "Are you sure you want to delete this source?";
                             break;
-                        case ESyncType.DOCUMENT:
+                        case ESyncType.InfoRecord:
                             msg = "Are you sure you want to delete this information record and all links associated with it?";
                             break;
-                        case ESyncType.REPOSITORY:
+                        case ESyncType.Repository:
                             msg = "Are you sure you want to delete this repository?";
                             break;
-                        case ESyncType.PROJECT:
+                        case ESyncType.Project:
                             msg = "Are you sure you want to delete this project and all of its objectives/tasks?";
                             break;
-                        case ESyncType.RESEARCHOBJECTIVE:
+                        case ESyncType.Objective:
                             msg = "Are you sure you want to delete this objective and all of its research tasks?";
                             break;
-                        case ESyncType.RESEARCHTASK:
+                        case ESyncType.Task:
                             msg = "Are you sure you want to delete this research task?";
                             break;
                         default:
@@ -101,25 +101,25 @@ namespace Fenvalix.MainApp
                     // sync rows are still removed below.
                     switch (_rootRecordType)
                     {
-                        case ESyncType.SUBJECT:
+                        case ESyncType.Subject:
                             _DataService.GetDataAccess().DeleteRecord<SUBJECT>(selectedObj.ID);
                             break;
-                        case ESyncType.SOURCE:
+                        case ESyncType.Source:
                             _DataService.GetDataAccess().DeleteRecord<SOURCE>(selectedObj.ID);
                             break;
-                        case ESyncType.DOCUMENT:
+                        case ESyncType.InfoRecord:
                             _DataService.GetDataAccess().DeleteRecord<DOCUMENT>(selectedObj.ID);
                             break;
-                        case ESyncType.REPOSITORY:
+                        case ESyncType.Repository:
                             _DataService.GetDataAccess().DeleteRecord<REPOSITORY>(selectedObj.ID);
                             break;
-                        case ESyncType.PROJECT:
+                        case ESyncType.Project:
                             _DataService.GetDataAccess().DeleteRecord<PROJECT>(selectedObj.ID);
                             break;
-                        case ESyncType.RESEARCHOBJECTIVE:
+                        case ESyncType.Objective:
                             _DataService.GetDataAccess().DeleteRecord<RESEARCHOBJECTIVE>(selectedObj.ID);
                             break;
-                        case ESyncType.RESEARCHTASK:
+                        case ESyncType.Task:
                             _DataService.GetDataAccess().DeleteRecord<RESEARCHTASK>(selectedObj.ID);
                             break;
                     }
@@ -273,7 +273,7 @@ namespace Fenvalix.MainApp
         {
             // Advanced options apply only to subject transfers with a file type other than
             // FileMaker. PerformAutoUIDMatch and PerformUpdateMatchedIDs use the same gate.
-            return OtherFileType != EFileInterfaceType.FILEMAKER && _rootRecordType == ESyncType.SUBJECT;
+            return OtherFileType != EFileInterfaceType.FILEMAKER && _rootRecordType == ESyncType.Subject;
         }
 
         void ExecuteAdvancedOptionsCommand()
@@ -292,7 +292,7 @@ namespace Fenvalix.MainApp
         // ***********************************************************************
         bool CanChooseColumnsCommand()
         {
-            return (_rootRecordType == ESyncType.SUBJECT);
+            return (_rootRecordType == ESyncType.Subject);
         }
 
         /// <summary>
@@ -511,7 +511,7 @@ namespace Fenvalix.MainApp
 
             // Values above NONE are real options. NONE or below hides the note even when the
             // option is active.
-            if (msg.ImportActive && msg.ImportAltID > EAdvancedOptions.NONE)
+            if (msg.ImportActive && msg.ImportAltID > EAltIDHandling.None)
             {
                 AdvancedImportText = $"Option set: Import {fileTypeString}'s {dispText} value as Alternate ID."; ;
                 AdvancedImportIsVisible = true;
@@ -522,7 +522,7 @@ namespace Fenvalix.MainApp
                 AdvancedImportIsVisible = false;
             }
 
-            if (msg.ExportActive && msg.ExportAltID > EAdvancedOptions.NONE)
+            if (msg.ExportActive && msg.ExportAltID > EAltIDHandling.None)
             {
                 AdvancedExportText = $"Option set: Export Alternate ID as {fileTypeString} {IDField2Text} value.";
                 AdvancedExportIsVisible = true;
@@ -610,7 +610,7 @@ namespace Fenvalix.MainApp
             {
                 _abortTransfer = true;
                 _overwriteConflicts = false;
-                ConflictAction = EConflictAction.UNCHANGED;
+                ConflictAction = EConflictAction.skipImport;
                 return false;
             }
             return true;
@@ -655,7 +655,7 @@ namespace Fenvalix.MainApp
             {
                 return;
             }
-            if (RootRecordType != ESyncType.SUBJECT)
+            if (RootRecordType != ESyncType.Subject)
             {
                 return;
             }
@@ -687,7 +687,7 @@ namespace Fenvalix.MainApp
                         // the user is told at the end.
                         if (_ExtDataService.AlreadyInUseCheck(RootRecordType, OtherGridItemsSet[otherRow]))
                         {
-                            LogUtil.Log($"Another record is already linked to same external RIN ({OtherGridItemsSet[otherRow].SYNCID1}) ", ELogPriority.HIGH);
+                            LogUtil.Log($"Another record is already linked to same external RIN ({OtherGridItemsSet[otherRow].SYNCID1}) ", ELogPriority.Warning);
                             alreadyInUse = true;
                             continue;
                         }
@@ -773,7 +773,7 @@ namespace Fenvalix.MainApp
             {
                 return;
             }
-            if (RootRecordType != ESyncType.SUBJECT)
+            if (RootRecordType != ESyncType.Subject)
             {
                 return;
             }

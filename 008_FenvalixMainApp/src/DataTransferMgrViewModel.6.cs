@@ -12,7 +12,6 @@ using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.MainApp.Messages;
 using DevExpress.Data.Filtering;
 using DevExpress.Mvvm;
 using DevExpress.Xpf.Grid;
@@ -292,7 +291,7 @@ namespace Fenvalix.MainApp
                 // the reset stops before the grids load.
                 if (String.IsNullOrEmpty(_CustomIDColumns) && String.IsNullOrEmpty(_DefaultIDColumns))
                 {
-                    LogUtil.Log("There are no column settings available for the External Files list", ELogPriority.ERROR);
+                    LogUtil.Log("There are no column settings available for the External Files list", ELogPriority.Error);
                     _DialogService.ShowErrorMessage("There are no column settings available for the External Files list", "Display Error", null);
                     return;
                 }
@@ -541,7 +540,7 @@ namespace Fenvalix.MainApp
                     _rules.AlwaysIncludeSourcesForInfoRecs = true;
                     _rules.AlwaysIncludeMedia = true;
                     break;
-                case ESyncType.Association:
+                case ESyncType.Family:
                     _rules.AlwaysIncludeReposForSources = true;
                     _rules.AlwaysIncludeSourcesForInfoRecs = true;
                     _rules.AlwaysIncludeMedia = true;
@@ -555,7 +554,7 @@ namespace Fenvalix.MainApp
                 default:
                     return;
             }
-            PerformDataTransfer(EDataTransferType.LimitedFenvalixTransfer);
+            PerformDataTransfer(EDataTransferType.Partial);
         }
 
         private void PerformDataImport()
@@ -637,7 +636,7 @@ namespace Fenvalix.MainApp
                     // reload the grids.
                     ResetFenvalixGridData ();
                     _DirtyExtData = true;
-                    _DataService.AddActivity(EActivityAction.Export, Path.GetFileName(OtherFilename), OtherFileType);
+                    _DataService.AddActivity(EActivityAction.Exported, Path.GetFileName(OtherFilename), OtherFileType);
 
                     // The switch below decides the final value; every case sets it.
                     bool forceReread = true;

@@ -119,12 +119,12 @@ namespace Fenvalix.MainApp
 					}
 				}
 
-				LogUtil.Log("PreImport Backup requested for: ", _FilePath, ELogPriority.Dev);
+				LogUtil.Log("PreImport Backup requested for: ", _FilePath, ELogPriority.Information);
 
 				BUfilename = BUfilename + ".clzbu";
 				datelen += ".clzbu".Length;
 
-				LogUtil.Log(string.Format("Backing up {0} to {1}   Folder: {2}", filename, BUfilename, _BUFolderPath), ELogPriority.Dev);
+				LogUtil.Log(string.Format("Backing up {0} to {1}   Folder: {2}", filename, BUfilename, _BUFolderPath), ELogPriority.Information);
 
 				// From here on the database is closed. Any false return below relies on the caller
 				// to reopen it.
@@ -149,11 +149,11 @@ namespace Fenvalix.MainApp
 
 							switch (dtType)
 							{
-								case EDataTransferType.FenvalixFullMerge: oType = EBackupSvcOperation.FullMergeImportFromBackup;
+								case EDataTransferType.Full: oType = EBackupSvcOperation.FullImportBackup;
 									break;
-								case EDataTransferType.FenvalixPartialMerge: oType = EBackupSvcOperation.FenvalixMergeImportFromBackup;
+								case EDataTransferType.Partial: oType = EBackupSvcOperation.PartialImportBackup;
 									break;
-								case EDataTransferType.validExternalImport: oType = EBackupSvcOperation.ExternalImportFromBackup;
+								case EDataTransferType.Import: oType = EBackupSvcOperation.ImportBackup;
 									break;
 								// An unknown transfer type aborts the operation, because no
 								// message type could be routed back to an import.
@@ -190,20 +190,20 @@ namespace Fenvalix.MainApp
 				
 				switch (dtType)
 				{
-					case EDataTransferType.FenvalixFullMerge: 
+					case EDataTransferType.Full: 
 						// Cleared while the archive runs so the backup service treats this backup
 						// as part of an import. It is set back to true on completion and on
 						// failure.
 						_BackupService.SetBackupFromTools(false);
-						_BackupService.StartZipAction(_FilePath, _BUFolderPath + BUfilename, EBackupSvcOperation.FullMergeImportFromBackup);
+						_BackupService.StartZipAction(_FilePath, _BUFolderPath + BUfilename, EBackupSvcOperation.FullImportBackup);
 						break;
-					case EDataTransferType.FenvalixPartialMerge:
+					case EDataTransferType.Partial:
 						_BackupService.SetBackupFromTools(false);
-						_BackupService.StartZipAction(_FilePath, _BUFolderPath + BUfilename, EBackupSvcOperation.FenvalixMergeImportFromBackup);
+						_BackupService.StartZipAction(_FilePath, _BUFolderPath + BUfilename, EBackupSvcOperation.PartialImportBackup);
 						break;
-					case EDataTransferType.validExternalImport:
+					case EDataTransferType.Import:
 						_BackupService.SetBackupFromTools(false);
-						_BackupService.StartZipAction(_FilePath, _BUFolderPath + BUfilename, EBackupSvcOperation.ExternalImportFromBackup);
+						_BackupService.StartZipAction(_FilePath, _BUFolderPath + BUfilename, EBackupSvcOperation.ImportBackup);
 						break;
 				}
 			}
@@ -228,7 +228,7 @@ namespace Fenvalix.MainApp
 		private void BackupOperationCompleted(BackupSvcResultMessage obj)
 		{
 			string logMsg = @"DTM.BackupOperationCompleted: {0}  {1}  ";
-			LogUtil.Log(string.Format(logMsg, obj.OperationType.ToString(), obj.IsSuccessful.ToString()), ELogPriority.Dev);
+			LogUtil.Log(string.Format(logMsg, obj.OperationType.ToString(), obj.IsSuccessful.ToString()), ELogPriority.Information);
 
 			// Restored before any branch, so a later backup made from tools is not treated as an
 			// import backup.
@@ -245,14 +245,14 @@ namespace Fenvalix.MainApp
 				{
 					switch (obj.OperationType)
 					{
-						case EBackupSvcOperation.FullMergeImportFromBackup:
-							ExecuteActualImport(EDataTransferType.FenvalixFullMerge);
+						case EBackupSvcOperation.FullImportBackup:
+							ExecuteActualImport(EDataTransferType.Full);
 							break;
-						case EBackupSvcOperation.ExternalImportFromBackup:
-							ExecuteActualImport(EDataTransferType.validExternalImport);
+						case EBackupSvcOperation.ImportBackup:
+							ExecuteActualImport(EDataTransferType.Import);
 							break;
-						case EBackupSvcOperation.FenvalixMergeImportFromBackup:
-							ExecuteActualImport(EDataTransferType.FenvalixPartialMerge);
+						case EBackupSvcOperation.PartialImportBackup:
+							ExecuteActualImport(EDataTransferType.Partial);
 							break;
 						default:
 							break;
@@ -275,9 +275,9 @@ namespace Fenvalix.MainApp
 		
 		private void SwitchPanels()
 		{
-			ScreenChangeMessage scMess = new ScreenChangeMessage() { OldValue = EClzScreenTypes.Landing, NewValue = EClzScreenTypes.Landing, OldListType = EListControlTypes.status, ForceView =  0};
+			ScreenChangeMessage scMess = new ScreenChangeMessage() { OldValue = EClzScreenTypes.Home, NewValue = EClzScreenTypes.Home, OldListType = EListControlTypes.status, ForceView =  0};
 			
-			LogUtil.Log($"SCREEN CHANGE to {scMess.NewValue.ToString()} due to no open database", ELogPriority.Dev);
+			LogUtil.Log($"SCREEN CHANGE to {scMess.NewValue.ToString()} due to no open database", ELogPriority.Information);
 			Messenger.Default.Send(scMess);
 		}		
 		#endregion
@@ -313,8 +313,8 @@ namespace Fenvalix.MainApp
 					//Alert user to start of import operation in the status bar		
 					switch (dtType)
 					{
-						case EDataTransferType.FenvalixPartialMerge: 
-							LogUtil.Log("Beginning merge of selected items into Fenvalix", ELogPriority.Dev);
+						case EDataTransferType.Partial: 
+							LogUtil.Log("Beginning merge of selected items into Fenvalix", ELogPriority.Information);
 							Messenger.Default.Send(new UserMessage() { Message = "Beginning merge of selected items into Fenvalix" });
 							Mouse.OverrideCursor = Cursors.Wait;
 							
@@ -345,8 +345,8 @@ namespace Fenvalix.MainApp
 							Messenger.Default.Send(new BusyIndicatorStatusMessage() { IsBusy = false, Header = "", ForMainWindow = false });
 							Mouse.OverrideCursor = null;
 							break;
-						case EDataTransferType.FenvalixFullMerge: 
-							LogUtil.Log("Beginning full merge of Fenvalix databases", ELogPriority.Dev);
+						case EDataTransferType.Full: 
+							LogUtil.Log("Beginning full merge of Fenvalix databases", ELogPriority.Information);
 							Messenger.Default.Send(new UserMessage() { Message = "Beginning full merge of Fenvalix databases" });
 							Mouse.OverrideCursor = Cursors.Wait;
 							Messenger.Default.Send(new BusyIndicatorStatusMessage() { IsBusy = true, Header = "Merge in progress.", ForMainWindow = false });
@@ -369,8 +369,8 @@ namespace Fenvalix.MainApp
 							Messenger.Default.Send(new BusyIndicatorStatusMessage() { IsBusy = false, Header = "", ForMainWindow = false });
 							Mouse.OverrideCursor = null;
 							break;
-						case EDataTransferType.validExternalImport: 
-							LogUtil.Log("Beginning import of data from external file", ELogPriority.Dev);
+						case EDataTransferType.Import: 
+							LogUtil.Log("Beginning import of data from external file", ELogPriority.Information);
 							Messenger.Default.Send(new UserMessage() { Message = "Beginning import of data from external file" });
 							Messenger.Default.Send(new BusyIndicatorStatusMessage() { ForMainWindow = false, IsBusy = true, Header = "Preparing for import..." });
 
@@ -478,7 +478,7 @@ namespace Fenvalix.MainApp
 				}
 				
 				//add the activity log entry
-				_DataService.AddActivity(EActivityAction.ImportDBFile, Path.GetFileName(OtherFilename), OtherFileType);
+				_DataService.AddActivity(EActivityAction.Imported, Path.GetFileName(OtherFilename), OtherFileType);
 			}
 			catch (AbortDTMException adtmex)
 			{
@@ -493,7 +493,7 @@ namespace Fenvalix.MainApp
 			{
 				Mouse.OverrideCursor = null;
 				Messenger.Default.Send(new BusyIndicatorStatusMessage() { IsBusy = false, Header = "", ForMainWindow = false });
-				LogUtil.Log(string.Format(@"DTM: Error during execution of data transfer or import ({0})", dtType.ToString()), ELogPriority.Dev);
+				LogUtil.Log(string.Format(@"DTM: Error during execution of data transfer or import ({0})", dtType.ToString()), ELogPriority.Information);
 				LogUtil.LogException(ex);
 
 				_DialogService.ShowExceptionMessage("An error occurred while executing the data import operation.", "Contact Fenvalix Support", ex, true);
@@ -528,7 +528,7 @@ namespace Fenvalix.MainApp
 			catch (Exception ex)
 			{
 				string logMsg = @"DTM.MakeTemporaryCopy: {0}  {1}  ";
-				LogUtil.Log(string.Format(logMsg, currentFilePath, _TempBUFilePath), ELogPriority.Dev);
+				LogUtil.Log(string.Format(logMsg, currentFilePath, _TempBUFilePath), ELogPriority.Information);
 
 				_DialogService.ShowExceptionMessage("An error occurred while creating the temporary backup database copy.", "Contact Fenvalix Support", ex, true);
 				return false;
@@ -726,20 +726,20 @@ namespace Fenvalix.MainApp
 			RaisePropertyChanged("EnableNext");
 			RaisePropertyChanged("EnableFinish");
 			
-			LogUtil.Log(@"Opening Research Import Wizard.", ELogPriority.Dev);
+			LogUtil.Log(@"Opening Research Import Wizard.", ELogPriority.Information);
 		
 			rireView.ShowDialog();
 
 			if (rireView.FinishOK)
 			{
-				LogUtil.Log(@"Wizard closed, OK", ELogPriority.Dev);
+				LogUtil.Log(@"Wizard closed, OK", ELogPriority.Information);
 			}
 			else
 			{
 				//reset flag so ResearchOpName will be reset at beginning of operation.
 				_SelectAllItemsFlag = null;
 				_ResearchImportParams = null;
-				LogUtil.Log(@"Wizard closed: Failed or Cancelled", ELogPriority.Dev);
+				LogUtil.Log(@"Wizard closed: Failed or Cancelled", ELogPriority.Information);
 			}
 
 			rireView.Owner = null;

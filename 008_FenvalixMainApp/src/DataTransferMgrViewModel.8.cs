@@ -129,7 +129,7 @@ namespace Fenvalix.MainApp
         public void Cleanup()
         {
             // The Guid tells apart the cleanup of one manager instance from another in the log.
-            LogUtil.Log("DataTransferMgr: Cleanup of " + DTM_Guid.ToString(), ELogPriority.eStandard);
+            LogUtil.Log("DataTransferMgr: Cleanup of " + DTM_Guid.ToString(), ELogPriority.Information);
 
             // Unregister from Messenger 
             Messenger.Default.Unregister<TransferStatusMessage>(this, UpdateTransferStatus);

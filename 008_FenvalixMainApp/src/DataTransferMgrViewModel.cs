@@ -21,7 +21,6 @@ using System.Windows.Threading;
 using System.Windows.Media.Effects;
 using DevExpress.Data.Async;
 using DevExpress.Xpf.Charts.Model;
-using static Fenvalix.Common.FenvalixUtil;
 using DevExpress.Xpf.RichEdit;
 
 
@@ -513,7 +512,7 @@ namespace Fenvalix.MainApp
                 // drop them.
                 if (CanSaveExtLinksCommand())
                 {
-                    _DataService.AddActivity(EActivityAction.USERSAVE, Path.GetFileName(OtherFilename), OtherFileType);
+                    _DataService.AddActivity(EActivityAction.Modified, Path.GetFileName(OtherFilename), OtherFileType);
                     ExecuteSaveExtLinksCommand();
                 }
                 // The backing field is assigned only after the save, so the save still runs
@@ -521,7 +520,7 @@ namespace Fenvalix.MainApp
                 _rootRecordType = value;
                 LogUtil.Log(string.Format(
                     "DataTransferMgr: RootRecordType = {0}", _rootRecordType.ToString()),
-                    ELogPriority.ACTIVITY_DIAGNOSTIC_LOG);
+                    ELogPriority.Information);
                 InvalidateCommands();
                 RaisePropertyChanged("RootRecordType");
                 // RuleItems is indexed by the record type, so it must be re-raised whenever the
@@ -879,7 +878,7 @@ namespace Fenvalix.MainApp
                     "DTM.CreateNewProject   val = {0},   DTM: {1}",
                     value.ToString(),
                     DTM_Guid.ToString()),
-                    ELogPriority.ACTIVITY_DIAGNOSTIC_LOG);
+                    ELogPriority.Information);
                 // Toggling keeps two sets of field values. On leaving new-project mode, the typed
                 // fields are stashed in the _saved* fields. On returning, they are restored, so
                 // switching to an existing project and back does not lose the draft.

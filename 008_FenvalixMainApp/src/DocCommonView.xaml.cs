@@ -41,7 +41,7 @@ namespace Fenvalix.MainApp
         {
             if (nm.EditorContext != EEditorContext.Document)
             { return; }
-            if (nm.TemplateFormatType == ETemplateFormatType.FormStyle)
+            if (nm.TemplateFormatType == ETemplateFormatType.Form)
             {
                 Initialize();
             }

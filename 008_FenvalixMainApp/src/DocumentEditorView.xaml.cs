@@ -48,7 +48,7 @@ namespace Fenvalix.MainApp
         public DocumentEditorView()
         {
             DocEditViewGUID = Guid.NewGuid();
-            LogUtil.Log($"DocEditView {DocEditViewGUID.ToString()} constructed.", ELogPriority.Normal);
+            LogUtil.Log($"DocEditView {DocEditViewGUID.ToString()} constructed.", ELogPriority.Information);
 
             InitializeComponent();
 
@@ -56,7 +56,7 @@ namespace Fenvalix.MainApp
             ((DocumentEditorViewModel)this.DataContext).Initialize();
 
             // Set up the media viewer.
-            _FenvalixMediaViewer = new MediaViewerView(EMediaOwnerType.Document);
+            _FenvalixMediaViewer = new MediaViewerView(EMediaOwnerType.DOCUMENT);
             // The viewer starts attached inside the collapsed host grid.
             ViewerHostGrid.Children.Add(_FenvalixMediaViewer);
 
@@ -77,11 +77,11 @@ namespace Fenvalix.MainApp
 
             _SourcePanel = new SourcePanelView(EEditorContext.Document);
             _SubjectPanel = new SubjectPanel();
-            _MediaPanel = new MediaPanel(EMediaOwnerType.Document, false);
-            _EventsPanel = new EventsPanel(EClzScreenTypes.Doc);
+            _MediaPanel = new MediaPanel(EMediaOwnerType.DOCUMENT, false);
+            _EventsPanel = new EventsPanel(EClzScreenTypes.Information_Records);
             _FamilyPanel = new FamilyPanel();
             _TaskPanel = new PlanningPanelView(EEditorContext.Document);
-            _TaskPanel.MyScreenType = EChildListTabType.DocPlanning;
+            _TaskPanel.MyScreenType = EChildListTabType.Planning;
 
             // Add tab to the tab widget.
             sideTabControl.Items.Add(new DXTabItem() { Header = "Sour_ce", MinHeight = 20, Content = _SourcePanel });
@@ -148,7 +148,7 @@ namespace Fenvalix.MainApp
             if (((DocumentEditorViewModel)this.DataContext).CurrentDocumentId == null)
             {
                 // Reached when both codes are zero or less, or when the open set no identifier.
-                LogUtil.Log("Information Record edit requested, but no identification provided.", ELogPriority.Critical);
+                LogUtil.Log("Information Record edit requested, but no identification provided.", ELogPriority.Error);
                 return;
             }
 
@@ -173,7 +173,7 @@ namespace Fenvalix.MainApp
             }
 
             // Fire messages to load the corresponding panels.
-            LogUtil.Log($"DocEditrView.Initializing", ELogPriority.Normal);
+            LogUtil.Log($"DocEditrView.Initializing", ELogPriority.Information);
             // Side panels load from this message, so it must follow the choice of content view.
             EditorDataLoadedMessage dataMsg = new EditorDataLoadedMessage() { EditorContext = EEditorContext.Document, TemplateCode = TemplateCode, TemplateFormatType = ((DocumentEditorViewModel)this.DataContext).CurrentTemplateFormat };
             Messenger.Default.Send(dataMsg);
@@ -196,7 +196,7 @@ namespace Fenvalix.MainApp
             // Juice the clients.
             if (_FenvalixMediaViewer != null)
             {
-                Messenger.Default.Send(new Fenvalix.Common.ViewerUseModeMessage() { OwnerType = EMediaOwnerType.Document, ViewerUseMode = useMode });
+                Messenger.Default.Send(new Fenvalix.Common.ViewerUseModeMessage() { OwnerType = EMediaOwnerType.DOCUMENT, ViewerUseMode = useMode });
             }
         }
 
@@ -243,7 +243,7 @@ namespace Fenvalix.MainApp
         private void ViewerActionMonitor(ViewerActionMessage obj)
         {
             // Viewer messages for other owners share this channel and are ignored.
-            if (obj.EditorType != EMediaOwnerType.Document )
+            if (obj.EditorType != EMediaOwnerType.DOCUMENT )
                 return;
 
             switch (obj.ViewerAction)
@@ -293,12 +293,12 @@ namespace Fenvalix.MainApp
 
                 // Show Viewer.
                 case EViewerActions.ShowViewer:
-                    LogUtil.Log("DocumentEditorView:  ViewerActionMonitor...  ShowViewer", ELogPriority.Normal);
+                    LogUtil.Log("DocumentEditorView:  ViewerActionMonitor...  ShowViewer", ELogPriority.Information);
                     InflateInternalViewer();
                     break;
 
                 // Popup Viewer.
-                case EViewerActions.PopupViewer:
+                case EViewerActions.FloatViewer:
                     // Release the content to the popup
                     if (_FenvalixMediaViewer != null && ViewerHostGrid.Children.Contains(_FenvalixMediaViewer))
                     {
@@ -363,7 +363,7 @@ namespace Fenvalix.MainApp
                     else
                     {
                         // Just ignore it.
-                        LogUtil.Log("Attempted to dock viewer when already internal.", ELogPriority.Normal);
+                        LogUtil.Log("Attempted to dock viewer when already internal.", ELogPriority.Information);
                     }
                     break;
             }
@@ -374,7 +374,7 @@ namespace Fenvalix.MainApp
         {
             if (_FenvalixMediaViewer != null)
             {
-                LogUtil.Log("DocumentEditorView:  InflatingInternalViewer.", ELogPriority.Normal);
+                LogUtil.Log("DocumentEditorView:  InflatingInternalViewer.", ELogPriority.Information);
 
                 // Stored heights come back as grid lengths; only the viewer's value is read here,
                 // while the detail and subject lengths are checked for star or auto before use.
@@ -398,7 +398,7 @@ namespace Fenvalix.MainApp
 
                 // Only grid templates use the details height, and only a fixed pixel value is
                 // carried over.
-                if (((DocumentEditorViewModel)DataContext).CurrentTemplateFormat == ETemplateFormatType.Grid && detailGL.IsStar == false && detailGL.IsAuto == false)
+                if (((DocumentEditorViewModel)DataContext).CurrentTemplateFormat == ETemplateFormatType.Spreadsheet && detailGL.IsStar == false && detailGL.IsAuto == false)
                     objectHgt = detailGL.Value;
 
                 // Only form templates use the subjects height, under the same fixed pixel rule.
@@ -424,7 +424,7 @@ namespace Fenvalix.MainApp
 
                 // Clients are told the viewer is attached before the layout pass, so they can size
                 // themselves within it.
-                SetViewUseMode(EMediaViewerUseModes.Attached);
+                SetViewUseMode(EMediaViewerUseModes.Internal);
 
                 // Ensure the layout pass has passed for the content grid.
                 DBUtils.DoEvents();
@@ -450,7 +450,7 @@ namespace Fenvalix.MainApp
 
                 // Only the height for the current template format is pushed. The other value stays
                 // at the "50" set above.
-                if (((DocumentEditorViewModel)DataContext).CurrentTemplateFormat == ETemplateFormatType.Grid)
+                if (((DocumentEditorViewModel)DataContext).CurrentTemplateFormat == ETemplateFormatType.Spreadsheet)
                 {
                     ((DocumentEditorViewModel)DataContext).DocDetailsHgt = XTools.GetGridLength(objectHgt);
                 }
@@ -664,7 +664,7 @@ namespace Fenvalix.MainApp
 
         private void UserControl_Loaded(object sender, RoutedEventArgs e)
          {
-            LogUtil.Log($"DocEditView.Loaded", ELogPriority.Normal);
+            LogUtil.Log($"DocEditView.Loaded", ELogPriority.Information);
 
             // Lets our views know that we are good to go.
             this.Dispatcher.InvokeAsync(() => {
@@ -676,7 +676,7 @@ namespace Fenvalix.MainApp
 
         internal void WindowFullyLoaded()
         {
-            Fenvalix.Common.LogUtil.Log("DocEditView.WindowsFullyLoaded", ELogPriority.Normal);
+            Fenvalix.Common.LogUtil.Log("DocEditView.WindowsFullyLoaded", ELogPriority.Information);
             Messenger.Default.Send<string>("DOCUMENT WINDOW LOADED");
 
             Mouse.OverrideCursor = null;

@@ -40,7 +40,7 @@ namespace Fenvalix.MainApp
         private string newDocText2 = "Save and Start New Record";
         private string newDocToolTip = "Saves current information record and starts a new one.";
         private bool _CommandInProgress;
-        private EMediaViewerUseModes _CurrentViewerUseMode = EMediaViewerUseModes.Collapsed;
+        private EMediaViewerUseModes _CurrentViewerUseMode = EMediaViewerUseModes.Internal;
         private bool _resetSelector = true;
         private string _newDocButtonText;
         private string _newDocToolTip;
@@ -253,7 +253,7 @@ namespace Fenvalix.MainApp
         public DocumentEditorViewModel(IDataService dataService, IFenvalixDialogService dialogService, IConfigService configService, IReportService reportService)
         {
             _DocEditVMGuid = Guid.NewGuid();
-            LogUtil.Log(string.Format("InfoEditorViewModel {0}: Starting Constructor.", _DocEditVMGuid.ToString()), ELogPriority.logCONFIG);
+            LogUtil.Log(string.Format("InfoEditorViewModel {0}: Starting Constructor.", _DocEditVMGuid.ToString()), ELogPriority.Information);
 
             _DataService = dataService;
             _DialogService = dialogService;
@@ -266,7 +266,7 @@ namespace Fenvalix.MainApp
             _DocSubjectsHgt = XTools.ConvertSettingsStrToGL(Properties.Settings.Default.DocSubjectsHgt, null);
             _DocTabCtrlWidth = XTools.ConvertSettingsStrToGL(Properties.Settings.Default.DocTabCtrlWidth, null);
 
-            NavClass = ENavigation_Class.INFO_RECORD;
+            NavClass = ENavigation_Class.ncDocument;
             
             NewDocText = newDocText1;
             NewDocToolTip = newDocToolTip;
@@ -388,7 +388,7 @@ namespace Fenvalix.MainApp
                         {
                             this.Send(new PrintRecordMessage
                             {
-                                EditorContext = EEditorContext.INFOEDITOR,
+                                EditorContext = EEditorContext.Document,
                                 ItemName = _DataService.GetCurrentTemplate().TITLE,
                                 PrintRecord = false,
                                 ExportToExcel = true,
@@ -400,7 +400,7 @@ namespace Fenvalix.MainApp
                         {
                             this.Send(new PrintRecordMessage
                             {
-                                EditorContext = EEditorContext.INFOEDITOR,
+                                EditorContext = EEditorContext.Document,
                                 ItemName = _DataService.GetCurrentTemplate().TITLE,
                                 PrintRecord = false,
                                 ExportToExcel = true,
@@ -518,7 +518,7 @@ namespace Fenvalix.MainApp
                         RecordSelections = docIDs.ToArray(),
                         ReportID = null,
                         EnableSelections = false,
-                        ReportType = EReportTypes.Maingrid,
+                        ReportType = EReportTypes.Table,
                         ReportTemplateGroup = 222189675071699035L,
                         ApplyFilter = false,
                         UseCachedMode = false,
@@ -550,7 +550,7 @@ namespace Fenvalix.MainApp
         }
         private void DataLoadedMonitor(EditorDataLoadedMessage msg)
         {
-            if (msg.EditorContext != EEditorContext.INFOEDITOR) return;
+            if (msg.EditorContext != EEditorContext.Document) return;
             SetupMediaViewer();
         }
 
@@ -587,7 +587,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         public void Initialize()
         {
-            LogUtil.Log(string.Format("InfoEditorViewModel {0}: Initialize.", _DocEditVMGuid.ToString()), ELogPriority.logCONFIG);
+            LogUtil.Log(string.Format("InfoEditorViewModel {0}: Initialize.", _DocEditVMGuid.ToString()), ELogPriority.Information);
             DetailCopyMode = _ConfigService.GetOptions().DefaultCodeMode4DocDetails;
             ActiveSubjType = (long)ESubjectType.Person;
             ActiveSubjEnabled = true;
@@ -596,15 +596,15 @@ namespace Fenvalix.MainApp
             {
                 case EMediaViewerStartup.PreConfigure:
                     {
-                        CurrentMediaViewerUseMode = EMediaViewerUseModes.Collapsed;
+                        CurrentMediaViewerUseMode = EMediaViewerUseModes.Internal;
                         break;
                     }
                 case EMediaViewerStartup.AllMaximized:
                     {
-                        CurrentMediaViewerUseMode = EMediaViewerUseModes.Maximized;
+                        CurrentMediaViewerUseMode = EMediaViewerUseModes.External;
                         break;
                     }
-                case EMediaViewerStartup.History:
+                case EMediaViewerStartup.AsLast:
                     {
                         CurrentMediaViewerUseMode = (EMediaViewerUseModes)Properties.Settings.Default.ViewerUseMode;
                         break;
@@ -619,22 +619,22 @@ namespace Fenvalix.MainApp
         private void ShowMedia(ShowMediaItemMessage obj)
         {
 
-            if (obj.OwnerType == EMediaOwnerType.INFO_DOC_EDITOR)
+            if (obj.OwnerType == EMediaOwnerType.DOCUMENT)
             {
-                if (_CurrentViewerUseMode == EMediaViewerUseModes.Maximized)
+                if (_CurrentViewerUseMode == EMediaViewerUseModes.External)
                 {
                     this.Send(new ViewerActionMessage
                     {
-                        EditorType = EMediaOwnerType.INFO_DOC_EDITOR,
-                        ViewerAction = EViewerActions.Maximize
+                        EditorType = EMediaOwnerType.DOCUMENT,
+                        ViewerAction = EViewerActions.ShowViewer
                     });
                 }
                 else
                 {
                     this.Send(new ViewerActionMessage
                     {
-                        EditorType = EMediaOwnerType.INFO_DOC_EDITOR,
-                        ViewerAction = EViewerActions.Restore
+                        EditorType = EMediaOwnerType.DOCUMENT,
+                        ViewerAction = EViewerActions.ShowViewer
                     });
                 }
             }
@@ -700,7 +700,7 @@ namespace Fenvalix.MainApp
         {
             LogUtil.Log(
                     string.Format("DocEditrVM.SetupMediaView: FullContentHgt {0} ", FullContentHgt.ToString())
-                        , ELogPriority.logCONFIG);
+                        , ELogPriority.Information);
             // Does nothing until the view has reported its height. Below half a unit the viewer is
             // treated as not laid out yet.
             if (FullContentHgt < 0.5)
@@ -709,7 +709,7 @@ namespace Fenvalix.MainApp
 
             this.Send(new ViewerUseModeMessage
             {
-                OwnerType = EMediaOwnerType.INFO_DOC_EDITOR,
+                OwnerType = EMediaOwnerType.DOCUMENT,
                 ViewerUseMode = CurrentMediaViewerUseMode
             });
 
@@ -728,7 +728,7 @@ namespace Fenvalix.MainApp
                     {
                         ShowMediaItemMessage msg = new ShowMediaItemMessage
                         {
-                            OwnerType = EMediaOwnerType.INFO_DOC_EDITOR,
+                            OwnerType = EMediaOwnerType.DOCUMENT,
                             MediaItemVM = mediaLink
                         };
                         this.Send(msg);
@@ -743,7 +743,7 @@ namespace Fenvalix.MainApp
                         {
                             ShowMediaItemMessage msg = new ShowMediaItemMessage
                             {
-                                OwnerType = EMediaOwnerType.INFO_DOC_EDITOR,
+                                OwnerType = EMediaOwnerType.DOCUMENT,
                                 MediaItemVM = mediaLink
                             };
                             this.Send(msg);
@@ -755,7 +755,7 @@ namespace Fenvalix.MainApp
                 {
                     this.Send(new ViewerActionMessage
                     {
-                        EditorType = EMediaOwnerType.INFO_DOC_EDITOR,
+                        EditorType = EMediaOwnerType.DOCUMENT,
                         ViewerAction = EViewerActions.SetToCacheMediaMode
                     });
                 }
@@ -765,7 +765,7 @@ namespace Fenvalix.MainApp
             {
                 this.Send(new ViewerActionMessage()
                 {
-                    EditorType = EMediaOwnerType.INFO_DOC_EDITOR,
+                    EditorType = EMediaOwnerType.DOCUMENT,
                     ViewerAction = EViewerActions.SetToCacheMediaMode
                 });
             }
@@ -799,7 +799,7 @@ namespace Fenvalix.MainApp
             try
             {
 
-                LogUtil.Log(string.Format("Opening Document File... Template Code: {0}  DocID: {1}", templateCode.GetValueOrDefault().ToString(), documentID.GetValueOrDefault().ToString()), ELogPriority.logCONFIG);
+                LogUtil.Log(string.Format("Opening Document File... Template Code: {0}  DocID: {1}", templateCode.GetValueOrDefault().ToString(), documentID.GetValueOrDefault().ToString()), ELogPriority.Information);
                 _InitialSource = null;
                 NewDocText = newDocText1;
 
@@ -828,7 +828,7 @@ namespace Fenvalix.MainApp
                 }
                 else
                 {
-                    LogUtil.Log("Opening Document File...  Aborted due to null template or docID.", ELogPriority.logCONFIG);
+                    LogUtil.Log("Opening Document File...  Aborted due to null template or docID.", ELogPriority.Information);
                     _DataService.ClearCurrentDocument();
                     return false;
                 }
@@ -839,7 +839,7 @@ namespace Fenvalix.MainApp
 
                 GetNavData();
                 UpdateCommands();
-                LogUtil.Log(string.Format("Opening Document Completed... Template Code: {0}", Template.TEMPLATECODE.ToString()), ELogPriority.logCONFIG);
+                LogUtil.Log(string.Format("Opening Document Completed... Template Code: {0}", Template.TEMPLATECODE.ToString()), ELogPriority.Information);
                 return true;
 
             }
@@ -945,7 +945,7 @@ namespace Fenvalix.MainApp
 
                 _DialogService.ShowInfoMessage(msg, "Information Record Conversion Completed");
 
-                LogUtil.Log(string.Format("Document Conversion Completed... Template Code: {0}", Template.TEMPLATECODE.ToString()), ELogPriority.logCONFIG);
+                LogUtil.Log(string.Format("Document Conversion Completed... Template Code: {0}", Template.TEMPLATECODE.ToString()), ELogPriority.Information);
                 return true;
 
             }
@@ -1020,7 +1020,7 @@ namespace Fenvalix.MainApp
                 }
             }
             this.Send<string>("CLOSE DOCUMENT WINDOW");
-            LogUtil.Log("Document editor is closing.", ELogPriority.logCONFIG);
+            LogUtil.Log("Document editor is closing.", ELogPriority.Information);
             return true;
         }
 
@@ -1095,7 +1095,7 @@ namespace Fenvalix.MainApp
                 {
                     foreach (var member in fam.SubGroups)
                     {
-                        if (member.PARENTCHILD == EParentChild.Unknown)
+                        if (member.PARENTCHILD == EParentChild.Other)
                         {
                             unknownFamilyMembers = true;
                         }
@@ -1197,7 +1197,7 @@ namespace Fenvalix.MainApp
                 if ((resultID != null) && (resultID > 0))
                 {
 
-                    const EOverlayScreenType docOvelayType = EOverlayScreenType.EnhancedInfoDoc;
+                    const EOverlayScreenType docOvelayType = EOverlayScreenType.Document;
 
                     // Which request goes out depends on how this editor was started. With both a
                     // research task and an initial source, the new record keeps the source,
@@ -1412,7 +1412,7 @@ namespace Fenvalix.MainApp
                     return false;
                 }
 
-                LogUtil.Log(string.Format("InfoEditorViewModel {0}: Saving Document.", _DocEditVMGuid.ToString()), ELogPriority.logCONFIG);
+                LogUtil.Log(string.Format("InfoEditorViewModel {0}: Saving Document.", _DocEditVMGuid.ToString()), ELogPriority.Information);
                 if (DirtyHgtSettings)
                 {
                     SaveHgtSettings();
@@ -1533,7 +1533,7 @@ namespace Fenvalix.MainApp
                 {
                     ID = newDocID,
                     IsNew = (_OriginalID <= 0),
-                    ScreenType = EClzScreenTypes.ScreenInfoRecordEditor
+                    ScreenType = EClzScreenTypes.Information_Records
                 });
             }
             catch (Exception ex)
@@ -1558,7 +1558,7 @@ namespace Fenvalix.MainApp
         {
             if (_CommandInProgress) return;
             PerformDocumentSave(true, true);
-            LogUtil.Log("Exiting Document Editor", ELogPriority.logCONFIG);
+            LogUtil.Log("Exiting Document Editor", ELogPriority.Information);
         }
 
         /// <summary>
@@ -1622,7 +1622,7 @@ namespace Fenvalix.MainApp
             }
             try
             {
-                LogUtil.Log(string.Format("InfoEditorViewModel {0}: Cancel Document Information.", _DocEditVMGuid.ToString()), ELogPriority.logCONFIG);
+                LogUtil.Log(string.Format("InfoEditorViewModel {0}: Cancel Document Information.", _DocEditVMGuid.ToString()), ELogPriority.Information);
                 this.Send(new UserMessage { Message = "Information Record editing cancelled by user." });
                 this.Send("CLOSE DOCUMENT WINDOW");
 
@@ -1750,7 +1750,7 @@ namespace Fenvalix.MainApp
                 }
 
 
-                SubjectSelectorView subjectSelectorView = new SubjectSelectorView(ELinkMode.SubjectDocumentLink,
+                SubjectSelectorView subjectSelectorView = new SubjectSelectorView(ELinkMode.DocumentSubject,
                     _resetSelector, ResearchObjectiveID)
                 {
                     Owner = Application.Current.MainWindow,
@@ -1792,7 +1792,7 @@ namespace Fenvalix.MainApp
         }
         private void AddLinkSubject(AddLinkSubjectMessage msg)
         {
-            if (msg.LinkMode != ELinkMode.SubjectDocumentLink) return;
+            if (msg.LinkMode != ELinkMode.DocumentSubject) return;
 
             int itemCount = 1;
             foreach (var newLinkSubject in msg.SelectedGridItems)
@@ -1874,8 +1874,28 @@ namespace Fenvalix.MainApp
         #endregion
         #endregion
 
+        #region Messenger helpers
+        // This view model registers, unregisters and sends its messages through these, always on
+        // the default messenger with itself as the recipient.
+        private void Register<TMessage>(Action<TMessage> action)
+        {
+            Messenger.Default.Register<TMessage>(this, action);
+        }
 
+        private void Unregister<TMessage>(Action<TMessage> action)
+        {
+            Messenger.Default.Unregister<TMessage>(this, action);
+        }
 
+        private void Send<TMessage>(TMessage message)
+        {
+            Messenger.Default.Send<TMessage>(message);
+        }
 
+        private void Send<TMessage>(TMessage message, object token)
+        {
+            Messenger.Default.Send<TMessage>(message, token);
+        }
+        #endregion
     }
 }

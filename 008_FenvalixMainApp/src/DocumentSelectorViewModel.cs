@@ -1,11 +1,9 @@
 using System.Windows;
 using Fenvalix.Common;
 using Fenvalix.DataService;
-using Fenvalix.DataService.NavigationModel;
 using Fenvalix.ReportService;
 using DevExpress.Mvvm;
 using Messenger = DevExpress.Mvvm.Messenger;
-using NavNodeModel = Fenvalix.Common.NavNodeModel;
 
 namespace Fenvalix.MainApp
 {
@@ -107,8 +105,8 @@ namespace Fenvalix.MainApp
         public DocumentSelectorViewModel(IDataService dataService, IFenvalixDialogService dialogService, IConfigService configService, IMediaService mediaService, IReportService reportService)
             : base(dataService, dialogService, configService, mediaService, reportService)
         {
-            _ThisViewDataType = EClzScreenTypes.clzStypeDocument;
-            this.NavClass = ENavigation_Class.NC_Document;
+            _ThisViewDataType = EClzScreenTypes.Information_Records;
+            this.NavClass = ENavigation_Class.ncDocument;
             this.NavTreeTitle = "Information Record Types";
             _CurrentListType = EListControlTypes.DoubleClickOpensDocument;
             _TreeColSettings = null;
@@ -166,7 +164,7 @@ namespace Fenvalix.MainApp
 
         protected override void RefreshDataList()
         {
-            SetBusyIndicator(true);
+            SetBusyIndicator(true, false);
   
             // The view is held in init mode while the list is rebuilt, so the grid does not redraw
             // part way through.
@@ -245,7 +243,7 @@ namespace Fenvalix.MainApp
             // Commands are rechecked because the list change can alter whether linking is allowed.
             InvalidateCommands();
 
-            SetBusyIndicator(false);
+            SetBusyIndicator(false, false);
         }
 
         public MainGridView GetGridView()
@@ -321,7 +319,7 @@ namespace Fenvalix.MainApp
                 // columns are set up.
                 if (string.IsNullOrEmpty(_SelectedTreeItem.CustomGridColumns) && string.IsNullOrEmpty(_SelectedTreeItem.DefaultGridColumns))
                 {
-                    LogUtil.Log($"There are no column settings available for template or group type: {_SelectedTreeItem.Caption}.", ELogPriority.clzLogWarning);
+                    LogUtil.Log($"There are no column settings available for template or group type: {_SelectedTreeItem.Caption}.", ELogPriority.Warning);
                     _DialogService.ShowErrorMessage("There are no column settings available for this template or group type.", "Display Error", null);
                     return;
                 }

@@ -42,7 +42,7 @@ namespace Fenvalix.MainApp
 
         private void SelectTreeItem(SelectNavTreeItemMessage msg)
         {
-            if (msg.ScreenType == EClzScreenTypes.Documents)
+            if (msg.ScreenType == EClzScreenTypes.Information_Records)
             {
                 DocNavTree.SelectedItem = msg.SelectItem;
                 if (DocNavTree.SelectedItem == null)
@@ -114,7 +114,7 @@ namespace Fenvalix.MainApp
         {
             //The message was sent from the NewRecordViewModel when a new doc is cancelled, deleted, or saved.
             //Evaluate it and find the doc, select it, and bring it into view.
-            if (IsVisible && obj.ScreenType == EClzScreenTypes.Documents)
+            if (IsVisible && obj.ScreenType == EClzScreenTypes.Information_Records)
             {
                 // The selection is queued at Input priority, so it runs after work already queued
                 // at higher priority, such as the list refreshing after the change.
@@ -151,9 +151,9 @@ namespace Fenvalix.MainApp
 
         private void ExportToExcel(ExcelExportMessage message)
         {
-            if (message.ScreenType == EClzScreenTypes.Documents)
+            if (message.ScreenType == EClzScreenTypes.Information_Records)
             {
-                if (message.ControlType == EListControlTypes.MainGridView)
+                if (message.ControlType == EListControlTypes.Grid)
                 {
                     if (((DocumentsViewModel)this.DataContext).SupportedViews.Count > 0)
                     {
@@ -166,7 +166,7 @@ namespace Fenvalix.MainApp
                 }
                 else
                 {
-                    if (message.ControlType == EListControlTypes.CompositeView)
+                    if (message.ControlType == EListControlTypes.Tree)
                     {
                         if (((DocumentsViewModel)this.DataContext).SupportedViews.Count > 1)
                         {

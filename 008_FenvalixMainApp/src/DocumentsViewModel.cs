@@ -116,7 +116,7 @@ namespace Fenvalix.MainApp
             base(dataService, dialogService, configService, mediaService, reportService)
         {
             _ThisViewDataType = EClzScreenTypes.ctCTRecord;
-            NavClass = ENavigation_Class.CT_RECORD;
+            NavClass = ENavigation_Class.ncDocument;
             NavTreeTitle = "Record Types";
             // Other screens can ask for an orphan check through the messenger; deletes on this
             // screen call the same handler directly.
@@ -271,7 +271,7 @@ namespace Fenvalix.MainApp
                 {
                     switch (_CurrentListType)
                     {
-                        case EListControlTypes.clMainGrid:
+                        case EListControlTypes.Grid:
                             // The existing selection is kept when there is one; only when nothing
                             // is selected does the code look for the surviving record by ID.
                             if (SelectedGridItem == null)
@@ -290,12 +290,12 @@ namespace Fenvalix.MainApp
                                 if (mView.DisplayRecord)
                                 {
                                     Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
-                                    { RecordClass = EOverlayScreenType.osInfoRecord, RecordID = mView.RecordID, RecordType = SelectedGridItem.TEMPLATECODE, IsNewItem = false });
+                                    { RecordClass = EOverlayScreenType.Document, RecordID = mView.RecordID, RecordType = SelectedGridItem.TEMPLATECODE, IsNewItem = false });
                                 }
                             }
                             break;
 
-                        case EListControlTypes.clCompositeView:
+                        case EListControlTypes.Tree:
                             if (SelectedCompItem == null)
                             {
                                 foreach (DocListItemModel doc in GridItemsSet)
@@ -314,7 +314,7 @@ namespace Fenvalix.MainApp
                                 if (mView.DisplayRecord)
                                 {
                                     Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
-                                    { RecordClass = EOverlayScreenType.osInfoRecord, RecordID = mView.RecordID, RecordType = (SelectedCompItem as DocListItemModel).TEMPLATECODE, IsNewItem = false });
+                                    { RecordClass = EOverlayScreenType.Document, RecordID = mView.RecordID, RecordType = (SelectedCompItem as DocListItemModel).TEMPLATECODE, IsNewItem = false });
                                 }
                             }
                             break;
@@ -342,7 +342,7 @@ namespace Fenvalix.MainApp
         {
             List<long> ids = new List<long>();
             long? templateCD = null;
-            ENavigation_Class tClass = ENavigation_Class.NOT_ASSIGNED;
+            ENavigation_Class tClass = ENavigation_Class.ncHome;
             // The calling routine has to make some up front assumptions about what type of items are selected
             // So at the time this routine is reached (since it is shared), we know to process based on the type of SelectedCompItems[0]
             foreach (Object o in items)
@@ -354,30 +354,30 @@ namespace Fenvalix.MainApp
                 {
                     templateCD = (o as DocListItemModel).TEMPLATECODE;
                     ids.Add((o as DocListItemModel).DOCUMENTID);
-                    tClass = ENavigation_Class.CT_RECORD;
+                    tClass = ENavigation_Class.ncDocument;
                 }
                 else if (SelectedCompItems[0].GetType() == typeof(SubjListItemModel))
                 {
                     templateCD = (o as SubjListItemModel).SUBJECTTYPE;
                     ids.Add((o as SubjListItemModel).SUBJECTID);
-                    tClass = ENavigation_Class.CT_SUBJECT;
+                    tClass = ENavigation_Class.ncSubject;
                 }
                 else if (SelectedCompItems[0].GetType() == typeof(SourceListItemModel))
                 {
                     templateCD = (o as SourceListItemModel).SOURCETEMPLATECODE;
                     ids.Add((o as SourceListItemModel).SOURCEID);
-                    tClass = ENavigation_Class.CT_SOURCE;
+                    tClass = ENavigation_Class.ncSource;
                 }
                 else if (SelectedCompItems[0].GetType() == typeof(ReposListItemModel))
                 {
                     // Repositories carry no template code, so templateCD stays null for them.
                     ids.Add((o as ReposListItemModel).REPOSITORYID);
-                    tClass = ENavigation_Class.CT_REPOSITORY;
+                    tClass = ENavigation_Class.ncRepository;
                 }
             }
             // An empty selection, or one of an unhandled type, leaves the class unassigned and
             // nothing is merged.
-            if (tClass == ENavigation_Class.NOT_ASSIGNED)
+            if (tClass == ENavigation_Class.ncHome)
             {
                 return;
             }
@@ -395,7 +395,7 @@ namespace Fenvalix.MainApp
                     // sources and repositories are merged and refreshed without being reopened.
                     switch (tClass)
                     {
-                        case ENavigation_Class.CT_RECORD:
+                        case ENavigation_Class.ncDocument:
                             foreach (DocListItemModel doc in GridItemsSet)
                             {
                                 if (doc.DOCUMENTID == mView.RecordID)
@@ -407,17 +407,17 @@ namespace Fenvalix.MainApp
                             if (SelectedGridItem != null && mView.DisplayRecord)
                             {
                                 Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
-                                { RecordClass = EOverlayScreenType.osInfoRecord, RecordID = mView.RecordID, RecordType = SelectedGridItem.TEMPLATECODE, IsNewItem = false });
+                                { RecordClass = EOverlayScreenType.Document, RecordID = mView.RecordID, RecordType = SelectedGridItem.TEMPLATECODE, IsNewItem = false });
                             }
                             break;
-                        case ENavigation_Class.CT_SUBJECT:
+                        case ENavigation_Class.ncSubject:
                             // The grid selection is cleared because it holds document rows, and a
                             // subject ID cannot match any of them.
                             SelectedGridItem = null;
                             if (mView.DisplayRecord)
                             {
                                 Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
-                                { RecordClass = EOverlayScreenType.osSubject, RecordID = mView.RecordID, RecordType = templateCD, IsNewItem = false });
+                                { RecordClass = EOverlayScreenType.Subject, RecordID = mView.RecordID, RecordType = templateCD, IsNewItem = false });
                             }
                             break;
                     }
@@ -425,11 +425,11 @@ namespace Fenvalix.MainApp
                     RefreshDataList();
                     // Reloads a list when it either holds the merged type or is the screen that
                     // started the merge.
-                    if (tClass == ENavigation_Class.CT_RECORD || NavClass == ENavigation_Class.CT_RECORD)
+                    if (tClass == ENavigation_Class.ncDocument || NavClass == ENavigation_Class.ncDocument)
                     {
                         Messenger.Default.Send("REFRESH THE DOCUMENTS LIST");
                     }
-                    if (tClass == ENavigation_Class.CT_SUBJECT || NavClass == ENavigation_Class.CT_SUBJECT)
+                    if (tClass == ENavigation_Class.ncSubject || NavClass == ENavigation_Class.ncSubject)
                     {
                         Messenger.Default.Send("REFRESH THE SUBJECTS LIST");
 
@@ -486,20 +486,20 @@ namespace Fenvalix.MainApp
 
             switch (_CurrentListType)
             {
-                case EListControlTypes.clMainGrid:
+                case EListControlTypes.Grid:
                     if (SelectedGridItem != null)
                     {
                         // Only the first selected record is opened for conversion; NewTemplateCode
                         // carries the target template so the editor can apply the change.
                         Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
-                        { RecordClass = EOverlayScreenType.osInfoRecord, RecordID = ids[0], RecordType = newTemplate, IsNewItem = false, NewTemplateCode = newTemplate });
+                        { RecordClass = EOverlayScreenType.Document, RecordID = ids[0], RecordType = newTemplate, IsNewItem = false, NewTemplateCode = newTemplate });
                     }
                     break;
-                case EListControlTypes.clCompositeView:
+                case EListControlTypes.Tree:
                     if (SelectedCompItem != null && SelectedCompItem.GetType() == typeof(DocListItemModel))
                     {
                         Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
-                        { RecordClass = EOverlayScreenType.osInfoRecord, RecordID = ids[0], RecordType = (SelectedCompItem as DocListItemModel).TEMPLATECODE, IsNewItem = false, NewTemplateCode = newTemplate });
+                        { RecordClass = EOverlayScreenType.Document, RecordID = ids[0], RecordType = (SelectedCompItem as DocListItemModel).TEMPLATECODE, IsNewItem = false, NewTemplateCode = newTemplate });
                     }
                     break;
             }
@@ -513,7 +513,7 @@ namespace Fenvalix.MainApp
 
             switch (_CurrentListType)
             {
-                case EListControlTypes.clMainGrid:
+                case EListControlTypes.Grid:
                     if (SelectedGridItems == null)
                     {
                         return;
@@ -528,14 +528,14 @@ namespace Fenvalix.MainApp
                         RecordSelections = idList.ToArray(),
                         ReportID = null,
                         EnableSelections = true,
-                        ReportType = EReportTypes.ctStoredReport,
+                        ReportType = EReportTypes.Special,
                         ReportTemplateGroup = DocListItemModel.RECORD_TEMPLATE_GROUP,
                         SpecialTemplateGroup = _SelectedTreeItem.ItemID == 82927114939883488 ? 0 : _SelectedTreeItem.ItemID,
                         ApplyFilter = _FilterActive
                     });
 
                     break;
-                case EListControlTypes.clCompositeView:
+                case EListControlTypes.Tree:
                     if (SelectedCompItems == null)
                     {
                         return;
@@ -549,7 +549,7 @@ namespace Fenvalix.MainApp
 
                     switch (t)
                     {
-                        case EListModelType.MT_DOCUMENT:
+                        case EListModelType.document:
                             templateGroup = DocListItemModel.RECORD_TEMPLATE_GROUP;
                             break;
                         case EListModelType.MT_PERSON:
@@ -558,17 +558,17 @@ namespace Fenvalix.MainApp
                         case EListModelType.MT_CORPORATION:
                             templateGroup = SubjListItemModel.CORP_TEMPLATE_GROUP;
                             break;
-                        case EListModelType.MT_SOURCE:
+                        case EListModelType.source:
                             templateGroup = SourceListItemModel.SOURCE_TEMPLATE_GROUP;
                             break;
-                        case EListModelType.MT_REPOSITORY:
+                        case EListModelType.repos:
                             templateGroup = ReposListItemModel.REPOS_TEMPLATE_GROUP;
                             break;
                         case EListModelType.MT_MEDIA:
-                            templateGroup = AttachListItemModel.MEDIA_TEMPLATE_GROUP;
+                            templateGroup = MediaListItemModel.MEDIA_TEMPLATE_GROUP;
                             break;
                         case EListModelType.MT_EVENT:
-                            templateGroup = EventListItemModel.EVENT_TEMPLATE_GROUP;
+                            templateGroup = EventLocationListModel.EVENT_TEMPLATE_GROUP;
                             break;
                     }
 
@@ -589,7 +589,7 @@ namespace Fenvalix.MainApp
                         RecordSelections = idList.ToArray(),
                         ReportID = null,
                         EnableSelections = true,
-                        ReportType = EReportTypes.ctStoredReport,
+                        ReportType = EReportTypes.Special,
                         ReportTemplateGroup = templateGroup,
                         SpecialTemplateGroup = spclTemplateGroup,
                         ApplyFilter = _FilterActive
@@ -604,26 +604,26 @@ namespace Fenvalix.MainApp
             _currentRecord = 0;
             switch (_CurrentListType)
             {
-                case EListControlTypes.clMainGrid:
+                case EListControlTypes.Grid:
                     if (SelectedGridItem != null)
                     {
                         _currentRecord = SelectedGridItem.DOCUMENTID;
-                        _CurrentsDataRecordType = EDataRecordTypes.dtDocAttachmentLink;
+                        _CurrentsDataRecordType = EDataRecordTypes.InfoRecord;
                     }
 
                     break;
-                case EListControlTypes.clCompositeView:
+                case EListControlTypes.Tree:
                     if (SelectedCompItem != null)
                     {
                         if (SelectedCompItem.GetType() == typeof(SubjListItemModel))
                         {
                             _currentRecord = SelectedCompItem.ID;
-                            _CurrentsDataRecordType = EDataRecordTypes.dtAttachmentSubjectLink;
+                            _CurrentsDataRecordType = EDataRecordTypes.Subject;
                         }
                         else if (SelectedCompItem.GetType() == typeof(DocListItemModel))
                         {
                             _currentRecord = SelectedCompItem.ID;
-                            _CurrentsDataRecordType = EDataRecordTypes.dtDocAttachmentLink;
+                            _CurrentsDataRecordType = EDataRecordTypes.InfoRecord;
                         }
                     }
                     break;
@@ -638,10 +638,10 @@ namespace Fenvalix.MainApp
             EarlyCensusWorksheet ecView = null;
             switch (_CurrentListType)
             {
-                case EListControlTypes.clMainGrid:
+                case EListControlTypes.Grid:
                     ecView = new EarlyCensusWorksheet(SelectedGridItems);
                     break;
-                case EListControlTypes.clCompositeView:
+                case EListControlTypes.Tree:
                     ecView = new EarlyCensusWorksheet(SelectedCompItems);
                     break;
                 default:
@@ -849,7 +849,7 @@ namespace Fenvalix.MainApp
                             bvm.ConflictsList.Add(new BulkEditConflictModel()
                             {
                                 ID = doc.ID,
-                                NavClass = ENavigation_Class.CT_RECORD,
+                                NavClass = ENavigation_Class.ncDocument,
                                 OrigValue = doc.ALTERNATEID,
                                 NewValue = tmpVal,
                                 ItemPsn = count2
@@ -911,7 +911,7 @@ namespace Fenvalix.MainApp
                             bvm.ConflictsList.Add(new BulkEditConflictModel()
                             {
                                 ID = doc.ID,
-                                NavClass = ENavigation_Class.CT_RECORD,
+                                NavClass = ENavigation_Class.ncDocument,
                                 OrigValue = doc.USERFIELD1,
                                 NewValue = tmpVal,
                                 ItemPsn = count2
@@ -966,7 +966,7 @@ namespace Fenvalix.MainApp
                             bvm.ConflictsList.Add(new BulkEditConflictModel()
                             {
                                 ID = doc.ID,
-                                NavClass = ENavigation_Class.CT_RECORD,
+                                NavClass = ENavigation_Class.ncDocument,
                                 OrigValue = doc.USERFIELD2,
                                 NewValue = tmpVal,
                                 ItemPsn = count2
@@ -1032,7 +1032,7 @@ namespace Fenvalix.MainApp
                             bvm.ConflictsList.Add(new BulkEditConflictModel()
                             {
                                 ID = doc.ID,
-                                NavClass = ENavigation_Class.CT_RECORD,
+                                NavClass = ENavigation_Class.ncDocument,
                                 OrigValue = string.IsNullOrEmpty(doc.SourceLabel) ? doc.SourceTitle : doc.SourceLabel,
                                 NewValue = tmpConflict,
                                 ItemPsn = count2
@@ -1068,7 +1068,7 @@ namespace Fenvalix.MainApp
         {
             switch (_CurrentListType)
             {
-                case EListControlTypes.clMainGrid:
+                case EListControlTypes.Grid:
                     if (SelectedGridItem != null)
                     {
                         // Export handles one record at a time; a multi-row selection is rejected
@@ -1080,7 +1080,7 @@ namespace Fenvalix.MainApp
                         }
                         Messenger.Default.Send<ExportRecordRequestMessage>(new ExportRecordRequestMessage()
                         {
-                            RecordClass = EOverlayScreenType.osInfoRecord,
+                            RecordClass = EOverlayScreenType.Document,
                             RecordID = SelectedGridItem.DOCUMENTID,
                             RecordType = SelectedGridItem.TEMPLATECODE,
                             LastExport = SelectedGridItem.ExportDate,
@@ -1088,7 +1088,7 @@ namespace Fenvalix.MainApp
                         });
                     }
                     break;
-                case EListControlTypes.clCompositeView:
+                case EListControlTypes.Tree:
                     if (SelectedCompItem != null)
                     {
                         if (SelectedCompItems.Count > 1)
@@ -1100,7 +1100,7 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send<ExportRecordRequestMessage>(new ExportRecordRequestMessage()
                             {
-                                RecordClass = EOverlayScreenType.osInfoRecord,
+                                RecordClass = EOverlayScreenType.Document,
                                 RecordID = SelectedCompItem.ID,
                                 RecordType = (SelectedCompItem as DocListItemModel).TEMPLATECODE,
                                 LastExport = (SelectedCompItem as DocListItemModel).ExportDate,
@@ -1115,7 +1115,7 @@ namespace Fenvalix.MainApp
                             {
                                 Messenger.Default.Send<ExportRecordRequestMessage>(new ExportRecordRequestMessage()
                                 {
-                                    RecordClass = EOverlayScreenType.osSubject,
+                                    RecordClass = EOverlayScreenType.Subject,
                                     RecordID = (SelectedCompItem as SubjListItemModel).SUBJECTID,
                                     RecordType = (SelectedCompItem as SubjListItemModel).SUBJECTTYPE,
                                     LastExport = (SelectedCompItem as SubjListItemModel).ExportDate,
@@ -1137,7 +1137,7 @@ namespace Fenvalix.MainApp
             // should be a template node.
             Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
             {
-                RecordClass = EOverlayScreenType.osInfoRecord,
+                RecordClass = EOverlayScreenType.Document,
                 RecordID = null,
                 RecordType = _SelectedTreeItem.ItemID,
                 IsNewItem = true
@@ -1148,12 +1148,12 @@ namespace Fenvalix.MainApp
         {
             switch (_CurrentListType)
             {
-                case EListControlTypes.clMainGrid:
+                case EListControlTypes.Grid:
                     if (SelectedGridItem != null)
                     {
                         Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
                         {
-                            RecordClass = EOverlayScreenType.osInfoRecord,
+                            RecordClass = EOverlayScreenType.Document,
                             RecordID = SelectedGridItem.DOCUMENTID,
                             RecordType = SelectedGridItem.TEMPLATECODE,
                             IsNewItem = false
@@ -1161,14 +1161,14 @@ namespace Fenvalix.MainApp
                     }
 
                     break;
-                case EListControlTypes.clCompositeView:
+                case EListControlTypes.Tree:
                     if (SelectedCompItem != null)
                     {
                         if (SelectedCompItem.GetType() == typeof(SubjListItemModel))
                         {
                             Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
                             {
-                                RecordClass = EOverlayScreenType.osSubject,
+                                RecordClass = EOverlayScreenType.Subject,
                                 RecordID = (SelectedCompItem as SubjListItemModel).SUBJECTID,
                                 RecordType = (SelectedCompItem as SubjListItemModel).SUBJECTTYPE,
                                 IsNewItem = false
@@ -1178,7 +1178,7 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
                             {
-                                RecordClass = EOverlayScreenType.osInfoRecord,
+                                RecordClass = EOverlayScreenType.Document,
                                 RecordID = SelectedCompItem.ID,
                                 RecordType = (SelectedCompItem as DocListItemModel).TEMPLATECODE,
                                 IsNewItem = false
@@ -1201,10 +1201,10 @@ namespace Fenvalix.MainApp
             // leaves doc null, and the method returns below.
             switch (_CurrentListType)
             {
-                case EListControlTypes.clMainGrid:
+                case EListControlTypes.Grid:
                     doc = item as DocListItemModel;
                     break;
-                case EListControlTypes.clCompositeView:
+                case EListControlTypes.Tree:
                     doc = item as DocListItemModel;
                     break;
             }
@@ -1258,7 +1258,7 @@ namespace Fenvalix.MainApp
                 CheckOrphansSubjectsMessage csm = new CheckOrphansSubjectsMessage()
                 {
                     DocumentID = null,
-                    SubjectType = ESubjectType.stNone,
+                    SubjectType = ESubjectType.ALL,
                     AllowDelete = true,
                     RemovedSubjectIDs = relatedStructures,
                     DocumentDeleted = true
@@ -1448,7 +1448,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 6,
                 Visible = true,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 0,
@@ -1468,7 +1468,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 1,
                 Visible = true,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 1,
@@ -1489,7 +1489,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 0,
                 Visible = true,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 2,
@@ -1509,7 +1509,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 0,
                 Visible = true,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 3,
@@ -1537,7 +1537,7 @@ namespace Fenvalix.MainApp
                     ToolPanelConditionType = 0,
                     SortComparerType = 0,
                     Visible = true,
-                    CtrlType = EInfoControlType.ctMaskedTextBox,
+                    CtrlType = EInfoControlType.Editbox,
                     AllowEditing = false,
                     AllowSorting = true,
                     ColumnID = 4,
@@ -1558,7 +1558,7 @@ namespace Fenvalix.MainApp
                     ToolPanelConditionType = 0,
                     SortComparerType = 0,
                     Visible = false,
-                    CtrlType = EInfoControlType.ctMaskedTextBox,
+                    CtrlType = EInfoControlType.Editbox,
                     AllowEditing = false,
                     AllowSorting = true,
                     ColumnID = 4,
@@ -1587,7 +1587,7 @@ namespace Fenvalix.MainApp
                     ToolPanelConditionType = 0,
                     SortComparerType = 0,
                     Visible = true,
-                    CtrlType = EInfoControlType.ctMaskedTextBox,
+                    CtrlType = EInfoControlType.Editbox,
                     AllowEditing = false,
                     AllowSorting = true,
                     ColumnID = 5,
@@ -1608,7 +1608,7 @@ namespace Fenvalix.MainApp
                     ToolPanelConditionType = 0,
                     SortComparerType = 0,
                     Visible = false,
-                    CtrlType = EInfoControlType.ctMaskedTextBox,
+                    CtrlType = EInfoControlType.Editbox,
                     AllowEditing = false,
                     AllowSorting = true,
                     ColumnID = 5,
@@ -1629,7 +1629,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 1,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 6,
@@ -1649,7 +1649,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 1,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 7,
@@ -1669,7 +1669,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 1,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 8,
@@ -1689,7 +1689,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 2,
                 SortComparerType = 0,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 9,
@@ -1709,7 +1709,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 7,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 10,
@@ -1729,7 +1729,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 0,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 11,
@@ -1748,7 +1748,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 0,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 12,
@@ -1768,7 +1768,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 1,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 13,
@@ -1788,7 +1788,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 0,
                 SortComparerType = 1,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 14,
@@ -1807,7 +1807,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 2,
                 SortComparerType = 0,
                 Visible = true,
-                CtrlType = EInfoControlType.ctCheckMarkCombo,
+                CtrlType = EInfoControlType.Combobox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 15,
@@ -1826,7 +1826,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 1,
                 SortComparerType = 5,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 16,
@@ -1845,7 +1845,7 @@ namespace Fenvalix.MainApp
                 ToolPanelConditionType = 1,
                 SortComparerType = 5,
                 Visible = false,
-                CtrlType = EInfoControlType.ctMaskedTextBox,
+                CtrlType = EInfoControlType.Editbox,
                 AllowEditing = false,
                 AllowSorting = true,
                 ColumnID = 17,

@@ -105,7 +105,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log("MainGridView: An error occurred while updating the drill down column Settings from Current.", ELogPriority.Normal);
+                LogUtil.Log("MainGridView: An error occurred while updating the drill down column Settings from Current.", ELogPriority.Information);
                 LogUtil.LogException(ex);
             }
 
@@ -236,11 +236,11 @@ namespace Fenvalix.MainApp
                     SortComparers.Add(new SortComparer { Comparer = new NumericTextUComparer(), PropertyName = FieldName });
                     sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.DocumentYear:
+                case ESortComparerType.Year:
                     SortComparers.Add(new SortComparer { Comparer = new DocumentYearComparer(), PropertyName = FieldName });
                     sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.Event:
+                case ESortComparerType.EventDate:
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.EVENT1"))
                     {
                         SortComparers.Add(new SortComparer { Comparer = new Event1DateComparer(), PropertyName = FieldName });
@@ -266,7 +266,7 @@ namespace Fenvalix.MainApp
                     SortComparers.Add(new SortComparer { Comparer = new SubjectNameComparer(), PropertyName = FieldName });
                     sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.RecordDate:
+                case ESortComparerType.DateTime:
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.CREATE"))
                     {
                         SortComparers.Add(new SortComparer { Comparer = new CreatedDateComparer(), PropertyName = FieldName });
@@ -283,11 +283,11 @@ namespace Fenvalix.MainApp
                         sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     }
                     break;
-                case ESortComparerType.ID:
+                case ESortComparerType.NumericTextID:
                     SortComparers.Add(new SortComparer { Comparer = new NumericTextIDComparer(), PropertyName = FieldName });
                     sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.RIN:
+                case ESortComparerType.NumericTextRIN:
                     SortComparers.Add(new SortComparer { Comparer = new NumericTextRINComparer(), PropertyName = FieldName });
                     sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     break;
@@ -341,7 +341,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", ELogPriority.Normal);
+                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", ELogPriority.Information);
                 LogUtil.LogException(ex);
             }
         }
@@ -362,7 +362,7 @@ namespace Fenvalix.MainApp
             MaxExpandAllLevel = 99;
             // Only the tree grid for this screen type responds. The expand buttons are recomputed
             // after RefreshData because children may have changed.
-            if (msg.ListType == EListControlTypes.TreeGrid && msg.ScreenType == this.MyScreenType)
+            if (msg.ListType == EListControlTypes.Tree && msg.ScreenType == this.MyScreenType)
             {
                 if (TreeGrid != null && msg.RefreshDataNeeded)
                 {

@@ -51,17 +51,17 @@ namespace Fenvalix.MainApp
                         // autocomplete editor.
                         template = (isConstrained || (!isAutoFill && !isHist)) ? ComboboxEditorTemplate : AutoCompleteEditorTemplate;
                         break;
-                    case EInfoControlType.Boolean:
+                    case EInfoControlType.Checkbox:
                         template = BooleanEditorTemplate;
                         break;
                     case EInfoControlType.Memo:
                     case EInfoControlType.Notepad:
                         template = MemoEditorTemplate;
                         break;
-                    case EInfoControlType.Date:
+                    case EInfoControlType.DateEditor:
                         template = DateEditorTemplate;
                         break;
-                    case EInfoControlType.Status:
+                    case EInfoControlType.RatingStars:
                         // The Status star template is chosen by exact, case-sensitive field path,
                         // so a renamed binding path falls back to RatingStarsTemplate.
                         switch (((ClzDXColumn)cellData.Column).FieldName)

@@ -1,6 +1,5 @@
 using Fenvalix.Common;
 using Fenvalix.DataService;
-using Fenvalix.DataService.ViewModels;
 using Fenvalix.DataService.Wrappers;
 using DevExpress.Mvvm;
 using System.ComponentModel.Composition;
@@ -174,7 +173,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void RefreshNodeAction(RefreshAssertedTreesMessage obj)
         {
-            if (obj.TargetClass == EAssertedTargetClass.Event && obj.ScreenTypes == EClzScreenTypes.Main)
+            if (obj.TargetClass == EAssertedTargetClass.Events && obj.ScreenTypes == EClzScreenTypes.Home)
             {
                 TreeListNode parentnode = null;
                 // Cleanup sets vtEvents to null, so a message arriving after cleanup must not
@@ -205,7 +204,7 @@ namespace Fenvalix.MainApp
         private void EventGrid_Loaded(object sender, RoutedEventArgs e)
         {
             // Just making sure the outliner node in the grid is expanded => so first action after Window loaded...
-            RefreshNodeAction(new RefreshAssertedTreesMessage() { TargetClass = EAssertedTargetClass.Event, ScreenTypes = EClzScreenTypes.Main });
+            RefreshNodeAction(new RefreshAssertedTreesMessage() { TargetClass = EAssertedTargetClass.Events, ScreenTypes = EClzScreenTypes.Home });
         }
 
         /// <summary>

@@ -33,7 +33,7 @@ namespace Fenvalix.MainApp
 		private void RefreshEventListView(RefreshMainDisplayMessage msg)
 		{
 			// Ignores refresh requests meant for other screens.
-			if (msg.ScreenType != EClzScreenTypes.LocationEventEditorView)
+			if (msg.ScreenType != EClzScreenTypes.EventListEditor)
 			{
 				return;
 			}

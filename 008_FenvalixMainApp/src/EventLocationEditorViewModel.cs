@@ -172,7 +172,7 @@ namespace Fenvalix.MainApp
                 //  Start editing this document
                 EditRecordRequestMessage _msg = new EditRecordRequestMessage
                 {
-                    RecordClass = EOverlayScreenType.INFORECORD,
+                    RecordClass = EOverlayScreenType.Document,
                     RecordID = _recID,
                     RecordType = _InfoRecType,
                     IsNewItem = false
@@ -197,7 +197,7 @@ namespace Fenvalix.MainApp
         {
             // The list is rebuilt only when data was flagged as changed and this screen is the one
             // being shown, so other screens do not trigger a reload.
-            if (_DirtyContent && message.NewValue == EClzScreenTypes.EventLocationEditor)
+            if (_DirtyContent && message.NewValue == EClzScreenTypes.EventListEditor)
             {
                 BuildEventLocationList();
             }
@@ -427,7 +427,7 @@ namespace Fenvalix.MainApp
                 {
                     ShowMatchesRowStyle = false,
                     ListType = EListControlTypes.DocIRListControl,
-                    ScreenType = EClzScreenTypes.ActiveDocument,
+                    ScreenType = EClzScreenTypes.Information_Records,
                     RefreshDataNeeded = true
                 };
 

@@ -9,7 +9,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
-using Fenvalix.MainApp.Messages;
 using Fenvalix.Common.Ioc;
 using WindowsInput.Native;
 using WindowsInput;
@@ -41,10 +40,10 @@ namespace Fenvalix.MainApp
             _screenType = scrType;
             // The export editor and the subject editor use different view models. Any other screen
             // type gets no data context.
-            if (scrType == EClzScreenTypes.ExportEditor)
+            if (scrType == EClzScreenTypes.ExportDialog)
                 DataContext = SimpleIoc.Default.GetInstance<SidePanelViewModel>();
             else 
-                if (scrType == EClzScreenTypes.SubjectEditor)
+                if (scrType == EClzScreenTypes.Subjects)
                 DataContext = SimpleIoc.Default.GetInstance<SubjectEditorViewModel>();
             else 
                 DataContext = null;
@@ -54,9 +53,9 @@ namespace Fenvalix.MainApp
             // The initial state is editable only on the subject editor.
             SidePanelEditStatusMessage sidePanelStatusMessage = new()
                 {
-                AssertedTargetClass = EAssertedTargetClass.Event,
+                AssertedTargetClass = EAssertedTargetClass.Events,
                 ScreenType = scrType,
-                InEditableState = scrType == EClzScreenTypes.SubjectEditor
+                InEditableState = scrType == EClzScreenTypes.Subjects
                 };
             Messenger.Default.Send(sidePanelStatusMessage);
             }
@@ -160,8 +159,8 @@ namespace Fenvalix.MainApp
             {
             // Reacts only to event refreshes aimed at the export editor. Other classes and screens
             // share this message.
-            if (obj!.TargetClass == EAssertedTargetClass.Event &&
-                                 obj.ScreenTypes == EClzScreenTypes.ExportEditor)
+            if (obj!.TargetClass == EAssertedTargetClass.Events &&
+                                 obj.ScreenTypes == EClzScreenTypes.ExportDialog)
                 {
                 ((SidePanelViewModel)DataContext).RefreshAssertedItemsTree(obj.TargetClass);
                 TreeListNode? rootNode = null;
@@ -418,7 +417,7 @@ namespace Fenvalix.MainApp
         {
             SidePanelEditStatusMessage sidePanelStatusMessage = new()
                 {
-                AssertedTargetClass = EAssertedTargetClass.Event,
+                AssertedTargetClass = EAssertedTargetClass.Events,
                 ScreenType = _screenType,
                 InEditableState = true
                 };

@@ -44,7 +44,7 @@ namespace Fenvalix.MainApp
             {
                 switch ((EFileInterfaceType)i)
                 {
-                    case EFileInterfaceType.Fenvalix5:
+                    case EFileInterfaceType.Fenvalix:
                         IconsDict.Add(i, ExtFiletypeIcons.GetResourceFile("Fenvalix.MainApp.Resources.fenvalix5@16px.png"));
                         break;
                     case EFileInterfaceType.Legacy:
@@ -56,17 +56,17 @@ namespace Fenvalix.MainApp
                     case EFileInterfaceType.RootsMagic:
                         IconsDict.Add(i, ExtFiletypeIcons.GetResourceFile("Fenvalix.MainApp.Resources.RootsMagic@16px.png"));
                         break;
-                    case EFileInterfaceType.FamilyHistorian:
+                    case EFileInterfaceType.FHist:
                         IconsDict.Add(i, ExtFiletypeIcons.GetResourceFile("Fenvalix.MainApp.Resources.fh@16px.png"));
                         break;
-                    case EFileInterfaceType.AncestralQuest:
+                    case EFileInterfaceType.AncQuest:
                         IconsDict.Add(i, ExtFiletypeIcons.GetResourceFile("Fenvalix.MainApp.Resources.AncQuest@16px.png"));
                         break;
-                    case EFileInterfaceType.FamilyTreeMaker:
+                    case EFileInterfaceType.FTM:
                         IconsDict.Add(i, ExtFiletypeIcons.GetResourceFile("Fenvalix.MainApp.Resources.FTM@16px.png"));
                         break;
                     // "Default"
-                    case EFileInterfaceType.Default:
+                    case EFileInterfaceType.None:
                         IconsDict.Add(i, ExtFiletypeIcons.GetResourceFile("Fenvalix.MainApp.Resources.blank@16px.png"));
                         break;
                     // Shares the blank 16px icon with Default.

@@ -49,11 +49,11 @@ namespace Fenvalix.MainApp
             ((ExtTransferViewModel)this.DataContext).RecordID = recordID;
             ((ExtTransferViewModel)this.DataContext).OwnerWindow = this;
 
-            LogUtil.Log("Setting up export of " + recordClass.ToString() + " record ID " + recordID.ToString(), ELogPriority.eMessage, null);
+            LogUtil.Log("Setting up export of " + recordClass.ToString() + " record ID " + recordID.ToString(), ELogPriority.Information, null);
 
             switch (recordClass)
             {
-                case EOverlayScreenType.ePersonView:
+                case EOverlayScreenType.Subject:
                     //we could export people, events, sources, repos and families
                     PeopleTab.Visibility = Visibility.Visible;
                     EventsTab.Visibility = Visibility.Visible;
@@ -63,7 +63,7 @@ namespace Fenvalix.MainApp
                     SettingsButton.Visibility = Visibility.Visible;
                     etTabControl.SelectedItem = PeopleTab;
                     break;
-                case EOverlayScreenType.eRepoView:
+                case EOverlayScreenType.Repository:
                     //we will export repos only.
                     PeopleTab.Visibility = Visibility.Collapsed;
                     EventsTab.Visibility = Visibility.Collapsed;
@@ -73,7 +73,7 @@ namespace Fenvalix.MainApp
                     SettingsButton.Visibility = Visibility.Collapsed;
                     etTabControl.SelectedItem = ReposTab;
                     break;
-                case EOverlayScreenType.eSourceView:
+                case EOverlayScreenType.Source:
                     PeopleTab.Visibility = Visibility.Collapsed;
                     EventsTab.Visibility = Visibility.Collapsed;
                     SourceTab.Visibility = Visibility.Visible;
@@ -96,7 +96,7 @@ namespace Fenvalix.MainApp
                     // An unsupported record class hides the window but construction keeps going,
                     // including the data load below.
                     this.Hide();
-                    LogUtil.Log("Attempted to export invalid record type.", ELogPriority.eError, null);
+                    LogUtil.Log("Attempted to export invalid record type.", ELogPriority.Error, null);
                     break;
             }
 
@@ -111,7 +111,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception e1)
             {
-                LogUtil.Log("Error while loading external data", ELogPriority.eError, null);
+                LogUtil.Log("Error while loading external data", ELogPriority.Error, null);
                 LogUtil.LogException(e1);
                 ((ExtTransferViewModel)this.DataContext).ShowExceptionMsg(e1, "Error while loading external data.");
                 Canceled = true;
@@ -183,7 +183,7 @@ namespace Fenvalix.MainApp
 
         private void RefreshNodeAction(RefreshAssertedTreesMessage obj)
         {
-            if (obj.TargetClass == EAssertedTargetClass.eEvents && obj.ScreenTypes == EClzScreenTypes.eExportView)
+            if (obj.TargetClass == EAssertedTargetClass.Events && obj.ScreenTypes == EClzScreenTypes.ExportDialog)
             {
                 TreeListNode _eventEventNode = null;
 
@@ -196,7 +196,7 @@ namespace Fenvalix.MainApp
                     }
                     if (_eventEventNode != null) { ((TreeListView)vtEvents.View).ExpandNode(_eventEventNode.RowHandle); return; }
                 }
-            } else if (obj.TargetClass == EAssertedTargetClass.eFamilies && obj.ScreenTypes == EClzScreenTypes.eExportView)
+            } else if (obj.TargetClass == EAssertedTargetClass.Families && obj.ScreenTypes == EClzScreenTypes.ExportDialog)
             {
                 ((TreeListView)vtFamilies.View).ExpandAllNodes();
             }
@@ -246,7 +246,7 @@ namespace Fenvalix.MainApp
             Messenger.Default.Send<BusyIndicatorStatusMessage>(new BusyIndicatorStatusMessage {IsBusy = false, ForMainWindow = false});
             Mouse.OverrideCursor = null;
 
-            if (loadFinished && ((ExtTransferViewModel)this.DataContext).ExportFileType != EFileInterfaceType.eNone)
+            if (loadFinished && ((ExtTransferViewModel)this.DataContext).ExportFileType != EFileInterfaceType.None)
             {
                 ((ExtTransferViewModel)this.DataContext).ApplyExportSettings();
             }
@@ -330,7 +330,7 @@ namespace Fenvalix.MainApp
 
             TreeGridRecordVM rec = (e.Row as TreeGridRecordVM);
 
-            ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.ePersonTree, rec);
+            ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.Subject, rec);
 
             switch (rec.Level)
             {
@@ -358,7 +358,7 @@ namespace Fenvalix.MainApp
             if (!rec.Selectable && rec.ParentRec != null)
                 rec.IsChecked = rec.ParentRec.IsChecked;
             else
-                ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.eETreeGrid, rec);
+                ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.Event, rec);
         }
 
         private void vtSource_NodeCheckStateChanged(object sender, TreeListNodeEventArgs e)
@@ -367,7 +367,7 @@ namespace Fenvalix.MainApp
             if (!rec.Selectable && rec.ParentRec != null)
                 rec.IsChecked = rec.ParentRec.IsChecked;
             else
-                ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.eSTreeGrid, rec);
+                ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.Subject, rec);
         }
 
         private void vtRepository_NodeCheckStateChanged(object sender, TreeListNodeEventArgs e)
@@ -376,7 +376,7 @@ namespace Fenvalix.MainApp
             if (!rec.Selectable && rec.ParentRec != null)
                 rec.IsChecked = rec.ParentRec.IsChecked;
             else
-                ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.eRTreeGrid, rec);
+                ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.Repository, rec);
         }
 
         private void vtFamilies_NodeCheckStateChanged(object sender, TreeListNodeEventArgs e)
@@ -386,14 +386,14 @@ namespace Fenvalix.MainApp
             {
                 // A family member row follows its family only when that person is also active, but
                 // it stays checked whenever the family already exists.
-                if (rec.RecType == ETreeRecordType.eFamTreeMember)
+                if (rec.RecType == ETreeRecordType.FamilyMember)
                     rec.IsChecked = (rec.ParentRec.IsChecked && rec.ActivePerson) || rec.ParentRec.IsExisting;
                 else
                     rec.IsChecked = rec.ParentRec.IsChecked;
             }
             else
             {
-                ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.eFTreeGrid, rec);
+                ((ExtTransferViewModel)this.DataContext).UpdateDomain(ESyncType.Family, rec);
             }
         }
 

@@ -591,7 +591,7 @@ namespace Fenvalix.MainApp
                             ItalicsLabelText = "(Bold lines indicate Primary person(s) for main event.)";
                             // The primary-person note only applies to document exports, because
                             // only those have a main event.
-                            ItalicsLabelVisibility = RecordClass == EOverlayScreenType.DocSummary;
+                            ItalicsLabelVisibility = RecordClass == EOverlayScreenType.Document;
                             break;
                         default:
                             ItalicsLabelVisibility = false;
@@ -1050,7 +1050,7 @@ namespace Fenvalix.MainApp
             // A change of the parent/spouse flag ("1" in Column2Text) on a member rebuilds the
             // family header. The header lists the flagged members joined by " / ", for example
             // "John Smith / Mary Jones".
-            if (e.PropertyName == "Column2Text" && treeRec.RecType == ETreeRecordType.FamilyParent)
+            if (e.PropertyName == "Column2Text" && treeRec.RecType == ETreeRecordType.FamilyMember)
             {
                 //if the Spouse/Parent flag has changed, 
                 StringBuilder sb = new StringBuilder();
@@ -1069,7 +1069,7 @@ namespace Fenvalix.MainApp
                 RaisePropertyChanged("SelectedFamily");
                 RaisePropertyChanged("FamilyItemsSet");
             }
-            else if (e.PropertyName == "Column6Text" && treeRec.RecType == ETreeRecordType.FamilyParent && _PeopleItemsSet != null)
+            else if (e.PropertyName == "Column6Text" && treeRec.RecType == ETreeRecordType.FamilyMember && _PeopleItemsSet != null)
             {
                 //update the same person object in the people tree
                 foreach (TreeGridRecordVM parentRec in _PeopleItemsSet)
@@ -1102,7 +1102,7 @@ namespace Fenvalix.MainApp
         private void PersonPropChanged(object sender, System.ComponentModel.PropertyChangedEventArgs e)
         {
             TreeGridRecordVM treeRec = sender as TreeGridRecordVM;
-            if (e.PropertyName == "Column4Text" && treeRec.RecType == ETreeRecordType.ExportPerson)
+            if (e.PropertyName == "Column4Text" && treeRec.RecType == ETreeRecordType.People)
             {
                 UpdatePersonExternalReference(treeRec);
             }
@@ -1140,7 +1140,7 @@ namespace Fenvalix.MainApp
         {
             // Export settings apply only to document exports, and the flag stops the dialog from
             // opening twice.
-            return !_ExportSettingsInProgress && RecordClass == EOverlayScreenType.DocSummary;
+            return !_ExportSettingsInProgress && RecordClass == EOverlayScreenType.Document;
         }
 
         private void ExecuteExportSettingsCommand()
@@ -1191,7 +1191,7 @@ namespace Fenvalix.MainApp
         {
             // Only document exports have event and subject settings to apply. Event settings have
             // to run first because they fill the vitals dictionaries that subject settings read.
-            if (RecordClass == EOverlayScreenType.DocSummary)
+            if (RecordClass == EOverlayScreenType.Document)
             {
                 ApplyEventSettings();
                 ApplySubjectSettings();
@@ -1224,7 +1224,7 @@ namespace Fenvalix.MainApp
                 // For birth and death events, eventID becomes the SUBJECT1ID of the principal
                 // subgroup. If more than one subgroup is principal, the last one wins. It stays 0
                 // when there is no principal, and then no vitals are recorded for that event.
-                if (eventRec.Model.SourceType == ETreeSourceType.TargetEvent)
+                if (eventRec.Model.SourceType == ETreeSourceType.AssertedTargetModel)
                 {
                     if (evType == 50921392429831852 || evType == 50921392431870872) //birth or death event
                     {
@@ -1492,7 +1492,7 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                _AdvancedExport = EAltIDHandling.ByFenvaLix;
+                _AdvancedExport = EAltIDHandling.None;
                 AdvancedExportText = "";
                 AdvancedExportIsVisible = false;
             }
@@ -1525,7 +1525,7 @@ namespace Fenvalix.MainApp
             // The label stays visible if either of the two options is active.
             AdvancedExportIsVisible = AdvancedExportIsVisible | AdvancedUIDOverrideIsVisible;
 
-            LogUtil.Log($@"ExtXfer UpdatedAdvOpts: _AdvAltID Export = {msg.ImportAltID}   _AdvAltID Import = {msg.ExportAltID}   UID= {msg.ExportUID} ", ELogPriority.Normal);
+            LogUtil.Log($@"ExtXfer UpdatedAdvOpts: _AdvAltID Export = {msg.ImportAltID}   _AdvAltID Import = {msg.ExportAltID}   UID= {msg.ExportUID} ", ELogPriority.Information);
         }
 
         /// <summary>
@@ -1559,9 +1559,9 @@ namespace Fenvalix.MainApp
                         PropertyName = string.Format("RowData.Row.Model.{0}", FieldName) });
                     ColumnSortMode = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.SpouseFirst:
+                case ESortComparerType.SubjectName:
                     break;
-                case ESortComparerType.ExtRef:
+                case ESortComparerType.NumericTextID:
                     break;
             }
 
@@ -1603,22 +1603,22 @@ namespace Fenvalix.MainApp
             bool enableExport = false;
             switch (RecordClass)
             {
-                case EOverlayScreenType.REPOSITORYVM:
+                case EOverlayScreenType.Repository:
                     enableExport = CountIncludedTreeItems(RepositoryItemsSet) > 0 && !UseExistingRepository;
                     break;
-                case EOverlayScreenType.SOURCEVM:
+                case EOverlayScreenType.Source:
                     // && binds tighter than ||. Export is enabled when there is a checked
                     // repository not tied to an existing one, or a checked source not tied to an
                     // existing one.
                     enableExport = CountIncludedTreeItems(RepositoryItemsSet) > 0 && !UseExistingRepository
                             || (CountIncludedTreeItems(SourceItemsSet) > 0 && !UseExistingSource);
                     break;
-                case EOverlayScreenType.DocSummary:
+                case EOverlayScreenType.Document:
                     enableExport = CountIncludedTreeItems(RepositoryItemsSet) > 0 && !UseExistingRepository
                             || CountIncludedTreeItems(SourceItemsSet) > 0 && !UseExistingSource
                             || CountIncludedTreeItems(PeopleItemsSet) > 0;
                     break;
-                case EOverlayScreenType.SUBJECTVM:
+                case EOverlayScreenType.Subject:
                     enableExport = CountIncludedTreeItems(PeopleItemsSet) > 0;
                     break;
             }
@@ -1631,20 +1631,20 @@ namespace Fenvalix.MainApp
             ESyncExportType exportType;
             switch (overlayType)
             {
-                case EOverlayScreenType.REPOSITORYVM:
+                case EOverlayScreenType.Repository:
                     exportType = ESyncExportType.Repository;
                     break;
-                case EOverlayScreenType.SOURCEVM:
+                case EOverlayScreenType.Source:
                     exportType = ESyncExportType.Source;
                     break;
-                case EOverlayScreenType.DocSummary:
+                case EOverlayScreenType.Document:
                     exportType = ESyncExportType.Document;
                     //if you're exporting related images, you also have to choose that option at the data level
                     if (RecordType == 50922030588982680 || RecordType == 50922030588526043 || RecordType == 50922030589909349 || RecordType == 50922030589897915)
-                        exportType = ESyncExportType.Media;
+                        exportType = ESyncExportType.Image;
                     break;
-                case EOverlayScreenType.SUBJECTVM:
-                    exportType = ESyncExportType.People;
+                case EOverlayScreenType.Subject:
+                    exportType = ESyncExportType.Person;
                     break;
                 default:
                     exportType = ESyncExportType.Document;
@@ -1670,8 +1670,8 @@ namespace Fenvalix.MainApp
             csyncExport.Events = new List<DocumentEventModel>();
             csyncExport.FamilyList = new FamilyLists();
             csyncExport.SuggestedList = new FamilyLists();
-            csyncExport.Source = new CSource(ESourceTitlingMode.AllInOne);
-            csyncExport.ExternalSource = new CSource(ESourceTitlingMode.AllInOne);
+            csyncExport.Source = new CSource(ESourceTitlingMode.SourceTitle);
+            csyncExport.ExternalSource = new CSource(ESourceTitlingMode.SourceTitle);
             csyncExport.CiteMedia = new List<MediaRecModel>();
             csyncExport.SourceMedia = new List<MediaRecModel>();
             csyncExport.Repository = new CRepository();
@@ -1689,7 +1689,7 @@ namespace Fenvalix.MainApp
             int monthCaps = Fenvalix.AccessSupport.modDateRoutines.MonthCaps_;
             int monthName = Fenvalix.AccessSupport.modDateRoutines.MonthName_;                
             bool includeMedia = false;
-            if (ExportFileType == EFileInterfaceType.Gedcom || ExportFileType == EFileInterfaceType.GedcomFile || ExportFileType == EFileInterfaceType.Unknown)
+            if (ExportFileType == EFileInterfaceType.GEDCOM || ExportFileType == EFileInterfaceType.GEDCOM || ExportFileType == EFileInterfaceType.None)
             {
                 Fenvalix.AccessSupport.modDateRoutines.MonthCaps_ = 1;        //all caps
 				Fenvalix.AccessSupport.modDateRoutines.MonthName_ = 0;		   //use abbrev		
@@ -1875,8 +1875,8 @@ namespace Fenvalix.MainApp
 
                 //Designate the Database to Export to
                 string _ExportFile = _ExtDBService.GetExternalFilePath();
-                if (_ExtDBAccess.ExtFileType == EFileInterfaceType.RootsMagic || _ExtDBAccess.ExtFileType == EFileInterfaceType.AncestralQuest  
-                    || (_ExtDBAccess.ExtFileType == EFileInterfaceType.Gedcom && !_ExtDBAccess.ExportOnlyMode))
+                if (_ExtDBAccess.ExtFileType == EFileInterfaceType.RootsMagic || _ExtDBAccess.ExtFileType == EFileInterfaceType.AncQuest  
+                    || (_ExtDBAccess.ExtFileType == EFileInterfaceType.GEDCOM && !_ExtDBAccess.ExportOnlyMode))
                     _ExportFile = string.Empty;
 
                 EDataRecordTypes DataRecordType = EDataRecordTypes.Document;
@@ -1884,27 +1884,27 @@ namespace Fenvalix.MainApp
                 {
                     case ESyncExportType.Document:
                         _ExtDBAccess.ExportDataType = "InfoData";
-                        DataRecordType = EDataRecordTypes.Event;
+                        DataRecordType = EDataRecordTypes.InfoRecord;
                         break;
-                    case ESyncExportType.Media:
+                    case ESyncExportType.Image:
                         _ExtDBAccess.ExportDataType = "Images";
-                        DataRecordType = EDataRecordTypes.Event;
+                        DataRecordType = EDataRecordTypes.InfoRecord;
                         break;
-                    case ESyncExportType.People:
+                    case ESyncExportType.Person:
                         _ExtDBAccess.ExportDataType = "People";
-                        DataRecordType = EDataRecordTypes.Person;
+                        DataRecordType = EDataRecordTypes.Subject;
                         break;
                     case ESyncExportType.Source:
                         _ExtDBAccess.ExportDataType = "Sources";
-                        DataRecordType = EDataRecordTypes.Citation;
+                        DataRecordType = EDataRecordTypes.InfoRecord;
                         break;
                     case ESyncExportType.Repository:
                         _ExtDBAccess.ExportDataType = "Repositories";
-                        DataRecordType = EDataRecordTypes.SourceRepository;
+                        DataRecordType = EDataRecordTypes.Repository;
                         break;
                 }
 
-                LogUtil.Log("Performing export of " + _ExtDBAccess.ExportDataType + " record ID " + RecordID, ELogPriority.Normal);
+                LogUtil.Log("Performing export of " + _ExtDBAccess.ExportDataType + " record ID " + RecordID, ELogPriority.Information);
 
                 if (string.IsNullOrEmpty(_ExportFile))
                 {
@@ -1913,7 +1913,7 @@ namespace Fenvalix.MainApp
                     // the in-progress flag is cleared.
                     if (string.IsNullOrEmpty(_ExportFile))
                     {
-                        DevExpress.Mvvm.Messenger.Default.Send(new ImportExportLogMessage { Priority = ELogPriority.Normal, Description = "No filename " +
+                        DevExpress.Mvvm.Messenger.Default.Send(new ImportExportLogMessage { Priority = ELogPriority.Information, Description = "No filename " +
                             $@"for the GEDCOM output was provided.   Export cancelled.", TechInfo="", exception=null, TransferMode=EDataTransferType.Export});
                         LogUtil.EndXLog("Export transfer cancelled.");
                         UpdateCommands();
@@ -1930,7 +1930,7 @@ namespace Fenvalix.MainApp
                 {
                     if (!_MediaService.SetMediaActions(_ConfigService, ExportFileType, _ExportFile))
                     {
-                        DevExpress.Mvvm.Messenger.Default.Send(new ImportExportLogMessage { Priority = ELogPriority.Normal, Description = "Setup of media copying actions " +
+                        DevExpress.Mvvm.Messenger.Default.Send(new ImportExportLogMessage { Priority = ELogPriority.Information, Description = "Setup of media copying actions " +
                             $@"was not completed.   Export cancelled.", TechInfo="", exception=null, TransferMode=EDataTransferType.Export});
                         Mouse.OverrideCursor = null;                       
                         _exportInProgress = false;
@@ -1994,7 +1994,7 @@ namespace Fenvalix.MainApp
                             }
                             break;
 
-                        case EFileInterfaceType.FamilyHistorian:
+                        case EFileInterfaceType.FHist:
                             if (!string.IsNullOrEmpty(_ExtDBService.GetFileStatusMessage()))
                             {
                                 warnMessage.Append(Environment.NewLine);
@@ -2052,8 +2052,8 @@ namespace Fenvalix.MainApp
             RaisePropertyChanged("EventItemsSet");
             Messenger.Default.Send(new RefreshAssertedTreesMessage
             {
-                TargetClass = EAssertedTargetClass.Event,
-                ScreenTypes = EClzScreenTypes.DocFocus | EClzScreenTypes.ExportTransfer
+                TargetClass = EAssertedTargetClass.Events,
+                ScreenTypes = EClzScreenTypes.Information_Records | EClzScreenTypes.ExportDialog
             });
         }
 
@@ -2093,7 +2093,7 @@ namespace Fenvalix.MainApp
                 _DialogService.ShowInfoMessage("Too many parents in the family have been identified." + Environment.NewLine +
                     "Correct this family and build additional families manually if you can identify them.", 
                     "Invalid Families Need Correction", null);
-            Messenger.Default.Send(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Family});
+            Messenger.Default.Send(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Families});
         }
 
         private bool CanExecManageFamilyMemberCmd()
@@ -2121,7 +2121,7 @@ namespace Fenvalix.MainApp
                 }
             }
             //nothing should write to the att record here, so ok to open at the document level in the participant manager
-            ParticipantManagerView pmw = new ParticipantManagerView(EAssertedTargetClass.Family) { DataContext = this, SupportingExportWindow = true,
+            ParticipantManagerView pmw = new ParticipantManagerView(EAssertedTargetClass.Families) { DataContext = this, SupportingExportWindow = true,
                 Owner = Application.Current.MainWindow };
             pmw.ShowDialog();
             pmw.Owner = null;
@@ -2135,8 +2135,8 @@ namespace Fenvalix.MainApp
             _TargetATM = null;
             Messenger.Default.Send(new RefreshAssertedTreesMessage
             {
-                TargetClass = EAssertedTargetClass.Family,
-                ScreenTypes = EClzScreenTypes.DocFocus | EClzScreenTypes.ExportTransfer
+                TargetClass = EAssertedTargetClass.Families,
+                ScreenTypes = EClzScreenTypes.Information_Records | EClzScreenTypes.ExportDialog
             });
         }
 
@@ -2193,10 +2193,10 @@ namespace Fenvalix.MainApp
                             break;
                         case EAssertedTargetClass.DocSummary:
                             break;
-                        case EAssertedTargetClass.Event:
+                        case EAssertedTargetClass.Events:
                             _EventService.AddEventParticipant(_TargetATM, subjId);
                             break;
-                        case EAssertedTargetClass.Family:
+                        case EAssertedTargetClass.Families:
                             //attach extra role codes for families too
                             _FamilyService.AddFamilyMember(_TargetATM, subjId, (EParentChild)((ExpandoVM)subject).ParentChild);
 
@@ -2228,7 +2228,7 @@ namespace Fenvalix.MainApp
                 }
 
                 //Call this only for family reconciliation
-                if (targetClass == EAssertedTargetClass.Family)
+                if (targetClass == EAssertedTargetClass.Families)
                 {
                     //update the treeview
                     while (_selectedFamily != null && _selectedFamily.ParentRec != null)
@@ -2289,12 +2289,12 @@ namespace Fenvalix.MainApp
                     break;
                 case EAssertedTargetClass.DocSummary:
                     break;
-                case EAssertedTargetClass.Event:
+                case EAssertedTargetClass.Events:
                     EventItemsSet = _EventService.GetDocEventTree(true, _ExtDBAccess);
                     RaisePropertyChanged("EventItemsSet");
                     _TargetATM = null;
                     break;
-                case EAssertedTargetClass.Family:
+                case EAssertedTargetClass.Families:
                     _FamilyService.SetExtFilePath(_ExportFilePath);
                     // An empty family tree is stored as null and the grid is told to reload. The
                     // tree itself is not rebuilt here.
@@ -2453,7 +2453,7 @@ namespace Fenvalix.MainApp
             {
                 TreeGridRecordVM treeRec = recContent as TreeGridRecordVM;
                 //name alternate type ranges  from 901-904
-                if (treeRec.RecType == ETreeRecordType.SubjectName && treeRec.ExportTypeCode >= 901 && treeRec.ExportTypeCode <= 904)
+                if (treeRec.RecType == ETreeRecordType.People && treeRec.ExportTypeCode >= 901 && treeRec.ExportTypeCode <= 904)
                 {
                     TreeGridRecordVM pRec = treeRec.ParentRec;
                     if (pRec.Children.Count > 4)
@@ -2492,7 +2492,7 @@ namespace Fenvalix.MainApp
         {
             switch (sender)
             {
-                case ESyncType.People:
+                case ESyncType.Subject:
                     // For a top-level person, checking the row sets its detail rows by export
                     // code. Unchecking clears every row except codes 20 and 50, which keep their
                     // own state.
@@ -2521,7 +2521,7 @@ namespace Fenvalix.MainApp
                                     case 18://by _AdvancedExport
                                         // With native-app handling, the alternate ID comes from
                                         // the external file, so its row is checked and locked.
-                                        if (_AdvancedExport == EAltIDHandling.ByNativeApp)
+                                        if (_AdvancedExport == EAltIDHandling.None)
                                         {
                                             curRec.IsChecked = true;
                                             curRec.Selectable = false;//The value always comes from the external file
@@ -2746,7 +2746,7 @@ namespace Fenvalix.MainApp
             if (PrimaryExternalFileID == null)
             {
                 PrimaryExternalFileID = _DataService.GetPrimaryExternalID();
-                ExportFileType = EFileInterfaceType.Unknown;
+                ExportFileType = EFileInterfaceType.None;
                 ExportFilePath = "No export file is designated!";
 
                 if (PrimaryExternalFileID == null)
@@ -2757,20 +2757,20 @@ namespace Fenvalix.MainApp
                     {
                         // Target value 1 selects a GEDCOM file. Any other value selects the Gedcom
                         // interface.
-                        ExportFileType = GedcomTargetSelection.IntValue == 1 ? EFileInterfaceType.GedcomFile : EFileInterfaceType.Gedcom;
+                        ExportFileType = GedcomTargetSelection.IntValue == 1 ? EFileInterfaceType.GEDCOM : EFileInterfaceType.GEDCOM;
                         ExportFilePath = "";
                     }
                     else
                     {
-                        ExportFileType = EFileInterfaceType.Unknown;
+                        ExportFileType = EFileInterfaceType.None;
                     }
                     
                     gdView.Owner = null;
                     gdView.Close();
 
-                    if (ExportFileType == EFileInterfaceType.Unknown)
+                    if (ExportFileType == EFileInterfaceType.None)
                     {
-                        LogUtil.Log("Export Transfer aborted by user, no Primary external file.", ELogPriority.Normal);
+                        LogUtil.Log("Export Transfer aborted by user, no Primary external file.", ELogPriority.Information);
                         return false;
                     }
                 }
@@ -2783,11 +2783,11 @@ namespace Fenvalix.MainApp
                     }
                     catch(Exception e)
                     {
-                        LogUtil.Log($@"Attempting to get info related to external file ID {PrimaryExternalFileID}", ELogPriority.Normal);
+                        LogUtil.Log($@"Attempting to get info related to external file ID {PrimaryExternalFileID}", ELogPriority.Information);
                         _DialogService.ShowExceptionMessage("An error occurred while trying to retrieve information about the external file.",
                             "Contact support@vendor.example", e, true, OwnerWindow);
                         PrimaryExternalFileID = null;
-                        ExportFileType = EFileInterfaceType.Unknown;
+                        ExportFileType = EFileInterfaceType.None;
                         return false;
                     }
                 }
@@ -2799,21 +2799,21 @@ namespace Fenvalix.MainApp
                 {
                     _ExtDBService = new ExtDataService(_DialogService, _DataService, _ConfigService, _MediaService);
                     // Export-only covers the case with no primary file and both GEDCOM types.
-                    bool exportOnly = PrimaryExternalFileID == null || ExportFileType == EFileInterfaceType.Gedcom || ExportFileType == EFileInterfaceType.GedcomFile;
+                    bool exportOnly = PrimaryExternalFileID == null || ExportFileType == EFileInterfaceType.GEDCOM || ExportFileType == EFileInterfaceType.GEDCOM;
                     if (!_ExtDBService.Initialize(this, ExportFileType, true, exportOnly, _ExportFilePath))
                     {
                         LogUtil.Log(string.Format("ExtTrfrVM.InitExternalDataService: ExtDataService.Initialize failed. Type: {0}  File: {1}", 
-                            ExportFileType.ToString(), _ExportFilePath), ELogPriority.Normal);
+                            ExportFileType.ToString(), _ExportFilePath), ELogPriority.Information);
                         PrimaryExternalFileID = null;
-                        ExportFileType = EFileInterfaceType.Unknown;
+                        ExportFileType = EFileInterfaceType.None;
                         ExternalRepositoryText = string.Empty;
                         return false;
                     }
                     _ExtDBAccess = _ExtDBService.GetExtOtherDataAccess();
-                    long extFileID = _DataService.GetCurrentExtFileID().GetValueOrDefault();
-                    if (extFileID > 0)
+                    long currentExtFileID = _DataService.GetCurrentExtFileID().GetValueOrDefault();
+                    if (currentExtFileID > 0)
                     {
-                        _ExtDBService.SetLastTransferExternalID(extFileID.ToString());
+                        _ExtDBService.SetLastTransferExternalID(currentExtFileID.ToString());
 
                         //This is to bring the stored options into the UI and handle properly during export
                         EAltIDHandling altID = _ExtDBService.GetImportAltID(); 
@@ -2829,19 +2829,19 @@ namespace Fenvalix.MainApp
                         UpdateAdvancedOptions(new UpdateAdvanceOptionsMessage() { ImportActive = importActive, ImportAltID = altID,
                             ExportActive = exportActive, ExportAltID = expAltID, ExportUID = exportUID, ExportUIDActive = exportUIDActive});
 
-                        LogUtil.Log($@"EvtXfer VM: _AdvAltID Export = {altID}  _AdvAltID Import = {expAltID}   {exportUIDActive}", ELogPriority.Normal);
+                        LogUtil.Log($@"EvtXfer VM: _AdvAltID Export = {altID}  _AdvAltID Import = {expAltID}   {exportUIDActive}", ELogPriority.Information);
                     }
 
                     ExternalRepositoryText = string.Format("Use existing {0} repository:", _ExtDBService.GetExternalFileType().GetLabel());
                 }
                 catch (Exception ex)
                 {
-                    LogUtil.Log(string.Format($@"Attempting to open external file: {ExportFilePath}"), ELogPriority.Normal);
+                    LogUtil.Log(string.Format($@"Attempting to open external file: {ExportFilePath}"), ELogPriority.Information);
                     _DialogService.ShowExceptionMessage(@"An error occurred while opening the external file."
                         + Environment.NewLine + $@"({ExportFilePath})",
                         "Contact support@vendor.example", ex, true, OwnerWindow);
                     PrimaryExternalFileID = null;
-                    ExportFileType = EFileInterfaceType.Unknown;
+                    ExportFileType = EFileInterfaceType.None;
                     ExternalRepositoryText = string.Empty;
                     return false;
                 }
@@ -2862,7 +2862,7 @@ namespace Fenvalix.MainApp
                 DocumentLabelText = "";
                 switch (RecordClass)
                 {
-                    case EOverlayScreenType.REPOSITORYVM:
+                    case EOverlayScreenType.Repository:
                         _CurrentRepository = _DataService.GetCurrentRepository();
                         if (_CurrentRepository == null)
                         {
@@ -2884,7 +2884,7 @@ namespace Fenvalix.MainApp
                         _PeopleItemsSet = new ObservableCollection<TreeGridRecordVM>();
                         _FamilyItemsSet = new ObservableCollection<TreeGridRecordVM>();
                         break;
-                    case EOverlayScreenType.SOURCEVM:
+                    case EOverlayScreenType.Source:
                         _CurrentSource = _DataService.GetCurrentSource();
                         if (_CurrentSource == null)
                         {
@@ -2917,7 +2917,7 @@ namespace Fenvalix.MainApp
                         _PeopleItemsSet = new ObservableCollection<TreeGridRecordVM>();
                         _FamilyItemsSet = new ObservableCollection<TreeGridRecordVM>();
                         break;
-                    case EOverlayScreenType.DocSummary:
+                    case EOverlayScreenType.Document:
                         _CurrentDocument = _DataService.GetCurrentDocument();
                         if (_CurrentDocument == null)
                         {
@@ -2936,7 +2936,7 @@ namespace Fenvalix.MainApp
                                 Mouse.OverrideCursor = null;
                                 _DialogService.ShowWarningMessage("This record cannot be exported.  No people are linked to it.",
                                     "Export Not Available", OwnerWindow);
-                                ExportFileType = EFileInterfaceType.Unknown;
+                                ExportFileType = EFileInterfaceType.None;
                                 return false;
                             }
                             _EventItemsSet = _EventService.GetDocEventTree(true, _ExtDBAccess);
@@ -3004,7 +3004,7 @@ namespace Fenvalix.MainApp
 
                         }
                         break;
-                    case EOverlayScreenType.SUBJECTVM:
+                    case EOverlayScreenType.Subject:
                         SubjectDataModelVM subject = _DataService.GetCurrentSubject();
                         if (subject == null)
                         {
@@ -3062,7 +3062,7 @@ namespace Fenvalix.MainApp
                 EXTERNALSYNC extObj = _DataService.GetExternalLinksByIDToFile(ESyncType.Source, clzId, extFileID.GetValueOrDefault());
                 if (extObj != null)
                 {
-                    _extSource = new CSource(ESourceTitlingMode.AllInOne);
+                    _extSource = new CSource(ESourceTitlingMode.SourceTitle);
                     // A link whose unique ID does not parse, or is not above 0, is reported to the
                     // user as broken.
                     if (int.TryParse(extObj.SYNCUNIQUEID, out extMediaSrcID))
@@ -3130,7 +3130,7 @@ namespace Fenvalix.MainApp
 
             switch (ExportFileType)
             {
-                case EFileInterfaceType.Unknown:
+                case EFileInterfaceType.None:
                     RINColHdrText = "Ext. ID";
                     ExtPeopleValueHeader = "";
                     break;
@@ -3143,11 +3143,11 @@ namespace Fenvalix.MainApp
                     RINColHdrText = "Ext. ID";
                     ExtPeopleValueHeader = "Current RootsMagic Value";
                     break;
-                case EFileInterfaceType.FamilyHistorian:
+                case EFileInterfaceType.FHist:
                     RINColHdrText = "Ext. ID";
                     ExtPeopleValueHeader = "Family Historian Value";
                     break;
-                case EFileInterfaceType.AncestralQuest:
+                case EFileInterfaceType.AncQuest:
                     RINColHdrText = "RIN";
                     ExtPeopleValueHeader = "Current Ancestral Quest Value";
                     break;
@@ -3168,7 +3168,7 @@ namespace Fenvalix.MainApp
             }
             Mouse.OverrideCursor = null;
 
-            return ExportFileType != EFileInterfaceType.Unknown;
+            return ExportFileType != EFileInterfaceType.None;
         }
 
         /// <summary>
@@ -3179,7 +3179,7 @@ namespace Fenvalix.MainApp
         public bool LoadDataPart2(out bool GoToEditor)
         {
             GoToEditor = false;
-            if (RecordClass == EOverlayScreenType.DocSummary)
+            if (RecordClass == EOverlayScreenType.Document)
             {
                 //There could be a situation where there are multiple people and no families or events. User should be able to continue processing...no messages.
                 if ((RecordType == 50922030588982680) || (RecordType == 50922030588526043) || 

@@ -155,22 +155,22 @@ namespace Fenvalix.MainApp
 				// sort.
 				switch ((ESortComparerType)model.SortComparerType)
 				{
-					case ESortComparerType.NumericText:
+					case ESortComparerType.Normal:
 						(SortComparers).Add(new SortComparer() { Comparer = new NumericTextAComparer(), PropertyName = model.FieldName });
 						sortMode = ColumnSortMode.Custom;
 						break;
-                    case ESortComparerType.NumericTextU:
+                    case ESortComparerType.NumericTextUID:
                         (SortComparers).Add(new SortComparer() { Comparer = new NumericTextUComparer(), PropertyName = model.FieldName });
                         sortMode = ColumnSortMode.Custom;
                         break;
-					case ESortComparerType.DocumentYear:
+					case ESortComparerType.Year:
 						(SortComparers).Add(new SortComparer() { Comparer = new DocumentYearComparer(), PropertyName = model.FieldName });
 						sortMode = ColumnSortMode.Custom;
 						break;
 					// Only field names starting with EVENT1, EVENT2 or EVENT3 (case-insensitive),
 					// or exactly TargetDATE, get a comparer; any other EventDetail field sorts by
 					// default.
-					case ESortComparerType.EventDetail:
+					case ESortComparerType.EventDate:
 						if (model.FieldName.ToUpper().StartsWith("EVENT1"))
 						{
 							(SortComparers).Add(new SortComparer() { Comparer = new Event1DateComparer(), PropertyName = model.FieldName });
@@ -198,7 +198,7 @@ namespace Fenvalix.MainApp
 						break;
 					// Only field names starting with CREATE or UPDATE (case-insensitive) get a
 					// comparer; other ChangeDate fields sort by default.
-					case ESortComparerType.ChangeDate:
+					case ESortComparerType.DateTime:
 						if (model.FieldName.ToUpper().StartsWith("CREATE"))
 						{
 							(SortComparers).Add(new SortComparer() { Comparer = new CreatedDateComparer(), PropertyName = model.FieldName });

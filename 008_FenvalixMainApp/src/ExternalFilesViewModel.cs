@@ -243,7 +243,7 @@ namespace Fenvalix.MainApp
             // Targets with no case fall back to GEDCOM.
             switch ((EGEDCOMTarget)_GedcomTargetSelection.IntValue)
             {
-                case EGEDCOMTarget.GEDCOM:
+                case EGEDCOMTarget.Generic:
                     t = EFileInterfaceType.GEDCOM;
                     break;
                 case EGEDCOMTarget.ExcelXML:
@@ -397,7 +397,7 @@ namespace Fenvalix.MainApp
                 }
                 else if (targetPath.ToLower().EndsWith(".fdb"))
                 {
-                    _targetType = EFileInterfaceType.Ancestral;
+                    _targetType = EFileInterfaceType.AncQuest;
                 }
                 else if (targetPath.ToLower().Contains(".aq"))
                 {
@@ -415,7 +415,7 @@ namespace Fenvalix.MainApp
                     targetPath = _ExtDataService.GetExternalFilePath();
 
                     LogUtil.Log(String.Format("SyncXfer InitExternalDataService: ExtDataService.Initialize failed. Type: {0}  File: {1}",
-                        _targetType, targetPath), ELogPriority.LogAlways);
+                        _targetType, targetPath), ELogPriority.Information);
 
                     Messenger.Default.Send<BusyIndicatorStatusMessage>(new BusyIndicatorStatusMessage()
                     {
@@ -431,7 +431,7 @@ namespace Fenvalix.MainApp
                     _targetType = _ExtDataService.GetExternalFileType();
                     targetPath = _ExtDataService.GetExternalFilePath();
                     LogUtil.Log(String.Format("SyncXfer InitExternalDataService: ExtDataService.Initialize completed. Type: {0}  File: {1}",
-                        _targetType, targetPath), ELogPriority.LogAlways);
+                        _targetType, targetPath), ELogPriority.Information);
                 }
 
                 // Get a handle to the Sync File record for the target file (in the current Fenvalix database)
@@ -459,13 +459,13 @@ namespace Fenvalix.MainApp
                         string refDataValue = string.Empty, field = "SYNCID1";
                         switch (refField)
                         {
-                            case ESyncIDType.LinkedID:
+                            case ESyncIDType.RIN:
                                 {
                                     refDataValue = sourceSync.SYNCID1;
                                     field = "SYNCID1";
                                 }
                                 break;
-                            case ESyncIDType.RefID:
+                            case ESyncIDType.UserRef:
                                 {
                                     refDataValue = sourceSync.SYNCID2;
                                     field = "SYNCID2";
@@ -524,7 +524,7 @@ namespace Fenvalix.MainApp
                                 }
                                 catch (Exception ex)
                                 {
-                                    LogUtil.Log(String.Format("Last record type: {0}", _DataService.GetDataAccess().LastRecordType), ELogPriority.LogAlways);
+                                    LogUtil.Log(String.Format("Last record type: {0}", _DataService.GetDataAccess().LastRecordType), ELogPriority.Information);
                                     LogUtil.LogException(ex);
 
                                     _DialogService.ShowExceptionMessage("The new external link could not be added to the database.", "Contact Fenvalix support.",
@@ -580,7 +580,7 @@ namespace Fenvalix.MainApp
                                 }
                                 catch (Exception ex)
                                 {
-                                    LogUtil.Log(String.Format("Last record type: {0}", _DataService.GetDataAccess().LastRecordType), ELogPriority.LogAlways);
+                                    LogUtil.Log(String.Format("Last record type: {0}", _DataService.GetDataAccess().LastRecordType), ELogPriority.Information);
                                     LogUtil.LogException(ex);
 
                                     _DialogService.ShowExceptionMessage("The new external link could not be added to the database.", "Contact Fenvalix support.",
@@ -642,7 +642,7 @@ namespace Fenvalix.MainApp
                                 }
                                 catch (Exception ex)
                                 {
-                                    LogUtil.Log(String.Format("Last record type: {0}", _DataService.GetDataAccess().LastRecordType), ELogPriority.LogAlways);
+                                    LogUtil.Log(String.Format("Last record type: {0}", _DataService.GetDataAccess().LastRecordType), ELogPriority.Information);
                                     LogUtil.LogException(ex);
 
                                     _DialogService.ShowExceptionMessage("The new external link could not be added to the database.", "Contact Fenvalix support.",
@@ -695,7 +695,7 @@ namespace Fenvalix.MainApp
                             }
                             catch (Exception ex)
                             {
-                                LogUtil.Log(String.Format("Last record type: {0}", _DataService.GetDataAccess().LastRecordType), ELogPriority.LogAlways);
+                                LogUtil.Log(String.Format("Last record type: {0}", _DataService.GetDataAccess().LastRecordType), ELogPriority.Information);
                                 LogUtil.LogException(ex);
 
                                 _DialogService.ShowExceptionMessage("The new external link could not be added to the database.", "Contact Fenvalix support.",
@@ -726,7 +726,7 @@ namespace Fenvalix.MainApp
                 });
                 Mouse.OverrideCursor = null;
 
-                LogUtil.Log(string.Format("Perform Sync Transfer: An error occurred while transferring record link information."), ELogPriority.LogAlways);
+                LogUtil.Log(string.Format("Perform Sync Transfer: An error occurred while transferring record link information."), ELogPriority.Information);
                 LogUtil.LogException(ex);
                 _DialogService.ShowExceptionMessage("An error occurred while transferring record links.", "Contact Fenvalix Support.",
                     ex, true, Application.Current.MainWindow);
@@ -743,12 +743,12 @@ namespace Fenvalix.MainApp
             CPerson aPerson = new CPerson();
             switch (reffield)
             {
-                case ESyncIDType.LinkedID:
+                case ESyncIDType.RIN:
                     {
                         aPerson = _ExtDataService.GetExtOtherDataAccess().GetPersonByLinkedID(value);
                     }
                     break;
-                case ESyncIDType.RefID:
+                case ESyncIDType.UserRef:
                     {
                         aPerson = _ExtDataService.GetExtOtherDataAccess().GetPersonByLinkedID2(value);
                     }
@@ -908,7 +908,7 @@ namespace Fenvalix.MainApp
                 // before loading any rows.
                 if (String.IsNullOrEmpty(_CustomColumns) && String.IsNullOrEmpty(_DefaultColumns))
                 {
-                    LogUtil.Log("There are no column settings available for the External Files list", ELogPriority.LogCritical);
+                    LogUtil.Log("There are no column settings available for the External Files list", ELogPriority.Error);
                     _DialogService.ShowErrorMessage("There are no column settings available for the External Files list", "Display Error");
                     return;
                 }
@@ -1045,7 +1045,7 @@ namespace Fenvalix.MainApp
             if (string.IsNullOrEmpty(_CustomColumns))
             {
                 // We should never hit this point because the _CustomColumns are initialized if they are null
-                LogUtil.Log("Blank custom columns string in view in External Files View.", ELogPriority.LogAlways);
+                LogUtil.Log("Blank custom columns string in view in External Files View.", ELogPriority.Information);
             }
 
             if (_GridColSettings != null)
@@ -1056,7 +1056,7 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                LogUtil.Log("Failed column deserialization in SetupGridColumns of ExternalFilesList. ", ELogPriority.LogAlways); ;
+                LogUtil.Log("Failed column deserialization in SetupGridColumns of ExternalFilesList. ", ELogPriority.Information); ;
             }
         }
 

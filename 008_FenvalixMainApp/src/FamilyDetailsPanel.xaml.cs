@@ -1,6 +1,5 @@
 using Fenvalix.Common;
 using Fenvalix.DataService;
-using Fenvalix.DataService.ViewModels;
 using Fenvalix.DataService.Wrappers;
 using DevExpress.Mvvm;
 using DevExpress.Xpf.Editors;
@@ -75,7 +74,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void RefreshNodeAction(RefreshAssertedTreesMessage obj)
         {
-            if (obj.TargetClass == EAssertedTargetClass.Family &&  obj.ScreenTypes == EClzScreenTypes.Main)
+            if (obj.TargetClass == EAssertedTargetClass.Families &&  obj.ScreenTypes == EClzScreenTypes.Home)
             {
                 TreeListNode parentnode = null;
                 if (FamilyDGrid != null && FamilyDGrid.View != null)
@@ -103,7 +102,7 @@ namespace Fenvalix.MainApp
         private void FamilyGrid_Loaded(object sender, RoutedEventArgs e)
         {
             // Just making sure the outliner node in the grid is expanded => so first action after Window loaded...
-            RefreshNodeAction(new RefreshAssertedTreesMessage() { TargetClass = EAssertedTargetClass.Family, ScreenTypes = EClzScreenTypes.Main});
+            RefreshNodeAction(new RefreshAssertedTreesMessage() { TargetClass = EAssertedTargetClass.Families, ScreenTypes = EClzScreenTypes.Home});
         }
         /// <summary>
         /// Unlike the other panels, this one also clears keyboard focus, so a cell that still holds

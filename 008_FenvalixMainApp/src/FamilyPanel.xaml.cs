@@ -20,7 +20,7 @@ namespace Fenvalix.MainApp
             Messenger.Default.Register<RefreshAssertedTreesMessage>(this, RefreshNodeAction);
             // Starts by reporting the family panel of the edit screen as not being edited.
             Messenger.Default.Send<SidePanelEditStatusMessage>(new SidePanelEditStatusMessage()
-            { AssertedTargetClass=EAssertedTargetClass.Family, ScreenType=EClzScreenTypes.Edit, InEditableState=false });
+            { AssertedTargetClass=EAssertedTargetClass.Families, ScreenType=EClzScreenTypes.Information_Records, InEditableState=false });
 
         }
         #endregion Constructors
@@ -69,7 +69,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void RefreshNodeAction(RefreshAssertedTreesMessage obj)
         {
-            if (obj.TargetClass == EAssertedTargetClass.Family && obj.ScreenTypes == EClzScreenTypes.Edit)
+            if (obj.TargetClass == EAssertedTargetClass.Families && obj.ScreenTypes == EClzScreenTypes.Information_Records)
             {
                 ((SidePanelViewModel)DataContext).RefreshAssertedItemsTree(obj.TargetClass);
 
@@ -203,7 +203,7 @@ namespace Fenvalix.MainApp
             // Any keyboard focus entering the tree marks the panel as being edited; nothing shown
             // here sets it back to false.
             Messenger.Default.Send<SidePanelEditStatusMessage>(new SidePanelEditStatusMessage()
-            { AssertedTargetClass = EAssertedTargetClass.Family, ScreenType = EClzScreenTypes.Edit, InEditableState = true });
+            { AssertedTargetClass = EAssertedTargetClass.Families, ScreenType = EClzScreenTypes.Information_Records, InEditableState = true });
         }
     }
 }

@@ -123,7 +123,7 @@ namespace Fenvalix.MainApp
                 source.Add(special);
             }
 
-            foreach (string logDrive in DataHelper.Instance.GetLogicalDrives())
+            foreach (string logDrive in FileSystemHelper.Instance.GetLogicalDrives())
             {
                 LogicalDriveSystemItemModel logDriveItem = new LogicalDriveSystemItemModel(logDrive, _Owner);
                 source.Add(logDriveItem);

@@ -40,7 +40,7 @@ namespace Fenvalix.MainApp
                 var loadMes = new LoadFormDetailsDataMessage
                 {
                     DetailRecordIdx = SubjectCollection.IndexOf(_selectedSubject),
-                    Level = ETemplateLevelType.Record,
+                    Level = ETemplateLevelType.Document,
                     EditorContext = EEditorContext.Browsing,
                     IsNew = _isNewMode
                 };

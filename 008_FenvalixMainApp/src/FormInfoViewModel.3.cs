@@ -29,7 +29,7 @@ namespace Fenvalix.MainApp
         private bool CanExecuteChangeViewCommand()
         {
             // only check subject selected if switch to details form
-            return _CurrentViewType == EFormViewTypes.DetailForm || _selectedSubject != null && !_CommandInProgress;
+            return _CurrentViewType == EFormViewTypes.DetailsForm || _selectedSubject != null && !_CommandInProgress;
         }
 
         //*************************************************************************
@@ -44,7 +44,7 @@ namespace Fenvalix.MainApp
             UpdateCommands();
             try
             {
-                if (_CurrentViewType == EFormViewTypes.DetailForm)
+                if (_CurrentViewType == EFormViewTypes.DetailsForm)
                 {
                     // change back to main div reasons don't require a subject name.
                     if (AllowSelectionChange() == false)
@@ -59,7 +59,7 @@ namespace Fenvalix.MainApp
                     // SupportedViews[0] is taken to be the main form; CurrentViewType is updated
                     // only after navigation succeeds.
                     SupportedViews[0].NavigateExecute();
-                    CurrentViewType = EFormViewTypes.MainForm;
+                    CurrentViewType = EFormViewTypes.CommonForm;
                 }
                 else
                 {

@@ -18,7 +18,7 @@ namespace Fenvalix.MainApp
         private void NewSubjDocLink(NewSubjDocLinkMessage msg)
         {
 
-            if (SubjectCollection != null && _DataService.CurrentTemplateFormat() == ETemplateFormatType.Datasheet)
+            if (SubjectCollection != null && _DataService.CurrentTemplateFormat() == ETemplateFormatType.Spreadsheet)
             {
                 Messenger.Default.Send(new UserMessage() { Message = "Adding new subject." }); ;
                 _isNewMode = true;

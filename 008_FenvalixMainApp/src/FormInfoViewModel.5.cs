@@ -103,7 +103,7 @@ namespace Fenvalix.MainApp
 
             LogUtil.Log($"Loaded FormInfoViewModel Content Data:  SubjectCollection Count: {SubjectCollection.Count}");
             SupportedViews[0].NavigateExecute();
-            CurrentViewType = EFormViewTypes.Narrative;
+            CurrentViewType = EFormViewTypes.CommonForm;
         }
         /// <summary>
         /// Adds a comparer bound to "RowData.Row." plus the field name and returns Custom so the

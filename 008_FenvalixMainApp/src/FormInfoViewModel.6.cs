@@ -67,7 +67,7 @@ namespace Fenvalix.MainApp
                 IsChecked = false,
                 TextAlignment = TextAlignment.Center,
                 TextTrimming = TextTrimming.None,
-                SortComparerType = (int)ESortComparerType.ClooZID,
+                SortComparerType = (int)ESortComparerType.NumericTextID,
                 SortMode = ColumnSortMode.Custom,
                 ShowHeaderToolTip = true,
                 AllowSorting = true,
@@ -99,7 +99,7 @@ namespace Fenvalix.MainApp
 
             // Each custom-sorted column needs a comparer under the same field name it binds to. If
             // a FieldName changes, the name passed here must change with it.
-            AddSortComparer(ESortComparerType.ClooZID, "SUBJECTID");
+            AddSortComparer(ESortComparerType.NumericTextID, "SUBJECTID");
             AddSortComparer(ESortComparerType.Default, "ALTERNATEID");
 
             // With no "PageCol" mapping, neither the column nor its comparer is added, so there is
@@ -283,7 +283,7 @@ namespace Fenvalix.MainApp
                     AllowSorting = true,
                     AllowEditing = false,
                     Frozen = false,
-                    CtrlType = EInfoControlType.Boolean
+                    CtrlType = EInfoControlType.Checkbox
                 });
             }
 
@@ -303,7 +303,7 @@ namespace Fenvalix.MainApp
                 AllowSorting = true,
                 AllowEditing = false,
                 Frozen = false,
-                CtrlType = EInfoControlType.Boolean
+                CtrlType = EInfoControlType.Checkbox
             });
 
             // Column settings are changed in place on the backing list, so the view only picks up
@@ -314,7 +314,7 @@ namespace Fenvalix.MainApp
         public void UpdateCommands()
         {
             // Trigger all commands to reevaluate CanExecute by raising its event.
-            LogUtil.Log($"Invalidate FormInfoVM at {DateTime.Now.ToString()}", ELogPriority.Debug_low);
+            LogUtil.Log($"Invalidate FormInfoVM at {DateTime.Now.ToString()}", ELogPriority.Information);
             // Only the open-details command depends on _CommandInProgress2 and the selection, so
             // it is the only one told to re-check whether it can run.
             OpenFormDetailsCommand.RaiseCanExecuteChanged();
@@ -331,7 +331,7 @@ namespace Fenvalix.MainApp
                 // Index 0 of SupportedViews is the subject list and index 1 is the detail form;
                 // MsgMonitor, ExecuteOpenFormDetails and ReInitialize all depend on this order.
                 SupportedViews[0].NavigateExecute();
-                CurrentViewType = EFormViewTypes.Subjects;
+                CurrentViewType = EFormViewTypes.DetailsForm;
                 return;
             }
         }
@@ -383,7 +383,7 @@ namespace Fenvalix.MainApp
                 var msg = new LoadFormDetailsDataMessage
                 {
                     DetailRecordIdx = idx,
-                    Level = ETemplateLevelType.Subject,
+                    Level = ETemplateLevelType.Document,
                     EditorContext = EEditorContext.VerifyExtractedData,
                     IsNew = _isNewMode,
                 };
@@ -392,7 +392,7 @@ namespace Fenvalix.MainApp
                 // then cleared, so later opens load existing records.
                 _isNewMode = false;
 
-                CurrentViewType = EFormViewTypes.FormDetails;
+                CurrentViewType = EFormViewTypes.DetailsForm;
             }
             catch (Exception delException)
             {
@@ -445,7 +445,7 @@ namespace Fenvalix.MainApp
 
             // The view type is set after navigating so that it matches the list view that is now
             // shown.
-            CurrentViewType = EFormViewTypes.Subjects;
+            CurrentViewType = EFormViewTypes.DetailsForm;
             _cleanupInProgress = false;
         }
     }

@@ -32,7 +32,7 @@ namespace Fenvalix.MainApp
             // If SUBJECTTYPE does not parse, SubjType stays NotSet, so it only matches a previous
             // subject whose type also parses to NotSet.
             long currentST = 0;
-            ESubjectType SubjType = ESubjectType.NotSet;
+            ESubjectType SubjType = ESubjectType.ALL;
             if (Int64.TryParse(_selectedSubject["SUBJECTTYPE"].ToString(), out currentST))
                 SubjType = (ESubjectType)currentST;
 
@@ -81,16 +81,16 @@ namespace Fenvalix.MainApp
                         switch (type)
                         {
                             // Fields whose type is NotSet or unhandled do not change the name.
-                            case ESubjectType.NotSet:
+                            case ESubjectType.ALL:
                             default:
                                 {
                                     break;
                                 }
-                            case ESubjectType.Individual:
+                            case ESubjectType.Person:
                                 {
                                     // For a non-individual subject, individual-only fields are
                                     // skipped without reaching the rest of the loop body.
-                                    if ((ESubjectType)_selectedSubject.SubjectType != ESubjectType.Individual)
+                                    if ((ESubjectType)_selectedSubject.SubjectType != ESubjectType.Person)
                                         continue;
 
                                     // Only an Individual subject fills all four name parts; the
@@ -144,7 +144,7 @@ namespace Fenvalix.MainApp
                 // The new name is announced even when the name is locked; the lock only guards the
                 // row values below.
                 UpdateActualNameMessage msg = new UpdateActualNameMessage()
-                { Level = ETemplateLevelType.Primary, EditorContext = EEditorContext.Brief,
+                { Level = ETemplateLevelType.Document, EditorContext = EEditorContext.Brief,
                     ContentRecord = this.SelectedSubject,
                     Name1 = _selectedSubject.Surname,
                     Name2 = _selectedSubject.GivenName,

@@ -5,8 +5,6 @@ using DevExpress.Mvvm;
 using System.Dynamic;
 using System.Linq;
 using System.Windows;
-using Fenvalix.DataService.Extensions;
-using Fenvalix.MainApp.Support;
 using System.Media;
 using Fenvalix.Models;
 

@@ -175,11 +175,11 @@ namespace Fenvalix.MainApp
                 _CurrentViewType = value;
                 switch (_CurrentViewType)
                 {
-                    case (EFormViewTypes.InfoRecord):
+                    case (EFormViewTypes.CommonForm):
                         DisplayButtonText = ShowSubjDetailsText;
                         EnableDisplayButton = _selectedSubject != null; 
                         break;
-                    case (EFormViewTypes.SubjectDetail):
+                    case (EFormViewTypes.DetailsForm):
                         DisplayButtonText = ShowInfoRecText;
                         EnableDisplayButton = true;
                         break;
@@ -276,19 +276,19 @@ namespace Fenvalix.MainApp
                     _selectedSubject = value;
                     RaisePropertyChanged("SelectedSubject");
                     //trigger subject detail page if user is already on the page
-                    if (_selectedSubject != null && _CurrentViewType == EFormViewTypes.SubjectDetail)
+                    if (_selectedSubject != null && _CurrentViewType == EFormViewTypes.DetailsForm)
                     {
                         // When the detail page is already open, picking another subject reloads it
                         // for that subject rather than leaving the old one on screen.
                         OpenFormDetailsCommand.Execute(null);
                     }
-                    else if (_CurrentViewType == EFormViewTypes.SubjectDetail) 
+                    else if (_CurrentViewType == EFormViewTypes.DetailsForm) 
                     {
                         // With no subject selected the detail page has nothing to show, so the
                         // panel goes back to the common form (index 0 of SupportedViews) and the
                         // view type resets to match.
                         SupportedViews[0].NavigateExecute();
-                        CurrentViewType = EFormViewTypes.InfoRecord;
+                        CurrentViewType = EFormViewTypes.CommonForm;
                     }
 
                 // The toggle button is enabled only while a subject is selected, just as the

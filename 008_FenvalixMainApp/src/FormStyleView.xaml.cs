@@ -95,7 +95,7 @@ namespace Fenvalix.MainApp
 
         private void ComboBox_PreviewKeyDown(object sender, KeyEventArgs e)
         {
-            var cb = sender as CynetraAutoCompleteEdit;
+            var cb = sender as ClzAutoCompleteEdit;
 
             // Escape is consumed only while the popup is open, so an Escape with the popup closed
             // still reaches parent handlers.
@@ -119,7 +119,7 @@ namespace Fenvalix.MainApp
 
             // Change notices are raised only for the Doc template level. Other levels edit without
             // raising them.
-            if (_ModelLevel != ETemplateLevelType.Doc) return;
+            if (_ModelLevel != ETemplateLevelType.Document) return;
 
             if (sender != null && sender is System.Windows.Controls.Control)
             {
@@ -127,13 +127,13 @@ namespace Fenvalix.MainApp
                 // Exact type checks are used, so subclasses of these editors produce no binding
                 // expression and never raise a notice. CheckBox, MemoEdit and DateEdit senders
                 // fall through the same way.
-                if (sender.GetType() == typeof(CynetraTextEdit))
+                if (sender.GetType() == typeof(ClzTextEdit))
                 {
-                    be = ((System.Windows.Controls.Control)(CynetraTextEdit)sender).GetBindingExpression(System.Windows.Controls.TextBox.TextProperty);
+                    be = ((System.Windows.Controls.Control)(ClzTextEdit)sender).GetBindingExpression(System.Windows.Controls.TextBox.TextProperty);
                 }
-                else if (sender.GetType() == typeof(CynetraAutoCompleteEdit))
+                else if (sender.GetType() == typeof(ClzAutoCompleteEdit))
                 {
-                    be = ((System.Windows.Controls.Control)(CynetraAutoCompleteEdit)sender).GetBindingExpression(System.Windows.Controls.TextBox.TextProperty);
+                    be = ((System.Windows.Controls.Control)(ClzAutoCompleteEdit)sender).GetBindingExpression(System.Windows.Controls.TextBox.TextProperty);
                 }
                 else if (sender.GetType() == typeof(AutoSuggestEdit))
                 {
@@ -166,24 +166,24 @@ namespace Fenvalix.MainApp
 
         private void FlexAutoCompleteEdit_SizeChanged(object sender, SizeChangedEventArgs e)
         {
-            if (sender != null && sender is DevExpress.Xpf.Editors.BaseEdit && sender.GetType() == typeof(CynetraFlexAutoCompleteEdit))
+            if (sender != null && sender is DevExpress.Xpf.Editors.BaseEdit && sender.GetType() == typeof(ClzFlexAutoCompleteEdit))
             {
                 // Only width changes regenerate the display text, because the fitted text depends
                 // on the available width alone.
                 if (e.WidthChanged == true)
                 {
-                    ((CynetraFlexAutoCompleteEdit)sender).RegenDisplayText();
+                    ((ClzFlexAutoCompleteEdit)sender).RegenDisplayText();
                 }
             }
         }
 
         private void TextEdit_SizeChanged(object sender, SizeChangedEventArgs e)
         {
-            if (sender != null && sender is DevExpress.Xpf.Editors.BaseEdit && sender.GetType() == typeof(CynetraFlexTextEdit))
+            if (sender != null && sender is DevExpress.Xpf.Editors.BaseEdit && sender.GetType() == typeof(ClzFlexTextEdit))
             {
                 if (e.WidthChanged == true)
                 {
-                    ((CynetraFlexTextEdit)sender).RegenDisplayText();
+                    ((ClzFlexTextEdit)sender).RegenDisplayText();
                 }
             }
         }

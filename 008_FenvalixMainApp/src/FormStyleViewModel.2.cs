@@ -12,11 +12,8 @@ using System.Dynamic;
 using System.Security.Policy;
 using DevExpress.Office.Utils;
 using Kjs.AppLife.Logging;
-using Fenvalix.Common.Utils;
 using Fenvalix.MainApp;
-using Fenvalix.ModelsVM;
 using static System.Windows.Forms.VisualStyles.VisualStyleElement.TrackBar;
-using Fenvalix.DataAccess.Utils;
 using System.Security.Cryptography;
 
 namespace Fenvalix.MainApp
@@ -49,13 +46,13 @@ namespace Fenvalix.MainApp
                         _CurrentSource = this._DataService.GetCurrentDocument().SOURCE;
                     else if (editorContext == EEditorContext.Source)
                         _CurrentSource = this._DataService.GetCurrentSource();
-                    else if (editorContext == EEditorContext.Researchtask)
+                    else if (editorContext == EEditorContext.Task)
                         _CurrentSource = this._DataService.GetCurrentResearchTask().Source;
                     break;
                 case ETemplateLevelType.Project:
                     _CurrentProject = this._DataService.GetCurrentProject();
                     break;
-                case ETemplateLevelType.ResearchObjective:
+                case ETemplateLevelType.Objective:
                     _CurrentObjective = this._DataService.GetCurrentResearchObjective();
                     break;
                 case ETemplateLevelType.ResearchTask:
@@ -240,7 +237,7 @@ namespace Fenvalix.MainApp
             if (_CurrentObjective != null)
             {
                 // Setup SourceSearchObjective content as necessary
-                if (level == ETemplateLevelType.ResearchObjective)
+                if (level == ETemplateLevelType.Objective)
                 {
                     FieldsCollection = this._DataService.GetCurrentResearchLayout(level).Fields;
                     ContentDataRecord = _DataService.SetupObjectiveContent(FieldsCollection, _CurrentObjective);
@@ -281,7 +278,7 @@ namespace Fenvalix.MainApp
                         FieldsCollection = this._DataService.GetCurrentSourceLayout().Fields;
                         ContentDataRecord = _CurrentSource.SourceContent.Records[0];
                     }
-                    else if (editorContext == EEditorContext.Researchtask)
+                    else if (editorContext == EEditorContext.Task)
                     {
                         FieldsCollection = this._DataService.GetResearchSourceLayout().Fields;
                         ContentDataRecord = _CurrentSource.SourceContent.Records[0];

@@ -35,7 +35,7 @@ namespace Fenvalix.MainApp
             foreach (FieldModelVM field in FieldsCollection)
                 switch (LevelType)
                 {
-                    case ETemplateLevelType.ResearchObjective:
+                    case ETemplateLevelType.Objective:
                         if (field.INFOTYPECODE == 130149338730928745) // Show Hidden objective
                         {
                             field.VALIDATION = "";
@@ -61,7 +61,7 @@ namespace Fenvalix.MainApp
             foreach (FormFieldModel field in FormFields)
                 switch (field.LevelType)
                 {
-                    case ETemplateLevelType.ResearchObjective:
+                    case ETemplateLevelType.Objective:
                         if (field.FieldModel.INFOTYPECODE == 130149338730928745) // Show Hidden objective
                         {
                             if (_CurrentObjective != null && _CurrentObjective.Project != null && _CurrentObjective.Project.HIDDEN)
@@ -188,7 +188,7 @@ namespace Fenvalix.MainApp
                     if (formField.FieldModel.AUTOFILL || formField.FieldModel.HISTORY)
                         formField.FillAutoCompletionSource(_DataService);
                     break;
-                case EInfoControlType.COMBOBOX:
+                case EInfoControlType.Combobox:
                     if (formField.FieldModel.CONSTRAINEDIT || (!formField.FieldModel.AUTOFILL && !formField.FieldModel.HISTORY))
                         formField.ControlName = "C" + field.INFODESCCODE.ToString();
                     else
@@ -203,16 +203,16 @@ namespace Fenvalix.MainApp
                 case EInfoControlType.COMBOBOX_EXCLUSIVE:
                     formField.ControlName = "M" + field.INFODESCCODE.ToString();
                     break;
-                case EInfoControlType.DISPLAYBOX:
+                case EInfoControlType.Label:
                     formField.ControlName = "L" + field.INFODESCCODE.ToString();
                     break;
                 case EInfoControlType.CHECKED_LISTBOX:
                     formField.ControlName = "M" + field.INFODESCCODE.ToString();
                     break;
-                case EInfoControlType.CHECKBOX:
+                case EInfoControlType.Checkbox:
                     formField.ControlName = "B" + field.INFODESCCODE.ToString();
                     break;
-                case EInfoControlType.CALENDAR:
+                case EInfoControlType.DateEditor:
                     formField.ControlName = "D" + field.INFODESCCODE.ToString();
                     break;
                 case EInfoControlType.NUMERIC_BOX:

@@ -20,8 +20,8 @@ namespace Fenvalix.MainApp
                         break;
                     // Non-physical types build the name from name1 alone, passing empty strings
                     // for the other parts.
-                    case ESubjectType.Organisational:
-                        contentRecord["ACTUALNAME"] = _DataService.BuildFullName(name1, "", "", "", ESubjectType.Organisational);
+                    case ESubjectType.Business:
+                        contentRecord["ACTUALNAME"] = _DataService.BuildFullName(name1, "", "", "", ESubjectType.Business);
                         break;
                     case ESubjectType.Postal:
                         contentRecord["ACTUALNAME"] = _DataService.BuildFullName(name1, "", "", "", ESubjectType.Postal);

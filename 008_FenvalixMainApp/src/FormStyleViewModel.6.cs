@@ -43,7 +43,7 @@ namespace Fenvalix.MainApp
             ContentDataRecord[fieldNo] = ffcMsg.Value;
 
             //Dealing with Subject Name in the form style tab
-            if (ViewModelLevel == ETemplateLevelType.Subject)
+            if (ViewModelLevel == ETemplateLevelType.Document)
             {
                 // Each subject type has its own set of InfoType codes for its name fields. An
                 // unknown subject type or code stores only the raw value and updates no name
@@ -180,7 +180,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case (ESubjectType.Alias):
+                    case (ESubjectType.Person):
                         switch(ffcMsg.InfoType)
                         {
                             // For Alias and Company, 79695149254341597 is the field edited first

@@ -34,7 +34,7 @@ namespace Fenvalix.MainApp
           // TypesAndTreatmentsUI and unknown contexts never update.
           ShouldUpdate = (_CurrentSource != null) && (FormFields != null);
           break;
-        case EEditorContext.SourceEditor:
+        case EEditorContext.Source:
           ShouldUpdate = (_CurrentSource != null) && (FormFields != null);
           break;
         case EEditorContext.CodeHierarchyPanel:
@@ -104,7 +104,7 @@ namespace Fenvalix.MainApp
     {
       // Applies only on a Detail-level panel, and only when the message targets this level and
       // editor context; every matching field is set.
-      if (ViewModelLevel == ETemplateLevelType.Detail)
+      if (ViewModelLevel == ETemplateLevelType.Details)
       {
         if (ViewModelLevel == msg.Level)
         {

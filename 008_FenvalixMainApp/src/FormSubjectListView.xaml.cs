@@ -182,11 +182,11 @@ namespace Fenvalix.MainApp
                     customSetting.Columns = null;
                 }
 
-                LogUtil.Log(string.Format("Deserializing Grid: SubjectListGrid Col 4 Sort: {0}", this.SubjectListGrid.Columns[4].AllowSorting.ToString()), ELogPriority.priLOW, null);
+                LogUtil.Log(string.Format("Deserializing Grid: SubjectListGrid Col 4 Sort: {0}", this.SubjectListGrid.Columns[4].AllowSorting.ToString()), ELogPriority.Information, null);
             }
             catch (Exception e)
             {
-                LogUtil.Log("Deserialize failed.", ELogPriority.priERROR, null);
+                LogUtil.Log("Deserialize failed.", ELogPriority.Error, null);
                 LogUtil.LogException(e);
             }
         }
@@ -331,8 +331,8 @@ namespace Fenvalix.MainApp
                     LoadFormDetailsDataMessage jumpMessage = new LoadFormDetailsDataMessage()
                     {
                         DetailRecordIdx = ((FormInfoViewModel)DataContext).SubjectCollection.IndexOf(SubjectListGrid.SelectedItem),
-                        Level = ETemplateLevelType.Subject,
-                        EditorContext = EEditorContext.FormEdit,
+                        Level = ETemplateLevelType.Document,
+                        EditorContext = EEditorContext.Document,
                         IsNew = false,
                     };
 

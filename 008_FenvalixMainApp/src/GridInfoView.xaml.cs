@@ -27,7 +27,7 @@ namespace Fenvalix.MainApp
         {
             // A fresh id per instance lets log lines from different panels be told apart.
             _GridInfoViewGuid = Guid.NewGuid();
-            LogUtil.Log(string.Format("GridInfoView {0} constructed.", _GridInfoViewGuid.ToString()), ELogPriority.Normal);
+            LogUtil.Log(string.Format("GridInfoView {0} constructed.", _GridInfoViewGuid.ToString()), ELogPriority.Information);
             InitializeComponent();
 
             _DocCommonView = new DocCommonView();
@@ -74,10 +74,10 @@ namespace Fenvalix.MainApp
                 return;
             }
 
-            LogUtil.Log(string.Format("GridInfoView {0} FillContentFrames.", _GridInfoViewGuid.ToString()), ELogPriority.Normal);
+            LogUtil.Log(string.Format("GridInfoView {0} FillContentFrames.", _GridInfoViewGuid.ToString()), ELogPriority.Information);
 
             // Form template loads are left to FormInfoView.
-            if (nm.TemplateFormatType == ETemplateFormatType.Grid)
+            if (nm.TemplateFormatType == ETemplateFormatType.Spreadsheet)
             {
                 if (_DocCommonView != null)         // Common panel is always visible for grid types.
                 {

@@ -66,7 +66,7 @@ namespace Fenvalix.MainApp
 
         private void RefreshSubjDocLink(RefreshSubjDocLinkMessage msg)
         {
-            if (msg.TemplateType == ETemplateFormatType.NarrativeGrid)
+            if (msg.TemplateType == ETemplateFormatType.Form)
             {
                 // Resorting rebuilds the row mapping and can move the grid's selection, so it must
                 // run before the selection is set from the message below.
@@ -128,7 +128,7 @@ namespace Fenvalix.MainApp
         {
             if (msg == "SAVING CURRENT DOCUMENT" || msg == "SERIALIZE DOCUMENT GRIDS")
             {
-                LogUtil.Log(String.Format("GridStylePageView {0} serializing grid (save doc msg).", _GridStylePageViewGuid.ToString()), ELogPriority.Debug);
+                LogUtil.Log(String.Format("GridStylePageView {0} serializing grid (save doc msg).", _GridStylePageViewGuid.ToString()), ELogPriority.Information);
                 SerializeGrid();
             }
             if (msg == "CHECK FOR SIZE CHANGE OF GRID")
@@ -173,7 +173,7 @@ namespace Fenvalix.MainApp
             (this.DataContext as GridStylePageViewModel).LoadHeaderBands(PageNumber);
 
             // apply custom column sorting for columns with comparers
-            foreach (CynetraDXColumn clzcol in DetailGrid.Columns)
+            foreach (ClzDXColumn clzcol in DetailGrid.Columns)
             {
                 // Only columns that have a registered comparer are switched to custom sorting, and
                 // OnCustomColumnSort uses the same lookup, so the two must agree on FieldName.
@@ -494,11 +494,11 @@ namespace Fenvalix.MainApp
         {
             if (sender != null &&
                 sender is BaseEdit &&
-                sender.GetType() == typeof(CynetraFlexTextEdit))
+                sender.GetType() == typeof(ClzFlexTextEdit))
             {
                 if (e.WidthChanged)
                 {
-                    ((CynetraFlexTextEdit)sender).RegenDisplayText();   // DisplayText auto-updating upon sizechange.
+                    ((ClzFlexTextEdit)sender).RegenDisplayText();   // DisplayText auto-updating upon sizechange.
                 }
             }
         }
@@ -510,10 +510,10 @@ namespace Fenvalix.MainApp
         private void TableView_GetActiveEditorNeedsKey(object sender, GetActiveEditorNeedsKeyEventArgs e)
         {
             // An exact type match is used here, so classes derived from
-            // CynetraAutoCompleteEditBase skip this block.
-            if (e.TemplateChild.GetType() == typeof(CynetraAutoCompleteEditBase))
+            // ClzAutoCompleteEditBase skip this block.
+            if (e.TemplateChild.GetType() == typeof(ClzAutoCompleteEditBase))
             {
-                CynetraAutoCompleteEditBase combo = (CynetraAutoCompleteEditBase)e.TemplateChild;
+                ClzAutoCompleteEditBase combo = (ClzAutoCompleteEditBase)e.TemplateChild;
                 if (e.Key == Key.Tab)  // Tab key indicates exit from this editor move to the next one
                 {
                     if (combo.IsPopupOpen && combo.PopupElement != null && combo.PopupElement is GridControl)
@@ -576,7 +576,7 @@ namespace Fenvalix.MainApp
 
          private void PART_Editor_PreviewGotKeyboardFocus(object sender, KeyboardFocusChangedEventArgs e)
         { 
-            CynetraAutoCompleteEditBase combo = sender as CynetraAutoCompleteEditBase;
+            ClzAutoCompleteEditBase combo = sender as ClzAutoCompleteEditBase;
             // The editor is remembered here so that the mouse-up which follows the focus change
             // runs SelectAll only once. The Add runs even when the sender is not an auto-complete
             // editor, which adds null.
@@ -585,7 +585,7 @@ namespace Fenvalix.MainApp
 
         private void PART_Editor_PreviewMouseUp(object sender, MouseButtonEventArgs e)
         {
-            CynetraAutoCompleteEditBase combo = sender as CynetraAutoCompleteEditBase;
+            ClzAutoCompleteEditBase combo = sender as ClzAutoCompleteEditBase;
             if (EditorsToFocus.Contains(combo))
             {
                 EditorsToFocus.Remove(combo);
@@ -724,13 +724,13 @@ namespace Fenvalix.MainApp
                     {
                         ResortLinks = false,
                         SelectSubjectID = ((ExpandoVM)DetailGrid.SelectedItem).SubjectID,
-                        TemplateType = ETemplateFormatType.NarrativeGrid
+                        TemplateType = ETemplateFormatType.Form
                     };
                     Messenger.Default.Send(msg);
                 }
                 else
                 {
-                    LogUtil.Log("DetailGridItem null and action skipped.", ELogPriority.Debug);
+                    LogUtil.Log("DetailGridItem null and action skipped.", ELogPriority.Information);
                 }
             }
         }

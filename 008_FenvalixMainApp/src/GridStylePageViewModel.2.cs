@@ -1,8 +1,6 @@
 using System;
 using DevExpress.Mvvm;
 using Fenvalix.Common;
-using static Fenvalix.Common.ColumnLayoutCommon;
-using static Fenvalix.Common.FenvalixGlobalConstants;
 using Fenvalix.DataService;
 using System.Collections.Generic;
 using Fenvalix.DataService.Wrappers;
@@ -118,11 +116,11 @@ namespace Fenvalix.MainApp
           // refresh the assigned/asserted grid view if open, unselect/remove row that was just unlinked
           Messenger.Default.Send(new RefreshAssertedTreesMessage()
 						{
-							TargetClass = EAssertedTargetClass.ATClose,
+							TargetClass = EAssertedTargetClass.Undefined,
             });
           Messenger.Default.Send(new RefreshAssertedTreesMessage()
 						{
-							TargetClass = EAssertedTargetClass.DAFull,
+							TargetClass = EAssertedTargetClass.Undefined,
             });
         }
       }

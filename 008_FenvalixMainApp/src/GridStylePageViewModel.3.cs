@@ -12,7 +12,6 @@ using DevExpress.Xpf.Bars;
 using DevExpress.Xpf.PivotGrid;
 using DevExpress.Xpf.Printing;
 
-using Fenvalix.Common.Engines;
 
 
 namespace Fenvalix.MainApp
@@ -25,7 +24,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void NewSubjDocLink(NewSubjDocLinkMessage msg)
         {
-            if (ContentDataSet != null && _DataService.CurrentTemplateFormat() == ETemplateFormatType.Table)
+            if (ContentDataSet != null && _DataService.CurrentTemplateFormat() == ETemplateFormatType.Spreadsheet)
             {
                 var lastModel = ((dynamic)ContentDataSet[ContentDataSet.Count - 1]).Model;
                 // Assumes ContentDataSet is non-empty; with zero rows the index Count - 1 is -1

@@ -7,38 +7,17 @@ using Fenvalix.DataService;
 using Fenvalix.DataAccess;
 using Fenvalix.AccessSupport;
 using Microsoft.Win32;
-using Fenvalix.Common.Language.Lookups;
-using Fenvalix.Common.Templates;
 using DevExpress.Xpf.Export;
 using DevExpress.XtraPrinting;
 using Fenvalix.ReportService;
-using Fenvalix.DataAccess.ModificationTypes;
-using Fenvalix.Common.Enums;
-using Fenvalix.MainApp.UserData.ClockPages;
-using Fenvalix.MainApp.UserData.DocPages;
 using DevExpress.Data;
-using Fenvalix.MainApp.UserData.SocialRing.GenealogyProcessors;
-using Fenvalix.Models.SharingData;
-using Fenvalix.Models.DocSavedViewModels;
 using DevExpress.Xpf.Core;
 using DevExpress.XtraRichEdit.Layout;
 using WindowsInput;
 using WindowsInput.Native;
 using DevExpress.Xpf.Docking;
-using Fenvalix.Common.Templates.ReportTemplate;
 using DevExpress.Xpf.Bars;
-using Fenvalix.Common.Language;
-using Fenvalix.MainApp.UserData;
-using Fenvalix.Common.Templates.GridStyleTemplate;
-using Fenvalix.MainApp.UserData.Relations;
-using static Fenvalix.Common.Language.LanguageConstant;
-using Fenvalix.Models.AccessoryData;
-using Fenvalix.MainApp.UserData.GridStylePages;
 using DevExpress.Xpf.Editors.Popups;
-using Fenvalix.MainApp.UserData.Event;
-using ConverterRow = Fenvalix.Common.Interfaces.ConverterRow;
-using Fenvalix.Common.Interfaces;
-using Fenvalix.Models.SkippedItemModels;
 
 namespace Fenvalix.MainApp
 {
@@ -83,7 +62,7 @@ namespace Fenvalix.MainApp
                             SelectedSubject["Name3"],
                             SelectedSubject["Name4"]);
                         break;
-                    case ESubjectType.Organisation:
+                    case ESubjectType.Business:
                         SelectedSubject["Name1"] = string.Copy(SelectedSubject.Surname);
                         SelectedSubject["NAME"] = SelectedSubject["Name1"];
                         // Two spaces separate the name from the bracketed id, e.g. "Parish Church

@@ -18,8 +18,6 @@ using Fenvalix.DataService;
 using Fenvalix.Common;
 using DevExpress.Spreadsheet;
 using DevExpress.Xpf.Spreadsheet;
-using Fenvalix.Window.Utilities;
-using Fenvalix.Models.Models;
 
 using DevExpress.Xpf.ReportDesigner;
 using DevExpress.XtraReports.UI;
@@ -60,7 +58,7 @@ namespace Fenvalix.MainApp
                     if (colLeaving.LookupTableType == EValueLookupTable.Dates)
                     {
                         int monthIx = 0;
-                        EDateLanguage lang = EDateLanguage.English;
+                        EDateLanguage lang = EDateLanguage.dlEnglish;
                         // The grid binds columns as "RowData.Row.<key>", so the prefix is stripped
                         // to get the subject's own field key.
                         var keyStr = colLeaving.FieldName.Replace("RowData.Row.", "");
@@ -69,9 +67,9 @@ namespace Fenvalix.MainApp
                             // A month already stored as a three-letter English abbreviation is
                             // left as it is. A longer English name or any other language is
                             // rewritten in English.
-                            if ((lang != EDateLanguage.English) || (SelectedSubject[keyStr].Length > 3))
+                            if ((lang != EDateLanguage.dlEnglish) || (SelectedSubject[keyStr].Length > 3))
                             {
-                                lang = EDateLanguage.English;
+                                lang = EDateLanguage.dlEnglish;
                                 SelectedSubject[keyStr] = ClzDateResources.GetMonthAbbr(monthIx, lang);
                             }
                         }

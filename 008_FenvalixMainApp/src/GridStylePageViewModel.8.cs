@@ -5,10 +5,8 @@ using DevExpress.Xpf.Grid;
 using Fenvalix.MainApp;
 using Fenvalix.DataService;
 using Fenvalix.DataAccess;
-using Fenvalix.DataService.ViewModel;
 using DevExpress.Mvvm.UI;
 using DevExpress.Xpf.Docking;
-using static Fenvalix.AccessSupport.DataModeAccess;
 using DevExpress.Xpf.Printing;
 using System.Windows;
 using DevExpress.Utils;
@@ -21,7 +19,6 @@ using DevExpress.Xpf.ReportDesigner;
 using DevExpress.Xpf.Printing.Xps;
 using DevExpress.Xpf.PropertyGrid;
 using System.Windows.Threading;
-using Fenvalix.MainApp.UI;
 using Fenvalix.AccessSupport;
 
 namespace Fenvalix.MainApp
@@ -55,8 +52,8 @@ namespace Fenvalix.MainApp
             // and ROWHEADER unchanged but still raises the change notification.
             switch ((ESubjectType)((ExpandoVM)_selectedSubject).SubjectType)
             {
-                case ESubjectType.Individual:
-                    SelectedSubject["NAME"] = _DataService.BuildFullName(name1, name2, name3, name4, ESubjectType.Individual);  // re-calculate full name
+                case ESubjectType.Person:
+                    SelectedSubject["NAME"] = _DataService.BuildFullName(name1, name2, name3, name4, ESubjectType.Person);  // re-calculate full name
                     // NAME is assigned first because the header reads it back. The format puts two
                     // spaces before the bracketed id, e.g. "Smith, John  [42]".
                     SelectedSubject["ROWHEADER"] = String.Format("{0}  [{1}]", SelectedSubject["NAME"], subjectID);

@@ -338,7 +338,7 @@ namespace Fenvalix.MainApp
 
                 // Any column that offers suggestions gets a completion source. AutoFillList holds
                 // the names from that source, and it is left empty when the source is null.
-                if (column.CtrlType == EInfoControlType.ComboBox || column.Constrained || column.AutoFill
+                if (column.CtrlType == EInfoControlType.Combobox || column.Constrained || column.AutoFill
                             || column.History)
                 {
                     column.Source = this._DataService.GetAutoCompletionSource(selField.INFOTYPECODE, (EValueLookupTable)((int)selField.TABLENAMEID),
@@ -355,9 +355,9 @@ namespace Fenvalix.MainApp
                 }
                 // This check must come after the source is loaded. A text box with autofill or
                 // history is turned into a combo box so it can show the suggestion list.
-                if (column.CtrlType == EInfoControlType.TextBox && (column.AutoFill || column.History))
+                if (column.CtrlType == EInfoControlType.Editbox && (column.AutoFill || column.History))
                 {
-                    column.CtrlType = EInfoControlType.ComboBox;
+                    column.CtrlType = EInfoControlType.Combobox;
                 }
                 column.CellTemplateSelector = new EditorTemplateSelector();
 
@@ -389,7 +389,7 @@ namespace Fenvalix.MainApp
                                 break;
                         }
                         break;
-                    case ESortType.SortByNumericText:
+                    case ESortType.stLeadingDigits:
                         SortComparers.Add(new SortComparer
                         { Comparer = new MappedNumericTextComparer(column.FieldName), PropertyName = "RowData.Row." + column.FieldName });
                         break;
@@ -397,12 +397,12 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                LogUtil.Log($"Missing data for field while building grid columns", ELogPriority.EXCEPTION);
+                LogUtil.Log($"Missing data for field while building grid columns", ELogPriority.Error);
             }
 
-            if (column.CtrlType == EInfoControlType.defaultType)
+            if (column.CtrlType == EInfoControlType.Undefined)
             {
-                LogUtil.Log($"Missing data for field while building grid columns:  {column.HeaderText}", ELogPriority.EXCEPTION);
+                LogUtil.Log($"Missing data for field while building grid columns:  {column.HeaderText}", ELogPriority.Error);
             }
         }
 

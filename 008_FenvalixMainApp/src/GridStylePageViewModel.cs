@@ -200,7 +200,7 @@ namespace Fenvalix.MainApp
             // The Guid only tags log lines, so construction can be matched with later entries for
             // the same instance.
             _GridStylePageVMGuid = Guid.NewGuid();
-            LogUtil.Log(string.Format("GridStylePageVM {0} constructed.", _GridStylePageVMGuid.ToString()), ELogPriority.LOW);
+            LogUtil.Log(string.Format("GridStylePageVM {0} constructed.", _GridStylePageVMGuid.ToString()), ELogPriority.Information);
             _DataService = dataService;
             DialogService = dialogService;
             _ConfigService = configService;

@@ -28,7 +28,7 @@ namespace Fenvalix.MainApp
             this._DataService = dataService;
             this._DialogService = dialogService;
             _GridStyleVMGuid = Guid.NewGuid();
-            LogUtil.Log(String.Format("GridStyleVM {0} constructed.", _GridStyleVMGuid.ToString()), ELogPriority.LogAll, null);
+            LogUtil.Log(String.Format("GridStyleVM {0} constructed.", _GridStyleVMGuid.ToString()), ELogPriority.Information, null);
                                                 
             this.ActivePageViewModel = null;
             RefreshData();

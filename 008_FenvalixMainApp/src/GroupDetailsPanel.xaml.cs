@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using Fenvalix.Common;
-using Fenvalix.MainApp.CommonControls;
 using Fenvalix.Models;
 
 namespace Fenvalix.MainApp

@@ -60,7 +60,7 @@ namespace Fenvalix.MainApp
             //This will intercept a screen change request for the homepage.
             //Normally, this thing just jumps to the last active view displayed rather than going thru
             //the button phase, but I have made provision for it to display a view supplied as part of the message.
-            if (msg.NewValue == EClzScreenTypes.HOME && (((HomePageViewModel)this.DataContext).SupportedViews.Count > 0) && (HomeContentFrame.Content != null))
+            if (msg.NewValue == EClzScreenTypes.Home && (((HomePageViewModel)this.DataContext).SupportedViews.Count > 0) && (HomeContentFrame.Content != null))
             {
                 LogUtil.Log(String.Format("HomeContent navigating to view {0}   Last view: {1}", msg.ForceView.ToString(), _LastSupportedView.ToString()));
                 // A non-negative ForceView indexes SupportedViews directly; it must be below
@@ -73,7 +73,7 @@ namespace Fenvalix.MainApp
                     Application.Current.Dispatcher.InvokeAsync(() => { SetLastFocus(); }, DispatcherPriority.Background);
                 }
             }
-            else if (msg.NewValue == EClzScreenTypes.HOME) 
+            else if (msg.NewValue == EClzScreenTypes.Home) 
                 ((HomePageViewModel)this.DataContext).SetupSupportedViews();
         }
 

@@ -156,7 +156,7 @@ namespace Fenvalix.MainApp
         public HomePageViewModel(IDataService dataService, IFenvalixDialogService dialogService,
             IConfigService configService, IBackupService backupService, INewsService newsService)
         {
-            NavClass = ENavigation_Class.HOMEPAGE;
+            NavClass = ENavigation_Class.ncHome;
 
             _DataService = dataService;
             _DialogService = dialogService;
@@ -165,7 +165,7 @@ namespace Fenvalix.MainApp
             _NewsService = newsService;
 
 
-            _DataService.SetDatabaseType(EDatabaseType.FENVALIX);
+            _DataService.SetDatabaseType(EDatabaseType.SQLiteClz4);
             _MRUList = _DataService.GetMostRecentFiles();
             _IsContentPrepared = false;
             #region commands defined here
@@ -370,10 +370,10 @@ namespace Fenvalix.MainApp
             {
                 switch (_ConfigService.GetOptions().BackupDBonAppExit)
                 {
-                    case EBackupOnDBClose.DECLINED:
+                    case EBackupOnDBClose.None:
                         performBackup = false;
                         break;
-                    case EBackupOnDBClose.PROMPT:
+                    case EBackupOnDBClose.Ask:
                         if (_DialogService.ShowYesNoMessage(
                             $"Backup the {currentFileName} database file?", "Backup Requested",
                             MessageBoxButtonDefault.Button1))
@@ -381,7 +381,7 @@ namespace Fenvalix.MainApp
                             performBackup = true;
                         }
                         break;
-                    case EBackupOnDBClose.PERFORM:
+                    case EBackupOnDBClose.Always:
                         performBackup |= doBackupConfirmed;
                         break;
                     default:
@@ -584,9 +584,9 @@ namespace Fenvalix.MainApp
             {
                 switch (_ConfigService.GetOptions().BackupDBonClose)
                 {
-                    case EBackupOnDBClose.DECLINED:
+                    case EBackupOnDBClose.None:
                         break;
-                    case EBackupOnDBClose.PROMPT:
+                    case EBackupOnDBClose.Ask:
                         if (_DialogService.ShowYesNoMessage(
                             $"Backup the {_currentDbPath} database file?", "Backup Requested",
                             MessageBoxButtonDefault.Button1))
@@ -594,7 +594,7 @@ namespace Fenvalix.MainApp
                             PerformBackup(_currentDbPath);
                         }
                         break;
-                    case EBackupOnDBClose.PERFORM:
+                    case EBackupOnDBClose.Always:
                         PerformBackup(_currentDbPath);
                         break;
                     default:
@@ -675,7 +675,7 @@ namespace Fenvalix.MainApp
                 //   Check the number of backups, delete oldest if necessary.
 
 
-                _BackupService.StartZipAction(dbPath, backupPath + destFilename, EBackupSvcOperation.BACKUP);
+                _BackupService.StartZipAction(dbPath, backupPath + destFilename, EBackupSvcOperation.Backup);
             }
             catch (Exception e)
             {
@@ -694,7 +694,7 @@ namespace Fenvalix.MainApp
         /// <param name="obj"></param>
         private void BackupOperationCompleted(BackupSvcResultMessage obj)
         {
-            if (obj.OperationType != EBackupSvcOperation.BACKUP)
+            if (obj.OperationType != EBackupSvcOperation.Backup)
                 return;
 
             try
@@ -774,7 +774,7 @@ namespace Fenvalix.MainApp
 
         private void OnScreenChange(ScreenChangeMessage msg)
         {
-            if (msg.NewValue == EClzScreenTypes.STARTUPWELCOME)
+            if (msg.NewValue == EClzScreenTypes.Home)
             {
                 if (!_IsContentPrepared)
                 {
@@ -786,7 +786,7 @@ namespace Fenvalix.MainApp
                 {
                     _InitialDisplay = false;
                     Messenger.Default.Send(new InitialDisplayMessage
-                        { ScreenType = EClzScreenTypes.STARTUPWELCOME });
+                        { ScreenType = EClzScreenTypes.Home });
                 }
 
 

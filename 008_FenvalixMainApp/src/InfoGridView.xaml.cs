@@ -46,7 +46,7 @@ namespace Fenvalix.MainApp
         {
             // Every open grid gets this broadcast, so it acts only when both the list kind and its
             // own screen type match.
-            if (obj.ListType == EListControlTypes.InfoGrid && obj.ChildListType == this.MyScreenType)
+            if (obj.ListType == EListControlTypes.Grid && obj.ChildListType == this.MyScreenType)
             {
                 if (childInfoGrid is not null)
                 {
@@ -65,9 +65,9 @@ namespace Fenvalix.MainApp
                 // other context ignores the message.
                 switch (msg.EditorContext)
                 {
-                    case EEditorContext.Editor_Documents:
-                    case EEditorContext.Editor_Sources:
-                    case EEditorContext.Editor_Repositories:
+                    case EEditorContext.Document:
+                    case EEditorContext.Source:
+                    case EEditorContext.Repository:
                         var hCol = childInfoGrid.Columns["RowData.Row.HIDDEN"];
 
                         // When the grid has no HIDDEN column neither branch runs, so no filter is
@@ -99,7 +99,7 @@ namespace Fenvalix.MainApp
 
             if (childInfoGrid is null || childInfoGrid.Columns is null || colSettings is null)
             {
-                LogUtil.Log("InfoGridView.UpdateColumnSettingsFromCurrent:  Returned empty col set due to null childInfoGrid or colSettings", Common.ELogPriority.High);
+                LogUtil.Log("InfoGridView.UpdateColumnSettingsFromCurrent:  Returned empty col set due to null childInfoGrid or colSettings", Common.ELogPriority.Warning);
                 return newColSet;
             }
 
@@ -217,11 +217,11 @@ namespace Fenvalix.MainApp
             FieldName = "RowData.Row." + FieldName;
             switch (SortComparerType)
             {
-                case ESortComparerType.NumericTextA:
+                case ESortComparerType.NumericTextAltID:
                     SortComparers.Add(new SortComparer() { Comparer = new NumericTextAComparer(), PropertyName = FieldName });
                     sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.NumericTextU:
+                case ESortComparerType.NumericTextUID:
                     SortComparers.Add(new SortComparer() { Comparer = new NumericTextUComparer(), PropertyName = FieldName });
                     sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     break;
@@ -231,7 +231,7 @@ namespace Fenvalix.MainApp
                     break;
                 // Which event comparer applies is chosen by the field's prefix; an event field
                 // that fits none of them gets no comparer and keeps the Default sort mode.
-                case ESortComparerType.Event:
+                case ESortComparerType.EventDate:
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.EVENT1"))
                     {
                         SortComparers.Add(new SortComparer() { Comparer = new Event1DateComparer(), PropertyName = FieldName });
@@ -254,11 +254,11 @@ namespace Fenvalix.MainApp
                     }
 
                     break;
-                case ESortComparerType.Subject:
+                case ESortComparerType.SubjectName:
                     SortComparers.Add(new SortComparer() { Comparer = new SubjectNameComparer(), PropertyName = FieldName });
                     sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.DateCreatedOrUpdated:
+                case ESortComparerType.DateTime:
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.CREATE"))
                     {
                         SortComparers.Add(new SortComparer() { Comparer = new CreatedDateComparer(), PropertyName = FieldName });
@@ -365,7 +365,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", Common.ELogPriority.Medium);
+                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", Common.ELogPriority.Information);
                 LogUtil.LogException(ex);
             }
 

@@ -662,7 +662,7 @@ namespace Fenvalix.MainApp
             // refresh for any other listed type updates only the top-level counts; any other
             // message is ignored.
             if ( (action == "REFRESH THE SUBJECTS LIST" && _focusDataType == EFocusDataType.Subject)
-                || (action == "REFRESH THE DOCUMENTS LIST" && _focusDataType == EFocusDataType.Document)
+                || (action == "REFRESH THE DOCUMENTS LIST" && _focusDataType == EFocusDataType.InfoRecord)
                 || (action == "REFRESH THE SOURCES LIST" && _focusDataType == EFocusDataType.Source)
                 || (action == "REFRESH THE REPOSITORIES LIST" && _focusDataType == EFocusDataType.Repository)
                 || (action == "REFRESH THE PROJECTS LIST" && _focusDataType == EFocusDataType.Project) )
@@ -717,7 +717,7 @@ namespace Fenvalix.MainApp
                     // its value.
                     this.TreeMapToolTipPattern = "{L}: Used by {V} subjects";
                     break;
-                case EFocusDataType.Document:
+                case EFocusDataType.InfoRecord:
                     this.TreeMapItems = _DataService.GetInfoRecMapCounts(0);
                     this.TreeMapDesc = string.Format($"(The graphic below shows the most frequently used Information Record types.)");
                     this.TreeMapToolTipPattern = "{L}: {V} Information Records";
@@ -826,10 +826,10 @@ namespace Fenvalix.MainApp
 
                         this.RaisePropertiesChanged(nameof (SubjectTypeCollection));
                         break;
-                    case EFocusDataType.Document:
+                    case EFocusDataType.InfoRecord:
                         this.MediaCount = _DataService.GetDataAccess().GetCount<MEDIA>();
                         var typePhotoUsage = _DataService.GetDataAccess().GetMediaPhotoCount();
-                        var typeDocUsage = _DataService.GetDataAccess().GetMediaUseageByType((int)ERecordType.InfoRecord);
+                        var typeDocUsage = _DataService.GetDataAccess().GetMediaUseageByType((int)EMediaOwnerType.DOCUMENT);
 
                         // The data access results may hold null totals, which are shown as zero.
                         this.MediaInPhotos = (long)(typePhotoUsage.TotalMedia ?? 0);
@@ -861,7 +861,7 @@ namespace Fenvalix.MainApp
                         // gives 75.
                         this.SrcUsedPercent = _sourceCount > 0 ? (int)(Math.Round(((float)this.SrcUsedCount / (float)_sourceCount * 100.0))) : 0;
 
-                        var typeSrcUsage = _DataService.GetDataAccess().GetMediaUseageByType((int)ERecordType.Source);
+                        var typeSrcUsage = _DataService.GetDataAccess().GetMediaUseageByType((int)EMediaOwnerType.SOURCE);
                         this.MediaSrcLinks = (long)(typeSrcUsage.TotalMediaLinks ?? 0);
                         this.SrcWithMediaLinks = (long)(typeSrcUsage.TotalDocs ?? 0);
 
@@ -878,7 +878,7 @@ namespace Fenvalix.MainApp
                     case EFocusDataType.Repository:
                         this._reposInfoSeries = new ObservableCollection<InfoSeries>();
 
-                        var typeReposUsage = _DataService.GetDataAccess().GetMediaUseageByType((int)ERecordType.Repository);
+                        var typeReposUsage = _DataService.GetDataAccess().GetMediaUseageByType((int)EMediaOwnerType.REPOSITORY);
                         this.MediaReposLinks = (long)(typeReposUsage.TotalMediaLinks ?? 0);
                         this.ReposWithMediaLinks = (long)(typeReposUsage.TotalDocs ?? 0);
                         InfoSeries ds3 = new InfoSeries();

@@ -94,7 +94,7 @@ namespace Fenvalix.MainApp
             (this.Content as FrameworkElement).LayoutTransform = new System.Windows.Media.ScaleTransform(_zoomScale, _zoomScale);
 
             switch (linkMode)
-            {   case ELinkMode.ToDocument:
+            {   case ELinkMode.DocumentSubject:
                     Title = "Select subject to link to document";
                     break;
 

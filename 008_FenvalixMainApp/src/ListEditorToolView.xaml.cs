@@ -53,11 +53,11 @@ namespace Fenvalix.MainApp
 		/// </summary>
 		private void searchTextBox_GotFocus(object sender, RoutedEventArgs e)
 		{
-			((ListEditorToolViewModel)DataContext).ListEditorMode = EListEditorMode.Search;
+			((ListEditorToolViewModel)DataContext).ListEditorMode = EListEditorMode.SEARCHTEXT;
 		}
 		private void templatesCombo_GotFocus(object sender, RoutedEventArgs e)
 		{
-			((ListEditorToolViewModel)DataContext).ListEditorMode = EListEditorMode.Template;
+			((ListEditorToolViewModel)DataContext).ListEditorMode = EListEditorMode.SELECTEDTEMPLATE;
 		}
 
 		private void tblview_ShowingEditor(object sender, ShowingEditorEventArgs e)

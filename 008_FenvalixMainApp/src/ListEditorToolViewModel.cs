@@ -45,7 +45,7 @@ namespace Fenvalix.MainApp
             TemplateList = _DataService.GetTemplateList();
             ContentTextList = null;
             FieldsTreeEnabled = true;
-            ListEditorSearchMode = EListEditorSearchMode.AnyMatches;
+            ListEditorSearchMode = EListEditorSearchMode.Contains;
 
             _selectedTextItems.CollectionChanged += _selectedTextItems_CollectionChanged;
             ShowAddRow = false;            
@@ -101,10 +101,10 @@ namespace Fenvalix.MainApp
                     // mode. That mode change runs ProcessModeChange, which sets this property back
                     // to null through its own setter, so the field is assigned to value again
                     // afterwards.
-                    if (ListEditorMode == EListEditorMode.SearchResults)
+                    if (ListEditorMode == EListEditorMode.SEARCHTEXT)
                     {
                         //need to wait until data content has been loaded before allowing a selection switch.
-                        ListEditorMode = EListEditorMode.PickList;
+                        ListEditorMode = EListEditorMode.ALLTEMPLATES;
                         _selectedListTreeItem = value;
                     }
 
@@ -126,18 +126,18 @@ namespace Fenvalix.MainApp
                     UpdateContentList(true);
                     if (_selectedListTreeItem != null)
                     {
-                        if (ListEditorMode != EListEditorMode.SearchResults)
+                        if (ListEditorMode != EListEditorMode.SEARCHTEXT)
                         {
                             // Items with InfoTypeCode 0 or below are read-only group nodes.
                             // Editing is disabled and no add row is offered for them.
                             AllowContentEditing = _selectedListTreeItem.InfoTypeCode > 0;
                             switch ((EContentListTable)_selectedListTreeItem.ListTableType)
                             {
-                                case EContentListTable.Subject:
+                                case EContentListTable.SUBJECT:
                                 case EContentListTable.Sources:
-                                case EContentListTable.Common:
-                                case EContentListTable.Details:
-                                case EContentListTable.Quotes:
+                                case EContentListTable.DOCUMENTCOMMONCONTENT:
+                                case EContentListTable.DOCUMENTDETAILSCONTENT:
+                                case EContentListTable.SOURCEFIELDCONTENT:
                                 case EContentListTable.Documents:
                                     // These table types never show an add row. The add command
                                     // also refuses Subject through its own check.
@@ -148,7 +148,7 @@ namespace Fenvalix.MainApp
                                 case EContentListTable.NamesWithAlias:
                                 case EContentListTable.Roles:
                                 case EContentListTable.ListValue:
-                                case EContentListTable.Places:
+                                case EContentListTable.PLACEPART:
                                 case EContentListTable.RoleSequence:
                                 case EContentListTable.EventType:
                                 case EContentListTable.Calendar:
@@ -182,7 +182,7 @@ namespace Fenvalix.MainApp
              if (value != _selectedTemplateType)
                 {
                         _selectedTemplateType = value;                        
-                        if ((_listEditorMode == EListEditorMode.TemplateEdit) && (_selectedTemplateType != null))
+                        if ((_listEditorMode == EListEditorMode.SELECTEDTEMPLATE) && (_selectedTemplateType != null))
                             LoadTemplateTreeData(_selectedTemplateType.ID);
                     }
                     RaisePropertiesChanged(nameof(SelectedTemplateType));
@@ -229,7 +229,7 @@ namespace Fenvalix.MainApp
                     ProcessModeChange();
 
                 ShowAddRow = false;
-                if ((value != EListEditorMode.SearchResults) && (_selectedListTreeItem != null))
+                if ((value != EListEditorMode.SEARCHTEXT) && (_selectedListTreeItem != null))
                     ShowAddRow = _selectedListTreeItem.InfoTypeCode > 0;               
 
                 RaisePropertyChanged(nameof(ListEditorMode));
@@ -417,7 +417,7 @@ namespace Fenvalix.MainApp
 
         private void ExecuteDisplayDuplicatesCommand()
         {
-            ListEditorMode = EListEditorMode.Duplicates;
+            ListEditorMode = EListEditorMode.DUPLICATES;
             ShowAddRow = false;
             AllowContentEditing = true;
             BuildDuplicateContentList();
@@ -429,7 +429,7 @@ namespace Fenvalix.MainApp
         }
         private void ExecuteDisplayOrphansCommand()
         {
-            ListEditorMode = EListEditorMode.Orphans;
+            ListEditorMode = EListEditorMode.ORPHANS;
             ShowAddRow = false;
             AllowContentEditing = true;
             BuildOrphanContentList();
@@ -444,7 +444,7 @@ namespace Fenvalix.MainApp
             if (_DirtyContent && (message.NewValue == EClzScreenTypes.Undefined))
             {
                 //if picklist - we must have a filter loaded (see null check on lte selected) if not, no reloading the results. 
-                if ((SelectedListTreeItem != null) || ((ListEditorMode == EListEditorMode.SearchResults) && (!String.IsNullOrEmpty(_searchText))))
+                if ((SelectedListTreeItem != null) || ((ListEditorMode == EListEditorMode.SEARCHTEXT) && (!String.IsNullOrEmpty(_searchText))))
                 {
                     RefreshContentTextList();
                 }
@@ -467,7 +467,7 @@ namespace Fenvalix.MainApp
                 _DirtyContent = false;
                 // Goes through the ListEditorMode setter, which may run ProcessModeChange and save
                 // pending edits before the database goes away.
-                ListEditorMode = EListEditorMode.SearchResults;
+                ListEditorMode = EListEditorMode.SEARCHTEXT;
                 SelectedListTreeItem = null;
                 SelectedTextItem = null;
 
@@ -500,7 +500,7 @@ namespace Fenvalix.MainApp
 
             // In search, duplicates and orphans views the rows can come from different fields. The
             // type of the first row is used, and every other row must match it.
-            if (ListEditorMode == EListEditorMode.SearchResults || ListEditorMode == EListEditorMode.Duplicates || ListEditorMode == EListEditorMode.Orphans)
+            if (ListEditorMode == EListEditorMode.SEARCHTEXT || ListEditorMode == EListEditorMode.DUPLICATES || ListEditorMode == EListEditorMode.ORPHANS)
             {
                 thisinfotypecode = GetSearchInfoTypeCode(_selectedTextItems[0]);
 
@@ -583,7 +583,7 @@ namespace Fenvalix.MainApp
         {
             //get the info typecode we are working with - either the selected grid listitem or the infotypecode of the selected content items.
             long thisinfotypecode;
-            if (ListEditorMode == EListEditorMode.SearchResults || ListEditorMode == EListEditorMode.Duplicates || ListEditorMode == EListEditorMode.Orphans)
+            if (ListEditorMode == EListEditorMode.SEARCHTEXT || ListEditorMode == EListEditorMode.DUPLICATES || ListEditorMode == EListEditorMode.ORPHANS)
             {
                 thisinfotypecode = GetSearchInfoTypeCode(_selectedTextItems[0]);
             }
@@ -650,7 +650,7 @@ namespace Fenvalix.MainApp
             // is computed for single selections only, in _selectedTextItems_CollectionChanged.
             if (_selectedTextItem == null || ContentTextList == null || ContentTextList.Count == 0)
                 return false;
-            if ((ListEditorMode == EListEditorMode.SearchResults) || (ListEditorMode == EListEditorMode.Orphans) || (ListEditorMode == EListEditorMode.Duplicates))
+            if ((ListEditorMode == EListEditorMode.SEARCHTEXT) || (ListEditorMode == EListEditorMode.ORPHANS) || (ListEditorMode == EListEditorMode.DUPLICATES))
                 return (_currentRecordUseCount > 0);     
             else
                 return ((_selectedListTreeItem != null) && (_selectedListTreeItem.InfoTypeCode > 0) && (_currentRecordUseCount > 0));
@@ -667,7 +667,7 @@ namespace Fenvalix.MainApp
             }
 
             long thisinfotypecode;
-            if ((ListEditorMode == EListEditorMode.SearchResults) || (ListEditorMode == EListEditorMode.Orphans) || (ListEditorMode == EListEditorMode.Duplicates))
+            if ((ListEditorMode == EListEditorMode.SEARCHTEXT) || (ListEditorMode == EListEditorMode.ORPHANS) || (ListEditorMode == EListEditorMode.DUPLICATES))
             {
                 thisinfotypecode = GetSearchInfoTypeCode(_selectedTextItem);
             }
@@ -720,7 +720,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void ExecuteSearchTextCommand(string text)
         { 
-            ListEditorMode = EListEditorMode.SearchResults;
+            ListEditorMode = EListEditorMode.SEARCHTEXT;
           
             _searchText = text.Trim();
             _DirtyContent = true;
@@ -747,12 +747,12 @@ namespace Fenvalix.MainApp
         /// </summary>
         private bool CanAddNewItemCommand()
         {
-            if (ListEditorMode == EListEditorMode.SearchResults || ListEditorMode == EListEditorMode.Duplicates || ListEditorMode == EListEditorMode.Orphans)
+            if (ListEditorMode == EListEditorMode.SEARCHTEXT || ListEditorMode == EListEditorMode.DUPLICATES || ListEditorMode == EListEditorMode.ORPHANS)
             {
                 return false;
             }
 
-            if ((SelectedListTreeItem == null) || (SelectedListTreeItem.InfoTypeCode == 0) || (SelectedListTreeItem.ListTableType == EContentListTable.Subject))
+            if ((SelectedListTreeItem == null) || (SelectedListTreeItem.InfoTypeCode == 0) || (SelectedListTreeItem.ListTableType == EContentListTable.SUBJECT))
             {
                 return false;
             }
@@ -857,7 +857,7 @@ namespace Fenvalix.MainApp
                 InfoTypeCode = SelectedListTreeItem.InfoTypeCode,
                 InfoTypeLabel = newInfoType.LABEL,
                 IsLookupTableType = true,
-                ParentType = EUsageTableType.Template,
+                ParentType = EUsageTableType.INFO_REC,
                 SubjectType = stype,
                 TableType = SelectedListTreeItem.ListTableType,
                 UseCount = null
@@ -879,7 +879,7 @@ namespace Fenvalix.MainApp
                 RecordCountText = String.Empty;
 
                 long thisinfotypecode;
-                if (ListEditorMode == EListEditorMode.SearchResults || ListEditorMode == EListEditorMode.Duplicates || ListEditorMode == EListEditorMode.Orphans)
+                if (ListEditorMode == EListEditorMode.SEARCHTEXT || ListEditorMode == EListEditorMode.DUPLICATES || ListEditorMode == EListEditorMode.ORPHANS)
                 {
                     thisinfotypecode = GetSearchInfoTypeCode(_selectedTextItems[0]);
                 }
@@ -902,7 +902,7 @@ namespace Fenvalix.MainApp
                         RecordCountText = String.Format(LISTEDITOR_TEXT_USE_PLURAL, _currentRecordUseCount.ToString());
                 }
 
-                if ((ListEditorMode == EListEditorMode.SearchResults) || (ListEditorMode == EListEditorMode.Orphans) || (ListEditorMode == EListEditorMode.Duplicates))
+                if ((ListEditorMode == EListEditorMode.SEARCHTEXT) || (ListEditorMode == EListEditorMode.ORPHANS) || (ListEditorMode == EListEditorMode.DUPLICATES))
                     RecordListHeader = String.Format("Occurences of text values containing {0}", _selectedTextItems[0].Text);
                 else
                     RecordListHeader = String.Format("Occurences of '{0}' values containing {1}", _selectedListTreeItem.Text, _selectedTextItems[0].Text);
@@ -923,12 +923,12 @@ namespace Fenvalix.MainApp
                SaveContentEdits();
             }
 
-            if (_listEditorMode == EListEditorMode.PickList)
+            if (_listEditorMode == EListEditorMode.ALLTEMPLATES)
             {
                 LoadTemplateTreeData();
                 FieldsTreeEnabled = true;
             }
-            else if (_listEditorMode == EListEditorMode.TemplateEdit)
+            else if (_listEditorMode == EListEditorMode.SELECTEDTEMPLATE)
             {
                 FieldsTreeEnabled = true;
                 if (SelectedTemplateType == null)
@@ -1064,7 +1064,7 @@ namespace Fenvalix.MainApp
             {
                 switch (listTableType)
                 {
-                    case EContentListTable.Subject:
+                    case EContentListTable.SUBJECT:
                         if (infotypecode == INFO_SEX)
                         {
                             cnt = _DataService.GetSexContentList();
@@ -1079,11 +1079,11 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EContentListTable.Details:
+                    case EContentListTable.DOCUMENTDETAILSCONTENT:
                         cnt = _DataService.GetDetailsContentList(infotypecode);
                         break;
 
-                    case EContentListTable.Common:
+                    case EContentListTable.DOCUMENTCOMMONCONTENT:
                         cnt = _DataService.GetCommonContentList(infotypecode);
                         break;
 
@@ -1141,7 +1141,7 @@ namespace Fenvalix.MainApp
                         cnt = _DataService.GetListValueList(infotypecode);
                         break;
 
-                    case EContentListTable.Places:
+                    case EContentListTable.PLACEPART:
                         cnt = _DataService.GetPlacesList(infotypecode);
                         break;
 
@@ -1179,7 +1179,7 @@ namespace Fenvalix.MainApp
                             cnt = null;
                         break;
 
-                    case EContentListTable.Quotes:
+                    case EContentListTable.SOURCEFIELDCONTENT:
                         cnt = null;
                         break;
 
@@ -1322,7 +1322,7 @@ namespace Fenvalix.MainApp
             {
                 if (_DirtyContent)
                 {
-                    if (_listEditorMode == EListEditorMode.SearchResults)
+                    if (_listEditorMode == EListEditorMode.SEARCHTEXT)
                     {
                         ShowAddRow = false;
                         BuildSearchResultsList(); //clears the selections.
@@ -1341,7 +1341,7 @@ namespace Fenvalix.MainApp
                             _searchText = string.Empty; //if we don't clear this - it reloads the saved search.
                         }
                     }
-                    else if (_listEditorMode == EListEditorMode.Duplicates)
+                    else if (_listEditorMode == EListEditorMode.DUPLICATES)
                     {
                         ShowAddRow = false;
                         AllowContentEditing = true;
@@ -1349,7 +1349,7 @@ namespace Fenvalix.MainApp
                         BuildDuplicateContentList();
                         _DirtyContent = false;
                     }
-                    else if (_listEditorMode == EListEditorMode.Orphans)
+                    else if (_listEditorMode == EListEditorMode.ORPHANS)
                     {
                         ShowAddRow = false;
                         AllowContentEditing = true;
@@ -1410,7 +1410,7 @@ namespace Fenvalix.MainApp
                 // marked dirty so that a reload brings them back.
                 if (ContentTextList.RemovedItems.Count > 0)
                 {
-                    LogUtil.Log(LOG_TOOLVM_REMOVEDITEM, ELogPriority.Warn);
+                    LogUtil.Log(LOG_TOOLVM_REMOVEDITEM, ELogPriority.Warning);
                     hasDuplicates = true;
                     _DirtyContent = true;
                 }
@@ -1459,8 +1459,8 @@ namespace Fenvalix.MainApp
                     {
                         //if a duplicate name/text would be created for sources, common, details or documents table type
                         if (moditem.TableType == EContentListTable.Sources ||
-                            moditem.TableType == EContentListTable.Common ||
-                            moditem.TableType == EContentListTable.Details ||
+                            moditem.TableType == EContentListTable.DOCUMENTCOMMONCONTENT ||
+                            moditem.TableType == EContentListTable.DOCUMENTDETAILSCONTENT ||
                             moditem.TableType == EContentListTable.Documents)
                         {
                             // For Sources, Common, Details and Documents, a modified text that now

@@ -694,7 +694,7 @@ namespace Fenvalix.MainApp
             {
             // The comparer type is set on every call, before the base comparison reads it. A
             // selects general alphanumeric text sorting.
-            _SortComparerType = ESortComparerType.A;
+            _SortComparerType = ESortComparerType.Normal;
             return base.Compare(x, y);
             }
 
@@ -708,7 +708,7 @@ namespace Fenvalix.MainApp
         public override int Compare(object x, object y)
             {
             // U selects the text sorting used by the Unified Document display.
-            _SortComparerType = ESortComparerType.U;
+            _SortComparerType = ESortComparerType.Normal;
             return base.Compare(x, y);
             }
         }

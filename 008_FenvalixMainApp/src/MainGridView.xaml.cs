@@ -14,7 +14,6 @@ using DevExpress.Xpf.Grid.LookUp;
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.DataService;
-using Fenvalix.MainApp.ContainerItemList;
 using DevExpress.Mvvm.POCO;
 using DevExpress.XtraGrid;
 using MatchTests = Fenvalix.Common.MatchTests;
@@ -63,7 +62,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void ApplyBestFitColumns(BestFitColumnsMessage obj)
         {
-            if (obj.ListType == EListControlTypes.Main)
+            if (obj.ListType == EListControlTypes.Grid)
             {
                 if (obj.ScreenType == MyScreenType)
                 {
@@ -136,7 +135,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log("MainGridView: An error occurred while updating the column Settings from Current.", ELogPriority.SevereError);
+                LogUtil.Log("MainGridView: An error occurred while updating the column Settings from Current.", ELogPriority.Error);
                 LogUtil.LogException(ex);
             }
 
@@ -223,22 +222,22 @@ namespace Fenvalix.MainApp
 
             switch (SortComparerType)
             {
-                case ESortComparerType.NumericTextA:
+                case ESortComparerType.NumericTextAltID:
                     SortComparers.Add(new SortComparer { Comparer = new NumericTextAComparer(), PropertyName = FieldName });
                     returnMode = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.NumericTextU:
+                case ESortComparerType.NumericTextUID:
                     SortComparers.Add(new SortComparer { Comparer = new NumericTextUComparer(), PropertyName = FieldName });
                     returnMode = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.DocumentYear:
+                case ESortComparerType.Year:
                     SortComparers.Add(new SortComparer { Comparer = new DocumentYearComparer(), PropertyName = FieldName });
                     returnMode = ColumnSortMode.Custom;
                     break;
                 // MainDates picks its comparer from the field name itself. EVENT1, EVENT2 and
                 // EVENT3 match by prefix, and TARGETDATE must match exactly. Any other field
                 // marked MainDates falls back to Default sorting.
-                case ESortComparerType.MainDates:
+                case ESortComparerType.EventDate:
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.EVENT1"))
                     {
                         SortComparers.Add(new SortComparer { Comparer = new Event1DateComparer(), PropertyName = FieldName });
@@ -275,7 +274,7 @@ namespace Fenvalix.MainApp
                     returnMode = ColumnSortMode.Custom;
                     break;
                 // The same applies here: only names starting with CREATE or UPDATE get a comparer.
-                case ESortComparerType.CreateUpdateDate:
+                case ESortComparerType.DateTime:
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.CREATE"))
                     {
                         SortComparers.Add(new SortComparer { Comparer = new CreatedDateComparer(), PropertyName = FieldName });
@@ -418,7 +417,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", ELogPriority.SevereError);
+                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", ELogPriority.Error);
                 LogUtil.LogException(ex);
             }
         }
@@ -434,7 +433,7 @@ namespace Fenvalix.MainApp
 
         private void RefreshMainView(RefreshMainDisplayMessage msg)
         {
-            if (msg.ListType != EListControlTypes.Main) { return; }
+            if (msg.ListType != EListControlTypes.Grid) { return; }
             if (msg.ScreenType == MyScreenType)
             {
                 RefreshFilter(msg.RefreshDataNeeded);

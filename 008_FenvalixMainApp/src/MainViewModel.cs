@@ -471,7 +471,7 @@ namespace Fenvalix.MainApp
                }
                switch (_ConfigService.GetOptions().UserAtStartup)
                {
-                  case EUserStartup.UseLastUsed:
+                  case EUserStartup.Previous:
                      // For "use last", a prompt or a legacy user name is needed only when no valid
                      // id was stored.
                      if (_ConfigService.GetOptions().LastUserID <= 0)
@@ -491,10 +491,10 @@ namespace Fenvalix.MainApp
                              UserNameInquiry("");
                      }
                      break;
-                  case EUserStartup.ShowEntryScreen:
+                  case EUserStartup.Ask:
                       UserNameInquiry("");
                       break;
-                  case EUserStartup.UseOperatingSystem:
+                  case EUserStartup.WinUser:
                         string userName = System.Environment.UserName;
                         RESEARCHERVM rsch = _DataService.GetResearcherByName(userName);
                         _DataService.SetCurrentResearcherID(rsch.RESEARCHERID);
@@ -596,7 +596,7 @@ namespace Fenvalix.MainApp
                    _DialogService.ShowAlertMessage("The serial number you entered does not support Fenvalix 5." + Environment.NewLine
                                                         + "If you believe this is an error, try running Fenvalix again or go to support.fenvalix.example to locate you latest serial number." + Environment.NewLine + Environment.NewLine
                                                         + "Fenvalix will now exit.", "Invalid Serial Number");
-                   LogUtil.Log("INVALID LICENSE", ELogPriority.Critical);
+                   LogUtil.Log("INVALID LICENSE", ELogPriority.Error);
                    _programSetupOK = false;
                    // The splash screen is closed before shutdown so it does not sit over the
                    // licence alert or the shutdown prompt.
@@ -608,7 +608,7 @@ namespace Fenvalix.MainApp
                            ((App)Application.Current).ClzSplashScrnMgr = null;
                        }
                    }
-                   ShutdownService.RequestShutdown(exitIfContinue: true, bypassConfirmation: false);
+                   ShutdownService.RequestShutdown(canShutdown: true, requestBackup: false);
                }
 
                if (_programSetupOK)
@@ -654,7 +654,7 @@ namespace Fenvalix.MainApp
                 StartupOpenFenvalixDB(openParameter);
                 _DataService.ClearCurrentTemplate();
                 _SelectedMainTabIndex = 0;
-                _CurrentListType = _ConfigService.GetOptions().GridTreeStartup;
+                _CurrentListType = (EListControlTypes)_ConfigService.GetOptions().GridTreeStartup;   // Grid = Grid, Composite_View = Tree (the composite tree grid)
                 if (FenvalixGlobal.IsBeta)
                     _versionTitle = string.Format("***BETA v{0}***", SystemInfo.ApplicationVersion());
                 else
@@ -867,32 +867,32 @@ namespace Fenvalix.MainApp
 
                     switch (layer.ScreenType)
                     {
-                        case EOverlayScreenType.RepositoryEditor:
+                        case EOverlayScreenType.Repository:
                             _DataService.ClearCurrentRepository();
                             if (_ConfigService.GetOptions().AutoRefreshMediaExplorer)
                                 MessengerExtensions.Send(Messenger.Default, new DisplayMediaUseViewMessage { ForceRefreshOnly = true });
                             break;
-                        case EOverlayScreenType.SourceEditor:
+                        case EOverlayScreenType.Source:
                             _DataService.ClearCurrentSource();
                             if (_ConfigService.GetOptions().AutoRefreshMediaExplorer)
                                 MessengerExtensions.Send(Messenger.Default, new DisplayMediaUseViewMessage { ForceRefreshOnly = true });
                             break;
-                        case EOverlayScreenType.DocumentEditor:
+                        case EOverlayScreenType.Document:
                             _DataService.ClearCurrentDocument();
                             _DataService.ClearCurrentTemplate();
                             if (_ConfigService.GetOptions().AutoRefreshMediaExplorer)
                                 MessengerExtensions.Send(Messenger.Default, new DisplayMediaUseViewMessage { ForceRefreshOnly = true });
                             break;
-                        case EOverlayScreenType.SubjectEditor:
+                        case EOverlayScreenType.Subject:
                             _DataService.ClearCurrentSubject();
                             break;
-                        case EOverlayScreenType.ProjectEditor:
+                        case EOverlayScreenType.Project:
                             _DataService.ClearCurrentProject();
                             break;
-                        case EOverlayScreenType.ObjectiveEditor:
+                        case EOverlayScreenType.Objective:
                             _DataService.ClearCurrentObjective();
                             break;
-                        case EOverlayScreenType.TaskEditor:
+                        case EOverlayScreenType.Task:
                             _DataService.ClearCurrentTask();
                             break;
                     }
@@ -918,20 +918,20 @@ namespace Fenvalix.MainApp
                         // oldSaved means the editor just closed saved its data. The uncovered
                         // parent editor then reloads its data or its child lists so they show that
                         // change.
-                        if (layer.ScreenType == EOverlayScreenType.SubjectEditor && oldSaved)
+                        if (layer.ScreenType == EOverlayScreenType.Subject && oldSaved)
                         {
                             ((SubjectEditorViewModel)layer.OverlayScreenView.DataContext).ReLoadData();
                         }
                         UpdateTitleStrings();
                         MessengerExtensions.Send(Messenger.Default, new OverlayDocumentScreenMessage { UserControl = layer.OverlayScreenView, Title = _historyStr + layer.Title, TitleToolTip = _titleToolTip, ShortTitle = layer.ShortTitle, InitialDisplay = false });
-                        if (layer.ScreenType == EOverlayScreenType.ProjectEditor && oldSaved)
+                        if (layer.ScreenType == EOverlayScreenType.Project && oldSaved)
                             ((ProjectEditorViewModel)layer.OverlayScreenView.DataContext).RefreshChildList();
-                        if (layer.ScreenType == EOverlayScreenType.ObjectiveEditor && oldSaved)
+                        if (layer.ScreenType == EOverlayScreenType.Objective && oldSaved)
                         {
                             ((ObjectiveEditorViewModel)layer.OverlayScreenView.DataContext).RefreshTargetSubjects();
                             ((ObjectiveEditorViewModel)layer.OverlayScreenView.DataContext).RefreshChildList();
                         }
-                        if (layer.ScreenType == EOverlayScreenType.TaskEditor && oldSaved)
+                        if (layer.ScreenType == EOverlayScreenType.Task && oldSaved)
                             ((TaskEditorViewModel)layer.OverlayScreenView.DataContext).RefreshChildList();
                     }
                 }
@@ -1065,8 +1065,8 @@ namespace Fenvalix.MainApp
                 dataExportView.Close();
 
                 // Only information records offer a jump from the export dialog to their editor.
-                if (goToEditor && msg.RecordClass == EOverlayScreenType.DocumentEditor)
-                    RecordEditRequested(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.DocumentEditor, RecordID = msg.RecordID, RecordType = msg.RecordType, IsNewItem = false });
+                if (goToEditor && msg.RecordClass == EOverlayScreenType.Document)
+                    RecordEditRequested(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.Document, RecordID = msg.RecordID, RecordType = msg.RecordType, IsNewItem = false });
 
             }
 
@@ -1078,12 +1078,12 @@ namespace Fenvalix.MainApp
             {
                 if (_BackupService.IsBackupServiceBusy())
                 {
-                    if (_BackupService.GetCurrentBackupOperation() == EBackupSvcOperation.RecoveryOp)
+                    if (_BackupService.GetCurrentBackupOperation() == EBackupSvcOperation.Recovery)
                     {
                         LogUtil.Log("MainVM Shutdown Confirm Cancelled due to ongoing recovery operation.", ELogPriority.Information);
                         nMsg(true);
                     }
-                    else if (_BackupService.GetCurrentBackupOperation() == EBackupSvcOperation.NoOp)
+                    else if (_BackupService.GetCurrentBackupOperation() == EBackupSvcOperation.None)
                     {
                         nMsg(false);
                     }
@@ -1126,7 +1126,7 @@ namespace Fenvalix.MainApp
             /// </summary>
             private void WaitForBackupActionMessageMonitor(Action<bool> nMsg)
             {
-                if (_ConfigService.GetOptions().BackupDBonAppExit != EBackupOnDBClose.Off)
+                if (_ConfigService.GetOptions().BackupDBonAppExit != EBackupOnDBClose.None)
                 {
                     if (_backupOnShudownAttempted == false && IsShuttingDownForUpdate == false)
                     {
@@ -1179,7 +1179,7 @@ namespace Fenvalix.MainApp
                 switch (msg.RecordClass)
                 {
             // # ------------  EDIT REPOSITORY  ------#   #-------------------- REPOSITORIES ---------------------------
-                    case EOverlayScreenType.RepositoryEditor:
+                    case EOverlayScreenType.Repository:
                         // Repository editors have no record type, so any type carried by the
                         // message is replaced with 0 to let the new-item branch run Initialize.
                         recType = 0;
@@ -1206,7 +1206,7 @@ namespace Fenvalix.MainApp
                         break;
 
             // # ------------  EDIT SOURCE   ------  #  #------------------ SOURCES ---------------------------------      
-                    case EOverlayScreenType.SourceEditor:
+                    case EOverlayScreenType.Source:
                         if (_OverlayScreenStack.Contains(this.SourceEditorOverlay))
                         {
                             _DialogService.ShowWarningMessage("Source Editor is already in use.", "Editor In Use");
@@ -1228,7 +1228,7 @@ namespace Fenvalix.MainApp
                         break;
 
             // # ------------  EDIT DOCUMENT  ------ #  #-------------------- INFORMATION ---------------------------
-                    case EOverlayScreenType.DocumentEditor:
+                    case EOverlayScreenType.Document:
                         if (_OverlayScreenStack.Contains(this.DocumentEditorOverlay))
                         {
                             _DialogService.ShowWarningMessage("Document Editor is already in use.", "Editor In Use");
@@ -1251,7 +1251,7 @@ namespace Fenvalix.MainApp
                         break;
 
             // # ------------  EDIT SUBJECT   -----  #  #-----------------------  SUBJECTS  -------------------------
-                    case EOverlayScreenType.SubjectEditor:
+                    case EOverlayScreenType.Subject:
                         if (_OverlayScreenStack.Contains(this.SubjectEditorOverlay))
                         {
                             _DialogService.ShowWarningMessage("Subject Editor is already in use.", "Editor In Use");
@@ -1273,7 +1273,7 @@ namespace Fenvalix.MainApp
                         break;
 
             // # ------------  EDIT PROJECT   -------#  #--------------------------- PLAN -------------------------
-                    case EOverlayScreenType.ProjectEditor:
+                    case EOverlayScreenType.Project:
                         // The planning mode is read from RecordType with an explicit cast. When
                         // RecordType is null this cast throws before the duplicate check below.
                         EEditorPlanningModes planningModeNew = (EEditorPlanningModes)msg.RecordType;
@@ -1298,7 +1298,7 @@ namespace Fenvalix.MainApp
                         break;
 
             // # ------------  EDIT OBJECTIVE  -------#  #-------------------- OBJECTIVE ----------------------
-                    case EOverlayScreenType.ObjectiveEditor:
+                    case EOverlayScreenType.Objective:
                         recType = 0;
                         if (_OverlayScreenStack.Contains(this.ResearchObjEditorOverlay))
                         {
@@ -1321,7 +1321,7 @@ namespace Fenvalix.MainApp
                         break;
 
             // # ------------  EDIT TASK  ------------- #  #--------------------------PLAN ------------------------
-                    case EOverlayScreenType.TaskEditor:
+                    case EOverlayScreenType.Task:
                         recType = 0;
                         if (_OverlayScreenStack.Contains(this.ResearchTaskEditorOverlay))
                         {
@@ -1344,7 +1344,7 @@ namespace Fenvalix.MainApp
                         break;
 
             // # ------------  EDIT REPORT  --- -------# --------------------- TEMPLATES ---------------------------
-                    case EOverlayScreenType.ReportDesigner:
+                    case EOverlayScreenType.Report:
                         if (_OverlayScreenStack.Contains(this.ReportDesignerOverlay))
                         {
                             _DialogService.ShowWarningMessage("Report Designer is already in use.", "Editor In Use");
@@ -1382,7 +1382,7 @@ namespace Fenvalix.MainApp
 
                      // No layer is pushed for the transfer manager, so recView stays null and the
                      // try block returns at once. Only the request flag is reset.
-                     case EOverlayScreenType.DataTransferManager:
+                     case EOverlayScreenType.Links:
                          recDescr = "Data Transfer Manager";
                          recName = "Data Transfer Manager";
                          break;
@@ -1414,19 +1414,19 @@ namespace Fenvalix.MainApp
 
                             switch (msg.RecordClass)
                             {
-                                case EOverlayScreenType.RepositoryEditor:
+                                case EOverlayScreenType.Repository:
                                     // A single space makes the title check below pass for
                                     // repositories. Because its length is not over 2, no " --- "
                                     // suffix is added.
                                     activeDataType = " ";
                                     ((RepositoryEditorView)recView).Initialize((long)recType);
                                     break;
-                                case EOverlayScreenType.SourceEditor:
+                                case EOverlayScreenType.Source:
                                     ((SourceEditorView)recView).Initialize((long)recType, 0);
                                     if (_DataService.GetSourceTemplate((long)recType) != null)
                                         activeDataType = _DataService.GetSourceTemplate((long)recType).SOURCETEMPLATENAME;
                                     break;
-                                case EOverlayScreenType.DocumentEditor:
+                                case EOverlayScreenType.Document:
                                     ((DocumentEditorView)recView).Initialize((long)recType, 0, researchObjID, 0);
                                     if (_DataService.GetCurrentDocument() == null)
                                        activeDataType = "";
@@ -1454,7 +1454,7 @@ namespace Fenvalix.MainApp
                                     }
 
                                     break;
-                                case EOverlayScreenType.SubjectEditor:
+                                case EOverlayScreenType.Subject:
                                     if(msg.ParentResearchObjective != null)
                                         ((SubjectEditorViewModel)recView.DataContext).ParentResearchObjectiveData = msg.ParentResearchObjective;
                                     else ((SubjectEditorViewModel)recView.DataContext).ParentResearchObjectiveData = null;
@@ -1463,7 +1463,7 @@ namespace Fenvalix.MainApp
                                     if (_DataService.GetCurrentSubject() != null)
                                         activeDataType = ((ESubjectType)recType).GetLabel();
                                     break;
-                                case EOverlayScreenType.ProjectEditor:
+                                case EOverlayScreenType.Project:
                                     ((ProjectEditorView)recView).Initialize(recID.GetValueOrDefault());
                                         if (_DataService.GetCurrentProject() != null)
                                             if (recID > 0)
@@ -1471,7 +1471,7 @@ namespace Fenvalix.MainApp
                                             else
                                                 activeDataType = string.Format("Project ID: {0}", "NEW");
                                     break;
-                                case EOverlayScreenType.ObjectiveEditor:
+                                case EOverlayScreenType.Objective:
                                     if (msg.ParentProject != null)
                                         ((ObjectiveEditorView)recView).Initialize(msg.ParentProject.PROJECTID, recID.GetValueOrDefault());
                                     else ((ObjectiveEditorView)recView).Initialize(projID.GetValueOrDefault(), recID.GetValueOrDefault());
@@ -1482,7 +1482,7 @@ namespace Fenvalix.MainApp
                                             else
                                                 activeDataType = string.Format("Research Objective ID: {0}", "NEW");
                                     break;
-                                case EOverlayScreenType.TaskEditor:
+                                case EOverlayScreenType.Task:
                                     if(msg.ParentResearchObjective != null && msg.ParentResearchObjective.Project != null)
                                         ((TaskEditorView)recView).Initialize(msg.ParentResearchObjective.Project.PROJECTID, msg.ParentResearchObjective.RESEARCHOBJECTIVEID, sourceID, recID.GetValueOrDefault());
                                     else ((TaskEditorView)recView).Initialize(projID.GetValueOrDefault(), researchObjID.GetValueOrDefault(), sourceID, recID.GetValueOrDefault());
@@ -1493,7 +1493,7 @@ namespace Fenvalix.MainApp
                                             else
                                                 activeDataType = string.Format("Research Task ID: {0}", "NEW");
                                     break;
-                                case EOverlayScreenType.ReportDesigner:
+                                case EOverlayScreenType.Report:
                                         if (((ReportEditorView)recView).Initialize(recID.GetValueOrDefault(), (long)recType))
                                         {
                                             if (recID > 0)
@@ -1517,28 +1517,28 @@ namespace Fenvalix.MainApp
 
                                 switch (msg.RecordClass)
                                 {
-                                    case EOverlayScreenType.RepositoryEditor:
+                                    case EOverlayScreenType.Repository:
                                         this.RepositoryEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.SourceEditor:
+                                    case EOverlayScreenType.Source:
                                         this.SourceEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.DocumentEditor:
+                                    case EOverlayScreenType.Document:
                                         this.DocumentEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.SubjectEditor:
+                                    case EOverlayScreenType.Subject:
                                         this.SubjectEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.ProjectEditor:
+                                    case EOverlayScreenType.Project:
                                         this.ProjectEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.ObjectiveEditor:
+                                    case EOverlayScreenType.Objective:
                                         this.ResearchObjEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.TaskEditor:
+                                    case EOverlayScreenType.Task:
                                         this.ResearchTaskEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.ReportDesigner:
+                                    case EOverlayScreenType.Report:
                                         this.ReportDesignerOverlay.Title = newTitle;
                                         break;
                                 }
@@ -1597,18 +1597,18 @@ namespace Fenvalix.MainApp
 
                             switch (msg.RecordClass)
                             {
-                                case EOverlayScreenType.RepositoryEditor:
+                                case EOverlayScreenType.Repository:
                                     ((RepositoryEditorView)recView).Initialize((long)recID);
                                     activeDataType = _DataService.GetCurrentRepository().REPOSITORYNAME;
                                     if (string.IsNullOrEmpty(activeDataType))
                                         activeDataType = "Unnamed";
                                     break;
-                                case EOverlayScreenType.SourceEditor:
+                                case EOverlayScreenType.Source:
                                     ((SourceEditorView)recView).Initialize(recType.GetValueOrDefault(), (long)recID);
                                     if (_DataService.GetSourceTemplate(recType.GetValueOrDefault()) != null)
                                         activeDataType = _DataService.GetSourceTemplate(recType.GetValueOrDefault()).SOURCETEMPLATENAME;
                                     break;
-                                case EOverlayScreenType.DocumentEditor:
+                                case EOverlayScreenType.Document:
                                     ((DocumentEditorView)recView).Initialize(recType.GetValueOrDefault(), (long)recID, researchObjID, newTemplateCode.GetValueOrDefault());
                                     if (_DataService.GetCurrentDocument() == null)
                                         activeDataType = "";
@@ -1635,7 +1635,7 @@ namespace Fenvalix.MainApp
                                         }
                                     }
                                     break;
-                                case EOverlayScreenType.SubjectEditor:
+                                case EOverlayScreenType.Subject:
                                     if(msg.ParentResearchObjective != null)
                                         ((SubjectEditorViewModel)recView.DataContext).ParentResearchObjectiveData = msg.ParentResearchObjective;
                                     else((SubjectEditorViewModel)recView.DataContext).ParentResearchObjectiveData = null;
@@ -1644,7 +1644,7 @@ namespace Fenvalix.MainApp
                                     if (_DataService.GetCurrentSubject() != null)
                                         activeDataType = string.Format("{0} {1}", _DataService.GetCurrentSubject().SUBJECT.Name2, _DataService.GetCurrentSubject().SUBJECT.Name1);
                                     break;
-                                case EOverlayScreenType.ProjectEditor:
+                                case EOverlayScreenType.Project:
                                 ((ProjectEditorView)recView).Initialize((long)recID);
                                 if (_DataService.GetCurrentProject() != null)
                                 {
@@ -1653,7 +1653,7 @@ namespace Fenvalix.MainApp
                                         activeDataType = "Untitled";
                                 }
                                 break;
-                            case EOverlayScreenType.ObjectiveEditor:
+                            case EOverlayScreenType.Objective:
                                 if(msg.ParentProject != null)
                                     ((ObjectiveEditorView)recView).Initialize(msg.ParentProject.PROJECTID, (long)recID);
                                 else ((ObjectiveEditorView)recView).Initialize(projID.GetValueOrDefault(), (long)recID);
@@ -1665,7 +1665,7 @@ namespace Fenvalix.MainApp
                                             activeDataType = "Untitled";
                                     }
                                     break;
-                                case EOverlayScreenType.TaskEditor:
+                                case EOverlayScreenType.Task:
                                     if(msg.ParentResearchObjective != null)
                                         ((TaskEditorView)recView).Initialize(msg.ParentResearchObjective.Project.PROJECTID, msg.ParentResearchObjective.RESEARCHOBJECTIVEID, sourceID, (long)recID);
                                     else ((TaskEditorView)recView).Initialize(projID.GetValueOrDefault(), researchObjID.GetValueOrDefault(), sourceID, (long)recID);
@@ -1677,7 +1677,7 @@ namespace Fenvalix.MainApp
                                             activeDataType = "Untitled";
                                     }
                                     break;
-                                case EOverlayScreenType.ReportDesigner:
+                                case EOverlayScreenType.Report:
                                         if (((ReportEditorView)recView).Initialize((long)recID, 0))
                                         {
                                             activeDataType = _ReportService.GetReportName();
@@ -1693,28 +1693,28 @@ namespace Fenvalix.MainApp
 
                                 switch (msg.RecordClass)
                                 {
-                                    case EOverlayScreenType.RepositoryEditor:
+                                    case EOverlayScreenType.Repository:
                                         this.RepositoryEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.SourceEditor:
+                                    case EOverlayScreenType.Source:
                                         this.SourceEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.DocumentEditor:
+                                    case EOverlayScreenType.Document:
                                         this.DocumentEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.SubjectEditor:
+                                    case EOverlayScreenType.Subject:
                                         this.SubjectEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.ProjectEditor:
+                                    case EOverlayScreenType.Project:
                                         this.ProjectEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.ObjectiveEditor:
+                                    case EOverlayScreenType.Objective:
                                         this.ResearchObjEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.TaskEditor:
+                                    case EOverlayScreenType.Task:
                                         this.ResearchTaskEditorOverlay.Title = newTitle;
                                         break;
-                                    case EOverlayScreenType.ReportDesigner:
+                                    case EOverlayScreenType.Report:
                                         this.ReportDesignerOverlay.Title = newTitle;
                                         break;
                                 }
@@ -1747,28 +1747,28 @@ namespace Fenvalix.MainApp
                     _DialogService.ShowExceptionMessage(string.Format("An error occurred in the {0} editor.", recDescr), string.Format("Contact Fenvalix support to report the issue."), ex);
                     switch (msg.RecordClass)
                     {
-                        case EOverlayScreenType.RepositoryEditor:
+                        case EOverlayScreenType.Repository:
                             RepositoryEditorOverlay = null;
                             break;
-                        case EOverlayScreenType.SourceEditor:
+                        case EOverlayScreenType.Source:
                             SourceEditorOverlay = null;
                             break;
-                        case EOverlayScreenType.DocumentEditor:
+                        case EOverlayScreenType.Document:
                             DocumentEditorOverlay = null;
                             break;
-                        case EOverlayScreenType.SubjectEditor:
+                        case EOverlayScreenType.Subject:
                             SubjectEditorOverlay = null;
                             break;
-                        case EOverlayScreenType.ProjectEditor:
+                        case EOverlayScreenType.Project:
                             ProjectEditorOverlay = null;
                             break;
-                        case EOverlayScreenType.ObjectiveEditor:
+                        case EOverlayScreenType.Objective:
                             ResearchObjEditorOverlay = null;
                             break;
-                        case EOverlayScreenType.TaskEditor:
+                        case EOverlayScreenType.Task:
                             ResearchTaskEditorOverlay = null;
                             break;
-                        case EOverlayScreenType.ReportDesigner:
+                        case EOverlayScreenType.Report:
                             ReportDesignerOverlay = null;
                             break;
                     }
@@ -1779,29 +1779,29 @@ namespace Fenvalix.MainApp
                 // carrying the result.
                 switch (msg.RecordClass)
                 {
-                        case EOverlayScreenType.RepositoryEditor:
-                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Repositories, IsOpen = editorSuccesful });
+                        case EOverlayScreenType.Repository:
+                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Repository, IsOpen = editorSuccesful });
                             break;
-                        case EOverlayScreenType.SourceEditor:
-                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Sources, IsOpen = editorSuccesful });
+                        case EOverlayScreenType.Source:
+                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Source, IsOpen = editorSuccesful });
                             break;
-                        case EOverlayScreenType.DocumentEditor:
-                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Information, IsOpen = editorSuccesful });
+                        case EOverlayScreenType.Document:
+                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Document, IsOpen = editorSuccesful });
                             break;
-                        case EOverlayScreenType.SubjectEditor:
-                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Subjects, IsOpen = editorSuccesful });
+                        case EOverlayScreenType.Subject:
+                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Subject, IsOpen = editorSuccesful });
                             break;
-                        case EOverlayScreenType.ProjectEditor:
-                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Planning, IsOpen = editorSuccesful });
+                        case EOverlayScreenType.Project:
+                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Project, IsOpen = editorSuccesful });
                             break;
-                        case EOverlayScreenType.ObjectiveEditor:
-                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.ResearchObjs, IsOpen = editorSuccesful });
+                        case EOverlayScreenType.Objective:
+                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Objective, IsOpen = editorSuccesful });
                             break;
-                        case EOverlayScreenType.TaskEditor:
-                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.ResearchTasks, IsOpen = editorSuccesful });
+                        case EOverlayScreenType.Task:
+                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Task, IsOpen = editorSuccesful });
                             break;
-                        case EOverlayScreenType.ReportDesigner:
-                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Templates, IsOpen = editorSuccesful });
+                        case EOverlayScreenType.Report:
+                            MessengerExtensions.Send(Messenger.Default, new EditorStatusMessage { EditorContext = EEditorContext.Report, IsOpen = editorSuccesful });
                             break;
                     }
                     // The cursor is cleared at Background priority, after pending layout and
@@ -1835,7 +1835,7 @@ namespace Fenvalix.MainApp
                     RecordOutputOptions options = _ReportService.GetOutputOptions(msg.EditorContext);
                     switch (msg.EditorContext)
                     {
-                        case EEditorContext.Repositories:
+                        case EEditorContext.Repository:
                             RepositoryEditorView context = null;
                             if (RepositoryEditorOverlay.OverlayScreenView != null)
                                 context = (RepositoryEditorView)RepositoryEditorOverlay.OverlayScreenView;
@@ -1860,7 +1860,7 @@ namespace Fenvalix.MainApp
                             else
                                 _DialogService.ShowWarningMessage("No output destination was selected.", "Report Request Cancelled",Application.Current.MainWindow);
                             break;
-                        case EEditorContext.Sources:
+                        case EEditorContext.Source:
                             SourceEditorView sourceContext = null;
                             if (SourceEditorOverlay.OverlayScreenView != null)
                                 sourceContext = (SourceEditorView)SourceEditorOverlay.OverlayScreenView;
@@ -1885,7 +1885,7 @@ namespace Fenvalix.MainApp
                                 _DialogService.ShowWarningMessage("No output destination was selected.", "Report Request Cancelled", Application.Current.MainWindow);
                             break;
 
-                        case EEditorContext.Information:
+                        case EEditorContext.Document:
                             DocumentEditorView documentContext = null;
                             if (DocumentEditorOverlay.OverlayScreenView != null)
                                 documentContext = (DocumentEditorView)DocumentEditorOverlay.OverlayScreenView;
@@ -1913,7 +1913,7 @@ namespace Fenvalix.MainApp
                             else
                                 _DialogService.ShowWarningMessage("No output destination was selected.", "Report Request Cancelled", Application.Current.MainWindow);
                             break;
-                        case EEditorContext.Subjects:
+                        case EEditorContext.Subject:
                             SubjectEditorView subjectContext = null;
                             if (SubjectEditorOverlay.OverlayScreenView != null)
                                 subjectContext = (SubjectEditorView)SubjectEditorOverlay.OverlayScreenView;
@@ -1938,7 +1938,7 @@ namespace Fenvalix.MainApp
                             else
                                 _DialogService.ShowWarningMessage("No output destination was selected.", "Report Request Cancelled", Application.Current.MainWindow);
                             break;
-                        case EEditorContext.Planning:
+                        case EEditorContext.Project:
                             ProjectEditorView projectContext = null;
                             if (ProjectEditorOverlay.OverlayScreenView != null)
                                 projectContext = (ProjectEditorView)ProjectEditorOverlay.OverlayScreenView;
@@ -1963,7 +1963,7 @@ namespace Fenvalix.MainApp
                             else
                                 _DialogService.ShowWarningMessage("No output destination was selected.", "Report Request Cancelled", Application.Current.MainWindow);
                             break;
-                        case EEditorContext.ResearchObjs:
+                        case EEditorContext.Objective:
                             ObjectiveEditorView objectiveContext = null;
                             if (ResearchObjEditorOverlay.OverlayScreenView != null)
                                 objectiveContext = (ObjectiveEditorView)ResearchObjEditorOverlay.OverlayScreenView;
@@ -1990,7 +1990,7 @@ namespace Fenvalix.MainApp
                             else
                                 _DialogService.ShowWarningMessage("No output destination was selected.", "Report Request Cancelled", Application.Current.MainWindow);
                             break;
-                        case EEditorContext.ResearchTasks:
+                        case EEditorContext.Task:
                             RESEARCHTASKVM task = _DataService.GetCurrentResearchTask();
                             options.ExportToExcel = true;
                             options.IncludeSource = false;
@@ -2262,7 +2262,7 @@ namespace Fenvalix.MainApp
                 }
                 catch (Exception sysex)
                 {
-                    LogUtil.Log("Failed logging of disk info", ELogPriority.Critical);
+                    LogUtil.Log("Failed logging of disk info", ELogPriority.Error);
                     LogUtil.LogException(sysex);
                 }
 
@@ -2472,7 +2472,7 @@ namespace Fenvalix.MainApp
                LogUtil.Log(string.Format("Backing up {0} to {1}   Folder: {2}", dbFile, fileName2, backupFolder));
 
                _BackupService.CheckBackupCount(_ConfigService.GetOptions().MaxBackups, backupFolder, dbFile, addedChars, ".clzbu");
-               _BackupService.StartZipAction(dbPath, backupFolder + fileName2, EBackupSvcOperation.BackupOp);
+               _BackupService.StartZipAction(dbPath, backupFolder + fileName2, EBackupSvcOperation.Backup);
             }
 
             catch (Exception ex)
@@ -2491,7 +2491,7 @@ namespace Fenvalix.MainApp
             /// </summary>
             private void BackupOperationCompleted(BackupSvcResultMessage obj)
          {
-            if (obj.OperationType == EBackupSvcOperation.BackupOp)
+            if (obj.OperationType == EBackupSvcOperation.Backup)
             {
                if (obj.IsSuccessful)
                {
@@ -2510,7 +2510,7 @@ namespace Fenvalix.MainApp
                      _DialogService.ShowExceptionMessage("An error occurred while attempting the backup operation.", "Contact Fenvalix Support", obj.Exception.Message);
                }
                else LogUtil.Log("Backup cancelled by user.");
-                ShutdownService.RequestShutdown(exitIfContinue: true, bypassConfirmation: false);
+                ShutdownService.RequestShutdown(canShutdown: true, requestBackup: false);
             }
          }
         //END BACKUP --------------------
@@ -2571,28 +2571,28 @@ namespace Fenvalix.MainApp
                     {
                         switch (_OverlayScreenStack.Peek().ScreenType)
                         {
-                            case EOverlayScreenType.RepositoryEditor:
+                            case EOverlayScreenType.Repository:
                                 MessengerExtensions.Send(Messenger.Default, "CONFIRMING REPOSITORY CLOSING");
                                 break;
-                            case EOverlayScreenType.SourceEditor:
+                            case EOverlayScreenType.Source:
                                 MessengerExtensions.Send(Messenger.Default, "CONFIRMING SOURCE CLOSING");
                                 break;
-                            case EOverlayScreenType.DocumentEditor:
+                            case EOverlayScreenType.Document:
                                 MessengerExtensions.Send(Messenger.Default, "CONFIRMING DOCUMENT CLOSING");
                                 break;
-                            case EOverlayScreenType.SubjectEditor:
+                            case EOverlayScreenType.Subject:
                                 MessengerExtensions.Send(Messenger.Default, "CONFIRMING SUBJECT CLOSING");
                                 break;
-                            case EOverlayScreenType.ProjectEditor:
+                            case EOverlayScreenType.Project:
                                 MessengerExtensions.Send(Messenger.Default, "CONFIRMING PROJECT CLOSING");
                                 break;
-                            case EOverlayScreenType.ObjectiveEditor:
+                            case EOverlayScreenType.Objective:
                                 MessengerExtensions.Send(Messenger.Default, "CONFIRMING OBJECTIVE CLOSING");
                                 break;
-                            case EOverlayScreenType.TaskEditor:
+                            case EOverlayScreenType.Task:
                                 MessengerExtensions.Send(Messenger.Default, "CONFIRMING ACTIVITY CLOSING");
                                 break;
-                            case EOverlayScreenType.ReportDesigner:
+                            case EOverlayScreenType.Report:
                                 MessengerExtensions.Send(Messenger.Default, "CONFIRMING REPORT CLOSING");
                                 break;
                         }
@@ -2663,20 +2663,20 @@ namespace Fenvalix.MainApp
                 {
                     switch (_ConfigService.GetOptions().BackupDBonAppExit)
                     {
-                        case EBackupOnDBClose.Off:
+                        case EBackupOnDBClose.None:
                             bkupRequest = false;
                             break;
-                        case EBackupOnDBClose.QueryUser:
+                        case EBackupOnDBClose.Ask:
                             if (_DialogService.ShowYesNoMessage(string.Format("Backup the {0} database file?", backupStamped), "Backup Requested", MessageBoxButtonDefault.Button2))
                                 bkupRequest = true;
                             break;
-                        case EBackupOnDBClose.AlwaysBackup:
+                        case EBackupOnDBClose.Always:
                             bkupRequest = bkupNeeded;
                             break;
                     }
                 }
 
-                bool cancelShutdown = !ShutdownService.RequestShutdown(exitIfContinue: false, bypassConfirmation: bkupRequest);
+                bool cancelShutdown = !ShutdownService.RequestShutdown(canShutdown: false, requestBackup: bkupRequest);
 
                 if (!cancelShutdown)
                 {

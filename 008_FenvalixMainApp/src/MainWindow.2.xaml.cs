@@ -62,13 +62,13 @@ namespace Fenvalix.MainApp
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "GenericSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Generic,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CensusSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Census,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Censuses,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CivilSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Civil,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ReligiousSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Religious,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "DirectoriesSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.DirRecs,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Directories,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ImageSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Images,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "LandSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
@@ -83,7 +83,7 @@ namespace Fenvalix.MainApp
                     // bindings in the switch below, and the column loop has no case for it. Its
                     // entry therefore carries only what this initializer sets.
                     SupportedViews.Add(new SubjEditorViewVM { View = new ResearchTaskPanel(), ViewDisplay = "ResearchDetailsPanel", ViewType = typeof(ResearchTaskPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Research,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Planning,});
                     break;
 
                 // Family, Group and Generic build the same thirteen tabs in the same order:
@@ -99,13 +99,13 @@ namespace Fenvalix.MainApp
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "GenericSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Generic,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CensusSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Census,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Censuses,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CivilSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Civil,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ReligiousSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Religious,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "DirectoriesSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.DirRecs,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Directories,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ImageSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Images,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "LandSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
@@ -117,7 +117,7 @@ namespace Fenvalix.MainApp
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CommsSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Communications,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new ResearchTaskPanel(), ViewDisplay = "ResearchDetailsPanel", ViewType = typeof(ResearchTaskPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Research,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Planning,});
                     break;
 
                 case ESubjectType.Group:
@@ -128,13 +128,13 @@ namespace Fenvalix.MainApp
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "GenericSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Generic,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CensusSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Census,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Censuses,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CivilSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Civil,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ReligiousSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Religious,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "DirectoriesSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.DirRecs,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Directories,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ImageSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Images,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "LandSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
@@ -146,7 +146,7 @@ namespace Fenvalix.MainApp
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CommsSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Communications,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new ResearchTaskPanel(), ViewDisplay = "ResearchDetailsPanel", ViewType = typeof(ResearchTaskPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Research,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Planning,});
                     break;
 
                 // Place matches the Family set position for position, except that position 10 is
@@ -160,13 +160,13 @@ namespace Fenvalix.MainApp
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "GenericSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel),
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Generic,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CensusSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel),
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Census,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Censuses,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CivilSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel),
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Civil,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ReligiousSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel),
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Religious,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "DirectoriesSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel),
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.DirRecs,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Directories,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ImageSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel),
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Images,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "LandSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel),
@@ -178,7 +178,7 @@ namespace Fenvalix.MainApp
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CommsSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel),
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Communications,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new ResearchTaskPanel(), ViewDisplay = "ResearchDetailsPanel", ViewType = typeof(ResearchTaskPanel), ViewModelType = typeof(SubjectEditorViewModel),
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Research,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Planning,});
                     break;
 
                 // Links builds no tabs, so the list stays empty. The binding switch then does
@@ -194,13 +194,13 @@ namespace Fenvalix.MainApp
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "GenericSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Generic,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CensusSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Census,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Censuses,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CivilSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Civil,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ReligiousSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Religious,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "DirectoriesSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.DirRecs,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Directories,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "ImageSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Images,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "LandSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
@@ -212,7 +212,7 @@ namespace Fenvalix.MainApp
                     SupportedViews.Add(new SubjEditorViewVM { View = new DocSubjectsPanel(), ViewDisplay = "CommsSubjectsPanel", ViewType = typeof(DocSubjectsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Communications,});
                     SupportedViews.Add(new SubjEditorViewVM { View = new ResearchTaskPanel(), ViewDisplay = "ResearchDetailsPanel", ViewType = typeof(ResearchTaskPanel), ViewModelType = typeof(SubjectEditorViewModel), 
-                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Research,});
+                        ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Planning,});
                     break;
 
                 // Any other subject type also leaves the list empty.
@@ -564,7 +564,7 @@ namespace Fenvalix.MainApp
                 // Tab types with no case here, such as Research, are left untouched.
                 switch (supView.ViewTabType)
                 {
-                    case EChildListTabType.Census:
+                    case EChildListTabType.Censuses:
                         // Document tabs take their default layout from the data service, passing a
                         // fixed number per tab type. Each number appears in exactly one case. A
                         // copied case that keeps the old number gives two tab types the same
@@ -574,7 +574,7 @@ namespace Fenvalix.MainApp
                         // defaults each time the method is called.
                         supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615675515289208);
                         break;
-                    case EChildListTabType.DirRecs:
+                    case EChildListTabType.Directories:
                         supView.CustomColumns = SubjectDataModel.CustomDirColumns;
                         supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615707502329992);
                         break;

@@ -86,7 +86,7 @@ namespace Fenvalix.MainApp
             }
 
             //...indicate launch after setting top properties
-            LogUtil.Log("", ELogPriority.INFO, FenvalixMain.AppInstance);
+            LogUtil.Log("", ELogPriority.Information, FenvalixMain.AppInstance);
             #endregion
 
 
@@ -255,7 +255,7 @@ namespace Fenvalix.MainApp
             //...handle ancillary loaders
             if (false ==((MainViewModel)(this.DataContext)).Setup())
             {
-                LogUtil.Log("MainWindow:  Program Aborted at Setup.   (Probably bad serial number)", ELogPriority.INFO);
+                LogUtil.Log("MainWindow:  Program Aborted at Setup.   (Probably bad serial number)", ELogPriority.Information);
                 // If setup fails, the constructor returns here, so no data context, zoom or
                 // closing hook from the view model is set up.
                 return;
@@ -267,7 +267,7 @@ namespace Fenvalix.MainApp
             {
                 for (int i = 0; i < args.Length; ++i)
                 {
-                    LogUtil.Log(string.Format("arg[{0}]:  {1}", i, args[i]), ELogPriority.INFO);
+                    LogUtil.Log(string.Format("arg[{0}]:  {1}", i, args[i]), ELogPriority.Information);
                 }
             }
 
@@ -310,7 +310,7 @@ namespace Fenvalix.MainApp
 
                 rootItem.LayoutTransform = new ScaleTransform(zoomScale, zoomScale);
 
-                LogUtil.Log("MainWindow:  Initial Construction Completed.   (Main Fully Loaded queued as async)", ELogPriority.INFO);
+                LogUtil.Log("MainWindow:  Initial Construction Completed.   (Main Fully Loaded queued as async)", ELogPriority.Information);
             }
 
         } //... end main window constructor
@@ -593,7 +593,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void MainFenvalixWindow_Loaded(object sender, RoutedEventArgs e)
         {
-            LogUtil.Log(string.Format($"MainFenvalixWindow Loaded,  kill splash, setup timer"), ELogPriority.INFO);
+            LogUtil.Log(string.Format($"MainFenvalixWindow Loaded,  kill splash, setup timer"), ELogPriority.Information);
 
             if (App.Current != null)
             {
@@ -665,7 +665,7 @@ namespace Fenvalix.MainApp
             // InitialDisplayMessage.
             if (((MainViewModel)(this.DataContext)).DoUpdateCheck && !_VersionUpdatePerformed)
             {
-                LogUtil.Log($"MainWindow: Starting update check... with screen {obj.ScreenType.ToString()}", ELogPriority.INFO);
+                LogUtil.Log($"MainWindow: Starting update check... with screen {obj.ScreenType.ToString()}", ELogPriority.Information);
 
                 if (SystemInfo.IsInternetAvailable())
                 {
@@ -779,7 +779,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void KjsUpdate_UpdateReady(object sender, RoutedEventArgs e)
         {
-            LogUtil.Log("KjsUpdate:  Update Ready, Details being opened.", ELogPriority.INFO);
+            LogUtil.Log("KjsUpdate:  Update Ready, Details being opened.", ELogPriority.Information);
 
             // set property to false if not needed for manual updates...
             kjsUpdate.IsDetailsOpen = Common.FenvalixGlobal.UpdateCheckAtStartup;
@@ -797,7 +797,7 @@ namespace Fenvalix.MainApp
             // The instance mutex is released when the update display becomes hidden.
             if (!(bool)e.NewValue)
             {
-                LogUtil.Log("kjsUpdate Visible: {0}", ((bool)e.NewValue).ToString(), ELogPriority.INFO);
+                LogUtil.Log("kjsUpdate Visible: {0}", ((bool)e.NewValue).ToString(), ELogPriority.Information);
 
                 FenvalixMain.ReleaseMutex();
 
@@ -806,7 +806,7 @@ namespace Fenvalix.MainApp
 
         private void kjsUpdate_Unloaded(object sender, RoutedEventArgs e)
         {
-            LogUtil.Log("kjsUpdate Unloaded.", ELogPriority.INFO);
+            LogUtil.Log("kjsUpdate Unloaded.", ELogPriority.Information);
         }
 
         #endregion

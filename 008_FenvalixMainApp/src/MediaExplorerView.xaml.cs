@@ -36,7 +36,7 @@ namespace Fenvalix.MainApp
         private bool _isClosing;
 
 
-        public MediaExplorerView(EClzScreenTypes activeTab, int? editorContext)
+        public MediaExplorerView(EClzScreenTypes activeTab, int? editorContext = null)
         {
             InitializeComponent();
             Messenger.Default.Register<string>(this, action =>
@@ -413,7 +413,7 @@ namespace Fenvalix.MainApp
                     });
                     columnSortMode = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.FileExtension:
+                case ESortComparerType.FileSysFileType:
 
                     this.SortComparers.Add(new SortComparer()
                     {
@@ -422,7 +422,7 @@ namespace Fenvalix.MainApp
                     });
                     columnSortMode = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.ItemType:
+                case ESortComparerType.FileSysItemType:
 
                     this.SortComparers.Add(new SortComparer()
                     {
@@ -434,7 +434,7 @@ namespace Fenvalix.MainApp
                 // Date columns get a custom comparer only when the field name starts with
                 // Creation, LastWrite or LastAccess, compared in upper case; any other date field
                 // keeps the default sort mode.
-                case ESortComparerType.Datetime:
+                case ESortComparerType.DateTime:
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.CREATION"))
                     {
                         this.SortComparers.Add(new SortComparer()

@@ -126,20 +126,20 @@ namespace Fenvalix.MainApp
 
                 switch (mediaType)
                 {
-                    case EMediaType.Image:
+                    case EMediaType.Picture:
                         // Each built-in type can be redirected to the system default application
                         // by a per-type setting held in the view model.
-                        if (((MediaGalleryViewModel)this.DataContext).UseSystemDefaultViewer(EMediaType.Image))
+                        if (((MediaGalleryViewModel)this.DataContext).UseSystemDefaultViewer(EMediaType.Picture))
                         {
-                            OpenExternalSystemViewer(item, EMediaType.Image);
+                            OpenExternalSystemViewer(item, EMediaType.Picture);
                             return;
                         }
                         ShowItemInImageViewer(item);
                         break;
-                    case EMediaType.Pdf:
-                        if (((MediaGalleryViewModel)this.DataContext).UseSystemDefaultViewer(EMediaType.Pdf))
+                    case EMediaType.PDF:
+                        if (((MediaGalleryViewModel)this.DataContext).UseSystemDefaultViewer(EMediaType.PDF))
                         {
-                            OpenExternalSystemViewer(item, EMediaType.Pdf);
+                            OpenExternalSystemViewer(item, EMediaType.PDF);
                             return;
                         }
                         ShowItemInPdfViewer(item);
@@ -152,10 +152,10 @@ namespace Fenvalix.MainApp
                         }
                         ShowItemInTextViewer(item);
                         break;
-                    case EMediaType.Spreadsheet:
-                        if (((MediaGalleryViewModel)this.DataContext).UseSystemDefaultViewer(EMediaType.Spreadsheet))
+                    case EMediaType.EXCEL:
+                        if (((MediaGalleryViewModel)this.DataContext).UseSystemDefaultViewer(EMediaType.EXCEL))
                         {
-                            OpenExternalSystemViewer(item, EMediaType.Spreadsheet);
+                            OpenExternalSystemViewer(item, EMediaType.EXCEL);
                             return;
                         }
                         ShowItemInSpreadsheetViewer(item);

@@ -428,7 +428,7 @@ namespace Fenvalix.MainApp
             {
                 // Exceptions while moving focus are logged and swallowed, so a failed key press
                 // never escapes the handler.
-                LogUtil.Log("Error while attempting to move focus in media panel.", ELogPriority.eError);
+                LogUtil.Log("Error while attempting to move focus in media panel.", ELogPriority.Error);
                 LogUtil.LogException(ex);
             }
 
@@ -483,7 +483,7 @@ namespace Fenvalix.MainApp
                     case EMediaOwnerType.medpSECTION:
                         ClzScreenType = EClzScreenTypes.sctSections;
                         break;
-                    case EMediaOwnerType.medpSOURCE:
+                    case EMediaOwnerType.SOURCE:
                         ClzScreenType = EClzScreenTypes.sctSources;
                         break;
                     case EMediaOwnerType.medpFILE:
@@ -499,7 +499,7 @@ namespace Fenvalix.MainApp
                         break;
                     // An owner type with no mapping leaves the screen type at sctNone, and the
                     // message is still sent with that value.
-                    case EMediaOwnerType.medpNone:
+                    case EMediaOwnerType.NONE:
                     default:
                         break;
                 }

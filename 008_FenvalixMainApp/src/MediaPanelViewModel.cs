@@ -173,7 +173,7 @@ namespace Fenvalix.MainApp
         {
             // Copying is offered only from the Document panel. The copy goes to the user library
             // panel through an AddNewMediaFileMessage with IsCopy set.
-            return _PanelOwnerType == EMediaOwnerType.Document && _selectedMedia != null;
+            return _PanelOwnerType == EMediaOwnerType.DOCUMENT && _selectedMedia != null;
         }
         private void ExecuteCopyMediaCommand()
         {
@@ -181,7 +181,7 @@ namespace Fenvalix.MainApp
             {
                 FilePath = _selectedMedia.Media.FILEPATH,
                 MediaType = _MediaService.DetermineType(_selectedMedia.Media.FILEPATH),
-                MediaOwnerType = EMediaOwnerType.UserLibrary,
+                MediaOwnerType = EMediaOwnerType.MEDIAGALLERY,
                 IsCopy = true,
                 Title = _selectedMedia.Media.TITLE,
                 Tags = _selectedMedia.Media.TAGS,
@@ -615,7 +615,7 @@ namespace Fenvalix.MainApp
                         _selectedMedia.IsSelected = true;
                         // Website media is always opened by the system viewer, so that flag is
                         // forced on whenever such an item is selected.
-                        if (_selectedMedia.Media.MEDIATYPE == (int)EMediaType.Website)
+                        if (_selectedMedia.Media.MEDIATYPE == (int)EMediaType.URL)
                         {
                             _selectedMedia.MediaLink.USESYSTEMVIEWER = true;
                             RaisePropertyChanged("SystemBoxEnabled");
@@ -786,16 +786,16 @@ namespace Fenvalix.MainApp
 
                 switch (_PanelOwnerType)
                 {
-                    case EMediaOwnerType.Document:
+                    case EMediaOwnerType.DOCUMENT:
                         MediaOverlayText = "There are no media files associated with this Information Record.";
                         break;
-                    case EMediaOwnerType.Source:
+                    case EMediaOwnerType.SOURCE:
                         MediaOverlayText = "There are no media files associated with this Source.";
                         break;
-                    case EMediaOwnerType.Repository:
+                    case EMediaOwnerType.REPOSITORY:
                         MediaOverlayText = "There are no media files associated with this Repository.";
                         break;
-                    case EMediaOwnerType.Subject:
+                    case EMediaOwnerType.SUBJECT:
                         MediaOverlayText = "No Information Record has been selected, or the selected record is not associated with any media files.";
                         break;
                     default:
@@ -857,7 +857,7 @@ namespace Fenvalix.MainApp
             {
                 if (_selectedMedia != null)
                 {
-                    if (_selectedMedia.Media.MEDIATYPE == (int)EMediaType.Website)
+                    if (_selectedMedia.Media.MEDIATYPE == (int)EMediaType.URL)
                     {
                         _selectedMedia.MediaLink.USESYSTEMVIEWER = true;
                         return false;
@@ -882,15 +882,15 @@ namespace Fenvalix.MainApp
                     EMediaType mediatype = (EMediaType)_selectedMedia.Media.MEDIATYPE;
                     switch (mediatype)
                     {
-                        case EMediaType.Image:
+                        case EMediaType.Picture:
                             return _ConfigService.GetOptions().UseFenvalixImageViewer;
-                        case EMediaType.Website:
+                        case EMediaType.URL:
                             return true;
                         case EMediaType.PDF:
                             return _ConfigService.GetOptions().UseFenvalixPdfViewer;
-                        case EMediaType.RichEdit:
+                        case EMediaType.Text:
                             return _ConfigService.GetOptions().UseFenvalixTextViewer;
-                        case EMediaType.ExcelSpreadsheet:
+                        case EMediaType.EXCEL:
                             return _ConfigService.GetOptions().UseFenvalixSpreadsheetViewer;
                         default:
                             return true;
@@ -972,7 +972,7 @@ namespace Fenvalix.MainApp
 
         private void SubjectDataLoaded(MediaLinksLoadedMessage obj)
         {
-            if (_PanelOwnerType != EMediaOwnerType.Subject)
+            if (_PanelOwnerType != EMediaOwnerType.SUBJECT)
                 return;
 
             // The subject list comes straight from the message, and primary marking is hidden for
@@ -995,7 +995,7 @@ namespace Fenvalix.MainApp
         private void DocumentDataLoaded(MediaLinksLoadedMessage obj)
         {
             // doc data loads media links, source does not
-            if (_PanelOwnerType != EMediaOwnerType.Document)
+            if (_PanelOwnerType != EMediaOwnerType.DOCUMENT)
                 return;
 
             // The document's own links are used here instead of the message's.
@@ -1045,7 +1045,7 @@ namespace Fenvalix.MainApp
         }
         private void RepositoryDataLoaded(MediaLinksLoadedMessage obj)
         {
-            if (_PanelOwnerType != EMediaOwnerType.Repository)
+            if (_PanelOwnerType != EMediaOwnerType.REPOSITORY)
                 return;
 
             REPOSITORYVM docpkg = _DataService.GetCurrentRepository();     // for reading only
@@ -1085,7 +1085,7 @@ namespace Fenvalix.MainApp
         }
         private void SourceDataLoaded(MediaLinksLoadedMessage obj)
         {
-            if (_PanelOwnerType != EMediaOwnerType.Source)
+            if (_PanelOwnerType != EMediaOwnerType.SOURCE)
                 return;
 
             SOURCEVM srcpkg = _DataService.GetCurrentSource();     // for reading only
@@ -1162,8 +1162,8 @@ namespace Fenvalix.MainApp
                     var type = (EMediaType)mvm.MEDIATYPE;
                     // These media types are opened with the system viewer, so every link sharing
                     // this media object has the flag set.
-                    if (type == EMediaType.Website || type == EMediaType.Video ||
-                        type == EMediaType.Text || type == EMediaType.Web)
+                    if (type == EMediaType.URL || type == EMediaType.Video ||
+                        type == EMediaType.Text || type == EMediaType.URL)
                     {
                         foreach (var mlModel in MediaLinks)
                         {
@@ -1205,7 +1205,7 @@ namespace Fenvalix.MainApp
         {
             if (msg == "DOCUMENT CLOSING")
             {
-                if (_PanelOwnerType == EMediaOwnerType.Document)
+                if (_PanelOwnerType == EMediaOwnerType.DOCUMENT)
                 {
                     SelectedMedia = null;
                     _MediaLinks = null;
@@ -1214,7 +1214,7 @@ namespace Fenvalix.MainApp
             }
             else if (msg == "SOURCE CLOSING")
             {
-                if (_PanelOwnerType == EMediaOwnerType.Source)
+                if (_PanelOwnerType == EMediaOwnerType.SOURCE)
                 {
                     SelectedMedia = null;
                     _MediaLinks = null;
@@ -1223,7 +1223,7 @@ namespace Fenvalix.MainApp
             }
             else if (msg == "REPOSITORY CLOSING")
             {
-                if (_PanelOwnerType == EMediaOwnerType.Repository)
+                if (_PanelOwnerType == EMediaOwnerType.REPOSITORY)
                 {
                     SelectedMedia = null;
                     _MediaLinks = null;
@@ -1232,7 +1232,7 @@ namespace Fenvalix.MainApp
             }
             else if (msg == "SUBJECT CLOSING")
             {
-                if (_PanelOwnerType == EMediaOwnerType.Subject)
+                if (_PanelOwnerType == EMediaOwnerType.SUBJECT)
                 {
                     SelectedMedia = null;
                     _MediaLinks = null;

@@ -33,7 +33,7 @@ namespace Fenvalix.MainApp
 
             switch (obj.Action)
             {
-                case EOutlineAction.expandSelectedNode:
+                case EOutlineAction.Expand:
                     {
                         if (obj.RowData != null)
                         {
@@ -44,12 +44,12 @@ namespace Fenvalix.MainApp
                         }
                         break;
                     }
-                case EOutlineAction.expandAllNodes:
+                case EOutlineAction.ExpandAll:
                     {
                         this.fileListView.ExpandAllNodes();
                         break;
                     }
-                case EOutlineAction.collapseSelectedNode:
+                case EOutlineAction.Collapse:
                     {
                         if (obj.RowData != null)
                         {
@@ -58,12 +58,12 @@ namespace Fenvalix.MainApp
                         }
                         break;
                     }
-                case EOutlineAction.collapseAllNodes:
+                case EOutlineAction.CollapseAll:
                     {
                         this.fileListView.CollapseAllNodes();
                         break;
                     }
-                case EOutlineAction.collapseToRootLevel:
+                case EOutlineAction.ExpandRoots:
                     {
                         // Each top-level node is opened down to the first level that holds files
                         // or empty folders.
@@ -73,7 +73,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
                     }
-                case EOutlineAction.ensureVisible:
+                case EOutlineAction.ExpandParents:
                     {
                         if (obj.RowData != null)
                         {
@@ -81,12 +81,12 @@ namespace Fenvalix.MainApp
                         }
                         break;
                     }
-                case EOutlineAction.saveVisibleItem:
+                case EOutlineAction.SaveScrollLocation:
                     {
                         ((MediaToolViewModel)this.DataContext).LastVisibleItem = this.fileListView.GetNodeByVisibleIndex(this.fileListView.TopRowIndex).Content;
                         break;
                     }
-                case EOutlineAction.tryReverting:
+                case EOutlineAction.RestoreScrollLocation:
                     {
                         if (obj.RowData != null)
                         {
@@ -183,7 +183,7 @@ namespace Fenvalix.MainApp
                         MediaTreeRecord record = (MediaTreeRecord)node.Content;
                         // Double-clicking a folder toggles it. An empty, collapsed folder is left
                         // as it is.
-                        if (record.LocType == EMediaTreeRecType.directory)
+                        if (record.LocType == EMediaTreeRecType.Folder)
                         {
                             if (node.IsExpanded)
                             {

@@ -81,7 +81,7 @@ namespace Fenvalix.MainApp
                      nm.ViewDisplay == ((MediaViewerViewModel)DataContext).SupportedMediaViews[i].viewVM.ViewDisplay)
                   {
                     LogUtil.Log(string.Format("MediaViewerView xaml.cs:  ShowUserControl  Adding: {0} to {1}    {2} ",
-                         nm.ViewDisplay.ToString(), ((MediaViewerViewModel)DataContext).ViewerOwnerType.ToString(), ((MediaViewerViewModel)DataContext).MediaViewerGUID.ToString()), ELogPriority.eDeepDiagnostic);
+                         nm.ViewDisplay.ToString(), ((MediaViewerViewModel)DataContext).ViewerOwnerType.ToString(), ((MediaViewerViewModel)DataContext).MediaViewerGUID.ToString()), ELogPriority.Information);
 
                     MediaViewerFrame.Content = nm.View;
                     // The new view takes the frame's height so it fills the panel.

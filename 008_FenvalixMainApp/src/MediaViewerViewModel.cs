@@ -71,7 +71,7 @@ namespace Fenvalix.MainApp
 
             //give this a unique id so we can debug the messaging
             MediaViewerGUID = Guid.NewGuid();
-            LogUtil.Log(String.Format("MediaViewerVM: Created GUID {0}", _mediaViewerGUID.ToString()), ELogPriority.Debug);
+            LogUtil.Log(String.Format("MediaViewerVM: Created GUID {0}", _mediaViewerGUID.ToString()), ELogPriority.Information);
 
             // Initialize runs before SupportedMediaViews is created, so nothing it calls may touch
             // the view list.
@@ -83,10 +83,10 @@ namespace Fenvalix.MainApp
             // image, 1 PDF, 2 word processor, 3 spreadsheet, 4 empty. Keep this order, or the
             // casts elsewhere will hit the wrong view.
             SupportedMediaViews.Add(new SupportedMediaView() { viewVM = new ViewVM() { ViewDisplay = "ImageView" + ViewerOwnerType.ToString(), ViewType = typeof(FenvalixImageViewer), ViewModelType = typeof(MediaViewerViewModel) }, viewerType = EMediaViewTypes.ImageViewer, currentFilePath = "" });
-            SupportedMediaViews.Add(new SupportedMediaView() { viewVM = new ViewVM() { ViewDisplay = "PdfView" + ViewerOwnerType.ToString(), ViewType = typeof(pdfView), ViewModelType = typeof(MediaViewerViewModel) }, viewerType = EMediaViewTypes.PDFViewer, currentFilePath = "" });
-            SupportedMediaViews.Add(new SupportedMediaView() { viewVM = new ViewVM() { ViewDisplay = "TextView" + ViewerOwnerType.ToString(), ViewType = typeof(textView), ViewModelType = typeof(MediaViewerViewModel) }, viewerType = EMediaViewTypes.WordProcessorView, currentFilePath = "" });
-            SupportedMediaViews.Add(new SupportedMediaView() { viewVM = new ViewVM() { ViewDisplay = "SpreadsheetView" + ViewerOwnerType.ToString(), ViewType = typeof(spreadsheetView), ViewModelType = typeof(MediaViewerViewModel) }, viewerType = EMediaViewTypes.SpreadSheetView, currentFilePath = "" });
-            SupportedMediaViews.Add(new SupportedMediaView() { viewVM = new ViewVM() { ViewDisplay = "EmptyViewer" + ViewerOwnerType.ToString(), ViewType = typeof(emptyView), ViewModelType = typeof(MediaViewerViewModel) }, viewerType = EMediaViewTypes.NoView, currentFilePath = "" });
+            SupportedMediaViews.Add(new SupportedMediaView() { viewVM = new ViewVM() { ViewDisplay = "PdfView" + ViewerOwnerType.ToString(), ViewType = typeof(pdfView), ViewModelType = typeof(MediaViewerViewModel) }, viewerType = EMediaViewTypes.PdfViewer, currentFilePath = "" });
+            SupportedMediaViews.Add(new SupportedMediaView() { viewVM = new ViewVM() { ViewDisplay = "TextView" + ViewerOwnerType.ToString(), ViewType = typeof(textView), ViewModelType = typeof(MediaViewerViewModel) }, viewerType = EMediaViewTypes.TextViewer, currentFilePath = "" });
+            SupportedMediaViews.Add(new SupportedMediaView() { viewVM = new ViewVM() { ViewDisplay = "SpreadsheetView" + ViewerOwnerType.ToString(), ViewType = typeof(spreadsheetView), ViewModelType = typeof(MediaViewerViewModel) }, viewerType = EMediaViewTypes.SpreadsheetViewer, currentFilePath = "" });
+            SupportedMediaViews.Add(new SupportedMediaView() { viewVM = new ViewVM() { ViewDisplay = "EmptyViewer" + ViewerOwnerType.ToString(), ViewType = typeof(emptyView), ViewModelType = typeof(MediaViewerViewModel) }, viewerType = EMediaViewTypes.None, currentFilePath = "" });
         }
 
         #endregion
@@ -95,7 +95,7 @@ namespace Fenvalix.MainApp
         {
             CurrentMediaViewType = EMediaViewTypes.ImageViewer;
             CurrentMediaVM = null;
-            _UseMode = EMediaViewerUseModes.NormalMode;  //set no matter what mode we are in
+            _UseMode = EMediaViewerUseModes.Internal;  //set no matter what mode we are in
 
             this.RefreshData();
         }
@@ -146,14 +146,14 @@ namespace Fenvalix.MainApp
                                 ((FenvalixImageViewer)(mediaview.viewVM.View)).OwnerType = _ViewerOwnerType;
 
                                 break;
-                            case EMediaViewTypes.PDFViewer:
+                            case EMediaViewTypes.PdfViewer:
                                 ((((pdfView)(mediaview.viewVM.View)).pdfviewer1)).CloseDocumentCommand.Execute(null);
                                 break;
-                            case EMediaViewTypes.WordProcessorView:
+                            case EMediaViewTypes.TextViewer:
                                 if (((textView)(SupportedMediaViews[2].viewVM.View)).textViewBox.IsLoaded)
                                     ((textView)(SupportedMediaViews[2].viewVM.View)).textViewBox.CreateNewDocument();
                                 break;
-                            case EMediaViewTypes.SpreadSheetView:
+                            case EMediaViewTypes.SpreadsheetViewer:
                                 if (((spreadsheetView)(SupportedMediaViews[3].viewVM.View)).spreadsheetCtrl.IsLoaded)
                                     ((spreadsheetView)(SupportedMediaViews[3].viewVM.View)).spreadsheetCtrl.CreateNewDocument();
                                 break;
@@ -189,14 +189,14 @@ namespace Fenvalix.MainApp
                                 ((FenvalixImageViewer)(mediaview.viewVM.View)).OwnerType = _ViewerOwnerType;
 
                                 break;
-                            case EMediaViewTypes.PDFViewer:
+                            case EMediaViewTypes.PdfViewer:
                                 ((((pdfView)(mediaview.viewVM.View)).pdfviewer1)).CloseDocumentCommand.Execute(null);
                                 break;
-                            case EMediaViewTypes.WordProcessorView:
+                            case EMediaViewTypes.TextViewer:
                                 if (((textView)(SupportedMediaViews[2].viewVM.View)).textViewBox.IsLoaded)
                                     ((textView)(SupportedMediaViews[2].viewVM.View)).textViewBox.CreateNewDocument();
                                 break;
-                            case EMediaViewTypes.SpreadSheetView:
+                            case EMediaViewTypes.SpreadsheetViewer:
                                 if (((spreadsheetView)(SupportedMediaViews[3].viewVM.View)).spreadsheetCtrl.IsLoaded)
                                     ((spreadsheetView)(SupportedMediaViews[3].viewVM.View)).spreadsheetCtrl.CreateNewDocument();
                                 break;
@@ -233,17 +233,17 @@ namespace Fenvalix.MainApp
                     {
                         case EMediaViewTypes.ImageViewer:
                             break;
-                        case EMediaViewTypes.NoView:
+                        case EMediaViewTypes.None:
                             break;
-                        case EMediaViewTypes.PDFViewer:
+                        case EMediaViewTypes.PdfViewer:
                             ((pdfView)(mediaview.viewVM.View))?.Cleanup();
                             ((pdfView)(mediaview.viewVM.View)).pdfviewer1 = null;
                             break;
-                        case EMediaViewTypes.WordProcessorView:
+                        case EMediaViewTypes.TextViewer:
                             ((textView)(mediaview.viewVM.View)).textViewBox.Dispose();
                             ((textView)(mediaview.viewVM.View)).textViewBox = null;
                             break;
-                        case EMediaViewTypes.SpreadSheetView:
+                        case EMediaViewTypes.SpreadsheetViewer:
                             ((spreadsheetView)(mediaview.viewVM.View)).spreadsheetCtrl.Dispose();
                             ((spreadsheetView)(mediaview.viewVM.View)).spreadsheetCtrl = null;
                             break;
@@ -284,7 +284,7 @@ namespace Fenvalix.MainApp
             // editor.
             if (msg == "DOCUMENT CLOSING")   // document editor is closing
             {
-                if (_ViewerOwnerType != EMediaOwnerType.Document) return;
+                if (_ViewerOwnerType != EMediaOwnerType.DOCUMENT) return;
                 // The empty FilePath unloads every viewer. Initialize then clears the current
                 // media and resets the use mode to normal.
                 ClearViewer(new UnloadViewerMessage() { FilePath = "", OwnerType = _ViewerOwnerType});
@@ -292,19 +292,19 @@ namespace Fenvalix.MainApp
             }
             else if (msg == "SOURCE CLOSING")   // source editor is closing
             {
-                if (_ViewerOwnerType != EMediaOwnerType.Source) return;
+                if (_ViewerOwnerType != EMediaOwnerType.SOURCE) return;
                 ClearViewer(new UnloadViewerMessage() { FilePath = "", OwnerType = _ViewerOwnerType});
                 this.Initialize();
             }
             else if (msg == "REPOSITORY CLOSING")   // repository editor is closing
             {
-                if (_ViewerOwnerType != EMediaOwnerType.Repository) return;
+                if (_ViewerOwnerType != EMediaOwnerType.REPOSITORY) return;
                 ClearViewer(new UnloadViewerMessage() { FilePath = "", OwnerType = _ViewerOwnerType});
                 this.Initialize();
             }
             else if (msg == "SUBJECT CLOSING")   // subject editor is closing
             {
-                if (_ViewerOwnerType != EMediaOwnerType.Subject) return;
+                if (_ViewerOwnerType != EMediaOwnerType.SUBJECT) return;
                 ClearViewer(new UnloadViewerMessage() { FilePath = "", OwnerType = _ViewerOwnerType});
                 this.Initialize();
             }
@@ -320,7 +320,7 @@ namespace Fenvalix.MainApp
                     {
                         switch (mediaview.viewerType)
                         {
-                            case EMediaViewTypes.NoView: //save for system viewer
+                            case EMediaViewTypes.None: //save for system viewer
                                 break;
                             case EMediaViewTypes.ImageViewer:
                                 string updateviewsettings = ((FenvalixImageViewer)(mediaview.viewVM.View)).SaveViewerSettings();
@@ -331,15 +331,15 @@ namespace Fenvalix.MainApp
                                     CurrentMediaVM.Media.VIEWSETTINGS = updateviewsettings;
                                 }
                                 break;
-                            case EMediaViewTypes.PDFViewer:
+                            case EMediaViewTypes.PdfViewer:
                                 //clear the current document
                                 ((((pdfView)(mediaview.viewVM.View)).pdfviewer1)).CloseDocumentCommand.Execute(null);
                                 break;
-                            case EMediaViewTypes.WordProcessorView:
+                            case EMediaViewTypes.TextViewer:
                                 if (((textView)(SupportedMediaViews[2].viewVM.View)).textViewBox.IsLoaded)
                                     ((textView)(SupportedMediaViews[2].viewVM.View)).textViewBox.CreateNewDocument();
                                 break;
-                            case EMediaViewTypes.SpreadSheetView:
+                            case EMediaViewTypes.SpreadsheetViewer:
                                 if (((spreadsheetView)(SupportedMediaViews[3].viewVM.View)).spreadsheetCtrl.IsLoaded)
                                     ((spreadsheetView)(SupportedMediaViews[3].viewVM.View)).spreadsheetCtrl.CreateNewDocument();
                                 break;
@@ -362,7 +362,7 @@ namespace Fenvalix.MainApp
         //receives the message from another vm to display a specific media file
         private void ShowMedia(ShowMediaItemMessage msg)
         {
-            LogUtil.Log(string.Format("MediaViewerVM ShowMedia: GUID {0}   My type: {1}  Need: {2}", _mediaViewerGUID.ToString(), _ViewerOwnerType.ToString(), msg.OwnerType.ToString()), ELogPriority.Debug);
+            LogUtil.Log(string.Format("MediaViewerVM ShowMedia: GUID {0}   My type: {1}  Need: {2}", _mediaViewerGUID.ToString(), _ViewerOwnerType.ToString(), msg.OwnerType.ToString()), ELogPriority.Information);
 
             // The log line above runs for every instance, so ShowMedia traffic can be traced per
             // instance GUID before this filter is applied.
@@ -378,14 +378,14 @@ namespace Fenvalix.MainApp
                 {
                     switch ((EMediaType)CurrentMediaVM.Model.Media.MEDIATYPE)
                     {
-                        case EMediaType.Image:
+                        case EMediaType.Picture:
                             if (SupportedMediaViews[0].viewVM.View != null)
                                 if (!CurrentMediaVM.Model.MediaLink.USESYSTEMVIEWER)
                                     currentSettings = ((FenvalixImageViewer)(SupportedMediaViews[0].viewVM.View)).SaveViewerSettings();
                             break;
                         case EMediaType.Word:
                             break;
-                        case EMediaType.Sound:
+                        case EMediaType.Audio:
                             break;
                         case EMediaType.Video:
                             break;
@@ -393,7 +393,7 @@ namespace Fenvalix.MainApp
                             break;
                         case EMediaType.Transcript:
                             break;
-                        case EMediaType.Spreadsheet:
+                        case EMediaType.EXCEL:
                             break;
                         case EMediaType.Text:
                             break;
@@ -416,7 +416,7 @@ namespace Fenvalix.MainApp
 
                 switch ((EMediaType)msg.MediaItemVM.Media.MEDIATYPE)
                 {
-                    case EMediaType.Image:
+                    case EMediaType.Picture:
                         // The system viewer is used if the link asks for it, or if the option for
                         // the built-in viewer of that type is turned off. Any other media type
                         // always uses the system viewer.
@@ -428,7 +428,7 @@ namespace Fenvalix.MainApp
                     case EMediaType.Text:
                         msg.MediaItemVM.UseSystemViewer = msg.MediaItemVM.MediaLink.USESYSTEMVIEWER || !_ConfigService.GetOptions().UseFenvalixTextViewer;
                         break;
-                    case EMediaType.Spreadsheet:
+                    case EMediaType.EXCEL:
                         msg.MediaItemVM.UseSystemViewer = msg.MediaItemVM.MediaLink.USESYSTEMVIEWER || !_ConfigService.GetOptions().UseFenvalixSpreadsheetViewer;
                         break;
                     default:                    //use the system viewer
@@ -440,7 +440,7 @@ namespace Fenvalix.MainApp
                 {
                     // The editor is told to reset its view before the file is handed to the
                     // external program.
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource });  //reset the viewer
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer });  //reset the viewer
                 }
 
                 //set the current media for the viewer
@@ -466,9 +466,9 @@ namespace Fenvalix.MainApp
             {
                 // The empty view is found by casting NoView to an int, so this relies on NoView's
                 // enum value being 4, its position in SupportedMediaViews.
-                SupportedMediaViews[(int)(EMediaViewTypes.NoView)].viewVM.NavigateExecute();
+                SupportedMediaViews[(int)(EMediaViewTypes.None)].viewVM.NavigateExecute();
                 CurrentMediaVM = null;
-                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource }); //reset the viewer
+                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer }); //reset the viewer
                 return;
             }
 
@@ -478,7 +478,7 @@ namespace Fenvalix.MainApp
             string currentFilename = string.Copy(mlmVM.Media.FILEPATH);
 
             // Directory items are not files, so the existence check is skipped for them.
-            if (mlmVM.Media.MEDIATYPE != (int)(EMediaType.DirectoryItem))
+            if (mlmVM.Media.MEDIATYPE != (int)(EMediaType.Other))
             {
                 if (!System.IO.File.Exists(currentFilename))
                 {
@@ -492,7 +492,7 @@ namespace Fenvalix.MainApp
                         mlmVM.Media.THUMBWIDTH = w;
                         if (UseDocumentViewer) { mlmVM.UseSystemViewer = true; }
                     }
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource }); //reset the viewer
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer }); //reset the viewer
                     return;
                 }
             }
@@ -506,7 +506,7 @@ namespace Fenvalix.MainApp
                 _MediaService.DisplayFile(currentFilename, (EMediaType)(mlmVM.Model.Media.MEDIATYPE));
                 // NoView marks that the external program is showing the file and no built-in view
                 // is active.
-                MediaViewType = EMediaViewTypes.NoView;
+                MediaViewType = EMediaViewTypes.None;
             }
             else
             {
@@ -547,7 +547,7 @@ namespace Fenvalix.MainApp
                                 }
                             }
 
-                            LogUtil.Log(String.Format("Openining in Viewer: {0}   {1} ", _UseMode.ToString(), currentFilename), ELogPriority.Debug);
+                            LogUtil.Log(String.Format("Openining in Viewer: {0}   {1} ", _UseMode.ToString(), currentFilename), ELogPriority.Information);
 
                             // Pending dispatcher work is processed so the new view is in place
                             // before it is configured.
@@ -558,14 +558,14 @@ namespace Fenvalix.MainApp
                             ((FenvalixImageViewer)(SupportedMediaViews[0].viewVM.View)).UseMode = _UseMode;
                             ((FenvalixImageViewer)(SupportedMediaViews[0].viewVM.View)).SetAutoCloseBtn(true);
 
-                            LogUtil.Log(String.Format("Hardware acceleration mode on: {0}  Use Mode: {1} ", onoff.ToString(), _UseMode.ToString()), ELogPriority.Debug);
+                            LogUtil.Log(String.Format("Hardware acceleration mode on: {0}  Use Mode: {1} ", onoff.ToString(), _UseMode.ToString()), ELogPriority.Information);
 
                             ((FenvalixImageViewer)(SupportedMediaViews[0].viewVM.View)).UseHardwareAccel = onoff;
 
                             // Performance mode is on only in the Document editor with the current
                             // template's code equal to this value. In every other case it is
                             // false.
-                            bool PerformanceModeUpdate = ((ViewerOwnerType == EMediaOwnerType.Document) && (_DataService.GetCurrentTemplate().TEMPLATECODE == 50922030588982680L));
+                            bool PerformanceModeUpdate = ((ViewerOwnerType == EMediaOwnerType.DOCUMENT) && (_DataService.GetCurrentTemplate().TEMPLATECODE == 50922030588982680L));
 
                             ((FenvalixImageViewer)(SupportedMediaViews[0].viewVM.View)).DisplayFile(currentFilename, PerformanceModeUpdate, ViewerSettings);
                             // The path is recorded after display so that ClearViewer can find this
@@ -582,7 +582,7 @@ namespace Fenvalix.MainApp
 
                         }
                         break;
-                    case EMediaViewTypes.PDFViewer:
+                    case EMediaViewTypes.PdfViewer:
                         // DoEvents lets the PDF view finish loading before OpenDocument is called
                         // on it.
                         SupportedMediaViews[1].viewVM.NavigateExecute();
@@ -614,21 +614,21 @@ namespace Fenvalix.MainApp
                             if (showsystemviewer)
                             {
                                 ((((pdfView)(SupportedMediaViews[1].viewVM.View)).pdfviewer1)).CloseDocumentCommand.Execute(null);
-                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource });//reset the viewer
+                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer });//reset the viewer
                                 // The flag is set on the link model, which ShowMedia reads the
                                 // next time this item is shown.
                                 mlmVM.MediaLink.USESYSTEMVIEWER = true;
                                 _MediaService.DisplayFile(currentFilename, (EMediaType)(mlmVM.Model.Media.MEDIATYPE));
-                                MediaViewType = EMediaViewTypes.NoView;
+                                MediaViewType = EMediaViewTypes.None;
                             }
                             else
                             {
                                 ((((pdfView)(SupportedMediaViews[1].viewVM.View)).pdfviewer1)).CloseDocumentCommand.Execute(null);
-                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource });//reset the viewer
+                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer });//reset the viewer
                             }
                         }
                         break;
-                    case EMediaViewTypes.WordProcessorView:
+                    case EMediaViewTypes.TextViewer:
                         SupportedMediaViews[2].viewVM.NavigateExecute();
                         try
                         {
@@ -652,20 +652,20 @@ namespace Fenvalix.MainApp
 
                             if (showsystemviewer)
                             {
-                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource });//reset the viewer
+                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer });//reset the viewer
                                 // This is the same fallback as for PDF: the link is switched to
                                 // the system viewer and the file is opened externally.
                                 mlmVM.MediaLink.USESYSTEMVIEWER = true;
                                 _MediaService.DisplayFile(currentFilename, (EMediaType)(mlmVM.Model.Media.MEDIATYPE));
-                                MediaViewType = EMediaViewTypes.NoView;
+                                MediaViewType = EMediaViewTypes.None;
                             }
                             else
                             {
-                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource });//reset the viewer
+                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer });//reset the viewer
                             }
                         }
                         break;
-                    case EMediaViewTypes.SpreadSheetView:
+                    case EMediaViewTypes.SpreadsheetViewer:
                         // The spreadsheet view is given a dispatcher pass before its control loads
                         // the file.
                         SupportedMediaViews[3].viewVM.NavigateExecute();
@@ -688,15 +688,15 @@ namespace Fenvalix.MainApp
 
                             if (showsystemviewer)
                             {
-                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource });//reset the viewer
+                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer });//reset the viewer
                                 // This is the same fallback as for PDF and word-processor files.
                                 mlmVM.MediaLink.USESYSTEMVIEWER = true;
                                 _MediaService.DisplayFile(currentFilename, (EMediaType)(mlmVM.Model.Media.MEDIATYPE));
-                                MediaViewType = EMediaViewTypes.NoView;
+                                MediaViewType = EMediaViewTypes.None;
                             }
                             else
                             {
-                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource });//reset the viewer
+                                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer });//reset the viewer
                             }
                         }
                         break;
@@ -720,7 +720,7 @@ namespace Fenvalix.MainApp
             {
                 LogUtil.LogException(e.Exception);
                 _DialogService.ShowWarningMessage(e.Exception.Message, "Invalid Format");
-                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource });//reset the viewer
+                Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer });//reset the viewer
                 // This marks the link so that later displays of this item use the system viewer.
                 CurrentMediaVM.MediaLink.USESYSTEMVIEWER = true;
                 RaisePropertyChanged(nameof(CurrentMediaVM.MediaLink.USESYSTEMVIEWER));
@@ -730,7 +730,7 @@ namespace Fenvalix.MainApp
         // shutdown the textviewer and revert back to the system display
         private void ShutdownTextViewer()
         {
-            Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.VAShowSource }); //reset the viewer
+            Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.ViewerOwnerType, ViewerAction = EViewerActions.ShowViewer }); //reset the viewer
             // CurrentMediaVM must not be null here, because nothing in this method checks it.
             CurrentMediaVM.MediaLink.USESYSTEMVIEWER = true;
             RaisePropertyChanged(nameof(CurrentMediaVM.MediaLink.USESYSTEMVIEWER));

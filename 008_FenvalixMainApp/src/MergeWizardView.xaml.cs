@@ -41,7 +41,7 @@ namespace Fenvalix.MainApp
             ((FrameworkElement)this.Content).LayoutTransform = new ScaleTransform(zoomRatio, zoomRatio);
             this.Height = this.Height * zoomRatio;
             this.Width = this.Width * zoomRatio;
-            LogUtil.Log("Merge/Clone Wizard View Initiated.", ELogPriority.Application_Event);
+            LogUtil.Log("Merge/Clone Wizard View Initiated.", ELogPriority.Information);
         }
 
         // Used to identify panel involved in merge/clone wizard                       

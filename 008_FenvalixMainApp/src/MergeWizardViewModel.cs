@@ -266,7 +266,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void PrepareWizardSubjectData(List<long> idset)
         {
-            _DataService.SetupMergeLibs(idset, ENavigation_Class.Subject);
+            _DataService.SetupMergeLibs(idset, ENavigation_Class.ncSubject);
             SubjectDataModelVM sd1 = _DataService.GetMergeSubject(1);
             SubjectDataModelVM sd2 = _DataService.GetMergeSubject(2);
 
@@ -327,7 +327,7 @@ namespace Fenvalix.MainApp
         }
         private void PrepareWizardRepositoryData(List<long> idset)
         {
-            _DataService.SetupMergeLibs(idset, ENavigation_Class.Repository);
+            _DataService.SetupMergeLibs(idset, ENavigation_Class.ncRepository);
             REPOSITORYVM sd1 = _DataService.GetMergeRepository(1);
             REPOSITORYVM sd2 = _DataService.GetMergeRepository(2);
 
@@ -365,7 +365,7 @@ namespace Fenvalix.MainApp
             }
             switch (dataType)
             {
-                case ENavigation_Class.Subject:
+                case ENavigation_Class.ncSubject:
                     syncType = ESyncType.Subject;
                     var dpTypeConflicts = _DataService.GetSubjDocConflicts(idset[0], idset[1]);
                     if (dpTypeConflicts.Count > 0)
@@ -394,7 +394,7 @@ namespace Fenvalix.MainApp
                         // Clearing these makes any later PerformMerge call for this request fail
                         // its match check.
                         lastIDset.Clear();
-                        lastDataType = ENavigation_Class.None;
+                        lastDataType = ENavigation_Class.ncHome;
                         return true;
                     }
 
@@ -443,7 +443,7 @@ namespace Fenvalix.MainApp
                         RaisePropertyChanged("Pages");
 
                         lastIDset.Clear();
-                        lastDataType = ENavigation_Class.None;
+                        lastDataType = ENavigation_Class.ncHome;
                         return true;
                     }
 
@@ -451,7 +451,7 @@ namespace Fenvalix.MainApp
                     Page2Text = "Select which Source ID should be used for the new (merged) source:";
                     break;
 
-                case ENavigation_Class.Repository:
+                case ENavigation_Class.ncRepository:
                     // Repositories have no prerequisite checks, so they go straight to the
                     // selection page.
                     syncType = ESyncType.Manual;
@@ -459,9 +459,9 @@ namespace Fenvalix.MainApp
                     Page2Text = "Select which Repository ID should be used for the new (merged) repository:";
                     break;
 
-                case ENavigation_Class.Document:
+                case ENavigation_Class.ncDocument:
                     syncType = ESyncType.Manual;
-                    _DataService.SetupMergeLibs(idset, ENavigation_Class.Document);
+                    _DataService.SetupMergeLibs(idset, ENavigation_Class.ncDocument);
                     DocumentDataModelVM doc1 = _DataService.GetMergeDocument(1);
                     DocumentDataModelVM doc2 = _DataService.GetMergeDocument(2);
 
@@ -504,7 +504,7 @@ namespace Fenvalix.MainApp
                         RaisePropertyChanged("Pages");
 
                         lastIDset.Clear();
-                        lastDataType = ENavigation_Class.None;
+                        lastDataType = ENavigation_Class.ncHome;
                         return true;
                     }
 
@@ -561,12 +561,12 @@ namespace Fenvalix.MainApp
                     _SelectedItemLibNum = 2;
                 } else {
                     _SelectedItemLibNum = 1;
-                    LogUtil.Log("Merge Operation: Selected Target item not properly completed.", ELogPriority.High);
+                    LogUtil.Log("Merge Operation: Selected Target item not properly completed.", ELogPriority.Warning);
                 }
             }
             switch (lastDataType)
             {
-                case ENavigation_Class.Subject:         // show subject field conflicts, if any
+                case ENavigation_Class.ncSubject:         // show subject field conflicts, if any
                     SubjectDataModelVM sd1 = _DataService.GetMergeSubject(1);
                     SubjectDataModelVM sd2 = _DataService.GetMergeSubject(2);
                     // New dictionaries are needed on every pass, because CompareFields uses Add
@@ -588,7 +588,7 @@ namespace Fenvalix.MainApp
                     ShowNoConflictsMsg = !ShowConflictsList;
                     break;
 
-                case ENavigation_Class.Repository:      // this always requires processing
+                case ENavigation_Class.ncRepository:      // this always requires processing
                     REPOSITORYVM r1 = _DataService.GetMergeRepository(1);
                     REPOSITORYVM r2 = _DataService.GetMergeRepository(2);
                     ContentValues = new Dictionary<string, string>();
@@ -598,7 +598,7 @@ namespace Fenvalix.MainApp
                     ShowNoConflictsMsg = !ShowConflictsList;
                     break;
 
-                case ENavigation_Class.Document:
+                case ENavigation_Class.ncDocument:
                     DocumentDataModelVM d1 = _DataService.GetMergeDocument(1);
                     DocumentDataModelVM d2 = _DataService.GetMergeDocument(2);
                     ContentValues = new Dictionary<string, string>();
@@ -636,7 +636,7 @@ namespace Fenvalix.MainApp
 
             switch (dataType)
             {
-                case ENavigation_Class.Subject:
+                case ENavigation_Class.ncSubject:
                     result = ProcessSubjectFields();
                     break;
 
@@ -644,11 +644,11 @@ namespace Fenvalix.MainApp
                     result = ProcessSourceFields();
                     break;
 
-                case ENavigation_Class.Repository:
+                case ENavigation_Class.ncRepository:
                     result = ProcessRepositoryFields();
                     break;
 
-                case ENavigation_Class.Document:
+                case ENavigation_Class.ncDocument:
                     result = ProcessDocumentFields();
                     break;
 
@@ -693,7 +693,7 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                LogUtil.Log(string.Format("Merge process aborted with bad selected subject Item ID: {0}", SelectedItem.FenvalixID), ELogPriority.High);
+                LogUtil.Log(string.Format("Merge process aborted with bad selected subject Item ID: {0}", SelectedItem.FenvalixID), ELogPriority.Warning);
                 return false;
             }
 
@@ -744,20 +744,20 @@ namespace Fenvalix.MainApp
                         ContentValues[keyName] = newValue;
                     } else {
                         ContentValues.Add(keyName, newValue);
-                        LogUtil.Log("MergeWizard process SubjectFields missing key " + keyName, ELogPriority.High);
+                        LogUtil.Log("MergeWizard process SubjectFields missing key " + keyName, ELogPriority.Warning);
                     }
                 }
             }
             if ((subj1 == null) || (subj2 == null))
             {
-                LogUtil.Log("Merge process aborted with null Subject references", ELogPriority.Medium);
+                LogUtil.Log("Merge process aborted with null Subject references", ELogPriority.Information);
                 return false;
             }
 
             // for IDs
             long tgtSubjID = subj2.SUBJECTID;               // target subject ID to be updated
             long subjID = subj1.SUBJECTID;
-            LogUtil.Log(String.Format("Merging subjectID {0} into {1}", tgtSubjID, subjID), ELogPriority.Medium);
+            LogUtil.Log(String.Format("Merging subjectID {0} into {1}", tgtSubjID, subjID), ELogPriority.Information);
 
             // The surviving subject's type picks the fields that are written. Each key read here
             // must have been added by the matching case in CompareSubjectFields.
@@ -801,7 +801,7 @@ namespace Fenvalix.MainApp
                     subj1.DESCRIPTION = ContentValues["DESCRIPTION"];
                     subj1.ENTITYTYPE = ContentValues["ENTITYTYPE"];
                     break;
-                case ESubjectType.RealEstate:   // Real Estate
+                case ESubjectType.Building:   // Real Estate
                     subj1.Name1 = ContentValues["Name1"];
                     subj1.Name2 = ContentValues["Name2"];
                     subj1.Name3 = ContentValues["Name3"];
@@ -905,7 +905,7 @@ namespace Fenvalix.MainApp
             _DataService.GetDataAccess().UpdateAltTargetID(tgtSubjID, MergeRecordID);
             _DataService.GetDataAccess().UpdateObjTargetID(tgtSubjID, MergeRecordID);
 
-            if (_DataService.SaveMergeItem(selLibNum, ENavigation_Class.Subject, inSelLibNum))
+            if (_DataService.SaveMergeItem(selLibNum, ENavigation_Class.ncSubject, inSelLibNum))
             {
                 return true;
             }
@@ -937,7 +937,7 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                LogUtil.Log(string.Format("Source Merge process aborted with bad selected source Item ID: {0}", SelectedItem.FenvalixID), ELogPriority.High);
+                LogUtil.Log(string.Format("Source Merge process aborted with bad selected source Item ID: {0}", SelectedItem.FenvalixID), ELogPriority.Warning);
                 return false;
             }
 
@@ -955,7 +955,7 @@ namespace Fenvalix.MainApp
 
             if ((ContentOptions == null) || (ContentValues == null))
             {
-                LogUtil.Log("Source Merge process aborted with null ContentOptions", ELogPriority.High);
+                LogUtil.Log("Source Merge process aborted with null ContentOptions", ELogPriority.Warning);
                 return false;
             }
             foreach (KeyValuePair<string, FieldConflictModel> pair in ContentOptions)
@@ -1156,7 +1156,7 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                LogUtil.Log(string.Format("Merge process aborted with bad selected subject Item ID: {0}", SelectedItem.FenvalixID), ELogPriority.High);
+                LogUtil.Log(string.Format("Merge process aborted with bad selected subject Item ID: {0}", SelectedItem.FenvalixID), ELogPriority.Warning);
                 return false;
             }
 
@@ -1196,7 +1196,7 @@ namespace Fenvalix.MainApp
 
             MergeRecordID = selRepos.REPOSITORYID;
 
-            if (_DataService.SaveMergeItem(selLibNum, ENavigation_Class.Repository, inSelLibNum))
+            if (_DataService.SaveMergeItem(selLibNum, ENavigation_Class.ncRepository, inSelLibNum))
             {
                 return true;
             }
@@ -1225,7 +1225,7 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                LogUtil.Log(string.Format("Information Record Merge process aborted with bad selected document Item ID: {0}", SelectedItem.FenvalixID), ELogPriority.High);
+                LogUtil.Log(string.Format("Information Record Merge process aborted with bad selected document Item ID: {0}", SelectedItem.FenvalixID), ELogPriority.Warning);
                 return false;
             }
 
@@ -1357,7 +1357,7 @@ namespace Fenvalix.MainApp
 
             MergeRecordID = selRec.DocumentID;
 
-            if (_DataService.SaveMergeItem(selLibNum, ENavigation_Class.Document, inSelLibNum))
+            if (_DataService.SaveMergeItem(selLibNum, ENavigation_Class.ncDocument, inSelLibNum))
             {
                 return true;
             }
@@ -1476,7 +1476,7 @@ namespace Fenvalix.MainApp
                     CompareFields(subj1.SUBJECT.DESCRIPTION, subj2.SUBJECT.DESCRIPTION, "Description", targetSelection, "DESCRIPTION", 0, fldConflicts);
                     CompareFields(subj1.SUBJECT.ENTITYTYPE, subj2.SUBJECT.ENTITYTYPE, "Type of Business", targetSelection, "ENTITYTYPE", 0, fldConflicts);
                     break;
-                case ESubjectType.RealEstate:   // Real Estate
+                case ESubjectType.Building:   // Real Estate
                     CompareFields(subj1.SUBJECT.Name1, subj2.SUBJECT.Name1, "Real Estate/Building Name", targetSelection, "Name1", 0, fldConflicts);
                     CompareFields(subj1.SUBJECT.Name2, subj2.SUBJECT.Name2, "Street No.", targetSelection, "Name2", 0, fldConflicts);
                     CompareFields(subj1.SUBJECT.Name3, subj2.SUBJECT.Name3, "Current Street Name", targetSelection, "Name3", 0, fldConflicts);

@@ -146,14 +146,14 @@ namespace Fenvalix.MainApp
             get {
                 // The shared column settings point to whichever list type is active; other list
                 // types get null and assignments to them are dropped.
-                if (_CurrentListType == EListControlTypes.GRID || _CurrentListType == EListControlTypes.GRIDGALLERY)
+                if (_CurrentListType == EListControlTypes.Grid || _CurrentListType == EListControlTypes.PageGrid)
                 { return _GridColSettings; }
-                else if (_CurrentListType == EListControlTypes.COMPOSITE)
+                else if (_CurrentListType == EListControlTypes.Tree)
                 { return _TreeColSettings;} 
                 else { return null; } }
             set  { 
-              if (_CurrentListType == EListControlTypes.GRID || _CurrentListType == EListControlTypes.GRIDGALLERY) { _GridColSettings = value; }
-              else if (_CurrentListType == EListControlTypes.COMPOSITE) { _TreeColSettings = value; } RaisePropertyChanged("ColumnSettings"); }
+              if (_CurrentListType == EListControlTypes.Grid || _CurrentListType == EListControlTypes.PageGrid) { _GridColSettings = value; }
+              else if (_CurrentListType == EListControlTypes.Tree) { _TreeColSettings = value; } RaisePropertyChanged("ColumnSettings"); }
         }
 
         public ObservableCollection<MainGridColumnSettings> GridColumnSettings
@@ -429,7 +429,7 @@ namespace Fenvalix.MainApp
             // trigger a refresh if tree selection changed while inactive and set the listview selection index to 0 so that we can disable the new button.
             
             
-            LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  ResetNavTreeSelection   TreeItemSelected: {_IsTreeItemSelected.ToString()}" , ELogPriority.Info);
+            LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  ResetNavTreeSelection   TreeItemSelected: {_IsTreeItemSelected.ToString()}" , ELogPriority.Information);
             if (this.SelectedTreeItem == null && this.ViewNavigation != null && ViewNavigation.Count > 0)
             {
                 // A screen with no selection asks the tree to pick its first entry; dirty data is
@@ -465,14 +465,14 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                LogUtil.Log("NavigatedViewModel: GetNavData - NavClass out of SubGroup range.", ELogPriority.Info);
+                LogUtil.Log("NavigatedViewModel: GetNavData - NavClass out of SubGroup range.", ELogPriority.Information);
             }
             this.RaisePropertyChanged("ViewNavigation");
         }
 
         protected virtual void ProcessViewNavigation()
         {
-            LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  ProcessViewNavigation  ", ELogPriority.Info);
+            LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  ProcessViewNavigation  ", ELogPriority.Information);
             _GridColSettings = null;
             _TreeColSettings = null;
             _GridSortSettings = null;
@@ -499,7 +499,7 @@ namespace Fenvalix.MainApp
         {
             try
             {
-                LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  RefreshDisplay   TreeItemSelected: {_IsTreeItemSelected.ToString()}", ELogPriority.Info);
+                LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  RefreshDisplay   TreeItemSelected: {_IsTreeItemSelected.ToString()}", ELogPriority.Information);
                 // While this screen is not shown, a refresh is only recorded as dirty data.
                 // ResetNavTreeSelection or OnScreenChange repeats it when the screen becomes
                 // active.
@@ -510,7 +510,7 @@ namespace Fenvalix.MainApp
 
                     if (_SelectedTreeItem == null)
                     {
-                        LogUtil.Log("No Selected Tree Item.   RefreshDisplay ", ELogPriority.Info);
+                        LogUtil.Log("No Selected Tree Item.   RefreshDisplay ", ELogPriority.Information);
                         return;
                     }
                     else  if (_SelectedTreeItem.IsGroupItem && _SelectedTreeItem.ItemID == 50919782746631922L)
@@ -785,9 +785,9 @@ namespace Fenvalix.MainApp
         private bool CanExecuteMediaViewCommand() {
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     { return (SelectedGridItem != null); }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     { return (SelectedCompItem != null); }
                 default:
                     return false;
@@ -813,8 +813,8 @@ namespace Fenvalix.MainApp
 
         private bool CanOpenMediaUseView()
         {
-            return _ThisViewDataType == EClzScreenTypes.MEDIADOCUMENTS || _ThisViewDataType == EClzScreenTypes.MEDIAREPOS 
-                || _ThisViewDataType == EClzScreenTypes.MEDIASOURCES || _ThisViewDataType == EClzScreenTypes.PLANNING || _ThisViewDataType == EClzScreenTypes.MEDIALIST;
+            return _ThisViewDataType == EClzScreenTypes.Information_Records || _ThisViewDataType == EClzScreenTypes.Repositories 
+                || _ThisViewDataType == EClzScreenTypes.Sources || _ThisViewDataType == EClzScreenTypes.Planning || _ThisViewDataType == EClzScreenTypes.MEDIALIST;
         }
 
         private void ExecuteOpenMediaUseView()
@@ -828,11 +828,11 @@ namespace Fenvalix.MainApp
         {
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                             return (SelectedGridItems != null && SelectedGridItems.Count > 0);
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         if (SelectedCompItems != null && SelectedCompItems.Count > 0)
                         {
@@ -872,15 +872,15 @@ namespace Fenvalix.MainApp
         {
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                         return (this.SelectedGridItems.Count > 0);
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         return (this.SelectedCompItems.Count > 0);
                     }
-                case EListControlTypes.GRIDGALLERY:
+                case EListControlTypes.PageGrid:
                     {
                         return (this.SelectedGridItems.Count > 0);
                     }
@@ -902,7 +902,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log($"Error while exporting an Excel file", ELogPriority.Info);
+                LogUtil.Log($"Error while exporting an Excel file", ELogPriority.Information);
                 LogUtil.LogException(ex);
                 if (ex.InnerException != null)
                 {
@@ -923,8 +923,8 @@ namespace Fenvalix.MainApp
         }
         private bool CanExecuteRunAllExcelCommand()
         {
-            return ((_CurrentListType == EListControlTypes.GRID || _CurrentListType == EListControlTypes.COMPOSITE ||
-                _CurrentListType == EListControlTypes.GRIDGALLERY) && (this.GridItemsSet.Count() > 0));
+            return ((_CurrentListType == EListControlTypes.Grid || _CurrentListType == EListControlTypes.Tree ||
+                _CurrentListType == EListControlTypes.PageGrid) && (this.GridItemsSet.Count() > 0));
         }
 
         protected virtual void ExecuteRunAllExcelCommand()
@@ -941,7 +941,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log($"Error while exporting an Excel file", ELogPriority.Info);
+                LogUtil.Log($"Error while exporting an Excel file", ELogPriority.Information);
                 LogUtil.LogException(ex);
                 if (ex.InnerException != null)
                 {
@@ -977,7 +977,7 @@ namespace Fenvalix.MainApp
 
         private void PrimaryExternalLinkChange(PrimaryExternalLinkChangeMessage obj)
         {
-            if ( _ThisViewDataType == EClzScreenTypes.MEDIAREPOS || _ThisViewDataType == EClzScreenTypes.MEDIASOURCES || _ThisViewDataType == EClzScreenTypes.MEDIADOCUMENTS)
+            if ( _ThisViewDataType == EClzScreenTypes.Repositories || _ThisViewDataType == EClzScreenTypes.Sources || _ThisViewDataType == EClzScreenTypes.Information_Records)
             {
                 this.RefreshDisplay(false);
                 return;
@@ -990,7 +990,7 @@ namespace Fenvalix.MainApp
                 bool nowHas = obj.NewExtFileID != null && obj.NewExtFileID > 0;
                 // Only an ID greater than 0 counts as a linked primary file. The previous state is
                 // passed on so layout extraction knows these columns were shown before.
-                if (_CurrentListType == EListControlTypes.GRID || _CurrentListType == EListControlTypes.GRIDGALLERY)
+                if (_CurrentListType == EListControlTypes.Grid || _CurrentListType == EListControlTypes.PageGrid)
                 {
                     ExtractGridColumnDetails(currHad);
                     foreach (MainGridColumnSettings ent in _GridColSettings)
@@ -1044,11 +1044,11 @@ namespace Fenvalix.MainApp
         {
             switch (_ThisViewDataType )
             {
-                case EClzScreenTypes.PLANNING:
+                case EClzScreenTypes.Planning:
                     {
                         // Opening a matching editor from anywhere locks New and Edit on this
                         // screen until MsgMonitor sees the matching close message.
-                        if (obj.EditorContext == EEditorContext.PROJECT_EDITOR || obj.EditorContext == EEditorContext.ACTIVITY || obj.EditorContext == EEditorContext.OBJECTIVE)
+                        if (obj.EditorContext == EEditorContext.Project || obj.EditorContext == EEditorContext.Activity || obj.EditorContext == EEditorContext.Objective)
                         {
                             _EditorInUse = true;
                             this.InvalidateCommands();
@@ -1056,9 +1056,9 @@ namespace Fenvalix.MainApp
 
                         break;
                     }
-                case EClzScreenTypes.MEDIADOCUMENTS:
+                case EClzScreenTypes.Information_Records:
                     {
-                        if (obj.EditorContext == EEditorContext.DOCUMENT)
+                        if (obj.EditorContext == EEditorContext.Document)
                         {
                             _EditorInUse = true;
                             this.InvalidateCommands();
@@ -1066,9 +1066,9 @@ namespace Fenvalix.MainApp
 
                         break;
                     }
-                case EClzScreenTypes.MEDIASOURCES:
+                case EClzScreenTypes.Sources:
                     {
-                        if (obj.EditorContext == EEditorContext.SOURCE)
+                        if (obj.EditorContext == EEditorContext.Source)
                         {
                             _EditorInUse = true;
                             this.InvalidateCommands();
@@ -1076,9 +1076,9 @@ namespace Fenvalix.MainApp
 
                         break;
                     }
-                case EClzScreenTypes.MEDIAREPOS:
+                case EClzScreenTypes.Repositories:
                     {
-                        if (obj.EditorContext == EEditorContext.REPOSITORY)
+                        if (obj.EditorContext == EEditorContext.Repository)
                         {
                             _EditorInUse = true;
                             this.InvalidateCommands();
@@ -1088,7 +1088,7 @@ namespace Fenvalix.MainApp
                     }
                 case EClzScreenTypes.MEDIALIST:
                     {
-                        if (obj.EditorContext == EEditorContext.SUBJECT)
+                        if (obj.EditorContext == EEditorContext.Subject)
                         {
                             _EditorInUse = true;
                             this.InvalidateCommands();
@@ -1105,16 +1105,16 @@ namespace Fenvalix.MainApp
             // or tree load is running; it is cleared when the action returns.
             if (_actionInProgress) { return false; }
             // only works with certain data types
-            if (NavClass == ENavigation_Class.NAV_BY_SUBJECT || NavClass == ENavigation_Class.NAV_BY_DOC || NavClass == ENavigation_Class.NAV_BY_SOURCE)
+            if (NavClass == ENavigation_Class.ncSubject || NavClass == ENavigation_Class.ncDocument || NavClass == ENavigation_Class.ncSource)
             {
                 switch (_CurrentListType)
                 {
-                    case EListControlTypes.GRID:
+                    case EListControlTypes.Grid:
                         {
                             if (SelectedGridItems == null) { return false; }
                             return SelectedGridItems.Count >0;
                         }
-                    case EListControlTypes.COMPOSITE:
+                    case EListControlTypes.Tree:
                         {
                             if (SelectedCompItems == null) { return false; }
                             return (SelectedCompItems.Count >0);
@@ -1132,13 +1132,13 @@ namespace Fenvalix.MainApp
             {
                 switch (_CurrentListType)
                 {
-                    case EListControlTypes.GRID:
+                    case EListControlTypes.Grid:
                         {
                             BulkEditItem(_selectedGridItems);
                             _SearchParamsChanged = true;
                             break;
                         }
-                    case EListControlTypes.COMPOSITE:
+                    case EListControlTypes.Tree:
                         {
                             BulkEditItem(_selectedCompItems);
                             _SearchParamsChanged = true;
@@ -1158,16 +1158,16 @@ namespace Fenvalix.MainApp
         {
             if (_actionInProgress) { return false; }
             // only certain data classes allow item merging.
-            if (NavClass == ENavigation_Class.NAV_BY_REPOS || NavClass == ENavigation_Class.NAV_BY_SOURCE || NavClass == ENavigation_Class.NAV_BY_DOC || NavClass == ENavigation_Class.NAV_BY_SUBJECT)
+            if (NavClass == ENavigation_Class.ncRepository || NavClass == ENavigation_Class.ncSource || NavClass == ENavigation_Class.ncDocument || NavClass == ENavigation_Class.ncSubject)
             {
                 switch (_CurrentListType)
                 {
-                    case EListControlTypes.GRID:
+                    case EListControlTypes.Grid:
                         {
                             if (SelectedGridItems == null) { return false; }
                             return (SelectedGridItems.Count == 2);
                         }
-                    case EListControlTypes.COMPOSITE:
+                    case EListControlTypes.Tree:
                         {
                             // Merging needs exactly two selected rows, and in the tree both must
                             // be of the same model type.
@@ -1186,7 +1186,7 @@ namespace Fenvalix.MainApp
             _actionInProgress = true;
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                         if(SupportedViews.Count > 0)
                             ExtractGridColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
@@ -1196,7 +1196,7 @@ namespace Fenvalix.MainApp
                         _SearchParamsChanged = true;
                         break;
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         if (SupportedViews.Count > 0)
                             ExtractGridColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
@@ -1213,19 +1213,19 @@ namespace Fenvalix.MainApp
         private bool CanConvertDocument()
         {
             if (_actionInProgress) { return false; }
-            if (NavClass == ENavigation_Class.NAV_BY_DOC)
+            if (NavClass == ENavigation_Class.ncDocument)
             {
                 switch (_CurrentListType)
                 {
-                    case EListControlTypes.GRID:
+                    case EListControlTypes.Grid:
                         {
                             if (SelectedGridItems == null) { return false; }
                             return (SelectedGridItems.Count == 1);
                         }
-                    case EListControlTypes.COMPOSITE:
+                    case EListControlTypes.Tree:
                         {
                             if (SelectedCompItems == null || SelectedCompItems.Count != 1) { return false; }
-                            if (NavClass == ENavigation_Class.NAV_BY_DOC) 
+                            if (NavClass == ENavigation_Class.ncDocument) 
                                 { if (SelectedCompItems[0].GetType() != typeof(DocListItemModel)) { return false; } }
                             else { return false; }
                             return true;
@@ -1241,12 +1241,12 @@ namespace Fenvalix.MainApp
             _actionInProgress = true;
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                         ConvertItems(_selectedGridItems);
                         break;
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         ConvertItems(_selectedCompItems);
                         break;
@@ -1258,36 +1258,36 @@ namespace Fenvalix.MainApp
         private bool CanCloneItems()
         {
             if (_actionInProgress) { return false; }
-            if (NavClass == ENavigation_Class.NAV_BY_SUBJECT || NavClass == ENavigation_Class.NAV_BY_DOC)             
+            if (NavClass == ENavigation_Class.ncSubject || NavClass == ENavigation_Class.ncDocument)             
             {
                 switch (_CurrentListType)
                 {
-                    case EListControlTypes.GRID:
+                    case EListControlTypes.Grid:
                         {
                             if (SelectedGridItems == null) { return false; }
                             return (SelectedGridItems.Count == 1);
                         }
-                    case EListControlTypes.COMPOSITE:
+                    case EListControlTypes.Tree:
                         {
                             if (SelectedCompItems == null || SelectedCompItems.Count != 1) { return false; }
                             switch (this.NavClass)
                             {
-                                case ENavigation_Class.NAV_BY_DOC:
+                                case ENavigation_Class.ncDocument:
                                     {
                                         if (SelectedCompItems[0].GetType() != typeof(DocListItemModel)) { return false; }
                                         break;
                                     }
-                                case ENavigation_Class.NAV_BY_SUBJECT:
+                                case ENavigation_Class.ncSubject:
                                     {
                                         if (SelectedCompItems[0].GetType() != typeof(SubjListItemModel)) { return false; }
                                         break;
                                     }
-                                case ENavigation_Class.NAV_BY_SOURCE:
+                                case ENavigation_Class.ncSource:
                                     {
                                         if (SelectedCompItems[0].GetType() != typeof(SourceListItemModel)) { return false; }
                                         break;
                                     }
-                                case ENavigation_Class.NAV_BY_REPOS:
+                                case ENavigation_Class.ncRepository:
                                     {
                                         if (SelectedCompItems[0].GetType() != typeof(ReposListItemModel)) { return false; }
                                         break;
@@ -1306,14 +1306,14 @@ namespace Fenvalix.MainApp
             _actionInProgress = true;
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                         CloneItems(_selectedGridItems);
                         _SearchParamsChanged = true;
                         this.RefreshDisplay();
                         break;
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         CloneItems(_selectedCompItems);
                         _SearchParamsChanged = true;
@@ -1384,7 +1384,7 @@ namespace Fenvalix.MainApp
             bool enable = false;
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                         if (SelectedGridItem != null && _selectedGridItems.Count > 0)
                         {
@@ -1392,7 +1392,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         if (SelectedCompItem != null && SelectedCompItems.Count > 0)
                         {
@@ -1418,11 +1418,11 @@ namespace Fenvalix.MainApp
             if (_actionInProgress) { return; }
             _actionInProgress = true;
 
-            if (_CurrentListType == EListControlTypes.GRID)
+            if (_CurrentListType == EListControlTypes.Grid)
             {
                 ExtractGridColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
             }
-            else if (_CurrentListType != EListControlTypes.GRIDGALLERY)
+            else if (_CurrentListType != EListControlTypes.PageGrid)
             {
                 ExtractCompositeColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
             }
@@ -1449,7 +1449,7 @@ namespace Fenvalix.MainApp
         #region Change Events
         protected virtual void DbPathChange(DbPathChangeMessage msg)
         {
-            LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  DbPathChange to '{msg.DbPath}'  TreeItemSelected: {_IsTreeItemSelected.ToString()}", ELogPriority.Info);
+            LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  DbPathChange to '{msg.DbPath}'  TreeItemSelected: {_IsTreeItemSelected.ToString()}", ELogPriority.Information);
 
             if (string.IsNullOrEmpty(msg.DbPath))
             {
@@ -1476,7 +1476,7 @@ namespace Fenvalix.MainApp
         {
             // Entering this screen prepares views, menus and search options only once, and later
             // reloads only dirty data.
-            LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  OnScreenChange to  '{msg.NewValue.ToString()}'  TreeItemSelcted was: {_IsTreeItemSelected.ToString()}  IsContentPrepared: {IsContentPrepared.ToString()}   Dirty: {_HasDirtyData.ToString()}  {_guid}", ELogPriority.Info);
+            LogUtil.Log($"NavViewModel {_ThisViewDataType.ToString()},  OnScreenChange to  '{msg.NewValue.ToString()}'  TreeItemSelcted was: {_IsTreeItemSelected.ToString()}  IsContentPrepared: {IsContentPrepared.ToString()}   Dirty: {_HasDirtyData.ToString()}  {_guid}", ELogPriority.Information);
             if (msg.NewValue == _ThisViewDataType)
             {
                 _IsTreeItemSelected = true;
@@ -1519,7 +1519,7 @@ namespace Fenvalix.MainApp
         {
             if (SupportedViews.Count > 0)
             {
-                if (_ThisViewDataType == EClzScreenTypes.PIVOTLIST)
+                if (_ThisViewDataType == EClzScreenTypes.Analysis)
                 {
                     PivotGridView gridView = (PivotGridView)SupportedViews[0].View;
                     gridView.DataContext = this;
@@ -1554,17 +1554,17 @@ namespace Fenvalix.MainApp
         public virtual void SetInitialPanel(EListControlTypes useListType)
         {
             this.RegisterEvents();
-            if (useListType == EListControlTypes.GRID)
+            if (useListType == EListControlTypes.Grid)
             {
                 SupportedViews[0].NavigateExecute();
-                _CurrentListType = EListControlTypes.GRID;
+                _CurrentListType = EListControlTypes.Grid;
                 this.ShowGrid = false;
                 this.ShowComposite = true;
             }
-            else if (SupportedViews.Count > 1 && useListType == EListControlTypes.COMPOSITE)
+            else if (SupportedViews.Count > 1 && useListType == EListControlTypes.Tree)
             {
                 SupportedViews[1].NavigateExecute();
-                _CurrentListType = EListControlTypes.COMPOSITE;
+                _CurrentListType = EListControlTypes.Tree;
                 this.ShowComposite = false;
                 this.ShowGrid = true;
             }
@@ -1597,11 +1597,11 @@ namespace Fenvalix.MainApp
             }
                 switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                         return (SelectedGridItem != null);
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         return (SelectedCompItem != null);
                     }
@@ -1616,11 +1616,11 @@ namespace Fenvalix.MainApp
             if (!_exportInProgress)
             {
                 _exportInProgress = true;
-                if (_CurrentListType == EListControlTypes.GRID)
+                if (_CurrentListType == EListControlTypes.Grid)
                 {
                     ExtractGridColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
                 }
-                else if (_CurrentListType != EListControlTypes.GRIDGALLERY)
+                else if (_CurrentListType != EListControlTypes.PageGrid)
                 {
                     ExtractCompositeColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
                 }
@@ -1634,12 +1634,12 @@ namespace Fenvalix.MainApp
         {
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
-                        if (_SelectedTreeItem != null && _SelectedTreeItem.NavClass == ENavigation_Class.NAV_BY_EXTERNAL) { return false; }
+                        if (_SelectedTreeItem != null && _SelectedTreeItem.NavClass == ENavigation_Class.ncExtFile) { return false; }
                         return (_SelectedTreeItem != null && !_SelectedTreeItem.IsGroupItem && !_EditorInUse);
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         return (_SelectedTreeItem != null && !_SelectedTreeItem.IsGroupItem && !_EditorInUse);
                     }
@@ -1656,11 +1656,11 @@ namespace Fenvalix.MainApp
             // editor.
             _EditorInUse = true;
             this.InvalidateCommands();
-            if (_CurrentListType == EListControlTypes.GRID)
+            if (_CurrentListType == EListControlTypes.Grid)
             {
                 ExtractGridColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
             }
-            else if(_CurrentListType != EListControlTypes.GRIDGALLERY)
+            else if(_CurrentListType != EListControlTypes.PageGrid)
             {
                 ExtractCompositeColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
             }
@@ -1672,15 +1672,15 @@ namespace Fenvalix.MainApp
         {
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                         return (SelectedGridItem != null && !_EditorInUse);
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         return (SelectedCompItem != null && !_EditorInUse);
                     }
-                case EListControlTypes.GRIDGALLERY:
+                case EListControlTypes.PageGrid:
                     {
                         return (SelectedCompItem != null && !_EditorInUse);
                     }
@@ -1693,11 +1693,11 @@ namespace Fenvalix.MainApp
             if (_EditorInUse) { return; }
 
             _EditorInUse = true;
-            if (_CurrentListType == EListControlTypes.GRID)
+            if (_CurrentListType == EListControlTypes.Grid)
             {
                 ExtractGridColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
             }
-            else if (_CurrentListType == EListControlTypes.GRIDGALLERY)
+            else if (_CurrentListType == EListControlTypes.PageGrid)
             {
                 ExtractCompositeColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
             }
@@ -1713,13 +1713,13 @@ namespace Fenvalix.MainApp
         {
             switch (_CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                         if (SelectedGridItems == null) { return false; }
                         return SelectedGridItems.Count > 0;
                     }
-                case EListControlTypes.COMPOSITE:
-                case EListControlTypes.GRIDGALLERY:
+                case EListControlTypes.Tree:
+                case EListControlTypes.PageGrid:
                     {
                         if (SelectedCompItems == null) { return false; }
                         foreach(var itm in _selectedCompItems)
@@ -1738,7 +1738,7 @@ namespace Fenvalix.MainApp
         private void ExecuteDeleteItem()
         {
             ObservableCollection<object> itms = new ObservableCollection<object>();
-            if (_CurrentListType == EListControlTypes.GRID)
+            if (_CurrentListType == EListControlTypes.Grid)
             {
                 ExtractGridColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
             }
@@ -1748,7 +1748,7 @@ namespace Fenvalix.MainApp
             }
             msgCheckBoxData = new MsgBoxExCheckBoxData() { CheckBoxText = "Do not show again (this session)", CheckBoxIsChecked = false };
             string warnTxt = "Do you really want to delete the selected item?";
-            if (_CurrentListType == EListControlTypes.GRID)
+            if (_CurrentListType == EListControlTypes.Grid)
             {
                 if (_selectedGridItems.Count > 1)
                 { warnTxt = $"Do you really want to delete the selected {_selectedGridItems.Count.ToString()} items?"; }
@@ -1768,7 +1768,7 @@ namespace Fenvalix.MainApp
             {
                 switch (_CurrentListType)
                 {
-                    case EListControlTypes.GRID:
+                    case EListControlTypes.Grid:
                         {
                             foreach (var itm in _selectedGridItems)
                             {
@@ -1785,8 +1785,8 @@ namespace Fenvalix.MainApp
                             _SearchParamsChanged = true;
                             break;
                         }
-                    case EListControlTypes.COMPOSITE:
-                    case EListControlTypes.GRIDGALLERY:
+                    case EListControlTypes.Tree:
+                    case EListControlTypes.PageGrid:
                         {
                             foreach (var itm in _selectedCompItems)
                             {
@@ -1822,7 +1822,7 @@ namespace Fenvalix.MainApp
 
         protected virtual bool CanShowGroupBy()
         {
-            return this._CurrentListType == EListControlTypes.GRID;
+            return this._CurrentListType == EListControlTypes.Grid;
         }
 
         protected virtual void ExecuteShowToolbar()
@@ -1845,11 +1845,11 @@ namespace Fenvalix.MainApp
             ccv.Owner = App.Current.MainWindow;
             ccv.DataContext = this;
 
-            if (_CurrentListType == EListControlTypes.GRID)
+            if (_CurrentListType == EListControlTypes.Grid)
             {
                 ExtractGridColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
             }
-            else if (_CurrentListType == EListControlTypes.GRIDGALLERY)
+            else if (_CurrentListType == EListControlTypes.PageGrid)
             {
                 ExtractGridColumnDetails(_DataService.GetCurrentExtFileID().HasValue);
             }
@@ -1970,7 +1970,7 @@ namespace Fenvalix.MainApp
                     }
                     catch (Exception ex)
                     {
-                        LogUtil.Log("Exception while Executing Main View Expand All", ELogPriority.Info);
+                        LogUtil.Log("Exception while Executing Main View Expand All", ELogPriority.Information);
                         LogUtil.LogException(ex);
                         _DialogService.ShowNonCriticalExceptionMessage("Fenvalix had a problem expanding all the requested records.", "Collapse all nodes and try again.", ex.Message, true);
                     }
@@ -1990,7 +1990,7 @@ namespace Fenvalix.MainApp
                     }
                     catch (Exception ex)
                     {
-                        LogUtil.Log("Exception while Executing Main View Expand All", ELogPriority.Info);
+                        LogUtil.Log("Exception while Executing Main View Expand All", ELogPriority.Information);
                         LogUtil.LogException(ex);
                         _DialogService.ShowNonCriticalExceptionMessage("Fenvalix had a problem expanding all the requested records.", "Collapse all nodes and try again.", ex.Message, true);
                     }
@@ -2028,12 +2028,12 @@ namespace Fenvalix.MainApp
         {
             switch (this._CurrentListType)
             {
-                case EListControlTypes.GRID:
+                case EListControlTypes.Grid:
                     {
                         if (this.CanExecuteEditItem()) { this.ExecuteEditItem(); }
                         break;
                     }
-                case EListControlTypes.COMPOSITE:
+                case EListControlTypes.Tree:
                     {
                         // In tree views only the alternate action opens the editor, so a plain
                         // double-click can expand a node instead.
@@ -2384,7 +2384,7 @@ namespace Fenvalix.MainApp
 
         protected virtual void SetupGridColumns()
         {
-            LogUtil.Log($"SetupGridColumns - {SupportedViews.Count.ToString()} SupportedViews", ELogPriority.Info);
+            LogUtil.Log($"SetupGridColumns - {SupportedViews.Count.ToString()} SupportedViews", ELogPriority.Information);
 
             if (SupportedViews.Count > 0)
             {   
@@ -2430,7 +2430,7 @@ namespace Fenvalix.MainApp
             }
             switch (_ThisViewDataType)
             {
-                case EClzScreenTypes.PLANNING:
+                case EClzScreenTypes.Planning:
                     if (action == "PROJECT CLOSING" || action == "CLOSE SAVED PROJECT WINDOW" || action == "OBJECTIVE CLOSING" || action == "ACTIVITY CLOSING" ||
                         action == "CLOSE SAVED OBJECTIVE WINDOW" || action == "CLOSE SAVED ACTIVITY WINDOW" || action == "DOCUMENT CLOSING" || action == "CLOSE SAVED DOCUMENT WINDOW" ||
                         action == "SUBJECT CLOSING" || action == "CLOSE SAVED SUBJECT WINDOW") 
@@ -2442,8 +2442,8 @@ namespace Fenvalix.MainApp
                     }
                     break;
 
-                case EClzScreenTypes.MEDIAREPOS:
-                    if (_CurrentListType == EListControlTypes.COMPOSITE || _CurrentListType == EListControlTypes.GRIDGALLERY)
+                case EClzScreenTypes.Repositories:
+                    if (_CurrentListType == EListControlTypes.Tree || _CurrentListType == EListControlTypes.PageGrid)
                     {
                         if (action == "REPOSITORY CLOSING" || action == "CLOSE SAVED REPOS WINDOW" || action == "SOURCE CLOSING" || action == "CLOSE SAVED SOURCE WINDOW" ||
                         action == "DOCUMENT CLOSING" || action == "CLOSE SAVED DOCUMENT WINDOW" || action == "SUBJECT CLOSING" || action == "CLOSE SAVED SUBJECT WINDOW")
@@ -2461,8 +2461,8 @@ namespace Fenvalix.MainApp
                         }
                     }
                     break;
-                case EClzScreenTypes.MEDIASOURCES:
-                    if (_CurrentListType == EListControlTypes.COMPOSITE || _CurrentListType == EListControlTypes.GRIDGALLERY)
+                case EClzScreenTypes.Sources:
+                    if (_CurrentListType == EListControlTypes.Tree || _CurrentListType == EListControlTypes.PageGrid)
                     {
                         if (action == "SOURCE CLOSING" || action == "CLOSE SAVED SOURCE WINDOW" || action == "DOCUMENT CLOSING" ||
                         action == "CLOSE DOCUMENT WINDOW" || action == "SUBJECT CLOSING" || action == "CLOSE SAVED SUBJECT WINDOW")
@@ -2480,8 +2480,8 @@ namespace Fenvalix.MainApp
                         }
                     }
                     break;
-                case EClzScreenTypes.MEDIADOCUMENTS:
-                        if (_CurrentListType == EListControlTypes.COMPOSITE || _CurrentListType == EListControlTypes.GRIDGALLERY)
+                case EClzScreenTypes.Information_Records:
+                        if (_CurrentListType == EListControlTypes.Tree || _CurrentListType == EListControlTypes.PageGrid)
                         {
                             if (action == "DOCUMENT CLOSING" || action == "CLOSE SAVED DOCUMENT WINDOW" || action == "SUBJECT CLOSING" ||
                             action == "CLOSE SUBJECT WINDOW")
@@ -2513,7 +2513,7 @@ namespace Fenvalix.MainApp
                     }
                     break;
                 case EClzScreenTypes.MEDIALIST:
-                    if (_CurrentListType == EListControlTypes.COMPOSITE || _CurrentListType == EListControlTypes.GRIDGALLERY)
+                    if (_CurrentListType == EListControlTypes.Tree || _CurrentListType == EListControlTypes.PageGrid)
                     {
                         if (action == "SUBJECT CLOSING" || action == "CLOSE SAVED SUBJECT WINDOW" || action == "DOCUMENT CLOSING" ||
                         action == "CLOSE DOCUMENT WINDOW")
@@ -2542,14 +2542,14 @@ namespace Fenvalix.MainApp
                         }
                     }
                     break;
-                case EClzScreenTypes.REPORTDESIGNER:
+                case EClzScreenTypes.Reports:
                     if (action == "REPORT DESIGNER CLOSING" || action == "CLOSE SAVED REPORT DESIGNER WINDOW")
                     {
                         this._EditorInUse = false;
                         this.InvalidateCommands();
                     }
                     break;
-                case EClzScreenTypes.PIVOTLIST:
+                case EClzScreenTypes.Analysis:
                     if (action == "SUBJECT CLOSING" || action == "CLOSE SAVED SUBJECT WINDOW" || action == "DOCUMENT CLOSING" || action == "CLOSE DOCUMENT WINDOW")
                     {
                         this._EditorInUse = false;
@@ -2618,7 +2618,7 @@ namespace Fenvalix.MainApp
         public void tb_SearchRequested(object sender, EventArgs e)
         {
             
-            if (this._ConfigService.GetOptions().SearchFilterOnEnter == ESearchFilterOnEnterType.FIND_ON_ENTER)
+            if (this._ConfigService.GetOptions().SearchFilterOnEnter == ESearchFilterOnEnterType.Search)
             {
                 if (CanExecuteSearchCommand()) { ExecuteSearchCommand(); }
             }
@@ -2640,9 +2640,9 @@ namespace Fenvalix.MainApp
 
         private void ExecuteToggleCompositeCommand()
         {
-            LogUtil.Log($"TOGGLE GRID/COMPOSITE: Current List type: {_CurrentListType.ToString()} on {_ThisViewDataType.ToString()} screen",ELogPriority.Info);
+            LogUtil.Log($"TOGGLE GRID/COMPOSITE: Current List type: {_CurrentListType.ToString()} on {_ThisViewDataType.ToString()} screen",ELogPriority.Information);
             int currRecord = -1;
-            if (_CurrentListType == EListControlTypes.GRID)
+            if (_CurrentListType == EListControlTypes.Grid)
             {
                 // The current view is refreshed without match styling before the switch, and the
                 // record index is taken so the same record can be selected in the other view.
@@ -2650,7 +2650,7 @@ namespace Fenvalix.MainApp
                 Messenger.Default.Send<RefreshMainDisplayMessage>(msg);
                 
                 currRecord = this.GetCurrentRecordIndex();
-                _CurrentListType = EListControlTypes.COMPOSITE;
+                _CurrentListType = EListControlTypes.Tree;
                 this.ShowComposite = false;
                 this.ShowGrid = true;
                 // SupportedViews is indexed by the list type value, so GRID must map to position 0
@@ -2672,12 +2672,12 @@ namespace Fenvalix.MainApp
                         Messenger.Default.Send<RefreshMainDisplayMessage>(msg);
                     }
             }
-            else if (_CurrentListType != EListControlTypes.GRIDGALLERY)
+            else if (_CurrentListType != EListControlTypes.PageGrid)
             {
                 RefreshMainDisplayMessage msg = new RefreshMainDisplayMessage() { ShowMatchesRowStyle = false, ListType = _CurrentListType, ScreenType = _ThisViewDataType, RefreshDataNeeded = false };
                 Messenger.Default.Send<RefreshMainDisplayMessage>(msg);
                 currRecord = this.GetCurrentRecordIndex();
-                _CurrentListType = EListControlTypes.GRID;
+                _CurrentListType = EListControlTypes.Grid;
                 this.ShowGrid = false;
                 this.ShowComposite = true;
                 SupportedViews[(int)_CurrentListType].NavigateExecute();
@@ -2714,7 +2714,7 @@ namespace Fenvalix.MainApp
 
         private void ExecuteSearchCommand()
         {
-            if (String.IsNullOrEmpty(SearchText) && (_OptionItemList[_SelectedOptionID].ConditionType != EToolPanelConditionTypes.BOOLEAN))
+            if (String.IsNullOrEmpty(SearchText) && (_OptionItemList[_SelectedOptionID].ConditionType != EToolPanelConditionTypes.Boolean))
             {
                 ClearMatches();  // handles updating grid data controls as necessary.
                 _SearchActive = false;
@@ -2797,7 +2797,7 @@ namespace Fenvalix.MainApp
                             ColumnLabel = "",
                             SearchText = sTxt1,
                             MappingName = sMapNm,
-                            ConditionType = EToolPanelConditionTypes.STRING,
+                            ConditionType = EToolPanelConditionTypes.String,
                             Include = true,
                             SearchCondition = _SelectedConditionID
                         });
@@ -2806,7 +2806,7 @@ namespace Fenvalix.MainApp
                             ColumnLabel = "",
                             SearchText = sTxt2,
                             MappingName = "Name2",
-                            ConditionType = EToolPanelConditionTypes.STRING,
+                            ConditionType = EToolPanelConditionTypes.String,
                             Include = true,
                             SearchCondition = _SelectedConditionID
                         });
@@ -3104,7 +3104,7 @@ namespace Fenvalix.MainApp
                 if (newRowHandle == -1) { return; }   // no matches, no actions needed
 
                 // after this, only works with records that qualify
-                if (_CurrentListType == EListControlTypes.GRID)
+                if (_CurrentListType == EListControlTypes.Grid)
                 {
                     MainGridView gridView = (MainGridView)SupportedViews[0].View;
                     if (gridView != null)
@@ -3153,7 +3153,7 @@ namespace Fenvalix.MainApp
             int cri = -1;   // current record index
             try
             {
-                if (_CurrentListType == EListControlTypes.GRID)
+                if (_CurrentListType == EListControlTypes.Grid)
                 {
                     if (SupportedViews[0].ViewType == typeof(MainGridView))
                     {
@@ -3164,7 +3164,7 @@ namespace Fenvalix.MainApp
                         }
                     }
                 }
-                else if(_CurrentListType != EListControlTypes.GRIDGALLERY)
+                else if(_CurrentListType != EListControlTypes.PageGrid)
                 {
                     if (SupportedViews[1].ViewType == typeof(CompositeView))
                     {
@@ -3204,7 +3204,7 @@ namespace Fenvalix.MainApp
         {
             try
             {
-                if (_CurrentListType == EListControlTypes.GRID )
+                if (_CurrentListType == EListControlTypes.Grid )
                 {
                     MainGridView gridView = (MainGridView)SupportedViews[0].View;
                     if (gridView != null)
@@ -3245,12 +3245,12 @@ namespace Fenvalix.MainApp
             this.FilterBorderThickness = 0.0;
             switch (_ConfigService.GetOptions().SearchFilterOnEnter)
             { 
-                case ESearchFilterOnEnterType.FIND_ON_ENTER:
+                case ESearchFilterOnEnterType.Search:
                     {
                         this.SearchBorderThickness = 0.75;
                         break;
                     }
-                case ESearchFilterOnEnterType.FILTER_ON_ENTER:
+                case ESearchFilterOnEnterType.Filter:
                     {
                         this.FilterBorderThickness = 0.75;
                         break;
@@ -3282,7 +3282,7 @@ namespace Fenvalix.MainApp
         private void ExecuteFilterCommand()
         {
             if (SupportedViews == null) { return; }
-            if (String.IsNullOrEmpty(SearchText) && (_OptionItemList[_SelectedOptionID].ConditionType != EToolPanelConditionTypes.BOOLEAN))
+            if (String.IsNullOrEmpty(SearchText) && (_OptionItemList[_SelectedOptionID].ConditionType != EToolPanelConditionTypes.Boolean))
             {
                 ClearMatches();  // handles updating grid data controls as necessary.
                 _SearchActive = false;
@@ -3369,7 +3369,7 @@ namespace Fenvalix.MainApp
                             ColumnLabel = "",
                             SearchText = sTxt1,
                             MappingName = sMapNm,
-                            ConditionType = EToolPanelConditionTypes.STRING,
+                            ConditionType = EToolPanelConditionTypes.String,
                             Include = true,
                             SearchCondition = _SelectedConditionID
                         });
@@ -3378,7 +3378,7 @@ namespace Fenvalix.MainApp
                             ColumnLabel = "",
                             SearchText = sTxt2,
                             MappingName = "Name2",
-                            ConditionType = EToolPanelConditionTypes.STRING,
+                            ConditionType = EToolPanelConditionTypes.String,
                             Include = true,
                             SearchCondition = _SelectedConditionID
                         });
@@ -3515,7 +3515,7 @@ namespace Fenvalix.MainApp
                 // Resetting the match position makes the next Find start from the first match.
                 _CurrentMatchPsn = -1; // Global search position used to support Find Next functionality.
 
-                if (_CurrentListType == EListControlTypes.GRID)
+                if (_CurrentListType == EListControlTypes.Grid)
                 {
                     MainGridView gridView = (MainGridView)SupportedViews[0].View;
                     if (gridView != null)
@@ -3526,7 +3526,7 @@ namespace Fenvalix.MainApp
                         // An advanced action puts a placeholder into SearchText so the empty-text
                         // check below does not stop matching.
                         if (_AdvancedAction) { this.SearchText = "<Advanced>"; }
-                        if ((!string.IsNullOrEmpty(SearchText) || (this._OptionItemList[_SelectedOptionID].ConditionType == EToolPanelConditionTypes.BOOLEAN)) &&
+                        if ((!string.IsNullOrEmpty(SearchText) || (this._OptionItemList[_SelectedOptionID].ConditionType == EToolPanelConditionTypes.Boolean)) &&
                             (typeof(T) == typeof(BaseListItemModel) || typeof(T).IsSubclassOf(typeof(BaseListItemModel))))
                         {
                             foreach (T itm in GridItemsSet)
@@ -3571,7 +3571,7 @@ namespace Fenvalix.MainApp
                         }
                     }
                 }
-                else if (_CurrentListType == EListControlTypes.COMPOSITE)
+                else if (_CurrentListType == EListControlTypes.Tree)
                 {
                     CompositeView cmpView = (CompositeView)SupportedViews[1].View;
                     if (cmpView != null)
@@ -3579,7 +3579,7 @@ namespace Fenvalix.MainApp
                         ClearMatches();
                         int rowidx = -1;
                         if (_AdvancedAction) { this.SearchText = "<Advanced>"; }
-                        if (!string.IsNullOrEmpty(SearchText) || (this._OptionItemList[_SelectedOptionID].ConditionType == EToolPanelConditionTypes.BOOLEAN))
+                        if (!string.IsNullOrEmpty(SearchText) || (this._OptionItemList[_SelectedOptionID].ConditionType == EToolPanelConditionTypes.Boolean))
                         {
                             if (typeof(T) == typeof(BaseListItemModel) || typeof(T).IsSubclassOf(typeof(BaseListItemModel)))
                             {
@@ -3696,7 +3696,7 @@ namespace Fenvalix.MainApp
                     tstresult = TestParamItem(data, searchMapItem);
                     if (searchMapItem.Include)
                     {
-                        if (!string.IsNullOrEmpty(searchMapItem.SearchText) || (searchMapItem.ConditionType == EToolPanelConditionTypes.BOOLEAN))
+                        if (!string.IsNullOrEmpty(searchMapItem.SearchText) || (searchMapItem.ConditionType == EToolPanelConditionTypes.Boolean))
                         {
                             if (_IsAllMatchF)
                             {
@@ -3803,7 +3803,7 @@ namespace Fenvalix.MainApp
         #region centralized search testing
         public virtual bool CanDoSearchFilterCommand()
         {
-            return (_CurrentListType == EListControlTypes.GRID || _CurrentListType == EListControlTypes.COMPOSITE) && (SupportedViews.Count > 0 && GridItemsSet != null && GridItemsSet.Count > 0);
+            return (_CurrentListType == EListControlTypes.Grid || _CurrentListType == EListControlTypes.Tree) && (SupportedViews.Count > 0 && GridItemsSet != null && GridItemsSet.Count > 0);
         }
         private bool CanExecuteClearSearchCommand()
         {
@@ -3864,7 +3864,7 @@ namespace Fenvalix.MainApp
                 if (_SearchOptionsList.Count > 0)
                 {   // if SearchOptionsList has been filled, add a separator before the column options.
                     _SearchOptionsList.Add(new IndexedStringItem() { ID = _SearchOptionsList.Count, Value = "", IsSeparator = true });
-                    _OptionItemList.Add(new OptionListItem() { Header = "", MappingName = "", ConditionType = EToolPanelConditionTypes.STRING, DefaultCondition = 0 });
+                    _OptionItemList.Add(new OptionListItem() { Header = "", MappingName = "", ConditionType = EToolPanelConditionTypes.String, DefaultCondition = 0 });
                 }
 
                 foreach (MainGridColumnSettings msg in _GridColSettings)  // then add visible columns from the grid.
@@ -3974,7 +3974,7 @@ namespace Fenvalix.MainApp
                 return _OptionItemList[selectedOptionID].ConditionType;
             }
             else
-                return EToolPanelConditionTypes.STRING;
+                return EToolPanelConditionTypes.String;
         }
 
         /// <summary>
@@ -3986,26 +3986,26 @@ namespace Fenvalix.MainApp
             List<string> condItems = new List<string>();
             switch (conditionType)
             {
-                case EToolPanelConditionTypes.STRING:
-                    condItems.Add(((EStringSearchTypes)(int)(EStringSearchTypes.CONTAINS)).GetLabel());
+                case EToolPanelConditionTypes.String:
+                    condItems.Add(((EStringSearchTypes)(int)(EStringSearchTypes.Contains)).GetLabel());
                     condItems.Add(((EStringSearchTypes)(int)(EStringSearchTypes.EQUALS)).GetLabel());
-                    condItems.Add(((EStringSearchTypes)(int)(EStringSearchTypes.BEGINS_WITH)).GetLabel());
+                    condItems.Add(((EStringSearchTypes)(int)(EStringSearchTypes.StartsWith)).GetLabel());
                     break;
-                case EToolPanelConditionTypes.DATE:
-                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.INCLUDES_YEARS)).GetLabel());
-                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.EXACT_YEARS)).GetLabel());
-                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.YEAR_RAMGE)).GetLabel());
+                case EToolPanelConditionTypes.Year:
+                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel());
+                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel());
+                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel());
                     break;
 
-                case EToolPanelConditionTypes.NUMERIC:
-                    condItems.Add(((ENumericSearchTypes)(int)(ENumericSearchTypes.EQUALS)).GetLabel());
-                    condItems.Add(((ENumericSearchTypes)(int)(ENumericSearchTypes.GREATER_THAN)).GetLabel());
-                    condItems.Add(((ENumericSearchTypes)(int)(ENumericSearchTypes.LESS_THAN)).GetLabel());
+                case EToolPanelConditionTypes.Numeric:
+                    condItems.Add(((ENumericSearchTypes)(int)(ENumericSearchTypes.Equals)).GetLabel());
+                    condItems.Add(((ENumericSearchTypes)(int)(ENumericSearchTypes.GreaterThan)).GetLabel());
+                    condItems.Add(((ENumericSearchTypes)(int)(ENumericSearchTypes.LessThan)).GetLabel());
                     condItems.Add(((ENumericSearchTypes)(int)(ENumericSearchTypes.BETWEEN)).GetLabel());
                     break;
-                case EToolPanelConditionTypes.BOOLEAN:
-                    condItems.Add(((EBooleanSearchTypes)(int)(EBooleanSearchTypes.TRUE)).GetLabel());
-                    condItems.Add(((EBooleanSearchTypes)(int)(EBooleanSearchTypes.FALSE)).GetLabel());
+                case EToolPanelConditionTypes.Boolean:
+                    condItems.Add(((EBooleanSearchTypes)(int)(EBooleanSearchTypes.True)).GetLabel());
+                    condItems.Add(((EBooleanSearchTypes)(int)(EBooleanSearchTypes.False)).GetLabel());
                     break;
             }
             return condItems;
@@ -4021,26 +4021,26 @@ namespace Fenvalix.MainApp
             _ConditionsList.Clear();
             switch (conditionType)
             {
-                case EToolPanelConditionTypes.STRING:
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 0, Value = ((EStringSearchTypes)(int)(EStringSearchTypes.CONTAINS)).GetLabel() });
+                case EToolPanelConditionTypes.String:
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 0, Value = ((EStringSearchTypes)(int)(EStringSearchTypes.Contains)).GetLabel() });
                     _ConditionsList.Add(new IndexedStringItem() { ID = 1, Value = ((EStringSearchTypes)(int)(EStringSearchTypes.EQUALS)).GetLabel() });
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 2, Value = ((EStringSearchTypes)(int)(EStringSearchTypes.BEGINS_WITH)).GetLabel() });
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 2, Value = ((EStringSearchTypes)(int)(EStringSearchTypes.StartsWith)).GetLabel() });
                     break;
-                case EToolPanelConditionTypes.DATE:
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 0, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.INCLUDES_YEARS)).GetLabel() });
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 1, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.EXACT_YEARS)).GetLabel() });
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 2, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.YEAR_RAMGE)).GetLabel() });
+                case EToolPanelConditionTypes.Year:
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 0, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel() });
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 1, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel() });
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 2, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel() });
 
                     break;
-                case EToolPanelConditionTypes.NUMERIC:
-                     _ConditionsList.Add(new IndexedStringItem() { ID = 0, Value = ((ENumericSearchTypes)(int)(ENumericSearchTypes.EQUALS)).GetLabel() });
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 1, Value = ((ENumericSearchTypes)(int)(ENumericSearchTypes.GREATER_THAN)).GetLabel() });
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 2, Value = ((ENumericSearchTypes)(int)(ENumericSearchTypes.LESS_THAN)).GetLabel() });
+                case EToolPanelConditionTypes.Numeric:
+                     _ConditionsList.Add(new IndexedStringItem() { ID = 0, Value = ((ENumericSearchTypes)(int)(ENumericSearchTypes.Equals)).GetLabel() });
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 1, Value = ((ENumericSearchTypes)(int)(ENumericSearchTypes.GreaterThan)).GetLabel() });
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 2, Value = ((ENumericSearchTypes)(int)(ENumericSearchTypes.LessThan)).GetLabel() });
                     _ConditionsList.Add(new IndexedStringItem() { ID = 3, Value = ((ENumericSearchTypes)(int)(ENumericSearchTypes.BETWEEN)).GetLabel() });
                     break;
-                case EToolPanelConditionTypes.BOOLEAN:
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 0, Value = ((EBooleanSearchTypes)(int)(EBooleanSearchTypes.TRUE)).GetLabel() });
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 1, Value = ((EBooleanSearchTypes)(int)(EBooleanSearchTypes.FALSE)).GetLabel() });
+                case EToolPanelConditionTypes.Boolean:
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 0, Value = ((EBooleanSearchTypes)(int)(EBooleanSearchTypes.True)).GetLabel() });
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 1, Value = ((EBooleanSearchTypes)(int)(EBooleanSearchTypes.False)).GetLabel() });
                     break;
             }
             RaisePropertyChanged("ConditionsList");
@@ -4098,7 +4098,7 @@ namespace Fenvalix.MainApp
             // result is counted.
             if (paramItem.Include)
             {
-                EToolPanelConditionTypes conditionType = EToolPanelConditionTypes.STRING;
+                EToolPanelConditionTypes conditionType = EToolPanelConditionTypes.String;
                 MainGridColumnSettings mgcs = _GridColSettings.Where(c => c.FieldName == colMapName).FirstOrDefault();
                 // A parameter whose column is no longer in the grid settings clears the whole
                 // search and counts as a match, so a stale parameter never hides rows.
@@ -4108,10 +4108,10 @@ namespace Fenvalix.MainApp
 
                 switch (conditionType)
                 {
-                    case EToolPanelConditionTypes.STRING:
+                    case EToolPanelConditionTypes.String:
                         colValue = data.GetType().GetProperty(colMapName).GetValue(data, null);
                         break;
-                    case EToolPanelConditionTypes.DATE:
+                    case EToolPanelConditionTypes.Year:
                         string propName;
                         // AA Event start and end dates are stored as sortdates and stringdates.
                         // the Sort date starts at the 9th position and runs 17 chars.
@@ -4197,10 +4197,10 @@ namespace Fenvalix.MainApp
                         // 17-character slice, so both sides of the date test share one format.
                         searchTest = _DataService.GetSortDate(searchTest).Substring(9,17);
                         break;
-                    case EToolPanelConditionTypes.NUMERIC:
+                    case EToolPanelConditionTypes.Numeric:
                         colValue = GetCellValue(data, colMapName);
                         break;
-                    case EToolPanelConditionTypes.BOOLEAN:
+                    case EToolPanelConditionTypes.Boolean:
                         colValue = GetCellValue(data, colMapName);
                         // Boolean tests ignore the typed text, so they must not be skipped for
                         // having empty search text.
@@ -4222,19 +4222,19 @@ namespace Fenvalix.MainApp
                 {
                     switch (paramItem.ConditionType)
                     {
-                        case EToolPanelConditionTypes.STRING:
+                        case EToolPanelConditionTypes.String:
                             EStringSearchTypes stsType = (EStringSearchTypes)paramItem.SearchCondition;
                             result = MatchTests.TestStringValue(colValue.ToString(), searchTest, stsType, _AllowCaseSensitiveSearch);
                             break;
-                        case EToolPanelConditionTypes.DATE:
+                        case EToolPanelConditionTypes.Year:
                             EYearSearchTypes ysType = (EYearSearchTypes)paramItem.SearchCondition;
                             result = MatchTests.TestDateValue(colValue.ToString(), searchTest, _DialogService, ysType);
                             break;
-                        case EToolPanelConditionTypes.NUMERIC:
+                        case EToolPanelConditionTypes.Numeric:
                             ENumericSearchTypes nsType = (ENumericSearchTypes)paramItem.SearchCondition;
                             result = MatchTests.TestNumericValue(colValue.ToString(), searchTest, nsType);
                             break;
-                        case EToolPanelConditionTypes.BOOLEAN:
+                        case EToolPanelConditionTypes.Boolean:
                             EBooleanSearchTypes bsType = (EBooleanSearchTypes)paramItem.SearchCondition;
                             result = MatchTests.TestBooleanValue(colValue.ToString(), bsType);
                             break;
@@ -4337,7 +4337,7 @@ namespace Fenvalix.MainApp
                     {
                        return new ObservableCollection<BaseListItemModel>();
                     }
-                case EListModelType.REPOSITORY:
+                case EListModelType.repos:
                     {
                         ReposListItemModel rosItm = parentItem as ReposListItemModel;
                         List<SourceListItemModel> list = _DataService.GetSourcesByRepository(rosItm);
@@ -4346,27 +4346,27 @@ namespace Fenvalix.MainApp
                         if (list.Count == 0) { return null; }
                         return new ObservableCollection<BaseListItemModel>(list);
                     }
-                case EListModelType.SOURCE:
+                case EListModelType.source:
                     {
                         SourceListItemModel srcItm = parentItem as SourceListItemModel;
                         return new ObservableCollection<BaseListItemModel>(_DataService.GetDocumentsBySource(srcItm, false));
                     }
-                case EListModelType.DOCUMENT:
+                case EListModelType.document:
                     {
                         DocListItemModel docItm = parentItem as DocListItemModel;
                         return new ObservableCollection<BaseListItemModel>(_DataService.GetSubjectListByDocument(docItm, prExtFileID, true));
                     }
-                case EListModelType.SUBJECT:
+                case EListModelType.subject:
                     {
                         SubjListItemModel subjItm = parentItem as SubjListItemModel;
                         return new ObservableCollection<BaseListItemModel>(_DataService.GetDocumentLinksBySubject(subjItm, true));
                     }
-                case EListModelType.PRJ_ROOT:
+                case EListModelType.project:
                     {
                         PlanningListItemModel plItm = parentItem as PlanningListItemModel;
                         return new ObservableCollection<BaseListItemModel>(_DataService.GetObjectivesByProject(plItm));
                     }
-                case EListModelType.OBJECTIVE:
+                case EListModelType.researchobj:
                     {
                         PlanningListItemModel objItm = parentItem as PlanningListItemModel;
                         return new ObservableCollection<BaseListItemModel>(_DataService.GetTasksByObjective(objItm));
@@ -4390,22 +4390,22 @@ namespace Fenvalix.MainApp
             Int64 rsltID = -1;
             switch((EListModelType)(int)(item.ModelType))      
              {
-                case EListModelType.REPOSITORY:
+                case EListModelType.repos:
                     {
                         rsltID = ((ReposListItemModel)item).REPOSITORYID;
                         break;
                     }
-                case EListModelType.SOURCE:
+                case EListModelType.source:
                     {
                         rsltID = ((SourceListItemModel)item).SOURCEID;
                         break;
                     }
-                case EListModelType.DOCUMENT:
+                case EListModelType.document:
                     {
                         rsltID = ((DocListItemModel)item).DOCUMENTID;
                         break;
                     }
-                case EListModelType.SUBJECT:
+                case EListModelType.subject:
                     {
                         rsltID = ((SubjListItemModel)item).SUBJECTID;
                         break;
@@ -4415,7 +4415,7 @@ namespace Fenvalix.MainApp
                         rsltID = item.ID;
                         break;
                     }
-                case EListModelType.TMPLT_GRP:
+                case EListModelType.report:
                     {
                         rsltID = item.ID;
                         break;

@@ -106,7 +106,7 @@ namespace Fenvalix.MainApp
         private void Window_Closing(object sender, CancelEventArgs e)
         {
             this.PreviewKeyDown -= CloseOnEscape;
-            LogUtil.Log("New Subject View closed.", ELogPriority.INFO);
+            LogUtil.Log("New Subject View closed.", ELogPriority.Information);
             
             ((NewSubjectViewModel)this.DataContext).DialogOwnerWindow = null;
             // DataContext is cleared before the view model is unregistered, so this window no

@@ -445,7 +445,7 @@ namespace Fenvalix.MainApp
             // screens told about the new subject.
             if (SubjectModel.SUBJECTID > 0)
             {
-                Messenger.Default.Send<RecordChangeMessage>(new RecordChangeMessage { ScreenType = EClzScreenTypes.NewSubject, ID = SubjectModel.SUBJECTID, IsNew = true });
+                Messenger.Default.Send<RecordChangeMessage>(new RecordChangeMessage { ScreenType = EClzScreenTypes.Subjects, ID = SubjectModel.SUBJECTID, IsNew = true });
             }
         }
 

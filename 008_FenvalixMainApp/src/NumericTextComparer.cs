@@ -92,7 +92,7 @@ namespace Fenvalix.MainApp
             {
                 switch (_SortComparerType)
                 {
-                    case Fenvalix.Common.ESortComparerType.StringId:
+                    case Fenvalix.Common.ESortComparerType.Normal:
                         // A null or empty ID becomes "" and is marked non-numeric. The value is
                         // trimmed before any digit check, so leading spaces do not hide a number.
                         if (String.IsNullOrEmpty(((Fenvalix.Common.BaseListItemModel)x).ALTERNATEID))
@@ -116,7 +116,7 @@ namespace Fenvalix.MainApp
                             yValueNonNumeric = yValueNonNumeric || (!BeginsWithNumber(yValue));
                         }
                         break;
-                    case Fenvalix.Common.ESortComparerType.UserId:
+                    case Fenvalix.Common.ESortComparerType.NumericTextID:
                         if (String.IsNullOrEmpty(((Fenvalix.Common.BaseListItemModel)x).USERID))
                         {
                             xValueNonNumeric = true;
@@ -144,7 +144,7 @@ namespace Fenvalix.MainApp
             }
             else if (x is SEARCHRESULTLINKVM)
             {
-                if (_SortComparerType == Fenvalix.Common.ESortComparerType.StringId)
+                if (_SortComparerType == Fenvalix.Common.ESortComparerType.Normal)
                 {
                     if (String.IsNullOrEmpty(((SEARCHRESULTLINKVM)x).ALTERNATEID))
                     {
@@ -172,7 +172,7 @@ namespace Fenvalix.MainApp
             }
             else if (x is RESEARCHTASKVM)
             {
-                if (_SortComparerType == Fenvalix.Common.ESortComparerType.StringId)
+                if (_SortComparerType == Fenvalix.Common.ESortComparerType.Normal)
                 {
                     if (String.IsNullOrEmpty(((RESEARCHTASKVM)x).ALTERNATEID))
                     {
@@ -200,7 +200,7 @@ namespace Fenvalix.MainApp
             }
             else if (x is RESEARCHOBJECTIVEVM)
             {
-                if (_SortComparerType == Fenvalix.Common.ESortComparerType.StringId)
+                if (_SortComparerType == Fenvalix.Common.ESortComparerType.Normal)
                 {
                     if (String.IsNullOrEmpty(((RESEARCHOBJECTIVEVM)x).ALTERNATEID))
                     {
@@ -228,7 +228,7 @@ namespace Fenvalix.MainApp
             }
             else if (x is SubjectDocDataModelVM)
             {
-                if (_SortComparerType == Fenvalix.Common.ESortComparerType.StringId)
+                if (_SortComparerType == Fenvalix.Common.ESortComparerType.Normal)
                 {
                     if (String.IsNullOrEmpty(((SubjectDocDataModelVM)x).ALTERNATEID))
                     {
@@ -256,7 +256,7 @@ namespace Fenvalix.MainApp
             }
             else if (x is SourceInfoRecListModelVM)
             {
-                if (_SortComparerType == Fenvalix.Common.ESortComparerType.StringId)
+                if (_SortComparerType == Fenvalix.Common.ESortComparerType.Normal)
                 {
                     if (String.IsNullOrEmpty(((SourceInfoRecListModelVM)x).ALTERNATEID))
                     {
@@ -284,7 +284,7 @@ namespace Fenvalix.MainApp
             }
             else if (x is DTMGridModelVM)
             {
-                if (_SortComparerType == Fenvalix.Common.ESortComparerType.StringId)
+                if (_SortComparerType == Fenvalix.Common.ESortComparerType.Normal)
                 {
                     if (String.IsNullOrEmpty(((DTMGridModelVM)x).ALTERNATEID))
                     {
@@ -312,7 +312,7 @@ namespace Fenvalix.MainApp
             }
             else if (x is TaskPanelRecordVM)
             {
-                if (_SortComparerType == Fenvalix.Common.ESortComparerType.StringId)
+                if (_SortComparerType == Fenvalix.Common.ESortComparerType.Normal)
                 {
                     if (String.IsNullOrEmpty(((TaskPanelRecordVM)x).ALTERNATEID))
                     {
@@ -344,7 +344,7 @@ namespace Fenvalix.MainApp
             // StringId values are compared run by run, so "A2" sorts before "A10". With ["A","2"]
             // against ["A","10"], the "A" runs are equal and then 2 < 10. The lead-integer path
             // below is used only for the other comparer types.
-            if (this._SortComparerType == Fenvalix.Common.ESortComparerType.StringId)
+            if (this._SortComparerType == Fenvalix.Common.ESortComparerType.Normal)
             {
                 List<string> xItems, yItems;
                 xItems = ParseByCharType(xValue);

@@ -41,7 +41,7 @@ namespace Fenvalix.MainApp
             // program's life.
             RObjEditViewGUID = Guid.NewGuid();
 
-            LogUtil.Log(string.Format("ResearchObjEditView {0} constructed.", RObjEditViewGUID.ToString()), ELogPriority.LOW_IMPACT);
+            LogUtil.Log(string.Format("ResearchObjEditView {0} constructed.", RObjEditViewGUID.ToString()), ELogPriority.Information);
 
             InitializeComponent();
 
@@ -58,7 +58,7 @@ namespace Fenvalix.MainApp
             this.DataContext = ((ViewModelLocator)Application.Current.Resources["Locator"]).ObjectiveEditorContext;
 
             // The form view is created once here and only replaced when a refresh message arrives.
-            objectiveView = new FormStyleView(ETemplateLevelType.OBJECTIVE_LEVEL_EDIT, EEditorContext.OBJECTIVE);
+            objectiveView = new FormStyleView(ETemplateLevelType.Objective, EEditorContext.Objective);
             objContentFrame.Content = objectiveView;
 
             // build the child targets and subject child lists
@@ -97,16 +97,16 @@ namespace Fenvalix.MainApp
             // stays null and closing skips the binding release.
             if (((ObjectiveEditorViewModel)this.DataContext).CurrentResearchObjectiveId == null)
             {
-                LogUtil.Log("Research objective edit requested, but no identification provided.", ELogPriority.HIGH_IMPACT);
+                LogUtil.Log("Research objective edit requested, but no identification provided.", ELogPriority.Warning);
                 return;
             }
 
             // construct the tabbed child list control
-            ((ObjectiveEditorViewModel)this.DataContext).SupportedViews[0].View = new InfoGridView(EEditorContext.OBJECTIVE);
+            ((ObjectiveEditorViewModel)this.DataContext).SupportedViews[0].View = new InfoGridView(EEditorContext.Objective);
 
             _TasksList = (InfoGridView)((ObjectiveEditorViewModel)this.DataContext).SupportedViews[0].View;
             _TasksList.DataContext = this.DataContext;
-            _TasksList.MyScreenType = EChildListTabType.OBJ_TASK_LIST;
+            _TasksList.MyScreenType = EChildListTabType.Tasks;
             childContentFrame.Content = _TasksList;
 
             // The grid's items, selection and columns all follow bindings owned by the view model;
@@ -121,7 +121,7 @@ namespace Fenvalix.MainApp
             ((ObjectiveEditorViewModel)this.DataContext).FinishDataSetup();
             // This view receives this message as well, so FillContentFrames renders the objective
             // form; handlers for other editor contexts ignore it.
-            EditorDataLoadedMessage contentTargetMessage = new EditorDataLoadedMessage() { EditorContext = EEditorContext.OBJECTIVE, TemplateCode = 130150608030171064, TemplateFormatType = ETemplateFormatType.FORM };
+            EditorDataLoadedMessage contentTargetMessage = new EditorDataLoadedMessage() { EditorContext = EEditorContext.Objective, TemplateCode = 130150608030171064, TemplateFormatType = ETemplateFormatType.Form };
             Messenger.Default.Send<EditorDataLoadedMessage>(contentTargetMessage);
 
             // Lets queued dispatcher work run before Initialize returns.
@@ -137,11 +137,11 @@ namespace Fenvalix.MainApp
         {
             // Refresh and load messages for other editors reach this view too and are ignored
             // here.
-            if (msg.EditorContext == EEditorContext.OBJECTIVE)
+            if (msg.EditorContext == EEditorContext.Objective)
             {
 
                 // render the display for objective type
-                objectiveView.LoadData(ETemplateLevelType.OBJECTIVE_LEVEL_EDIT, EEditorContext.OBJECTIVE);
+                objectiveView.LoadData(ETemplateLevelType.Objective, EEditorContext.Objective);
 
             }
 
@@ -228,7 +228,7 @@ namespace Fenvalix.MainApp
                     // Reset the IOC registration.
                     Common.Ioc.SimpleIoc.Default.Register<ObjectiveEditorViewModel>();
 
-                    LogUtil.Log("ObjectiveEditor xmal  Unregistered messages and events", ELogPriority.LOW_IMPACT);
+                    LogUtil.Log("ObjectiveEditor xmal  Unregistered messages and events", ELogPriority.Information);
                     nMsg.Invoke(false);
                 }
                 else
@@ -253,7 +253,7 @@ namespace Fenvalix.MainApp
         /// <param name="msg"></param>
         private void RefreshEditor(EditorRefreshMessage msg)
         {
-            if (msg.EditorContext == EEditorContext.OBJECTIVE)
+            if (msg.EditorContext == EEditorContext.Objective)
             {
 
                 // Remove and dispose the old container.
@@ -266,11 +266,11 @@ namespace Fenvalix.MainApp
 
                 // A new form is built rather than reloading the old one, so the refreshed template
                 // starts from an empty view.
-                objectiveView = new FormStyleView(ETemplateLevelType.OBJECTIVE_LEVEL_EDIT, EEditorContext.OBJECTIVE);
+                objectiveView = new FormStyleView(ETemplateLevelType.Objective, EEditorContext.Objective);
                 objContentFrame.Content = objectiveView;
 
                 // render the display for objective type
-                objectiveView.LoadData(ETemplateLevelType.OBJECTIVE_LEVEL_EDIT, EEditorContext.OBJECTIVE);
+                objectiveView.LoadData(ETemplateLevelType.Objective, EEditorContext.Objective);
             }
         }
 

@@ -134,8 +134,8 @@ namespace Fenvalix.MainApp
                 // setting itself.
                 Messenger.Default.Send(new SetShowHiddenMessage()
                 {
-                    ChildListType = EChildListTabType.ResearchObjectiveTasks,
-                    EditorContext = EEditorContext.ResearchObjectiveEditor,
+                    ChildListType = EChildListTabType.Tasks,
+                    EditorContext = EEditorContext.Objective,
                     ShowHidden = _ShowHidden
                 });
 
@@ -607,7 +607,7 @@ namespace Fenvalix.MainApp
             // Init the editing process
             if (ObjectiveData == null)
             {
-                LogUtil.Log("Requested objective was not found in current project.", ELogPriority.WarningPriority);
+                LogUtil.Log("Requested objective was not found in current project.", ELogPriority.Warning);
                 return;
             }
             // The selection is cleared first so a project from a previously opened objective
@@ -763,7 +763,7 @@ namespace Fenvalix.MainApp
                         Columns = ColumnSettings.ToList()
                     };
 
-                    CustomColumns = curr.Serialize();
+                    CustomColumns = Serializer.Serialize(curr);
                 }
 
                 // Neither a custom nor a default layout exists, so no grid columns can be built.
@@ -772,7 +772,7 @@ namespace Fenvalix.MainApp
                 if (String.IsNullOrEmpty(CustomColumns) && String.IsNullOrEmpty(DefaultColumns))
                 {
                     Mouse.OverrideCursor = null;
-                    LogUtil.Log("Objective Editor: There are no column settings available for tasks list.", ELogPriority.ErrorPriority);
+                    LogUtil.Log("Objective Editor: There are no column settings available for tasks list.", ELogPriority.Error);
                     _DialogService.ShowErrorMessage("There are no column settings available for the tasks in this editor.", "Display Error", null);
                     return;
                 }
@@ -833,7 +833,7 @@ namespace Fenvalix.MainApp
         {
             // Only add-link requests are handled. Other link modes sent on the same message type
             // are ignored.
-            if (msg.LinkMode != ELinkMode.AddLink)
+            if (msg.LinkMode != ELinkMode.DocumentSubject)
                 return;
 
             foreach (SubjListItemModel subj in msg.SelectedGridItems)
@@ -888,7 +888,7 @@ namespace Fenvalix.MainApp
             }
             if (String.IsNullOrEmpty(CustomColumns))
             {
-                LogUtil.Log("Blank custom columns string in view for objectives list", ELogPriority.DebugPriority);
+                LogUtil.Log("Blank custom columns string in view for objectives list", ELogPriority.Information);
                 return;
             }
 
@@ -899,7 +899,7 @@ namespace Fenvalix.MainApp
                 ((InfoGridView)SupportedViews[0].View).SetupGridColumns(new ObservableCollection<MainGridColumnSettings>(curr.Columns), false);
             }
             else
-                LogUtil.Log("Objective Editor: Failed column deserialization in SetupGridColumns. ", ELogPriority.DebugPriority);
+                LogUtil.Log("Objective Editor: Failed column deserialization in SetupGridColumns. ", ELogPriority.Information);
         }
 
         public List<ContextMenuItem> GetContextMenuItems()
@@ -1050,7 +1050,7 @@ namespace Fenvalix.MainApp
                 {
                     ID = objID,
                     IsNew = (_OriginalID < 0),
-                    ScreenType = EClzScreenTypes.ResearchObjectiveList
+                    ScreenType = EClzScreenTypes.Planning
                 });
             }
             catch (Exception e)
@@ -1202,7 +1202,7 @@ namespace Fenvalix.MainApp
                 // the two steps are in separate try blocks.
                 Messenger.Default.Send(new EditRecordRequestMessage()
                 {
-                    RecordClass = EOverlayScreenType.NewResearchObjective,
+                    RecordClass = EOverlayScreenType.Objective,
                     RecordID = -1,
                     ProjectID = saveProjectID,
                     RecordType = null,
@@ -1263,7 +1263,7 @@ namespace Fenvalix.MainApp
                         RecordSelections = selections.ToArray(),
                         ReportID = null,
                         EnableSelections = false,
-                        ReportType = EReportTypes.LookupCustomReports,
+                        ReportType = EReportTypes.Table,
                         ReportTemplateGroup = 222188919774534357L,
                         SpecialTemplateGroup = 0,
                         ApplyFilter = false,
@@ -1300,7 +1300,7 @@ namespace Fenvalix.MainApp
 
                 Messenger.Default.Send(new PrintRecordMessage()
                 {
-                    EditorContext = EEditorContext.ResearchObjectiveEditor,
+                    EditorContext = EEditorContext.Objective,
                     ItemName = _DataService.GetCurrentResearchObjective().TITLE,
                     PrintRecord = false,
                     ExportToExcel = true,
@@ -1407,7 +1407,7 @@ namespace Fenvalix.MainApp
                 Messenger.Default.Send(new BestFitColumnsMessage()
                 {
                     ListType = EListControlTypes.Parent,
-                    ChildListType = EChildListTabType.ResearchObjectiveTasks,
+                    ChildListType = EChildListTabType.Tasks,
                     BestFitAllColumns = true
                 });
 
@@ -1482,7 +1482,7 @@ namespace Fenvalix.MainApp
 
             try
             {
-                EListModelType itemType = EListModelType.TaskEdit;
+                EListModelType itemType = EListModelType.task;
 
                 Messenger.Default.Send(new EditRecordRequestMessage()
                 {
@@ -1534,7 +1534,7 @@ namespace Fenvalix.MainApp
 
             try
             {
-                EListModelType itemType = EListModelType.TaskEdit;
+                EListModelType itemType = EListModelType.task;
 
                 // A project change that has not been saved yet is saved before a new task is
                 // requested, so the task is created against the project that was just picked.
@@ -1645,7 +1645,7 @@ namespace Fenvalix.MainApp
 
             custSettings.Columns = CheckPositions(custSettings.Columns);
 
-            CustomColumns = custSettings.Serialize();
+            CustomColumns = Serializer.Serialize(custSettings);
             // The backing field is assigned directly, so the property setter's notification does
             // not fire. ColumnSettings is raised explicitly on the next line instead.
             _ColSettings = new ObservableCollection<MainGridColumnSettings>(custSettings.Columns);
@@ -1715,7 +1715,7 @@ namespace Fenvalix.MainApp
                 {
                     Columns = _ColSettings.ToList()
                 };
-                CustomColumns = objectiveGridColumns.Serialize();
+                CustomColumns = Serializer.Serialize(objectiveGridColumns);
 
             }
         }
@@ -1808,7 +1808,7 @@ namespace Fenvalix.MainApp
 
             Messenger.Default.Send(new EditRecordRequestMessage
             {
-                RecordClass = EOverlayScreenType.ResearchObjectiveLink,
+                RecordClass = EOverlayScreenType.Links,
                 RecordID = SelectedTarget.TARGETID,
                 RecordType = recordType,
                 ResearchObjectiveID = ObjectiveData.RESEARCHOBJECTIVEID,
@@ -1850,7 +1850,7 @@ namespace Fenvalix.MainApp
                     case EResearchTargetType.Subject:
                         break;
                 }
-                SubjectSelectorView subjectSelector = new SubjectSelectorView(ELinkMode.AddLink, _resetSelector, null)
+                SubjectSelectorView subjectSelector = new SubjectSelectorView(ELinkMode.DocumentSubject, _resetSelector, null)
                 {
                     Owner = Application.Current.MainWindow,
                     SubjectType = subjType  // Sets the view-port size of the selector

@@ -14,7 +14,6 @@ namespace Fenvalix.MainApp {
 
     using Fenvalix.Common;
     using Fenvalix.Common.Ioc;
-    using Fenvalix.Common.Support;
     using Fenvalix.DataService.Wrappers;
     using Fenvalix.Models;
 
@@ -48,7 +47,7 @@ namespace Fenvalix.MainApp {
             this.Width *= zoomScale;
 
             switch (targetClass) {
-                case EAssertedTargetClass.Family:
+                case EAssertedTargetClass.Families:
                     this.Title = "Family Members";
                     this.headerTextBlock.Text = "Select the persons to be included as a member of the family (use checkbox) and identify each as Parent or Child.";
                     // The relation column stays hidden except for families, where each ticked
@@ -61,17 +60,17 @@ namespace Fenvalix.MainApp {
                     this.Width = 650;
                     break;
 
-                case EAssertedTargetClass.Event:
+                case EAssertedTargetClass.Events:
                     this.Title = "Event Participants";
                     this.headerTextBlock.Text = "Select the persons to be included as participant in the event (use checkbox).";
                     break;
 
-                case EAssertedTargetClass.Group:
+                case EAssertedTargetClass.Groups:
                     this.Title = "Group Memebers";
                     this.headerTextBlock.Text = "Select the persons to be included as a member of the group (use checkbox).";
                     break;
 
-                case EAssertedTargetClass.None:
+                case EAssertedTargetClass.Undefined:
                 default:
                     break;
             }

@@ -151,7 +151,7 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                ((AnalysisViewModel)this.DataContext).CurrentDrillDownFieldType = EAnalysisFieldType.None;
+                ((AnalysisViewModel)this.DataContext).CurrentDrillDownFieldType = EAnalysisFieldType.Qty;
                 ((AnalysisViewModel)this.DataContext).SourceCellList = new List<AnalysisPivotItemModel>();
             }
             ((AnalysisViewModel)this.DataContext).ResetDrillDownSelection(focusedCell);
@@ -166,8 +166,8 @@ namespace Fenvalix.MainApp
         public EAnalysisFieldType GetPivotFieldType(CellInfo cellInfo)
         {
             if (cellInfo == null)
-                return EAnalysisFieldType.None;
-                        EAnalysisFieldType retType = EAnalysisFieldType.None;
+                return EAnalysisFieldType.Qty;
+                        EAnalysisFieldType retType = EAnalysisFieldType.Qty;
             if (cellInfo.DataField != null)
             {
                 if (cellInfo.DataField.Name.EndsWith("EventsCount"))
@@ -246,7 +246,7 @@ namespace Fenvalix.MainApp
                 }
                 else
                 {
-                    ((AnalysisViewModel)this.DataContext).CurrentDrillDownFieldType = EAnalysisFieldType.None;
+                    ((AnalysisViewModel)this.DataContext).CurrentDrillDownFieldType = EAnalysisFieldType.Qty;
                     ((AnalysisViewModel)this.DataContext).SourceCellList = new List<AnalysisPivotItemModel>();
                 }
             }

@@ -40,7 +40,7 @@ namespace Fenvalix.MainApp
             // the planning board can appropriately update but also recognize the ViewModel for
             // the Planning Board.
             vmKey = "Key" + editorContext.ToString();  
-            LogUtil.Log(string.Format("Planning Panel Created,  GUID  {0}    {1} ", PlanningPanelViewGUID.ToString(), vmKey), ELogPriority.e_Event);
+            LogUtil.Log(string.Format("Planning Panel Created,  GUID  {0}    {1} ", PlanningPanelViewGUID.ToString(), vmKey), ELogPriority.Information);
             // The view model is resolved by a key built from the editor context, so each editor
             // context gets its own PlanningPanelViewModel instance and column layout; the same key
             // is needed to unregister it.
@@ -159,7 +159,7 @@ namespace Fenvalix.MainApp
 
         public ObservableCollection<MainGridColumnSettings> UpdateColumnSettingsFromCurrent(ObservableCollection<MainGridColumnSettings> colSettings, bool primaryWasPrevSet)
         {
-            LogUtil.Log(string.Format("Planning Panel: UpdateColumnsSettingsFromCurrent,  {0}", PlanningPanelViewGUID.ToString()), ELogPriority.e_Event);
+            LogUtil.Log(string.Format("Planning Panel: UpdateColumnsSettingsFromCurrent,  {0}", PlanningPanelViewGUID.ToString()), ELogPriority.Information);
             ObservableCollection<MainGridColumnSettings> colSettingsList = new ObservableCollection<MainGridColumnSettings>();
 
             // Any exception ends the scan early and returns the settings collected up to that
@@ -220,7 +220,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log("CompositeView: An error occurred while updating the column Settings from Current.", ELogPriority.e_Event);
+                LogUtil.Log("CompositeView: An error occurred while updating the column Settings from Current.", ELogPriority.Information);
                 LogUtil.LogException(ex);
             }
             return colSettingsList;
@@ -287,19 +287,19 @@ namespace Fenvalix.MainApp
 
             switch (SortComp)
             {
-                case ESortComparerType.AlternateId: // ID
+                case ESortComparerType.NumericTextAltID: // ID
                     SortComparers.Add(new SortComparer() { Comparer = new NumericTextAComparer(), PropertyName = FieldName });
                     sortmode = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.Uid: // UID
+                case ESortComparerType.NumericTextUID: // UID
                     SortComparers.Add(new SortComparer() { Comparer = new NumericTextUComparer(), PropertyName = FieldName });
                     sortmode = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.DecadeDate: // DAT
+                case ESortComparerType.Year: // DAT
                     SortComparers.Add(new SortComparer() { Comparer = new DocumentYearComparer(), PropertyName = FieldName });
                     sortmode = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.StartEventDate: // DATE1
+                case ESortComparerType.EventDate: // DATE1
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.EVENT1"))
                     {
                         SortComparers.Add(new SortComparer() { Comparer = new Event1DateComparer(), PropertyName = FieldName });
@@ -321,11 +321,11 @@ namespace Fenvalix.MainApp
                         sortmode = ColumnSortMode.Custom;
                     }
                     break;
-                case ESortComparerType.SubjectTitle: // TITLE
+                case ESortComparerType.SubjectName: // TITLE
                     SortComparers.Add(new SortComparer() { Comparer = new SubjectNameComparer(), PropertyName = FieldName });
                     sortmode = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.CreatedUpdatedDateTime:
+                case ESortComparerType.DateTime:
                     if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.CREATE"))
                     {
                         SortComparers.Add(new SortComparer() { Comparer = new CreatedDateComparer(), PropertyName = FieldName });
@@ -346,7 +346,7 @@ namespace Fenvalix.MainApp
                 case ESortComparerType.IndividualIdentifier: // RIN, User Identifier or Accession File Record Number
                     SortComparers.Add(new SortComparer() { Comparer = new NumericTextRINComparer(), PropertyName = FieldName });
                     break;
-                case ESortComparerType.PackedDateTime:
+                case ESortComparerType.PackedDate:
                     SortComparers.Add(new SortComparer() { Comparer = new PackedDateComparer(), PropertyName = FieldName });
                     sortmode = ColumnSortMode.Custom;
                     break;
@@ -426,7 +426,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", ELogPriority.e_Event);
+                LogUtil.Log("MainGridView: An error occurred while setting up the grid columns", ELogPriority.Information);
                 LogUtil.LogException(ex);
             }
 
@@ -578,7 +578,7 @@ namespace Fenvalix.MainApp
             // ColumnsContainItem use it without a null test, so they must not be called
             // afterwards.
             childInfoGrid = null;
-            LogUtil.Log(string.Format("Planning Panel Cleanup (unregistration/grid disposal)   {0}", PlanningPanelViewGUID.ToString()), ELogPriority.e_Event);
+            LogUtil.Log(string.Format("Planning Panel Cleanup (unregistration/grid disposal)   {0}", PlanningPanelViewGUID.ToString()), ELogPriority.Information);
         }
 
         #endregion

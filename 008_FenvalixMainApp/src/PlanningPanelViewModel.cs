@@ -92,16 +92,16 @@ namespace Fenvalix.MainApp
                 // context has to be set before the view reads the caption.
                 switch(_EditorContext)
                 {
-                    case EEditorContext.ECEditSource:
+                    case EEditorContext.Source:
                         _PanelCaption = "Projects > Objectives > Tasks related to this record.";
                         break;
-                    case EEditorContext.ECEditDocument:
+                    case EEditorContext.Document:
                         _PanelCaption = "Projects > Objectives > Tasks related to this source.";
                         break;
-                    case EEditorContext.ECEditRepository:
+                    case EEditorContext.Repository:
                         _PanelCaption= "Projects > Objectives > Tasks related to this repository.";
                         break;
-                    case EEditorContext.ECEditSubject :
+                    case EEditorContext.Subject :
                         _PanelCaption = "Projects > Objectives > Tasks related to this subject.";
                         break;
 
@@ -151,7 +151,7 @@ namespace Fenvalix.MainApp
                 _ShowCompleted = value;
                 // The hidden and completed flags always travel together, so each setter sends both
                 // values to keep listeners in step.
-                Messenger.Default.Send<SetShowHiddenMessage>(new SetShowHiddenMessage { ChildListType = EChildListTabType.EPlanning, EditorContext = EditorContext, ShowHidden = _ShowHidden, ShowCompleted = _ShowCompleted });
+                Messenger.Default.Send<SetShowHiddenMessage>(new SetShowHiddenMessage { ChildListType = EChildListTabType.Planning, EditorContext = EditorContext, ShowHidden = _ShowHidden, ShowCompleted = _ShowCompleted });
                 RaisePropertyChanged("ShowCompleted");
             }
         }
@@ -162,7 +162,7 @@ namespace Fenvalix.MainApp
             set
             {
                 _ShowHidden = value;
-                Messenger.Default.Send<SetShowHiddenMessage>(new SetShowHiddenMessage { ChildListType = EChildListTabType.EPlanning, EditorContext = EditorContext, ShowHidden = _ShowHidden, ShowCompleted = _ShowCompleted });
+                Messenger.Default.Send<SetShowHiddenMessage>(new SetShowHiddenMessage { ChildListType = EChildListTabType.Planning, EditorContext = EditorContext, ShowHidden = _ShowHidden, ShowCompleted = _ShowCompleted });
                 RaisePropertyChanged("ShowHidden");
             }
         }
@@ -193,7 +193,7 @@ namespace Fenvalix.MainApp
 
             CtrlContextMenuItems = GetCtrlContextMenuItems();
             RowContextMenuItems = new List<ContextMenuItem>(GetContextMenuItems());
-            LogUtil.Log("PlanningPanel VM created with registered messaging", ELogPriority.ELDebug);
+            LogUtil.Log("PlanningPanel VM created with registered messaging", ELogPriority.Information);
 
 
         }
@@ -211,8 +211,8 @@ namespace Fenvalix.MainApp
 
         private void ExecuteNewObjective()
         {
-            EListModelType childListType = EListModelType.ResearchObjective;
-            EOverlayScreenType recordClass = EOverlayScreenType.ScResearchObjective;
+            EListModelType childListType = EListModelType.researchobj;
+            EOverlayScreenType recordClass = EOverlayScreenType.Objective;
             long? projectid = null;
 
             // A new objective goes under the project of the selected row, whatever its level; with
@@ -240,7 +240,7 @@ namespace Fenvalix.MainApp
                     objid = SelectedPlanningItem.ObjectiveID;
                 }
 
-                Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.ScResearchTask, RecordID = -1, ProjectID = prjid, ResearchObjectiveID = objid, RecordType = null, IsNewItem = true });
+                Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.Task, RecordID = -1, ProjectID = prjid, ResearchObjectiveID = objid, RecordType = null, IsNewItem = true });
             }
             catch(System.Exception ex)
             {
@@ -290,7 +290,7 @@ namespace Fenvalix.MainApp
         {
             BestFitColumnsMessage message = new BestFitColumnsMessage();
             message.ListType = EListControlTypes.EResultList;
-            message.ChildListType = EChildListTabType.EPlanning;
+            message.ChildListType = EChildListTabType.Planning;
             message.BestFitAllColumns = true;
 
             Messenger.Default.Send<BestFitColumnsMessage>(message);
@@ -328,10 +328,10 @@ namespace Fenvalix.MainApp
             switch(SelectedPlanningItem.LevelType)
             {
 
-                case ETemplateLevelType.TLProject:
+                case ETemplateLevelType.Project:
                     try
                     {
-                        Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.ScProject, RecordID = SelectedPlanningItem.ID, ProjectID = SelectedPlanningItem.ProjectID, ResearchObjectiveID = null, RecordType = (long)EListModelType.Project, IsNewItem = false });
+                        Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.Project, RecordID = SelectedPlanningItem.ID, ProjectID = SelectedPlanningItem.ProjectID, ResearchObjectiveID = null, RecordType = (long)EListModelType.project, IsNewItem = false });
                     }
                     catch(System.Exception ex)
                     {
@@ -339,10 +339,10 @@ namespace Fenvalix.MainApp
                         _DialogService.ShowExceptionMessage("An error occured while starting the Project Editor. ", "Contact Fenvalix support for assistance.", ex, true);
                     }
                     break;
-                case ETemplateLevelType.TLObjective:
+                case ETemplateLevelType.Objective:
                     try
                     {
-                        Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.ScResearchObjective, RecordID = SelectedPlanningItem.ID, ProjectID = SelectedPlanningItem.ProjectID, ResearchObjectiveID = SelectedPlanningItem.ObjectiveID, RecordType = (long)EListModelType.ResearchObjective, IsNewItem = false });
+                        Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.Objective, RecordID = SelectedPlanningItem.ID, ProjectID = SelectedPlanningItem.ProjectID, ResearchObjectiveID = SelectedPlanningItem.ObjectiveID, RecordType = (long)EListModelType.researchobj, IsNewItem = false });
                     }
                     catch(System.Exception ex)
                     {
@@ -350,10 +350,10 @@ namespace Fenvalix.MainApp
                         _DialogService.ShowExceptionMessage("An error occured while starting the Research Objective Editor. ", "Contact Fenvalix support for assistance.", ex, true);
                     }
                     break;
-                case ETemplateLevelType.TLTask:
+                case ETemplateLevelType.Task:
                     try
                     {
-                        Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.ScResearchTask, RecordID = SelectedPlanningItem.ID, ProjectID = SelectedPlanningItem.ProjectID, ResearchObjectiveID = SelectedPlanningItem.ObjectiveID, RecordType = (long)EListModelType.ResearchTask, IsNewItem = false });
+                        Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.Task, RecordID = SelectedPlanningItem.ID, ProjectID = SelectedPlanningItem.ProjectID, ResearchObjectiveID = SelectedPlanningItem.ObjectiveID, RecordType = (long)EListModelType.task, IsNewItem = false });
                     }
                     catch(System.Exception ex)
                     {
@@ -380,7 +380,7 @@ namespace Fenvalix.MainApp
                 // The source editor context reads the current document's tasks and the document
                 // context reads the current source's tasks; the overlay captions follow that
                 // pairing.
-                case EEditorContext.ECEditSource:
+                case EEditorContext.Source:
                     if(_DataService.GetCurrentDocument() != null)
                         tasks = _DataService.GetCurrentDocument().Tasks;
 
@@ -393,7 +393,7 @@ namespace Fenvalix.MainApp
                             DetailOverlayText = "";
                     }
                     break;
-                case EEditorContext.ECEditDocument:
+                case EEditorContext.Document:
                     if(_DataService.GetCurrentSource() != null)
                         tasks = _DataService.GetCurrentSource().Tasks;
 
@@ -407,7 +407,7 @@ namespace Fenvalix.MainApp
                     }
                     break;
 
-                case EEditorContext.ECEditRepository:
+                case EEditorContext.Repository:
                     if(_DataService.GetCurrentRepository() != null)
                         tasks = _DataService.GetCurrentRepository().Tasks;
 
@@ -422,7 +422,7 @@ namespace Fenvalix.MainApp
                     break;
                 // For subjects the overlay state is not changed, so whatever overlay was last set
                 // stays.
-                case EEditorContext.ECEditSubject:
+                case EEditorContext.Subject:
                     if(_DataService.GetCurrentSubject() != null)
                         tasks = _DataService.GetCurrentSubject().Tasks;
                     break;
@@ -446,25 +446,25 @@ namespace Fenvalix.MainApp
         {
             switch(_EditorContext)
             {
-                case EEditorContext.ECEditSource:
+                case EEditorContext.Source:
                     if(_DataService.GetCurrentDocument() != null)
                     {
                         _DataService.ReloadCurrentDocumentTasks();
                     }
                     break;
-                case EEditorContext.ECEditDocument:
+                case EEditorContext.Document:
                     if(_DataService.GetCurrentSource() != null)
                     {
                         _DataService.ReloadCurrentSourceTasks();
                     }
                     break;
-                case EEditorContext.ECEditRepository:
+                case EEditorContext.Repository:
                     if(_DataService.GetCurrentRepository() != null)
                     {
                         _DataService.ReloadCurrentRepositoryTasks();
                     }
                     break;
-                case EEditorContext.ECEditSubject:
+                case EEditorContext.Subject:
                     if(_DataService.GetCurrentSubject() != null)
                     {
                         _DataService.ReloadCurrentSubjectTasks();
@@ -495,19 +495,19 @@ namespace Fenvalix.MainApp
 
             switch(EditorContext)
             {
-                case EEditorContext.ECEditSource:
+                case EEditorContext.Source:
                     // Each editor context loads and saves its column layout under its own key, and
                     // these keys must match the ones in SaveColumnDetails or a saved layout is
                     // never read back.
                     CustomColumns = _DataService.GetCustomColumns(134929273774849531L);
                     break;
-                case EEditorContext.ECEditDocument:
+                case EEditorContext.Document:
                     CustomColumns = _DataService.GetCustomColumns(134929309812365058L);
                     break;
-                case EEditorContext.ECEditRepository:
+                case EEditorContext.Repository:
                     CustomColumns = _DataService.GetCustomColumns(134929668575522158L);
                     break;
-                case EEditorContext.ECEditSubject:
+                case EEditorContext.Subject:
                     // The subject context and any other context share the same layout key.
                     CustomColumns = _DataService.GetCustomColumns(113472477268758699L);
                     break;
@@ -568,23 +568,23 @@ namespace Fenvalix.MainApp
             {
                 UpdateTaskList();
             }
-            else if(msg == "DOCUMENT CLOSING" && _EditorContext == EEditorContext.ECEditSource)
+            else if(msg == "DOCUMENT CLOSING" && _EditorContext == EEditorContext.Source)
             {
                 SaveColumnDetails();
                 UpdateCommands();
 
             }
-            else if(msg == "SOURCE CLOSING" && _EditorContext == EEditorContext.ECEditDocument)
+            else if(msg == "SOURCE CLOSING" && _EditorContext == EEditorContext.Document)
             {
                 SaveColumnDetails();
                 UpdateCommands();
             }
-            else if(msg == "REPOSITORY CLOSING" && _EditorContext == EEditorContext.ECEditRepository)
+            else if(msg == "REPOSITORY CLOSING" && _EditorContext == EEditorContext.Repository)
             {
                 SaveColumnDetails();
                 UpdateCommands();
             }
-            else if(msg == "SUBJECT CLOSING" && _EditorContext == EEditorContext.ECEditSubject)
+            else if(msg == "SUBJECT CLOSING" && _EditorContext == EEditorContext.Subject)
                 UpdateCommands();
 
         }
@@ -641,7 +641,7 @@ namespace Fenvalix.MainApp
                 // is told and nothing changes.
                 if(string.IsNullOrEmpty(CustomColumns) && string.IsNullOrEmpty(DefaultColumns))
                 {
-                    LogUtil.Log("There are no column settings available for the results list", ELogPriority.ELWarning);
+                    LogUtil.Log("There are no column settings available for the results list", ELogPriority.Warning);
                     _DialogService.ShowErrorMessage("There are no column settings available for the results list", "Display Error");
                     return;
                 }
@@ -697,7 +697,7 @@ namespace Fenvalix.MainApp
             // With no View or no layout the grid keeps its current columns.
             if(String.IsNullOrEmpty(CustomColumns))
             {
-                LogUtil.Log("Blank custom columns string for Results List", ELogPriority.ELDebug);
+                LogUtil.Log("Blank custom columns string for Results List", ELogPriority.Information);
                 return;
             }
 
@@ -708,7 +708,7 @@ namespace Fenvalix.MainApp
             if(mgSettings != null)
             {
 
-                LogUtil.Log(string.Format("Setting up Grid Columns, Planning  GUID  {0}", View.PlanningPanelViewGUID.ToString()), ELogPriority.ELDebug);
+                LogUtil.Log(string.Format("Setting up Grid Columns, Planning  GUID  {0}", View.PlanningPanelViewGUID.ToString()), ELogPriority.Information);
 
                 PlanningColumnSettings = new ObservableCollection<MainGridColumnSettings>(mgSettings.Columns);
 
@@ -795,7 +795,7 @@ namespace Fenvalix.MainApp
 
                 // Any comparer other than Standard needs custom sort mode so the grid asks for the
                 // custom comparison.
-                if(colsetting.SortComparerType == ESortComparerTypes.Standard)
+                if(colsetting.SortComparerType == (int)ESortComparerType.Normal)
                     colsetting.SortMode = DevExpress.XtraGrid.ColumnSortMode.Default;
                 else
                     colsetting.SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
@@ -871,16 +871,16 @@ namespace Fenvalix.MainApp
 
             switch(EditorContext)
             {
-                case EEditorContext.ECEditSource:
+                case EEditorContext.Source:
                     _DataService.SaveCustomColumnSettings(CustomColumns, 134929273774849531L);
                     break;
-                case EEditorContext.ECEditDocument:
+                case EEditorContext.Document:
                     _DataService.SaveCustomColumnSettings(CustomColumns, 134929309812365058L);
                     break;
-                case EEditorContext.ECEditRepository:
+                case EEditorContext.Repository:
                     _DataService.SaveCustomColumnSettings(CustomColumns, 134929668575522158L);
                     break;
-                case EEditorContext.ECEditSubject:
+                case EEditorContext.Subject:
                     _DataService.SaveCustomColumnSettings(CustomColumns, 113472477268758699L);
                     break;
 
@@ -940,8 +940,8 @@ namespace Fenvalix.MainApp
                 Width = 45,
                 TextAlignment = TextAlignment.Left,
                 TextTrimming = TextTrimming.CharacterEllipsis,
-                ToolPanelConditionType = EToolPanelConditionType.SoundBiteColumn,
-                SortComparerType = ESortComparerTypes.Numeric,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.NumericString,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom,
                 AllowSorting = true,
                 ShowHeaderToolTip = true,
@@ -955,8 +955,8 @@ namespace Fenvalix.MainApp
                 Width = 65,
                 TextAlignment = TextAlignment.Left,
                 TextTrimming = TextTrimming.CharacterEllipsis,
-                ToolPanelConditionType = EToolPanelConditionType.SoundBiteColumn,
-                SortComparerType = ESortComparerTypes.Standard,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.Normal,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
                 AllowSorting = true,
                 Visible = true
@@ -968,8 +968,8 @@ namespace Fenvalix.MainApp
                 Width = 160,
                 TextAlignment = TextAlignment.Left,
                 TextTrimming = TextTrimming.CharacterEllipsis,
-                ToolPanelConditionType = EToolPanelConditionType.SoundBiteColumn,
-                SortComparerType = ESortComparerTypes.Standard,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.Normal,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
                 AllowSorting = true,
                 Visible = true
@@ -982,8 +982,8 @@ namespace Fenvalix.MainApp
                 Width = 200,
                 TextAlignment = TextAlignment.Left,
                 TextTrimming = TextTrimming.CharacterEllipsis,
-                ToolPanelConditionType = EToolPanelConditionType.SoundBiteColumn,
-                SortComparerType = ESortComparerTypes.Standard,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.Normal,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
                 AllowSorting = true,
                 Visible = false,
@@ -996,8 +996,8 @@ namespace Fenvalix.MainApp
                 Width = 120,
                 TextAlignment = TextAlignment.Center,
                 TextTrimming = TextTrimming.CharacterEllipsis,
-                ToolPanelConditionType = EToolPanelConditionType.SoundBiteColumn,
-                SortComparerType = ESortComparerTypes.NumberText,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.NUMERICTEXT,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom,
                 AllowSorting = true,
                 Visible = false,
@@ -1008,10 +1008,10 @@ namespace Fenvalix.MainApp
                 HeaderText = "Priority",
                 FieldName = "PRIORITYRATING",
                 Width = 90,
-                CtrlType = EInfoControlType.Rating,
+                CtrlType = EInfoControlType.RatingStars,
                 TextAlignment = TextAlignment.Center,
-                ToolPanelConditionType = EToolPanelConditionType.TranscriptColumn,
-                SortComparerType = ESortComparerTypes.Standard,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.Normal,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
                 AllowSorting = true,
                 Visible = true,
@@ -1024,8 +1024,8 @@ namespace Fenvalix.MainApp
                 FieldName = "COMPLETED",
                 Width = 85,
                 TextAlignment = TextAlignment.Center,
-                ToolPanelConditionType = EToolPanelConditionType.SoundBiteColumn,
-                SortComparerType = ESortComparerTypes.Standard,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.Normal,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
                 AllowSorting = true,
                 Visible = true,
@@ -1038,8 +1038,8 @@ namespace Fenvalix.MainApp
                 FieldName = "HIDDEN",
                 Width = 80,
                 TextAlignment = TextAlignment.Center,
-                ToolPanelConditionType = EToolPanelConditionType.SoundBiteColumn,
-                SortComparerType = ESortComparerTypes.Standard,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.Normal,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
                 AllowSorting = true,
                 Visible = false,
@@ -1051,8 +1051,8 @@ namespace Fenvalix.MainApp
                 FieldName = "STATUSNOTE",
                 Width = 150,
                 TextAlignment = TextAlignment.Left,
-                ToolPanelConditionType = EToolPanelConditionType.SoundBiteColumn,
-                SortComparerType = ESortComparerTypes.Standard,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.Normal,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
                 AllowSorting = true,
                 Visible = false,
@@ -1062,10 +1062,10 @@ namespace Fenvalix.MainApp
                 HeaderText = "User Rating",
                 FieldName = "USERRATING",
                 Width = 95,
-                CtrlType = EInfoControlType.Rating,
+                CtrlType = EInfoControlType.RatingStars,
                 TextAlignment = TextAlignment.Center,
-                ToolPanelConditionType = EToolPanelConditionType.TranscriptColumn,
-                SortComparerType = ESortComparerTypes.Standard,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.Normal,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
                 AllowSorting = true,
                 Visible = true,
@@ -1077,8 +1077,8 @@ namespace Fenvalix.MainApp
                 FieldName = "COMMENTS",
                 Width = 100,
                 TextAlignment = TextAlignment.Left,
-                ToolPanelConditionType = EToolPanelConditionType.SoundBiteColumn,
-                SortComparerType = ESortComparerTypes.Standard,
+                ToolPanelConditionType = (int)EToolPanelConditionTypes.String,
+                SortComparerType = (int)ESortComparerType.Normal,
                 SortMode = DevExpress.XtraGrid.ColumnSortMode.Default,
                 AllowSorting = true,
                 Visible = false,
@@ -1121,7 +1121,7 @@ namespace Fenvalix.MainApp
 
             TaskList = null;
 
-            LogUtil.Log("Planning Panel VM  Cleanup-   messaging unregistered", ELogPriority.ELDebug);
+            LogUtil.Log("Planning Panel VM  Cleanup-   messaging unregistered", ELogPriority.Information);
         }
 
 

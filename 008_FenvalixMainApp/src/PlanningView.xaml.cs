@@ -39,7 +39,7 @@ namespace Fenvalix.MainApp
         #region === Events ===
         private void SelectTreeItem(SelectNavTreeItemMessage msg)
         {
-            if (msg.ScreenType == EClzScreenTypes.PlanningPage)
+            if (msg.ScreenType == EClzScreenTypes.Planning)
             {
                 // The assignment is repeated once when the first attempt leaves the selection
                 // null.
@@ -59,7 +59,7 @@ namespace Fenvalix.MainApp
 
         private void SetHiddenRows(SetShowHiddenMessage msg)
         {
-            if (msg.ChildListType == EChildListTabType.Main)
+            if (msg.ChildListType == EChildListTabType.Generic)
             {
                 foreach (ViewVM view in ((PlanningViewModel)DataContext).SupportedViews)
                 {
@@ -118,7 +118,7 @@ namespace Fenvalix.MainApp
 
         private void RecordChangeOccurred(RecordChangeMessage obj)
         {
-            if (IsVisible && obj.ScreenType == EClzScreenTypes.PlanningPage)
+            if (IsVisible && obj.ScreenType == EClzScreenTypes.Planning)
             {
                 // Deferred at Input priority so the grid or tree has rebuilt from the record
                 // change before selection is attempted; selecting synchronously could target rows
@@ -156,17 +156,17 @@ namespace Fenvalix.MainApp
 
         private void ExportToExcel(ExcelExportMessage message)
         {
-            if (message.ScreenType == EClzScreenTypes.PlanningPage)
+            if (message.ScreenType == EClzScreenTypes.Planning)
             {
                 // The export picks views by position: index 0 must be the MainGridView and index 1
                 // the CompositeView, and the Count checks guard against a list too short to hold
                 // them.
-                if (message.ControlType == EListControlTypes.GridControl && ((PlanningViewModel)DataContext).SupportedViews.Count > 0)
+                if (message.ControlType == EListControlTypes.Grid && ((PlanningViewModel)DataContext).SupportedViews.Count > 0)
                 {
                     MainGridView currentGridView = ((PlanningViewModel)DataContext).SupportedViews[0].View as MainGridView;
                     ((PlanningViewModel)DataContext).OutputGridListToExcel(currentGridView, message.ExportSelectedRecordsOnly, "Planning Records");
                 }
-                else if (message.ControlType == EListControlTypes.TreeGrid && ((PlanningViewModel)DataContext).SupportedViews.Count > 1)
+                else if (message.ControlType == EListControlTypes.Tree && ((PlanningViewModel)DataContext).SupportedViews.Count > 1)
                 {
                     CompositeView thisView = ((PlanningViewModel)DataContext).SupportedViews[1].View as CompositeView;
 
@@ -246,7 +246,7 @@ namespace Fenvalix.MainApp
 
         private void UserControl_Loaded(object sender, RoutedEventArgs e)
         {
-            LogUtil.Log("PlanningView usercontrol Loaded - Start", ELogPriority.Info);
+            LogUtil.Log("PlanningView usercontrol Loaded - Start", ELogPriority.Information);
 
             // The tool panel shares the planning view model so its commands and search bind to the
             // same state.
@@ -255,7 +255,7 @@ namespace Fenvalix.MainApp
 
             if (((PlanningViewModel)DataContext).IsContentPrepared)
             {
-                LogUtil.Log("PlanningView InvokeAsync of ResetNavTreeSelection", ELogPriority.Info);
+                LogUtil.Log("PlanningView InvokeAsync of ResetNavTreeSelection", ELogPriority.Information);
 
                 // Nav tree selection is reset after layout at Input priority, and only once the
                 // view model reports its content prepared, so reloading the control does not act
@@ -266,7 +266,7 @@ namespace Fenvalix.MainApp
                 }, System.Windows.Threading.DispatcherPriority.Input);
             }
 
-            LogUtil.Log("PlanningView usercontrol Loaded Completed.", ELogPriority.Info);
+            LogUtil.Log("PlanningView usercontrol Loaded Completed.", ELogPriority.Information);
         }
     }
 }

@@ -69,8 +69,8 @@ namespace Fenvalix.MainApp
             :
             base(dataService, dialogService, configService, mediaService, reportService)
         {
-            _ThisViewDataType = EClzScreenTypes.ePlanning; 
-            NavClass = ENavigation_Class.PlanningTools; 
+            _ThisViewDataType = EClzScreenTypes.Planning; 
+            NavClass = ENavigation_Class.ncResearch; 
             NavTreeTitle = "Planning Tools";
             
             ListModelType = EListModelType.PlanProject;
@@ -137,8 +137,8 @@ namespace Fenvalix.MainApp
             bool bExec = false;
             switch (_CurrentListType)
             {
-                case EListControlTypes.eMainGrid: if (_SelectedTreeItem != null) bExec = true; break;
-                case EListControlTypes.eComposite: if (_SelectedTreeItem != null) bExec = true; break;
+                case EListControlTypes.Grid: if (_SelectedTreeItem != null) bExec = true; break;
+                case EListControlTypes.Tree: if (_SelectedTreeItem != null) bExec = true; break;
                 default: break;
             }
             return bExec;
@@ -155,7 +155,7 @@ namespace Fenvalix.MainApp
                     ListModelType = EListModelType.PlanProject;
                     break;
                 case 50919782746550724L: //Research Objectives
-                    ListModelType = EListModelType.PlanObjective;
+                    ListModelType = EListModelType.researchobj;
                     break;
                 case 129128648335416395L: //Research Tasks
                     ListModelType = EListModelType.PlanTask;
@@ -173,7 +173,7 @@ namespace Fenvalix.MainApp
 
             switch (_CurrentListType)
             {
-                case EListControlTypes.eMainGrid:
+                case EListControlTypes.Grid:
                     if (SelectedGridItems != null)
                     {
                         foreach (object o in SelectedGridItems)
@@ -186,18 +186,18 @@ namespace Fenvalix.MainApp
                         switch (ListModelType)
                         {
                             case EListModelType.PlanProject:
-                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.eUserList, ReportTemplateGroup = 222188855211987091L, ApplyFilter = _FilterActive });
+                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = 222188855211987091L, ApplyFilter = _FilterActive });
                                 break;
-                            case EListModelType.PlanObjective:
-                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.eUserList, ReportTemplateGroup = 222188919774534357L, ApplyFilter = _FilterActive });
+                            case EListModelType.researchobj:
+                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = 222188919774534357L, ApplyFilter = _FilterActive });
                                 break;
                             case EListModelType.PlanTask:
-                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.eUserList, ReportTemplateGroup = 222189144048679426L, ApplyFilter = _FilterActive });
+                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = 222189144048679426L, ApplyFilter = _FilterActive });
                                 break;
                         }
                     }
                     break;
-                case EListControlTypes.eComposite:
+                case EListControlTypes.Tree:
                     {
                         if (SelectedCompItems != null)
                         {
@@ -214,30 +214,30 @@ namespace Fenvalix.MainApp
                             // templates.
                             switch (type)
                             {
-                                case EListModelType.Document:
+                                case EListModelType.document:
                                     templatey = 222189833739529908L;
                                     break;
-                                case EListModelType.Subject:
+                                case EListModelType.subject:
                                     templatey = 222189724222748428L;
                                     break;
-                                case EListModelType.Repository:
+                                case EListModelType.repos:
                                     templatey = 222189675071699035L;
                                     break;
-                                case EListModelType.Project:
+                                case EListModelType.project:
                                     templatey = 222189547906090553L;
                                     break;
                                 case EListModelType.PlanProject:
                                     templatey = 222188855211987091L;
                                     break;
-                                case EListModelType.PlanObjective:
+                                case EListModelType.researchobj:
                                     templatey = 222188919774534357L;
                                     break;
                                 case EListModelType.PlanTask:
                                     templatey = 222189144048679426L;
                                     break;
                                 // Undefined, Search and CheckList keep template group 0.
-                                case EListModelType.Undefined:
-                                case EListModelType.Search:
+                                case EListModelType.none:
+                                case EListModelType.srchresult:
                                 case EListModelType.CheckList:
                                     break;
                             }
@@ -250,7 +250,7 @@ namespace Fenvalix.MainApp
                                 level = Math.Max(((BaseListItemModel)o).Level, level);
                             }
 
-                            Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.eUserList, ReportTemplateGroup = templatey, ApplyFilter = _FilterActive }); 
+                            Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = templatey, ApplyFilter = _FilterActive }); 
                         }
                     }
                     break;
@@ -271,7 +271,7 @@ namespace Fenvalix.MainApp
                 case EListModelType.PlanProject:
                     Messenger.Default.Send(new FilterActivityMessage { FilterActive = filterActive, ReportTemplateGroupCode = 222188855211987091L, SpecialTemplateGroup = 0}); 
                     break;
-                case EListModelType.PlanObjective:
+                case EListModelType.researchobj:
                     Messenger.Default.Send(new FilterActivityMessage { FilterActive = filterActive, ReportTemplateGroupCode = 222188919774534357L, SpecialTemplateGroup = 0 }); 
                     break;
                 case EListModelType.PlanTask:
@@ -336,8 +336,8 @@ namespace Fenvalix.MainApp
 
         protected override void AddNewItem()
         {
-            EListModelType newItemType = EListModelType.Undefined;
-            EOverlayScreenType screenType = EOverlayScreenType.ePlanningItem;
+            EListModelType newItemType = EListModelType.none;
+            EOverlayScreenType screenType = EOverlayScreenType.Project;
             int count = GridItemsSet.Count;
             String rMessage = String.Empty;
             long? raiseProjectID;
@@ -348,7 +348,7 @@ namespace Fenvalix.MainApp
             {
                 case 50919782746421329L: //Project
                     newItemType = EListModelType.PlanProject;
-                    screenType = EOverlayScreenType.ePlanningItem;
+                    screenType = EOverlayScreenType.Project;
                     break;
                 case 50919782746550724L: //Objective
                     // The project count is cached and only re-queried while it is unknown or zero,
@@ -365,8 +365,8 @@ namespace Fenvalix.MainApp
                     {
                         rMessage = "A project must exist before adding an objective or task."; 
                     }
-                    newItemType = EListModelType.PlanObjective;
-                    screenType = EOverlayScreenType.ePlanningObj;
+                    newItemType = EListModelType.researchobj;
+                    screenType = EOverlayScreenType.Objective;
                     break;
                 case 129128648335416395L: //Task
                     // A task needs both a project and an objective, so both cached counts are
@@ -388,7 +388,7 @@ namespace Fenvalix.MainApp
                         rMessage = "A project and an objective must both exist before adding a task."; 
                     }
                     newItemType = EListModelType.PlanTask;
-                    screenType = EOverlayScreenType.ePlanningTask;
+                    screenType = EOverlayScreenType.Task;
                     break;
             }
 
@@ -409,7 +409,7 @@ namespace Fenvalix.MainApp
             raiseTaskID = null;
             switch (_CurrentListType)
             {
-                case EListControlTypes.eMainGrid:
+                case EListControlTypes.Grid:
                     if (SelectedGridItem != null)
                     {
                         raiseProjectID = SelectedGridItem.PROJECTID;
@@ -418,7 +418,7 @@ namespace Fenvalix.MainApp
                     }
 
                     break;
-                case EListControlTypes.eComposite:
+                case EListControlTypes.Tree:
                     if (SelectedCompItem != null && SelectedCompItem.GetType() == typeof(PlanningListItemModel))
                     { 
                         PlanningListItemModel selItem = SelectedCompItem as PlanningListItemModel;
@@ -433,7 +433,7 @@ namespace Fenvalix.MainApp
                                 raiseProjectID = selItem.ID;
                                 raiseObjectiveID = null;
                                 break;
-                            case EListModelType.PlanObjective:
+                            case EListModelType.researchobj:
                                 raiseProjectID = selItem.PROJECTID;
                                 raiseObjectiveID = selItem.ID;
                                 break;
@@ -459,7 +459,7 @@ namespace Fenvalix.MainApp
 
             switch (_CurrentListType)
             {
-                case EListControlTypes.eMainGrid:
+                case EListControlTypes.Grid:
                     if (SelectedGridItem != null)
                     { 
                         // The editor screen follows the selected tree node, not the row's own
@@ -467,13 +467,13 @@ namespace Fenvalix.MainApp
                         switch (_SelectedTreeItem.ItemID)
                         {
                             case 50919782746421329L: //Project
-                                eType = EOverlayScreenType.ePlanningItem;
+                                eType = EOverlayScreenType.Project;
                                 break;
                             case 50919782746550724L: //Objective
-                                eType = EOverlayScreenType.ePlanningObj;
+                                eType = EOverlayScreenType.Objective;
                                 break;
                             case 129128648335416395L: //Task
-                                eType = EOverlayScreenType.ePlanningTask;
+                                eType = EOverlayScreenType.Task;
                                 break;
                             default:
                                 return;
@@ -483,29 +483,29 @@ namespace Fenvalix.MainApp
                         Messenger.Default.Send(new EditRecordRequestMessage { RecordClass = eType, RecordID = SelectedGridItem.ID, ProjectID = SelectedGridItem.PROJECTID, ResearchObjectiveID = SelectedGridItem.RESEARCHOBJECTIVEID, RecordType = SelectedGridItem.ModelType, IsNewItem = false }); 
                     }
                     break;
-                case EListControlTypes.eComposite:
+                case EListControlTypes.Tree:
                     if (SelectedCompItem != null)
                     {
                         if (SelectedCompItem.GetType() == typeof(PlanningListItemModel))
                         {
                             // ePlanningItem is the fallback when ModelType matches none of the
                             // three planning types.
-                            eType = EOverlayScreenType.ePlanningItem; 
+                            eType = EOverlayScreenType.Project; 
                             switch ((EListModelType)((PlanningListItemModel)SelectedCompItem).ModelType)
                             {
-                                case EListModelType.PlanProject: eType = EOverlayScreenType.ePlanningItem; break;
-                                case EListModelType.PlanObjective: eType = EOverlayScreenType.ePlanningObj; break;
-                                case EListModelType.PlanTask: eType = EOverlayScreenType.ePlanningTask; break;
+                                case EListModelType.PlanProject: eType = EOverlayScreenType.Project; break;
+                                case EListModelType.researchobj: eType = EOverlayScreenType.Objective; break;
+                                case EListModelType.PlanTask: eType = EOverlayScreenType.Task; break;
                             }
                             Messenger.Default.Send(new EditRecordRequestMessage { RecordClass = eType, RecordID = SelectedCompItem.ID, ProjectID = ((PlanningListItemModel)SelectedCompItem).PROJECTID, ResearchObjectiveID = ((PlanningListItemModel)SelectedCompItem).RESEARCHOBJECTIVEID, RecordType = SelectedCompItem.ModelType, IsNewItem = false }); 
                         }
                         else if (SelectedCompItem.GetType() == typeof(DocListItemModel))
                         {
-                            Messenger.Default.Send(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.eResrcDocs, RecordID = SelectedCompItem.ID, RecordType = ((DocListItemModel)SelectedCompItem).TEMPLATECODE, IsNewItem = false }); 
+                            Messenger.Default.Send(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.Document, RecordID = SelectedCompItem.ID, RecordType = ((DocListItemModel)SelectedCompItem).TEMPLATECODE, IsNewItem = false }); 
                         }
                         else if (SelectedCompItem.GetType() == typeof(SubjListItemModel))
                         {
-                            Messenger.Default.Send(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.eResrcSubj, RecordID = SelectedCompItem.ID, RecordType = ((SubjListItemModel)SelectedCompItem).SUBJECTTYPE, IsNewItem = false }); 
+                            Messenger.Default.Send(new EditRecordRequestMessage { RecordClass = EOverlayScreenType.Subject, RecordID = SelectedCompItem.ID, RecordType = ((SubjListItemModel)SelectedCompItem).SUBJECTTYPE, IsNewItem = false }); 
                         }
                     }
                     break;
@@ -525,8 +525,8 @@ namespace Fenvalix.MainApp
             PlanningListItemModel raiseItem = null;
             switch (_CurrentListType)
             {
-                case EListControlTypes.eMainGrid: raiseItem = item as PlanningListItemModel; break;
-                case EListControlTypes.eComposite: raiseItem = item as PlanningListItemModel; break;
+                case EListControlTypes.Grid: raiseItem = item as PlanningListItemModel; break;
+                case EListControlTypes.Tree: raiseItem = item as PlanningListItemModel; break;
             }
             // Only planning rows can be deleted from this screen. Document or subject rows shown
             // in the tree fall out here without a prompt.
@@ -541,7 +541,7 @@ namespace Fenvalix.MainApp
                     _NumProjects = null;
                     _NumObjectives = null;
                     break;
-                case EListModelType.PlanObjective:
+                case EListModelType.researchobj:
                     rMessage = "Are you sure you want to delete this research objective?";
                     // Only the objective count can change here. The project count stays cached.
                     _NumObjectives = null;
@@ -549,7 +549,7 @@ namespace Fenvalix.MainApp
                 case EListModelType.PlanTask:
                     rMessage = "Are you sure you want to delete this research task?";
                     break;
-                case EListModelType.Search:
+                case EListModelType.srchresult:
                     rMessage = "Are you sure you want to delete this search result?";
                     break;
                 default:
@@ -630,7 +630,7 @@ namespace Fenvalix.MainApp
                 }
             }
 
-            Messenger.Default.Send(new SetShowHiddenMessage { ChildListType = EChildListTabType.eNotApplicable, ShowHidden = jk }); 
+            Messenger.Default.Send(new SetShowHiddenMessage { ChildListType = EChildListTabType.None, ShowHidden = this.ShowHidden }); 
         }
 
         /// <summary>
@@ -690,7 +690,7 @@ namespace Fenvalix.MainApp
                             break;
                     }
                     break;
-                case EListModelType.PlanObjective:
+                case EListModelType.researchobj:
                     sOption = _ConfigService.GetOptions().ObjectiveSearchDefault.ToString().ToUpper();
                     switch (sOption)
                     {
@@ -761,7 +761,7 @@ namespace Fenvalix.MainApp
                 // The header names the top-level ID and, in brackets, what the same column holds
                 // for child rows in the tree.
                 case EListModelType.PlanProject: headerA00 = "Project ID" + Environment.NewLine + "(Objective/Tasks)"; break;
-                case EListModelType.PlanObjective: headerA00 = "Research Objective ID" + Environment.NewLine + "(Task ID)"; break;
+                case EListModelType.researchobj: headerA00 = "Research Objective ID" + Environment.NewLine + "(Task ID)"; break;
                 case EListModelType.PlanTask: headerA00 = "Task ID" + Environment.NewLine + "(Search Result)"; break;
                 default:
                     break;
@@ -770,54 +770,54 @@ namespace Fenvalix.MainApp
 
             // COLUMN0 uses the Special00 comparer rather than a text sort, because the column
             // mixes IDs of different levels.
-            gridCols.Add(new MainGridColumnSettings() { HeaderText = headerA00, FieldName = "COLUMN0", Width = 115, TextAlignment = System.Windows.TextAlignment.Left, TextTrimming=System.Windows.TextTrimming.CharacterEllipsis, ToolPanelConditionType=ToolPanelConditionType.None, SortComparerType = EGridSortComparerType.Special00, Visible = true });
+            gridCols.Add(new MainGridColumnSettings() { HeaderText = headerA00, FieldName = "COLUMN0", Width = 115, TextAlignment = System.Windows.TextAlignment.Left, TextTrimming=System.Windows.TextTrimming.CharacterEllipsis, ToolPanelConditionType=(int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true });
 
             String headerA01 = "";
             switch (ListModelType)
             {
                 case EListModelType.PlanProject: headerA01 = "Project Title" + Environment.NewLine + "(Objective/Task/Results)"; break;
-                case EListModelType.PlanObjective: headerA01 = "Objective Title" + Environment.NewLine + "(Task/Results)"; break;
+                case EListModelType.researchobj: headerA01 = "Objective Title" + Environment.NewLine + "(Task/Results)"; break;
                 case EListModelType.PlanTask: headerA01 = "Task Title" + Environment.NewLine + "(Search Results)"; break;
                 default:
                     break;
             }
 
-            gridCols.Add(new MainGridColumnSettings() { HeaderText = headerA01, FieldName = "COLUMN1", Width = 175, TextAlignment = System.Windows.TextAlignment.Left, TextTrimming = System.Windows.TextTrimming.CharacterEllipsis, ToolPanelConditionType = ToolPanelConditionType.None, SortComparerType = EGridSortComparerType.Text, Visible = true });
+            gridCols.Add(new MainGridColumnSettings() { HeaderText = headerA01, FieldName = "COLUMN1", Width = 175, TextAlignment = System.Windows.TextAlignment.Left, TextTrimming = System.Windows.TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true });
 
             String headerA02 = "";
             switch (ListModelType)
             {
                 case EListModelType.PlanProject: headerA02 = "Description" + Environment.NewLine + "(Objective)"; break;
-                case EListModelType.PlanObjective: headerA02 = "Objective" + Environment.NewLine + "(Description)"; break;
+                case EListModelType.researchobj: headerA02 = "Objective" + Environment.NewLine + "(Description)"; break;
                 case EListModelType.PlanTask: headerA02 = "Description"; break;
                 default:
                     break;
             }
-             gridCols.Add(new MainGridColumnSettings() { HeaderText = headerA02, FieldName = "COLUMN2", Width = 300, TextAlignment = System.Windows.TextAlignment.Left, TextTrimming = System.Windows.TextTrimming.CharacterEllipsis, ToolPanelConditionType = ToolPanelConditionType.None, SortComparerType = EGridSortComparerType.Text, Visible = true });
+             gridCols.Add(new MainGridColumnSettings() { HeaderText = headerA02, FieldName = "COLUMN2", Width = 300, TextAlignment = System.Windows.TextAlignment.Left, TextTrimming = System.Windows.TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true });
 
             // Search rows have no alternate ID, so the column is added only for the three planning
             // types. It starts hidden.
             switch (ListModelType)
             {
                 case EListModelType.PlanProject:
-                case EListModelType.PlanObjective:
+                case EListModelType.researchobj:
                 case EListModelType.PlanTask:
-                    gridCols.Add(new MainGridColumnSettings() { HeaderText = "Alternate ID", FieldName = "ALTERNATEID", Width = 130, TextAlignment = System.Windows.TextAlignment.Left, TextTrimming = System.Windows.TextTrimming.CharacterEllipsis, ToolPanelConditionType = ToolPanelConditionType.None, SortComparerType = EGridSortComparerType.Number, Visible = false });
+                    gridCols.Add(new MainGridColumnSettings() { HeaderText = "Alternate ID", FieldName = "ALTERNATEID", Width = 130, TextAlignment = System.Windows.TextAlignment.Left, TextTrimming = System.Windows.TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.NumericString, Visible = false });
                     break;
-                case EListModelType.Search:
+                case EListModelType.srchresult:
                     break;
                 default:
                     break;
             }
 
-            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Priority", FieldName = "PRIORITYRATING", Width = 100, TextAlignment = System.Windows.TextAlignment.Center, ToolPanelConditionType = ToolPanelConditionType.Checklist, SortComparerType = EGridSortComparerType.Text, Visible = true, CtrlType = EInfoControlType.eChecklist, AllowEditing = false, AllowSorting = true, ColumnID = 11 , PositionIndex = 6, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
-            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Completed", FieldName = "COMPLETED", Width = 100, TextAlignment = System.Windows.TextAlignment.Center, ToolPanelConditionType = ToolPanelConditionType.None, SortComparerType = EGridSortComparerType.Text, Visible = true });
+            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Priority", FieldName = "PRIORITYRATING", Width = 100, TextAlignment = System.Windows.TextAlignment.Center, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.Normal, Visible = true, CtrlType = EInfoControlType.Checkbox, AllowEditing = false, AllowSorting = true, ColumnID = 11 , PositionIndex = 6, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Completed", FieldName = "COMPLETED", Width = 100, TextAlignment = System.Windows.TextAlignment.Center, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true });
             // HIDDEN is kept as a column, though not shown, because FilterRecords reads the flag
             // from the cell value.
-            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Hidden", FieldName = "HIDDEN", Width = 80, TextAlignment = System.Windows.TextAlignment.Center, ToolPanelConditionType = ToolPanelConditionType.None, SortComparerType = EGridSortComparerType.Text, Visible = false });
-            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Status Notes", FieldName = "STATUSNOTE", Width = 200, TextAlignment = System.Windows.TextAlignment.Left, ToolPanelConditionType = ToolPanelConditionType.None, SortComparerType = EGridSortComparerType.Text, Visible = true });
-            gridCols.Add(new MainGridColumnSettings() { HeaderText = "User Rating", FieldName = "USERRATING", Width = 100, TextAlignment = System.Windows.TextAlignment.Center, ToolPanelConditionType = ToolPanelConditionType.Checklist, SortComparerType = EGridSortComparerType.Text, Visible = true, CtrlType = EInfoControlType.eChecklist, AllowEditing = false, AllowSorting = true, ColumnID = 11, PositionIndex = 6, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
-            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Comments", FieldName = "COMMENTS", Width = 100, TextAlignment = System.Windows.TextAlignment.Left, ToolPanelConditionType = ToolPanelConditionType.None, SortComparerType = EGridSortComparerType.Text, Visible = true });
+            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Hidden", FieldName = "HIDDEN", Width = 80, TextAlignment = System.Windows.TextAlignment.Center, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = false });
+            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Status Notes", FieldName = "STATUSNOTE", Width = 200, TextAlignment = System.Windows.TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true });
+            gridCols.Add(new MainGridColumnSettings() { HeaderText = "User Rating", FieldName = "USERRATING", Width = 100, TextAlignment = System.Windows.TextAlignment.Center, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.Normal, Visible = true, CtrlType = EInfoControlType.Checkbox, AllowEditing = false, AllowSorting = true, ColumnID = 11, PositionIndex = 6, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+            gridCols.Add(new MainGridColumnSettings() { HeaderText = "Comments", FieldName = "COMMENTS", Width = 100, TextAlignment = System.Windows.TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true });
 
             return newSet;
         }

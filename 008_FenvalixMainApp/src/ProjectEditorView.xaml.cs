@@ -27,7 +27,7 @@ namespace Fenvalix.MainApp
 		{
             ProjEditViewGUID = Guid.NewGuid();
             LogUtil.Log(String.Format("ProjectEditView {0} constructed.", ProjEditViewGUID.ToString())
-                            , ELogPriority.MEDIUM_PRIORITY, null);
+                            , ELogPriority.Information, null);
             this.InitializeComponent();
 
             Messenger.Default.Register<string>(this, MsgMonitor);
@@ -46,8 +46,8 @@ namespace Fenvalix.MainApp
             this.DataContext = ((ViewModelLocator)Application.Current.Resources["Locator"]).ProjectEditorContext;
             ((ProjectEditorViewModel)DataContext).Initialize();
 
-            projectView = new FormStyleView(ETemplateLevelType.PROJECT
-                     , EEditorContext.RESEARCH_EDT);
+            projectView = new FormStyleView(ETemplateLevelType.Project
+                     , EEditorContext.Task);
             projContentFrame.Content = projectView;
  
         }
@@ -72,16 +72,16 @@ namespace Fenvalix.MainApp
             if (!((ProjectEditorViewModel)DataContext).CurrentProjectId.HasValue)
             {
                 LogUtil.Log("Project edit requested, but no identification provided."
-                                            , ELogPriority.IMPORTANT, null);
+                                            , ELogPriority.Warning, null);
                 return;
             }
 
             //create and setup the Objectives grid
-            ((ProjectEditorViewModel)DataContext).SupportedViews[0].View = new InfoGridView(EEditorContext.RESEARCH_EDT);
+            ((ProjectEditorViewModel)DataContext).SupportedViews[0].View = new InfoGridView(EEditorContext.Task);
 
             _ObjectivesList = (InfoGridView)((ProjectEditorViewModel)DataContext).SupportedViews[0].View;
             _ObjectivesList.DataContext = DataContext;
-            _ObjectivesList.MyScreenType = EChildListTabType.OBJECTIVE;
+            _ObjectivesList.MyScreenType = EChildListTabType.Objectives;
             childContentFrame.Content = _ObjectivesList;
 
             //setup bindings ( no lookup column bindings for this grid )
@@ -101,11 +101,11 @@ namespace Fenvalix.MainApp
             // sending it last means the grid and its bindings already exist when the form fills.
             EditorDataLoadedMessage edLMsg = new EditorDataLoadedMessage
             {
-                EditorContext = EEditorContext.RESEARCH_EDT
+                EditorContext = EEditorContext.Task
                 ,
                 TemplateCode = 130148875943155461
                 ,
-                TemplateFormatType = ETemplateFormatType.FORM_STYLE_VERTICAL
+                TemplateFormatType = ETemplateFormatType.Form
             };
 
             // Every registered listener receives this, so FillContentFrames checks the editor
@@ -118,9 +118,9 @@ namespace Fenvalix.MainApp
 
         private void FillContentFrames(EditorDataLoadedMessage msg)
         {
-            if (msg.EditorContext == EEditorContext.RESEARCH_EDT)
+            if (msg.EditorContext == EEditorContext.Task)
             {
-                projectView.LoadData(ETemplateLevelType.PROJECT, EEditorContext.RESEARCH_EDT);
+                projectView.LoadData(ETemplateLevelType.Project, EEditorContext.Task);
             }
         }
 
@@ -187,7 +187,7 @@ namespace Fenvalix.MainApp
                     // editor a new instance instead of the one cleaned up here.
                     Fenvalix.Common.Ioc.SimpleIoc.Default.Unregister<ProjectEditorViewModel>();
                     Fenvalix.Common.Ioc.SimpleIoc.Default.Register<ProjectEditorViewModel>();
-                    LogUtil.Log("ProjectEditor xmal  Unregistered messages and events", ELogPriority.MEDIUM_PRIORITY, null);
+                    LogUtil.Log("ProjectEditor xmal  Unregistered messages and events", ELogPriority.Information, null);
 
                     nMsg(false);
                 }
@@ -219,7 +219,7 @@ namespace Fenvalix.MainApp
 
         private void RefreshEditor(EditorRefreshMessage msg)
         {
-            if (msg.EditorContext == EEditorContext.RESEARCH_EDT)
+            if (msg.EditorContext == EEditorContext.Task)
             {
                 // The old form is cleaned up before it is replaced, so it does not keep handlers
                 // that would react together with the new form.
@@ -228,9 +228,9 @@ namespace Fenvalix.MainApp
                     projectView.Cleanup();
                     projectView = null;
                 }
-                projectView = new FormStyleView(ETemplateLevelType.PROJECT, EEditorContext.RESEARCH_EDT);
+                projectView = new FormStyleView(ETemplateLevelType.Project, EEditorContext.Task);
                 projContentFrame.Content = projectView;
-                projectView.LoadData(ETemplateLevelType.PROJECT, EEditorContext.RESEARCH_EDT);
+                projectView.LoadData(ETemplateLevelType.Project, EEditorContext.Task);
             }
         }
 

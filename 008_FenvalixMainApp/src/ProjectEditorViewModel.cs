@@ -112,8 +112,8 @@ namespace Fenvalix.MainApp
                 _ShowHidden = value;
                 Messenger.Default.Send(new SetShowHiddenMessage()
                 {
-                    ChildListType = EChildListTabType.ResearchObjectives,
-                    EditorContext = EEditorContext.PROJECT,
+                    ChildListType = EChildListTabType.Objectives,
+                    EditorContext = EEditorContext.Project,
                     ShowHidden = _ShowHidden,
                 });
                 RaisePropertyChanged("ShowHidden");
@@ -456,7 +456,7 @@ namespace Fenvalix.MainApp
                 // reset before the dialog so the dialog does not show a busy cursor.
                 if ((string.IsNullOrEmpty(CustomColumns)) && (string.IsNullOrEmpty(DefaultColumns)))
                 {
-                    LogUtil.Log($"Project Editor: There are no column settings available for objectives list.", ELogPriority.High);
+                    LogUtil.Log($"Project Editor: There are no column settings available for objectives list.", ELogPriority.Warning);
                     Mouse.OverrideCursor = null;
                     _DialogService.ShowErrorMessage("There are no column settings available for the objectives in this editor.",
                                                     $"Display Error");
@@ -662,7 +662,7 @@ namespace Fenvalix.MainApp
 
                 // IsNew comes from _OriginalID, which stays -1 for a project created in this
                 // editor even after its first save.
-                Messenger.Default.Send(new RecordChangeMessage() { ID = ID, IsNew = (_OriginalID < 0), ScreenType = EClzScreenTypes.PROJECT });
+                Messenger.Default.Send(new RecordChangeMessage() { ID = ID, IsNew = (_OriginalID < 0), ScreenType = EClzScreenTypes.Planning });
 
             }
             catch (Exception exc)
@@ -841,7 +841,7 @@ namespace Fenvalix.MainApp
                     RecordSelections = IDList.ToArray(),
                     ReportID = null,
                     EnableSelections = false,
-                    ReportType = EReportTypes.SYSTEM,
+                    ReportType = EReportTypes.Special,
                     ReportTemplateGroup = 222188855211987091L,
                     SpecialTemplateGroup = 0L,
                     ApplyFilter = false,
@@ -878,7 +878,7 @@ namespace Fenvalix.MainApp
             {
                 Messenger.Default.Send(new PrintRecordMessage()
                 {
-                    EditorContext = EEditorContext.PROJECT,
+                    EditorContext = EEditorContext.Project,
                     ItemName = _DataService.GetCurrentProject().TITLE,
                     PrintRecord = false,
                     ExportToExcel = true,
@@ -973,7 +973,7 @@ namespace Fenvalix.MainApp
 
             try
             {
-                Messenger.Default.Send(new BestFitColumnsMessage() { ListType = EListControlTypes.MAIN, ChildListType = EChildListTabType.ResearchObjectives, BestFitAllColumns = true });
+                Messenger.Default.Send(new BestFitColumnsMessage() { ListType = EListControlTypes.Grid, ChildListType = EChildListTabType.Objectives, BestFitAllColumns = true });
             }
             catch (Exception exc)
             {
@@ -1050,8 +1050,8 @@ namespace Fenvalix.MainApp
             try
             {
                 //make call to open the single RO screen.  Editing action is open SingleROView (from main menu) in Editor mode 
-                var roType = EListModelType.RESEARCHOBJECTIVE;
-                var type = EOverlayScreenType.LIST_RESEARCHOBJECTIVE;
+                var roType = EListModelType.researchobj;
+                var type = EOverlayScreenType.Objective;
 
                 Messenger.Default.Send(new EditRecordRequestMessage()
                 {
@@ -1092,8 +1092,8 @@ namespace Fenvalix.MainApp
             try
             {
                 //make call to open the single RO screen.  If item is new, must set isnew flag.
-                var roType = EListModelType.RESEARCHOBJECTIVE;
-                var type = EOverlayScreenType.LIST_RESEARCHOBJECTIVE;
+                var roType = EListModelType.researchobj;
+                var type = EOverlayScreenType.Objective;
 
                 Messenger.Default.Send(new EditRecordRequestMessage()
                 {
@@ -1238,7 +1238,7 @@ namespace Fenvalix.MainApp
                 _ColSettings = new ObservableCollection<MainGridColumnSettings>(activeColSet.Columns);
                 if (_ColSettings.Count == 0)
                 {
-                    LogUtil.Log("Project Editor.ExtractColumnDetails:  _ColSettings count = 0.", ELogPriority.High);
+                    LogUtil.Log("Project Editor.ExtractColumnDetails:  _ColSettings count = 0.", ELogPriority.Warning);
                 }
             }
 
@@ -1249,16 +1249,16 @@ namespace Fenvalix.MainApp
                 _ColSettings = (SupportedViews[0].View as InfoGridView).UpdateColumnSettingsFromCurrent(_ColSettings, _DataService.GetPrimaryExternalID().HasValue);
                 if (_ColSettings.Count == 0)
                 {
-                    LogUtil.Log("Project Editor.ExtractColumnDetails:  No columns in colSettings.", ELogPriority.High);
+                    LogUtil.Log("Project Editor.ExtractColumnDetails:  No columns in colSettings.", ELogPriority.Warning);
                     if (activeColSet != null)
                     {
-                        LogUtil.Log($"Project Editor.ExtractColumnDetails:  activeColSet columns count: {activeColSet.Columns.Count.ToString()}.", ELogPriority.High);
+                        LogUtil.Log($"Project Editor.ExtractColumnDetails:  activeColSet columns count: {activeColSet.Columns.Count.ToString()}.", ELogPriority.Warning);
                     }
                 }
             }
             else
             {
-                LogUtil.Log("Project Editor.ExtractColumnDetails:  SupportedViews not available to Update column settings from current.", ELogPriority.High);
+                LogUtil.Log("Project Editor.ExtractColumnDetails:  SupportedViews not available to Update column settings from current.", ELogPriority.Warning);
             }
 
             if (_ColSettings != null && _ColSettings.Count > 0)

@@ -199,7 +199,7 @@ namespace Fenvalix.MainApp
         {
             _ReportEditVMGuid = Guid.NewGuid();
             LogUtil.Log(string.Format("ReportEditorViewModel {0}: Starting Constructor.",
-                                    _ReportEditVMGuid.ToString()), ELogPriority.logNormal);
+                                    _ReportEditVMGuid.ToString()), ELogPriority.Information);
             _DataService = dataService;
             _DialogService = dialogService;
             _ConfigService = configService;
@@ -212,7 +212,7 @@ namespace Fenvalix.MainApp
         public void Initialize()
         {
             LogUtil.Log(string.Format("ReportEditorViewModel {0}: Initialize.",
-                                    _ReportEditVMGuid.ToString()), ELogPriority.logNormal);
+                                    _ReportEditVMGuid.ToString()), ELogPriority.Information);
             ReportStorage = (FenvalixReportStorage)_ReportService.GetReportStorage();
         }
 
@@ -267,7 +267,7 @@ namespace Fenvalix.MainApp
 
             LogUtil.Log(string.Format("Opening Report  ID: {0}   {1}", 
                         reportID.ToString(), 
-                        reportType.ToString()), ELogPriority.logNormal);
+                        reportType.ToString()), ELogPriority.Information);
             try
             {
                 if (reportID > 0)
@@ -288,9 +288,9 @@ namespace Fenvalix.MainApp
                 LogUtil.LogException(ex);
                 _DialogService.ShowExceptionMessage("An error occured while trying to create or open the report.",
                                                     "Contact Fenvalix support.",
-                                                    ex, HostWindow: null);
+                                                    ex, ownerWindow: null);
             }
-            LogUtil.Log("Opening Report...  Completed", ELogPriority.logNormal);
+            LogUtil.Log("Opening Report...  Completed", ELogPriority.Information);
             return null;
         }
 

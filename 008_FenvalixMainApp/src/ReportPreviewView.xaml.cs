@@ -176,11 +176,11 @@ namespace Fenvalix.MainApp
 
       // set the principals and activeperson to bold
       if (cellvm.ActivePerson)
-        if ((cellvm.RecType == Common.ETreeRecordType.ePERSON) ||
-          (cellvm.RecType == Common.ETreeRecordType.ePERSONNEL))
+        if ((cellvm.RecType == Common.ETreeRecordType.People) ||
+          (cellvm.RecType == Common.ETreeRecordType.People))
           return FontWeights.Bold;
       // This cast assumes every subject record wraps a PeopleGridModel.
-      if ((cellvm.RecType == Common.ETreeRecordType.eSUBJECTS) && ((Fenvalix.DataService.PeopleGridModel)(object)((Fenvalix.DataService.Wrappers.ModelWrapper<Models.TreeGridRecord>)cellvm).Model).IsPrincipal)
+      if ((cellvm.RecType == Common.ETreeRecordType.People) && ((Fenvalix.DataService.PeopleGridModel)(object)((Fenvalix.DataService.Wrappers.ModelWrapper<Models.TreeGridRecord>)cellvm).Model).IsPrincipal)
         return FontWeights.Bold;
 
       return DependencyProperty.UnsetValue;

@@ -2,6 +2,7 @@ using Fenvalix.Common;
 using Fenvalix.Common.Ioc;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
+using Fenvalix.ReportService;
 using DevExpress.Mvvm;
 using DevExpress.Mvvm.Native;
 using DevExpress.Utils;
@@ -66,12 +67,12 @@ namespace Fenvalix.MainApp
                 else if (value.GetType() == typeof(XtraReport))
                 {
                     _report = value as XtraReport;
-                    LogUtil.Log("ReportPreviewViewModel - Report property set.  XtraReport   " + _report.Name, ELogPriority.logNormal);
+                    LogUtil.Log("ReportPreviewViewModel - Report property set.  XtraReport   " + _report.Name, ELogPriority.Information);
                 }
                 else
                 {
                     _reportSource = value as CachedReportSource;
-                    LogUtil.Log("ReportPreviewViewModel - Report property set. CachedReportSource " + ((XtraReport)_reportSource.Report).Name, ELogPriority.logNormal);
+                    LogUtil.Log("ReportPreviewViewModel - Report property set. CachedReportSource " + ((XtraReport)_reportSource.Report).Name, ELogPriority.Information);
                 }
                 OnReportChanged(oldValue);
                 RaisePropertyChanged("Report");
@@ -159,7 +160,7 @@ namespace Fenvalix.MainApp
             _ReportPreviewVMGuid = Guid.NewGuid();
 
             LogUtil.Log(string.Format("ReportPreviewViewModel {0}: Starting Constructor.",
-                                    _ReportPreviewVMGuid.ToString()), ELogPriority.logNormal);
+                                    _ReportPreviewVMGuid.ToString()), ELogPriority.Information);
 
             _DataService = dataService;
             _DialogService = dialogService;
@@ -332,7 +333,7 @@ namespace Fenvalix.MainApp
         {
             args.Handled = true;
             LogUtil.LogException(args.Exception);
-            LogUtil.Log("Exception occurred with type:  " + Report.GetType().Name, ELogPriority.logError);
+            LogUtil.Log("Exception occurred with type:  " + Report.GetType().Name, ELogPriority.Error);
             _DialogService.ShowNonCriticalExceptionMessage("An error occurred while generating the report",
                                                 "Contact support@vendor.example for assistance",
                                                 args.Exception.Message, true, HostWindow);

@@ -160,7 +160,7 @@ namespace Fenvalix.MainApp
 
         private void UserControl_Loaded(object sender, RoutedEventArgs e)
         {
-            LogUtil.Log("ReportsView usercontrol Loaded", ELogPriority.Higest);
+            LogUtil.Log("ReportsView usercontrol Loaded", ELogPriority.Error);
             // The tool panel binds to the same view model as this control, so its commands and
             // search text act on the reports list.
             ViewToolPanel.DataContext = this.DataContext;
@@ -170,14 +170,14 @@ namespace Fenvalix.MainApp
             // priority so it runs after loading finishes.
             if (((ReportsViewModel)this.DataContext).IsContentPrepared == true)
             {
-                LogUtil.Log("ReportView InvokeAsync ResetNavTreeSelection.", ELogPriority.Higest);
+                LogUtil.Log("ReportView InvokeAsync ResetNavTreeSelection.", ELogPriority.Error);
                 this.Dispatcher.InvokeAsync(() =>
                 {
                     ((ReportsViewModel)this.DataContext).ResetNavTreeSelection();
                 },
                 System.Windows.Threading.DispatcherPriority.Input); 
             }
-            LogUtil.Log("ReportView usercontrol Loaded Completed.", ELogPriority.Higest);
+            LogUtil.Log("ReportView usercontrol Loaded Completed.", ELogPriority.Error);
         }
     }
 }

@@ -54,7 +54,7 @@ namespace Fenvalix.MainApp
         public ReportsViewModel(IDataService dataService, IFenvalixDialogService dialogService, IConfigService configService, IMediaService mediaService, IReportService reportService) : base(dataService, dialogService, configService, mediaService, reportService)
         {
             _ThisViewDataType = EClzScreenTypes.Reports;
-            this.NavClass = ENavigation_Class.Reports;
+            this.NavClass = ENavigation_Class.ncReport;
             this.NavTreeTitle = "Reports";
             this.ShowToolBar = false;
             ImportReportCommand = new DelegateCommand(ExecuteImportReport, CanImportReport);
@@ -94,7 +94,7 @@ namespace Fenvalix.MainApp
                     // Export is blocked while the editor is in use, so a report is not exported
                     // halfway through an edit.
                     return this.SelectedGridItems != null && this.SelectedGridItems.Count > 0 && _EditorInUse == false;                    
-                case EListControlTypes.Composite:
+                case EListControlTypes.Tree:
                     return this.SelectedCompItems != null && this.SelectedCompItems.Count > 0 && _EditorInUse == false;                    
                 default: return false;
             }
@@ -109,7 +109,7 @@ namespace Fenvalix.MainApp
                     // under program data instead.
                     _ReportService.ExportReports(this.SelectedGridItems, "");
                     break;
-                case EListControlTypes.Composite:
+                case EListControlTypes.Tree:
                     _ReportService.ExportReports(this.SelectedCompItems, "");
                     break;
                 default:  break;
@@ -150,7 +150,7 @@ namespace Fenvalix.MainApp
             {
                 case EListControlTypes.Grid:
                     return this.SelectedGridItems != null && this.SelectedGridItems.Count > 0 && _EditorInUse == false;
-                case EListControlTypes.Composite:
+                case EListControlTypes.Tree:
                     return this.SelectedCompItems != null && this.SelectedCompItems.Count > 0 && _EditorInUse == false;
                 default: return false;
             }
@@ -167,7 +167,7 @@ namespace Fenvalix.MainApp
                 case EListControlTypes.Grid:
                     _ReportService.ExportReports(this.SelectedGridItems, appDir);
                     break;
-                case EListControlTypes.Composite:
+                case EListControlTypes.Tree:
                     _ReportService.ExportReports(this.SelectedCompItems, appDir);
                     break;
                 default: break;
@@ -299,7 +299,7 @@ namespace Fenvalix.MainApp
 
         protected override void AddNewItem()
         {
-            var cz = EOverlayScreenType.ReportEditor;
+            var cz = EOverlayScreenType.Report;
             // A new report has no RecordID. RecordType carries the selected nav group so the
             // editor knows which group the report belongs to.
             Messenger.Default.Send(new EditRecordRequestMessage
@@ -316,7 +316,7 @@ namespace Fenvalix.MainApp
 
         protected override void EditExistingItem()
         {
-            var cz = EOverlayScreenType.ReportEditor;
+            var cz = EOverlayScreenType.Report;
             // Editing happens only in grid mode; in composite mode nothing is sent.
             switch (this._CurrentListType)
             {
@@ -352,7 +352,7 @@ namespace Fenvalix.MainApp
                 case EListControlTypes.Grid:
                     cm = item as ReportsListItemModel;
                     break;
-                case EListControlTypes.Composite:
+                case EListControlTypes.Tree:
                     cm = item as ReportsListItemModel; 
                     break;
                 default:
@@ -365,7 +365,7 @@ namespace Fenvalix.MainApp
             // in a selection and not others. The activity is logged before the delete runs.
             if (this._ConfigService.CanEditReports(cm.Standard))
             {
-                this._DataService.AddActivity(EActivityAction.DeleteRecord, cm, 0);
+                this._DataService.AddActivity(EActivityAction.Deleted, cm, 0);
                 this._DataService.DeleteReport(cm.ID);
             }
         }
@@ -491,7 +491,7 @@ namespace Fenvalix.MainApp
                         if (CanExecuteDisplayReport()) ExecuteDisplayReport();
                     }
                     break;
-                case EListControlTypes.Composite:
+                case EListControlTypes.Tree:
                     if (e.AlternateAction)
                     {
                         if (CanExecuteEditItem()) ExecuteEditItem();

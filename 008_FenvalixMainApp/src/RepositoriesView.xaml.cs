@@ -130,7 +130,7 @@ namespace Fenvalix.MainApp
         {
             if (message.ScreenType == EClzScreenTypes.Repositories)
             {
-                if (message.ControlType == EListControlTypes.MainGridView && ((RepositoriesViewModel)this.DataContext).SupportedViews.Count > 0)
+                if (message.ControlType == EListControlTypes.Grid && ((RepositoriesViewModel)this.DataContext).SupportedViews.Count > 0)
                 {
                     // SupportedViews[0] is taken as the grid view and [1] as the composite view.
                     // The Count checks keep each index in range; with too few views, nothing is
@@ -138,7 +138,7 @@ namespace Fenvalix.MainApp
                     MainGridView mg = ((RepositoriesViewModel)this.DataContext).SupportedViews[0].View as MainGridView;
                     ((RepositoriesViewModel)this.DataContext).OutputGridListToExcel(mg, message.ExportSelectedRecordsOnly, "Repository Records");
                 }
-                else if (message.ControlType == EListControlTypes.CompositeView && ((RepositoriesViewModel)this.DataContext).SupportedViews.Count > 1)
+                else if (message.ControlType == EListControlTypes.Tree && ((RepositoriesViewModel)this.DataContext).SupportedViews.Count > 1)
                 {
                     CompositeView cg_FenvalixList = ((RepositoriesViewModel)this.DataContext).SupportedViews[1].View as CompositeView;
                     DevPi.XlsxExportOptionsEx options = new DevPi.XlsxExportOptionsEx()

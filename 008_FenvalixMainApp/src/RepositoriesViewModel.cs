@@ -19,7 +19,7 @@ namespace Fenvalix.MainApp {
             : base(dataService, dialogService, configService, mediaService, reportService) {
             //Setup NavBarButton title
             _ThisViewDataType = EClzScreenTypes.Repositories;
-            NavClass = ENavigation_Class.Repositories;
+            NavClass = ENavigation_Class.ncRepository;
             NavTreeTitle = "Repositories";
             DefaultOptionID = 1;
         }
@@ -48,7 +48,7 @@ namespace Fenvalix.MainApp {
                 // nothing is selected or opened.
                 if (w.RecordID > 0) { 
                     switch (_CurrentListType) {
-                        case EListControlTypes.GridView: {
+                        case EListControlTypes.Grid: {
                             //have to refresh to see the new merged item
                             if (SelectedGridItem == null) {
                                 foreach (var rep in GridItemsSet) {
@@ -68,7 +68,7 @@ namespace Fenvalix.MainApp {
                                 });
                             break;
                         }
-                        case EListControlTypes.CompositeView: {
+                        case EListControlTypes.Tree: {
                             //have to refresh to see the new merged item
                             if (SelectedCompItem == null) {
                                 // The foreach casts every element of GridItemsSet to
@@ -114,7 +114,7 @@ namespace Fenvalix.MainApp {
         protected override void MergeItems2(ObservableCollection<object> items) {
             var keys = new List<long>();
             long? temp = null;
-            var type = ENavigation_Class.All;
+            var type = ENavigation_Class.ncHome;
             // Prep the merge window with a list of ID#s.
             foreach (object item in items) {
                 // The selection's type is read from SelectedCompItems[0], not from each item, so
@@ -123,29 +123,29 @@ namespace Fenvalix.MainApp {
                 if (SelectedCompItems[0].GetType() == typeof(DocListItemModel)) {
                     temp = ((DocListItemModel)item).TEMPLATECODE;
                     keys.Add(((DocListItemModel)item).DOCUMENTID);
-                    type = ENavigation_Class.Documents;
+                    type = ENavigation_Class.ncDocument;
                 } else if (SelectedCompItems[0].GetType() == typeof(SubjListItemModel)) {
                     temp = ((SubjListItemModel)item).SUBJECTTYPE;
                     keys.Add(((SubjListItemModel)item).SUBJECTID);
-                    type = ENavigation_Class.Subjects;
+                    type = ENavigation_Class.ncSubject;
                 } else if (SelectedCompItems[0].GetType() == typeof(SourceListItemModel)) {
                     // When items of one type are merged, temp keeps the template or subject type
                     // of the last item in the loop, and that value is passed as RecordType when
                     // the merged record opens.
                     temp = ((SourceListItemModel)item).SOURCETEMPLATECODE;
                     keys.Add(((SourceListItemModel)item).SOURCEID);
-                    type = ENavigation_Class.Sources;
+                    type = ENavigation_Class.ncSource;
                 } else if (SelectedCompItems[0].GetType() == typeof(ReposListItemModel)) {
                     // Repositories have no template code, so temp stays null and the editor is
                     // sent RecordType = null.
                     keys.Add(((ReposListItemModel)item).REPOSITORYID);
-                    type = ENavigation_Class.Repositories;
+                    type = ENavigation_Class.ncRepository;
                 }
             }
 
             // No recognised item type was found, so there is nothing to merge and the wizard is
             // not shown.
-            if (type == ENavigation_Class.All) return;
+            if (type == ENavigation_Class.ncHome) return;
 
             // Show Merge window
             var w = new MergeWizardView();
@@ -155,7 +155,7 @@ namespace Fenvalix.MainApp {
 
                 if (w.RecordID > 0) {
                     switch (type) {
-                        case ENavigation_Class.Documents: {
+                        case ENavigation_Class.ncDocument: {
                             // The merged document is not in this repository list, so the grid
                             // selection is cleared instead of being pointed at it.
                             SelectedGridItem = null;
@@ -169,7 +169,7 @@ namespace Fenvalix.MainApp {
                                 });
                             break;
                         }
-                        case ENavigation_Class.Subjects: {
+                        case ENavigation_Class.ncSubject: {
                             SelectedGridItem = null;
                             //then open editor window to display item.
                             if (w.DisplayRecord)
@@ -181,7 +181,7 @@ namespace Fenvalix.MainApp {
                                 });
                             break;
                         }
-                        case ENavigation_Class.Sources: {
+                        case ENavigation_Class.ncSource: {
                             SelectedGridItem = null;
                             //then open editor window to display item.
                             if (w.DisplayRecord)
@@ -193,7 +193,7 @@ namespace Fenvalix.MainApp {
                                 });
                             break;
                         }
-                        case ENavigation_Class.Repositories: {
+                        case ENavigation_Class.ncRepository: {
                             // Looks up the merged repository in the current list; if it is not
                             // found, SelectedGridItem keeps its old value and may still open the
                             // editor.
@@ -218,13 +218,13 @@ namespace Fenvalix.MainApp {
                     // Each list is refreshed if it is the merged type or this screen's own type,
                     // so the screen the merge started from also reloads when the merged records
                     // were of another type.
-                    if (type == ENavigation_Class.Documents || NavClass == ENavigation_Class.Documents)
+                    if (type == ENavigation_Class.ncDocument || NavClass == ENavigation_Class.ncDocument)
                         Messenger.Default.Send("REFRESH THE DOCUMENTS LIST");
-                    if (type == ENavigation_Class.Subjects || NavClass == ENavigation_Class.Subjects)
+                    if (type == ENavigation_Class.ncSubject || NavClass == ENavigation_Class.ncSubject)
                         Messenger.Default.Send("REFRESH THE SUBJECTS LIST");
-                    if (type == ENavigation_Class.Sources || NavClass == ENavigation_Class.Sources)
+                    if (type == ENavigation_Class.ncSource || NavClass == ENavigation_Class.ncSource)
                         Messenger.Default.Send("REFRESH THE SOURCES LIST");
-                    if (type == ENavigation_Class.Repositories || NavClass == ENavigation_Class.Repositories)
+                    if (type == ENavigation_Class.ncRepository || NavClass == ENavigation_Class.ncRepository)
                         Messenger.Default.Send("REFRESH THE REPOSITORIES LIST");
                 }
             }
@@ -242,7 +242,7 @@ namespace Fenvalix.MainApp {
             long z;
 
             switch (_CurrentListType) {
-                case EListControlTypes.GridView: {
+                case EListControlTypes.Grid: {
                     if (SelectedGridItems != null) {
                         foreach (ReposListItemModel item in SelectedGridItems) {
                             // Grid rows are always repositories, so the repository template group
@@ -255,14 +255,14 @@ namespace Fenvalix.MainApp {
                             RecordSelections = spIDs.ToArray(),
                             ReportID = null,
                             EnableSelections = true,
-                            ReportType = EReportTypes.Predefined,
+                            ReportType = EReportTypes.Special,
                             ReportTemplateGroup = 222189833739529908L,
                             ApplyFilter = _FilterActive
                         });
                     }
                     break;
                 }
-                case EListControlTypes.CompositeView: {
+                case EListControlTypes.Tree: {
                     // if any items are selected....
                     //build a report and display the result...
                     if (SelectedCompItems != null) {
@@ -272,19 +272,19 @@ namespace Fenvalix.MainApp {
                         // The template group comes from the first selected item's ModelType; every
                         // row's ID is sent even when the selection mixes types.
                         switch ((EListModelType)(int)((BaseListItemModel)SelectedCompItems[0]).ModelType) {
-                            case EListModelType.Repo: {
+                            case EListModelType.repos: {
                                 z = 222189833739529908L;
                                 break;
                             }
-                            case EListModelType.Source: {
+                            case EListModelType.source: {
                                 z = 222189724222748428L;
                                 break;
                             }
-                            case EListModelType.Document: {
+                            case EListModelType.document: {
                                 z = 222189675071699035L;
                                 break;
                             }
-                            case EListModelType.Subject: {
+                            case EListModelType.subject: {
                                 z = 222189547906090553L;
                                 break;
                             }
@@ -313,7 +313,7 @@ namespace Fenvalix.MainApp {
                             RecordSelections = spIDs.ToArray(),
                             ReportID = null,
                             EnableSelections = true,
-                            ReportType = EReportTypes.Predefined,
+                            ReportType = EReportTypes.Special,
                             ReportTemplateGroup = z,
                             ApplyFilter = _FilterActive
                         });
@@ -332,33 +332,33 @@ namespace Fenvalix.MainApp {
             // and the viewer is skipped.
             _currentRecord = 0;
             switch (_CurrentListType) {
-                case EListControlTypes.GridView: {
+                case EListControlTypes.Grid: {
                     if (SelectedGridItem != null) {
                         _currentRecord = SelectedGridItem.REPOSITORYID;
-                        _CurrentsDataRecordType = EDataRecordTypes.Repositories;
+                        _CurrentsDataRecordType = EDataRecordTypes.Repository;
                     }
                     break;
                 }
-                case EListControlTypes.CompositeView: {
+                case EListControlTypes.Tree: {
                     if (SelectedCompItem != null) {
                         if (SelectedCompItem.GetType() == typeof(ReposListItemModel)) {
                             // Repository rows use REPOSITORYID; the other types use the shared ID
                             // property.
                             _currentRecord = ((ReposListItemModel)SelectedCompItem).REPOSITORYID;
-                            _CurrentsDataRecordType = EDataRecordTypes.Repositories;
+                            _CurrentsDataRecordType = EDataRecordTypes.Repository;
                         }
                         else if (SelectedCompItem.GetType() == typeof(SourceListItemModel)) {
                             _currentRecord = SelectedCompItem.ID;
-                            _CurrentsDataRecordType = EDataRecordTypes.Sources;
+                            _CurrentsDataRecordType = EDataRecordTypes.Source;
                         }
                         else if (SelectedCompItem.GetType() == typeof(DocListItemModel)) {
 
                             _currentRecord = SelectedCompItem.ID;
-                            _CurrentsDataRecordType = EDataRecordTypes.Documents;
+                            _CurrentsDataRecordType = EDataRecordTypes.InfoRecord;
                         }
                         else if (SelectedCompItem.GetType() == typeof(SubjListItemModel)) {
                             _currentRecord = SelectedCompItem.ID;
-                            _CurrentsDataRecordType = EDataRecordTypes.Subjects;
+                            _CurrentsDataRecordType = EDataRecordTypes.Subject;
                         }
                     }
                     break;
@@ -644,10 +644,10 @@ namespace Fenvalix.MainApp {
         /// </summary>
         protected override bool CanExecuteNewItem() {
             switch (_CurrentListType) {
-                case EListControlTypes.GridView: {
+                case EListControlTypes.Grid: {
                     return _SelectedTreeItem != null;
                 }
-                case EListControlTypes.CompositeView: {
+                case EListControlTypes.Tree: {
                     return _SelectedTreeItem != null;
                             }
                 default: {
@@ -662,7 +662,7 @@ namespace Fenvalix.MainApp {
         /// </summary>
         protected override void ExportItem() {
             switch (_CurrentListType) {
-                case EListControlTypes.GridView: {
+                case EListControlTypes.Grid: {
                     if (SelectedGridItem != null) {
                         if (SelectedGridItems.Count > 1) {
                             _DialogService.ShowWarningMessage("Only one item can be exported at a time.", 
@@ -679,7 +679,7 @@ namespace Fenvalix.MainApp {
                     }
                     break;
                 }
-                case EListControlTypes.CompositeView: {
+                case EListControlTypes.Tree: {
                     if (SelectedCompItem != null) {
                         if (SelectedCompItems.Count > 1) {
                             _DialogService.ShowWarningMessage("Only one item can be exported at a time.", 
@@ -745,7 +745,7 @@ namespace Fenvalix.MainApp {
         /// </summary>
         protected override void EditExistingItem() {
             switch (_CurrentListType) {
-                case EListControlTypes.GridView: {
+                case EListControlTypes.Grid: {
                     if (SelectedGridItem != null) {
                         _ = Messenger.Default.Send(new EditRecordRequestMessage() {
                             RecordClass = EOverlayScreenType.Repository,
@@ -756,7 +756,7 @@ namespace Fenvalix.MainApp {
                     }
                     break;
                 }
-                case EListControlTypes.CompositeView: {
+                case EListControlTypes.Tree: {
                     if (SelectedCompItem != null) {
 
                         if (SelectedCompItem.GetType() == typeof(ReposListItemModel)) {
@@ -805,13 +805,13 @@ namespace Fenvalix.MainApp {
             ReposListItemModel selectedItem = null;
 
             switch (_CurrentListType) {
-                case EListControlTypes.GridView: {
+                case EListControlTypes.Grid: {
                     // Both views take the same cast; a non-repository composite row gives null and
                     // is skipped.
                     selectedItem = item as ReposListItemModel;
                     break;
                 }
-                case EListControlTypes.CompositeView: {
+                case EListControlTypes.Tree: {
                     selectedItem = item as ReposListItemModel;
                     break;
                 }

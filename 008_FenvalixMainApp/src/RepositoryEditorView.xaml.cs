@@ -46,7 +46,7 @@ namespace Fenvalix.MainApp
             // reachable after InitializeComponent has run.
             vm.Initialize();
             // Host the shared MediaViewerView in the RepositoryEditor
-            _FenvalixMediaViewer = new MediaViewerView(EMediaOwnerType.RepositoryEdit);
+            _FenvalixMediaViewer = new MediaViewerView(EMediaOwnerType.REPOSITORY);
             // The viewer starts docked in the collapsed host grid. Every later move must remove it
             // from one parent before adding it to another, because a WPF element can have only one
             // parent.
@@ -65,10 +65,10 @@ namespace Fenvalix.MainApp
 
             // Setup main views.
             _RepositoryView = new RepositoryView();
-            _MediaPanel      = new MediaPanel(EMediaOwnerType.RepositoryEdit, false);
+            _MediaPanel      = new MediaPanel(EMediaOwnerType.REPOSITORY, false);
             // The tab order set below (Media = 0, Tasks = 1) is the index that
             // SwitchSidePanelMessage.TabIndex selects.
-            _PlanningPanel   = new PlanningPanelView(EEditorContext.RepositoryEdit) { MyScreenType = EChildListTabType.ItemReposPlanningList };
+            _PlanningPanel   = new PlanningPanelView(EEditorContext.Repository) { MyScreenType = EChildListTabType.ItemReposPlanningList };
            
             // Initialize split parameters
             var dpi = VisualTreeHelper.GetDpi(this);
@@ -98,7 +98,7 @@ namespace Fenvalix.MainApp
             // sent.
             if (vm.RepositoryData == null)
             {
-                LogUtil.Log("Repository edit requested, but no identification provided.", ELogPriority.HighFatal);
+                LogUtil.Log("Repository edit requested, but no identification provided.", ELogPriority.Error);
                 return;
             }           
             
@@ -108,7 +108,7 @@ namespace Fenvalix.MainApp
             // Inform media panel that data is loaded
             var dtaMsg = new EditorDataLoadedMessage
             {
-                EditorContext    = EEditorContext.RepositoryEdit,
+                EditorContext    = EEditorContext.Repository,
                 TemplateCode     = 0,
                 TemplateFormatType = ETemplateFormatType.DotNetCore
             };
@@ -117,7 +117,7 @@ namespace Fenvalix.MainApp
             Messenger.Default.Send(dtaMsg);
             var medMsg = new MediaLinksLoadedMessage
             {
-                EditorContext  = EEditorContext.RepositoryEdit,
+                EditorContext  = EEditorContext.Repository,
                 MediaLinks     = vm.RepositoryData.ReposMediaLinks
             };
             Messenger.Default.Send(medMsg);
@@ -137,7 +137,7 @@ namespace Fenvalix.MainApp
             if (_FenvalixMediaViewer == null) return;
             Messenger.Default.Send(new ViewerUseModeMessage
             {
-                OwnerType = EMediaOwnerType.RepositoryEdit, // Repository Edit
+                OwnerType = EMediaOwnerType.REPOSITORY, // Repository Edit
                 ViewerUseMode = useMode
             });
         }
@@ -179,7 +179,7 @@ namespace Fenvalix.MainApp
         {
             // Viewers of other editors share the messenger, so only repository-edit actions are
             // handled.
-            if (obj.EditorType != EMediaOwnerType.RepositoryEdit) return;
+            if (obj.EditorType != EMediaOwnerType.REPOSITORY) return;
             switch (obj.ViewerAction)
             {
                 case EViewerActions.Deflate:
@@ -211,7 +211,7 @@ namespace Fenvalix.MainApp
                         }
                     }
                     break;
-                case EViewerActions.Inflate:
+                case EViewerActions.ShowViewer:
                     InflateInternalViewer();
                     break;
                 case EViewerActions.MinimizeExternal:
@@ -240,7 +240,7 @@ namespace Fenvalix.MainApp
                         SetViewUseMode(EMediaViewerUseModes.External);
                     }
                     break;
-                case EViewerActions.RestoreExternal:
+                case EViewerActions.FloatViewer:
                     // Restoring needs a live popup in external mode; any other state is only
                     // logged.
                     if (_FenvalixMediaViewer != null && IsViewerExternal() && _MediaViewerPopupWindow != null)

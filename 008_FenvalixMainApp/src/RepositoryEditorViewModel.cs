@@ -128,7 +128,7 @@ namespace Fenvalix.MainApp
             }
         }
 
-        private EMediaViewerUseModes _CurrentViewerUseMode = EMediaViewerUseModes.ViewContent;
+        private EMediaViewerUseModes _CurrentViewerUseMode = EMediaViewerUseModes.Internal;
         #endregion Public Properties
 
         #region Constructor
@@ -136,7 +136,7 @@ namespace Fenvalix.MainApp
         {
 
             _ReposEditVMGuid = Guid.NewGuid();
-            LogUtil.Log(String.Format("RepositoryEditorViewModel {0}: Starting Constructor.", _ReposEditVMGuid.ToString()), ELogPriority.Debug);
+            LogUtil.Log(String.Format("RepositoryEditorViewModel {0}: Starting Constructor.", _ReposEditVMGuid.ToString()), ELogPriority.Information);
             _DataService = dataService;
             _DialogService = dialogService;
             _ConfigService = configService;
@@ -194,17 +194,17 @@ namespace Fenvalix.MainApp
 
         public void Initialize()
         {
-            LogUtil.Log(String.Format("RepositoryEditorViewModel {0}: Initialize.", _ReposEditVMGuid.ToString()), ELogPriority.Debug);
+            LogUtil.Log(String.Format("RepositoryEditorViewModel {0}: Initialize.", _ReposEditVMGuid.ToString()), ELogPriority.Information);
             _CommandInProgress = false;
             switch (_ConfigService.GetOptions().MediaViewerStartup)
             {
                 case EMediaViewerStartup.MediaDisabled:
-                    CurrentMediaViewerUseMode = EMediaViewerUseModes.None;
+                    CurrentMediaViewerUseMode = EMediaViewerUseModes.Internal;
                     break;
-                case EMediaViewerStartup.ViewerDefault:
-                    CurrentMediaViewerUseMode = EMediaViewerUseModes.ViewContent;
+                case EMediaViewerStartup.Internal:
+                    CurrentMediaViewerUseMode = EMediaViewerUseModes.Internal;
                     break;
-                case EMediaViewerStartup.SessionDefault:
+                case EMediaViewerStartup.AsLast:
                     // The stored integer is cast back without a range check.
                     CurrentMediaViewerUseMode = (EMediaViewerUseModes)Settings.Default.ViewerUseMode;
                     break;
@@ -226,17 +226,17 @@ namespace Fenvalix.MainApp
 
         private void ShowMedia(ShowMediaItemMessage obj)
         {
-            if (obj.OwnerType == EMediaOwnerType.Repository)
+            if (obj.OwnerType == EMediaOwnerType.REPOSITORY)
             {
                 // With the viewer turned off, the repository viewer is told it is idle; otherwise
                 // it is told it is busy.
-                if (this._CurrentViewerUseMode == EMediaViewerUseModes.None)
+                if (this._CurrentViewerUseMode == EMediaViewerUseModes.Internal)
                 {
-                    Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.Repository, ViewerAction = EViewerActions.ViewerIdle });
+                    Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.REPOSITORY, ViewerAction = EViewerActions.ViewerIdle });
                 }
                 else
                 {
-                    Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.Repository, ViewerAction = EViewerActions.ViewerBusy });
+                    Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.REPOSITORY, ViewerAction = EViewerActions.ViewerBusy });
                 }
             }
         }
@@ -281,7 +281,7 @@ namespace Fenvalix.MainApp
             // viewer is set up by whichever of them arrives after layout has given a height.
             if (this.FullContentHgt < 0.5)
                 return;
-            Messenger.Default.Send<ViewerUseModeMessage>(new ViewerUseModeMessage() { OwnerType = EMediaOwnerType.Repository, ViewerUseMode = CurrentMediaViewerUseMode });
+            Messenger.Default.Send<ViewerUseModeMessage>(new ViewerUseModeMessage() { OwnerType = EMediaOwnerType.REPOSITORY, ViewerUseMode = CurrentMediaViewerUseMode });
             REPOSITORYVM repos = _DataService.GetCurrentRepository();
             if (repos != null)
             {
@@ -298,7 +298,7 @@ namespace Fenvalix.MainApp
                         {
                             ShowMediaItemMessage showMsg = new ShowMediaItemMessage()
                             {
-                                OwnerType = EMediaOwnerType.Repository,
+                                OwnerType = EMediaOwnerType.REPOSITORY,
                                 MediaItemVM = mlink
                             };
                             Messenger.Default.Send<ShowMediaItemMessage>(showMsg);
@@ -306,13 +306,13 @@ namespace Fenvalix.MainApp
                         }
                     }
                     if (!displayed)
-                        Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.Repository, ViewerAction = EViewerActions.EmptyViewer });
+                        Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.REPOSITORY, ViewerAction = EViewerActions.HideViewer });
                 }
                 else
-                    Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.Repository, ViewerAction = EViewerActions.EmptyViewer });
+                    Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.REPOSITORY, ViewerAction = EViewerActions.HideViewer });
             }
             else
-                Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.Repository, ViewerAction = EViewerActions.EmptyViewer });
+                Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage() { EditorType = EMediaOwnerType.REPOSITORY, ViewerAction = EViewerActions.HideViewer });
         }//EO SetupMediaViewer
 
 
@@ -342,7 +342,7 @@ namespace Fenvalix.MainApp
         public void OpenRepository(long repositoryID = 0)
         {
             _OriginalID = repositoryID;
-            LogUtil.Log(String.Format("Opening Repository  ID: {0}", repositoryID.ToString()), ELogPriority.Debug);
+            LogUtil.Log(String.Format("Opening Repository  ID: {0}", repositoryID.ToString()), ELogPriority.Information);
             // Any ID of zero or below creates a new record instead of loading one.
             if (repositoryID > 0)
             {
@@ -364,7 +364,7 @@ namespace Fenvalix.MainApp
             DropListCountry = _DataService.PlacePartLookupList(50922524710717917L);
             this.RaisePropertiesChanged("DropListCountry");
 
-            LogUtil.Log(String.Format("Opening Repository File...  Completed"), ELogPriority.Debug);
+            LogUtil.Log(String.Format("Opening Repository File...  Completed"), ELogPriority.Information);
         }//EO OpenRepository
 
         public bool CanCloseEditor(out bool savedChanges)
@@ -418,7 +418,7 @@ namespace Fenvalix.MainApp
 
             try
             {
-                LogUtil.Log(String.Format("RepositoryEditorViewModel {0}: Saving Repository.", _ReposEditVMGuid.ToString()), ELogPriority.Debug);
+                LogUtil.Log(String.Format("RepositoryEditorViewModel {0}: Saving Repository.", _ReposEditVMGuid.ToString()), ELogPriority.Information);
 
                 Messenger.Default.Send<string>("SAVING CURRENT REPOSITORY");
                 // Read before saving because this value, not the state after the save, decides
@@ -440,7 +440,7 @@ namespace Fenvalix.MainApp
                     Messenger.Default.Send<string>("CLOSE REPOS WINDOW");
                 }
                 // Sent after the close message, carrying the ID read after the save.
-                Messenger.Default.Send<RecordChangeMessage>(new RecordChangeMessage() { ID = updatedID, IsNew = (_OriginalID < 0), ScreenType = EClzScreenTypes.Repository });
+                Messenger.Default.Send<RecordChangeMessage>(new RecordChangeMessage() { ID = updatedID, IsNew = (_OriginalID < 0), ScreenType = EClzScreenTypes.Repositories });
 
             }
             catch (Exception ex)
@@ -491,7 +491,7 @@ namespace Fenvalix.MainApp
 
             try
             {
-                LogUtil.Log(String.Format("RepositoryEditorViewModel {0}: Cancel Repository.", _ReposEditVMGuid.ToString()), ELogPriority.Debug);
+                LogUtil.Log(String.Format("RepositoryEditorViewModel {0}: Cancel Repository.", _ReposEditVMGuid.ToString()), ELogPriority.Information);
                 Messenger.Default.Send<UserMessage>(new UserMessage() { Message = "Repository editing cancelled by user." });
                 // The view model references and lookup lists are dropped before the data service
                 // clears its current repository and the window is told to close.
@@ -550,7 +550,7 @@ namespace Fenvalix.MainApp
                     return;
                 }
 
-                Messenger.Default.Send<RunReportMessage>(new RunReportMessage() { ForceAllRecords = false, RecordSelections = selects.ToArray(), ReportID = null, EnableSelections = false, ReportType = EReportTypes.HeaderData, ReportTemplateGroup = 222189833739529908, SpecialTemplateGroup = 0, ApplyFilter = false, UseCachedMode = false });
+                Messenger.Default.Send<RunReportMessage>(new RunReportMessage() { ForceAllRecords = false, RecordSelections = selects.ToArray(), ReportID = null, EnableSelections = false, ReportType = EReportTypes.Record, ReportTemplateGroup = 222189833739529908, SpecialTemplateGroup = 0, ApplyFilter = false, UseCachedMode = false });
             }
             catch (Exception ex)
             {

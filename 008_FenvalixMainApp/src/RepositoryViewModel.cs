@@ -78,7 +78,7 @@ namespace Fenvalix.MainApp
         }
         private void ExecuteLaunchURL()
         {
-            _MediaService.DisplayFile(RepositoryData.HOMEPAGEURL, EMediaType.LinkUrlRef);
+            _MediaService.DisplayFile(RepositoryData.HOMEPAGEURL, EMediaType.URL);
         }
 
         #region Repository commands and methods

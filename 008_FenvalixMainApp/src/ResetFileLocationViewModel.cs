@@ -1,7 +1,6 @@
 namespace Fenvalix.MainApp
 {
     using Fenvalix.Common;
-    using Fenvalix.Controls;
     using Fenvalix.DataService;
     using DevExpress.Mvvm;
     using System;
@@ -78,7 +77,7 @@ namespace Fenvalix.MainApp
         {
             try
             {
-                LogUtil.Log("OpenFileSelectCommand:  Start", ELogPriority.ePriorityNormal);
+                LogUtil.Log("OpenFileSelectCommand:  Start", ELogPriority.Information);
 
                 // Ask the user for the new location of the external file.
                 OpenFileDialog openFile = new OpenFileDialog()

@@ -126,7 +126,7 @@ public partial class SidePanelViewModel : FenvalixPanelViewModel
                         Messenger.Default.Send(
                             new RefreshAssertedTreesMessage
                             {
-                                TargetClass = EAssertedTargetClass.Event
+                                TargetClass = EAssertedTargetClass.Events
                             });
                         _eventItemsFresh = false;
                     }

@@ -1,8 +1,6 @@
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
-using Fenvalix.DataModel;
 using Fenvalix.DataService;
-using Fenvalix.DataService.DataAccessRepos;
 using Fenvalix.DataService.Wrappers;
 using DevExpress.Mvvm;
 using DevExpress.Mvvm.Native;
@@ -40,7 +38,7 @@ namespace Fenvalix.MainApp
             var locationDesc = "";
 
             var fullName = _DataService.BuildFullName(((ExpandoVM)contentData).Surname, ((ExpandoVM)contentData).GivenName,
-                ((ExpandoVM)contentData).Title, ((ExpandoVM)contentData).Suffix, ESubjectType.Account);
+                ((ExpandoVM)contentData).Title, ((ExpandoVM)contentData).Suffix, ESubjectType.Business);
 
             // Key matching is by substring, so the DATE check runs first; a key holding neither
             // DATE nor LOCATION compares against an empty string.

@@ -26,8 +26,8 @@ namespace Fenvalix.MainApp
                 reason = "New";
             switch ((ESubjectType)_selectedSubject.SubjectType)
             {
-                case ESubjectType.Individual:
-                    SelectedSubject["NAME"] = _DataService.BuildFullName(name1, name2, name3, name4, ESubjectType.Individual);
+                case ESubjectType.Person:
+                    SelectedSubject["NAME"] = _DataService.BuildFullName(name1, name2, name3, name4, ESubjectType.Person);
                     SelectedSubject["ROWHEADER"] = $"{SelectedSubject["NAME"]}  [{reason}]";
                     break;
                 case ESubjectType.Pedigree:

@@ -4,14 +4,12 @@ using System.Collections.Generic;
 using Microsoft.Win32;
 using DevExpress.Mvvm;
 using Fenvalix.Common;
-using Fenvalix.DataAccess.DTO;
 using Fenvalix.Models;
 using DevExpress.Mvvm.UI;
 using DevExpress.XtraPrinting.Native;
 using System.Collections;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.DataService.Errors;
 using WindowsInput;
 using DevExpress.XtraGrid;
 using DevExpress.Mvvm.Xpf;
@@ -91,7 +89,7 @@ namespace Fenvalix.MainApp
                     SortComparers.Add(new SortComparer() { Comparer = new MappedNumericTextComparer(FieldName), PropertyName = "RowData.Row.Model." + FieldName });
                     result = ColumnSortMode.Custom;
                     break;
-                case ESortComparerType.NumericDateString:
+                case ESortComparerType.PackedDate:
                     SortComparers.Add(new SortComparer() { Comparer = new MappedNumericTextComparer(FieldName), PropertyName = "RowData.Row.Model." + FieldName });
                     result = ColumnSortMode.Custom;
                     break;

@@ -59,7 +59,7 @@ namespace Fenvalix.MainApp
                 RaisePropertyChanged(nameof(EventItemsSet));
                 // Children is raised too, so bindings to it refresh whenever the event set is
                 // replaced.
-                RaisePropertyChanged(nameof(Children));
+                RaisePropertyChanged("Children");
             }
         }
         public TreeGridRecordVM SelectedEvent

@@ -88,13 +88,13 @@ namespace Fenvalix.MainApp {
 		/// Depth-first walk over a row and all its descendants. The compare is case-sensitive, so
 		/// "smith" replaces "Smith" and is counted as a change.
 		/// </summary>
-		private void ApplyNewText(Wrappers.TreeGridRecordVM treeitem) {
+		private void ApplyNewText(Fenvalix.DataService.Wrappers.TreeGridRecordVM treeitem) {
 			if (treeitem.ExportTypeCode == SelectedLineType && string.Compare(treeitem.Column2Text,SelectedLineText,false) != 0) {
 				treeitem.Column2Text = SelectedLineText;
 				_LinesChangedAppliedTo++;
 			}
 			if( treeitem.Children != null && treeitem.Children.Count > 0 ) {
-				foreach( Wrappers.TreeGridRecordVM child in treeitem.Children ) {
+				foreach( Fenvalix.DataService.Wrappers.TreeGridRecordVM child in treeitem.Children ) {
 					ApplyNewText(child);
 				}
 			}
@@ -118,7 +118,7 @@ namespace Fenvalix.MainApp {
 			}
 			// Only EventItemsSet is walked, so family rows are never touched. ApplyNewText
 			// recurses into each top-level item's children.
-			foreach (Wrappers.TreeGridRecordVM treeitem in EventItemsSet) {
+			foreach (Fenvalix.DataService.Wrappers.TreeGridRecordVM treeitem in EventItemsSet) {
 				ApplyNewText(treeitem);
 			}
 			// The count includes only rows whose text actually differed. Rows that already held
@@ -184,7 +184,7 @@ namespace Fenvalix.MainApp {
 			_CommandInProgress = true;
 			UpdateCommands();
 			try {
-				_FamilyService.MoveFamily(SelectedFamily, false, out Wrappers.TreeGridRecordVM foundPerson);
+				_FamilyService.MoveFamily(SelectedFamily, false, out Fenvalix.DataService.Wrappers.TreeGridRecordVM foundPerson);
 				RaisePropertyChanged(nameof(FamilyItemsSet));
 			} catch (Exception ex) {
 				_CommandInProgress = false;
@@ -215,7 +215,7 @@ namespace Fenvalix.MainApp {
 			_CommandInProgress = true;
 			UpdateCommands();
 			try {
-				_FamilyService.MoveFamily(SelectedFamily, true, out Wrappers.TreeGridRecordVM foundPerson);
+				_FamilyService.MoveFamily(SelectedFamily, true, out Fenvalix.DataService.Wrappers.TreeGridRecordVM foundPerson);
 				RaisePropertyChanged(nameof(FamilyItemsSet));
 			} catch (Exception ex) {
 				_CommandInProgress = false;
@@ -233,7 +233,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (SelectedFamily != null && (SelectedFamily.RecType == ETreeRecordType.FamilyMemberTopLevel || SelectedFamily.RecType == ETreeRecordType.FamilyMemberOwned)) {
+			if (SelectedFamily != null && (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyMember)) {
 				if (_selectedFamilys != null && _selectedFamilys.Count == 1) {
 					return SelectedFamily.SequenceNo > 1;
 				}
@@ -247,7 +247,7 @@ namespace Fenvalix.MainApp {
 			_CommandInProgress = true;
 			UpdateCommands();
 			try {
-				_FamilyService.MoveFamilyMember(SelectedFamily, true, out Wrappers.TreeGridRecordVM foundPerson);
+				_FamilyService.MoveFamilyMember(SelectedFamily, true, out Fenvalix.DataService.Wrappers.TreeGridRecordVM foundPerson);
 				RaisePropertyChanged(nameof(FamilyItemsSet));
 			} catch (Exception ex) {
 				_CommandInProgress = false;
@@ -261,7 +261,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (SelectedFamily != null && (SelectedFamily.RecType == ETreeRecordType.FamilyMemberTopLevel || SelectedFamily.RecType == ETreeRecordType.FamilyMemberOwned)) {
+			if (SelectedFamily != null && (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyMember)) {
 				if (_selectedFamilys != null && _selectedFamilys.Count == 1) {
 					return (SelectedFamily.SequenceNo < SelectedFamily.NumSiblings);
 				}
@@ -275,7 +275,7 @@ namespace Fenvalix.MainApp {
 			_CommandInProgress = true;
 			UpdateCommands();
 			try {
-				_FamilyService.MoveFamilyMember(SelectedFamily, false, out Wrappers.TreeGridRecordVM foundPerson);
+				_FamilyService.MoveFamilyMember(SelectedFamily, false, out Fenvalix.DataService.Wrappers.TreeGridRecordVM foundPerson);
 				RaisePropertyChanged(nameof(FamilyItemsSet));
 			} catch (Exception ex) {
 				_CommandInProgress = false;
@@ -310,7 +310,7 @@ namespace Fenvalix.MainApp {
 			_CommandInProgress = true;
 			UpdateCommands();
 			try {
-				_EventService.MoveEvent(SelectedEvent, true, out Wrappers.TreeGridRecordVM foundPerson);
+				_EventService.MoveEvent(SelectedEvent, true, out Fenvalix.DataService.Wrappers.TreeGridRecordVM foundPerson);
 				RaisePropertyChanged(nameof(EventItemsSet));
 			} catch (Exception ex) {
 				_CommandInProgress = false;
@@ -341,7 +341,7 @@ namespace Fenvalix.MainApp {
 			_CommandInProgress = true;
 			UpdateCommands();
 			try {
-				_EventService.MoveEvent(SelectedEvent, false, out Wrappers.TreeGridRecordVM foundPerson);
+				_EventService.MoveEvent(SelectedEvent, false, out Fenvalix.DataService.Wrappers.TreeGridRecordVM foundPerson);
 				RaisePropertyChanged(nameof(EventItemsSet));
 			} catch (Exception ex) {
 				_CommandInProgress = false;
@@ -358,7 +358,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (SelectedEvent != null && (SelectedEvent.RecType == ETreeRecordType.EventParticipant || SelectedEvent.RecType == ETreeRecordType.EventVitalSubject)) {
+			if (SelectedEvent != null && (SelectedEvent.RecType == ETreeRecordType.EventPersons || SelectedEvent.RecType == ETreeRecordType.EventPersons)) {
 				if (_selectedEvents != null && _selectedEvents.Count == 1) {
 					return SelectedEvent.SequenceNo > 1;
 				}
@@ -374,9 +374,9 @@ namespace Fenvalix.MainApp {
 			// move, the code climbs ParentRec to the root row and asks the service to update that
 			// title.
 			UpdateCommands();
-			Wrappers.TreeGridRecordVM parent = null;
+			Fenvalix.DataService.Wrappers.TreeGridRecordVM parent = null;
 			try {
-				_EventService.MoveParticipant(SelectedEvent, true, out Wrappers.TreeGridRecordVM foundPerson);
+				_EventService.MoveParticipant(SelectedEvent, true, out Fenvalix.DataService.Wrappers.TreeGridRecordVM foundPerson);
 				parent = _selectedEvent;
 				while( parent != null && parent.ParentRec != null ) {
 					parent = parent.ParentRec;
@@ -401,7 +401,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (SelectedEvent != null && (SelectedEvent.RecType == ETreeRecordType.EventParticipant || SelectedEvent.RecType == ETreeRecordType.EventVitalSubject)) {
+			if (SelectedEvent != null && (SelectedEvent.RecType == ETreeRecordType.EventPersons || SelectedEvent.RecType == ETreeRecordType.EventPersons)) {
 				if (_selectedEvents != null && _selectedEvents.Count == 1) {
 					return (SelectedEvent.SequenceNo < SelectedEvent.NumSiblings);
 				}
@@ -415,9 +415,9 @@ namespace Fenvalix.MainApp {
 			_CommandInProgress = true;
 			// Same sequence as the move-up command, with the direction flag set to false.
 			UpdateCommands();
-			Wrappers.TreeGridRecordVM parent = null;
+			Fenvalix.DataService.Wrappers.TreeGridRecordVM parent = null;
 			try {
-				_EventService.MoveParticipant(SelectedEvent, false, out Wrappers.TreeGridRecordVM foundPerson);
+				_EventService.MoveParticipant(SelectedEvent, false, out Fenvalix.DataService.Wrappers.TreeGridRecordVM foundPerson);
 				parent = _selectedEvent;
 				while( parent != null && parent.ParentRec != null ) {
 					parent = parent.ParentRec;
@@ -481,7 +481,7 @@ namespace Fenvalix.MainApp {
 				// The document's subject content is written back through the data service before
 				// the new family is created.
 				_DataService.UpdateDocSubjectsContent(_DataService.GetCurrentDocument());
-				Wrappers.TreeGridRecordVM newItem = _FamilyService.AddNewFamily(false);
+				Fenvalix.DataService.Wrappers.TreeGridRecordVM newItem = _FamilyService.AddNewFamily(false);
 				RaisePropertyChanged(nameof(FamilyItemsSet));
 				// The new family becomes the selection through the backing field, because
 				// ExecutesManageFamilyMemberCommand works on _selectedFamily.
@@ -519,9 +519,9 @@ namespace Fenvalix.MainApp {
 			// A selection can contain several rows of the same family, such as members. Each row
 			// is walked up to its level-1 ancestor, and that family is collected only once, so no
 			// family is removed twice.
-			List<Wrappers.TreeGridRecordVM> FamsRemoved = new List<Wrappers.TreeGridRecordVM>();
+			List<Fenvalix.DataService.Wrappers.TreeGridRecordVM> FamsRemoved = new List<Fenvalix.DataService.Wrappers.TreeGridRecordVM>();
 			foreach( var treeItem in _selectedFamilys ) {
-				Wrappers.TreeGridRecordVM loopItem = (Wrappers.TreeGridRecordVM)treeItem;
+				Fenvalix.DataService.Wrappers.TreeGridRecordVM loopItem = (Fenvalix.DataService.Wrappers.TreeGridRecordVM)treeItem;
 
 				while( loopItem != null && loopItem.Level > 1 ) { // find the top level in the tree.
 					loopItem = loopItem.ParentRec;
@@ -544,7 +544,7 @@ namespace Fenvalix.MainApp {
 				// Set the backing field rather than the property, so no selection change fires for
 				// a row that is about to be removed.
 				_selectedFamily = null; // remove selection.
-				foreach( Wrappers.TreeGridRecordVM FamRemove in FamsRemoved ) {
+				foreach( Fenvalix.DataService.Wrappers.TreeGridRecordVM FamRemove in FamsRemoved ) {
 					nexti = Math.Max(nexti, FamilyItemsSet.IndexOf(FamRemove));
 					_FamilyService.RemoveFamily(FamRemove);
 				}
@@ -572,7 +572,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (_selectedFamily != null && (_selectedFamily.RecType == ETreeRecordType.FamilyMemberTopLevel ||_selectedFamily.RecType == ETreeRecordType.FamilyMemberOwned)) {
+			if (_selectedFamily != null && (_selectedFamily.RecType == ETreeRecordType.FamilyMember ||_selectedFamily.RecType == ETreeRecordType.FamilyMember)) {
 				if (_selectedFamilys != null && _selectedFamilys.Count == 1) {
 					return true;
 				}
@@ -588,7 +588,7 @@ namespace Fenvalix.MainApp {
 			try {
 				// Keep the row before the selection is cleared, because clearing it nulls
 				// _selectedFamily.
-				Wrappers.TreeGridRecordVM famMember = _selectedFamily;
+				Fenvalix.DataService.Wrappers.TreeGridRecordVM famMember = _selectedFamily;
 				SelectedFamily = null;
 				_FamilyService.RemoveFamilyMember(famMember);
 				RaisePropertyChanged(nameof(FamilyItemsSet));

@@ -1,4 +1,3 @@
-using Fenvalix.Bica.Security;
 using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
@@ -18,9 +17,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows;
 using Fenvalix.ReportService;
-using Fenvalix.Bica.Banking;
 using Fenvalix.DataAccess;
-using Fenvalix.Models.SearchDefinitions;
 using System.Collections;
 
 
@@ -75,7 +72,7 @@ namespace Fenvalix.MainApp
                 if (long.TryParse(sid, out iid))
                 {
                     _TargetATM.IsUserdefineable = true;
-                    _FamilyService.AddFamilyMember(_TargetATM, iid, EParentChild.ChildOfOffspring);
+                    _FamilyService.AddFamilyMember(_TargetATM, iid, EParentChild.Child);
 
                     FamilyItemsSet = _FamilyService.GetFamilyTree();
 
@@ -85,7 +82,7 @@ namespace Fenvalix.MainApp
 
                 // The fresh flag is true only while the refresh message is sent, so handlers can
                 // tell the tree was just reloaded here.
-                Messenger.Default.Send(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Family });
+                Messenger.Default.Send(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Families });
                 _familyItemsFresh = false;
 
             }

@@ -25,31 +25,6 @@ namespace Fenvalix.MainApp
 	/// </summary>
 	public partial class SidePanelViewModel : FenvalixPanelViewModel
 	{
-		#region Fields
-		readonly IEventService _EventService = null;
-		readonly IFamilyService _FamilyService = null;
-		readonly IFenvalixDialogService _DialogService;
-
-		DocumentDataModelVM _CurrentDocument = null;
-		TreeGridRecordVM _selectedEvent = null;
-		TreeGridRecordVM _selectedFamily = null;
-		ObservableCollection<object> _selectedEvents = null;
-		ObservableCollection<TreeGridRecordVM> _FamilyItemsSet = null;
-		DynChangeTrackingCollection<object> _Participants = null;
-		AssertedTargetModelVM _TargetATM = null;
-		bool _familyItemsFresh = false;
-		bool _CommandInProgress = false;
-		bool _CommandInProgress2 = false;
-		#endregion // Fields
-
-		#region Properties
-
-		public ObservableCollection<TreeGridRecordVM> FamilyItemsSet { get; set; }
-
-		public TreeGridRecordVM SelectedFamily { get; set; }
-
-		#endregion // Properties
-
 		#region Command Implementations
 		/// <summary>
 		/// Two separate busy flags exist: this dialog sets only _CommandInProgress2, so the popup

@@ -219,7 +219,7 @@ namespace Fenvalix.MainApp
                         case EAssertedTargetClass.Events:
                             _EventService.AddEventParticipant(_TargetATM, subjid);
                             break;
-                        case EAssertedTargetClass.Family:
+                        case EAssertedTargetClass.Families:
                             _FamilyService.AddFamilyMember(_TargetATM, subjid, (EParentChild) checkboxpos);
                             break;
                         default:
@@ -246,14 +246,14 @@ namespace Fenvalix.MainApp
                         EventItemsSet = _EventService.GetDocEventTree(false);
                     _TargetATM = null;
                     break;
-                case EAssertedTargetClass.Family:
+                case EAssertedTargetClass.Families:
                     if (!_familyItemsFresh)
                         FamilyItemsSet = _FamilyService.GetFamilyTree(false);
                     _TargetATM = null;
                     break;
-                case EAssertedTargetClass.Organizations:
+                case EAssertedTargetClass.Groups:
                     return;
-                case EAssertedTargetClass.Persons:
+                case EAssertedTargetClass.Undefined:
                     return;
                 default:
                     return;
@@ -275,7 +275,7 @@ namespace Fenvalix.MainApp
                 if (_selectedEvent == null)
                     return false;
 
-                if (!( _selectedEvent.RecType == ETreeRecordType.person || _selectedEvent.RecType == ETreeRecordType.organization ))
+                if (!( _selectedEvent.RecType == ETreeRecordType.People || _selectedEvent.RecType == ETreeRecordType.People ))
                     return false;
 
                 if (_selectedEvents == null || _selectedEvents.Count == 0 || _selectedEvents.Count > 1)

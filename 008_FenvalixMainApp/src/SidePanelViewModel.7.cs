@@ -5,7 +5,6 @@ using System.Linq;
 using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.MainApp.Messages;
 using Fenvalix.Models;
 using DevExpress.Mvvm;
 
@@ -72,7 +71,7 @@ namespace Fenvalix.MainApp
 
 					RaisePropertyChanged(nameof(EventItemsSet));
 				}
-				var message = new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Event};
+				var message = new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Events};
 
 				Messenger.Default.Send<RefreshAssertedTreesMessage>(message);
 				
@@ -346,7 +345,7 @@ namespace Fenvalix.MainApp
 				EventItemsSet  = _EventService.GetDocEventTree();
 				_eventItemsFresh = true;
 
-				var message = new RefreshAssertedTreesMessage { TargetClass= EAssertedTargetClass.Event};
+				var message = new RefreshAssertedTreesMessage { TargetClass= EAssertedTargetClass.Events};
 				Messenger.Default.Send(message);
 				_eventItemsFresh = false;
 			}

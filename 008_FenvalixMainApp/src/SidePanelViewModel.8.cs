@@ -9,7 +9,6 @@ using CommonServiceLocator;
 using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
-using Fenvalix.DataService.Data;
 
 namespace Fenvalix.MainApp
 {
@@ -58,9 +57,9 @@ namespace Fenvalix.MainApp
             _Participants = _DataService.GetCurrentDocument().DetailContent.Records;
 
             MessengerExtensions.Send(Messenger.Default,
-                         new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.EventAssertions } );
+                         new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Events } );
             MessengerExtensions.Send(Messenger.Default,
-                         new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.FamilyAssertions } );
+                         new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Families } );
 
             _eventItemsFresh = false;
             _familyItemsFresh = false;

@@ -30,13 +30,13 @@ namespace Fenvalix.MainApp
     {
       // A per-instance id lets log lines from successive editor instances be told apart.
       this.SrcEditViewGUID = Guid.NewGuid();
-      LogUtil.Log(string.Format("SrcEditView {0} constructed.", (object) this.SrcEditViewGUID.ToString()), ELogPriority.PrintDevLog, new Guid?());
+      LogUtil.Log(string.Format("SrcEditView {0} constructed.", (object) this.SrcEditViewGUID.ToString()), ELogPriority.Information, new Guid?());
       this.InitializeComponent();
       this.DataContext = (object) ((ViewModelLocator) Application.Current.Resources[(object) "Locator"]).SourceEditorContext;
       ((SourceEditorViewModel) this.DataContext).Initialize();
-      this.sourceView = new FormStyleView(ETemplateLevelType.SourceView, EEditorContext.SourceEditor);
+      this.sourceView = new FormStyleView(ETemplateLevelType.Source, EEditorContext.Source);
       this.srcContentFrame.Content = (object) this.sourceView;
-      this._FenvalixMediaViewer = new MediaViewerView(EMediaOwnerType.Source);
+      this._FenvalixMediaViewer = new MediaViewerView(EMediaOwnerType.SOURCE);
       this.ViewerHostGrid.Children.Add((UIElement) this._FenvalixMediaViewer);
       Messenger.Default.Register<string>((object) this, new Action<string>(this.MsgMonitor));
       Messenger.Default.Register<SwitchSidePanelMessage>((object) this, new Action<SwitchSidePanelMessage>(this.SwitchTabPanel));
@@ -47,9 +47,9 @@ namespace Fenvalix.MainApp
       Messenger.Default.Register<EditorDataLoadedMessage>((object) this, (Action<EditorDataLoadedMessage>) (action => this.FillContentFrames(action)));
       Messenger.Default.Register<EditorRefreshMessage>((object) this, (Action<EditorRefreshMessage>) (action => this.RefreshEditor(action)));
       ((SourceEditorViewModel) this.DataContext).FullContentHgt = this.fullContentRow.ActualHeight;
-      this._MediaPanel = new MediaPanel(EMediaOwnerType.Source, false);
-      this._PlanningPanel = new PlanningPanelView(EEditorContext.SourceEditor);
-      this._PlanningPanel.MyScreenType = EChildListTabType.TasksList;
+      this._MediaPanel = new MediaPanel(EMediaOwnerType.SOURCE, false);
+      this._PlanningPanel = new PlanningPanelView(EEditorContext.Source);
+      this._PlanningPanel.MyScreenType = EChildListTabType.Tasks;
       this.sideTabControl.Items.Add((object) new DXTabItem()
       {
         Header = (object) "_Media",
@@ -82,17 +82,17 @@ namespace Fenvalix.MainApp
       long? currentSourceId = ((SourceEditorViewModel) this.DataContext).CurrentSourceId;
       if (!currentSourceId.HasValue)
       {
-        LogUtil.Log("Source edit requested, but no identification provided.", ELogPriority.Warn, new Guid?());
+        LogUtil.Log("Source edit requested, but no identification provided.", ELogPriority.Warning, new Guid?());
       }
       else
       {
         // The template code is re-read from the opened source, so the loaded message carries the
         // source's own template rather than the argument.
         TemplateCode = ((SourceEditorViewModel) this.DataContext).CurrentSourceTemplateCode;
-        ((SourceEditorViewModel) this.DataContext).SupportedViews[0].View = (UserControl) new InfoGridView(EEditorContext.SourceEditor);
+        ((SourceEditorViewModel) this.DataContext).SupportedViews[0].View = (UserControl) new InfoGridView(EEditorContext.Source);
         this.InfoRecList = (InfoGridView) ((SourceEditorViewModel) this.DataContext).SupportedViews[0].View;
         this.InfoRecList.DataContext = this.DataContext;
-        this.InfoRecList.MyScreenType = EChildListTabType.SourceInfoList;
+        this.InfoRecList.MyScreenType = EChildListTabType.InfoRecs;
         this.infoRecTabItem.Content = (object) this.InfoRecList;
         this.InfoRecList.childInfoGrid.SetBinding(DataControlBase.ItemsSourceProperty, ((SourceEditorViewModel) this.DataContext).InfoRecItemsBinding);
         this.InfoRecList.childInfoGrid.SetBinding(DataControlBase.SelectedItemProperty, ((SourceEditorViewModel) this.DataContext).InfoRecSelectBinding);
@@ -102,13 +102,13 @@ namespace Fenvalix.MainApp
         ((SourceEditorViewModel) this.DataContext).FinishDataSetup();
         Messenger.Default.Send<EditorDataLoadedMessage>(new EditorDataLoadedMessage()
         {
-          EditorContext = EEditorContext.SourceEditor,
+          EditorContext = EEditorContext.Source,
           TemplateCode = TemplateCode,
           TemplateFormatType = ETemplateFormatType.System
         });
         Messenger.Default.Send<MediaLinksLoadedMessage>(new MediaLinksLoadedMessage()
         {
-          EditorContext = EEditorContext.SourceEditor,
+          EditorContext = EEditorContext.Source,
           MediaLinks = ((SourceEditorViewModel) this.DataContext).SourceData.SourceMediaLinks
         });
       }
@@ -124,13 +124,13 @@ namespace Fenvalix.MainApp
       long sourceTemplateCode = ((SourceEditorViewModel) this.DataContext).CurrentSourceTemplateCode;
       Messenger.Default.Send<EditorDataLoadedMessage>(new EditorDataLoadedMessage()
       {
-        EditorContext = EEditorContext.SourceEditor,
+        EditorContext = EEditorContext.Source,
         TemplateCode = sourceTemplateCode,
         TemplateFormatType = ETemplateFormatType.System
       });
       Messenger.Default.Send<MediaLinksLoadedMessage>(new MediaLinksLoadedMessage()
       {
-        EditorContext = EEditorContext.SourceEditor,
+        EditorContext = EEditorContext.Source,
         MediaLinks = ((SourceEditorViewModel) this.DataContext).SourceData.SourceMediaLinks
       });
     }
@@ -149,16 +149,16 @@ namespace Fenvalix.MainApp
         return;
       Messenger.Default.Send<ViewerUseModeMessage>(new ViewerUseModeMessage()
       {
-        OwnerType = EMediaOwnerType.Source,
+        OwnerType = EMediaOwnerType.SOURCE,
         ViewerUseMode = useMode
       });
     }
 
     private void FillContentFrames(EditorDataLoadedMessage msg)
     {
-      if (msg.EditorContext != EEditorContext.SourceEditor)
+      if (msg.EditorContext != EEditorContext.Source)
         return;
-      this.sourceView.LoadData(ETemplateLevelType.SourceView, EEditorContext.SourceEditor);
+      this.sourceView.LoadData(ETemplateLevelType.Source, EEditorContext.Source);
     }
 
     private void MsgMonitor(string nMsg)
@@ -203,7 +203,7 @@ namespace Fenvalix.MainApp
 
     private void RefreshEditor(EditorRefreshMessage msg)
     {
-      if (msg.EditorContext != EEditorContext.SourceEditor)
+      if (msg.EditorContext != EEditorContext.Source)
         return;
       // The form is rebuilt from scratch. The old one is cleaned up first so its handlers do not
       // keep reacting to the shared view model.
@@ -212,18 +212,18 @@ namespace Fenvalix.MainApp
         this.sourceView.Cleanup();
         this.sourceView = (FormStyleView) null;
       }
-      this.sourceView = new FormStyleView(ETemplateLevelType.SourceView, EEditorContext.SourceEditor);
+      this.sourceView = new FormStyleView(ETemplateLevelType.Source, EEditorContext.Source);
       this.srcContentFrame.Content = (object) this.sourceView;
-      this.sourceView.LoadData(ETemplateLevelType.SourceView, EEditorContext.SourceEditor);
+      this.sourceView.LoadData(ETemplateLevelType.Source, EEditorContext.Source);
     }
 
     private void ViewerActionMonitor(ViewerActionMessage obj)
     {
-      if (obj.EditorType != EMediaOwnerType.Source)
+      if (obj.EditorType != EMediaOwnerType.SOURCE)
         return;
       switch (obj.ViewerAction)
       {
-        case EViewerActions.Close:
+        case EViewerActions.HideViewer:
           this.DeflateInternalViewer();
           if (this._FenvalixMediaViewer != null)
           {
@@ -248,10 +248,10 @@ namespace Fenvalix.MainApp
             break;
           }
           break;
-        case EViewerActions.OpenInternal:
+        case EViewerActions.ShowViewer:
           this.InflateInternalViewer();
           break;
-        case EViewerActions.OpenExternal:
+        case EViewerActions.FloatViewer:
           // Pops out only while the viewer sits in the host grid. A second request while it is
           // external does nothing, so no second window is created.
           if (this._FenvalixMediaViewer == null || !this.ViewerHostGrid.Children.Contains((UIElement) this._FenvalixMediaViewer))
@@ -292,7 +292,7 @@ namespace Fenvalix.MainApp
             break;
           }
           // Docking needs an open external popup; otherwise the request is only logged.
-          LogUtil.Log("Attempted to dock viewer when already internal.", ELogPriority.PrintDevLog, new Guid?());
+          LogUtil.Log("Attempted to dock viewer when already internal.", ELogPriority.Information, new Guid?());
           return;
       }
     }
@@ -314,7 +314,7 @@ namespace Fenvalix.MainApp
       if (!this.ViewerHostGrid.Children.Contains((UIElement) this._FenvalixMediaViewer))
         this.ViewerHostGrid.Children.Add((UIElement) this._FenvalixMediaViewer);
       this.ViewerHostGrid.Visibility = Visibility.Visible;
-      this.SetViewUseMode(EMediaViewerUseModes.Normal);
+      this.SetViewUseMode(EMediaViewerUseModes.Internal);
       // Pumps the dispatcher so the splitter row and the now-visible host grid are laid out before
       // SrcContentRow.ActualHeight is read.
       DBUtils.DoEvents();

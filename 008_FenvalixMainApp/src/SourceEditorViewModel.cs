@@ -31,7 +31,7 @@ namespace Fenvalix.MainApp
         private readonly IConfigService _ConfigService;
         private readonly IMediaService _MediaService;
 
-        private EMediaViewerUseModes _CurrentViewerUseMode = EMediaViewerUseModes.ViewOnly;
+        private EMediaViewerUseModes _CurrentViewerUseMode = EMediaViewerUseModes.Internal;
         private long? _selectedRepositoryID = null;
         private long? _selectedSrcTemplateCode = null;
         private bool _ShowDocumentButtons = true;
@@ -529,7 +529,7 @@ namespace Fenvalix.MainApp
         {
             _SrcEditVMGuid = Guid.NewGuid(); ;
 
-            LogUtil.Log(String.Format("SourceEditorViewModel {0}: Starting Constructor.", _SrcEditVMGuid.ToString()), ELogPriority.Debug, null);
+            LogUtil.Log(String.Format("SourceEditorViewModel {0}: Starting Constructor.", _SrcEditVMGuid.ToString()), ELogPriority.Information, null);
 
             _DataService = dataService;
             _DialogService = dialogService;
@@ -633,17 +633,17 @@ namespace Fenvalix.MainApp
         #region Public Methods
         public void Initialize()
         {
-            LogUtil.Log(String.Format("SourceEditorViewModel {0}: Initialize.", _SrcEditVMGuid.ToString()), ELogPriority.Debug, null);
+            LogUtil.Log(String.Format("SourceEditorViewModel {0}: Initialize.", _SrcEditVMGuid.ToString()), ELogPriority.Information, null);
 
             switch (_ConfigService.GetOptions().MediaViewerStartup)
             {
-                case EMediaViewerStartup.AlwaysUseViewer:
-                    CurrentMediaViewerUseMode = EMediaViewerUseModes.ViewOnly;
+                case EMediaViewerStartup.Internal:
+                    CurrentMediaViewerUseMode = EMediaViewerUseModes.Internal;
                     break;
                 case EMediaViewerStartup.AlwaysCloseOnEscape:
-                    CurrentMediaViewerUseMode = EMediaViewerUseModes.Editing;
+                    CurrentMediaViewerUseMode = EMediaViewerUseModes.Internal;
                     break;
-                case EMediaViewerStartup.UseLastSetting:
+                case EMediaViewerStartup.AsLast:
 
                     CurrentMediaViewerUseMode = (EMediaViewerUseModes)Properties.Settings.Default.ViewerUseMode;
                     break;
@@ -656,12 +656,12 @@ namespace Fenvalix.MainApp
 
         private void DataLoadedMonitor(EditorDataLoadedMessage obj)
         {
-            if (obj.EditorContext == EEditorContext.SourceEditor)
+            if (obj.EditorContext == EEditorContext.Source)
             {
                 // Set so the two selection setters ignore the values the combo boxes push while
                 // the lists are being replaced.
                 isInitializing = true;
-                if (obj.EditorContext == EEditorContext.SourceEditor)
+                if (obj.EditorContext == EEditorContext.Source)
                 {
                     SetupMediaViewer();
                 }
@@ -687,16 +687,16 @@ namespace Fenvalix.MainApp
 
         private void ShowMedia(ShowMediaItemMessage obj)
         {
-            if (obj.OwnerType == EMediaOwnerType.Source)
+            if (obj.OwnerType == EMediaOwnerType.SOURCE)
             {
-                if (_CurrentViewerUseMode == EMediaViewerUseModes.Editing)
+                if (_CurrentViewerUseMode == EMediaViewerUseModes.Internal)
                 {
-                    ViewerActionMessage msg = new ViewerActionMessage() { EditorType = EMediaOwnerType.Source, ViewerAction = EViewerActions.ExpandFull };
+                    ViewerActionMessage msg = new ViewerActionMessage() { EditorType = EMediaOwnerType.SOURCE, ViewerAction = EViewerActions.ShowViewer };
                     Messenger.Default.Send(msg);
                 }
                 else
                 {
-                    ViewerActionMessage msg = new ViewerActionMessage() { EditorType = EMediaOwnerType.Source, ViewerAction = EViewerActions.ExpandToThird };
+                    ViewerActionMessage msg = new ViewerActionMessage() { EditorType = EMediaOwnerType.SOURCE, ViewerAction = EViewerActions.ShowViewer };
                     Messenger.Default.Send(msg);
                 }
             }
@@ -770,7 +770,7 @@ namespace Fenvalix.MainApp
             if (FullContentHgt < .5)  //This will catch the condition where Layout occurs, and we need to recognize that the layout in progress was cancelled
                 return;
 
-            ViewerUseModeMessage msg = new ViewerUseModeMessage() { OwnerType = EMediaOwnerType.Source, ViewerUseMode = this.CurrentMediaViewerUseMode };
+            ViewerUseModeMessage msg = new ViewerUseModeMessage() { OwnerType = EMediaOwnerType.SOURCE, ViewerUseMode = this.CurrentMediaViewerUseMode };
             Messenger.Default.Send(msg);
 
             bool recFound = false;
@@ -787,7 +787,7 @@ namespace Fenvalix.MainApp
                     {
                         if (mediaLinkModel.Media.MEDIAID == doc.DISPLAYONEDIT)
                         {
-                            ShowMediaItemMessage msg2 = new ShowMediaItemMessage() { OwnerType = EMediaOwnerType.Source, MediaItemVM = mediaLinkModel };
+                            ShowMediaItemMessage msg2 = new ShowMediaItemMessage() { OwnerType = EMediaOwnerType.SOURCE, MediaItemVM = mediaLinkModel };
 
                             Messenger.Default.Send(msg2);
                             recFound = true;
@@ -798,7 +798,7 @@ namespace Fenvalix.MainApp
                         return;
                     else
                     {
-                        ViewerActionMessage msg3 = new ViewerActionMessage() { EditorType = EMediaOwnerType.Source, ViewerAction = EViewerActions.CollapseAll };
+                        ViewerActionMessage msg3 = new ViewerActionMessage() { EditorType = EMediaOwnerType.SOURCE, ViewerAction = EViewerActions.HideViewer };
                         Messenger.Default.Send(msg3);
                         return;
                     }
@@ -807,7 +807,7 @@ namespace Fenvalix.MainApp
             }
 
             //if there is no doc, or no record 
-            ViewerActionMessage msg4 = new ViewerActionMessage() { EditorType = EMediaOwnerType.Source, ViewerAction = EViewerActions.CollapseAll };
+            ViewerActionMessage msg4 = new ViewerActionMessage() { EditorType = EMediaOwnerType.SOURCE, ViewerAction = EViewerActions.HideViewer };
             Messenger.Default.Send(msg4);
         }
 
@@ -831,7 +831,7 @@ namespace Fenvalix.MainApp
 
         public void OpenSource(long? templateCode, long? sourceID = null)
         {
-            LogUtil.Log(String.Format("Opening Source... TC: {0}  SrcID: {1}", templateCode.GetValueOrDefault().ToString(), sourceID.GetValueOrDefault().ToString()), ELogPriority.Debug, null);
+            LogUtil.Log(String.Format("Opening Source... TC: {0}  SrcID: {1}", templateCode.GetValueOrDefault().ToString(), sourceID.GetValueOrDefault().ToString()), ELogPriority.Information, null);
             
             _EditorActive = true;
             // A missing ID is stored as -1. The save uses this value to tell listeners whether the
@@ -862,7 +862,7 @@ namespace Fenvalix.MainApp
 
             UpdateCommands();
 
-            LogUtil.Log("Opening Source...  Completed", ELogPriority.Debug, null);
+            LogUtil.Log("Opening Source...  Completed", ELogPriority.Information, null);
         }
 
         public void NewSourceFromCopy(long selectedSourceID)
@@ -874,7 +874,7 @@ namespace Fenvalix.MainApp
             {
                 _DataService.CreateNewCurrentSource(srcToCopyVM.SOURCETEMPLATECODE);
  
-                _DataService.TransferSourceContent(srcToCopyVM, SourceData, EEditorContext.SourceEditor);
+                _DataService.TransferSourceContent(srcToCopyVM, SourceData, EEditorContext.Source);
                
                 
                 SourceData.REPOSITORYID = srcToCopyVM.REPOSITORYID;
@@ -891,7 +891,7 @@ namespace Fenvalix.MainApp
                 RaisePropertyChanged("SourceRemarks");
 
                 UpdateCommands();
-                LogUtil.Log("Source Editor: Using Current Source", ELogPriority.Debug, null);
+                LogUtil.Log("Source Editor: Using Current Source", ELogPriority.Information, null);
             }  
         }
 
@@ -983,7 +983,7 @@ namespace Fenvalix.MainApp
 
             try
             {
-                LogUtil.Log(String.Format("SourceEditorViewModel {0}: Saving Document.", _SrcEditVMGuid.ToString()), ELogPriority.Debug, null);
+                LogUtil.Log(String.Format("SourceEditorViewModel {0}: Saving Document.", _SrcEditVMGuid.ToString()), ELogPriority.Information, null);
 
                 Messenger.Default.Send("SAVING CURRENT SOURCE");
 
@@ -1003,7 +1003,7 @@ namespace Fenvalix.MainApp
                     Messenger.Default.Send("CLOSE SOURCE WINDOW");
 
                 // notify that record has new ID
-                RecordChangeMessage msg = new RecordChangeMessage() { ID = srcID, IsNew = ((this._OriginalID <=0) ? true : false), ScreenType = EClzScreenTypes.SourceEditor };
+                RecordChangeMessage msg = new RecordChangeMessage() { ID = srcID, IsNew = ((this._OriginalID <=0) ? true : false), ScreenType = EClzScreenTypes.Sources };
                 Messenger.Default.Send(msg);
 
             }
@@ -1047,7 +1047,7 @@ namespace Fenvalix.MainApp
                     bool result =
                         _DialogService.ShowYesNoMessage(
                             "Are you sure you want to cancel changes to this Source Record?", "Cancel Requested",
-                            MessageBoxButtonDefault.Button2, Owner: Application.Current.MainWindow);
+                            MessageBoxButtonDefault.Button2, ownerWindow: Application.Current.MainWindow);
                     if (!result)
                     {
                         _CommandInProgress = false;
@@ -1056,7 +1056,7 @@ namespace Fenvalix.MainApp
                     }
                 }
 
-                LogUtil.Log(String.Format("SourceEditorViewModel {0}: Cancel Source.", _SrcEditVMGuid.ToString()), ELogPriority.Debug, null);
+                LogUtil.Log(String.Format("SourceEditorViewModel {0}: Cancel Source.", _SrcEditVMGuid.ToString()), ELogPriority.Information, null);
 
                 Messenger.Default.Send(new UserMessage() { Message = "Source editing cancelled by user." });
 
@@ -1114,7 +1114,7 @@ namespace Fenvalix.MainApp
                     RecordSelections = sourceSelections.ToArray(), 
                     ReportID = null,
                     EnableSelections = false,
-                    ReportType = EReportTypes.Source,
+                    ReportType = EReportTypes.Record,
                     ReportTemplateGroup = 222189724222748428,
                     SpecialTemplateGroup = 0,
                     ApplyFilter = false,
@@ -1154,7 +1154,7 @@ namespace Fenvalix.MainApp
             {
                 Messenger.Default.Send(new PrintRecordMessage()
                 {
-                    EditorContext = EEditorContext.SourceEditor,
+                    EditorContext = EEditorContext.Source,
                     ItemName = String.IsNullOrEmpty(this._DataService.GetCurrentSource().SOURCELABEL) ? this._DataService.GetCurrentSource().SOURCETITLE : this._DataService.GetCurrentSource().SOURCELABEL,
                     PrintRecord = false,
                     ExportToExcel = true,
@@ -1414,7 +1414,7 @@ namespace Fenvalix.MainApp
 
             if (String.IsNullOrEmpty(CustomColumns))
             {
-                LogUtil.Log("Blank custom columns string for Information Records List", ELogPriority.Debug);
+                LogUtil.Log("Blank custom columns string for Information Records List", ELogPriority.Information);
                 // there are no columns, so there is nothing to do here.
                 return;
             }
@@ -1677,7 +1677,7 @@ namespace Fenvalix.MainApp
                         InfoTypeCode = 77446507955593618,
                         NewValue = SourceData.QUICKURL,
                         ApprovalMessageFormat = reposURLMsg,
-                        EditContext = EEditorContext.SourceEditor
+                        EditContext = EEditorContext.Source
                     };
                     Messenger.Default.Send(msg);
                 }
@@ -1687,7 +1687,7 @@ namespace Fenvalix.MainApp
 
         private void AddLinkToExistingDocument(AddLinkDocumentMessage obj)
         {
-            if (obj.EditorContext != EEditorContext.SourceEditor)
+            if (obj.EditorContext != EEditorContext.Source)
                 return;
 
 
@@ -1800,7 +1800,7 @@ namespace Fenvalix.MainApp
                     }
                     else
                     {
-                        _DataService.SaveSourceModel(_DataService.GetCurrentSource(), EEditorContext.SourceEditor);
+                        _DataService.SaveSourceModel(_DataService.GetCurrentSource(), EEditorContext.Source);
                         _DataService.GetCurrentSource().SOURCEID = _DataService.GetCurrentSource().SOURCEID;
                         _DataService.GetCurrentSource().REPOSITORYID = _DataService.GetCurrentSource().REPOSITORYID;
                         
@@ -1864,7 +1864,7 @@ namespace Fenvalix.MainApp
                     }
                     else
                     {
-                        _DataService.SaveSourceModel(_DataService.GetCurrentSource(), EEditorContext.SourceEditor);
+                        _DataService.SaveSourceModel(_DataService.GetCurrentSource(), EEditorContext.Source);
                         _DataService.GetCurrentSource().SOURCEID = _DataService.GetCurrentSource().SOURCEID;
                         _DataService.GetCurrentSource().REPOSITORYID = _DataService.GetCurrentSource().REPOSITORYID;
 
@@ -1937,14 +1937,14 @@ namespace Fenvalix.MainApp
 
                     if (!(_DataService.GetCurrentSource().SOURCEID == -1 && String.IsNullOrEmpty(_DataService.GetCurrentSource().SOURCELABEL) && String.IsNullOrEmpty(_DataService.GetCurrentSource().SOURCETITLE)))
                     {
-                        _DataService.SaveSourceModel(_DataService.GetCurrentSource(), EEditorContext.SourceEditor);
+                        _DataService.SaveSourceModel(_DataService.GetCurrentSource(), EEditorContext.Source);
                         _DataService.GetCurrentSource().SOURCEID = _DataService.GetCurrentSource().SOURCEID;
                         _DataService.GetCurrentSource().REPOSITORYID = _DataService.GetCurrentSource().REPOSITORYID;
                     }
                 }
 
                 // open the document selector to choose from existing docs
-                DocumentSelectorView docSelect = new DocumentSelectorView(EEditorContext.SourceEditor); 
+                DocumentSelectorView docSelect = new DocumentSelectorView(EEditorContext.Source); 
                 docSelect.Owner = Application.Current.MainWindow;
                 docSelect.SubjTabType = EChildListTabType.ConReconDocs;
                 AnimatedWindowPositionHelpher.EnsureWindowIsVisibleWithAnimation(docSelect);
@@ -1987,7 +1987,7 @@ namespace Fenvalix.MainApp
         {
             Messenger.Default.Send(new BestFitColumnsMessage()
             {
-                ListType = EListControlTypes.DynamicGrid,
+                ListType = EListControlTypes.Grid,
                 ChildListType = EChildListTabType.ConReconDocs,
                 BestFitAllColumns = true
             });
@@ -2091,16 +2091,16 @@ namespace Fenvalix.MainApp
 
                 if (linkedDocs.Count > 1)
                 {
-                    EApplySourceChange resp = _DialogService.ShowSourceChangeDialog(linkedDocs, EEditorContext.SourceEditor);
+                    EApplySourceChange resp = _DialogService.ShowSourceChangeDialog(linkedDocs, EEditorContext.Source);
 
                     switch (resp)
                     {
-                        case EApplySourceChange.CancelChange:
+                        case EApplySourceChange.Cancel:
                             // don't do anything
                             break;
-                        case EApplySourceChange.ApplyChange:
+                        case EApplySourceChange.All:
                             return true;
-                        case EApplySourceChange.CreateNew:
+                        case EApplySourceChange.Current_Doc:
                             //reset the label for a new source record.
                             src.SOURCEID = -1;
                             foreach (var item in src.SourceContentRecs)
@@ -2140,9 +2140,9 @@ namespace Fenvalix.MainApp
                     // holds the new code, set by the setter before this call, so it is passed back
                     // in. An editor refresh is then broadcast so the screen rebuilds for the new
                     // layout.
-                    src = _DataService.ChangeSourceType(src.SOURCETEMPLATECODE, src, EEditorContext.SourceEditor);  // re-set the type code, delete the content and create new content.
+                    src = _DataService.ChangeSourceType(src.SOURCETEMPLATECODE, src, EEditorContext.Source);  // re-set the type code, delete the content and create new content.
 
-                    EditorRefreshMessage msg = new EditorRefreshMessage() { EditorContext = EEditorContext.SourceEditor };
+                    EditorRefreshMessage msg = new EditorRefreshMessage() { EditorContext = EEditorContext.Source };
                     Messenger.Default.Send(msg);
                 }
                 
@@ -2173,16 +2173,16 @@ namespace Fenvalix.MainApp
 
             if (linkedDocs.Count > 1)
             {
-                EApplySourceChange resp = _DialogService.ShowSourceChangeDialog(linkedDocs, EEditorContext.SourceEditor);
+                EApplySourceChange resp = _DialogService.ShowSourceChangeDialog(linkedDocs, EEditorContext.Source);
 
                 switch (resp)
                 {
-                    case EApplySourceChange.CancelChange:
+                    case EApplySourceChange.Cancel:
                         // don't do anything
                         break;
-                    case EApplySourceChange.ApplyChange:
+                    case EApplySourceChange.All:
                         return true;
-                    case EApplySourceChange.CreateNew:
+                    case EApplySourceChange.Current_Doc:
                         //reset the label for a new source record.
                         src.SOURCEID = -1;
                         foreach (var item in src.SourceContentRecs)

@@ -41,13 +41,13 @@ namespace Fenvalix.MainApp {
 		public SOURCEVM SourceData {
 			get {
 				switch(EditorContext) {					
-					case EEditorContext.DOCUMENT:
+					case EEditorContext.Document:
 						if (_DataService.GetCurrentDocument() != null) { 
 							return _DataService.GetCurrentDocument().SOURCE;
 						} else {
 							return null;
 						}
-					case EEditorContext.RESEARCHTASK:
+					case EEditorContext.Task:
 						if (_DataService.GetCurrentResearchTask() != null) {
 							return _DataService.GetCurrentResearchTask().Source;							
 						} else {
@@ -59,12 +59,12 @@ namespace Fenvalix.MainApp {
 			}
 			set {
 				switch (EditorContext) {					
-					case EEditorContext.DOCUMENT:
+					case EEditorContext.Document:
 						if (_DataService.GetCurrentDocument() != null) { 
 							_DataService.GetCurrentDocument().SOURCE = value;
 						}
 						break;
-					case EEditorContext.RESEARCHTASK:
+					case EEditorContext.Task:
 						if (_DataService.GetCurrentResearchTask() != null) {
 							_DataService.GetCurrentResearchTask().Source = value;							
 						}
@@ -89,13 +89,13 @@ namespace Fenvalix.MainApp {
 		public long? SourceID {
 			get {
 				switch (EditorContext) {					
-					case EEditorContext.DOCUMENT:
+					case EEditorContext.Document:
 						if (_DataService.GetCurrentDocument() != null) { 
 								return _DataService.GetCurrentDocument().SOURCEID;
 						} else {
 							return null;
 						}
-					case EEditorContext.RESEARCHTASK:
+					case EEditorContext.Task:
 						if (_DataService.GetCurrentResearchTask() != null) {
 							return _DataService.GetCurrentResearchTask().SOURCEID;							
 						} else {
@@ -107,11 +107,11 @@ namespace Fenvalix.MainApp {
 			}
 			set {
 				switch (EditorContext) {
-					case EEditorContext.DOCUMENT:
+					case EEditorContext.Document:
 						_SourceID = value;
 						_DataService.GetCurrentDocument().SOURCEID = value;
 						break;
-					case EEditorContext.RESEARCHTASK:
+					case EEditorContext.Task:
 						_SourceID = value;
 						_DataService.GetCurrentResearchTask().SOURCEID = value;
 						break;					
@@ -130,13 +130,13 @@ namespace Fenvalix.MainApp {
 			get {
 				switch (EditorContext) {
 				
-					case EEditorContext.DOCUMENT:
+					case EEditorContext.Document:
 						if (_DataService.GetCurrentDocument() != null) { 
 							return _DataService.GetCurrentDocument().LastSourceIDUsed;
 						} else {
 							return null;
 						}
-					case EEditorContext.RESEARCHTASK:
+					case EEditorContext.Task:
 						return null; 
 					default:
 						return _SourceID;
@@ -163,7 +163,7 @@ namespace Fenvalix.MainApp {
 				_EditorContext = value;
 				switch (_EditorContext) {
 					
-					case EEditorContext.RESEARCHTASK:
+					case EEditorContext.Task:
 						_PanelCaption = "Default Source and Repository for information records under this task.";
 						break;
 					default:
@@ -196,13 +196,13 @@ namespace Fenvalix.MainApp {
 			get {
 				switch (EditorContext) { 
 				
-					case EEditorContext.DOCUMENT:
+					case EEditorContext.Document:
 						if (_DataService.GetCurrentDocument() != null) {
 							return true;
 						} else {
 							return false;
 						}
-					case EEditorContext.RESEARCHTASK:
+					case EEditorContext.Task:
 						if (_DataService.GetCurrentResearchTask() != null) {
 							return true;
 						} else {
@@ -495,7 +495,7 @@ namespace Fenvalix.MainApp {
 
 		public bool IsInfoRecEditor {
 			get {
-				return _EditorContext == EEditorContext.DOCUMENT;
+				return _EditorContext == EEditorContext.Document;
 			}
 		}
 
@@ -533,15 +533,15 @@ namespace Fenvalix.MainApp {
 			get {
 				if(SelectedSourceMedia != null) {
 					switch((EMediaType) SelectedSourceMedia.Media.MEDIATYPE) {
-						case EMediaType.IMAGE:
+						case EMediaType.Picture:
 							return _ConfigService.GetOptions().UseFenvalixImageViewer;
 						case EMediaType.URL:
 							return true;									
 						case EMediaType.PDF:
 							return _ConfigService.GetOptions().UseFenvalixPdfViewer;
-						case EMediaType.TEXT:
+						case EMediaType.Text:
 							return _ConfigService.GetOptions().UseFenvalixTextViewer;
-						case EMediaType.SPREADSHEET:
+						case EMediaType.EXCEL:
 							return _ConfigService.GetOptions().UseFenvalixSpreadsheetViewer;
 						default:
 							return true;
@@ -749,7 +749,7 @@ namespace Fenvalix.MainApp {
 		/// loaded.
 		/// </summary>
 		public void SetInitialSource(SetInitialSourceMessage obj) {
-			if(_EditorContext == EEditorContext.DOCUMENT) { 
+			if(_EditorContext == EEditorContext.Document) { 
 				_InitialSource = obj;
 			}
 		}
@@ -854,7 +854,7 @@ namespace Fenvalix.MainApp {
 							"Deletion of Previous Source",
 							MessageBoxButtonDefault.No,
 							null) == true) {
-							_DataService.AddActivity(EActivityAction.Delete, SourceData);
+							_DataService.AddActivity(EActivityAction.Deleted, SourceData);
 							_DataService.DeleteSource(SourceData.SOURCEID, EditorContext);
 							// Set after a deletion so ReplaceSource reloads the sources list and
 							// the deleted source drops out of it.
@@ -1041,7 +1041,7 @@ namespace Fenvalix.MainApp {
 		private void ReplaceSource(SOURCEVM newSourceVM, bool refreshSourcesList) {
 			SourceData = newSourceVM;
 			SourceID = newSourceVM.SOURCEID;
-			if (EditorContext == EEditorContext.RESEARCHTASK && _DataService.GetCurrentResearchTask() != null) {
+			if (EditorContext == EEditorContext.Task && _DataService.GetCurrentResearchTask() != null) {
 				//Need to update the displayed values in the research task pane
 				_DataService.GetCurrentResearchTask().RepositoryName = SourceData.Repository.REPOSITORYNAME;
 				_DataService.GetCurrentResearchTask().SourceName = SourceData.SOURCELABEL;
@@ -1302,7 +1302,7 @@ namespace Fenvalix.MainApp {
 				// With no source yet, a blank new source of the current type is created.
 				SourceData = _DataService.GetSource(-1, _selectedSrcTemplateCode, EditorContext);
 			}
-			if (EditorContext == EEditorContext.DOCUMENT) {
+			if (EditorContext == EEditorContext.Document) {
 				// These template codes are the only record types that show the primary control.
 				PrimaryVisibility = (obj.TemplateCode == 50922030588982680 || obj.TemplateCode == 50922030588526043 || obj.TemplateCode == 50922030589897915);
 			} else {
@@ -1369,12 +1369,12 @@ namespace Fenvalix.MainApp {
 		/// instance keeps its data.
 		/// </summary>
 		private void MsgMonitor(string msg) {
-			if (msg == "DOCUMENT CLOSING"  && EditorContext == EEditorContext.DOCUMENT) {
+			if (msg == "DOCUMENT CLOSING"  && EditorContext == EEditorContext.Document) {
 				UpdateCommands();
 				_InitialSource = null;
 				_SourceData = null;
 				_ChangeSelectionMade = false;
-			} else if (msg == "ACTIVITY CLOSING" && EditorContext == EEditorContext.RESEARCHTASK) {
+			} else if (msg == "ACTIVITY CLOSING" && EditorContext == EEditorContext.Task) {
 				UpdateCommands();
 				_InitialSource = null;
 				_SourceData = null;

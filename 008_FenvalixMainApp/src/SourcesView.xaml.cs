@@ -46,7 +46,7 @@ namespace Fenvalix.MainApp
 
 		private void SelectTreeItem(SelectNavTreeItemMessage msg)
 		{
-			if (msg.ScreenType == EClzScreenTypes.Source)
+			if (msg.ScreenType == EClzScreenTypes.Sources)
 			{
 				SrcNavTree.SelectedItem = msg.SelectItem;
 				if (SrcNavTree.SelectedItem == null)
@@ -90,7 +90,7 @@ namespace Fenvalix.MainApp
 		{
 			// Only a visible Source screen reacts, so hidden instances ignore record changes meant
 			// for other screens.
-			if (IsVisible && obj.ScreenType == EClzScreenTypes.Source)
+			if (IsVisible && obj.ScreenType == EClzScreenTypes.Sources)
 			{
 				// Selection is queued at Input priority so it runs after the list has taken the
 				// changed record; the message may arrive off the UI thread.
@@ -125,7 +125,7 @@ namespace Fenvalix.MainApp
 
 		private void ExportToExcel(ExcelExportMessage message)
 		{
-			if (message.ScreenType == EClzScreenTypes.Source)
+			if (message.ScreenType == EClzScreenTypes.Sources)
 			{
 				// The grid export needs at least one supported view and the tree export at least
 				// two, because each reads a fixed index of SupportedViews.

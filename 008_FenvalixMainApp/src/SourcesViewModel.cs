@@ -42,8 +42,8 @@ namespace Fenvalix.MainApp
 		{
 			// These three values set up the base class for sources: the screen type, the
 			// navigation tree class, and the tree title.
-			_ThisViewDataType = EClzScreenTypes.SOURCE;
-			NavClass = ENavigation_Class.SourceType;
+			_ThisViewDataType = EClzScreenTypes.Sources;
+			NavClass = ENavigation_Class.ncSource;
 			NavTreeTitle = "Source Types";
 			// The copy command's CanExecute depends on the current selection, so it must be
 			// re-queried whenever the selection changes.
@@ -77,7 +77,7 @@ namespace Fenvalix.MainApp
 				{
 					switch (_CurrentListType)
 					{
-						case EListControlTypes.GRID:
+						case EListControlTypes.Grid:
 							// The current selection is kept if there is one. Otherwise the
 							// surviving record is looked up in the grid list so its template code
 							// is available for the edit request.
@@ -99,7 +99,7 @@ namespace Fenvalix.MainApp
 								{
 									Messenger.Default.Send(new EditRecordRequestMessage()
 									{
-										RecordClass = EOverlayScreenType.SOURCE,
+										RecordClass = EOverlayScreenType.Source,
 										RecordID = mwView.RecordID,
 										RecordType = SelectedGridItem.SOURCETEMPLATECODE,
 										IsNewItem = false
@@ -107,7 +107,7 @@ namespace Fenvalix.MainApp
 								}
 							}
 							break;
-						case EListControlTypes.COMPOSITE:
+						case EListControlTypes.Tree:
 							if (SelectedCompItem == null)
 							{
 								foreach (SourceListItemModel src in GridItemsSet)
@@ -129,7 +129,7 @@ namespace Fenvalix.MainApp
 								{
 									Messenger.Default.Send(new EditRecordRequestMessage()
 									{
-										RecordClass = EOverlayScreenType.SOURCE,
+										RecordClass = EOverlayScreenType.Source,
 										RecordID = mwView.RecordID,
 										RecordType = ((SourceListItemModel)SelectedCompItem).SOURCETEMPLATECODE,
 										IsNewItem = false
@@ -155,7 +155,7 @@ namespace Fenvalix.MainApp
 		{
 			List<long> mergeItems = new List<long>();
 			long? templateID = null;
-			ENavigation_Class navClass = ENavigation_Class.Unknown;
+			ENavigation_Class navClass = ENavigation_Class.ncHome;
 
 			foreach (object o in items)
 			{
@@ -166,19 +166,19 @@ namespace Fenvalix.MainApp
 				{
 					templateID = ((DocListItemModel)o).TEMPLATECODE;
 					mergeItems.Add(((DocListItemModel)o).DOCUMENTID);
-					navClass = ENavigation_Class.DocumentType;
+					navClass = ENavigation_Class.ncDocument;
 				}
 				else if (SelectedCompItems[0].GetType() == typeof(SubjListItemModel))
 				{
 					templateID = ((SubjListItemModel)o).SUBJECTTYPE;
 					mergeItems.Add(((SubjListItemModel)o).SUBJECTID);
-					navClass = ENavigation_Class.SubjectType;
+					navClass = ENavigation_Class.ncSubject;
 				}
 				else if (SelectedCompItems[0].GetType() == typeof(SourceListItemModel))
 				{
 					templateID = ((SourceListItemModel)o).SOURCETEMPLATECODE;
 					mergeItems.Add(((SourceListItemModel)o).SOURCEID);
-					navClass = ENavigation_Class.SourceType;
+					navClass = ENavigation_Class.ncSource;
 				}
 				else if (SelectedCompItems[0].GetType() == typeof(ReposListItemModel))
 				{
@@ -186,13 +186,13 @@ namespace Fenvalix.MainApp
 					// switch below has no repository case, so no edit request is sent after a
 					// repository merge.
 					mergeItems.Add(((ReposListItemModel)o).REPOSITORYID);
-					navClass = ENavigation_Class.ReposType;
+					navClass = ENavigation_Class.ncRepository;
 				}
 			}
 
 			// When the first item is none of the four known list types, the method returns before
 			// any merge dialog is created.
-			if (navClass == ENavigation_Class.Unknown)
+			if (navClass == ENavigation_Class.ncHome)
 			{
 				return;
 			}
@@ -208,35 +208,35 @@ namespace Fenvalix.MainApp
 				{
 					switch (navClass)
 					{
-						case ENavigation_Class.DocumentType:
+						case ENavigation_Class.ncDocument:
 							SelectedGridItem = null;
 
 							if (mwView.DisplayRecord)
 							{
 								Messenger.Default.Send(new EditRecordRequestMessage()
 								{
-									RecordClass = EOverlayScreenType.DOCUMENT,
+									RecordClass = EOverlayScreenType.Document,
 									RecordID = mwView.RecordID,
 									RecordType = templateID,
 									IsNewItem = false
 								});
 							}
 							break;
-						case ENavigation_Class.SubjectType:
+						case ENavigation_Class.ncSubject:
 							SelectedGridItem = null;
 
 							if (mwView.DisplayRecord)
 							{
 								Messenger.Default.Send(new EditRecordRequestMessage()
 								{
-									RecordClass = EOverlayScreenType.SUBJECT,
+									RecordClass = EOverlayScreenType.Subject,
 									RecordID = mwView.RecordID,
 									RecordType = templateID,
 									IsNewItem = false
 								});
 							}
 							break;
-						case ENavigation_Class.SourceType:
+						case ENavigation_Class.ncSource:
 							// After the merge only the surviving record ID is known. The matching
 							// row is looked up so its template code can go with the edit request.
 							// This only finds the row if the grid list still holds it at this
@@ -256,7 +256,7 @@ namespace Fenvalix.MainApp
 								{
 									Messenger.Default.Send(new EditRecordRequestMessage()
 									{
-										RecordClass = EOverlayScreenType.SOURCE,
+										RecordClass = EOverlayScreenType.Source,
 										RecordID = mwView.RecordID,
 										RecordType = SelectedGridItem.SOURCETEMPLATECODE,
 										IsNewItem = false
@@ -270,15 +270,15 @@ namespace Fenvalix.MainApp
 					// navClass is the kind of record that was merged, while NavClass is this
 					// screen's own kind. A list is refreshed if it matches either one, so both the
 					// screen showing the merged records and the screen that owns them reload.
-					if ((navClass == ENavigation_Class.DocumentType) || (NavClass == ENavigation_Class.DocumentType))
+					if ((navClass == ENavigation_Class.ncDocument) || (NavClass == ENavigation_Class.ncDocument))
 					{
 						Messenger.Default.Send("REFRESH THE DOCUMENTS LIST");
 					}
-					if ((navClass == ENavigation_Class.SubjectType) || (NavClass == ENavigation_Class.SubjectType))
+					if ((navClass == ENavigation_Class.ncSubject) || (NavClass == ENavigation_Class.ncSubject))
 					{
 						Messenger.Default.Send("REFRESH THE SUBJECTS LIST");
 					}
-					if ((navClass == ENavigation_Class.SourceType) || (NavClass == ENavigation_Class.SourceType))
+					if ((navClass == ENavigation_Class.ncSource) || (NavClass == ENavigation_Class.ncSource))
 					{
 						Messenger.Default.Send("REFRESH THE SOURCES LIST");
 					}
@@ -296,7 +296,7 @@ namespace Fenvalix.MainApp
 
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.GRID:
+				case EListControlTypes.Grid:
 					if (SelectedGridItems == null)
 					{
 						return;
@@ -315,12 +315,12 @@ namespace Fenvalix.MainApp
 						RecordSelections = selections.ToArray(),
 						ReportID = null,
 						EnableSelections = true,
-						ReportType = EReportTypes.BOARDQUILT,
+						ReportType = EReportTypes.Special,
 						ReportTemplateGroup = 222189724222748428L,
 						ApplyFilter = _FilterActive
 					});
 					break;
-				case EListControlTypes.COMPOSITE:
+				case EListControlTypes.Tree:
 					if (SelectedCompItems == null)
 					{
 						return;
@@ -342,7 +342,7 @@ namespace Fenvalix.MainApp
 						case EListModelType.Ancestor:
 							templateGroup = 222189724222748428L;
 							break;
-						case EListModelType.Document:
+						case EListModelType.document:
 							templateGroup = 222189675071699035L;
 							break;
 						case EListModelType.Media:
@@ -351,15 +351,15 @@ namespace Fenvalix.MainApp
 						case EListModelType.Places:
 							templateGroup = 222188855211987091L;
 							break;
-						case EListModelType.Repository:
+						case EListModelType.repos:
 							templateGroup = 222188919774534357L;
 							break;
-						case EListModelType.ToDo:
+						case EListModelType.task:
 							templateGroup = 222189144048679426L;
 							break;
 						case EListModelType.People:
 							break;
-						case EListModelType.Source:
+						case EListModelType.source:
 							break;
 						case EListModelType.Information:
 							break;
@@ -376,7 +376,7 @@ namespace Fenvalix.MainApp
 						RecordSelections = selections.ToArray(),
 						ReportID = null,
 						EnableSelections = true,
-						ReportType = EReportTypes.BOARDQUILT,
+						ReportType = EReportTypes.Special,
 						ReportTemplateGroup = templateGroup,
 						ApplyFilter = _FilterActive
 					});
@@ -393,30 +393,30 @@ namespace Fenvalix.MainApp
 
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.GRID:
+				case EListControlTypes.Grid:
 					if (SelectedGridItem != null)
 					{
 						_currentRecord = SelectedGridItem.SOURCEID;
-						_CurrentsDataRecordType = EDataRecordTypes.SOURCE;
+						_CurrentsDataRecordType = EDataRecordTypes.Source;
 					}
 					break;
-				case EListControlTypes.COMPOSITE:
+				case EListControlTypes.Tree:
 					if (SelectedCompItem != null)
 					{
 						if (SelectedCompItem.GetType() == typeof(SourceListItemModel))
 						{
 							_currentRecord = ((SourceListItemModel)SelectedCompItem).SOURCEID;
-							_CurrentsDataRecordType = EDataRecordTypes.SOURCE;
+							_CurrentsDataRecordType = EDataRecordTypes.Source;
 						}
 						else if (SelectedCompItem.GetType() == typeof(DocListItemModel))
 						{
 							_currentRecord = SelectedCompItem.ID;
-							_CurrentsDataRecordType = EDataRecordTypes.DOCUMENT;
+							_CurrentsDataRecordType = EDataRecordTypes.InfoRecord;
 						}
 						else if (SelectedCompItem.GetType() == typeof(SubjListItemModel))
 						{
 							_currentRecord = SelectedCompItem.ID;
-							_CurrentsDataRecordType = EDataRecordTypes.SUBJECT;
+							_CurrentsDataRecordType = EDataRecordTypes.Subject;
 						}
 					}
 					break;
@@ -595,7 +595,7 @@ namespace Fenvalix.MainApp
 		{
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.GRID:
+				case EListControlTypes.Grid:
 					if (SelectedGridItem != null)
 					{
 						// SelectedGridItem can be set while several rows are selected, so the
@@ -608,7 +608,7 @@ namespace Fenvalix.MainApp
 
 						Messenger.Default.Send(new ExportRecordRequestMessage()
 						{
-							RecordClass = EOverlayScreenType.SOURCE,
+							RecordClass = EOverlayScreenType.Source,
 							RecordID = SelectedGridItem.SOURCEID,
 							RecordType = SelectedGridItem.SOURCETEMPLATECODE,
 							LastExport = SelectedGridItem.ExportDate,
@@ -616,7 +616,7 @@ namespace Fenvalix.MainApp
 						});
 					}
 					break;
-				case EListControlTypes.COMPOSITE:
+				case EListControlTypes.Tree:
 					if (SelectedCompItem != null)
 					{
 						if (SelectedCompItems.Count > 1)
@@ -629,7 +629,7 @@ namespace Fenvalix.MainApp
 						{
 							Messenger.Default.Send(new ExportRecordRequestMessage()
 							{
-								RecordClass = EOverlayScreenType.SOURCE,
+								RecordClass = EOverlayScreenType.Source,
 								RecordID = SelectedCompItem.ID,
 								RecordType = ((SourceListItemModel)SelectedCompItem).SOURCETEMPLATECODE,
 								LastExport = ((SourceListItemModel)SelectedCompItem).ExportDate,
@@ -641,7 +641,7 @@ namespace Fenvalix.MainApp
 						{
 							Messenger.Default.Send(new ExportRecordRequestMessage()
 							{
-								RecordClass = EOverlayScreenType.DOCUMENT,
+								RecordClass = EOverlayScreenType.Document,
 								RecordID = SelectedCompItem.ID,
 								RecordType = ((DocListItemModel)SelectedCompItem).TEMPLATECODE,
 								LastExport = ((DocListItemModel)SelectedCompItem).ExportDate,
@@ -657,7 +657,7 @@ namespace Fenvalix.MainApp
 							{
 								Messenger.Default.Send(new ExportRecordRequestMessage()
 								{
-									RecordClass = EOverlayScreenType.SUBJECT,
+									RecordClass = EOverlayScreenType.Subject,
 									RecordID = SelectedCompItem.ID,
 									RecordType = ((SubjListItemModel)SelectedCompItem).SUBJECTTYPE,
 									LastExport = ((SubjListItemModel)SelectedCompItem).ExportDate,
@@ -683,13 +683,13 @@ namespace Fenvalix.MainApp
 		{
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.GRID:
+				case EListControlTypes.Grid:
 					if ((SelectedGridItem != null) && (SelectedGridItem.SOURCEID > 0))
 					{
 						return true;
 					}
 					break;
-				case EListControlTypes.COMPOSITE:
+				case EListControlTypes.Tree:
 					if ((SelectedCompItem != null) && (SelectedCompItem.GetType() == typeof(SourceListItemModel) && (SelectedCompItem.ID > 0)))
 					{
 						return true;
@@ -703,21 +703,21 @@ namespace Fenvalix.MainApp
 		{
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.GRID:
+				case EListControlTypes.Grid:
 					// This relies on CanExecNewSrcCopyCmd having been checked, so the selection is
 					// not null and, in composite view, is a SourceListItemModel.
 					Messenger.Default.Send(new EditRecordRequestMessage()
 					{
-						RecordClass = EOverlayScreenType.SOURCE,
+						RecordClass = EOverlayScreenType.Source,
 						RecordID = SelectedGridItem.SOURCEID,
 						RecordType = SelectedGridItem.SOURCETEMPLATECODE,
 						IsNewCopy = true
 					});
 					break;
-				case EListControlTypes.COMPOSITE:
+				case EListControlTypes.Tree:
 					Messenger.Default.Send(new EditRecordRequestMessage()
 					{
-						RecordClass = EOverlayScreenType.SOURCE,
+						RecordClass = EOverlayScreenType.Source,
 						RecordID = SelectedCompItem.ID,
 						RecordType = ((SourceListItemModel)SelectedCompItem).SOURCETEMPLATECODE,
 						IsNewCopy = true
@@ -732,7 +732,7 @@ namespace Fenvalix.MainApp
 			// be null when this is called.
 			Messenger.Default.Send(new EditRecordRequestMessage()
 			{
-				RecordClass = EOverlayScreenType.SOURCE,
+				RecordClass = EOverlayScreenType.Source,
 				RecordID = null,
 				RecordType = SelectedTreeItem.ItemID,
 				IsNewItem = true
@@ -742,26 +742,26 @@ namespace Fenvalix.MainApp
 		{
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.GRID:
+				case EListControlTypes.Grid:
 					if (SelectedGridItem != null)
 					{
 						Messenger.Default.Send(new EditRecordRequestMessage()
 						{
-							RecordClass = EOverlayScreenType.SOURCE,
+							RecordClass = EOverlayScreenType.Source,
 							RecordID = SelectedGridItem.SOURCEID,
 							RecordType = SelectedGridItem.SOURCETEMPLATECODE,
 							IsNewItem = false
 						});
 					}
 					break;
-				case EListControlTypes.COMPOSITE:
+				case EListControlTypes.Tree:
 					if (SelectedCompItem != null)
 					{
 						if (SelectedCompItem.GetType() == typeof(SourceListItemModel))
 						{
 							Messenger.Default.Send(new EditRecordRequestMessage()
 							{
-								RecordClass = EOverlayScreenType.SOURCE,
+								RecordClass = EOverlayScreenType.Source,
 								RecordID = SelectedCompItem.ID,
 								RecordType = ((SourceListItemModel)SelectedCompItem).SOURCETEMPLATECODE,
 								IsNewItem = false
@@ -772,7 +772,7 @@ namespace Fenvalix.MainApp
 						{
 							Messenger.Default.Send(new EditRecordRequestMessage()
 							{
-								RecordClass = EOverlayScreenType.DOCUMENT,
+								RecordClass = EOverlayScreenType.Document,
 								RecordID = SelectedCompItem.ID,
 								RecordType = ((DocListItemModel)SelectedCompItem).TEMPLATECODE,
 								IsNewItem = false
@@ -783,7 +783,7 @@ namespace Fenvalix.MainApp
 						{
 							Messenger.Default.Send(new EditRecordRequestMessage()
 							{
-								RecordClass = EOverlayScreenType.SUBJECT,
+								RecordClass = EOverlayScreenType.Subject,
 								RecordID = SelectedCompItem.ID,
 								RecordType = ((SubjListItemModel)SelectedCompItem).SUBJECTTYPE,
 								IsNewItem = false
@@ -863,7 +863,7 @@ namespace Fenvalix.MainApp
 						vm.ConflictsList.Add(new BulkEditConflictModel
 						{
 							ID = repoItem.ID,
-							NavClass = ENavigation_Class.SourceType,
+							NavClass = ENavigation_Class.ncSource,
 							OrigValue = repoItem.REPOSITORYNAME,
 							NewValue = repoName,
 							ItemPsn = i
@@ -923,12 +923,12 @@ namespace Fenvalix.MainApp
 
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.GRID:
+				case EListControlTypes.Grid:
 					// Only sources can be deleted from this screen. Documents or subjects selected
 					// in composite view become null here and are skipped without a message.
 					itemToDelete = item as SourceListItemModel;
 					break;
-				case EListControlTypes.COMPOSITE:
+				case EListControlTypes.Tree:
 					itemToDelete = item as SourceListItemModel;
 					break;
 			}
@@ -970,8 +970,8 @@ namespace Fenvalix.MainApp
 			if (confirmResult)
 			{
 				// The activity is logged before the delete, while the record still exists.
-				_DataService.AddActivity(EActivityAction.DELETE, itemToDelete);
-				_DataService.DeleteSource(itemToDelete.SOURCEID, EEditorContext.MAIN);
+				_DataService.AddActivity(EActivityAction.Deleted, itemToDelete);
+				_DataService.DeleteSource(itemToDelete.SOURCEID, EEditorContext.Document);
 			}
 		}
 		#endregion
@@ -1033,7 +1033,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 6,
 				Visible = true,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 0,
@@ -1050,7 +1050,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 0,
 				Visible = true,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 1,
@@ -1067,7 +1067,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 0,
 				Visible = true,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 2,
@@ -1084,7 +1084,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 0,
 				Visible = true,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 3,
@@ -1101,7 +1101,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 0,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 4,
@@ -1118,7 +1118,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 0,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 5,
@@ -1136,7 +1136,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 0,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 6,
@@ -1153,7 +1153,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 1,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 7,
@@ -1171,7 +1171,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 2,
 				SortComparerType = 0,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 8,
@@ -1189,7 +1189,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 7,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 9,
@@ -1207,7 +1207,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 0,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 10,
@@ -1224,7 +1224,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 0,
 				SortComparerType = 0,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 11,
@@ -1241,7 +1241,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 2,
 				SortComparerType = 0,
 				Visible = true,
-				CtrlType = EInfoControlType.RATING,
+				CtrlType = EInfoControlType.RatingStars,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 12,
@@ -1258,7 +1258,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 1,
 				SortComparerType = 5,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 13,
@@ -1275,7 +1275,7 @@ namespace Fenvalix.MainApp
 				ToolPanelConditionType = 1,
 				SortComparerType = 5,
 				Visible = false,
-				CtrlType = EInfoControlType.OTHER,
+				CtrlType = EInfoControlType.Undefined,
 				AllowEditing = false,
 				AllowSorting = true,
 				ColumnID = 14,

@@ -41,9 +41,9 @@ namespace Fenvalix.MainApp
                     // Exact type match: a subclass of InfoGridView or PlanningPanelView falls
                     // through to InfoWebPageTab.
                     if (Content.GetType() == typeof(InfoGridView))
-                        _ListControlType = EListControlTypes.InfoGrid;
+                        _ListControlType = EListControlTypes.Grid;
                     else if (Content.GetType() == typeof(PlanningPanelView))
-                        _ListControlType = EListControlTypes.PlanningGrid;
+                        _ListControlType = EListControlTypes.Grid;
                     else
                         _ListControlType = EListControlTypes.InfoWebPageTab;
                     RaisePropertyChanged("Content");

@@ -86,7 +86,7 @@ namespace Fenvalix.MainApp
 			set
 			{
 				_selectedSubjects = value;
-				OnParameterChanged("SelectedSubjects");
+				RaisePropertyChanged("SelectedSubjects");
 			}
 		}
 
@@ -289,7 +289,7 @@ namespace Fenvalix.MainApp
 			// Throws KeyNotFoundException when infoRecID was not gathered in SetupTimeline.
 			InfoRecCompareModel infoRecModel = FamilyInfoRecs[infoRecID];
 
-			if (displayType == EParentChild.Parental)
+			if (displayType == EParentChild.Parent)
 			{
 				int parentGroupCt = 0;
 
@@ -612,7 +612,7 @@ namespace Fenvalix.MainApp
 							{
 								if (target.SUBJECT1ID == subject.ID)
 								{
-									isParentChildRole = (target.PARENTCHILD == EParentChild.Parental);
+									isParentChildRole = (target.PARENTCHILD == EParentChild.Parent);
 								}
 								// Relatives not yet known are registered under the current
 								// subject's group, so they sort next to that subject. The subject
@@ -638,7 +638,7 @@ namespace Fenvalix.MainApp
 										InitialSubjectGroup = subjectGroup,
 										SelectedSubject = false,
 										SortBirthDate = string.IsNullOrEmpty(subj.EVENT1SORTDATE) ? 
-											(target.PARENTCHILD == EParentChild.Parental ? "00000000" : "99999999") : 
+											(target.PARENTCHILD == EParentChild.Parent ? "00000000" : "99999999") : 
 											subj.EVENT1SORTDATE
 									});
 								}
@@ -649,7 +649,7 @@ namespace Fenvalix.MainApp
 							{
 								SubjStringModel newModel = new SubjStringModel()
 								{
-									RoleStr = (target.PARENTCHILD == EParentChild.Parental) ? "P" : "C",
+									RoleStr = (target.PARENTCHILD == EParentChild.Parent) ? "P" : "C",
 									SubjID = (target.SUBJECT1ID ?? 0),
 									SelectedSubjectID = subject.SUBJECTID,
 									FamilyGroupID = family.ItemID

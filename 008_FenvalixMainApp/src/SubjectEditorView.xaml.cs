@@ -29,13 +29,13 @@ namespace Fenvalix.MainApp
         public SubjectEditorView()
         {
             SubjEditViewGUID = Guid.NewGuid();
-            LogUtil.Log($"SubjEditView {SubjEditViewGUID.ToString()} constructed.", ELogPriority.MESSAGE);
+            LogUtil.Log($"SubjEditView {SubjEditViewGUID.ToString()} constructed.", ELogPriority.Information);
             InitializeComponent();
 
             SubjectEditorViewModel vm = (SubjectEditorViewModel)this.DataContext;
             vm.Initialize();
 
-            _FenvalixMediaViewer = new MediaViewerView(EMediaOwnerType.SubjectEditor);
+            _FenvalixMediaViewer = new MediaViewerView(EMediaOwnerType.SUBJECT);
             ViewerHostGrid.Children.Add(_FenvalixMediaViewer);
 
             // At construction time the layout has not run, so ActualHeight is normally 0 here. The
@@ -47,7 +47,7 @@ namespace Fenvalix.MainApp
             Messenger.Default.Register<NavigateMessage>(this, action => ShowUserControl(action));
             Messenger.Default.Register<ViewerActionMessage>(this, ViewerActionMonitor);
 
-            _MediaPanel = new MediaPanel(EMediaOwnerType.SubjectEditor, true);
+            _MediaPanel = new MediaPanel(EMediaOwnerType.SUBJECT, true);
             mediaTabItem.Content = _MediaPanel;
 
             Typeface typeface = new Typeface(FontFamily, FontStyle, FontWeight, FontStretch);      // Default Typeface...
@@ -73,7 +73,7 @@ namespace Fenvalix.MainApp
 
             if (((SubjectEditorViewModel)this.DataContext).CurrentSubjectId == null)         // No id is a failure to open, apparently...
             {
-                LogUtil.Log("Subject edit requested, but no identification provided.", ELogPriority.WARNING);
+                LogUtil.Log("Subject edit requested, but no identification provided.", ELogPriority.Warning);
                 return;
             }
             else
@@ -92,7 +92,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private InfoGridView SetupInfoGridView(string headerStr, EChildListTabType childListType, int viewIdx)
         {
-            ((SubjectEditorViewModel)this.DataContext).SupportedViews[viewIdx].TabContentControl = new InfoGridView(EEditorContext.SubjectEditor);
+            ((SubjectEditorViewModel)this.DataContext).SupportedViews[viewIdx].TabContentControl = new InfoGridView(EEditorContext.Subject);
             InfoGridView view = (InfoGridView)((SubjectEditorViewModel)this.DataContext).SupportedViews[viewIdx].TabContentControl;
             view.DataContext = (SubjectEditorViewModel)this.DataContext;
             view.childInfoGrid.SetBinding(DevExpress.Xpf.Grid.DataControlBase.ItemsSourceProperty, ((SubjectEditorViewModel)this.DataContext).SupportedViews[viewIdx].ItemsBinding);
@@ -111,7 +111,7 @@ namespace Fenvalix.MainApp
         }
         private void SetupPlanningView(string headerStr, EChildListTabType childListType, int viewIdx)
         {
-            ((SubjectEditorViewModel)this.DataContext).SupportedViews[viewIdx].TabContentControl = new PlanningPanelView(EEditorContext.SubjectEditor);
+            ((SubjectEditorViewModel)this.DataContext).SupportedViews[viewIdx].TabContentControl = new PlanningPanelView(EEditorContext.Subject);
             PlanningPanelView view = (PlanningPanelView)((SubjectEditorViewModel)this.DataContext).SupportedViews[viewIdx].TabContentControl;
             view.MyScreenType = childListType;
             ((SubjectEditorViewModel)this.DataContext).SupportedViews[0].TabContentType = view.GetType();
@@ -135,109 +135,109 @@ namespace Fenvalix.MainApp
             {
                 case ESubjectType.Person:
                 case ESubjectType.Group:
-                    InfoGridView eventsView = SetupInfoGridView("Events", EChildListTabType.EventList, 0);
+                    InfoGridView eventsView = SetupInfoGridView("Events", EChildListTabType.Events, 0);
                     // The saved sorting is cleared so the event list always opens in ascending
                     // date order. If the date column is not found, the grid is left unsorted.
                     eventsView.childInfoGrid.SortInfo.Clear();
                     var eDateCol = eventsView.childInfoGrid.Columns["RowData.Row.TargetDATE"];
                     if (eDateCol != null)
                         eDateCol.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending;
-                    SetupInfoGridView("Family", EChildListTabType.FamilyList, 1);
-                    SetupInfoGridView("Generic Records", EChildListTabType.GenericDocsList, 3);
-                    SetupInfoGridView("Censuses", EChildListTabType.CensusList, 4);
-                    SetupInfoGridView("Civil Records", EChildListTabType.CivilList, 5);
+                    SetupInfoGridView("Family", EChildListTabType.Family, 1);
+                    SetupInfoGridView("Generic Records", EChildListTabType.Generic, 3);
+                    SetupInfoGridView("Censuses", EChildListTabType.Censuses, 4);
+                    SetupInfoGridView("Civil Records", EChildListTabType.Civil, 5);
                     SetupInfoGridView("Cultural/Religious", EChildListTabType.CulturalList, 6);
-                    SetupInfoGridView("Directories/Registers", EChildListTabType.DirectoryList, 7);
-                    SetupInfoGridView("Images/Recordings", EChildListTabType.ImagesList, 8);
-                    SetupInfoGridView("Land/Property", EChildListTabType.LandList, 9);
+                    SetupInfoGridView("Directories/Registers", EChildListTabType.Directories, 7);
+                    SetupInfoGridView("Images/Recordings", EChildListTabType.Images, 8);
+                    SetupInfoGridView("Land/Property", EChildListTabType.Land, 9);
                     SetupInfoGridView("News/Articles", EChildListTabType.LegalList, 10);
                     SetupInfoGridView("Personal Comms.", EChildListTabType.PersonalList, 11);
-                    SetupInfoGridView("External Links", EChildListTabType.ExternalLinkList, 12);
-                    SetupPlanningView("Research Objectives", EChildListTabType.ResearchPlanList, 13);
+                    SetupInfoGridView("External Links", EChildListTabType.Links, 12);
+                    SetupPlanningView("Research Objectives", EChildListTabType.Planning, 13);
                     break;
                 case ESubjectType.Place:
-                    InfoGridView placeEventsView = SetupInfoGridView("Events", EChildListTabType.EventList, 0);
+                    InfoGridView placeEventsView = SetupInfoGridView("Events", EChildListTabType.Events, 0);
                     placeEventsView.childInfoGrid.SortInfo.Clear();
                     var placeEDateCol = placeEventsView.childInfoGrid.Columns["RowData.Row.TargetDATE"];
                     if (placeEDateCol != null)
                         placeEDateCol.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending;
-                    SetupInfoGridView("Generic Records", EChildListTabType.GenericDocsList, 2);
-                    SetupInfoGridView("Censuses", EChildListTabType.CensusList, 3);
-                    SetupInfoGridView("Civil Records", EChildListTabType.CivilList, 4);
+                    SetupInfoGridView("Generic Records", EChildListTabType.Generic, 2);
+                    SetupInfoGridView("Censuses", EChildListTabType.Censuses, 3);
+                    SetupInfoGridView("Civil Records", EChildListTabType.Civil, 4);
                     SetupInfoGridView("Cultural/Religious", EChildListTabType.CulturalList, 5);
-                    SetupInfoGridView("Directories/Registers", EChildListTabType.DirectoryList, 6);
-                    SetupInfoGridView("Images/Recordings", EChildListTabType.ImagesList, 7);
-                    SetupInfoGridView("Land/Property", EChildListTabType.LandList, 8);
+                    SetupInfoGridView("Directories/Registers", EChildListTabType.Directories, 6);
+                    SetupInfoGridView("Images/Recordings", EChildListTabType.Images, 7);
+                    SetupInfoGridView("Land/Property", EChildListTabType.Land, 8);
                     SetupInfoGridView("News/Articles", EChildListTabType.LegalList, 9);
                     SetupInfoGridView("Personal Comms.", EChildListTabType.PersonalList, 11);
-                    SetupPlanningView("Research Objectives", EChildListTabType.ResearchPlanList, 12);
+                    SetupPlanningView("Research Objectives", EChildListTabType.Planning, 12);
                     break;
                 case ESubjectType.Event:
-                    InfoGridView tEventsView = SetupInfoGridView("Events", EChildListTabType.EventList, 0);
+                    InfoGridView tEventsView = SetupInfoGridView("Events", EChildListTabType.Events, 0);
                     tEventsView.childInfoGrid.SortInfo.Clear();
                     var tEDateCol = tEventsView.childInfoGrid.Columns["RowData.Row.TargetDATE"];
                     if (tEDateCol != null)
                         tEDateCol.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending;
-                    SetupInfoGridView("Generic Records", EChildListTabType.GenericDocsList, 2);
-                    SetupInfoGridView("Censuses", EChildListTabType.CensusList, 3);
-                    SetupInfoGridView("Civil Records", EChildListTabType.CivilList, 4);
+                    SetupInfoGridView("Generic Records", EChildListTabType.Generic, 2);
+                    SetupInfoGridView("Censuses", EChildListTabType.Censuses, 3);
+                    SetupInfoGridView("Civil Records", EChildListTabType.Civil, 4);
                     SetupInfoGridView("Cultural/Religious", EChildListTabType.CulturalList, 5);
-                    SetupInfoGridView("Directories/Registers", EChildListTabType.DirectoryList, 6);
-                    SetupInfoGridView("Images/Recordings", EChildListTabType.ImagesList, 7);
-                    SetupInfoGridView("Land/Property", EChildListTabType.LandList, 8);
+                    SetupInfoGridView("Directories/Registers", EChildListTabType.Directories, 6);
+                    SetupInfoGridView("Images/Recordings", EChildListTabType.Images, 7);
+                    SetupInfoGridView("Land/Property", EChildListTabType.Land, 8);
                     SetupInfoGridView("News/Articles", EChildListTabType.LegalList, 9);
                     SetupInfoGridView("Personal Comms.", EChildListTabType.PersonalList, 11);
-                    SetupPlanningView("Research Objectives", EChildListTabType.ResearchPlanList, 12);
+                    SetupPlanningView("Research Objectives", EChildListTabType.Planning, 12);
                     break;
                 case ESubjectType.Topic:
-                    InfoGridView tTopicsView = SetupInfoGridView("Events", EChildListTabType.EventList, 0);
+                    InfoGridView tTopicsView = SetupInfoGridView("Events", EChildListTabType.Events, 0);
                     tTopicsView.childInfoGrid.SortInfo.Clear();
                     var tTDateCol = tTopicsView.childInfoGrid.Columns["RowData.Row.TargetDATE"];
                     if (tTDateCol != null)
                         tTDateCol.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending;
-                    SetupInfoGridView("Generic Records", EChildListTabType.GenericDocsList, 2);
-                    SetupInfoGridView("Censuses", EChildListTabType.CensusList, 3);
-                    SetupInfoGridView("Civil Records", EChildListTabType.CivilList, 4);
+                    SetupInfoGridView("Generic Records", EChildListTabType.Generic, 2);
+                    SetupInfoGridView("Censuses", EChildListTabType.Censuses, 3);
+                    SetupInfoGridView("Civil Records", EChildListTabType.Civil, 4);
                     SetupInfoGridView("Cultural/Religious", EChildListTabType.CulturalList, 5);
-                    SetupInfoGridView("Directories/Registers", EChildListTabType.DirectoryList, 6);
-                    SetupInfoGridView("Images/Recordings", EChildListTabType.ImagesList, 7);
-                    SetupInfoGridView("Land/Property", EChildListTabType.LandList, 8);
+                    SetupInfoGridView("Directories/Registers", EChildListTabType.Directories, 6);
+                    SetupInfoGridView("Images/Recordings", EChildListTabType.Images, 7);
+                    SetupInfoGridView("Land/Property", EChildListTabType.Land, 8);
                     SetupInfoGridView("News/Articles", EChildListTabType.LegalList, 9);
                     SetupInfoGridView("Personal Comms.", EChildListTabType.PersonalList, 11);
-                    SetupPlanningView("Research Objectives", EChildListTabType.ResearchPlanList, 12);
+                    SetupPlanningView("Research Objectives", EChildListTabType.Planning, 12);
                     break;
                 case ESubjectType.Thing:
-                    InfoGridView tThingsView = SetupInfoGridView("Events", EChildListTabType.EventList, 0);
+                    InfoGridView tThingsView = SetupInfoGridView("Events", EChildListTabType.Events, 0);
                     tThingsView.childInfoGrid.SortInfo.Clear();
                     var tThDateCol = tThingsView.childInfoGrid.Columns["RowData.Row.TargetDATE"];
                     if (tThDateCol != null)
                         tThDateCol.SortOrder = DevExpress.Data.ColumnSortOrder.Ascending;
-                    SetupInfoGridView("Generic Records", EChildListTabType.GenericDocsList, 2);
-                    SetupInfoGridView("Censuses", EChildListTabType.CensusList, 3);
-                    SetupInfoGridView("Civil Records", EChildListTabType.CivilList, 4);
+                    SetupInfoGridView("Generic Records", EChildListTabType.Generic, 2);
+                    SetupInfoGridView("Censuses", EChildListTabType.Censuses, 3);
+                    SetupInfoGridView("Civil Records", EChildListTabType.Civil, 4);
                     SetupInfoGridView("Cultural/Religious", EChildListTabType.CulturalList, 5);
-                    SetupInfoGridView("Directories/Registers", EChildListTabType.DirectoryList, 6);
-                    SetupInfoGridView("Images/Recordings", EChildListTabType.ImagesList, 7);
-                    SetupInfoGridView("Land/Property", EChildListTabType.LandList, 8);
+                    SetupInfoGridView("Directories/Registers", EChildListTabType.Directories, 6);
+                    SetupInfoGridView("Images/Recordings", EChildListTabType.Images, 7);
+                    SetupInfoGridView("Land/Property", EChildListTabType.Land, 8);
                     SetupInfoGridView("News/Articles", EChildListTabType.LegalList, 9);
                     SetupInfoGridView("Personal Comms.", EChildListTabType.PersonalList, 11);
-                    SetupPlanningView("Research Objectives", EChildListTabType.ResearchPlanList, 12);
+                    SetupPlanningView("Research Objectives", EChildListTabType.Planning, 12);
                     break;
             }
             ((SubjectEditorViewModel)this.DataContext).FinishEditorSetup();
-            Fenvalix.Common.LogUtil.Log("Subject Editor childlist views setup.", ELogPriority.MESSAGE);
+            Fenvalix.Common.LogUtil.Log("Subject Editor childlist views setup.", ELogPriority.Information);
         }
 
         private bool IsViewerExternal()
         {
-            return ((SubjectEditorViewModel)this.DataContext).CurrentMediaViewerUseMode == EMediaViewerUseModes.Floating;
+            return ((SubjectEditorViewModel)this.DataContext).CurrentMediaViewerUseMode == EMediaViewerUseModes.External;
         }
 
         private void SetViewUseMode(EMediaViewerUseModes useMode)
         {
             ((SubjectEditorViewModel)this.DataContext).CurrentMediaViewerUseMode = useMode;
             if (_FenvalixMediaViewer != null)
-                Messenger.Default.Send(new ViewerUseModeMessage { OwnerType = EMediaOwnerType.SubjectEditor, ViewerUseMode = useMode });
+                Messenger.Default.Send(new ViewerUseModeMessage { OwnerType = EMediaOwnerType.SUBJECT, ViewerUseMode = useMode });
         }
 
         #region REGION -- Messaging Communications
@@ -318,7 +318,7 @@ namespace Fenvalix.MainApp
                 {
                     WasSaved = nMsg == "CLOSE SAVED SUBJECT WINDOW"
                 });
-                LogUtil.Log("SubjectEditor on hide   Cleared UI", ELogPriority.MESSAGE);
+                LogUtil.Log("SubjectEditor on hide   Cleared UI", ELogPriority.Information);
             }
         }
 
@@ -328,17 +328,17 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void ViewerActionMonitor(ViewerActionMessage obj)
         {
-            if (obj.EditorType == EMediaOwnerType.Unspecified)
+            if (obj.EditorType == EMediaOwnerType.NONE)
             {
-                LogUtil.Log($"Unspecified Viewer Action occurred:  {obj.ViewerAction.ToString()}", ELogPriority.MESSAGE);
+                LogUtil.Log($"Unspecified Viewer Action occurred:  {obj.ViewerAction.ToString()}", ELogPriority.Information);
                 return;
             }
-            if (obj.EditorType != EMediaOwnerType.SubjectEditor)
+            if (obj.EditorType != EMediaOwnerType.SUBJECT)
                 return;
 
             switch (obj.ViewerAction)
             {
-                case EViewerActions.Hide:
+                case EViewerActions.HideViewer:
                     Console.WriteLine("Hiding Subject Viewer");
                     // The internal area is collapsed first. A floating viewer has its bounds
                     // saved, is taken back out of the popup and is parented in the host grid
@@ -369,13 +369,13 @@ namespace Fenvalix.MainApp
                             ViewerHostGrid.Children.Add(_FenvalixMediaViewer);                                // Re-Add it into grid...
                     }
                     break;
-                case EViewerActions.Show:
+                case EViewerActions.ShowViewer:
                     {
                         Console.WriteLine("Showing Subject Viewer");
                         InflateInternalViewer();
                     }
                     break;
-                case EViewerActions.Float:
+                case EViewerActions.FloatViewer:
                     Console.WriteLine("Floating Subject Viewer");
                     if (_FenvalixMediaViewer != null)
                     {
@@ -403,11 +403,11 @@ namespace Fenvalix.MainApp
                             _MediaViewerPopupWindow.Show();
                             // The use mode changes only after Show, so listeners see Floating only
                             // once the popup exists.
-                            SetViewUseMode(EMediaViewerUseModes.Floating);
+                            SetViewUseMode(EMediaViewerUseModes.External);
                         }
                     }
                     break;
-                case EViewerActions.Dock:
+                case EViewerActions.DockViewer:
                     Console.WriteLine("Docking Subject Viewer");
                     // Docking only acts when the viewer is floating and a popup exists. Otherwise
                     // it does nothing.
@@ -462,7 +462,7 @@ namespace Fenvalix.MainApp
                 if (!ViewerHostGrid.Children.Contains(_FenvalixMediaViewer))
                     ViewerHostGrid.Children.Add(_FenvalixMediaViewer);
                 ViewerHostGrid.Visibility = Visibility.Visible;
-                SetViewUseMode(EMediaViewerUseModes.InWindow);
+                SetViewUseMode(EMediaViewerUseModes.Internal);
                 // Pumps the dispatcher so the new visibility is laid out and
                 // mainContentRow.ActualHeight reflects the visible viewer before it is measured
                 // again.
@@ -548,7 +548,7 @@ namespace Fenvalix.MainApp
                     // cleaned up above.
                     Common.Ioc.SimpleIoc.Default.Unregister<SubjectEditorViewModel>();
                     Common.Ioc.SimpleIoc.Default.Register<SubjectEditorViewModel>();
-                    LogUtil.Log("SubjectEditor xmal  Unregistered messages and events", ELogPriority.MESSAGE);
+                    LogUtil.Log("SubjectEditor xmal  Unregistered messages and events", ELogPriority.Information);
                     nMsg.Invoke(false);
                 }
                 else

@@ -144,7 +144,7 @@ namespace Fenvalix.MainApp
         public List<ContextMenuItem> CtrlContextMenuItems { get; set; }
         public List<ContextMenuItem> RowContextMenuItems { get; set; }
 
-        private EMediaViewerUseModes _CurrentViewerUseMode = EMediaViewerUseModes.NEW_WINDOW;
+        private EMediaViewerUseModes _CurrentViewerUseMode = EMediaViewerUseModes.External;
         /// <summary>
         /// Each set also writes the mode to user settings, so the PREVIOUS_USED startup option in
         /// Initialize can restore it later. The cast assumes the settings integer matches an enum
@@ -179,7 +179,7 @@ namespace Fenvalix.MainApp
         {
             // The GUID is used only to tell editor instances apart in log lines.
             _SubjEditVMGuid = Guid.NewGuid();
-            LogUtil.Log(string.Format("SubjectEditorViewModel {0}: Starting Constructor.", _SubjEditVMGuid.ToString()), ELogPriority.LOW);
+            LogUtil.Log(string.Format("SubjectEditorViewModel {0}: Starting Constructor.", _SubjEditVMGuid.ToString()), ELogPriority.Information);
             _DataService = dataService;
             _DialogService = dialogService;
             _ConfigService = configService;
@@ -264,7 +264,7 @@ namespace Fenvalix.MainApp
         {
             if (SubjectDataModel != null && SubjectDataModel.SUBJECT != null)
             {
-                _MediaService.DisplayFile(SubjectDataModel.SUBJECT.URL, EMediaType.WEBSITE);
+                _MediaService.DisplayFile(SubjectDataModel.SUBJECT.URL, EMediaType.URL);
             }
         }
         private bool CanExecOtherSurnamesCmd()
@@ -336,7 +336,7 @@ namespace Fenvalix.MainApp
         {
             // The link message is also sent by other editors, and only the main editor's request
             // is handled here.
-            if (obj.EditorContext != EEditorContext.MAIN_EDITOR) return;
+            if (obj.EditorContext != EEditorContext.Document) return;
 
             SUBJECT subj = SubjectDataModel.SUBJECT.Model;
             foreach (object item in obj.SelectedGridItems)
@@ -351,57 +351,57 @@ namespace Fenvalix.MainApp
                 // is still stored but is not added to any list here.
                 switch (CurrentTabType)
                 {
-                    case EChildListTabType.GENERIC_DOCS:
+                    case EChildListTabType.Generic:
                         GenericListItems.Add(newLink);
                         SelectedGenericItem = newLink;
                         RaisePropertyChanged("GenericListItems");
                         break;
-                    case EChildListTabType.COMMS:
+                    case EChildListTabType.Communications:
                         CommsListItems.Add(newLink);
                         SelectedCommsItem = newLink;
                         RaisePropertyChanged("CommsListItems");
                         break;
-                    case EChildListTabType.CENSUS:
+                    case EChildListTabType.Censuses:
                         CensusListItems.Add(newLink);
                         SelectedCensusItem = newLink;
                         RaisePropertyChanged("CensusListItems");
                         break;
-                    case EChildListTabType.DIR_REG:
+                    case EChildListTabType.Directories:
                         DirRegListItems.Add(newLink);
                         SelectedDirRegItem = newLink;
                         RaisePropertyChanged("DirRegListItems");
                         break;
-                    case EChildListTabType.CIVIL:
+                    case EChildListTabType.Civil:
                         CivilListItems.Add(newLink);
                         SelectedCivilItem = newLink;
                         RaisePropertyChanged("CivilListItems");
                         break;
-                    case EChildListTabType.RELIGIOUS:
+                    case EChildListTabType.Religious:
                         ReligiousListItems.Add(newLink);
                         SelectedReligiousItem = newLink;
                         RaisePropertyChanged("ReligiousListItems");
                         break;
-                    case EChildListTabType.LAND:
+                    case EChildListTabType.Land:
                         LandListItems.Add(newLink);
                         SelectedLandItem = newLink;
                         RaisePropertyChanged("LandListItems");
                         break;
-                    case EChildListTabType.NEWSPAPER:
+                    case EChildListTabType.News:
                         NewsListItems.Add(newLink);
                         SelectedNewsItem = newLink;
                         RaisePropertyChanged("NewsListItems");
                         break;
-                    case EChildListTabType.BUSINESS:
+                    case EChildListTabType.Business:
                         BusinessListItems.Add(newLink);
                         SelectedBusinessItem = newLink;
                         RaisePropertyChanged("BusinessListItems");
                         break;
-                    case EChildListTabType.HISTORICAL:
+                    case EChildListTabType.Historical:
                         HistoricalListItems.Add(newLink);
                         SelectedHistItem = newLink;
                         RaisePropertyChanged("HistoricalListItems");
                         break;
-                    case EChildListTabType.IMAGES:
+                    case EChildListTabType.Images:
                         ImageListItems.Add(newLink);
                         SelectedImageItem = newLink;
                         RaisePropertyChanged("ImageListItems");
@@ -422,13 +422,13 @@ namespace Fenvalix.MainApp
             // set the media viewer startup mode
             switch (_ConfigService.GetOptions().MediaViewerStartup)
             {
-                case EMediaViewerStartup.EXTERNAL_WINDOW:
-                    CurrentMediaViewerUseMode = EMediaViewerUseModes.NEW_WINDOW;
+                case EMediaViewerStartup.External:
+                    CurrentMediaViewerUseMode = EMediaViewerUseModes.External;
                     break;
-                case EMediaViewerStartup.SAME_WINDOW:
-                    CurrentMediaViewerUseMode = EMediaViewerUseModes.SAME_WINDOW;
+                case EMediaViewerStartup.Internal:
+                    CurrentMediaViewerUseMode = EMediaViewerUseModes.Internal;
                     break;
-                case EMediaViewerStartup.PREVIOUS_USED:
+                case EMediaViewerStartup.AsLast:
                     CurrentMediaViewerUseMode = (EMediaViewerUseModes)Settings.Default.ViewerUseMode;
                     break;
             }
@@ -446,7 +446,7 @@ namespace Fenvalix.MainApp
 
         private void EditorDataLoaded(EditorDataLoadedMessage obj)
         {
-            if (obj.EditorContext == EEditorContext.MAIN_EDITOR) SetupMediaViewer();
+            if (obj.EditorContext == EEditorContext.Document) SetupMediaViewer();
         }
 
         public void UpdateSubjectFields(SubjectChangeMessage msg)
@@ -474,64 +474,64 @@ namespace Fenvalix.MainApp
             {
                 switch (CurrentTabType)
                 {
-                    case EChildListTabType.CENSUS:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.CENSUS);
+                    case EChildListTabType.Censuses:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Censuses);
                         break;
-                    case EChildListTabType.GENERIC_DOCS:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.GENERIC_DOCS);
+                    case EChildListTabType.Generic:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Generic);
                         break;
-                    case EChildListTabType.COMMS:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.COMMS);
+                    case EChildListTabType.Communications:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Communications);
                         break;
-                    case EChildListTabType.RELIGIOUS:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.RELIGIOUS);
+                    case EChildListTabType.Religious:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Religious);
                         break;
-                    case EChildListTabType.DIR_REG:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.DIR_REG);
+                    case EChildListTabType.Directories:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Directories);
                         break;
-                    case EChildListTabType.CIVIL:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.CIVIL);
+                    case EChildListTabType.Civil:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Civil);
                         break;
-                    case EChildListTabType.LAND:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.LAND);
+                    case EChildListTabType.Land:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Land);
                         break;
-                    case EChildListTabType.NEWSPAPER:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.NEWSPAPER);
+                    case EChildListTabType.News:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.News);
                         break;
-                    case EChildListTabType.BUSINESS:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.BUSINESS);
+                    case EChildListTabType.Business:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Business);
                         break;
-                    case EChildListTabType.HISTORICAL:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.HISTORICAL);
+                    case EChildListTabType.Historical:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Historical);
                         break;
-                    case EChildListTabType.IMAGES:
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.IMAGES);
+                    case EChildListTabType.Images:
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Images);
                         break;
-                    case EChildListTabType.EVENT:
-                    case EChildListTabType.FAMILY:
+                    case EChildListTabType.Events:
+                    case EChildListTabType.Family:
                     // These event, family and group tabs can hold links into every document
                     // category, so all ten document categories are reloaded. The trailing numbers
                     // are written as they stand and do not follow the call order.
-                    case EChildListTabType.GROUP:  // reload everything
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.GENERIC_DOCS); //  1
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.CENSUS);       // 2
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.DIR_REG);       // 5
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.CIVIL);          // 3
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.COMMS);           // 8
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.RELIGIOUS);       // 4
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.LAND);             // 6
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.NEWSPAPER);           // 7
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.BUSINESS);            // 9
-                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.HISTORICAL);          // 10
+                    case EChildListTabType.Groups:  // reload everything
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Generic); //  1
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Censuses);       // 2
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Directories);       // 5
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Civil);          // 3
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Communications);           // 8
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Religious);       // 4
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Land);             // 6
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.News);           // 7
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Business);            // 9
+                        _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Historical);          // 10
                         break;
                     default:
                         break;
                 }
                 // Event, family and group links are reloaded for every tab, including document
                 // tabs. A document link change can alter what those lists show.
-                _DataService.ReloadCurrentSubjectLinks(EChildListTabType.EVENT);        // 12
-                _DataService.ReloadCurrentSubjectLinks(EChildListTabType.FAMILY);       // 13
-                _DataService.ReloadCurrentSubjectLinks(EChildListTabType.GROUP);        // 14
+                _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Events);        // 12
+                _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Family);       // 13
+                _DataService.ReloadCurrentSubjectLinks(EChildListTabType.Groups);        // 14
                 UpdateDocDetailsPanel();
             }
             else
@@ -592,13 +592,13 @@ namespace Fenvalix.MainApp
             {
                 // Only the SAME_WINDOW mode shows media inline. Every other mode, including the
                 // NEW_WINDOW default, opens a separate viewer window.
-                if (_CurrentViewerUseMode == EMediaViewerUseModes.SAME_WINDOW )
+                if (_CurrentViewerUseMode == EMediaViewerUseModes.Internal )
                 {
-                    Messenger.Default.Send(new ViewerActionMessage(){ EditorType = EMediaOwnerType.SUBJECT, ViewerAction = EViewerActions.SHOW_MEDIA});
+                    Messenger.Default.Send(new ViewerActionMessage(){ EditorType = EMediaOwnerType.SUBJECT, ViewerAction = EViewerActions.ShowViewer});
                 }
                 else
                 {
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = EMediaOwnerType.SUBJECT, ViewerAction = EViewerActions.NEW_WINDOW });
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = EMediaOwnerType.SUBJECT, ViewerAction = EViewerActions.FloatViewer });
                 }
             } 
         }

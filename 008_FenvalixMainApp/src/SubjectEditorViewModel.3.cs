@@ -131,12 +131,12 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
 
         Messenger.Default.Send<ViewerUseModeMessage>(new ViewerUseModeMessage
         {
-            OwnerType = EMediaOwnerType.Subject,
+            OwnerType = EMediaOwnerType.SUBJECT,
             ViewerUseMode = CurrentMediaViewerUseMode
         });
         Messenger.Default.Send<ViewerActionMessage>(new ViewerActionMessage
         {
-            EditorType = EMediaOwnerType.Subject,
+            EditorType = EMediaOwnerType.SUBJECT,
             ViewerAction = EViewerActions.NoRecord
         });
 
@@ -165,13 +165,13 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
                 case EChildListTabType.Generic:
                     numItems = GenericListItems.Count;
                     break;
-                case EChildListTabType.Communication:
+                case EChildListTabType.Communications:
                     numItems = CommsListItems.Count;
                     break;
-                case EChildListTabType.Denomination:
+                case EChildListTabType.Religious:
                     numItems = ReligiousListItems.Count;
                     break;
-                case EChildListTabType.Property:
+                case EChildListTabType.Land:
                     numItems = LandListItems.Count;
                     break;
                 case EChildListTabType.News:
@@ -180,25 +180,25 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
                 case EChildListTabType.Business:
                     numItems = BusinessListItems.Count;
                     break;
-                case EChildListTabType.History:
+                case EChildListTabType.Historical:
                     numItems = HistoricalListItems.Count;
                     break;
-                case EChildListTabType.Image:
+                case EChildListTabType.Images:
                     numItems = ImageListItems.Count;
                     break;
-                case EChildListTabType.Event:
+                case EChildListTabType.Events:
                     numItems = EventListItems.Count;
                     break;
                 case EChildListTabType.Family:
                     numItems = FamilyListItems.Count;
                     break;
-                case EChildListTabType.Group:
+                case EChildListTabType.Groups:
                     numItems = GroupListItems.Count;
                     break;
-                case EChildListTabType.Urls:
+                case EChildListTabType.Links:
                     numItems = LinkListItems.Count;
                     break;
-                case EChildListTabType.Task:
+                case EChildListTabType.Tasks:
                     numItems = TaskListItems.Count;
                     break;
                 default:
@@ -220,7 +220,7 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
 
         foreach (var item in _SubjTabItems)
         {
-            var screenType = EChildListTabType.NotSet;
+            var screenType = EChildListTabType.None;
 
             if (item.Content == null) continue;
 
@@ -230,7 +230,7 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
                     continue;
                 case EListControlTypes.Editor:
                     continue;
-                case EListControlTypes.InfoGridView:
+                case EListControlTypes.Grid:
                     screenType = ((InfoGridView)item.Content).MyScreenType;
                     break;
                 case EListControlTypes.PlanningList:
@@ -352,7 +352,7 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
                         mappedTargetType = EResearchTargetType.Business;
                         break;
                     default:
-                        mappedTargetType = EResearchTargetType.Document;
+                        mappedTargetType = EResearchTargetType.Unspecified;
                         break;
                 }
 
@@ -454,7 +454,7 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
         RefreshTabWeights();
         RaisePropertyChanged("SubjTabItems");
 
-        CurrentTabType = EChildListTabType.Event;
+        CurrentTabType = EChildListTabType.Events;
 
         RegisterEvents();
 
@@ -464,7 +464,7 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
         // Send message to let others know we are ready
         var msg = new EditorDataLoadedMessage
         {
-            EditorContext = EEditorContext.subject,
+            EditorContext = EEditorContext.Subject,
             RecordID = _DataService.GetCurrentSubject().SUBJECT.SUBJECTID
         };
         Messenger.Default.Send<EditorDataLoadedMessage>(msg);
@@ -792,7 +792,7 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
                 RecordSelections = subjSelections.ToArray(),
                 ReportID = null,
                 EnableSelections = false,
-                ReportType = EReportTypes.TemplateList,
+                ReportType = EReportTypes.Table,
                 ReportTemplateGroup = 222189547906090553L,
                 SpecialTemplateGroup = 0,
                 ApplyFilter = false,
@@ -838,7 +838,7 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
             // Invoke Printouts ViewModel via messaging
             Messenger.Default.Send(new PrintRecordMessage
             {
-                EditorContext = EEditorContext.subject,
+                EditorContext = EEditorContext.Subject,
                 ItemName = _DataService.GetCurrentSubject().GetFullName(),
                 PrintRecord = false,
                 ExportToExcel = true,

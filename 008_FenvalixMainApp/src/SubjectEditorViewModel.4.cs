@@ -61,7 +61,7 @@ namespace Fenvalix.MainApp
             {
                 if (SelectedFamily != null)
                 {
-                    if (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyServant)
+                    if (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyMember)
                     {
                         return SelectedFamily.SequenceNo > 1;
                     }
@@ -109,7 +109,7 @@ namespace Fenvalix.MainApp
             {
                 if (SelectedFamily != null)
                 {
-                    if (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyServant)
+                    if (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyMember)
                     {
                         return SelectedFamily.SequenceNo < SelectedFamily.NumSiblings;
                     }
@@ -221,7 +221,7 @@ namespace Fenvalix.MainApp
             {
                 if (SelectedEvent != null)
                 {
-                    if (SelectedEvent.RecType == ETreeRecordType.EventParticipant || SelectedEvent.RecType == ETreeRecordType.EventServant)
+                    if (SelectedEvent.RecType == ETreeRecordType.EventPersons || SelectedEvent.RecType == ETreeRecordType.EventPersons)
                     {
                         return SelectedEvent.SequenceNo > 1;
                     }
@@ -263,7 +263,7 @@ namespace Fenvalix.MainApp
             {
                 if (SelectedEvent != null)
                 {
-                    if (SelectedEvent.RecType == ETreeRecordType.EventParticipant || SelectedEvent.RecType == ETreeRecordType.EventServant)
+                    if (SelectedEvent.RecType == ETreeRecordType.EventPersons || SelectedEvent.RecType == ETreeRecordType.EventPersons)
                     {
                         return SelectedEvent.SequenceNo < SelectedEvent.NumSiblings;
                     }
@@ -425,10 +425,10 @@ namespace Fenvalix.MainApp
 
             switch(_CurrentTabType)
             {
-                case EChildListTabType.Census:
+                case EChildListTabType.Censuses:
                     return SelectedCensusItem != null;
 
-                case EChildListTabType.DirReg:
+                case EChildListTabType.Directories:
                     return SelectedDirRegItem != null;
 
                 case EChildListTabType.Civil:
@@ -437,7 +437,7 @@ namespace Fenvalix.MainApp
                 case EChildListTabType.Generic:
                     return SelectedGenericItem != null;
 
-                case EChildListTabType.Comms:
+                case EChildListTabType.Communications:
                     return SelectedCommsItem != null;
 
                 case EChildListTabType.Religious:
@@ -455,7 +455,7 @@ namespace Fenvalix.MainApp
                 case EChildListTabType.Historical:
                     return SelectedHistItem != null;
 
-                case EChildListTabType.Image:
+                case EChildListTabType.Images:
                     return SelectedImageItem != null;
 
                 case EChildListTabType.Planning:
@@ -495,19 +495,19 @@ namespace Fenvalix.MainApp
                         RaisePropertyChanged("GenericListItems");
                         break;
 
-                    case EChildListTabType.Comms:
+                    case EChildListTabType.Communications:
                         UnlinkSubjDocDataModel(SelectedCommsItem, CommsListItems);
                         SelectedCommsItem = null;
                         RaisePropertyChanged("CommsListItems");
                         break;
 
-                    case EChildListTabType.Census:
+                    case EChildListTabType.Censuses:
                         UnlinkSubjDocDataModel(SelectedCensusItem, CensusListItems);
                         SelectedCensusItem = null;
                         RaisePropertyChanged("CensusListItems");
                         break;
 
-                    case EChildListTabType.DirReg:
+                    case EChildListTabType.Directories:
                         UnlinkSubjDocDataModel(SelectedDirRegItem, DirRegListItems);
                         SelectedDirRegItem = null;
                         RaisePropertyChanged("DirRegListItems");
@@ -549,7 +549,7 @@ namespace Fenvalix.MainApp
                         RaisePropertyChanged("HistoricalListItems");
                         break;
 
-                    case EChildListTabType.Image:
+                    case EChildListTabType.Images:
                         UnlinkSubjDocDataModel(SelectedImageItem, ImageListItems);
                         SelectedImageItem = null;
                         RaisePropertyChanged("ImageListItems");
@@ -562,26 +562,26 @@ namespace Fenvalix.MainApp
                             // which target type is matched.
                             SUBJECTVM subj = _DataService.GetCurrentSubject().SUBJECT;
 
-                            EResearchTargetType targetType = EResearchTargetType.None;
+                            EResearchTargetType targetType = EResearchTargetType.Unspecified;
 
                             // Subject types not listed leave targetType as None. A target is then
                             // removed only if its TARGETTYPE is also None.
                             switch ((ESubjectType)subj.SUBJECTTYPE)
                             {
-                                case ESubjectType.GENERIC:
-                                    targetType = EResearchTargetType.GENERIC;
+                                case ESubjectType.Generic:
+                                    targetType = EResearchTargetType.Unspecified;
                                     break;
-                                case ESubjectType.EVENT:
-                                    targetType = EResearchTargetType.EVENT;
+                                case ESubjectType.Event:
+                                    targetType = EResearchTargetType.Event;
                                     break;
-                                case ESubjectType.FAMILY:
-                                    targetType = EResearchTargetType.FAMILY;
+                                case ESubjectType.Family:
+                                    targetType = EResearchTargetType.Family;
                                     break;
                                 case ESubjectType.CENSUS:
-                                    targetType = EResearchTargetType.CENSUS;
+                                    targetType = EResearchTargetType.Event;
                                     break;
-                                case ESubjectType.LAND_OWNERSHIP:
-                                    targetType = EResearchTargetType.LANDHOLDING;
+                                case ESubjectType.Building:
+                                    targetType = EResearchTargetType.Building;
                                     break;
                             }
 
@@ -663,7 +663,7 @@ namespace Fenvalix.MainApp
                     // AcceptChanges, called further down, clears that state.
                     if (EventListItems.IsChanged)
                     {
-                        _DataService.SaveCurrentSubject(EAssertedTargetClass.EventObject);
+                        _DataService.SaveCurrentSubject(EAssertedTargetClass.Events);
                     }
                     if (eventObject.SubGroups.Count > 0) 
                     { 
@@ -694,7 +694,7 @@ namespace Fenvalix.MainApp
                     }
                     if (FamilyListItems.IsChanged)
                     {
-                        _DataService.SaveCurrentSubject(EAssertedTargetClass.FamilyObject);
+                        _DataService.SaveCurrentSubject(EAssertedTargetClass.Families);
                     }
                     if (eventObject.SubGroups.Count > 0)
                     {
@@ -726,7 +726,7 @@ namespace Fenvalix.MainApp
                 // Column layout is saved before the window closes, so grid settings survive the
                 // delete.
                 LogUtil.Log(string.Format("SubjectEditorViewModel {0}: Cancel Subject.", _SubjEditVMGuid.ToString()), 
-                    ELogPriority.Debug);
+                    ELogPriority.Information);
                 SaveColumnDetails();
 
                 var msg = new UserMessage() { Message = "Deleting the current subject.", };
@@ -773,12 +773,12 @@ namespace Fenvalix.MainApp
             UpdateCommands();
             
             LogUtil.Log(string.Format("SubjectEditorViewModel {0}: Save / Start new Subject.", _SubjEditVMGuid.ToString()), 
-                ELogPriority.Debug);
+                ELogPriority.Information);
             // The request is built before saving, so it records the subject type and parent
             // objective as they are now. RecordID -1 together with IsNewItem asks for a new record
             // of the same type.
             EditRecordRequestMessage target = new EditRecordRequestMessage();
-            target.RecordClass = EOverlayScreenType.SubjectEditor;
+            target.RecordClass = EOverlayScreenType.Subject;
             target.RecordID = -1;
             target.RecordType = (int)CurrentSubjectType;
             target.ParentResearchObjective = ParentResearchObjectiveData;
@@ -855,12 +855,12 @@ namespace Fenvalix.MainApp
             EResearchTargetType targetType;
             switch ((ESubjectType)SubjectDataModel.SUBJECT.SUBJECTTYPE)
             {
-                case ESubjectType.GENERIC: targetType = EResearchTargetType.GENERIC; break;
-                case ESubjectType.EVENT: targetType = EResearchTargetType.EVENT; break;
-                case ESubjectType.FAMILY: targetType = EResearchTargetType.FAMILY; break;
-                case ESubjectType.CENSUS: targetType = EResearchTargetType.CENSUS; break;
-                case ESubjectType.LAND_OWNERSHIP: targetType = EResearchTargetType.LANDHOLDING; break;
-                default: targetType = EResearchTargetType.None; break;
+                case ESubjectType.Generic: targetType = EResearchTargetType.Unspecified; break;
+                case ESubjectType.Event: targetType = EResearchTargetType.Event; break;
+                case ESubjectType.Family: targetType = EResearchTargetType.Family; break;
+                case ESubjectType.CENSUS: targetType = EResearchTargetType.Event; break;
+                case ESubjectType.Building: targetType = EResearchTargetType.Building; break;
+                default: targetType = EResearchTargetType.Unspecified; break;
             }
 
             foreach (object item in msg.SelectedGridItems)

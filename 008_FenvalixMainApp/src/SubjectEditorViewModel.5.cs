@@ -20,7 +20,7 @@ namespace Fenvalix.MainApp
         {
             // Only messages in objective-linking mode are handled here; messages sent in other
             // link modes are ignored.
-            if (msg.LinkMode != ELinkMode.LinkObjective)
+            if (msg.LinkMode != ELinkMode.ObjectiveSubject)
             {
                 return;
             }
@@ -36,22 +36,22 @@ namespace Fenvalix.MainApp
 
                 // Episode is the default, so a subject type outside the five listed cases becomes
                 // an Episode target.
-                EResearchTargetType targetType = EResearchTargetType.Episode;
+                EResearchTargetType targetType = EResearchTargetType.Event;
                 switch ((ESubjectType)infoGridItem.SUBJECTTYPE)
                 {
-                    case ESubjectType.EVENT:
-                        targetType = EResearchTargetType.Episode;
+                    case ESubjectType.Event:
+                        targetType = EResearchTargetType.Event;
                         break;
-                    case ESubjectType.FAMILY:
+                    case ESubjectType.Family:
                         targetType = EResearchTargetType.Family;
                         break;
-                    case ESubjectType.PERSON:
+                    case ESubjectType.Person:
                         targetType = EResearchTargetType.Person;
                         break;
-                    case ESubjectType.ORG:
+                    case ESubjectType.Business:
                         targetType = EResearchTargetType.Organization;
                         break;
-                    case ESubjectType.LOCATION:
+                    case ESubjectType.Building:
                         targetType = EResearchTargetType.Location;
                         break;
                 }
@@ -156,20 +156,20 @@ namespace Fenvalix.MainApp
                 long subjectType;
                 switch (SelectedTarget.TARGETTYPE)
                 {
-                    case EResearchTargetType.Episode:
-                        subjectType = (long)ESubjectType.EVENT;
+                    case EResearchTargetType.Event:
+                        subjectType = (long)ESubjectType.Event;
                         break;
                     case EResearchTargetType.Family:
-                        subjectType = (long)ESubjectType.FAMILY;
+                        subjectType = (long)ESubjectType.Family;
                         break;
                     case EResearchTargetType.Person:
-                        subjectType = (long)ESubjectType.PERSON;
+                        subjectType = (long)ESubjectType.Person;
                         break;
                     case EResearchTargetType.Organization:
-                        subjectType = (long)ESubjectType.ORG;
+                        subjectType = (long)ESubjectType.Business;
                         break;
                     case EResearchTargetType.Location:
-                        subjectType = (long)ESubjectType.LOCATION;
+                        subjectType = (long)ESubjectType.Building;
                         break;
                     // An unknown target type clears the flag and returns without sending an edit
                     // request.
@@ -218,26 +218,26 @@ namespace Fenvalix.MainApp
             {
                 // EVENT is the fallback, so Episode and any unlisted target type open the selector
                 // on events.
-                var subjType = ESubjectType.EVENT;
+                var subjType = ESubjectType.Event;
                 switch (targetType)
                 {
                     case EResearchTargetType.Family:
-                        subjType = ESubjectType.FAMILY;
+                        subjType = ESubjectType.Family;
                         break;
                     case EResearchTargetType.Person:
-                        subjType = ESubjectType.PERSON;
+                        subjType = ESubjectType.Person;
                         break;
                     case EResearchTargetType.Organization:
-                        subjType = ESubjectType.ORG;
+                        subjType = ESubjectType.Business;
                         break;
                     case EResearchTargetType.Location:
-                        subjType = ESubjectType.LOCATION;
+                        subjType = ESubjectType.Building;
                         break;
                 }
 
                 // The selector sends AddLinkSubjectMessage in LinkObjective mode, which
                 // AddLinkSubject handles.
-                var selector = new SubjectSelectorView(ELinkMode.LinkObjective, _resetSelector)
+                var selector = new SubjectSelectorView(ELinkMode.ObjectiveSubject, _resetSelector)
                     {
                         Owner = System.Windows.Application.Current.MainWindow,
                         SubjectType = subjType

@@ -100,7 +100,7 @@ namespace Fenvalix.MainApp
                 RaisePropertyChanged(nameof(FamilyListItems));
                 RaisePropertyChanged(nameof(GroupListItems));
                 RaisePropertyChanged(nameof(LinkListItems));
-                RaisePropertyChanged(nameof(TaskItemsList));
+                RaisePropertyChanged(nameof(TaskListItems));
                 
                 UpdateCommands();
 
@@ -130,7 +130,7 @@ namespace Fenvalix.MainApp
             {
                 if (string.IsNullOrEmpty(view.CustomColumns))
                 {
-                    LogUtil.Log(string.Format("Blank custom columns string in view for tab type {0}", view.ViewTabType.ToString()), ELogPriority.Debug);
+                    LogUtil.Log(string.Format("Blank custom columns string in view for tab type {0}", view.ViewTabType.ToString()), ELogPriority.Information);
                     continue;
                 }
 
@@ -139,7 +139,7 @@ namespace Fenvalix.MainApp
                 MainGridSettings customSettings = Serializer.Deserialize<MainGridSettings>(view.CustomColumns) as MainGridSettings;
                 if (customSettings == null)
                 {
-                    LogUtil.Log(string.Format("Failed column deserialization in SetupGridColumns.  {0}", view.ViewTabType.ToString()), ELogPriority.Debug);
+                    LogUtil.Log(string.Format("Failed column deserialization in SetupGridColumns.  {0}", view.ViewTabType.ToString()), ELogPriority.Information);
                     continue;
                 }
 
@@ -161,7 +161,7 @@ namespace Fenvalix.MainApp
                         continue;
                     default:
                         return;
-                    case EChildListTabType.Event:
+                    case EChildListTabType.Events:
                         // The cast through object throws if the content control is not an
                         // InfoGridView. It does not yield null, so the null check below only
                         // catches a null control.
@@ -186,7 +186,7 @@ namespace Fenvalix.MainApp
                         tab.SetupGridColumns(FamilyColumnSettings, false);
                         tab.SetupGridSorting(customSettings.SortDescriptions);
                         continue;
-                    case EChildListTabType.Group:
+                    case EChildListTabType.Groups:
                         tab = (InfoGridView)(object)view.TabContentControl;
                         if (tab == null)
                         {
@@ -196,7 +196,7 @@ namespace Fenvalix.MainApp
                         tab.SetupGridColumns(GroupColumnSettings, false);
                         tab.SetupGridSorting(customSettings.SortDescriptions);
                         continue;
-                    case EChildListTabType.Census:
+                    case EChildListTabType.Censuses:
                         tab = (InfoGridView)(object)view.TabContentControl;
                         if (tab == null)
                         {
@@ -206,7 +206,7 @@ namespace Fenvalix.MainApp
                         tab.SetupGridColumns(CensusColumnSettings, false);
                         tab.SetupGridSorting(customSettings.SortDescriptions);
                         continue;
-                    case EChildListTabType.DirectoryReg:
+                    case EChildListTabType.Directories:
                         tab = (InfoGridView)(object)view.TabContentControl;
                         if (tab == null)
                         {
@@ -236,7 +236,7 @@ namespace Fenvalix.MainApp
                         tab.SetupGridColumns(GenericColumnSettings, false);
                         tab.SetupGridSorting(customSettings.SortDescriptions);
                         continue;
-                    case EChildListTabType.Comms:
+                    case EChildListTabType.Communications:
                         tab = (InfoGridView)(object)view.TabContentControl;
                         if (tab == null)
                         {
@@ -286,7 +286,7 @@ namespace Fenvalix.MainApp
                         tab.SetupGridColumns(HistColumnSettings, false);
                         tab.SetupGridSorting(customSettings.SortDescriptions);
                         continue;
-                    case EChildListTabType.Image:
+                    case EChildListTabType.Images:
                         tab = (InfoGridView)(object)view.TabContentControl;
                         if (tab == null)
                         {
@@ -296,7 +296,7 @@ namespace Fenvalix.MainApp
                         tab.SetupGridColumns(ImageColumnSettings, false);
                         tab.SetupGridSorting(customSettings.SortDescriptions);
                         continue;
-                    case EChildListTabType.Link:
+                    case EChildListTabType.Links:
                         tab = (InfoGridView)(object)view.TabContentControl;
                         if (tab == null)
                         {
@@ -333,7 +333,7 @@ namespace Fenvalix.MainApp
 
             switch (CurrentTabType)
             {
-                case EChildListTabType.Census:
+                case EChildListTabType.Censuses:
                     // A selection counts as valid only if an item with the same SUBJECTDOCUMENTID
                     // is still in the list. The match is by id, not reference, so a reloaded copy
                     // of the same record keeps the selection.
@@ -367,7 +367,7 @@ namespace Fenvalix.MainApp
                         DetailOverlayText = "No census records have been selected.";
                     }
                     break;
-                case EChildListTabType.DirectoryReg:
+                case EChildListTabType.Directories:
                     if (_SelectedDirRegItem != null)
                     {
                         foreach (SubjectDocDataModelVM docItem in DirRegListItems)
@@ -448,7 +448,7 @@ namespace Fenvalix.MainApp
                         DetailOverlayText = "No records have been selected.";
                     }
                     break;
-                case EChildListTabType.Comms:
+                case EChildListTabType.Communications:
                     if (_SelectedCommsItem != null)
                     {
                         foreach (SubjectDocDataModelVM docItem in CommsListItems)
@@ -610,7 +610,7 @@ namespace Fenvalix.MainApp
                         DetailOverlayText = "No records have been selected.";
                     }
                     break;
-                case EChildListTabType.Image:
+                case EChildListTabType.Images:
                     if (_SelectedImageItem != null)
                     {
                         foreach (SubjectDocDataModelVM docItem in ImageListItems)
@@ -637,7 +637,7 @@ namespace Fenvalix.MainApp
                         DetailOverlayText = "No image records have been selected.";
                     }
                     break;
-                case EChildListTabType.Event:
+                case EChildListTabType.Events:
                     if (_SelectedEventItem != null)
                     {
                         // Event, Family and Group rows are matched by ItemID. These tabs leave
@@ -684,7 +684,7 @@ namespace Fenvalix.MainApp
                         DetailOverlayText = "No records have been selected.";
                     }
                     break;
-                case EChildListTabType.Group:
+                case EChildListTabType.Groups:
                     if (_SelectedGroupItem != null)
                     {
                         foreach (AssertedTargetModelVM docItem in GroupListItems)
@@ -706,7 +706,7 @@ namespace Fenvalix.MainApp
                         DetailOverlayText = "No records have been selected.";
                     }
                     break;
-                case EChildListTabType.Link:
+                case EChildListTabType.Links:
                     // Link selection is not checked against LinkListItems, so a selection that is
                     // no longer listed stays set.
                     if (_SelectedLinkItem == null)
@@ -864,20 +864,20 @@ namespace Fenvalix.MainApp
             switch (view.ViewTabType)
             {
                 case EChildListTabType.Generic:
-                case EChildListTabType.Census:
-                case EChildListTabType.DirectoryReg:
+                case EChildListTabType.Censuses:
+                case EChildListTabType.Directories:
                 case EChildListTabType.Civil:
                 case EChildListTabType.Religious:
                 case EChildListTabType.Historical:
                 case EChildListTabType.Land:
                 case EChildListTabType.News:
                 case EChildListTabType.Business:
-                case EChildListTabType.Comms:
-                case EChildListTabType.Image:
-                case EChildListTabType.Event:
+                case EChildListTabType.Communications:
+                case EChildListTabType.Images:
+                case EChildListTabType.Events:
                 case EChildListTabType.Family:
-                case EChildListTabType.Group:
-                case EChildListTabType.Link:
+                case EChildListTabType.Groups:
+                case EChildListTabType.Links:
                     tab = (InfoGridView)(object)view.TabContentControl;
                     // If CustomColumns is empty or unreadable this yields null, and the grid is
                     // then read on top of an empty collection.

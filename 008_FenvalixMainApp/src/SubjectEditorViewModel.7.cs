@@ -44,11 +44,11 @@ namespace Fenvalix.MainApp
                         // each save would overwrite the other's stored layout.
                         switch (view.ViewTabType)
                         {
-                            case EChildListTabType.Census:
+                            case EChildListTabType.Censuses:
                                 SubjectDataModel.CustomCensusColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472457820781243L);
                                 break;
-                            case EChildListTabType.DirReg:
+                            case EChildListTabType.Directories:
                                 SubjectDataModel.CustomDirColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078630L);
                                 break;
@@ -60,7 +60,7 @@ namespace Fenvalix.MainApp
                                 SubjectDataModel.CustomGenericColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078639L);
                                 break;
-                            case EChildListTabType.Comms:
+                            case EChildListTabType.Communications:
                                 SubjectDataModel.CustomCommunicationColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078640L);
                                 break;
@@ -80,15 +80,15 @@ namespace Fenvalix.MainApp
                                 SubjectDataModel.CustomBusinessColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078634L);
                                 break;
-                            case EChildListTabType.Hist:
+                            case EChildListTabType.Historical:
                                 SubjectDataModel.CustomHistColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078635L);
                                 break;
-                            case EChildListTabType.Image:
+                            case EChildListTabType.Images:
                                 SubjectDataModel.CustomImageColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472470906457694L);
                                 break;
-                            case EChildListTabType.Event:
+                            case EChildListTabType.Events:
                                 SubjectDataModel.CustomEventColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113467256832813813L);
                                 break;
@@ -96,11 +96,11 @@ namespace Fenvalix.MainApp
                                 SubjectDataModel.CustomFamilyColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472437378033361L);
                                 break;
-                            case EChildListTabType.Group:
+                            case EChildListTabType.Groups:
                                 SubjectDataModel.CustomGroupColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472448921606353L);
                                 break;
-                            case EChildListTabType.ExternalFile:
+                            case EChildListTabType.Links:
                                 SubjectDataModel.CustomLinkColumns = view.CustomColumns;
                                 _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472483465194788L);
                                 break;
@@ -156,81 +156,81 @@ namespace Fenvalix.MainApp
                 // false still exist and can be turned on through the column chooser. Where
                 // SortComparerType is Numerical, NameField or DateTime, SortMode is Custom so that
                 // comparer is used; plain string columns keep the grid's default sort.
-                case EChildListTabType.Event:
+                case EChildListTabType.Events:
                     // Dates are sorted numerically, not as text, so that dates written in
                     // different forms still sort in date order.
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Event Date", FieldName = "TargetDATE", Width = 150, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.Numerical, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Event Type", FieldName = "TargetTitle", Width = 115, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Location", FieldName = "PLACESUMMARY", Width = 240, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Place Detail/Note", FieldName = "PLACEDETAIL", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Description", FieldName = "DESCRIPTION", Width = 155, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Event Date", FieldName = "TargetDATE", Width = 150, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.NumericTextID, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Event Type", FieldName = "TargetTitle", Width = 115, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Location", FieldName = "PLACESUMMARY", Width = 240, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Place Detail/Note", FieldName = "PLACEDETAIL", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Description", FieldName = "DESCRIPTION", Width = 155, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
                     // The header breaks across two lines through Environment.NewLine. The other
                     // two-line headers in these lists work the same way.
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Name" + Environment.NewLine + "(as appeared)", FieldName = "ActualName", Width = 105, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.NameField, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Role", FieldName = "Role1", Width = 90, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Principal?", FieldName = "ISPRINCIPAL", Width = 75, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Fenvalix ID" + Environment.NewLine + "(Info. Record)", FieldName = "DOCUMENTID", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Info. Year", FieldName = "DocumentDate", Width = 65, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Information Type", FieldName = "DocumentType", Width = 125, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Remarks", FieldName = "REMARKS", Width = 200, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Rationale", FieldName = "RATIONALE", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Informant", FieldName = "INFORMANT", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Evidence Assessment", FieldName = "EVIDENCEASSESSMENT", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Name" + Environment.NewLine + "(as appeared)", FieldName = "ActualName", Width = 105, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Role", FieldName = "Role1", Width = 90, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Principal?", FieldName = "ISPRINCIPAL", Width = 75, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Fenvalix ID" + Environment.NewLine + "(Info. Record)", FieldName = "DOCUMENTID", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Info. Year", FieldName = "DocumentDate", Width = 65, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Information Type", FieldName = "DocumentType", Width = 125, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Remarks", FieldName = "REMARKS", Width = 200, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Rationale", FieldName = "RATIONALE", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Informant", FieldName = "INFORMANT", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Evidence Assessment", FieldName = "EVIDENCEASSESSMENT", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
                     // The rating is shown with the rating control, centred, and cannot be edited
                     // in the grid.
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Confidence" + Environment.NewLine + "Rating", FieldName = "INFORATING", Width = 100, CtrlType = EInfoControlType.Rating, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, Visible = true, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Created", FieldName = "CreatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Created By", FieldName = "CreatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Updated", FieldName = "UpdatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Updated By", FieldName = "UpdatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Confidence" + Environment.NewLine + "Rating", FieldName = "INFORATING", Width = 100, CtrlType = EInfoControlType.RatingStars, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, Visible = true, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Created", FieldName = "CreatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Created By", FieldName = "CreatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Updated", FieldName = "UpdatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Updated By", FieldName = "UpdatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
                     break;
                 case EChildListTabType.Family:
                     // The title column is the only one in the Family and Group lists with
                     // ToolPanelConditionType 2. Every other column uses 0.
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Family Group", FieldName = "TargetTitle", Width = 150, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 2, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Name", FieldName = "SubjectName", Width = 105, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Parent/Child", FieldName = "PARENTCHILD", Width = 100, TextAlignment = TextAlignment.Center, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Family Group", FieldName = "TargetTitle", Width = 150, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 2, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Name", FieldName = "SubjectName", Width = 105, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Parent/Child", FieldName = "PARENTCHILD", Width = 100, TextAlignment = TextAlignment.Center, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
                     // In this grid Role2 is shown as the relationship to the father and Role1 as
                     // the relationship to the mother. In the Event and Group grids, Role1 is
                     // labelled plainly as Role.
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Relationship" + Environment.NewLine + "to Father", FieldName = "Role2", Width = 100, TextAlignment = TextAlignment.Center, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Relationship" + Environment.NewLine + "to Mother", FieldName = "Role1", Width = 100, TextAlignment = TextAlignment.Center, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Info. Year", FieldName = "DocumentDate", Width = 65, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Information Type", FieldName = "DocumentType", Width = 125, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Confidence" + Environment.NewLine + "Rating", FieldName = "INFORATING", Width = 100, CtrlType = EInfoControlType.Rating, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, Visible = true, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Created", FieldName = "CreatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Created By", FieldName = "CreatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Updated", FieldName = "UpdatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Updated By", FieldName = "UpdatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Relationship" + Environment.NewLine + "to Father", FieldName = "Role2", Width = 100, TextAlignment = TextAlignment.Center, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Relationship" + Environment.NewLine + "to Mother", FieldName = "Role1", Width = 100, TextAlignment = TextAlignment.Center, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Info. Year", FieldName = "DocumentDate", Width = 65, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Information Type", FieldName = "DocumentType", Width = 125, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Confidence" + Environment.NewLine + "Rating", FieldName = "INFORATING", Width = 100, CtrlType = EInfoControlType.RatingStars, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, Visible = true, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Center });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Created", FieldName = "CreatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Created By", FieldName = "CreatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Updated", FieldName = "UpdatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Updated By", FieldName = "UpdatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
                     break;
-                case EChildListTabType.Group:
+                case EChildListTabType.Groups:
                     // The Group default is a short list of title, name and role plus the audit
                     // columns. Unlike the other three grids, all of its audit columns start
                     // hidden.
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Group Title", FieldName = "TargetTitle", Width = 100, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 2, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Name", FieldName = "SubjectName", Width = 105, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Role", FieldName = "Role1", Width = 100, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Created", FieldName = "CreatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Created By", FieldName = "CreatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Updated", FieldName = "UpdatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Updated By", FieldName = "UpdatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Group Title", FieldName = "TargetTitle", Width = 100, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 2, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Name", FieldName = "SubjectName", Width = 105, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Role", FieldName = "Role1", Width = 100, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Created", FieldName = "CreatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Created By", FieldName = "CreatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Updated", FieldName = "UpdatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Updated By", FieldName = "UpdatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
                     break;
-                case EChildListTabType.ExternalFile:
-                    columns.Add(new MainGridColumnSettings() { HeaderText = "External File", FieldName = "SYNCFILEPATH", Width = 350, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings() { HeaderText = "File Type", FieldName = "ExternalFileType", Width = 100, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                case EChildListTabType.Links:
+                    columns.Add(new MainGridColumnSettings() { HeaderText = "External File", FieldName = "SYNCFILEPATH", Width = 350, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings() { HeaderText = "File Type", FieldName = "ExternalFileType", Width = 100, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = true });
                     // The RIN column sorts with the External comparer and the user reference
                     // column with NumericString. Both use Custom sort mode so those comparers take
                     // effect, while the other ID columns sort as plain strings.
-                    columns.Add(new MainGridColumnSettings() { HeaderText = "External ID (RIN)", FieldName = "SYNCID1", Width = 120, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.External, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings() { HeaderText = "User ID/ Reference", FieldName = "SYNCID2", Width = 120, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.NumericString, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings() { HeaderText = "Ancestral File No.", FieldName = "SYNCID3", Width = 120, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings() { HeaderText = "FamilySearch ID", FieldName = "SYNCID4", Width = 120, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Created", FieldName = "CreatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Created By", FieldName = "CreatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, AllowSorting = true, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, Visible = false });
+                    columns.Add(new MainGridColumnSettings() { HeaderText = "External ID (RIN)", FieldName = "SYNCID1", Width = 120, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings() { HeaderText = "User ID/ Reference", FieldName = "SYNCID2", Width = 120, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.NumericTextID, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings() { HeaderText = "Ancestral File No.", FieldName = "SYNCID3", Width = 120, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings() { HeaderText = "FamilySearch ID", FieldName = "SYNCID4", Width = 120, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Created", FieldName = "CreatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Created By", FieldName = "CreatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, AllowSorting = true, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, Visible = false });
                     // Date Updated starts visible in the Event, Family and ExternalFile grids.
                     // Date Created and the two By columns start hidden.
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Updated", FieldName = "UpdatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
-                    columns.Add(new MainGridColumnSettings { HeaderText = "Updated By", FieldName = "UpdatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = ESortType.String, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Date Updated", FieldName = "UpdatedDate", Width = 135, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.DateTime, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, AllowSorting = true, Visible = true });
+                    columns.Add(new MainGridColumnSettings { HeaderText = "Updated By", FieldName = "UpdatedBy", Width = 100, TextAlignment = TextAlignment.Left, ToolPanelConditionType = 0, SortComparerType = (int)ESortComparerType.Normal, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, AllowSorting = true, Visible = false });
                     break;
                 default:
                     return null;
@@ -282,10 +282,10 @@ namespace Fenvalix.MainApp
                 return false;
             switch (CurrentTabType)
             {
-                case EChildListTabType.Census:
+                case EChildListTabType.Censuses:
                     return SelectedCensusItem != null;
 
-                case EChildListTabType.DirReg:
+                case EChildListTabType.Directories:
                     return SelectedDirRegItem != null;
 
                 case EChildListTabType.Civil:
@@ -294,7 +294,7 @@ namespace Fenvalix.MainApp
                 case EChildListTabType.Generic:
                     return SelectedGenericItem != null;
 
-                case EChildListTabType.Comms:
+                case EChildListTabType.Communications:
                     return SelectedCommsItem != null;
 
                 case EChildListTabType.Religious:
@@ -309,13 +309,13 @@ namespace Fenvalix.MainApp
                 case EChildListTabType.Business:
                     return SelectedBusinessItem != null;
 
-                case EChildListTabType.Hist:
+                case EChildListTabType.Historical:
                     return SelectedHistItem != null;
 
-                case EChildListTabType.Image:
+                case EChildListTabType.Images:
                     return SelectedImageItem != null;
 
-                case EChildListTabType.Event:
+                case EChildListTabType.Events:
                     // Because the null check comes first, a row whose DOCUMENTID is null fails the
                     // check, and so does a row whose ID is 0 or negative.
                     return SelectedEventItem != null && SelectedEventItem.DOCUMENTID != null && SelectedEventItem.DOCUMENTID > 0;
@@ -323,10 +323,10 @@ namespace Fenvalix.MainApp
                 case EChildListTabType.Family:
                     return SelectedFamilyItem != null && SelectedFamilyItem.DOCUMENTID != null && SelectedFamilyItem.DOCUMENTID > 0;
 
-                case EChildListTabType.Group:
+                case EChildListTabType.Groups:
                     return SelectedGroupItem != null && SelectedGroupItem.DOCUMENTID != null && SelectedGroupItem.DOCUMENTID > 0;
 
-                case EChildListTabType.ExternalFile:
+                case EChildListTabType.Links:
                     return false;
             }
             return false;

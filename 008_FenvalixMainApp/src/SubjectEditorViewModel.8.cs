@@ -17,7 +17,6 @@ using Fenvalix.AccessSupport;
 using System.Globalization;
 using DevExpress.Xpf.PropertyGrid;
 using DevExpress.Xpf.Dialogs;
-using Fenvalix.DataService.TemplateContainers;
 using DevExpress.Drawing;
 
 namespace Fenvalix.MainApp
@@ -61,7 +60,7 @@ namespace Fenvalix.MainApp
                 // nothing is selected, nothing is sent.
                 switch (CurrentTabType)
                 {
-                    case EChildListTabType.Census:
+                    case EChildListTabType.Censuses:
                         {
                             if (SelectedCensusItem != null)
                             {
@@ -76,7 +75,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EChildListTabType.DirReg:
+                    case EChildListTabType.Directories:
                         {
                             if (SelectedDirRegItem != null)
                             {
@@ -106,7 +105,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EChildListTabType.Communication:
+                    case EChildListTabType.Communications:
                         {
                             if (SelectedCommsItem != null)
                             {
@@ -149,7 +148,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EChildListTabType.LandRecord:
+                    case EChildListTabType.Land:
                         {
                             if (SelectedLandItem != null)
                             {
@@ -164,7 +163,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EChildListTabType.Newspaper:
+                    case EChildListTabType.News:
                         {
                             if (SelectedNewsItem != null)
                             {
@@ -179,7 +178,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EChildListTabType.Progress:
+                    case EChildListTabType.Results:
                         {
                             if (SelectedBusinessItem != null)
                             {
@@ -194,7 +193,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EChildListTabType.HistGovt:
+                    case EChildListTabType.Historical:
                         if (SelectedHistItem != null)
                         {
                             Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
@@ -207,7 +206,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EChildListTabType.Image:
+                    case EChildListTabType.Images:
                         {
                             if (SelectedImageItem != null)
                             {
@@ -223,7 +222,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EChildListTabType.Event:
+                    case EChildListTabType.Events:
                         {
                             // Event, family and group rows may have no document: the request goes
                             // out only when DOCUMENTID is non-null and greater than zero. No
@@ -256,7 +255,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case EChildListTabType.Group:
+                    case EChildListTabType.Groups:
                         {
                             if (SelectedGroupItem != null && SelectedGroupItem.DOCUMENTID.HasValue && (SelectedGroupItem.DOCUMENTID ?? 0) > 0)
                             {
@@ -296,7 +295,7 @@ namespace Fenvalix.MainApp
                                 case ETemplateLevelType.Task:
                                     Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
                                     {
-                                        RecordClass = EOverlayScreenType.ResearchObjective,
+                                        RecordClass = EOverlayScreenType.Objective,
                                         RecordID = SelectedPlanningItem.ID,
                                         ProjectID = null,
                                         ResearchObjectiveID = null,
@@ -538,20 +537,20 @@ namespace Fenvalix.MainApp
                 // Every tab that ExecuteEditItem handles, except Planning-level variants it
                 // ignores, routes a grid action to it. Other tabs, such as Other and Link, ignore
                 // grid actions.
-                case EChildListTabType.Census:
+                case EChildListTabType.Censuses:
                 case EChildListTabType.Civil:
-                case EChildListTabType.Communication:
-                case EChildListTabType.DirReg:
-                case EChildListTabType.Event:
+                case EChildListTabType.Communications:
+                case EChildListTabType.Directories:
+                case EChildListTabType.Events:
                 case EChildListTabType.Family:
                 case EChildListTabType.Generic:
-                case EChildListTabType.Group:
-                case EChildListTabType.HistGovt:
-                case EChildListTabType.Image:
-                case EChildListTabType.LandRecord:
-                case EChildListTabType.Newspaper:
+                case EChildListTabType.Groups:
+                case EChildListTabType.Historical:
+                case EChildListTabType.Images:
+                case EChildListTabType.Land:
+                case EChildListTabType.News:
                 case EChildListTabType.Planning:
-                case EChildListTabType.Progress:
+                case EChildListTabType.Results:
                 case EChildListTabType.Religious:
                     ExecuteEditItem();
                     break;

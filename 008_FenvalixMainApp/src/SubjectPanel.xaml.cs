@@ -97,7 +97,7 @@ namespace Fenvalix.MainApp
             ContentPresenter cp = VisualTreeHelper.GetChild(SubjectTemplate, 0) as ContentPresenter;
             // Each branch looks up its named boxes inside the template's content presenter; a box
             // missing from that template comes back null and its Text access throws.
-            if (subjType == ESubjectType.PERSON) // 1
+            if (subjType == ESubjectType.Person) // 1
             {
                 // Get access to the custom controls on the datatemplate
                 DataTemplate personSubjConfigPanel = this.Resources["PersonSubject"] as DataTemplate;
@@ -109,7 +109,7 @@ namespace Fenvalix.MainApp
                 // Update subject full name in memory and in a local subject doc
                 ((SidePanelViewModel)DataContext).UpdateFullName(name1.Text, name2.Text, name3.Text, name4.Text);
             }
-            else if (subjType == ESubjectType.BUSINESS) //2
+            else if (subjType == ESubjectType.Business) //2
             {
                 // Get access to the custom controls on the datatemplate
                 DataTemplate bizSubjConfigPanel = this.Resources["BusinessSubject"] as DataTemplate;
@@ -125,7 +125,7 @@ namespace Fenvalix.MainApp
                 // Update subject full name in memory and in a local subject doc
                 ((SidePanelViewModel)DataContext).UpdateFullName(mainName1.Text, mainName2.Text, "", "");
             }
-            else if (subjType == ESubjectType.BUILDING)  //4
+            else if (subjType == ESubjectType.Building)  //4
             {
                 // Get access to the custom controls on the datatemplate
                 DataTemplate bldgSubjConfigPanel = this.Resources["BuildingSubject"] as DataTemplate;
@@ -140,7 +140,7 @@ namespace Fenvalix.MainApp
                 // Update subject full name in memory and in a local subject doc
                 ((SidePanelViewModel)DataContext).UpdateFullName(complex.Text, name.Text, street.Text,town.Text);
             }
-            else if (subjType == ESubjectType.SHIP) //8
+            else if (subjType == ESubjectType.Ship) //8
             {
                 // Get access to the custom controls on the datatemplate
                 DataTemplate shipSubjConfigPanel = this.Resources["ShipSubject"] as DataTemplate;
@@ -155,7 +155,7 @@ namespace Fenvalix.MainApp
                 // Update subject full name in memory and in a local subject doc
                 ((SidePanelViewModel)DataContext).UpdateFullName(name.Text, captain.Text, owner.Text, ownerType.Text);
             }
-            else if (subjType == ESubjectType.ARTIFACT) //16
+            else if (subjType == ESubjectType.Artifact) //16
             {
                 // Get access to the custom controls on the datatemplate
                 DataTemplate artSubjConfigPanel = this.Resources["ArtifactSubject"] as DataTemplate;

@@ -255,7 +255,7 @@ namespace Fenvalix.MainApp
             // The base class uses this screen type to match record-change messages and grid
             // settings, so it must be set before GetNavData runs below.
             _ThisViewDataType = EClzScreenTypes.Subjects;
-            NavClass = ENavigation_Class.Subjects;
+            NavClass = ENavigation_Class.ncSubject;
             NavTreeTitle = "Subject Types";
             _SSModelGuid = Guid.NewGuid();
             _CurrentListType = EListControlTypes.FullList;
@@ -350,7 +350,7 @@ namespace Fenvalix.MainApp
                 {
                     Header = OptionName,
                     MappingName = "<advanced 1>", 
-                    ConditionType = EToolPanelConditionTypes.Text, 
+                    ConditionType = EToolPanelConditionTypes.String, 
                     DefaultCondition = 0
                 });
                 OptionName = "Other Surname, Given Name";
@@ -359,7 +359,7 @@ namespace Fenvalix.MainApp
                 {
                     Header = OptionName,
                     MappingName = "<advanced 2>",
-                    ConditionType = EToolPanelConditionTypes.Text,
+                    ConditionType = EToolPanelConditionTypes.String,
                     DefaultCondition = 0
                 });
             }
@@ -560,7 +560,7 @@ namespace Fenvalix.MainApp
                 // is left without columns.
                 if (string.IsNullOrEmpty(_SelectedTreeItem.CustomGridColumns) && string.IsNullOrEmpty(_SelectedTreeItem.DefaultGridColumns))
                 {
-                    LogUtil.Log($"There are no column settings available for template or group type: {_SelectedTreeItem.Caption}.", ELogPriority.WARN);
+                    LogUtil.Log($"There are no column settings available for template or group type: {_SelectedTreeItem.Caption}.", ELogPriority.Warning);
                     _DialogService.ShowErrorMessage($"There are no column settings available for this template or group type.", "Display Error");
                     return;
                 }
@@ -620,36 +620,36 @@ namespace Fenvalix.MainApp
                                 switch (_SubjectType)
                                 {
                                     case ESubjectType.Person:
-                                        if (link.TARGETTYPE == EResearchTargetType.PERSON)
+                                        if (link.TARGETTYPE == EResearchTargetType.Person)
                                         {
                                             _targetedListItems.Add(_DataService.GetSubjListItem(link.TARGETID.GetValueOrDefault()));
                                         }
                                         break;
                                     case ESubjectType.Organization:
-                                        if (link.TARGETTYPE == EResearchTargetType.ORGANIZATION)
+                                        if (link.TARGETTYPE == EResearchTargetType.Business)
                                         {
                                             _targetedListItems.Add(_DataService.GetSubjListItem(link.TARGETID.GetValueOrDefault()));
                                         }
                                         break;
                                     case ESubjectType.Group:
-                                        if (link.TARGETTYPE == EResearchTargetType.GROUP)
+                                        if (link.TARGETTYPE == EResearchTargetType.Group)
                                         {
                                             _targetedListItems.Add(_DataService.GetSubjListItem(link.TARGETID.GetValueOrDefault()));
                                         }
                                         break;
                                     case ESubjectType.Location:
-                                        if (link.TARGETTYPE == EResearchTargetType.LOCATION)
+                                        if (link.TARGETTYPE == EResearchTargetType.Building)
                                         {
                                             _targetedListItems.Add(_DataService.GetSubjListItem(link.TARGETID.GetValueOrDefault()));
                                         }
                                         break;
                                     case ESubjectType.Incident:
-                                        if (link.TARGETTYPE == EResearchTargetType.INCIDENT)
+                                        if (link.TARGETTYPE == EResearchTargetType.Event)
                                         {
                                             _targetedListItems.Add(_DataService.GetSubjListItem(link.TARGETID.GetValueOrDefault()));
                                         }
                                         break;
-                                    case ESubjectType.Unassigned:
+                                    case ESubjectType.ALL:
                                         break;
                                 }
                             }
@@ -704,7 +704,7 @@ namespace Fenvalix.MainApp
                                         _targetedListItems.Add(_DataService.GetSubjListItem((long)link.TARGETID));
                                     }
                                     break;
-                                case ESubjectType.Unassigned:
+                                case ESubjectType.ALL:
                                     break;
                             }
                         }
@@ -859,7 +859,7 @@ namespace Fenvalix.MainApp
                 // The saved option and condition become the defaults only when no type is set yet
                 // or when the saved type matches the current one, so another type's columns are
                 // not preselected.
-                if (_SubjectType == ESubjectType.Unassigned || PrevSettingsSubjectType == _SubjectType)
+                if (_SubjectType == ESubjectType.ALL || PrevSettingsSubjectType == _SubjectType)
                 {
                     DefaultOptionID = SelectedOptionID;
                     DefaultConditionID = SelectedConditionID;
@@ -885,7 +885,7 @@ namespace Fenvalix.MainApp
                     {
                         // For a spouse group, the subgroups hold both the partners and the
                         // children of that union.
-                        if (grp.PARENTCHILD == EParentChild.Spouse)  // Parent/Child node above id are the spouses
+                        if (grp.PARENTCHILD == EParentChild.Other)  // Parent/Child node above id are the spouses
                         {
                             if (grp?.SubGroups != null)
                             {
@@ -895,7 +895,7 @@ namespace Fenvalix.MainApp
                                     // or child.
                                     if (!(spouse.SUBJECT1ID == id))  // don't add id to the list of spouses
                                     {
-                                        if (spouse.PARENTCHILD == EParentChild.Spouse)
+                                        if (spouse.PARENTCHILD == EParentChild.Other)
                                         {
                                             // Entries are keyed by subject ID, so a person reached
                                             // through several groups is listed once. Spouses get
@@ -905,7 +905,7 @@ namespace Fenvalix.MainApp
                                                 _SpouseDict.Add(spouse.SUBJECT1ID.GetValueOrDefault(), spouse.SubjectName);
                                             }
                                         }
-                                        else if (spouse.PARENTCHILD == EParentChild.ParentTarget) // children nodes
+                                        else if (spouse.PARENTCHILD == EParentChild.Parent) // children nodes
                                         {
                                             if (!_ChildDict.ContainsKey(spouse.SUBJECT1ID.GetValueOrDefault()))
                                             {
@@ -916,7 +916,7 @@ namespace Fenvalix.MainApp
                                 }
                             }
                         }
-                        else if (grp.PARENTCHILD == EParentChild.ParentTarget)
+                        else if (grp.PARENTCHILD == EParentChild.Parent)
                         {
                             if (grp?.SubGroups != null)
                             {
@@ -927,7 +927,7 @@ namespace Fenvalix.MainApp
                                     // listed as parents.
                                     if (!(child.SUBJECT1ID == id) && (child.SUBJECT1ID != grp.SUBJECT1ID))   // don't add id or parent row spouse as a parent 
                                     {
-                                        if (child.PARENTCHILD == EParentChild.Spouse)
+                                        if (child.PARENTCHILD == EParentChild.Other)
                                         {
                                             if (!_ParentDict.ContainsKey(child.SUBJECT1ID.GetValueOrDefault()))
                                             {

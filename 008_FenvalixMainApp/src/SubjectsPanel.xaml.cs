@@ -57,7 +57,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
 
                             MediaLinks = _SelectedCommsItem.MediaLinks
@@ -67,7 +67,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -108,7 +108,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
 
                             MediaLinks = _SelectedGenericItem.MediaLinks
@@ -118,7 +118,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -154,7 +154,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             
                             MediaLinks = _SelectedReligiousItem.MediaLinks
@@ -164,7 +164,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -201,7 +201,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
 
                             MediaLinks = _SelectedLandItem.MediaLinks
@@ -211,7 +211,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -247,7 +247,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = _SelectedNewsItem.MediaLinks
                         });
@@ -256,7 +256,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -295,7 +295,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
 
                             MediaLinks = _SelectedBusinessItem.MediaLinks
@@ -305,7 +305,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -344,7 +344,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
 
                             MediaLinks = _SelectedHistItem.MediaLinks
@@ -354,7 +354,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -390,7 +390,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
 
                             MediaLinks = _SelectedOtherItem.MediaLinks
@@ -400,7 +400,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -436,7 +436,7 @@ namespace Fenvalix.MainApp
                 {
                     Messenger.Default.Send(new MediaLinksLoadedMessage()
                     {
-                        EditorContext = EEditorContext.COMM,
+                        EditorContext = EEditorContext.Document,
                         ReadOnlyMode = true,
 
                         MediaLinks = _SelectedImageItem.MediaLinks
@@ -446,7 +446,7 @@ namespace Fenvalix.MainApp
                 {
                     Messenger.Default.Send(new MediaLinksLoadedMessage()
                     {
-                        EditorContext = EEditorContext.COMM,
+                        EditorContext = EEditorContext.Document,
                         ReadOnlyMode = true,
                         MediaLinks = null
                     });
@@ -493,8 +493,8 @@ namespace Fenvalix.MainApp
                             {
                                 Messenger.Default.Send(new RefreshAssertedTreesMessage()
                                 {
-                                    TargetClass = EAssertedTargetClass.EVENT,
-                                    ScreenTypes = EClzScreenTypes.ACTORS
+                                    TargetClass = EAssertedTargetClass.Events,
+                                    ScreenTypes = EClzScreenTypes.Subjects
                                 });
                             }
                         }
@@ -506,7 +506,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = _SelectedEventItem.MediaLinks
                         });
@@ -515,7 +515,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -555,8 +555,8 @@ namespace Fenvalix.MainApp
                             {
                                 Messenger.Default.Send(new RefreshAssertedTreesMessage()
                                 {
-                                    TargetClass = EAssertedTargetClass.FAMILY,
-                                    ScreenTypes = EClzScreenTypes.ACTORS
+                                    TargetClass = EAssertedTargetClass.Families,
+                                    ScreenTypes = EClzScreenTypes.Subjects
                                 });
                             }
                         }
@@ -569,7 +569,7 @@ namespace Fenvalix.MainApp
                         ShowOverlay = false;
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = _SelectedFamilyItem.MediaLinks
                         });
@@ -578,7 +578,7 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
@@ -615,8 +615,8 @@ namespace Fenvalix.MainApp
                             {
                                 Messenger.Default.Send(new RefreshAssertedTreesMessage()
                                 {
-                                    TargetClass = EAssertedTargetClass.FAMILY,
-                                    ScreenTypes = EClzScreenTypes.ACTORS
+                                    TargetClass = EAssertedTargetClass.Families,
+                                    ScreenTypes = EClzScreenTypes.Subjects
                                 });
                             }
                         }
@@ -625,7 +625,7 @@ namespace Fenvalix.MainApp
                     // Groups never publish media links; every change sends null.
                     Messenger.Default.Send(new MediaLinksLoadedMessage()
                     {
-                        EditorContext = EEditorContext.COMM,
+                        EditorContext = EEditorContext.Document,
                         ReadOnlyMode = true,
                         MediaLinks = null
                     });
@@ -743,7 +743,7 @@ namespace Fenvalix.MainApp
                 // refreshes the detail panel and commands.
                 switch (_CurrentTabType)
                 {
-                    case EChildListTabType.GENERIC:
+                    case EChildListTabType.Generic:
                         // The document tabs show the document buttons. EVENT, FAMILIES, GROUPS and
                         // LINKS hide them.
                         ShowDocumentButtons = true;
@@ -752,7 +752,7 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
 
                                 MediaLinks = _SelectedGenericItem.MediaLinks
@@ -762,21 +762,21 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
                         }
                         break;
                     // Same shape as the GENERIC case, using the census selection.
-                    case EChildListTabType.CENSUS:
+                    case EChildListTabType.Censuses:
                         
                     ShowDocumentButtons = true;
                     if (_SelectedCensusItem != null)
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
 
                             MediaLinks = _SelectedCensusItem.MediaLinks
@@ -786,20 +786,20 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
                     }
                     break;
                     // Same shape as the GENERIC case, using the DirReg selection.
-                    case EChildListTabType.DIRREG:
+                    case EChildListTabType.Directories:
                         ShowDocumentButtons = true;
                         if (_SelectedDirRegItem != null)
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
 
                                 MediaLinks = _SelectedDirRegItem.MediaLinks
@@ -809,20 +809,20 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
                         }
                         break;
                     // Same shape as the GENERIC case, using the civil selection.
-                    case EChildListTabType.CIVIL:
+                    case EChildListTabType.Civil:
                         ShowDocumentButtons = true;
                         if (_SelectedCivilItem != null)
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
 
                             MediaLinks = _SelectedCivilItem.MediaLinks
@@ -832,19 +832,19 @@ namespace Fenvalix.MainApp
                     {
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
                     }
                     break;
-                    case EChildListTabType.RELIGIOUS:
+                    case EChildListTabType.Religious:
                         ShowDocumentButtons = true;
                         if (_SelectedReligiousItem != null)
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
 
                                 MediaLinks = _SelectedReligiousItem.MediaLinks
@@ -854,19 +854,19 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
                         }
                         break;
-                    case EChildListTabType.LAND:
+                    case EChildListTabType.Land:
                         ShowDocumentButtons = true;
                         if (_SelectedLandItem != null)
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
 
                                 MediaLinks = _SelectedLandItem.MediaLinks
@@ -876,19 +876,19 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
                         }
                         break;
-                    case EChildListTabType.NEWS:
+                    case EChildListTabType.News:
                         ShowDocumentButtons = true;
                         if (_SelectedNewsItem != null)
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
 
                                 MediaLinks = _SelectedNewsItem.MediaLinks
@@ -898,7 +898,7 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
@@ -911,7 +911,7 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
 
                                 MediaLinks = _SelectedBusinessItem.MediaLinks
@@ -921,19 +921,19 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
                         }
                         break;
-                    case EChildListTabType.HISTORIC:
+                    case EChildListTabType.Historical:
                         ShowDocumentButtons = true;
                         if (_SelectedHistItem != null)
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
 
                                 MediaLinks = _SelectedHistItem.MediaLinks
@@ -943,19 +943,19 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
                         }
                         break;
-                    case EChildListTabType.COMMS:
+                    case EChildListTabType.Communications:
                         ShowDocumentButtons = true;
                         if (_SelectedCommsItem != null)
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
 
                                 MediaLinks = _SelectedCommsItem.MediaLinks
@@ -965,19 +965,19 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
                         }
                         break;
-                    case EChildListTabType.IMAGES:
+                    case EChildListTabType.Images:
                         ShowDocumentButtons = true;
                         if (_SelectedImageItem != null)
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
 
                                 MediaLinks = _SelectedImageItem.MediaLinks
@@ -987,7 +987,7 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
@@ -995,13 +995,13 @@ namespace Fenvalix.MainApp
                         break;
                     // Event and family tabs hide the document buttons but still publish their
                     // selection's media links.
-                    case EChildListTabType.EVENT:
+                    case EChildListTabType.Events:
                         ShowDocumentButtons = false;
                         if (_SelectedEventItem != null)
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = _SelectedEventItem.MediaLinks
                             });
@@ -1010,19 +1010,19 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
                         }
                         break;
-                    case EChildListTabType.FAMILIES:
+                    case EChildListTabType.Family:
                         ShowDocumentButtons = false;
                         if (_SelectedFamilyItem != null)
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = _SelectedFamilyItem.MediaLinks
                             });
@@ -1031,7 +1031,7 @@ namespace Fenvalix.MainApp
                         {
                             Messenger.Default.Send(new MediaLinksLoadedMessage()
                             {
-                                EditorContext = EEditorContext.COMM,
+                                EditorContext = EEditorContext.Document,
                                 ReadOnlyMode = true,
                                 MediaLinks = null
                             });
@@ -1039,20 +1039,20 @@ namespace Fenvalix.MainApp
                         break;
                     // Groups and links always publish null, matching their setters, which never
                     // send links either.
-                    case EChildListTabType.GROUPS:
+                    case EChildListTabType.Groups:
                         ShowDocumentButtons = false;
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });
                         break;
-                    case EChildListTabType.LINKS:
+                    case EChildListTabType.Links:
                         ShowDocumentButtons = false;
                         Messenger.Default.Send(new MediaLinksLoadedMessage()
                         {
-                            EditorContext = EEditorContext.COMM,
+                            EditorContext = EEditorContext.Document,
                             ReadOnlyMode = true,
                             MediaLinks = null
                         });

@@ -42,7 +42,7 @@ namespace Fenvalix.MainApp
             Messenger.Default.Register<RequestAnalysisMessage>(this, PerformAnalysis);
 
             DataContext = ((ViewModelLocator)Application.Current.Resources["Locator"]).SubjectsPage;
-            LogUtil.Log(string.Format("SubjectView constructed:  {0}", svGuid.ToString()), ELogPriority.Info);
+            LogUtil.Log(string.Format("SubjectView constructed:  {0}", svGuid.ToString()), ELogPriority.Information);
 
             // This handler is removed again in ShuttingDown, which runs only on the "APPLICATION
             // CLOSING" string message, not on Unloaded.
@@ -54,14 +54,14 @@ namespace Fenvalix.MainApp
         {
             if (message.ScreenType == EClzScreenTypes.Subjects)
             {
-                if (message.ControlType == EListControlTypes.AccordinViewList)
+                if (message.ControlType == EListControlTypes.Tree)
                 {
                     if (ViewModel.SupportedViews.Count > 0)
                     {
                         var selectedContext = ViewModel.SupportedViews[0].View;
                     }
                 }
-                else if (message.ControlType == EListControlTypes.CompositeViewList)
+                else if (message.ControlType == EListControlTypes.Tree)
                 {
                     if (ViewModel.SupportedViews.Count > 1)
                     {
@@ -76,7 +76,7 @@ namespace Fenvalix.MainApp
         {
             if (msg.ScreenType == EClzScreenTypes.Subjects)
             {
-                LogUtil.Log("SubjectView:   SelectTree Item", ELogPriority.Info);
+                LogUtil.Log("SubjectView:   SelectTree Item", ELogPriority.Information);
                 SubjNavTree.SelectedItem = msg.SelectItem;
 
                 if (SubjNavTree.SelectedItem == null)
@@ -90,7 +90,7 @@ namespace Fenvalix.MainApp
         {
             if (message.ScreenType == EClzScreenTypes.Subjects)
             {
-                if (message.ControlType == EListControlTypes.AccordinViewList)
+                if (message.ControlType == EListControlTypes.Tree)
                 {
                     if (ViewModel.SupportedViews.Count > 0)
                     {
@@ -102,7 +102,7 @@ namespace Fenvalix.MainApp
                         ViewModel.OutputGridListToExcel(selectedContext, message.ExportSelectedRecordsOnly, "Subject Records");
                     }
                 }
-                else if (message.ControlType == EListControlTypes.CompositeViewList)
+                else if (message.ControlType == EListControlTypes.Tree)
                 {
                     if (ViewModel.SupportedViews.Count > 1)
                     {
@@ -197,7 +197,7 @@ namespace Fenvalix.MainApp
                         // height this is NaN, which leaves the view sized by layout.
                         nm.View.Height = SubjectListFrame.Height;
 
-                        LogUtil.Log(string.Format("SubjectView... ShowUserControl...   {0}", svGuid.ToString()), ELogPriority.Info);
+                        LogUtil.Log(string.Format("SubjectView... ShowUserControl...   {0}", svGuid.ToString()), ELogPriority.Information);
                         return;
                     }
                 }
@@ -290,7 +290,7 @@ namespace Fenvalix.MainApp
             ///
             if (this.ViewModel.IsContentPrepared)
             {
-                LogUtil.Log(string.Format("Subjects View Loaded Event - DataContext Content Prepared     {0}", svGuid.ToString()), ELogPriority.Info);
+                LogUtil.Log(string.Format("Subjects View Loaded Event - DataContext Content Prepared     {0}", svGuid.ToString()), ELogPriority.Information);
                 // The reset is deferred to Input priority so it runs after the load pass
                 // completes.
                 Dispatcher.InvokeAsync(() =>
@@ -300,14 +300,14 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                LogUtil.Log(string.Format("Subjects View Loaded Event - Data Content NOT YET READY    {0}", svGuid.ToString()), ELogPriority.Info);
+                LogUtil.Log(string.Format("Subjects View Loaded Event - Data Content NOT YET READY    {0}", svGuid.ToString()), ELogPriority.Information);
             }
 
         }
 
         private void UserControl_Unloaded(object sender, RoutedEventArgs e)
         {
-            LogUtil.Log(string.Format("SubjectView  UNLOADED EVENT  {0}", svGuid.ToString()), ELogPriority.Info);
+            LogUtil.Log(string.Format("SubjectView  UNLOADED EVENT  {0}", svGuid.ToString()), ELogPriority.Information);
         }
 
     }

@@ -22,8 +22,8 @@ namespace Fenvalix.MainApp
 
 		public SubjectsViewModel(IDataService dataService, IFenvalixDialogService dialogService, IConfigService configService, IMediaService mediaService, IReportService reportService) : base(dataService, dialogService, configService, mediaService, reportService)
 		{
-			this._ThisViewDataType = EClzScreenTypes.Subject;
-			this.NavClass = ENavigation_Class.Subject;
+			this._ThisViewDataType = EClzScreenTypes.Subjects;
+			this.NavClass = ENavigation_Class.ncSubject;
 			this.NavTreeTitle = "Subject Types";
 
 			this.CompareSubjectsCommand = new DelegateCommand(ExecuteCompareSubjectsCommand, CanExecuteCompareSubjectsCommand);
@@ -33,14 +33,14 @@ namespace Fenvalix.MainApp
 		{
 			switch(_CurrentListType)
 			{
-				case EListControlTypes.MainGrid:
+				case EListControlTypes.Grid:
 					// Compare is enabled only for 1 to 99 selected rows.
 					if(SelectedGridItems != null && SelectedGridItems.Count > 0 && SelectedGridItems.Count < 100)
 						return true;
 					break;
 				// A composite grid can mix document rows with subject rows. If any document row is
 				// selected, Compare is disabled, because only subjects can be compared.
-				case EListControlTypes.CompGrid:
+				case EListControlTypes.Tree:
 					if (SelectedCompItems != null)
 					{
 						bool invalid = false;
@@ -66,14 +66,14 @@ namespace Fenvalix.MainApp
 			SubjectComparerView formComp;
 			switch(_CurrentListType)
 			{
-				case EListControlTypes.MainGrid:
+				case EListControlTypes.Grid:
 					if (SelectedGridItems != null)
 					{
 						foreach (object o in SelectedGridItems)
 							subjs.Add((SubjListItemModel)o);
 					}
 					break;
-				case EListControlTypes.CompGrid:
+				case EListControlTypes.Tree:
 					if (SelectedCompItems != null)
 					{
 						foreach (object o in SelectedCompItems)
@@ -141,14 +141,14 @@ namespace Fenvalix.MainApp
 			_currentRecord = 0;
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.MainGrid:
+				case EListControlTypes.Grid:
 					if (SelectedGridItem != null)
 					{
 						_currentRecord = SelectedGridItem.SUBJECTID;
 						_CurrentsDataRecordType = EDataRecordTypes.Subject;
 					}
 					break;
-				case EListControlTypes.CompGrid:
+				case EListControlTypes.Tree:
 					if (SelectedCompItem != null)
 					{
 						if (SelectedCompItem.GetType() == typeof(SubjListItemModel))
@@ -174,10 +174,10 @@ namespace Fenvalix.MainApp
 			EarlyCensusWorksheet form = null;
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.MainGrid:
+				case EListControlTypes.Grid:
 					form = new EarlyCensusWorksheet(this.SelectedGridItems);
 					break;
-				case EListControlTypes.CompGrid:
+				case EListControlTypes.Tree:
 					form = new EarlyCensusWorksheet(this.SelectedCompItems);
 					break;
 				default:
@@ -201,7 +201,7 @@ namespace Fenvalix.MainApp
 			List<long> recordIDList = new List<long>();
 			switch(_CurrentListType)
 			{
-				case EListControlTypes.MainGrid:
+				case EListControlTypes.Grid:
 					if (SelectedGridItems == null)
 						return;
 					// The main grid is expected to hold only SubjListItemModel rows; a row of any
@@ -210,11 +210,11 @@ namespace Fenvalix.MainApp
 						recordIDList.Add(subj.ID);
 
 					Messenger.Default.Send<RunReportMessage>(new RunReportMessage() { ForceAllRecords = false, RecordSelections = recordIDList.ToArray(), ReportID = null,
-							EnableSelections = true, ReportType = EReportTypes.Document,
+							EnableSelections = true, ReportType = EReportTypes.Record,
 							ReportTemplateGroup = 222189547906090553L, SpecialTemplateGroup = this._SelectedTreeItem.ItemID,
 							ApplyFilter = _FilterActive });
 					break;
-				case EListControlTypes.CompGrid:
+				case EListControlTypes.Tree:
 					if (SelectedCompItems == null)
 						break;
 					// The template group comes from the model type of the first selected row, so
@@ -234,16 +234,16 @@ namespace Fenvalix.MainApp
 						case EListModelType.CompFTMLExportView:
 							reportTemplateGroup = 222189675071699035L;
 							break;
-						case EListModelType.SubjGridView:
+						case EListModelType.subject:
 							reportTemplateGroup = 222189547906090553L;
 							break;
-						case EListModelType.DocGridView:
+						case EListModelType.document:
 							reportTemplateGroup = 222188855211987091L;
 							break;
-						case EListModelType.SourceGridView:
+						case EListModelType.source:
 							reportTemplateGroup = 222188919774534357L;
 							break;
-						case EListModelType.RepositoryGridView:
+						case EListModelType.repos:
 							reportTemplateGroup = 222189144048679426L;
 							break;
 						// Task views leave the template group at 0.
@@ -265,7 +265,7 @@ namespace Fenvalix.MainApp
 
 					Messenger.Default.Send<RunReportMessage>(new RunReportMessage() { ForceAllRecords = false, RecordSelections = recordIDList.ToArray(), ReportID = null,
 							
-							EnableSelections = true, ReportType = EReportTypes.Document,
+							EnableSelections = true, ReportType = EReportTypes.Record,
 							ReportTemplateGroup = reportTemplateGroup, SpecialTemplateGroup = specialTemplateGroup,
 							ApplyFilter = _FilterActive });
 					break;
@@ -412,8 +412,8 @@ namespace Fenvalix.MainApp
 		{
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.MainGrid:
-				case EListControlTypes.CompGrid:
+				case EListControlTypes.Grid:
+				case EListControlTypes.Tree:
 					if(this._SelectedTreeItem != null)
 						return true;
 					break;
@@ -429,7 +429,7 @@ namespace Fenvalix.MainApp
 				return;
 
 			string value = string.Empty;
-			BulkEditorView bvw = new BulkEditorView(ENavigation_Class.Subject);
+			BulkEditorView bvw = new BulkEditorView(ENavigation_Class.ncSubject);
 			bvw.Owner = Application.Current.MainWindow;
 			BulkEditorViewModel bvm = (BulkEditorViewModel)bvw.DataContext;
 			bvm.RecordCount = items.Count;
@@ -462,19 +462,19 @@ namespace Fenvalix.MainApp
 							case EBulkRecordType.UserField2:
 								srcValue = sub.ALTFIELD2;
 								break;
-							case EBulkRecordType.RIN_ID:
+							case EBulkRecordType.ExtRIN:
 								srcValue = sub.RIN;
 								break;
-							case EBulkRecordType.UserID_Reference:
+							case EBulkRecordType.ExtUserID:
 								srcValue = sub.USERID;
 								break;
-							case EBulkRecordType.AncestralFilesNum:
+							case EBulkRecordType.ExtAncsFileNo:
 								srcValue = sub.AFN;
 								break;
-							case EBulkRecordType.FSFT_ID:
+							case EBulkRecordType.ExtFSFTID:
 								srcValue = sub.FSFTID;
 								break;
-							case EBulkRecordType.FixedValue:
+							case EBulkRecordType.Fixed:
 								srcValue = (bvm.FixedSubjText == null ? string.Empty : bvm.FixedSubjText);
 								break;
 							default:
@@ -533,19 +533,19 @@ namespace Fenvalix.MainApp
 								case EBulkRecordType.UserField2:
 									srcValue = sub.ALTFIELD2;
 									break;
-								case EBulkRecordType.RIN_ID:
+								case EBulkRecordType.ExtRIN:
 									srcValue = sub.RIN;
 									break;
-								case EBulkRecordType.UserID_Reference:
+								case EBulkRecordType.ExtUserID:
 									srcValue = sub.USERID;
 									break;
-								case EBulkRecordType.AncestralFilesNum:
+								case EBulkRecordType.ExtAncsFileNo:
 									srcValue = sub.AFN;
 									break;
-								case EBulkRecordType.FSFT_ID:
+								case EBulkRecordType.ExtFSFTID:
 									srcValue = sub.FSFTID;
 									break;
-								case EBulkRecordType.FixedValue:
+								case EBulkRecordType.Fixed:
 									srcValue = (bvm.FixedSubjText == null ? string.Empty : bvm.FixedSubjText);
 									break;
 								default:
@@ -572,7 +572,7 @@ namespace Fenvalix.MainApp
 							bvm.ConflictsList.Add(new BulkEditConflictModel()
 							{
 								ID = sub.ID,
-								NavClass = ENavigation_Class.Subject,
+								NavClass = ENavigation_Class.ncSubject,
 								OrigValue = destValue,
 								NewValue = srcValue,
 								ItemPsn = i
@@ -613,19 +613,19 @@ namespace Fenvalix.MainApp
 							case EBulkRecordType.UserField2:
 								srcValue = sub.ALTFIELD2;
 								break;
-							case EBulkRecordType.RIN_ID:
+							case EBulkRecordType.ExtRIN:
 								srcValue = sub.RIN;
 								break;
-							case EBulkRecordType.UserID_Reference:
+							case EBulkRecordType.ExtUserID:
 								srcValue = sub.USERID;
 								break;
-							case EBulkRecordType.AncestralFilesNum:
+							case EBulkRecordType.ExtAncsFileNo:
 								srcValue = sub.AFN;
 								break;
-							case EBulkRecordType.FSFT_ID:
+							case EBulkRecordType.ExtFSFTID:
 								srcValue = sub.FSFTID;
 								break;
-							case EBulkRecordType.FixedValue:
+							case EBulkRecordType.Fixed:
 								srcValue = (bvm.FixedSubjText == null ? string.Empty : bvm.FixedSubjText);
 								break;
 							default:
@@ -686,7 +686,7 @@ namespace Fenvalix.MainApp
 					// Switch to and select an item in grid view
 					switch (_CurrentListType)
 					{
-						case EListControlTypes.MainGrid:
+						case EListControlTypes.Grid:
 							if (SelectedGridItem == null)
 							{
 								foreach (SubjListItemModel piItem in GridItemsSet)
@@ -702,7 +702,7 @@ namespace Fenvalix.MainApp
 							if (SelectedGridItem != null && vw.DisplayRecord)
 								Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage() { RecordClass = EOverlayScreenType.Subject, RecordID = vw.RecordID, RecordType = SelectedGridItem.SUBJECTTYPE, IsNewItem = false });
 							break;
-						case EListControlTypes.CompGrid:
+						case EListControlTypes.Tree:
 							if (SelectedCompItem == null)
 							{
 								foreach (SubjListItemModel piItem in GridItemsSet)
@@ -746,7 +746,7 @@ namespace Fenvalix.MainApp
 			// Setup record ID list
 			List<long> records = new List<long>();
 			long? recordType = null;
-			ENavigation_Class navClass = ENavigation_Class.None;
+			ENavigation_Class navClass = ENavigation_Class.ncHome;
 
 			foreach (object item in items)
 			{
@@ -756,13 +756,13 @@ namespace Fenvalix.MainApp
 				{
 					recordType = ((DocListItemModel)item).TEMPLATECODE;
 					records.Add(((DocListItemModel)item).DOCUMENTID);
-					navClass = ENavigation_Class.Document;
+					navClass = ENavigation_Class.ncDocument;
 				}
 				else if (SelectedCompItems[0].GetType() == typeof(SubjListItemModel))
 				{
 					recordType = ((SubjListItemModel)item).SUBJECTTYPE;
 					records.Add(((SubjListItemModel)item).SUBJECTID);
-					navClass = ENavigation_Class.Subject;
+					navClass = ENavigation_Class.ncSubject;
 				}
 				else if (SelectedCompItems[0].GetType() == typeof(SourceListItemModel))
 				{
@@ -773,11 +773,11 @@ namespace Fenvalix.MainApp
 				else if (SelectedCompItems[0].GetType() == typeof(ReposListItemModel))
 				{
 					records.Add(((ReposListItemModel)item).REPOSITORYID);
-					navClass = ENavigation_Class.Repository;
+					navClass = ENavigation_Class.ncRepository;
 				}
 			}
 
-			if (navClass == ENavigation_Class.None)
+			if (navClass == ENavigation_Class.ncHome)
 				return;
 
 			MergeWizardView vw = new MergeWizardView();
@@ -792,12 +792,12 @@ namespace Fenvalix.MainApp
 					// Switch to and select an item in grid view
 					switch (navClass)
 					{
-						case ENavigation_Class.Document:
+						case ENavigation_Class.ncDocument:
 							SelectedGridItem = null;
 							if(vw.DisplayRecord)
 								Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage() { RecordClass = EOverlayScreenType.Document, RecordID = vw.RecordID, RecordType = recordType, IsNewItem = false });
 							break;
-						case ENavigation_Class.Subject:
+						case ENavigation_Class.ncSubject:
 							foreach (SubjListItemModel piItem in GridItemsSet)
 							{
 								if (piItem.SUBJECTID == vw.RecordID)
@@ -816,9 +816,9 @@ namespace Fenvalix.MainApp
 					RefreshDataList();
 					// Both lists are refreshed when either the merged records or this screen are
 					// of that class.
-					if (navClass == ENavigation_Class.Document || this.NavClass == ENavigation_Class.Document)
+					if (navClass == ENavigation_Class.ncDocument || this.NavClass == ENavigation_Class.ncDocument)
 						Messenger.Default.Send<string>("REFRESH THE DOCUMENTS LIST");
-					if (navClass == ENavigation_Class.Subject || this.NavClass == ENavigation_Class.Subject)
+					if (navClass == ENavigation_Class.ncSubject || this.NavClass == ENavigation_Class.ncSubject)
 						Messenger.Default.Send<string>("REFRESH THE SUBJECTS LIST");
 				}
 			}
@@ -845,7 +845,7 @@ namespace Fenvalix.MainApp
 		{
 			switch(_CurrentListType)
 			{
-				case EListControlTypes.MainGrid:
+				case EListControlTypes.Grid:
 					if(this.SelectedGridItem != null)
 					{
 						// Only Standard subjects can be exported. The selection count is checked
@@ -864,7 +864,7 @@ namespace Fenvalix.MainApp
 							_DialogService.ShowWarningMessage("Only people can be exported, not businesses or real estate.", "Invalid Request Warning");
 					}
 					break;
-				case EListControlTypes.CompGrid:
+				case EListControlTypes.Tree:
 					if(this.SelectedCompItem != null)
 					{
 						if (this.SelectedCompItems.Count > 1)
@@ -911,11 +911,11 @@ namespace Fenvalix.MainApp
 		{
 			switch (_CurrentListType)
 			{
-				case EListControlTypes.MainGrid:
+				case EListControlTypes.Grid:
 					if (this.SelectedGridItem != null)
 						Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage() { RecordClass = EOverlayScreenType.Subject, RecordID = this.SelectedGridItem.SUBJECTID, RecordType = this.SelectedGridItem.SUBJECTTYPE, IsNewItem = false });
 					break;
-				case EListControlTypes.CompGrid:
+				case EListControlTypes.Tree:
 					if(this.SelectedCompItem != null)
 					{
 						if (SelectedCompItem.GetType() == typeof(DocListItemModel))
@@ -943,10 +943,10 @@ namespace Fenvalix.MainApp
 			SubjListItemModel subj = null;
 			switch(_CurrentListType)
 			{
-				case EListControlTypes.MainGrid:
+				case EListControlTypes.Grid:
 					subj = item as SubjListItemModel;
 					break;
-				case EListControlTypes.CompGrid:
+				case EListControlTypes.Tree:
 					subj = item as SubjListItemModel;
 					break;
 			}
@@ -1069,7 +1069,7 @@ namespace Fenvalix.MainApp
 				{
 					Header = searchOption,
 					MappingName = "<advanced 1>",
-					ConditionType = EToolPanelConditionTypes.Text,
+					ConditionType = EToolPanelConditionTypes.String,
 					DefaultCondition = 0
 				});
 
@@ -1079,7 +1079,7 @@ namespace Fenvalix.MainApp
 				{
 					Header = searchOption,
 					MappingName = "<advanced 2>",
-					ConditionType = EToolPanelConditionTypes.Text,
+					ConditionType = EToolPanelConditionTypes.String,
 					DefaultCondition = 0
 				});
 			}
@@ -1114,37 +1114,37 @@ namespace Fenvalix.MainApp
 			MainGridSettings mgs = new MainGridSettings() { Columns = gridCols, SortDescriptions = sortList };
 
 			long selectionID = this._SelectedTreeItem.ItemID;
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Subject ID" + Environment.NewLine + "(Personal File #)", FieldName = "COLUMN0", Width = 115, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.Precedence, Visible = true, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, ColumnID = 0, PositionIndex = 0, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Subject Name" + Environment.NewLine + "(Year & Event/Record Type)", FieldName = "COLUMN1", Width = 215, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.NameYear, Visible = true, ColumnID = 1, PositionIndex = 1, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Subject ID" + Environment.NewLine + "(Personal File #)", FieldName = "COLUMN0", Width = 115, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, ColumnID = 0, PositionIndex = 0, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Subject Name" + Environment.NewLine + "(Year & Event/Record Type)", FieldName = "COLUMN1", Width = 215, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Year, Visible = true, ColumnID = 1, PositionIndex = 1, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			if (selectionID == 50919782746606561L)
-				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Other Surnames" + Environment.NewLine + "(Names Appearing, Role/Relation)", FieldName = "COLUMN2", Width = 250, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.String_NoSort, Visible = true, ColumnID = 2, PositionIndex = 2, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Other Surnames" + Environment.NewLine + "(Names Appearing, Role/Relation)", FieldName = "COLUMN2", Width = 250, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, ColumnID = 2, PositionIndex = 2, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			else if(selectionID == 50919782746344993L || selectionID == 50919782746533625L)
-				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Owner" + Environment.NewLine + "(Names Appearing, Role/Relation)", FieldName = "COLUMN2", Width = 250, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.String_NoSort, Visible = true, ColumnID = 2, PositionIndex = 2, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Owner" + Environment.NewLine + "(Names Appearing, Role/Relation)", FieldName = "COLUMN2", Width = 250, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, ColumnID = 2, PositionIndex = 2, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			else
-				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Other Surnames/Owner" + Environment.NewLine + "(Names Appearing, Role/Relation)", FieldName = "COLUMN2", Width = 250, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.String_NoSort, Visible = true, ColumnID = 2, PositionIndex = 2, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Other Surnames/Owner" + Environment.NewLine + "(Names Appearing, Role/Relation)", FieldName = "COLUMN2", Width = 250, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, ColumnID = 2, PositionIndex = 2, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			if (selectionID == 50919782746344993L || selectionID == 50919782746533625L)
-				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Time Span" + Environment.NewLine + "(Location/Description)", FieldName = "COLUMN3", Width = 300, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Comparison, SortComparerType = (int)SortComparers.DateString_NoSortAlt, Visible = true, ColumnID = 3, PositionIndex = 3, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Time Span" + Environment.NewLine + "(Location/Description)", FieldName = "COLUMN3", Width = 300, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.DateTime, Visible = true, ColumnID = 3, PositionIndex = 3, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			else
-				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Vital Dates" + Environment.NewLine + "(Location/Description)", FieldName = "COLUMN3", Width = 300, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Comparison, SortComparerType = (int)SortComparers.DateString_NoSortAlt, Visible = true, ColumnID = 3, PositionIndex = 3, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Vital Dates" + Environment.NewLine + "(Location/Description)", FieldName = "COLUMN3", Width = 300, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.DateTime, Visible = true, ColumnID = 3, PositionIndex = 3, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Description", FieldName = "DESCRIPTION", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.String_NoSort, Visible = false, ColumnID = 4, PositionIndex = -1, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Remarks", FieldName = "REMARKS", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.String_NoSort, Visible = false, ColumnID = 5, PositionIndex = -1, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Filename", HeaderToolTip = "Name of file attached to Information Records", FieldName = "FILENAME", Width = 150, TextAlignment = TextAlignment.Left, TextTrimming= TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.String_NoSort, Visible = false, ColumnID = 6, PositionIndex = -1, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Alternate ID", FieldName = "ALTERNATEID", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.StringLength, Visible = true, ColumnID = 7, PositionIndex = 4, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Description", FieldName = "DESCRIPTION", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = false, ColumnID = 4, PositionIndex = -1, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Remarks", FieldName = "REMARKS", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = false, ColumnID = 5, PositionIndex = -1, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Filename", HeaderToolTip = "Name of file attached to Information Records", FieldName = "FILENAME", Width = 150, TextAlignment = TextAlignment.Left, TextTrimming= TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = false, ColumnID = 6, PositionIndex = -1, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Alternate ID", FieldName = "ALTERNATEID", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, ColumnID = 7, PositionIndex = 4, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
 			// ALTERNATEID, ALTFIELD1 and ALTFIELD2 all share PositionIndex 4. The two user-field
 			// headers come from the options, so their text follows what the user has set.
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = _ConfigService.GetOptions().UserField1Header, FieldName = "ALTFIELD1", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.StringLength, Visible = true, ColumnID = 8, PositionIndex = 4, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = _ConfigService.GetOptions().UserField2Header, FieldName = "ALTFIELD2", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.StringLength, Visible = true, ColumnID = 9, PositionIndex = 4, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "External ID (RIN)", FieldName = "RIN", Width = 135, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.LongNumber, Visible = false, ColumnID = 10, PositionIndex = -1, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "User ID/ Reference", FieldName = "USERID", Width = 135, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.IntegerNumString, Visible = false, ColumnID = 11, PositionIndex = -1, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Ancestral File No.", FieldName = "AFN", Width = 125, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.String_NoSort, Visible = false, ColumnID = 12, PositionIndex = -1, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "FamilySearch Family Tree ID", FieldName = "FSFT", Width = 130, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.Text, SortComparerType = (int)SortComparers.String_NoSort, ColumnID = 13, PositionIndex = -1, Visible = false, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "User Rating", FieldName = "USERRATING", Width = 100, TextAlignment = TextAlignment.Center, ToolPanelConditionType = (int)EToolPanelConditionTypes.StarRating, SortComparerType = (int)SortComparers.String_NoSort, Visible = false, ColumnID = 14, PositionIndex = -1, CtrlType = EInfoControlType.Ranking, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
-			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Date Updated", FieldName = "UpdatedDateStr", Width = 120, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.Comparison, SortComparerType = (int)SortComparers.MMDDYYYY_DataTypeNew, Visible = false, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, ColumnID = 15, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = _ConfigService.GetOptions().UserField1Header, FieldName = "ALTFIELD1", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, ColumnID = 8, PositionIndex = 4, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = _ConfigService.GetOptions().UserField2Header, FieldName = "ALTFIELD2", Width = 130, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, ColumnID = 9, PositionIndex = 4, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "External ID (RIN)", FieldName = "RIN", Width = 135, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.NumericTextID, Visible = false, ColumnID = 10, PositionIndex = -1, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "User ID/ Reference", FieldName = "USERID", Width = 135, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.NumericTextID, Visible = false, ColumnID = 11, PositionIndex = -1, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Ancestral File No.", FieldName = "AFN", Width = 125, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = false, ColumnID = 12, PositionIndex = -1, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "FamilySearch Family Tree ID", FieldName = "FSFT", Width = 130, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, ColumnID = 13, PositionIndex = -1, Visible = false, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "User Rating", FieldName = "USERRATING", Width = 100, TextAlignment = TextAlignment.Center, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.Normal, Visible = false, ColumnID = 14, PositionIndex = -1, CtrlType = EInfoControlType.RatingStars, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Left });
+			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Date Updated", FieldName = "UpdatedDateStr", Width = 120, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.DateTime, Visible = false, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, ColumnID = 15, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			// The Export Date column is added only for the standard subject tree entry, which
 			// matches the rule that only Standard subjects can be exported.
 			if (selectionID == 50919782746606561L)
-				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Export Date", FieldName = "ExportDateStr", Width = 120, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.Comparison, SortComparerType = (int)SortComparers.MMDDYYYY_DataTypeNew, Visible = false, CtrlType = EInfoControlType.StdText, AllowEditing = false, AllowSorting = true, ColumnID = 16, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
+				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Export Date", FieldName = "ExportDateStr", Width = 120, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.DateTime, Visible = false, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, ColumnID = 16, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 
 			return mgs;
 		}

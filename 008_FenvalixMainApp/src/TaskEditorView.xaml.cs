@@ -26,7 +26,7 @@ namespace Fenvalix.MainApp
         public TaskEditorView()
         {
             TaskEditViewGUID = Guid.NewGuid();
-            LogUtil.Log(string.Format("TaskEditView {0} constructed.", TaskEditViewGUID.ToString()), ELogPriority.INFO);
+            LogUtil.Log(string.Format("TaskEditView {0} constructed.", TaskEditViewGUID.ToString()), ELogPriority.Information);
             InitializeComponent();
             Messenger.Default.Register<string>(this, MsgMonitor);
 
@@ -41,9 +41,9 @@ namespace Fenvalix.MainApp
             ((TaskEditorViewModel)this.DataContext).Initialize();
             // The form view and source panel are created after the DataContext is set and
             // initialized.
-            tasksView = new FormStyleView(ETemplateLevelType.TaskRelationship, EEditorContext.TaskWindow);
+            tasksView = new FormStyleView(ETemplateLevelType.Task, EEditorContext.Task);
             taskContentFrame.Content = tasksView;
-            sidePanelDetailFrame.Content = new SourcePanelView(EEditorContext.TaskWindow);
+            sidePanelDetailFrame.Content = new SourcePanelView(EEditorContext.Task);
             // Font metrics are handed to the view model, which has no access to the control's
             // font; the second typeface is a semibold 18-unit variant.
             var myScheme = new Typeface(this.FontFamily, this.FontStyle, this.FontWeight, this.FontStretch);
@@ -73,11 +73,11 @@ namespace Fenvalix.MainApp
             // bindings are not set up.
             if (((TaskEditorViewModel)this.DataContext).CurrentResearchTaskId == null)
             {
-                LogUtil.Log("Research task edit requested, but no identification provided.", ELogPriority.WARNING);
+                LogUtil.Log("Research task edit requested, but no identification provided.", ELogPriority.Warning);
                 return;
             }
 
-            ((TaskEditorViewModel)this.DataContext).SupportedViews[0].View = new InfoGridView(EEditorContext.TaskWindow);
+            ((TaskEditorViewModel)this.DataContext).SupportedViews[0].View = new InfoGridView(EEditorContext.Task);
             ResultsList = (InfoGridView)((TaskEditorViewModel)this.DataContext).SupportedViews[0].View;
             ResultsList.DataContext = this.DataContext;
             ResultsList.MyScreenType = EChildListTabType.Results;
@@ -96,17 +96,17 @@ namespace Fenvalix.MainApp
             // Broadcast after FinishDataSetup; FillContentFrames in this same view receives it and
             // loads the task form.
             EditorDataLoadedMessage msg = new EditorDataLoadedMessage();
-            msg.EditorContext = EEditorContext.TaskWindow;
+            msg.EditorContext = EEditorContext.Task;
             msg.TemplateCode = 130151962444383733;
-            msg.TemplateFormatType = ETemplateFormatType.Stacked;
+            msg.TemplateFormatType = ETemplateFormatType.Form;
             Messenger.Default.Send(msg);
         }
 
         private void FillContentFrames(EditorDataLoadedMessage msg)
         {
-            if (msg.EditorContext == EEditorContext.TaskWindow)
+            if (msg.EditorContext == EEditorContext.Task)
             {
-                tasksView.LoadData(ETemplateLevelType.TaskRelationship, EEditorContext.TaskWindow);
+                tasksView.LoadData(ETemplateLevelType.Task, EEditorContext.Task);
             }
         }
 
@@ -192,7 +192,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void RefreshEditor(EditorRefreshMessage msg)
         {
-            if (msg.EditorContext == EEditorContext.TaskWindow)
+            if (msg.EditorContext == EEditorContext.Task)
             {
                 if (tasksView != null)
                 {
@@ -200,9 +200,9 @@ namespace Fenvalix.MainApp
                     tasksView = null;
                 }
 
-                tasksView = new FormStyleView(ETemplateLevelType.TaskRelationship, EEditorContext.TaskWindow);
+                tasksView = new FormStyleView(ETemplateLevelType.Task, EEditorContext.Task);
                 taskContentFrame.Content = tasksView;
-                tasksView.LoadData(ETemplateLevelType.TaskRelationship, EEditorContext.TaskWindow);
+                tasksView.LoadData(ETemplateLevelType.Task, EEditorContext.Task);
             }
         }
 

@@ -285,7 +285,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
                 RaisePropertyChanged("SelectedProject");
                 // The hidden-field message and revalidation run after every real change, so
                 // command states and error marks follow the new project.
-                Messenger.Default.Send(new UpdateHiddenFieldMessage() { LevelType = ETemplateLevelType.TopLevel });
+                Messenger.Default.Send(new UpdateHiddenFieldMessage() { LevelType = ETemplateLevelType.Document });
                 ClearErrors();
                 Validate();
                 UpdateCommands();
@@ -346,7 +346,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
                 }
             }
             RaisePropertyChanged("SelectedObjective");
-            Messenger.Default.Send(new UpdateHiddenFieldMessage() { LevelType = ETemplateLevelType.TopLevel });
+            Messenger.Default.Send(new UpdateHiddenFieldMessage() { LevelType = ETemplateLevelType.Document });
             ClearErrors();
             Validate();
             UpdateCommands();
@@ -369,7 +369,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
         _SubItemListHgt = XTools.ConvertSettingsStrToGL(Settings.Default.TaskSubItemsHgt);
         _SidePanelWidth = XTools.ConvertSettingsStrToGL(Settings.Default.TaskSidePanelWidth);
         _ShowDocumentButtons = true;
-        NavClass = ENavigation_Class.Information;
+        NavClass = ENavigation_Class.ncDocument;
 
         // All three handlers are registered for the life of this view model; Cleanup unregisters
         // them.
@@ -398,7 +398,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
 
     private void EditorDataLoaded(EditorDataLoadedMessage action)
     {
-        if (action.EditorContext == EEditorContext.TaskEditor)
+        if (action.EditorContext == EEditorContext.Task)
         {
             RaisePropertyChanged("ResultsListItems");
 
@@ -746,7 +746,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
             // so the refresh stops after an error message.
             if (string.IsNullOrEmpty(CustomColumns) && string.IsNullOrEmpty(DefaultColumns))
             {
-                LogUtil.Log("There are no column settings available for the results list", ELogPriority.Critical_ErrorLogOnly);
+                LogUtil.Log("There are no column settings available for the results list", ELogPriority.Error);
                 _DialogService.ShowErrorMessage("There are no column settings available for the results list", "Display Error");
                 return;
             }
@@ -1013,7 +1013,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
 
     private void AddLinkToExistingDocument(AddLinkDocumentMessage obj)
     {
-        if (obj.EditorContext != EEditorContext.TaskEditor)
+        if (obj.EditorContext != EEditorContext.Task)
             return;
         DocListItemModel doc;
         SEARCHRESULTLINKVM newLink;
@@ -1138,7 +1138,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
                         }
                         else
                         { 
-                            _DataService.SaveSourceModel(TaskData.Source, EEditorContext.TaskEditor);  // has own error display
+                            _DataService.SaveSourceModel(TaskData.Source, EEditorContext.Task);  // has own error display
                             TaskData.SOURCEID = TaskData.Source.SOURCEID;
                             TaskData.REPOSITORYID = TaskData.Source.REPOSITORYID;
                         }
@@ -1147,11 +1147,11 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
                         if (_DialogService.ShowYesNoMessage("The source data has been changed. Save it now for the new Information Record?", "Save Source Changes",
                             MessageBoxButtonDefault.Yes))
                         {
-                            _DataService.SaveSourceModel(TaskData.Source, EEditorContext.TaskEditor); //has own error display
+                            _DataService.SaveSourceModel(TaskData.Source, EEditorContext.Task); //has own error display
                             if (string.IsNullOrEmpty(TaskData.Source.SOURCELABEL)
                                 && string.IsNullOrEmpty(TaskData.Source.SOURCETITLE))
                             {
-                                _DataService.SaveSourceModel(TaskData.Source, EEditorContext.TaskEditor); //has own error display
+                                _DataService.SaveSourceModel(TaskData.Source, EEditorContext.Task); //has own error display
                                 TaskData.SOURCEID = TaskData.Source.SOURCEID;
                                 TaskData.REPOSITORYID = TaskData.Source.REPOSITORYID;
                             }
@@ -1296,8 +1296,8 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
         {
             Messenger.Default.Send(new BestFitColumnsMessage()
             {
-                ListType = EListControlTypes.FlatGrid,
-                ChildListType = EChildListTabType.TaskResults,
+                ListType = EListControlTypes.Grid,
+                ChildListType = EChildListTabType.Results,
                 BestFitAllColumns = true                
             });
         }
@@ -1325,10 +1325,10 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
         try
         {
             DocumentSelectorView documentSelectorView = new DocumentSelectorView(
-                                            EEditorContext.TaskEditor)
+                                            EEditorContext.Task)
             {
                 Owner = Application.Current.MainWindow,
-                SubjTabType = EChildListTabType.TaskDocs //used to make sure linking docs to already linked subject not allowed....this case there is none
+                SubjTabType = EChildListTabType.Tasks //used to make sure linking docs to already linked subject not allowed....this case there is none
             };
             AnimatedWindowPositionHelpher.EnsureWindowIsVisibleWithAnimation(documentSelectorView, 0.3);
             documentSelectorView.ShowDialog();
@@ -1418,7 +1418,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
             {
                 ID = rt_ID,
                 IsNew = _OriginalID < 0,
-                ScreenType = EClzScreenTypes.Research
+                ScreenType = EClzScreenTypes.Planning
             });
         }
         catch (Exception ex)
@@ -1554,7 +1554,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
             }
             else
             {
-                LogUtil.Log("Research Task was already closed????????????", ELogPriority.Critical_ErrorLogOnly);
+                LogUtil.Log("Research Task was already closed????????????", ELogPriority.Error);
 
             }
             Messenger.Default.Send("CLOSE ACTIVITY WINDOW");
@@ -1673,7 +1673,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
                 RecordSelections = recs.ToArray(),
                 ReportID = null,
                 EnableSelections = false,
-                ReportType = EReportTypes.System,
+                ReportType = EReportTypes.Special,
                 ReportTemplateGroup = 222189144048679426L,
                 SpecialTemplateGroup = 0,
                 ApplyFilter = false,
@@ -1707,7 +1707,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
         {
             Messenger.Default.Send(new PrintRecordMessage()
             {
-                EditorContext = EEditorContext.TaskEditor,
+                EditorContext = EEditorContext.Task,
                 ItemName = _DataService.GetCurrentResearchTask().TITLE,
                 PrintRecord = false,
                 ExportToExcel = true,

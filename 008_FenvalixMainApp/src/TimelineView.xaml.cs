@@ -158,13 +158,13 @@ namespace Fenvalix.MainApp
 				double textWidth = 0;
 				switch (((SubjectComparerViewModel)DataContext).EventContent)
 				{
-					case EEventContent.NAME:
+					case EEventContent.actualName:
 						text = task.ActualName;
 						break;
-					case EEventContent.LOCATION:
+					case EEventContent.location:
 						text = task.PlaceSummary;
 						break;
-					case EEventContent.DATE:
+					case EEventContent.eventDate:
 						text = task.EventDate;
 						break;
 				}
@@ -307,7 +307,7 @@ namespace Fenvalix.MainApp
 				}
 				catch (Exception err)
 				{
-					LogUtil.Log("Error occurred while generating a jpg image from Subject Comparer.", ELogPriority.CRITICAL);
+					LogUtil.Log("Error occurred while generating a jpg image from Subject Comparer.", ELogPriority.Error);
 					LogUtil.LogException(err);
 					((SubjectComparerViewModel)DataContext).GetDialogService().ShowNonCriticalExceptionMessage("An error occurred while generating the jpg image.",
 						"Contact Fenvalix Support.",
@@ -411,11 +411,11 @@ namespace Fenvalix.MainApp
 				// or values outside the three cases, fall back to the base selector.
 				switch (((SubjectComparerViewModel)task.DataContext).EventContent)
 				{
-					case EEventContent.NAME:
+					case EEventContent.actualName:
 						return NameTemplate;
-					case EEventContent.LOCATION:
+					case EEventContent.location:
 						return LocationTemplate;
-					case EEventContent.DATE:
+					case EEventContent.eventDate:
 						return DateTemplate;
 				}
             }

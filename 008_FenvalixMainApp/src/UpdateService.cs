@@ -159,7 +159,7 @@ namespace Fenvalix.MainApp
                     if (e.Result)
                     {
                         Common.LogUtil.Log("Updated version of Fenvalix found.",
-                            Common.ELogPriority.Priority);
+                            Common.ELogPriority.Information);
                         updStatusMsg.StatusType = UpdateStatusTypes.NewReleaseAvailable;
                         updStatusMsg.StatusText = "An updated version has been found.";
                         NewReleaseFound = true;
@@ -169,7 +169,7 @@ namespace Fenvalix.MainApp
                     else
                     {
                         Common.LogUtil.Log("Fenvalix software version is current.",
-                            Common.ELogPriority.Priority);
+                            Common.ELogPriority.Information);
                         updStatusMsg.StatusType = UpdateStatusTypes.UpToDate;
                         updStatusMsg.StatusText = "Fenvalix is up to date.";
                         this.CheckWasCompleted = true;
@@ -180,7 +180,7 @@ namespace Fenvalix.MainApp
                 {
                     // The operation was cancelled.
                     Common.LogUtil.Log("Fenvalix software version check was cancelled.",
-                            Common.ELogPriority.Priority);
+                            Common.ELogPriority.Information);
                     updStatusMsg.StatusType = UpdateStatusTypes.OperationCancelled;
                     updStatusMsg.StatusText = "The update check was cancelled.";
 
@@ -370,7 +370,7 @@ namespace Fenvalix.MainApp
                 else if (!e.Cancelled)
                 {
                     Common.LogUtil.Log("Updated version of Fenvalix downloaded.",
-                            Common.ELogPriority.Priority);
+                            Common.ELogPriority.Information);
                     updStatusMsg.StatusType = UpdateStatusTypes.ReadyToInstall;
                     updStatusMsg.StatusText = "An updated version is ready to install.";
 
@@ -384,7 +384,7 @@ namespace Fenvalix.MainApp
                 else
                 {
                     Common.LogUtil.Log("Fenvalix software download was cancelled.",
-                            Common.ELogPriority.Priority);
+                            Common.ELogPriority.Information);
 
                     updStatusMsg.StatusType = UpdateStatusTypes.OperationCancelled;
                     updStatusMsg.StatusText = "The update download was cancelled.";

@@ -463,5 +463,24 @@ namespace Fenvalix.MainApp
         }
         #endregion
 
+        #region *** Commands
+
+        private bool CanPerformUpdateCommand()
+        {
+            return this.ShowUpdateBtn;
+        }
+
+        /// <summary>
+        /// Applies the update that the main window's update service has ready, as the view's
+        /// Update button does.
+        /// </summary>
+        private void ExecutePerformUpdate()
+        {
+            UpdateService updateService = (Application.Current?.MainWindow as MainWindow)?.GetUpdateService();
+            if (updateService != null && updateService.HasUpdateReady)
+                updateService.ApplyUpdate();
+        }
+        #endregion
+
     }
 }

@@ -198,7 +198,7 @@ namespace Fenvalix.MainApp {
         #region Constructors and Init
 
         public V3to4UpgradeViewModel(IDataService dataService, IFenvalixDialogService dialogService, IConfigService configService) {
-            LogUtil.Log("V3to4UpgradeViewModel: Starting Constructor.", ELogPriority.LOW);
+            LogUtil.Log("V3to4UpgradeViewModel: Starting Constructor.", ELogPriority.Information);
 
             IDataService = dataService;
             IDialogService = dialogService;
@@ -224,7 +224,7 @@ namespace Fenvalix.MainApp {
         /// counters and both commands re-evaluated.
         /// </summary>
         public void Reset(string dbPath) {
-            LogUtil.Log("V3to4UpgradeViewModel: Reseting values.", ELogPriority.LOW);
+            LogUtil.Log("V3to4UpgradeViewModel: Reseting values.", ELogPriority.Information);
 
             MessageList.Clear();
             _UpgradeUnderway = false;
@@ -426,7 +426,7 @@ namespace Fenvalix.MainApp {
             UpgradeFenvalix3DBCommand.RaiseCanExecuteChanged();
         }
         private void ImageFileError(int RowIndex, string Message) {
-            con_LogMessage(Message, ELogPriority.WARNING, true);
+            con_LogMessage(Message, ELogPriority.Warning, true);
             DBUtils.DoEvents();
         }
 
@@ -436,8 +436,8 @@ namespace Fenvalix.MainApp {
         /// </summary>
         private void con_Error(string message, string exceptionMsg) {   // Errors immediately cease conversion
             
-            LogUtil.Log(message, ELogPriority.ERROR);
-            LogUtil.Log(exceptionMsg, ELogPriority.ERROR);
+            LogUtil.Log(message, ELogPriority.Error);
+            LogUtil.Log(exceptionMsg, ELogPriority.Error);
 
             IDialogService.ShowExceptionMessage(message,
                     "The upgrade has failed.  Contact Fenvalix support for assistance in resolving the issue.", exceptionMsg, true);
@@ -448,21 +448,21 @@ namespace Fenvalix.MainApp {
 
         private void con_LogMessage(string message, ELogPriority TypeMessage, bool Display) {
             switch(TypeMessage) {
-                case ELogPriority.LOW:
+                case ELogPriority.Information:
                     // A LOW message counts as success, so a single low-priority log line is enough
                     // for the success text when there are no errors or warnings.
                     pSuccessfulFlag = true;  // this method gets run for a successful test
-                    LogUtil.Log(message, ELogPriority.LOW);
+                    LogUtil.Log(message, ELogPriority.Information);
                     if (Display) AddItem("", message);
                     break;
-                case ELogPriority.ERROR:
+                case ELogPriority.Error:
                     pErrorFlag = true;
-                    LogUtil.Log(message, ELogPriority.ERROR);
+                    LogUtil.Log(message, ELogPriority.Error);
                     if (Display) AddItem("ERROR", message);
                     break;
-                case ELogPriority.WARNING:
+                case ELogPriority.Warning:
                     pWarningFlag = true;  
-                    LogUtil.Log(message, ELogPriority.WARNING);
+                    LogUtil.Log(message, ELogPriority.Warning);
                     if (Display) AddItem("WARNING", message);
                     break;
 
@@ -480,10 +480,10 @@ namespace Fenvalix.MainApp {
             TotRAM = ramUsed.ToString() + " MB";
 
             switch (msg.Action) {
-                case EConvMsgType.LOGMESSAGE:
+                case EConvMsgType.cvLog:
                     con_LogMessage(msg.Message, msg.TypeMessage, msg.Display);
                     break;
-                case EConvMsgType.ERROR:
+                case EConvMsgType.cvError:
                     con_Error(msg.Message, msg.ExceptionMsg);
                     break;
                 case EConvMsgType.METHODBEGIN:
@@ -504,35 +504,35 @@ namespace Fenvalix.MainApp {
                 case EConvMsgType.ROW:
                     EndRowConversion(msg.RowIndex);
                     break;
-                case EConvMsgType.IMAGEERROR:
+                case EConvMsgType.cvImageError:
                     ImageFileError(msg.RowIndex, msg.Message);
                     break;
                 case EConvMsgType.COUNT:
                     switch (msg.CountType) {
-                        case EConvCountType.SUBJECTS:
+                        case EConvCountType.Subjects:
                             TotSubjects = msg.Count;
                             break;
-                        case EConvCountType.MEDIA:
+                        case EConvCountType.Media:
                             TotMedia = msg.Count;
                             break;
-                        case EConvCountType.REPOSITORIES:
+                        case EConvCountType.Repositories:
                             TotRepos = msg.Count;
                             break;
-                        case EConvCountType.SOURCES:
+                        case EConvCountType.Sources:
                             TotSources = msg.Count;
                             break;
-                        case EConvCountType.DOCUMENTS:
+                        case EConvCountType.Documents:
                             TotDocuments = msg.Count;
                             break;
                     }
                     break; 
-                case EConvMsgType.METHODBEGINCLEANUP:
+                case EConvMsgType.cvBeginMemClear:
                     CleanVis = true;
                     break;
-                case EConvMsgType.METHODENDCLEANUP:
+                case EConvMsgType.cvEndMemClear:
                     CleanVis = false;
                     break;
-                case EConvMsgType.DOCLINKBEGIN:
+                case EConvMsgType.cvBeginLongDoc:
                     PBarDocLblVis = true;
                     PBarDocMax = 100;
                     PBarDocValue = 0;
@@ -546,7 +546,7 @@ namespace Fenvalix.MainApp {
                     PBarDocValue = msg.RowIndex;
                     DBUtils.DoEvents();
                     break;
-                case EConvMsgType.DOCLINKEND:
+                case EConvMsgType.cvEndLongDoc:
                     PBarDocLblVis = false;
                     PBarDocMax = 100;
                     PBarDocValue = 100;

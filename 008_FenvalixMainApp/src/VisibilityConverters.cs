@@ -22,18 +22,18 @@ namespace Fenvalix.MainApp
         Common.ESubjectType rt = (Common.ESubjectType)(long)value;
         switch (rt)
         {
-          case Common.ESubjectType.ePerson:
+          case Common.ESubjectType.Person:
             // Each call builds a new BitmapImage from the pack URI; the image is not cached.
             return new BitmapImage(new Uri("pack://application:,,,/Fenvalix;component/Resources/document_user@16px.png"));
-          case Common.ESubjectType.eOrg:
+          case Common.ESubjectType.Business:
             return new BitmapImage(new Uri("pack://application:,,,/Fenvalix;component/Resources/factory@16px.png"));
-          case Common.ESubjectType.ePlace:
+          case Common.ESubjectType.Building:
             return new BitmapImage(new Uri("pack://application:,,,/Fenvalix;component/Resources/home@16px.png"));
-          case Common.ESubjectType.eVehicle:
+          case Common.ESubjectType.Ship:
             return new BitmapImage(new Uri("pack://application:,,,/Fenvalix;component/Resources/vehicle_boat_cargo@16px.png"));
-          case Common.ESubjectType.eArtifact:
+          case Common.ESubjectType.Artifact:
             return new BitmapImage(new Uri("pack://application:,,,/Fenvalix;component/Resources/artifact@16px.png"));
-          case Common.ESubjectType.eNone:
+          case Common.ESubjectType.ALL:
             return null;
           default:
             return null;
@@ -62,14 +62,14 @@ namespace Fenvalix.MainApp
         Common.EResearchTargetType rt = (Common.EResearchTargetType)value;
         switch (rt)
         {
-          case Common.EResearchTargetType.ePeopleWithSubjectType:
+          case Common.EResearchTargetType.Person:
             return new BitmapImage(new Uri("pack://application:,,,/Fenvalix;component/Resources/people_customers@16px.png"));
-          case Common.EResearchTargetType.eCommoditiesWithSubjectType:
+          case Common.EResearchTargetType.Business:
             return new BitmapImage(new Uri("pack://application:,,,/Fenvalix;component/Resources/factory@16px.png"));
-          case Common.EResearchTargetType.eRelocationsWithSubjectType:
+          case Common.EResearchTargetType.Building:
             return new BitmapImage(new Uri("pack://application:,,,/Fenvalix;component/Resources/home@16px.png"));
           // eNone and unlisted targets show no icon.
-          case Common.EResearchTargetType.eNone:
+          case Common.EResearchTargetType.Unspecified:
             return null;
           default:
             return null;

@@ -37,7 +37,7 @@ namespace Fenvalix.MainApp
             {
                 switch (((RecordOutputOptions)item).BaseRecordType)
                 {
-                    case EEditorContext.InfoRec:
+                    case EEditorContext.Document:
                         {
                             return InfoRecOptTemplate;
                         }
@@ -45,7 +45,7 @@ namespace Fenvalix.MainApp
                         {
                             return SrcOptTemplate;
                         }
-                    case EEditorContext.Reposit:
+                    case EEditorContext.Repository:
                         {
                             return ReposOptTemplate;
                         }

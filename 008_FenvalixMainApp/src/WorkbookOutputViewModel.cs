@@ -46,9 +46,9 @@ namespace Fenvalix.MainApp
                         break;
                     case EEditorContext.Event:
                         break;
-                    case EEditorContext.Template:
+                    case EEditorContext.Report:
                         break;
-                    case EEditorContext.Reposit:
+                    case EEditorContext.Repository:
                         break;
                     case EEditorContext.Attach:
                         break;

@@ -65,7 +65,7 @@ namespace Fenvalix.MainApp
         {
             ViewToolPanel.SearchRequested -= (this.DataContext as DocumentSelectorViewModel).tb_SearchRequested;
             this.PreviewKeyDown -= new KeyEventHandler(CloseOnEscape);
-            LogUtil.Log("Document Selector View Closed.", ELogPriority.eDebug);
+            LogUtil.Log("Document Selector View Closed.", ELogPriority.Information);
             (this.DataContext as DocumentSelectorViewModel).DialogOwnerWindow = null;
 
             (DataContext as DocumentSelectorViewModel).Cleanup();

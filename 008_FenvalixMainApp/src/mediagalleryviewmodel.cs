@@ -66,7 +66,7 @@ namespace Fenvalix.MainApp
 
         #region Data Members
 
-        private EDataRecordTypes _tabType = EDataRecordTypes.UNKNOWN;
+        private EDataRecordTypes _tabType = EDataRecordTypes.Various;
         #endregion Data Members
         #region Constructor
         public MediaGalleryViewModel(IDataService dataService, IFenvalixDialogService dialogService, IConfigService configService, IMediaService mediaService)
@@ -153,7 +153,7 @@ namespace Fenvalix.MainApp
                     string personName = TextUtils.BuildFullName(person.Name1, person.Name2, person.Name3, person.Name4, (ESubjectType)person.SUBJECTTYPE);
                     recTitle = string.Format("Media Items linked to: {0} [{1}]", personName, RecID);
                     break;
-                case EDataRecordTypes.InfoRec:
+                case EDataRecordTypes.InfoRecord:
                     dynamic infoRec = _DataService.GetDataAccess().GetDocumentInfo(RecID).FirstOrDefault();
                     // Example: YEAR 1851, SHORTTITLE "<event> return", record 42, PLACESUMMARY
                     // "Leeds" gives "1851 <event> return [42] - Leeds". With EVENTTYPENAME
@@ -182,7 +182,7 @@ namespace Fenvalix.MainApp
             {
                 case EDataRecordTypes.Subject:
                     return _DataService.GetDataAccess().GetSubjectMedia(RecID);
-                case EDataRecordTypes.InfoRec:
+                case EDataRecordTypes.InfoRecord:
                     return _DataService.GetDataAccess().GetInfoRecMedia(RecID);
                 case EDataRecordTypes.Source:
                     return _DataService.GetDataAccess().GetSourceMedia(RecID);
@@ -216,7 +216,7 @@ namespace Fenvalix.MainApp
         {
             switch (mediaType)
             {
-                case EMediaType.Image:
+                case EMediaType.Picture:
                     return !_ConfigService.GetOptions().UseFenvalixImageViewer;
                 case EMediaType.Video:
                     // Video, rich text, external files and any unlisted type always go to the
@@ -226,10 +226,10 @@ namespace Fenvalix.MainApp
                     return !_ConfigService.GetOptions().UseFenvalixPdfViewer;
                 case EMediaType.Text:
                     return !_ConfigService.GetOptions().UseFenvalixTextViewer;
-                case EMediaType.Spreadsheet:
+                case EMediaType.EXCEL:
                     return !_ConfigService.GetOptions().UseFenvalixSpreadsheetViewer;
                 case EMediaType.RichText:
-                case EMediaType.ExternalFile:
+                case EMediaType.Other:
                 default:
                     return true;
             }
@@ -295,7 +295,7 @@ namespace Fenvalix.MainApp
                     break;
 
                 // fact or event version
-                case EDataRecordTypes.InfoRec:
+                case EDataRecordTypes.InfoRecord:
                     item.ToolTip1 = item.PlaceSummary;
                     item.ToolTip2 = item.MainHintStr;
                     // Source and repository keep slots 3 and 4 even when empty; the alternate ID

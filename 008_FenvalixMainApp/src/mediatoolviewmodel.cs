@@ -827,7 +827,7 @@ namespace Fenvalix.MainApp
                 }
                 catch (Exception ex)
                 {
-                    LogUtil.Log($"MediaToolViewModel - Manual relocation issue: {openDialog.InitialDirectory}", debugPriority: ELogPriority.ErrorHighImportance);
+                    LogUtil.Log($"MediaToolViewModel - Manual relocation issue: {openDialog.InitialDirectory}", priority: ELogPriority.Error);
                     LogUtil.LogException(ex);
                     _DialogService.ShowNonCriticalExceptionMessage("An error occurred while attempting to locate the file.", "Make sure you have permission to access the disk location and it is not in use.", ex.Message);
                 }
@@ -884,7 +884,7 @@ namespace Fenvalix.MainApp
                             }
                             else
                             {
-                                LogUtil.Log($"Media Loc Tool: ExecuteLocateFileCommand: Media Rec not found for ID  {mediaRec.MediaID.ToString()}", debugPriority: ELogPriority.ErrorHighImportance);
+                                LogUtil.Log($"Media Loc Tool: ExecuteLocateFileCommand: Media Rec not found for ID  {mediaRec.MediaID.ToString()}", priority: ELogPriority.Error);
                                 Mouse.OverrideCursor = null;
                                 this._DialogService.ShowErrorMessage("Media record not found.  Change not saved.", "Error Saving Media Location");
                             }
@@ -892,7 +892,7 @@ namespace Fenvalix.MainApp
                         else
                         {
                             Mouse.OverrideCursor = null;
-                            LogUtil.Log($"Media Loc Tool: ExecuteLocateFileCommand: Invalid Media ID  {mediaRec.MediaID.ToString()}", debugPriority: ELogPriority.ErrorHighImportance);
+                            LogUtil.Log($"Media Loc Tool: ExecuteLocateFileCommand: Invalid Media ID  {mediaRec.MediaID.ToString()}", priority: ELogPriority.Error);
                             this._DialogService.ShowErrorMessage("Invalid Media ID.  Change not saved.", "Error Saving Media Location");
                         }
 
@@ -907,7 +907,7 @@ namespace Fenvalix.MainApp
                 }
                 catch (Exception ex)
                 {
-                    LogUtil.Log($"MediaToolViewModel - media item update", debugPriority: ELogPriority.ErrorHighImportance);
+                    LogUtil.Log($"MediaToolViewModel - media item update", priority: ELogPriority.Error);
                     LogUtil.LogException(ex);
                     _DialogService.ShowNonCriticalExceptionMessage("An error occurred updating the media item.", "Contact Fenvalix support for assistance.", ex.Message);
                 }
@@ -1004,19 +1004,19 @@ namespace Fenvalix.MainApp
 
         private void WriteDiskInfoToLog(DriveInfo driveInfo)
         {
-            LogUtil.Log($"Drive {driveInfo.Name}", debugPriority: ELogPriority.ErrorHighImportance);
-            LogUtil.Log($"  Drive type: {driveInfo.DriveType}", debugPriority: ELogPriority.ErrorHighImportance);
+            LogUtil.Log($"Drive {driveInfo.Name}", priority: ELogPriority.Error);
+            LogUtil.Log($"  Drive type: {driveInfo.DriveType}", priority: ELogPriority.Error);
             if (driveInfo.IsReady == true)
             {
-                LogUtil.Log($"  Volume label: {driveInfo.VolumeLabel}", debugPriority: ELogPriority.ErrorHighImportance);
-                LogUtil.Log($"  File system: {driveInfo.DriveFormat}", debugPriority: ELogPriority.ErrorHighImportance);
-                LogUtil.Log($"  Available space to current user:{driveInfo.AvailableFreeSpace, 15} bytes", debugPriority: ELogPriority.ErrorHighImportance);
-                LogUtil.Log($"  Total available space:          {driveInfo.TotalFreeSpace, 15} bytes", debugPriority: ELogPriority.ErrorHighImportance);
-                LogUtil.Log($"  Total size of drive:            {driveInfo.TotalSize, 15} bytes ", debugPriority: ELogPriority.ErrorHighImportance);
+                LogUtil.Log($"  Volume label: {driveInfo.VolumeLabel}", priority: ELogPriority.Error);
+                LogUtil.Log($"  File system: {driveInfo.DriveFormat}", priority: ELogPriority.Error);
+                LogUtil.Log($"  Available space to current user:{driveInfo.AvailableFreeSpace, 15} bytes", priority: ELogPriority.Error);
+                LogUtil.Log($"  Total available space:          {driveInfo.TotalFreeSpace, 15} bytes", priority: ELogPriority.Error);
+                LogUtil.Log($"  Total size of drive:            {driveInfo.TotalSize, 15} bytes ", priority: ELogPriority.Error);
             }
             else
             {
-                LogUtil.Log($"Drive is not ready.", debugPriority: ELogPriority.ErrorHighImportance);
+                LogUtil.Log($"Drive is not ready.", priority: ELogPriority.Error);
             }
 
         }
@@ -1066,7 +1066,7 @@ namespace Fenvalix.MainApp
 
   
 
-            LogUtil.Log($"Drive info for {fPrefix} could not be found.", debugPriority: ELogPriority.ErrorHighImportance);
+            LogUtil.Log($"Drive info for {fPrefix} could not be found.", priority: ELogPriority.Error);
 
         }
 
@@ -1266,7 +1266,7 @@ namespace Fenvalix.MainApp
                             }
                             if (visItem != null)
                             {
-                                Messenger.Default.Send<MediaToolOutliningMessage>(new MediaToolOutliningMessage() { Action = EOutlineAction.SetScrollPosition, RowData = visItem });
+                                Messenger.Default.Send<MediaToolOutliningMessage>(new MediaToolOutliningMessage() { Action = EOutlineAction.RestoreScrollLocation, RowData = visItem });
                             }
                         }
                         else
@@ -1284,7 +1284,7 @@ namespace Fenvalix.MainApp
 
                             if (visItem != null)
                             {
-                                Messenger.Default.Send<MediaToolOutliningMessage>(new MediaToolOutliningMessage() { Action = EOutlineAction.SetScrollPosition, RowData = visItem });
+                                Messenger.Default.Send<MediaToolOutliningMessage>(new MediaToolOutliningMessage() { Action = EOutlineAction.RestoreScrollLocation, RowData = visItem });
                             }
 
                         }
@@ -1378,7 +1378,7 @@ namespace Fenvalix.MainApp
 
             catch (Exception ex)
             {
-                LogUtil.Log($"MediaToolViewModel - Failed Path Validation: {_SearchFolder}", debugPriority: ELogPriority.ErrorHighImportance);
+                LogUtil.Log($"MediaToolViewModel - Failed Path Validation: {_SearchFolder}", priority: ELogPriority.Error);
                 LogUtil.LogException(ex);
                 _SearchFolder = string.Empty;
 
@@ -1858,7 +1858,7 @@ namespace Fenvalix.MainApp
                     string qday = (record.DAY ?? "").ToString();
                     string qyear = (record.YEAR ?? "").ToString();
 
-                    string qdate = ClzDateResources.FormatSingleDate(qmonth, EDateLanguage.English, format, cap, qday, qyear);
+                    string qdate = ClzDateResources.FormatSingleDate(qmonth, EDateLanguage.dlEnglish, format, cap, qday, qyear);
 
                     string qevent = (record.EVENTTYPENAME ?? "").ToString();
                     string qsubj = (record.SUBJECT ?? "").ToString();
@@ -1876,12 +1876,12 @@ namespace Fenvalix.MainApp
                     string qfileId = (record.USERFILEID ?? "").ToString();
                     string qtitle = (record.TITLE ?? "").ToString();
 
-                    MediaInfoModel mInfo = new MediaInfoModel { MClass = EMediaInfoClass.TableHeader, FieldName = $"Info Rec ID: {qdocId} ({qfileId})", FieldData = $"Media Type: {qtitle}" };
+                    MediaInfoModel mInfo = new MediaInfoModel { MClass = EMediaInfoClass.Root, FieldName = $"Info Rec ID: {qdocId} ({qfileId})", FieldData = $"Media Type: {qtitle}" };
                     MediaInfoSource.Add(mInfo);
-                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.ChildData, FieldName = "Event", FieldData = qevent });
-                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.ChildData, FieldName = "Date", FieldData = qdate });
-                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.ChildData, FieldName = "Subject", FieldData = qsubj });
-                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.ChildData, FieldName = "Description", FieldData = qdesc });
+                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.Detail, FieldName = "Event", FieldData = qevent });
+                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.Detail, FieldName = "Date", FieldData = qdate });
+                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.Detail, FieldName = "Subject", FieldData = qsubj });
+                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.Detail, FieldName = "Description", FieldData = qdesc });
 
 
                 }
@@ -1905,11 +1905,11 @@ namespace Fenvalix.MainApp
 
 
 
-                    MediaInfoModel mInfo = new MediaInfoModel { MClass = EMediaInfoClass.TableHeader, FieldName = $"{qFileLocType}", FieldData = $"{docLabel}" };
+                    MediaInfoModel mInfo = new MediaInfoModel { MClass = EMediaInfoClass.Root, FieldName = $"{qFileLocType}", FieldData = $"{docLabel}" };
                     MediaInfoSource.Add(mInfo);
 
-                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.ChildData, FieldName = "Location", FieldData = (record.PLACESUMMARY ?? "").ToString() });
-                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.ChildData, FieldName = "Description", FieldData = (record.DESCRIPTION ?? "").ToString() });
+                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.Detail, FieldName = "Location", FieldData = (record.PLACESUMMARY ?? "").ToString() });
+                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.Detail, FieldName = "Description", FieldData = (record.DESCRIPTION ?? "").ToString() });
 
                 }
             }
@@ -1926,11 +1926,11 @@ namespace Fenvalix.MainApp
                     string qsrcTitle = (record.SOURCETITLE ?? "").ToString();
                     // The source heading uses the label, falling back to the title when the label
                     // is empty.
-                    MediaInfoModel mInfo = new MediaInfoModel { MClass = EMediaInfoClass.TableHeader, FieldName = $"{qFileLocType}", FieldData = !string.IsNullOrEmpty(qlabel) ? qlabel : qsrcTitle };
+                    MediaInfoModel mInfo = new MediaInfoModel { MClass = EMediaInfoClass.Root, FieldName = $"{qFileLocType}", FieldData = !string.IsNullOrEmpty(qlabel) ? qlabel : qsrcTitle };
                     MediaInfoSource.Add(mInfo);
-                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.ChildData, FieldName = "Title", FieldData = qsrcTitle });
+                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.Detail, FieldName = "Title", FieldData = qsrcTitle });
 
-                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.ChildData, FieldName = "Author", FieldData = (record.Author ?? "").ToString() });
+                    mInfo.Details.Add(new MediaInfoModel { MClass = EMediaInfoClass.Detail, FieldName = "Author", FieldData = (record.Author ?? "").ToString() });
 
                 }
 
@@ -1941,7 +1941,7 @@ namespace Fenvalix.MainApp
             {
                 foreach (dynamic record in mediaReposLinkRecords)
                 {
-                    MediaInfoModel mInfo = new MediaInfoModel { MClass = EMediaInfoClass.TableHeader, FieldName = "Repository", FieldData = (record.REPOSITORYNAME ?? "").ToString() };
+                    MediaInfoModel mInfo = new MediaInfoModel { MClass = EMediaInfoClass.Root, FieldName = "Repository", FieldData = (record.REPOSITORYNAME ?? "").ToString() };
                     MediaInfoSource.Add(mInfo);
                 }
 
@@ -1988,7 +1988,7 @@ namespace Fenvalix.MainApp
             }
             catch (Exception ex)
             {
-                LogUtil.Log($"Media Info View: Cannot complete the Image for: ", FilePath, debugPriority: ELogPriority.ErrorHighImportance);
+                LogUtil.Log($"Media Info View: Cannot complete the Image for: ", FilePath, priority: ELogPriority.Error);
                 LogUtil.LogException(ex);
                 _DialogService.ShowNonCriticalExceptionMessage(string.Format("Cannot complete the image for: {0}", FilePath), "Check to see if the media file is corrupted outside of Fenvalix. It is safe to proceed.", ex.Message);
             }

@@ -48,7 +48,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void SetHiddenRows(SetShowHiddenMessage msg)
         {
-            if ( msg.ChildListType == EChildListTabType.eResearchObjective )
+            if ( msg.ChildListType == EChildListTabType.Objectives )
             {
                 foreach (var vvm in (this.DataContext as ObjectiveSelectorViewModel).SupportedViews)
                 {
@@ -66,7 +66,7 @@ namespace Fenvalix.MainApp
         {
             ViewToolPanel.SearchRequested -= (this.DataContext as ObjectiveSelectorViewModel).tb_SearchRequested;
             this.PreviewKeyDown -= new KeyEventHandler(CloseOnEscape);
-            LogUtil.Log("Objective Selector View closed.", ELogPriority.eDebug);
+            LogUtil.Log("Objective Selector View closed.", ELogPriority.Information);
             (this.DataContext as ObjectiveSelectorViewModel).DialogOwnerWindow = null;
             Messenger.Default.Unregister<SetShowHiddenMessage>( this, SetHiddenRows );
             (DataContext as ObjectiveSelectorViewModel).Cleanup();

@@ -37,7 +37,7 @@ namespace Fenvalix.MainApp
             set
             {
                 _ShowHidden = value;
-                Messenger.Default.Send<SetShowHiddenMessage>( new SetShowHiddenMessage() {  ChildListType = EChildListTabType.eResearchObjective, EditorContext = EEditorContext.eResObjectiveContext, ShowHidden=this._ShowHidden } );
+                Messenger.Default.Send<SetShowHiddenMessage>( new SetShowHiddenMessage() {  ChildListType = EChildListTabType.Objectives, EditorContext = EEditorContext.Objective, ShowHidden=this._ShowHidden } );
                 RaisePropertyChanged("ShowHidden");
             }
         }
@@ -49,9 +49,9 @@ namespace Fenvalix.MainApp
         public ObjectiveSelectorViewModel( IDataService dataService, IFenvalixDialogService dialogService, IConfigService configService, IMediaService mediaService, Fenvalix.ReportService.IReportService reportService)
             : base(dataService, dialogService, configService, mediaService, reportService)
         {
-            _ThisViewDataType = EClzScreenTypes.eObjSelect;
-            NavClass = ENavigation_Class.eObjectiveSel;
-            _CurrentListType = EListControlTypes.eClassic;
+            _ThisViewDataType = EClzScreenTypes.Planning;
+            NavClass = ENavigation_Class.ncResearch;
+            _CurrentListType = EListControlTypes.Grid;
             _TreeColSettings = null;
             LinkObjectiveCommand = new DelegateCommand(ExecuteLinkSubjects, CanExecuteLinkSubjects);
             GetNavData(true);
@@ -188,7 +188,7 @@ namespace Fenvalix.MainApp
             {
                 if (String.IsNullOrEmpty(_SelectedTreeItem.CustomGridColumns) && String.IsNullOrEmpty(_SelectedTreeItem.DefaultGridColumns))
                 {
-                    LogUtil.Log($"There are no column settings available for template or group type: {_SelectedTreeItem.Caption}.", ELogPriority.eInfo);
+                    LogUtil.Log($"There are no column settings available for template or group type: {_SelectedTreeItem.Caption}.", ELogPriority.Information);
                     _DialogService.ShowErrorMessage("There are no column settings available for this template or group type.", "Display Error");
                     return;
                 }

@@ -86,7 +86,7 @@ namespace Fenvalix.MainApp
                         commandButton2.InvalidateVisual();
                         break;
                     }
-                case EMediaViewerUseModes.DockedView:
+                case EMediaViewerUseModes.Internal:
                     {
                         var img = commandButton1.Content as System.Windows.Controls.Image;
                         img.Source = Resources["Dock"] as System.Windows.Media.ImageSource;
@@ -129,11 +129,11 @@ namespace Fenvalix.MainApp
             switch (_UseMode)
             {
                 case EMediaViewerUseModes.FloatWithDock:
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.Dock });
-                    this.UseMode = EMediaViewerUseModes.DockedView;
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.DockViewer });
+                    this.UseMode = EMediaViewerUseModes.Internal;
                     break;
-                case EMediaViewerUseModes.DockedView:
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.Float });
+                case EMediaViewerUseModes.Internal:
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.FloatViewer });
                     this.UseMode = EMediaViewerUseModes.FloatWithDock;
                     break;
             }
@@ -147,11 +147,11 @@ namespace Fenvalix.MainApp
                     // Only in the floating mode is the document closed here before the viewer is
                     // asked to close; the docked case sends the message alone.
                     pdfviewer1.CloseDocumentCommand.Execute(null);
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.CloseViewer });
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.HideViewer });
                     break;
-                case EMediaViewerUseModes.DockedView:
+                case EMediaViewerUseModes.Internal:
                     {
-                        Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.CloseViewer });
+                        Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.HideViewer });
                     }
                     break;
                 default: break;

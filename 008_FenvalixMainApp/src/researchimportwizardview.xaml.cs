@@ -36,7 +36,7 @@ public partial class ResearchImportWizardView : ThemedWindow
 
         // Font, size and pixels-per-dip are handed to the view model above, presumably for
         // measuring text.
-        LogUtil.Log("Research Import Wizard View Initiated.", ELogPriority.eNone);
+        LogUtil.Log("Research Import Wizard View Initiated.", ELogPriority.Information);
 
     }
 

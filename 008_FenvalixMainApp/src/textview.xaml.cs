@@ -67,7 +67,7 @@ namespace Fenvalix.MainApp
                         commandButton2.InvalidateVisual();
                         break;
                     }
-                case EMediaViewerUseModes.DockedView:
+                case EMediaViewerUseModes.Internal:
                     {
                         var img = commandButton1.Content as System.Windows.Controls.Image;
                         img.Source = Resources["Dock"] as System.Windows.Media.ImageSource;
@@ -120,11 +120,11 @@ namespace Fenvalix.MainApp
             switch (_UseMode)
             {
                 case EMediaViewerUseModes.FloatWithDock:
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.Dock });
-                    UseMode = EMediaViewerUseModes.DockedView;
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.DockViewer });
+                    UseMode = EMediaViewerUseModes.Internal;
                     break;
-                case EMediaViewerUseModes.DockedView:
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.Float });
+                case EMediaViewerUseModes.Internal:
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.FloatViewer });
                     UseMode = EMediaViewerUseModes.FloatWithDock;
                     break;
             }
@@ -135,13 +135,13 @@ namespace Fenvalix.MainApp
             switch (this._UseMode)
             {
                 case EMediaViewerUseModes.FloatWithDock:
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.CloseViewer });
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.HideViewer });
                     break;
-                case EMediaViewerUseModes.DockedView:
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.CloseViewer });
+                case EMediaViewerUseModes.Internal:
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.HideViewer });
                     break;
                 case EMediaViewerUseModes.FloatWithoutDock:
-                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.CloseViewer });
+                    Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.HideViewer });
                     break;
                 default: break;
             }

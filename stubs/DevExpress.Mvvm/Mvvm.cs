@@ -15,7 +15,12 @@ namespace DevExpress.Mvvm
         void Send<TMessage>(TMessage message, Type messageTargetType, object token);
         void Unregister(object recipient);
         void Unregister<TMessage>(object recipient, object token, Action<TMessage> action);
+        void Register<TMessage>(object recipient, Action<TMessage> action);
+        void Send<TMessage>(TMessage message);
+        void Unregister<TMessage>(object recipient, Action<TMessage> action);
     }
+
+    public enum SplashScreenState { Closed, Showing, Shown, Closing, Active, ActivePipelining }
 
     public class Messenger : IMessenger
     {
@@ -42,6 +47,10 @@ namespace DevExpress.Mvvm
                 if (live) e.Action.DynamicInvoke(message);
             }
         }
+
+        public void Register<TMessage>(object recipient, Action<TMessage> action) => Register(recipient, null, false, action);
+        public void Send<TMessage>(TMessage message) => Send(message, null, null);
+        public void Unregister<TMessage>(object recipient, Action<TMessage> action) => Unregister(recipient, null, action);
 
         public void Unregister(object recipient)
         {
@@ -151,6 +160,7 @@ namespace DevExpress.Mvvm
         public string Copyright { get => GetValue<string>(); set => SetValue(value); }
         public bool IsIndeterminate { get => GetValue<bool>(); set => SetValue(value); }
         public double Progress { get => GetValue<double>(); set => SetValue(value); }
+        public string Status { get => GetValue<string>(); set => SetValue(value); }
     }
 
     public interface IFolderBrowserDialogService

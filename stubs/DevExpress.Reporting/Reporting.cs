@@ -206,7 +206,7 @@ namespace DevExpress.Spreadsheet
     public class SpreadsheetFont { public double Size { get; set; } public string Name { get; set; } public bool Bold { get; set; } public bool Italic { get; set; } public Color Color { get; set; } public SpreadsheetFontStyle FontStyle { get; set; } }
     public class Alignment { public SpreadsheetHorizontalAlignment Horizontal { get; set; } public SpreadsheetVerticalAlignment Vertical { get; set; } public bool WrapText { get; set; } public int RotationAngle { get; set; } }
     public class Border { public BorderLineStyle LineStyle { get; set; } public Color Color { get; set; } }
-    public class Borders { public Border TopBorder { get; } = new Border(); public Border BottomBorder { get; } = new Border(); public Border LeftBorder { get; } = new Border(); public Border RightBorder { get; } = new Border(); public void SetAllBorders(Color color, BorderLineStyle style) { } }
+    public class Borders { public Border TopBorder { get; } = new Border(); public Border BottomBorder { get; } = new Border(); public Border LeftBorder { get; } = new Border(); public Border RightBorder { get; } = new Border(); public void SetAllBorders(Color color, BorderLineStyle style) { } public void SetOutsideBorders(Color color, BorderLineStyle style) { } }
     public class Formatting { public Alignment Alignment { get; } = new Alignment(); public SpreadsheetFont Font { get; } = new SpreadsheetFont(); public Borders Borders { get; } = new Borders(); }
     public class CellRange
     {
@@ -227,10 +227,11 @@ namespace DevExpress.Spreadsheet
         public Formatting BeginUpdateFormatting() => new Formatting();
         public void EndUpdateFormatting(Formatting formatting) { }
         public string GetReferenceA1() => "";
+        public void SetInsideBorders(Color color, BorderLineStyle style) { }
     }
     public class Cell : CellRange { }
     public class Column : CellRange { public double Width { get; set; } public bool Visible { get; set; } }
-    public class Row : CellRange { public double Height { get; set; } }
+    public class Row : CellRange { public double Height { get; set; } public void AutoFit() { } }
     public class ColumnCollection { public Column this[int index] => new Column(); public Column this[string name] => new Column(); public void AutoFit(int first, int last) { } }
     public class RowCollection { public Row this[int index] => new Row(); }
     public class RangeProvider { public CellRange FromLTRB(int left, int top, int right, int bottom) => new CellRange(); public CellRange this[string reference] => new CellRange(); }
@@ -274,6 +275,7 @@ namespace DevExpress.Spreadsheet
         WorkbookTheme Theme { get; }
         void BeginUpdate();
         void EndUpdate();
+        void ExportToPdf(System.IO.Stream stream);
     }
 
     public class Worksheet
@@ -312,7 +314,8 @@ namespace DevExpress.Spreadsheet
         public void BeginUpdate() { } public void EndUpdate() { } public void Calculate() { }
         public void LoadDocument(string fileName, DocumentFormat format) { if (!System.IO.File.Exists(fileName)) throw new System.IO.FileNotFoundException(fileName); }
         public void SaveDocument(string fileName, DocumentFormat format) { }
-        public void ExportToPdf(string fileName, DevExpress.XtraPrinting.PdfExportOptions options) { }
+        public void ExportToPdf(string fileName, DevExpress.XtraPrinting.PdfExportOptions options) => throw new NotSupportedException("Spreadsheet export is not available in this build");
+        public void ExportToPdf(System.IO.Stream stream) => throw new NotSupportedException("Spreadsheet export is not available in this build");
         public void Print() { }
         public void Dispose() { }
     }
@@ -341,6 +344,7 @@ namespace DevExpress.XtraPrinting
 
     public class XlExportOptionsBase
     {
+        public bool RawDataMode { get; set; }
         public Export.ExportType ExportType { get; set; }
     }
 
@@ -422,4 +426,18 @@ namespace DevExpress.Data
 namespace DevExpress.XtraSpreadsheet.Commands
 {
     public enum SpreadsheetCommandId { None, CutSelection, CopySelection, PasteSelection, InsertHyperlinkContextMenuItem }
+}
+
+namespace DevExpress.XtraSpreadsheet
+{
+    public enum DocumentCapability { Default, Disabled, Enabled, Hidden }
+}
+
+namespace DevExpress.Data.TreeList
+{
+    public class TreeListNodeBase
+    {
+        public object Content { get; set; }
+        public int RowHandle { get; set; }
+    }
 }

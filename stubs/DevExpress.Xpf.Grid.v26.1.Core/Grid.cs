@@ -16,7 +16,7 @@ using DevExpress.Xpf.Grid.TreeList;
 namespace DevExpress.Xpf.Grid
 {
     [Flags]
-    public enum BestFitArea { None = 0, Header = 1, View = 2, Footer = 4, All = 7 }
+    public enum BestFitArea { None = 0, Header = 1, View = 2, Footer = 4, Rows = 8, All = 15 }
     public enum MultiSelectMode { None, Row, MultipleRow, Cell }
     public enum AutoGenerateColumnsMode { None, AddNew, KeepOld, RemoveOld }
     public enum NewItemRowPosition { None, Top, Bottom }
@@ -24,7 +24,6 @@ namespace DevExpress.Xpf.Grid
     public enum TreeDerivationMode { Selfreference, HierarchicalDataTemplate, ChildNodesSelector }
     public enum BestFitMode { Default, AllRows, VisibleRows, DistinctValues, Smart }
     public enum GridMenuType { None, Column, GroupPanel, RowCell, TotalSummary, GroupFooter, FixedTotalSummary, Band }
-    public enum ActivationAction { SingleClick, DoubleClick, ClickEdit, KeyEdit, ShowEditor, Focus, FocusTabbing, TabbingWithoutFocus, ExpandRowAction, CollapseRowAction }
 
     public class GridViewHitInfoBase
     {
@@ -32,6 +31,7 @@ namespace DevExpress.Xpf.Grid
         public GridColumn Column { get; set; }
         public bool InColumnPanel { get; set; }
         public bool InGroupPanel { get; set; }
+        public bool InRow => RowHandle != int.MinValue;
     }
 
     public class TableViewHitInfo : GridViewHitInfoBase { }
@@ -52,7 +52,7 @@ namespace DevExpress.Xpf.Grid
 
     public class ActivationActionEventArgsBase : EditorEventArgsBase
     {
-        public ActivationAction ActivationAction { get; set; }
+        public Editors.ActivationAction ActivationAction { get; set; }
         public EditorEventArgsBase EditorEventArgsBase => this;
     }
 
@@ -85,7 +85,39 @@ namespace DevExpress.Xpf.Grid
         }
     }
 
-    public class GridColumn : FrameworkContentElement
+    public class BaseColumn : FrameworkContentElement
+    {
+        public int VisibleIndex { get; set; }
+    }
+
+    public class ColumnBase : BaseColumn { }
+
+    public class GridColumnCollection : ObservableCollection<GridColumn> { }
+
+    public class GridSortInfo
+    {
+        public string FieldName { get; set; }
+        public Data.ColumnSortOrder SortOrder { get; set; }
+    }
+
+    public class GridSortInfoCollection : ObservableCollection<GridSortInfo> { }
+
+    public class GridColumnData : DependencyObject
+    {
+        public GridColumn Column { get; set; }
+    }
+
+    public class EditGridCellData : GridColumnData
+    {
+        public object Row { get; set; }
+        public object Value { get; set; }
+    }
+
+    public class GridCellData : EditGridCellData { }
+
+    public class GridCard : Control { }
+
+    public class GridColumn : ColumnBase
     {
         public string FieldName { get; set; }
         public object Header { get; set; }
@@ -94,7 +126,6 @@ namespace DevExpress.Xpf.Grid
         public DataTemplate HeaderTemplate { get; set; }
         public System.Windows.Data.BindingBase Binding { get; set; }
         public int ActualVisibleIndex { get; internal set; }
-        public int VisibleIndex { get; set; }
         public double ActualWidth => Width.Value;
         public bool FixedWidth { get; set; }
         public Utils.DefaultBoolean AllowSorting { get; set; } = Utils.DefaultBoolean.Default;
@@ -110,6 +141,7 @@ namespace DevExpress.Xpf.Grid
 
     public class DataViewBase : Control
     {
+        public System.Collections.Generic.IList<GridColumn> VisibleColumns { get; } = new System.Collections.Generic.List<GridColumn>();
         public bool AllowEditing { get; set; } = true;
         public bool AllowPerPixelScrolling { get; set; }
         public bool AllowSorting { get; set; } = true;
@@ -128,7 +160,9 @@ namespace DevExpress.Xpf.Grid
         public event EventHandler<CompleteRecordDragDropEventArgs> CompleteRecordDragDrop;
     }
 
-    public class TableView : DataViewBase
+    public class GridViewBase : DataViewBase { }
+
+    public class TableView : GridViewBase
     {
         public bool AllowFixedColumnMenu { get; set; }
         public bool AllowMoveColumnToDropArea { get; set; }
@@ -174,7 +208,7 @@ namespace DevExpress.Xpf.Grid
         public bool ShowValidationAttributeErrors { get; set; }
         public TreeDerivationMode TreeDerivationMode { get; set; }
         public IChildNodesSelector ChildNodesSelector { get; set; }
-        public Collection<TreeListNode> Nodes { get; } = new Collection<TreeListNode>();
+        public TreeListNodeCollection Nodes { get; } = new TreeListNodeCollection();
         public RowData FocusedRowData { get; } = new RowData();
         public int TopRowIndex { get; set; }
         System.Collections.Generic.List<TreeListNode> All() { var l = new System.Collections.Generic.List<TreeListNode>(); void Add(Collection<TreeListNode> ns) { foreach (var n in ns) { l.Add(n); Add(n.Nodes); } } Add(Nodes); return l; }
@@ -216,8 +250,10 @@ namespace DevExpress.Xpf.Grid
         public object SelectedItem { get => GetValue(SelectedItemProperty); set => SetValue(SelectedItemProperty, value); }
         public object CurrentItem { get => GetValue(CurrentItemProperty); set => SetValue(CurrentItemProperty, value); }
         public IEnumerable ColumnsSource { get => (IEnumerable)GetValue(ColumnsSourceProperty); set => SetValue(ColumnsSourceProperty, value); }
-        public ObservableCollection<GridColumn> Columns { get; } = new ObservableCollection<GridColumn>();
+        public GridColumnCollection Columns { get; } = new GridColumnCollection();
         public ObservableCollection<object> SelectedItems { get; } = new ObservableCollection<object>();
+        public GridSortInfoCollection SortInfo { get; } = new GridSortInfoCollection();
+        public GridColumn CurrentColumn { get; set; }
         public DataViewBase View { get; set; }
         public AutoGenerateColumnsMode AutoGenerateColumns { get; set; }
         public MultiSelectMode SelectionMode { get; set; }
@@ -270,16 +306,16 @@ namespace DevExpress.Xpf.Grid
         public TreeListNode CurrentNode { get; set; }
     }
 
-    public class TreeListNode
+    public class TreeListNodeCollection : Collection<TreeListNode> { }
+
+    public class TreeListNode : Data.TreeList.TreeListNodeBase
     {
-        public object Content { get; set; }
         public bool IsExpanded { get; set; }
         public bool? IsChecked { get; set; }
         public Utils.DefaultBoolean IsExpandButtonVisible { get; set; }
-        public int RowHandle { get; set; }
         public int Level => ParentNode == null ? 0 : ParentNode.Level + 1;
         public TreeListNode ParentNode { get; set; }
-        public Collection<TreeListNode> Nodes { get; } = new Collection<TreeListNode>();
+        public TreeListNodeCollection Nodes { get; } = new TreeListNodeCollection();
         public bool HasChildren => Nodes.Count > 0;
         public void ExpandAll() { IsExpanded = true; foreach (var n in Nodes) n.ExpandAll(); }
         public void CollapseAll() { IsExpanded = false; foreach (var n in Nodes) n.CollapseAll(); }
@@ -320,11 +356,7 @@ namespace DevExpress.Xpf.Grid
         public object OldItem { get; set; }
     }
 
-    public class SelectedItemChangedEventArgs : RoutedEventArgs
-    {
-        public object NewItem { get; set; }
-        public object OldItem { get; set; }
-    }
+    public class SelectedItemChangedEventArgs : CurrentItemChangedEventArgs { }
 
     public class ItemsSourceChangedEventArgs : RoutedEventArgs
     {
@@ -352,10 +384,14 @@ namespace DevExpress.Xpf.Grid
         public object Row { get; set; }
     }
 
-    public class CellValueChangedEventArgs : RowEventArgs
+    public class CellValueEventArgs : RowEventArgs
     {
         public GridColumn Column { get; set; }
         public object Value { get; set; }
+    }
+
+    public class CellValueChangedEventArgs : CellValueEventArgs
+    {
         public object OldValue { get; set; }
     }
 
@@ -499,7 +535,7 @@ namespace DevExpress.Xpf.Core
 
 namespace DevExpress.Xpf.Gantt
 {
-    public enum TimescaleUnit { Year, Quarter, Month, Week, Day, Hour, Minute }
+    public enum TimescaleUnit { None, Year, Semester, Quarter, Month, Week, Day, Hour, Minute, Second }
 
     public class TimescaleRuler
     {

@@ -30,6 +30,12 @@ namespace DevExpress.Xpf.Editors
 
     public interface IBaseEdit { }
 
+    public enum ActivationAction { KeyDown, KeyPress, KeyUp, DisplayTextChanged, EditingValueChanged, SingleClick, DoubleClick, ClickEdit, KeyEdit, ShowEditor, Focus, FocusTabbing, TabbingWithoutFocus, ExpandRowAction, CollapseRowAction }
+
+    public class ListBoxEditItem : ListBoxItem { }
+    public class CheckEditBox : System.Windows.Controls.Primitives.ToggleButton { }
+    public class EditorControl : Control { }
+
     public class BaseEdit : Control, IBaseEdit
     {
         public static readonly DependencyProperty EditValueProperty = P.Register<BaseEdit, object>("EditValue");
@@ -50,6 +56,9 @@ namespace DevExpress.Xpf.Editors
     public class TextEditBase : BaseEdit
     {
         public string Text { get; set; }
+        public string EditText { get => Text; set => Text = value; }
+        public bool AcceptsReturn { get; set; }
+        public void SelectAll() { SelectionStart = 0; SelectionLength = Text?.Length ?? 0; }
         public int SelectionStart { get; set; }
         public int SelectionLength { get; set; }
         public int CaretIndex { get; set; }
@@ -61,6 +70,8 @@ namespace DevExpress.Xpf.Editors
     {
         public string NullText { get; set; }
         public bool ShowNullText { get; set; }
+        public bool ShowNullTextIfFocused { get; set; }
+        public object NullValue { get; set; }
     }
 
     public class ButtonEdit : TextEdit
@@ -73,6 +84,7 @@ namespace DevExpress.Xpf.Editors
         public bool IsPopupOpen { get; set; }
         protected Popups.EditorPopupBase Popup { get; set; }
         protected FrameworkElement PopupElement { get; set; }
+        public void ClosePopup() => IsPopupOpen = false;
         protected virtual void OnPopupOpened() { }
         protected virtual void OnPopupClosed() { }
     }
@@ -110,6 +122,7 @@ namespace DevExpress.Xpf.Editors
         public static readonly DependencyProperty PrecisionProperty = P.Register<RatingEdit, RatingPrecision>("Precision");
         public int ItemsCount { get => (int)GetValue(ItemsCountProperty); set => SetValue(ItemsCountProperty, value); }
         public RatingPrecision Precision { get => (RatingPrecision)GetValue(PrecisionProperty); set => SetValue(PrecisionProperty, value); }
+        public double Value { get => EditValue is double d ? d : 0; set => EditValue = value; }
     }
 
     public class EditValueChangedEventArgs : RoutedEventArgs
@@ -214,6 +227,7 @@ namespace DevExpress.Xpf.Editors.Settings
     public class RatingEditSettings : BaseEditSettings
     {
         protected virtual void AssignToEditCore(IBaseEdit edit) { }
+        protected void SetValueFromSettings(DependencyProperty property, Action setter) { if (ReadLocalValue(property) != DependencyProperty.UnsetValue) setter(); }
     }
 }
 
@@ -301,6 +315,8 @@ namespace DevExpress.Xpf.Bars
         public event EventHandler<GalleryItemEventArgs> ItemClick;
     }
 
+    public class GalleryItemControl : Control { }
+
     public class GalleryItemCollection : ObservableCollection<GalleryItem>
     {
         public bool IsValidIndex(int index) => index >= 0 && index < Count;
@@ -335,6 +351,8 @@ namespace DevExpress.Xpf.Bars
 
 namespace DevExpress.Xpf.Accordion
 {
+    public class AccordionItem : HeaderedItemsControl { }
+
     public class AccordionControl : ItemsControl
     {
         public static readonly DependencyProperty IsExpandedProperty = DependencyProperty.Register("IsExpanded", typeof(bool), typeof(AccordionControl), new PropertyMetadata(true));
@@ -441,8 +459,14 @@ namespace DevExpress.Xpf.Docking.Base
 
 namespace DevExpress.Xpf.PdfViewer
 {
+    public class PdfAttachmentsViewerSettings
+    {
+        public bool HideAttachmentsViewer { get; set; }
+    }
+
     public class PdfViewerControl : Control
     {
+        public PdfAttachmentsViewerSettings AttachmentsViewerSettings { get; set; }
         public DocumentViewer.ZoomMode ZoomMode { get; set; }
         public DocumentViewer.PageDisplayMode PageDisplayMode { get; set; }
         public event EventHandler<ExceptionMessageEventArgs> ExceptionMessage;
@@ -493,6 +517,12 @@ namespace DevExpress.Xpf.PivotGrid
     public class FieldValueInfo
     {
         public PivotGridField Field { get; set; }
+    }
+
+    public class FieldValueItem
+    {
+        public bool IsColumn { get; set; }
+        public bool IsLastLevelItem { get; set; }
     }
 
     public class CellInfo
@@ -604,8 +634,21 @@ namespace DevExpress.Xpf.Spreadsheet
         public bool ShowTabs { get; set; }
     }
 
+    public class SpreadsheetBehaviorOptions
+    {
+        public XtraSpreadsheet.DocumentCapability Open { get; set; }
+        public XtraSpreadsheet.DocumentCapability Save { get; set; }
+        public XtraSpreadsheet.DocumentCapability CreateNew { get; set; }
+    }
+
+    public class SpreadsheetControlOptions
+    {
+        public SpreadsheetBehaviorOptions Behavior { get; } = new SpreadsheetBehaviorOptions();
+    }
+
     public class SpreadsheetControl : Control
     {
+        public SpreadsheetControlOptions Options { get; } = new SpreadsheetControlOptions();
         public DevExpress.Spreadsheet.IWorkbook Document { get; } = new DevExpress.Spreadsheet.Workbook();
         public OptionsBehavior OptionsBehavior { get; set; } = new OptionsBehavior();
         public event EventHandler<Menu.PopupMenuShowingEventArgs> PopupMenuShowing;
@@ -689,4 +732,41 @@ namespace DevExpress.Xpf.Charts
     }
 
     public class LineSeries2D : Control { }
+}
+
+namespace DevExpress.Xpf.Dialogs
+{
+    public abstract class DXFileDialog
+    {
+        public string Title { get; set; }
+        public string Filter { get; set; }
+        public string FileName { get; set; }
+        public string InitialDirectory { get; set; }
+        public string DefaultExt { get; set; }
+        public bool AddExtension { get; set; } = true;
+        public bool ValidateNames { get; set; } = true;
+        protected abstract Microsoft.Win32.FileDialog Create();
+
+        public bool? ShowDialog()
+        {
+            var d = Create();
+            d.Title = Title; d.Filter = Filter; d.FileName = FileName; d.InitialDirectory = InitialDirectory; d.DefaultExt = DefaultExt; d.AddExtension = AddExtension; d.ValidateNames = ValidateNames;
+            var r = d.ShowDialog();
+            FileName = d.FileName;
+            return r;
+        }
+    }
+
+    public class DXSaveFileDialog : DXFileDialog
+    {
+        public bool OverwritePrompt { get; set; } = true;
+        protected override Microsoft.Win32.FileDialog Create() => new Microsoft.Win32.SaveFileDialog { OverwritePrompt = OverwritePrompt };
+    }
+
+    public class DXOpenFileDialog : DXFileDialog
+    {
+        public bool CheckFileExists { get; set; } = true;
+        public bool Multiselect { get; set; }
+        protected override Microsoft.Win32.FileDialog Create() => new Microsoft.Win32.OpenFileDialog { CheckFileExists = CheckFileExists, Multiselect = Multiselect };
+    }
 }

@@ -26,6 +26,8 @@ namespace DevExpress.Xpf.Core
     public class WaitIndicator : ContentControl { }
 
     public class DXTabItem : TabItem { }
+    public class DXImage : System.Windows.Controls.Image { }
+    public class ObservableCollectionCore<T> : ObservableCollection<T> { }
 
     public class GalleryImageViewer : Control
     {
@@ -59,7 +61,6 @@ namespace DevExpress.Xpf.Core
         public object Item { get; set; }
     }
 
-    public enum SplashScreenState { Closed, Showing, Shown, Closing, Active, ActivePipelining }
     public enum TabContentCacheMode { None, CacheAllTabs, CacheTabsOnSelecting }
     public enum ScrollBarMode { Standard, TouchOverlap }
 

@@ -23,7 +23,7 @@ namespace Devart.Data.SQLite
     public enum LockingMode { Normal, Exclusive }
     public enum SQLiteForeignKeyConstraints { Default, Enable, Disable }
     public enum SQLiteDateFormats { ISO8601, Ticks }
-    public enum SQLiteType { Int, Float, Text, Blob }
+    public enum SQLiteType { Int }
 
     public class SQLiteException : DbException
     {
@@ -130,7 +130,7 @@ namespace Devart.Data.SQLite
         public SQLiteParameter(string parameterName, SQLiteType dbType, int size)
         {
             ParameterName = parameterName; Size = size;
-            DbType = dbType == SQLiteType.Int ? DbType.Int64 : dbType == SQLiteType.Float ? DbType.Double : dbType == SQLiteType.Blob ? DbType.Binary : DbType.String;
+            DbType = DbType.Int64;
         }
         public override DbType DbType { get => type ?? DbType.String; set => type = value; }
         public override ParameterDirection Direction { get; set; } = ParameterDirection.Input;

@@ -8,7 +8,6 @@ using System.Text;
 
 using Fenvalix.Common;
 using Fenvalix.Models;
-using Fenvalix.Services;
 
 namespace Fenvalix.DataService.Wrappers
 {
@@ -333,7 +332,7 @@ namespace Fenvalix.DataService.Wrappers
                     // lookup chose.
                     if (datasvc.GetCurrentTemplate().FORMATTYPE == 0) {
                         if (name == "SUBJECTID")
-                            comparerType = ESortComparerType.NUMERICTEXTID;
+                            comparerType = ESortComparerType.NumericTextID;
                         else if (name == "ALTERNATEID")
                             comparerType = ESortComparerType.NUMERICTEXT;
                     }
@@ -380,9 +379,9 @@ namespace Fenvalix.DataService.Wrappers
             var comparerType = sortProperty.SortComparerType;
             if (comparerType == ESortComparerType.NUMERICTEXT)
                 return new NumericTextComparer();
-            else if (comparerType == ESortComparerType.SUBJECTNAME)
+            else if (comparerType == ESortComparerType.SubjectName)
                 return new SubjectNameComparer();
-            else if (comparerType == ESortComparerType.NUMERICTEXTID)
+            else if (comparerType == ESortComparerType.NumericTextID)
                 return new NumericTextIDComparer();
 
             return null;

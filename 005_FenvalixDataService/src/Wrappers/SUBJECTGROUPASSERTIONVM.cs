@@ -1,5 +1,3 @@
-using Fenvalix.Common.Collections;
-using Fenvalix.DataService.EntityValidation;
 using Fenvalix.Models;
 
 namespace Fenvalix.DataService.Wrappers

@@ -1,5 +1,3 @@
-using Fenvalix.Common.Collections;
-using Fenvalix.DataService.EntityValidation;
 using Fenvalix.Models;
 using System;
 using System.Linq;

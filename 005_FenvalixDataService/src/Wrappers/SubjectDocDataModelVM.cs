@@ -1,5 +1,3 @@
-using Fenvalix.Common.Helpers;
-using Fenvalix.Common.Constants;
 using Fenvalix.Models;
 using System;
 using System.Linq;

@@ -1,6 +1,5 @@
 using Fenvalix.Common;
 using Fenvalix.Models;
-using DevExpress.Mvvm.POCO;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel.DataAnnotations;
@@ -277,7 +276,7 @@ namespace Fenvalix.DataService.Wrappers
                                     // case.
                                     switch (ExternalDataService.GetExportAltID())
                                     {
-                                        case EAltIDHandling.none:
+                                        case EAltIDHandling.None:
                                             break;
 
                                         case EAltIDHandling.export_primary_person_id:

@@ -1,3 +1,4 @@
+using System.Windows.Controls;
 using Fenvalix.Common;
 
 namespace Fenvalix.MainApp.TemplateEditor;

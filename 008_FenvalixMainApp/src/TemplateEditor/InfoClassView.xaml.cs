@@ -55,7 +55,7 @@ namespace Fenvalix.MainApp.TemplateEditor
 				// content.
 				if (nm.ViewType == supportedViews[i].ViewType)
 				{
-					LogUtil.Log("InfoClassView: Loading EditFrame.Content with: ", nm.View.ToString(), ELogPriority.Info, null);
+					LogUtil.Log("InfoClassView: Loading EditFrame.Content with: ", nm.View.ToString(), ELogPriority.Information, null);
 					EditFrame.Content = nm.View;
 					break;
 				}

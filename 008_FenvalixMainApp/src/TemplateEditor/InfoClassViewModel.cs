@@ -76,7 +76,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             _DataService = dataService;
             _DialogService = dialogService;
             this.InformationClass = new INFOCLASSLOOKUPVM(_DataService.GetInformationClass(0));
-            LogUtil.Log("InfoClassViewModel: DataService Loaded.", ELogPriority.DEBUG);
+            LogUtil.Log("InfoClassViewModel: DataService Loaded.", ELogPriority.Information);
 
             AddInfoType = new DelegateCommand(() => ExecuteAddInfoType(), () => CanExecuteAddInfoType());
             DeleteInfoItem = new DelegateCommand(() => ExecuteDeleteInfoItem(), () => CanExecuteDeleteInfoItem());
@@ -835,13 +835,13 @@ namespace Fenvalix.MainApp.TemplateEditor
                     }
                     this.UpdateModel(ModelItem, i, Level, GroupNode);
                 }
-                LogUtil.Log(String.Format("Info Item  Drop Event. {0} Model items updated in {1}", GroupNode.SubGroups.Count.ToString(), GroupNode.Caption), ELogPriority.DEBUG);
+                LogUtil.Log(String.Format("Info Item  Drop Event. {0} Model items updated in {1}", GroupNode.SubGroups.Count.ToString(), GroupNode.Caption), ELogPriority.Information);
                 _DataService.UpdateICNavTreeOrder(GroupNode.SubGroups);
 
             }
             catch (Exception ex)
             {
-                LogUtil.Log("Error: InfoClassViewModel.UpdateGroupOrder", ELogPriority.ERROR);
+                LogUtil.Log("Error: InfoClassViewModel.UpdateGroupOrder", ELogPriority.Error);
                 LogUtil.LogException(ex);
                 _DialogService.ShowExceptionMessage("Attempted update of navigation tree positioning failed.", "Contact Fenvalix support.", ex.Message, true);
             }
@@ -850,10 +850,10 @@ namespace Fenvalix.MainApp.TemplateEditor
 
         private void DumpTree (NavTreeViewModel parent)
         {
-            LogUtil.Log(String.Format("Level {0} Sort# {1} - {2}", parent.Level.ToString(), parent.SortOrder.ToString(), parent.Caption), ELogPriority.DEBUG);
+            LogUtil.Log(String.Format("Level {0} Sort# {1} - {2}", parent.Level.ToString(), parent.SortOrder.ToString(), parent.Caption), ELogPriority.Information);
             foreach (NavTreeViewModel child in parent.SubGroups) 
             {
-                LogUtil.Log(String.Format("{0} - {1}", child.SortOrder.ToString(), child.Caption), ELogPriority.DEBUG);
+                LogUtil.Log(String.Format("{0} - {1}", child.SortOrder.ToString(), child.Caption), ELogPriority.Information);
             }
             foreach (NavTreeViewModel child in parent.SubGroups)
             {

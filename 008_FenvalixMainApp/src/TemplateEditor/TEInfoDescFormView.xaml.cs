@@ -44,7 +44,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             DevExpress.Mvvm.Messenger.Default.Send(new PageSelectionMessage()
             {
                 CurrentPage = 0,
-                FormatType = ETemplateFormatType.FormatFormView
+                FormatType = ETemplateFormatType.Form
             });
         }
 
@@ -75,7 +75,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                 DevExpress.Mvvm.Messenger.Default.Send(new FieldSelectionMessage()
                 {
                     FieldModel = Model,
-                    FormatType = ETemplateFormatType.FormatFormView
+                    FormatType = ETemplateFormatType.Form
                 });
          }
       }

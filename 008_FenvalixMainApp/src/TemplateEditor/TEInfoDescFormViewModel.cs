@@ -50,7 +50,7 @@ namespace Fenvalix.MainApp.TemplateEditor
       // notification.
       _formFields = new ObservableCollection<FormFieldModel>();
 
-      LogUtil.Log("InfoDescGridViewModel created.", ELogPriority.debug);
+      LogUtil.Log("InfoDescGridViewModel created.", ELogPriority.Information);
     }
 
     private void InvalidateCommands()
@@ -369,9 +369,9 @@ namespace Fenvalix.MainApp.TemplateEditor
     {
       FieldModelVM newField;
 
-      if (ViewModelLevel == ETemplateLevelType.DETAILS)
+      if (ViewModelLevel == ETemplateLevelType.Details)
       {
-        newField = _DataService.GetNewField(ETemplateLevelType.DETAILS, _DataService.CurrentTemplateCode(), infoTypeCode);
+        newField = _DataService.GetNewField(ETemplateLevelType.Details, _DataService.CurrentTemplateCode(), infoTypeCode);
         newField.PAGE = 0;
         newField.YPOSITION = 0;
         // DETAILS level always uses page 0 of the details layout.
@@ -383,7 +383,7 @@ namespace Fenvalix.MainApp.TemplateEditor
       }
       else
       {
-        newField = _DataService.GetNewField(ETemplateLevelType.MAIN, _DataService.CurrentTemplateCode(), infoTypeCode);
+        newField = _DataService.GetNewField(ETemplateLevelType.Document, _DataService.CurrentTemplateCode(), infoTypeCode);
         newField.PAGE = 0;
         newField.YPOSITION = 0;
         newField.XPOSITION = _DataService.GetCurrentCommonLayout().Fields.Count;
@@ -406,9 +406,9 @@ namespace Fenvalix.MainApp.TemplateEditor
     {
       FieldModelVM newField;
 
-      if (ViewModelLevel == ETemplateLevelType.DETAILS)
+      if (ViewModelLevel == ETemplateLevelType.Details)
       {
-        newField = _DataService.GetNewField(ETemplateLevelType.DETAILS, _DataService.CurrentTemplateCode(), 0);
+        newField = _DataService.GetNewField(ETemplateLevelType.Details, _DataService.CurrentTemplateCode(), 0);
         newField.PAGE = 0;
         newField.C3FIELDID = C3Field;
         newField.ISVISIBLE = false;
@@ -418,7 +418,7 @@ namespace Fenvalix.MainApp.TemplateEditor
       }
       else
       {
-        newField = _DataService.GetNewField(ETemplateLevelType.MAIN, _DataService.CurrentTemplateCode(), 0);
+        newField = _DataService.GetNewField(ETemplateLevelType.Document, _DataService.CurrentTemplateCode(), 0);
         newField.PAGE = 0;
         newField.C3FIELDID = C3Field;
         newField.ISVISIBLE = false;
@@ -440,7 +440,7 @@ namespace Fenvalix.MainApp.TemplateEditor
     public void SetInfoType(Int64 infoTypeCode, int idxField)
     {
       FieldModelVM field;
-      if (ViewModelLevel == ETemplateLevelType.DETAILS)
+      if (ViewModelLevel == ETemplateLevelType.Details)
       {
         field = _DataService.GetCurrentDetailsLayout().Pages[0].Fields[idxField];
       }
@@ -456,7 +456,7 @@ namespace Fenvalix.MainApp.TemplateEditor
     private void FieldSetModRequests(GridFieldSetModMessage msg)
     {
       // Only DETAILS-format messages are acted on, whatever this view model's level is.
-      if (msg.FormatType != ETemplateFormatType.DETAILS)
+      if (msg.FormatType != ETemplateFormatType.Form)
       {
         return;
       }
@@ -523,7 +523,7 @@ namespace Fenvalix.MainApp.TemplateEditor
       // Remove from model and layout
 
       FieldModelVM fieldVM = (FieldModelVM)SelectedFieldModel;
-      if (ViewModelLevel == ETemplateLevelType.DETAILS)
+      if (ViewModelLevel == ETemplateLevelType.Details)
       {
         _DataService.GetCurrentDetailsLayout().Pages[0].Fields.Remove(fieldVM);
       }
@@ -573,7 +573,7 @@ namespace Fenvalix.MainApp.TemplateEditor
 
     private void ScreenUpdate(TemplateStatusChangeMessage msg)
     {
-      LogUtil.Log($"InfoDescFormViewModel ScreenUpdate ({msg.TemplateCode.ToString()}) Level {msg.TemplateFormatType.ToString()}", ELogPriority.debug);
+      LogUtil.Log($"InfoDescFormViewModel ScreenUpdate ({msg.TemplateCode.ToString()}) Level {msg.TemplateFormatType.ToString()}", ELogPriority.Information);
       // The backing field is replaced without a notification. FormFields is reassigned with a
       // notification on the next reload.
       _formFields = new ObservableCollection<FormFieldModel>();
@@ -590,7 +590,7 @@ namespace Fenvalix.MainApp.TemplateEditor
       {
         // && binds tighter than ||, so MAIN level always loads. DETAILS level loads only when the
         // message is for DETAILS.
-        if (msg.TemplateFormatType == ETemplateFormatType.DETAILS && ViewModelLevel == ETemplateLevelType.DETAILS || ViewModelLevel == ETemplateLevelType.MAIN)
+        if (msg.TemplateFormatType == ETemplateFormatType.Form && ViewModelLevel == ETemplateLevelType.Details || ViewModelLevel == ETemplateLevelType.Document)
         {
           LoadData(ViewModelLevel, msg.IsCloning);
         }
@@ -599,14 +599,14 @@ namespace Fenvalix.MainApp.TemplateEditor
 
     public void LoadData(ETemplateLevelType level, bool isCloning)
     {      
-      LogUtil.Log($"Loading data in InfoDescFormViewModel  ({_DataService.GetCurrentTemplate().TEMPLATECODE.ToString()}) Level {level.ToString()}", ELogPriority.debug);
+      LogUtil.Log($"Loading data in InfoDescFormViewModel  ({_DataService.GetCurrentTemplate().TEMPLATECODE.ToString()}) Level {level.ToString()}", ELogPriority.Information);
       // Loading clears shutdown mode, so a load after a shutdown request rebuilds again.
       ShutdownMode = false;
-      if (level == ETemplateLevelType.DETAILS)
+      if (level == ETemplateLevelType.Details)
       {
         FieldsCollection = _DataService.GetCurrentDetailsLayout().Pages[0].Fields;
       }
-      else if (level == ETemplateLevelType.MAIN)
+      else if (level == ETemplateLevelType.Document)
       {
         FieldsCollection = _DataService.GetCurrentCommonLayout().Fields;
       }
@@ -690,7 +690,7 @@ namespace Fenvalix.MainApp.TemplateEditor
           {
             switch (field.FieldModel.CONTROLTYPE)
             {
-              case EInfoControlType.CALCULATED:
+              case EInfoControlType.Editbox:
                 break;
               case EInfoControlType.DIRECT:
                 field.ControlName = "T" + fm.INFODESCCODE.ToString();
@@ -727,10 +727,10 @@ namespace Fenvalix.MainApp.TemplateEditor
               case EInfoControlType.TXTREADONLY:
                 field.ControlName = "M" + fm.INFODESCCODE.ToString();
                 break;
-              case EInfoControlType.CHECKBOX:
+              case EInfoControlType.Checkbox:
                 field.ControlName = "B" + fm.INFODESCCODE.ToString();
                 break;
-              case EInfoControlType.DATE:
+              case EInfoControlType.DateEditor:
                 field.ControlName = "D" + fm.INFODESCCODE.ToString();
                 break;
               case EInfoControlType.READONLYNUM:
@@ -763,23 +763,23 @@ namespace Fenvalix.MainApp.TemplateEditor
           object fieldvalue = null;
           switch (fm.VALUETYPE)
           {
-            case EInfoValueType.STRING:
+            case EInfoValueType.String:
               fieldvalue = fm.SAMPLEINPUT;
               break;
-            case EInfoValueType.NUMERIC:
+            case EInfoValueType.Integer:
               fieldvalue = 0;
               break;
             case EInfoValueType.INTDATE:
               // 19600901 is a date integer used for testing
               fieldvalue = 19600901;
               break;
-            case EInfoValueType.YNVALUE:
+            case EInfoValueType.Boolean:
               fieldvalue = true;
               break;
             case EInfoValueType.ISODATE:
               fieldvalue = DateTime.Now;
               break;
-            case EInfoValueType.CONTROL:
+            case EInfoValueType.Button:
               break;
           }
 

@@ -95,7 +95,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             InitializeComponent();
             PageNumber = pageNo;
             Initialize();
-            LogUtil.Log(String.Format("TEInfoDescGridPageView for page {0} was created. Uses {1} as the Instance", pageNo, vmKey), ELogPriority.Basic);
+            LogUtil.Log(String.Format("TEInfoDescGridPageView for page {0} was created. Uses {1} as the Instance", pageNo, vmKey), ELogPriority.Information);
         }
 
         private void Initialize()
@@ -263,7 +263,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             if ((e.NewItem != null) && (e.NewItem != null) && (e.NewItem.GetType() == typeof(FieldModelVM)))
             {
                 var fieldModel = e.NewItem as FieldModelVM;
-                Messenger.Default.Send(new FieldSelectionMessage() { FieldModel = fieldModel, FormatType = ETemplateFormatType.Grid });
+                Messenger.Default.Send(new FieldSelectionMessage() { FieldModel = fieldModel, FormatType = ETemplateFormatType.Spreadsheet });
             }
         }
 

@@ -2,7 +2,6 @@ using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
-using Fenvalix.MainApp.DynamicAccordionControl;
 using DevExpress.Mvvm;
 using DevExpress.Xpf.Grid.ConditionalFormattingDialog;
 using DevExpress.Mvvm.POCO;
@@ -26,7 +25,6 @@ using System.Windows.Controls;
 using DevExpress.Xpf.Editors.Helpers;
 using DevExpress.XtraPrinting.Export;
 using DevExpress.Xpf.Grid.Native;
-using Fenvalix.MainApp.MainBrowser.CustomFormEditor;
 using DevExpress.Xpf.Core.ConditionalFormatting;
 namespace Fenvalix.MainApp.TemplateEditor {
     /// <summary>
@@ -348,7 +346,7 @@ namespace Fenvalix.MainApp.TemplateEditor {
 
         public void GetLists()
         {
-            _infoTypeList = _DataService.InfoTypeList(EInfoTypeFlag.None);
+            _infoTypeList = _DataService.InfoTypeList(EInfoTypeFlag.itNone);
             _roleList = _DataService.StandardRoleList();
 
             _v3FieldList = _DataService.C3FieldList();
@@ -487,7 +485,7 @@ namespace Fenvalix.MainApp.TemplateEditor {
         private void FieldSetModRequests(GridFieldSetModMessage msg)
         {
             // Only messages for the GridCards format are handled; all others are ignored.
-            if (msg.FormatType != ETemplateFormatType.GridCards)
+            if (msg.FormatType != ETemplateFormatType.Spreadsheet)
                 return;
 
             FieldModelVM newCol = null;
@@ -701,7 +699,7 @@ namespace Fenvalix.MainApp.TemplateEditor {
                 column.LookupTableType = EValueLookupTable.None;
 
                 // create AutoCompleteEdit source if needed
-                if (column.CtrlType == EInfoControlType.AutoCompleteEdit || column.Constrained || column.AutoFill || column.History)
+                if (column.CtrlType == EInfoControlType.Combobox || column.Constrained || column.AutoFill || column.History)
                 {
                     column.Source = _DataService.GetAutoCompletionSource(fmRef.INFOTYPECODE, (EValueLookupTable)fmRef.TABLENAMEID, fmRef.ISDETAIL, fmRef.ISSOURCEFIELD);
                     column.LookupTableType = (EValueLookupTable)fmRef.TABLENAMEID;
@@ -714,11 +712,11 @@ namespace Fenvalix.MainApp.TemplateEditor {
 
                 // A plain TextBox with AutoFill or History is shown as an AutoCompleteEdit, so it
                 // can use the list built above.
-                if (column.CtrlType == EInfoControlType.TextBox)
+                if (column.CtrlType == EInfoControlType.Editbox)
                 {
                     if (column.AutoFill || column.History)
                     {
-                        column.CtrlType = EInfoControlType.AutoCompleteEdit;
+                        column.CtrlType = EInfoControlType.Combobox;
                     }
                 }
 
@@ -734,7 +732,7 @@ namespace Fenvalix.MainApp.TemplateEditor {
                         string data1 = "";
                         _DynDataSet.AddDefaultProperty(column.FieldName, data1);
                         break;
-                    case EInfoValueType.Numeric:
+                    case EInfoValueType.Integer:
                         string data2 = "";
                         _DynDataSet.AddDefaultProperty(column.FieldName, data2);
                         break;
@@ -742,7 +740,7 @@ namespace Fenvalix.MainApp.TemplateEditor {
                         string data3 = "";
                         _DynDataSet.AddDefaultProperty(column.FieldName, data3);
                         break;
-                    case EInfoValueType.Logical:
+                    case EInfoValueType.Boolean:
                         bool data4 = false;
                         _DynDataSet.AddDefaultProperty(column.FieldName, data4);
                         break;

@@ -1,3 +1,4 @@
+using System.Windows.Controls;
 using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;

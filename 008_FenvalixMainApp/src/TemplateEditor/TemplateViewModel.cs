@@ -135,7 +135,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                             // after a refused change.
                             if (ReentryFlag)
                             {
-                                LogUtil.Log("Reentered the template navigation tree.", ELogPriority.debug);
+                                LogUtil.Log("Reentered the template navigation tree.", ELogPriority.Information);
                                 if (_pendingItem!=null)
                                 {
                                     ReentryFlag = false;
@@ -171,7 +171,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                     {
                         if (_selectedItem!=null)
                         {
-                            LogUtil.Log(string.Format("Template NavTree Changing Selection {0} sel: {1}", _selectedItem.Caption, value.Caption), ELogPriority.debug);
+                            LogUtil.Log(string.Format("Template NavTree Changing Selection {0} sel: {1}", _selectedItem.Caption, value.Caption), ELogPriority.Information);
                             // Listeners receive both the old and the new item, but only when a
                             // previous selection existed.
                             Messenger.Default.Send<TemplateNavChangeMessage>(new TemplateNavChangeMessage()
@@ -184,7 +184,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                     }
                     else
                     {
-                        LogUtil.Log("Template Navigation Tree... attempted to select item of " + value.GetType().ToString(), ELogPriority.debug);
+                        LogUtil.Log("Template Navigation Tree... attempted to select item of " + value.GetType().ToString(), ELogPriority.Information);
                     }
                     // This reads _selectedItem and not value, so a rejected type above resets the
                     // editor for the old item. A template item whose ItemID is 0 or less opens no
@@ -251,15 +251,15 @@ namespace Fenvalix.MainApp.TemplateEditor
             {
                 return;
             }
-            _ThisViewDataType = EClzScreenTypes.Template_View;
-            NavClass = ENavigation_Class.Undefined;
+            _ThisViewDataType = EClzScreenTypes.TemplateEditor;
+            NavClass = ENavigation_Class.ncHome;
             NavTreeTitle = "Full Navigation Tree";
             // The current template is reset and an empty group (code 0, parent 0) is loaded before
             // any selection exists, so the editors have something to bind to.
             _DataService.ResetCurrentTemplate(0, 0);
             TemplateGroup = new TEMPLATEGROUPVM(_DataService.GetTemplateGroup(0,0));
 
-            LogUtil.Log("TemplateViewModel: DataService Loaded.  " + Guid.NewGuid().ToString(), ELogPriority.debug);
+            LogUtil.Log("TemplateViewModel: DataService Loaded.  " + Guid.NewGuid().ToString(), ELogPriority.Information);
             AddTemplate = new DelegateCommand(
                 ExecuteAddTemplate, CanExecuteAddTemplate);
             DeleteTemplate = new DelegateCommand(
@@ -316,7 +316,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                         };
             RaisePropertyChanged("TemplateViews");
             TemplateViews[0].NavigateExecute();
-            LogUtil.Log("TemplateViewModel: Done with Constructor.", ELogPriority.debug);
+            LogUtil.Log("TemplateViewModel: Done with Constructor.", ELogPriority.Information);
 
         }
 
@@ -391,7 +391,7 @@ namespace Fenvalix.MainApp.TemplateEditor
         /// </summary>
         private void ExecuteBuildColSetCommand()
         {
-            ENavigation_Class NavClass = (_selectedItem != null) ? _selectedItem.NavTreeItem.NavClass : ENavigation_Class.Undefined;
+            ENavigation_Class NavClass = (_selectedItem != null) ? _selectedItem.NavTreeItem.NavClass : ENavigation_Class.ncHome;
             if (_selectedItem!=null && _selectedItem.IsGroupItem == true)
             {
                 if (SelectedItem.NavTreeItem.NavClass == ENavigation_Class.SpecialColumns)
@@ -694,7 +694,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                 _DataService.ClearCurrentTemplate();
                 SelectedItem = null;
                 CurrentItem = NavItemsCollection[0];
-                LogUtil.Log("Closed active edit.  Null selection.", ELogPriority.debug);
+                LogUtil.Log("Closed active edit.  Null selection.", ELogPriority.Information);
                 TemplateStatusChangeMessage msg = new TemplateStatusChangeMessage()
                 {
                     TemplateCode = _DataService.CurrentTemplateCode(),
@@ -720,7 +720,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                 return false;
             }
             NavTreeViewModel ntm = _selectedItem;
-            LogUtil.Log(string.Format("Main Template VM: Reset Group Editor to {0}", ntm.NavTreeItem.ItemID.ToString()), ELogPriority.debug);
+            LogUtil.Log(string.Format("Main Template VM: Reset Group Editor to {0}", ntm.NavTreeItem.ItemID.ToString()), ELogPriority.Information);
             if (newParentID == null)
             {
                 TemplateGroup = new TEMPLATEGROUPVM( _DataService.GetTemplateGroup(ntm.NavTreeItem.ItemID, ntm.NavTreeItem.ParentItemID));
@@ -768,7 +768,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                 return false;
             }
             NavTreeViewModel ntm = _selectedItem;
-            LogUtil.Log(string.Format("Main Template VM: Reset data editor to {0}", ntm.NavTreeItem.ItemID.ToString()), ELogPriority.debug);
+            LogUtil.Log(string.Format("Main Template VM: Reset data editor to {0}", ntm.NavTreeItem.ItemID.ToString()), ELogPriority.Information);
             if (newParentID == null)
             {
                 _DataService.ResetCurrentTemplate(ntm.NavTreeItem.ItemID, ntm.NavTreeItem.ParentItemID);
@@ -798,7 +798,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             };
             Messenger.Default.Send(msg);
             ((TEMPLATEVM)Template).AcceptChanges();
-            LogUtil.Log("Main Template VM: Reset of editor completed.", ELogPriority.debug);
+            LogUtil.Log("Main Template VM: Reset of editor completed.", ELogPriority.Information);
             return true;
         }
 
@@ -1010,12 +1010,12 @@ namespace Fenvalix.MainApp.TemplateEditor
                 {
                     if (_selectedItem.NavTreeItem.IsGroupItem)
                     {
-                        LogUtil.Log(string.Format("Executing Delete action on group {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.debug);
+                        LogUtil.Log(string.Format("Executing Delete action on group {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.Information);
                         _DataService.DeleteTemplateGroup(_selectedItem.NavTreeItem.ItemID);
                     }
                     else
                     {
-                        LogUtil.Log(string.Format("Executing Delete action on template {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.debug);
+                        LogUtil.Log(string.Format("Executing Delete action on template {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.Information);
                         _DataService.DeleteCurrentTemplate(_selectedItem.NavTreeItem.ItemID);
                         _DataService.ClearCurrentTemplate();
                     }
@@ -1031,7 +1031,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                 _selectedItem = null;
                 InvalidateCommands();
                 InvalidateTreeCommands();
-                LogUtil.Log("Delete action completed, no selection made (null)", ELogPriority.debug);
+                LogUtil.Log("Delete action completed, no selection made (null)", ELogPriority.Information);
             }
         }
         /// <summary>
@@ -1134,7 +1134,7 @@ namespace Fenvalix.MainApp.TemplateEditor
         /// </summary>
         private void ExecuteDuplicateTemplateAsNew()
         {
-            LogUtil.Log(string.Format("Execute Duplication of selected item: {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.debug);
+            LogUtil.Log(string.Format("Execute Duplication of selected item: {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.Information);
             
             // this will validate and save any changes if anything is dirty....
             if (CloseActiveEdit() == false)
@@ -1182,8 +1182,8 @@ namespace Fenvalix.MainApp.TemplateEditor
             _selectedItem = AddNewModelToTree(newitem, parent);
             RaisePropertyChanged("SelectedItem");
 
-            LogUtil.Log(string.Format("TemplateVM: Duplication action completed for {0}", Template.TEMPLATECODE.ToString()), ELogPriority.debug);
-            LogUtil.Log(string.Format("TemplateVM: Selected item: {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.debug);
+            LogUtil.Log(string.Format("TemplateVM: Duplication action completed for {0}", Template.TEMPLATECODE.ToString()), ELogPriority.Information);
+            LogUtil.Log(string.Format("TemplateVM: Selected item: {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.Information);
 
             TemplateStatusChangeMessage msg = new TemplateStatusChangeMessage()
             {
@@ -1206,7 +1206,7 @@ namespace Fenvalix.MainApp.TemplateEditor
 
         private void ExecuteFillTemplate()
         {
-            LogUtil.Log(string.Format("Execute Fill of selected item: {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.debug);
+            LogUtil.Log(string.Format("Execute Fill of selected item: {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.Information);
             TemplateFillList FillListdlg = new TemplateFillList();
             FillListdlg.ShowDialog();
             FillListdlg.Close();
@@ -1449,13 +1449,13 @@ namespace Fenvalix.MainApp.TemplateEditor
                 }
                 LogUtil.Log(string.Format("Info Item  Drop Event. {0} Model items updated in {1}",
                     GroupNode.SubGroups.Count.ToString(),
-                    GroupNode.Caption), ELogPriority.debug);
+                    GroupNode.Caption), ELogPriority.Information);
                 //commit updates to collection
                 _DataService.UpdateTPNavTreeOrder(GroupNode.SubGroups);
             }
             catch (Exception ex)
             {
-                LogUtil.Log("Error: TemplateViewModel.UpdateGroupOrder", ELogPriority.error);
+                LogUtil.Log("Error: TemplateViewModel.UpdateGroupOrder", ELogPriority.Error);
                 LogUtil.LogException(ex);
                 _DialogService.ShowExceptionMessage("Attempted update of navigation tree positioning failed.", "Contact Fenvalix support.", ex.Message);
             }
@@ -1494,10 +1494,10 @@ namespace Fenvalix.MainApp.TemplateEditor
 
         private void DumpTree(NavTreeViewModel parent)
         {
-            LogUtil.Log(string.Format("Level {0} Sort# {1} - {2}", parent.Level.ToString(), parent.SortOrder.ToString(), parent.Caption), ELogPriority.debug);
+            LogUtil.Log(string.Format("Level {0} Sort# {1} - {2}", parent.Level.ToString(), parent.SortOrder.ToString(), parent.Caption), ELogPriority.Information);
             foreach (var child in parent.SubGroups)
             {
-                LogUtil.Log(string.Format("{0} - {1}", child.SortOrder.ToString(), child.Caption), ELogPriority.debug);
+                LogUtil.Log(string.Format("{0} - {1}", child.SortOrder.ToString(), child.Caption), ELogPriority.Information);
 
             }
             foreach (var child in parent.SubGroups)
@@ -1596,7 +1596,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             if (FindTreeItemByID(msg.SourceItemID) == null)
             {
                 LogUtil.Log("Templates Page: Source item for Fill operation not found; ID: ", (float)msg.SourceItemID,
-                    ELogPriority.debug);
+                    ELogPriority.Information);
                 _DialogService.ShowWarningMessage("The source record could not be found.  Fill aborted.", 
                     "Internal Data Error");
             }
@@ -1607,8 +1607,8 @@ namespace Fenvalix.MainApp.TemplateEditor
             }
             _DataService.CloneLayout(msg.SourceItemID, this._DataService.GetCurrentTemplate().TEMPLATECODE,msg.IncludeDocuments, msg.IncludeDetails);
             
-            LogUtil.Log(string.Format("TemplateVM: Copy action completed for {0}", Template.TEMPLATECODE.ToString()), ELogPriority.debug);
-            LogUtil.Log(string.Format("TemplateVM: Selected item: {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.debug);
+            LogUtil.Log(string.Format("TemplateVM: Copy action completed for {0}", Template.TEMPLATECODE.ToString()), ELogPriority.Information);
+            LogUtil.Log(string.Format("TemplateVM: Selected item: {0}", _selectedItem.NavTreeItem.ItemID.ToString()), ELogPriority.Information);
 
             TemplateStatusChangeMessage statusMsg = new TemplateStatusChangeMessage()
             {

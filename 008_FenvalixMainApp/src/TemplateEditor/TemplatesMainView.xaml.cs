@@ -156,27 +156,27 @@ namespace Fenvalix.MainApp.TemplateEditor
                         TemplateCommonTab.Visibility = Visibility.Visible;
                         break;
 
-                    case TEScreenTypes.Details:
+                    case TEScreenTypes.Detail:
                         TemplateDetailsTab.Visibility = Visibility.Visible;
                         break;
 
-                    case TEScreenTypes.Event:
+                    case TEScreenTypes.Events:
                         EventTab.Visibility = Visibility.Visible;
                         break;
 
-                    case TEScreenTypes.Place:
+                    case TEScreenTypes.Places:
                         PlaceTab.Visibility = Visibility.Visible;
                         break;
 
-                    case TEScreenTypes.Info:
+                    case TEScreenTypes.InfoClass:
                         InfoClassTab.Visibility = Visibility.Visible;
                         break;
 
-                    case TEScreenTypes.Source:
+                    case TEScreenTypes.Sources:
                         SourcesTab.Visibility = Visibility.Visible;
                         break;
 
-                    case TEScreenTypes.Categories:
+                    case TEScreenTypes.CiteCategories:
                         CategoriesTab.Visibility = Visibility.Visible;
                         break;
 
@@ -200,25 +200,25 @@ namespace Fenvalix.MainApp.TemplateEditor
                         TemplateCommonTab.Visibility = Visibility.Collapsed;
                         break;
 
-                    case TEScreenTypes.Details:
+                    case TEScreenTypes.Detail:
                         TemplateDetailsTab.Visibility = Visibility.Collapsed;
                         break;
 
-                    case TEScreenTypes.Event:
+                    case TEScreenTypes.Events:
                         EventTab.Visibility = Visibility.Collapsed;
                         break;
 
-                    case TEScreenTypes.Place:
+                    case TEScreenTypes.Places:
                         PlaceTab.Visibility = Visibility.Collapsed;
                         break;
 
-                    case TEScreenTypes.Info:
+                    case TEScreenTypes.InfoClass:
                         InfoClassTab.Visibility = Visibility.Collapsed;
                         break;
-                    case TEScreenTypes.Source:
+                    case TEScreenTypes.Sources:
                         SourcesTab.Visibility = Visibility.Collapsed;
                         break;
-                    case TEScreenTypes.Categories:
+                    case TEScreenTypes.CiteCategories:
                         CategoriesTab.Visibility = Visibility.Collapsed;
                         break;
                     case TEScreenTypes.News:
@@ -254,22 +254,22 @@ namespace Fenvalix.MainApp.TemplateEditor
                         newScreen = TEScreenTypes.Common;
                         break;
                     case "TemplateDetailsTab":
-                        newScreen = TEScreenTypes.Details;
+                        newScreen = TEScreenTypes.Detail;
                         break;
                     case "EventTab":
-                        newScreen = TEScreenTypes.Event;
+                        newScreen = TEScreenTypes.Events;
                         break;
                     case "PlaceTab":
-                        newScreen = TEScreenTypes.Place;
+                        newScreen = TEScreenTypes.Places;
                         break;
                     case "InfoClassTab":
-                        newScreen = TEScreenTypes.Info;
+                        newScreen = TEScreenTypes.InfoClass;
                         break;
                     case "SourcesTab":
-                        newScreen = TEScreenTypes.Source;
+                        newScreen = TEScreenTypes.Sources;
                         break;
                     case "CategoriesTab":
-                        newScreen = TEScreenTypes.Categories;
+                        newScreen = TEScreenTypes.CiteCategories;
                         break;
                     case "NewsTab":
                         newScreen = TEScreenTypes.News;
@@ -291,22 +291,22 @@ namespace Fenvalix.MainApp.TemplateEditor
                         oldScreen = TEScreenTypes.Common;
                         break;
                     case "TemplateDetailsTab":
-                        oldScreen = TEScreenTypes.Details;
+                        oldScreen = TEScreenTypes.Detail;
                         break;
                     case "EventTab":
-                        oldScreen = TEScreenTypes.Event;
+                        oldScreen = TEScreenTypes.Events;
                         break;
                     case "PlaceTab":
-                        oldScreen = TEScreenTypes.Place;
+                        oldScreen = TEScreenTypes.Places;
                         break;
                     case "InfoClassTab":
-                        oldScreen = TEScreenTypes.Info;
+                        oldScreen = TEScreenTypes.InfoClass;
                         break;
                     case "SourcesTab":
-                        oldScreen = TEScreenTypes.Source;
+                        oldScreen = TEScreenTypes.Sources;
                         break;
                     case "CategoriesTab":
-                        oldScreen = TEScreenTypes.Categories;
+                        oldScreen = TEScreenTypes.CiteCategories;
                         break;
                     case "NewsTab":
                         oldScreen = TEScreenTypes.News;

@@ -54,12 +54,12 @@ namespace Fenvalix.MainApp.TemplateEditor
                 {
                     Show =
                         {
-                            TEScreenTypes.Template, TEScreenTypes.Common, TEScreenTypes.Details
+                            TEScreenTypes.Template, TEScreenTypes.Common, TEScreenTypes.Detail
                         },
                     Hide =
                         {
-                            TEScreenTypes.Event, TEScreenTypes.Info, TEScreenTypes.Place, TEScreenTypes.Source,
-                            TEScreenTypes.Categories, TEScreenTypes.News
+                            TEScreenTypes.Events, TEScreenTypes.InfoClass, TEScreenTypes.Places, TEScreenTypes.Sources,
+                            TEScreenTypes.CiteCategories, TEScreenTypes.News
                         }
                 };
                 Messenger.Default.Send(tevis);
@@ -70,12 +70,12 @@ namespace Fenvalix.MainApp.TemplateEditor
                 {
                     Show =
                         {
-                            TEScreenTypes.Template, TEScreenTypes.Event, TEScreenTypes.Info, TEScreenTypes.Place, 
-                            TEScreenTypes.Source, TEScreenTypes.Categories, TEScreenTypes.News
+                            TEScreenTypes.Template, TEScreenTypes.Events, TEScreenTypes.InfoClass, TEScreenTypes.Places, 
+                            TEScreenTypes.Sources, TEScreenTypes.CiteCategories, TEScreenTypes.News
                         },
                     Hide =
                         {
-                            TEScreenTypes.Common, TEScreenTypes.Details
+                            TEScreenTypes.Common, TEScreenTypes.Detail
                         }
                 };
                 Messenger.Default.Send(tevis);
@@ -86,12 +86,12 @@ namespace Fenvalix.MainApp.TemplateEditor
                 {
                     Show =
                         {
-                            TEScreenTypes.Template, TEScreenTypes.Event, TEScreenTypes.Place,
-                            TEScreenTypes.Source, TEScreenTypes.Categories
+                            TEScreenTypes.Template, TEScreenTypes.Events, TEScreenTypes.Places,
+                            TEScreenTypes.Sources, TEScreenTypes.CiteCategories
                         },
                     Hide =
                         {
-                            TEScreenTypes.Common, TEScreenTypes.Details, TEScreenTypes.Info
+                            TEScreenTypes.Common, TEScreenTypes.Detail, TEScreenTypes.InfoClass
                         }
                 };
                 Messenger.Default.Send(tevis);

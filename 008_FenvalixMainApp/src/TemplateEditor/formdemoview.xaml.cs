@@ -1,10 +1,10 @@
+using System.Windows.Controls;
 using System.Windows.Media;
 
 using DevExpress.Mvvm;
 using DevExpress.Xpf.Editors;
 
 using Fenvalix.Common;
-using Fenvalix.Common.ComponentModel;
 using Fenvalix.Common.Ioc;
 using Fenvalix.DataService;
 

@@ -1,3 +1,4 @@
+using System.Windows;
 using DevExpress.Mvvm;
 
 using Fenvalix.Common;
@@ -46,7 +47,7 @@ public partial class TemplateDetailsView
                     FormDetailsGroup.Visibility = Visibility.Hidden;
                     GridDetailsGroup.Visibility = Visibility.Visible;
                 }
-            LogUtil.Log("TemplateDetailsView has been initialized.", ELogPriority.Debug, null);
+            LogUtil.Log("TemplateDetailsView has been initialized.", ELogPriority.Information, null);
         }
     }
 
@@ -67,7 +68,7 @@ public partial class TemplateDetailsView
             FormDetailsPanel.Content = _formDetailsView;
             break;
 
-        case ETemplateFormatType.Grid:
+        case ETemplateFormatType.Spreadsheet:
             FormDetailsGroup.Visibility = Visibility.Hidden;
             GridDetailsGroup.Visibility = Visibility.Visible;
             ((TemplateDetailsViewModel)this.DataContext).InitializePages();

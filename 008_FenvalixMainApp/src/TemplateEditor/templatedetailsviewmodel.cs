@@ -1,3 +1,5 @@
+using System;
+using System.Collections.Generic;
 using System.Collections.ObjectModel;
 
 using DevExpress.Mvvm;
@@ -144,7 +146,7 @@ public class TemplateDetailsViewModel : FenvalixPanelViewModel
         // A new collection on every call, so tabs from the previous template are dropped even when
         // the format is not grid.
         Panels = new ObservableCollection<DocumentViewModel>();
-        if (this._DataService.CurrentTemplateFormat() == ETemplateFormatType.Grid)
+        if (this._DataService.CurrentTemplateFormat() == ETemplateFormatType.Spreadsheet)
         {
             if (PageItems != null)
             {

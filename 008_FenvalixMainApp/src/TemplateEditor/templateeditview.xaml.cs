@@ -1,3 +1,4 @@
+using System;
 using System.Windows;
 using System.Windows.Controls;
 
@@ -22,7 +23,7 @@ public partial class TemplateEditView : UserControl
     public TemplateEditView()
     {
         // A new GUID in the log line tells separate constructions of this view apart.
-        LogUtil.Log( "Constructing a Template Edit View......   " + Guid.NewGuid().ToString(), ELogPriority.Debug, null );
+        LogUtil.Log( "Constructing a Template Edit View......   " + Guid.NewGuid().ToString(), ELogPriority.Information, null );
         InitializeComponent();
     }
 }

@@ -1,0 +1,120 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using Fenvalix.DataService.Wrappers;
+using Fenvalix.Models;
+using Xunit;
+
+namespace Fenvalix.Tests
+{
+    public class DataServiceTests
+    {
+        private static SOURCE NewSource()
+        {
+            return new SOURCE
+            {
+                SOURCEID = 7,
+                SOURCETITLE = "Parish register",
+                Repository = new REPOSITORY { REPOSITORYID = 3, REPOSITORYNAME = "County archive", ReposMediaLinks = new List<MediaLinkModel>(), Tasks = new List<TaskPanelRecord>() },
+                SourceContentRecs = new List<SOURCEFIELDCONTENT> { new SOURCEFIELDCONTENT { FIELDID = 1, FIELDVALUE = "Vol. 2" } },
+                SourceMediaLinks = new List<MediaLinkModel>(),
+                Tasks = new List<TaskPanelRecord>()
+            };
+        }
+
+        [Fact]
+        public void SourceWrapperTracksAnEditUntilAcceptedOrRejected()
+        {
+            SOURCE model = NewSource();
+            var source = new SOURCEVM(model);
+            Assert.False(source.IsChanged);
+
+            source.SOURCETITLE = "Census 1851";
+            Assert.True(source.IsChanged);
+            Assert.True(source.SOURCETITLEIsChanged);
+            Assert.Equal("Parish register", source.SOURCETITLEOriginalValue);
+            Assert.Equal("Census 1851", model.SOURCETITLE);
+
+            source.RejectChanges();
+            Assert.False(source.IsChanged);
+            Assert.Equal("Parish register", model.SOURCETITLE);
+
+            source.SOURCETITLE = "Census 1851";
+            source.AcceptChanges();
+            Assert.False(source.IsChanged);
+            Assert.Equal("Census 1851", source.SOURCETITLEOriginalValue);
+
+            // Setting a value back to its original is no change.
+            source.SOURCETITLE = "Census 1861";
+            source.SOURCETITLE = "Census 1851";
+            Assert.False(source.IsChanged);
+        }
+
+        [Fact]
+        public void RepositoryEditCountsForItsSourceAndIsRejectedWithIt()
+        {
+            SOURCE model = NewSource();
+            var source = new SOURCEVM(model);
+
+            source.Repository.REPOSITORYNAME = "State library";
+            Assert.True(source.IsChanged);
+
+            source.RejectChanges();
+            Assert.False(source.IsChanged);
+            Assert.Equal("County archive", model.Repository.REPOSITORYNAME);
+        }
+
+        [Fact]
+        public void SourceContentRecordsTrackAddedModifiedAndRemovedAndKeepTheModelListInStep()
+        {
+            SOURCE model = NewSource();
+            var source = new SOURCEVM(model);
+            var records = source.SourceContentRecs;
+
+            records.Add(new SOURCEFIELDCONTENTVM(new SOURCEFIELDCONTENT { FIELDID = 2, FIELDVALUE = "Page 14" }));
+            Assert.Single(records.AddedItems);
+            Assert.Equal(2, model.SourceContentRecs.Count);
+            Assert.True(source.IsChanged);
+
+            records[0].FIELDVALUE = "Vol. 3";
+            Assert.Single(records.ModifiedItems);
+
+            records.RemoveAt(0);
+            Assert.Single(records.RemovedItems);
+            Assert.Empty(records.ModifiedItems);
+            Assert.Equal(new long[] { 2 }, model.SourceContentRecs.Select(r => r.FIELDID));
+
+            records.RejectChanges();
+            Assert.False(records.IsChanged);
+            Assert.False(source.IsChanged);
+            Assert.Equal("Vol. 2", model.SourceContentRecs.Single().FIELDVALUE);
+        }
+
+        [Fact]
+        public void SourceWithoutItsRepositoryCannotBeWrapped()
+        {
+            SOURCE model = NewSource();
+            model.Repository = null;
+            Assert.Throws<ArgumentException>(() => new SOURCEVM(model));
+        }
+
+        [Fact]
+        public void ObjectiveNeedsItsProjectAndIsHiddenWhenTheProjectIs()
+        {
+            var objective = new RESEARCHOBJECTIVEVM(new RESEARCHOBJECTIVE { TITLE = "Find the marriage" });
+            Assert.False(objective.IsValid);
+            Assert.Contains("PROJECTID", objective.Errors.Keys);
+
+            objective.PROJECTID = 5;
+            Assert.True(objective.IsValid);
+
+            objective.Project = new PROJECT { PROJECTID = 5, HIDDEN = true };
+            objective.Validate();
+            Assert.False(objective.IsValid);
+            Assert.Contains("HIDDEN", objective.Errors.Keys);
+
+            objective.HIDDEN = true;
+            Assert.True(objective.IsValid);
+        }
+    }
+}
