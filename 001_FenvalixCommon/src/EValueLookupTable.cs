@@ -65,6 +65,15 @@ namespace Fenvalix.Common
         eMeasureList,
         ePeopleList,
         eRepositoryList,
-        eSourceTitleList
+        eSourceTitleList,
+        PRESETVALUES,
+        SOURCETYPE,
+        PERSON,
+        BORROWER,
+        HOLDER,
+        INSTITUTION,
+        NOTES,
+        FORM,
+        FORMPART
     }
 }

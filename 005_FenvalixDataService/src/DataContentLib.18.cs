@@ -181,7 +181,7 @@ namespace Fenvalix.DataService
         {
             Dictionary<string, object> commons = new Dictionary<string, object>();
 
-            List<DataContentModel> commonrecs = DataSvc.GetDataAccess().GetCommonContentItems(docModel.DocumentID);
+            List<DataContentModel> commonrecs = DataSvc.GetDataAccess().GetCommonContentItems(docModel.DocumentID).ToList();
             foreach (var r in commonrecs)
             {
                 DOCUMENTCOMMONCONTENT rec = new DOCUMENTCOMMONCONTENT

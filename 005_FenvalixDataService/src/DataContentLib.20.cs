@@ -205,7 +205,7 @@ namespace Fenvalix.DataService {
             // This is added after the template loop so a template key cannot take this slot. It
             // still uses the value computed earlier, before fixed and template entries were added.
             detailContent.Add("HASDETAILS", TextToObject(subjDocItem.HASDETAILS ? "1" : "0", Fenvalix.Common.EInfoValueType.Bool));
-            record = subjDocDetailData.AddNewRecord(detailContent);
+            record = (ValidatingExpandoVM)subjDocDetailData.AddNewRecord(detailContent);
             // Only types 1, 2, 4, 8 and 16 get type-specific checks; any other type gets only the
             // general checks below. Person (1) puts both name parts in one group, so one filled
             // part is enough. The other types pair their own name detail with the shared

@@ -50,7 +50,7 @@ namespace Fenvalix.DataService
                      else
                         strRetVal = "";
                   }
-                  else if (LookupID == EValueLookupTable.ROLE)
+                  else if (LookupID == EValueLookupTable.Role)
                   {
                      long rID;
                      if (long.TryParse(strRetVal, out rID))

@@ -61,7 +61,7 @@ namespace Fenvalix.DataService
                         // A new row is only inserted when there is something to store: an empty
                         // value or a YESNO value of "0" is never written, so "no" and blank both
                         // mean "no row exists".
-                        if (!string.IsNullOrEmpty(value) && !(item.VALUETYPE == EInfoValueType.YESNO && item.VALUE == "0"))
+                        if (!string.IsNullOrEmpty(value) && !(item.VALUETYPE == EInfoValueType.YesNo && item.VALUE == "0"))
                         {
                             try
                             {
@@ -89,7 +89,7 @@ namespace Fenvalix.DataService
                             }
                         }
                     }
-                    else if (string.IsNullOrEmpty(value) || (item.VALUETYPE == EInfoValueType.YESNO && item.VALUE == "0"))
+                    else if (string.IsNullOrEmpty(value) || (item.VALUETYPE == EInfoValueType.YesNo && item.VALUE == "0"))
                     {
                         // Remove it
                         DeleteDetailContent(item.CONTENTID);
@@ -193,7 +193,7 @@ namespace Fenvalix.DataService
  
             // Both the record and the collection are accepted so the freshly loaded values do not
             // count as user edits.
-            sourceContentData.Records[0].AcceptChanges();
+            ((ExpandoVM)sourceContentData.Records[0]).AcceptChanges();
             sourceContentData.Records.AcceptChanges();
 
         }
@@ -269,7 +269,7 @@ namespace Fenvalix.DataService
                     long LookupId;
                     // For lookup fields the stored value is an ID; the text shown comes from the
                     // lookup table and the ID is kept in LOOKUPID.
-                    if ( sourceItem.VALUETYPE == EInfoValueType.LOOKUP && long.TryParse(sourceItem.FIELDVALUE, out LookupId) )
+                    if ( sourceItem.VALUETYPE == EInfoValueType.Lookup && long.TryParse(sourceItem.FIELDVALUE, out LookupId) )
                     {
 
                             sourceItem.LOOKUPID = LookupId;
@@ -649,7 +649,7 @@ namespace Fenvalix.DataService
 
                 // Only lookup fields whose value parses as a number are resolved; a lookup field
                 // holding text keeps that text.
-                if (sourceItem.VALUETYPE == EInfoValueType.LOOKUP && long.TryParse(sourceItem.FIELDVALUE, out lookupCode))
+                if (sourceItem.VALUETYPE == EInfoValueType.Lookup && long.TryParse(sourceItem.FIELDVALUE, out lookupCode))
                 {
                     sourceItem.LOOKUPID = lookupCode;
                     fieldValue = GetLookupFieldValue(sourceItem);

@@ -80,7 +80,7 @@ namespace Fenvalix.DataService
             // AddNewRecord is given only the parsed fields; the rest of the code always reads and
             // writes Records[0], so this is expected to be the only row.
             sourceContentData.AddNewRecord(newSource);
-            sourceContentData.Records[0].AcceptChanges();
+            ((ExpandoVM)sourceContentData.Records[0]).AcceptChanges();
             sourceContentData.Records.AcceptChanges();
         }
 
@@ -102,7 +102,7 @@ namespace Fenvalix.DataService
         {
             // Nothing is copied back unless the single data row exists and has edits, which also
             // skips all lookup resolution for unchanged sources.
-            if (srcModelVM.SourceContent.Records.Count > 0 ? srcModelVM.SourceContent.Records[0].IsChanged : false)
+            if (srcModelVM.SourceContent.Records.Count > 0 ? ((ExpandoVM)srcModelVM.SourceContent.Records[0]).IsChanged : false)
             {
 
                 dynamic record = srcModelVM.SourceContent.Records[0];
@@ -365,7 +365,7 @@ namespace Fenvalix.DataService
             }
             srcModelVM.SourceContent.Records.AcceptChanges();
             // Assumes the data set has a row; an empty Records collection would throw here.
-            srcModelVM.SourceContent.Records[0].AcceptChanges();
+            ((ExpandoVM)srcModelVM.SourceContent.Records[0]).AcceptChanges();
             srcModelVM.SourceContentRecs.AcceptChanges();
         }
         

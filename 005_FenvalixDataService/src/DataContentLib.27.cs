@@ -171,7 +171,7 @@ namespace Fenvalix.DataService
                 // and filing reference, and its type, thumbnail, view settings and audit fields,
                 // replace what was gathered above, so the same file keeps the same details
                 // wherever it is linked.
-                List<MEDIA> mediaSummaries = DataSvc.GetDataAccess().GetMediaByName(filePath, mediaId_internal);
+                List<MEDIA> mediaSummaries = DataSvc.GetDataAccess().GetMediaByName(filePath, mediaId_internal).ToList();
 
                 var vm = mediaSummaries.FirstOrDefault();
                 if (vm != null)
@@ -316,7 +316,7 @@ namespace Fenvalix.DataService
             // thumbnail, and an icon-only result switches this link to the system viewer.
             if (ownerMediaLink.Media.THUMBNAIL == null)
             {
-                ownerMediaLink.Media.THUMBNAIL = DataSvc.MediaService().CreateThumbnailBytes(ownerMediaLink.Media.FILEPATH, (EMediaType)ownerMediaLink.Media.MEDIATYPE, ref thumbHeight, ref thumbWidth, ref isIconOnly);
+                ownerMediaLink.Media.THUMBNAIL = DataSvc.MediaService().CreateThumbnailBytes(ownerMediaLink.Media.FILEPATH, (EMediaType)ownerMediaLink.Media.MEDIATYPE, out thumbHeight, out thumbWidth, out isIconOnly);
                 ownerMediaLink.Media.THUMBHEIGHT = thumbHeight;
                 ownerMediaLink.Media.THUMBWIDTH = thumbWidth;
                 if (isIconOnly) ownerMediaLink.MediaLink.USESYSTEMVIEWER = true;

@@ -120,7 +120,7 @@ namespace Fenvalix.DataService
                     // are skipped.
                     isChanged = isChanged || CurrentDocumentVM.CommonContent.Records.IsChanged;
                     if (CurrentDocumentVM.CommonContent.Records.Count > 0)
-                        isChanged = isChanged || CurrentDocumentVM.CommonContent.Records[0].IsChanged;  // first record could be a trigger record.
+                        isChanged = isChanged || ((ExpandoVM)CurrentDocumentVM.CommonContent.Records[0]).IsChanged;  // first record could be a trigger record.
                 }
                 if (CurrentDocumentVM.DetailContent != null)
                 {
@@ -134,7 +134,7 @@ namespace Fenvalix.DataService
                 {
                     isChanged = isChanged || CurrentDocumentVM.SOURCE.SourceContent.Records.IsChanged;
                     if (CurrentDocumentVM.SOURCE.SourceContent.Records.Count > 0)
-                        isChanged = isChanged || CurrentDocumentVM.SOURCE.SourceContent.Records[0].IsChanged;  // first record could be a trigger record.
+                        isChanged = isChanged || ((ExpandoVM)CurrentDocumentVM.SOURCE.SourceContent.Records[0]).IsChanged;  // first record could be a trigger record.
                 }
             }
             return isChanged;

@@ -582,7 +582,7 @@ namespace Fenvalix.DataService
       return val;
     }
 
-    internal object TextToObject(string str, EInfoValueType valueType)
+    internal object TextToObject(string str, EInfoValueType valueType = EInfoValueType.String)
     {
       object obj = null;
       switch (valueType)

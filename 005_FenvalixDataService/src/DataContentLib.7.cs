@@ -27,7 +27,7 @@ namespace Fenvalix.DataService
                 UnloadSourceContent(sourceVM);
 
                 // accept the changes of the source content record and collection
-                sourceVM.SourceContent.Records[0].AcceptChanges();
+                ((ExpandoVM)sourceVM.SourceContent.Records[0]).AcceptChanges();
                 sourceVM.SourceContent.Records.AcceptChanges();
 
                 // save the source record values
@@ -101,7 +101,7 @@ namespace Fenvalix.DataService
 
             // ignore source changes with no changes
             if (document.SOURCE.IsChanged
-                || document.SOURCE.SourceContent.Records[0].IsChanged)
+                || ((ExpandoVM)document.SOURCE.SourceContent.Records[0]).IsChanged)
             {
                 SaveSourceModel(document.SOURCE);
                 

@@ -417,7 +417,7 @@ namespace Fenvalix.DataService
                               ClzDateResources.IsModifier(element, EDateModifier.BTW, ref eModifier) ||
                               ClzDateResources.IsModifier(element, EDateModifier.CIR, ref eModifier) ||
                               ClzDateResources.IsModifier(element, EDateModifier.BEF, ref eModifier) ||
-                              ClzDateResources.IsModifier(element, EDateModifier.EST, ref eModifier))    //modifier
+                              ClzDateResources.IsModifier(element, EDateModifier.Est, ref eModifier))    //modifier
                         {
                             Phrase = true;
                             this.Modifier = eModifier;
@@ -426,7 +426,7 @@ namespace Fenvalix.DataService
                             switch (eModifier)
                             {
                                 case EDateModifier.BEF:
-                                case EDateModifier.EST:
+                                case EDateModifier.Est:
                                     this.DateType = EDateType.Range_Fuzzy;
                                     break;
                                 case EDateModifier.TO:

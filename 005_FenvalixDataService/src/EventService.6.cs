@@ -1067,7 +1067,7 @@ namespace Fenvalix.DataService
                 {
                     // Lookup values return their display string; other types return the raw VALUE;
                     // a missing record gives an empty string.
-                    if (comrec.VALUETYPE == EInfoValueType.lookupValue)
+                    if (comrec.VALUETYPE == EInfoValueType.LookupValue)
                     {
                         if (comrec.VALUESTRING != null)
                             return comrec.VALUESTRING;
@@ -1107,7 +1107,7 @@ namespace Fenvalix.DataService
                     // An unparsable integer record is skipped so a later record of the same info
                     // type may supply the value.
                     if (comrec.VALUETYPE == EInfoValueType.integerValue ||
-                        comrec.VALUETYPE == EInfoValueType.lookupValue)
+                        comrec.VALUETYPE == EInfoValueType.LookupValue)
                     {
                         int i;
                         if (comrec.VALUE != null && int.TryParse(comrec.VALUE, out i))
@@ -1169,7 +1169,7 @@ namespace Fenvalix.DataService
                     long? c = info.ROLECODE;
                     if (c == roleCode)
                     {
-                        if (info.VALUETYPE == EInfoValueType.lookupValue)
+                        if (info.VALUETYPE == EInfoValueType.LookupValue)
                         {
                             if (info.VALUESTRING != null)
                                 return info.VALUESTRING;

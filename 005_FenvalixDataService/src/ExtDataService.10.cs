@@ -516,7 +516,7 @@ namespace Fenvalix.DataService
                     byte[] imageBytes = null;
 
                     imageBytes = _mediaService.CreateThumbnailBytes(mediaRec.FilePath, (EMediaType)newMedia.MEDIATYPE, 
-                        ref thumbHeight, ref thumbWidth, ref doFitHeight);
+                        out thumbHeight, out thumbWidth, out doFitHeight);
 
                     // The thumbnail fields keep their zero/null defaults when no thumbnail bytes
                     // could be produced for the file.

@@ -17,7 +17,7 @@ using Fenvalix.Models;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.AccessSupport;
-using RESEARCHTARGETLINK = Fenvalix.Models.RESEARCHTARGETLINK;
+using RESEARCHTARGETLINK = Fenvalix.DataAccess.RESEARCHTARGETLINK;
 using DOCUMENTCOMMONCONTENT = Fenvalix.DataAccess.DOCUMENTCOMMONCONTENT;
 using DOCUMENTDETAILSCONTENT = Fenvalix.DataAccess.DOCUMENTDETAILSCONTENT;
 using EVENT = Fenvalix.DataAccess.EVENT;
@@ -68,7 +68,7 @@ namespace Fenvalix.DataService
                             {
                                 SUBJECTVM s = _dataService.GetSubject(target.TARGETID);
                                 string nStr = _dataService.BuildFullName(
-                                    s.Name1, s.Name2, s.Name3, s.Name4);
+                                    s.Name1, s.Name2, s.Name3, s.Name4, (ESubjectType)s.SUBJECTTYPE);
                                 if (!string.IsNullOrEmpty(s.OTHERSURNAMES)) { nStr = nStr + "  [" + s.OTHERSURNAMES + "]"; }
 
                                 // A target whose DETAILNOTES is null would throw here, since
@@ -102,7 +102,7 @@ namespace Fenvalix.DataService
                 {
                     SUBJECTVM s = _dataService.GetSubject(target.TARGETID);
                     string nStr = _dataService.BuildFullName(
-                        s.Name1, s.Name2, s.Name3, s.Name4);
+                        s.Name1, s.Name2, s.Name3, s.Name4, (ESubjectType)s.SUBJECTTYPE);
                     if (!string.IsNullOrEmpty(s.OTHERSURNAMES)) { nStr = nStr + "  [" + s.OTHERSURNAMES + "]"; }
 
                     if (summaryDict.ContainsKey(target.DETAILNOTES))

@@ -49,7 +49,7 @@ namespace Fenvalix.DataService
             {
                 long? MediaId;
                 long addedSubjectId = currentID;
-                List<MediaRecModel> Medias = _ExtDBAccess.GetMediaLinks(extID, EMediaOwnerType.SUBJECT);
+                List<MediaRecModel> Medias = _ExtDBAccess.GetMediaLinks(extID, EMediaOwnerType.SUBJECT).ToList();
                 foreach (MediaRecModel selMedia in Medias)
                 {
                     string MediaFilePath = selMedia.FilePath;

@@ -63,11 +63,11 @@ namespace Fenvalix.DataService
                     case ESubjectType.VESSEL:
                         Conflicts.Add(new Conflict() { FieldName = "Date first voyage" , SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         break;
-                    case ESubjectType.VEHICLE:
+                    case ESubjectType.Vehicle:
                         Conflicts.Add(new Conflict() { FieldName = "Date made" , SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         Conflicts.Add(new Conflict() { FieldName = "Location"  , SourceValue = extSubject.EVENT1LOCATION, TargetValue = fenvalixSubject.EVENT1LOCATION });
                         break;
-                    case ESubjectType.UNDEFINED:
+                    case ESubjectType.Undefined:
                     default:
                         break;
                 }
@@ -90,11 +90,11 @@ namespace Fenvalix.DataService
                     case ESubjectType.VESSEL:
                         Conflicts.Add(new Conflict() { FieldName = "Date last voyage",	    SourceValue = extSubject.EVENT2DATE,	    TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         break;
-                    case ESubjectType.VEHICLE:
+                    case ESubjectType.Vehicle:
                         Conflicts.Add(new Conflict() { FieldName = "Date lost/disposed",	SourceValue = extSubject.EVENT2DATE,	    TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         Conflicts.Add(new Conflict() { FieldName = "Last Location",			SourceValue = extSubject.EVENT2LOCATION,    TargetValue = fenvalixSubject.EVENT2LOCATION	});
                         break;
-                    case ESubjectType.UNDEFINED:
+                    case ESubjectType.Undefined:
                     default:
                         break;
                 }

@@ -21,6 +21,14 @@ namespace Fenvalix.DataService
         /// first link in the collection is kept, the later ones are dropped, and one warning is
         /// shown after the loop.
         /// </summary>
+        /// <summary>
+        /// An empty set, used until the transfer builds the real one.
+        /// </summary>
+        public FenvalixTransferObjects()
+        {
+            XferDict = new Dictionary<long, TransferObj>();
+        }
+
         public FenvalixTransferObjects(ESyncType transferDataType, ChangeTrackingCollection<EXTERNALSYNCVM> extSyncVMs, bool isExport, Boolean forSubjects, IExtDataService extDataService)
         {
             _ExtDataService = extDataService;
@@ -99,7 +107,7 @@ namespace Fenvalix.DataService
                 string attributetype = "";
                 switch (transferDataType)
                 {
-                    case ESyncType.PERSON: attributetype = "subject"; break;
+                    case ESyncType.Person: attributetype = "subject"; break;
                     case ESyncType.Source: attributetype = "source"; break;
                     case ESyncType.Repository: attributetype = "repository"; break;
                     default: break;

@@ -606,7 +606,7 @@ namespace Fenvalix.DataService {
         #region Source Model Handling
 
         void DeleteSource(long sourceID, EEditorContext editorContext);
-        SOURCEVM GetSource(long sourceID, long? srcTemplateCode, EEditorContext editorContext);
+        SOURCEVM GetSource(long sourceID, long? srcTemplateCode = null, EEditorContext editorContext = EEditorContext.Source);
         void SaveSourceModel(SOURCEVM sourceVM, EEditorContext editorContext);
         SOURCEVM ChangeSourceType(long? newCiteTemplateCode, SOURCEVM sourceVM, EEditorContext editorContext);
         void TransferSourceContent(SOURCEVM prevSource, SOURCEVM newSource, EEditorContext editorContext);

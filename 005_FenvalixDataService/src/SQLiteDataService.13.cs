@@ -438,7 +438,7 @@ namespace Fenvalix.DataService
             extLinkModel.ExternalSubjectLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Subject, extFileID);
             extLinkModel.ExternalSourceLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Source, extFileID);
             extLinkModel.ExternalEventTypeLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.EventType, extFileID);
-            extLinkModel.ExternalDocumentLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.DOCUMENT, extFileID);
+            extLinkModel.ExternalDocumentLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Document, extFileID);
             extLinkModel.ExternalRepositoryLinks = GetDataAccess().GetSyncsByTypeandFile(ESyncType.Repository, extFileID);
             // Media, event, family, group, project, objective, task and researcher links are only
             // loaded for PEOPLE_PLACE_TIME files. For other file types those lists stay empty from
@@ -483,7 +483,7 @@ namespace Fenvalix.DataService
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalEventTypeLinks.Add(addObject);
                     break;
-                case ESyncType.DOCUMENT:
+                case ESyncType.Document:
                     addObject = new DVOC.EXTERNALSYNCVM(NewExternalLink(extLinkModel.ExternalFile.SYNCFILEID));
                     addObject.CLOOZRECTYPE = (long)syncType;
                     extLinkModel.ExternalDocumentLinks.Add(addObject);
@@ -587,7 +587,7 @@ namespace Fenvalix.DataService
                         LogUtil.LogException(ee);
                     }
                     break;
-                case ESyncType.DOCUMENT:
+                case ESyncType.Document:
                     try { 
                         DVOC.EXTERNALSYNCVM modifiedObject = extLinkModel.ExternalDocumentLinks.SingleOrDefault(e => (e.CLOOZID == fenvalixID));
                         if (modifiedObject != null)

@@ -375,7 +375,7 @@ namespace Fenvalix.DataService
             if (placesIncl)
             {
                 autofillList.Add(SetupLookupList(50922524721797043L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(200729218838089937L, EValueLookupTable.LISTVALUE, false, false));
+                autofillList.Add(SetupLookupList(200729218838089937L, EValueLookupTable.ListValue, false, false));
             }
             else
             {
@@ -393,7 +393,7 @@ namespace Fenvalix.DataService
                 autofillList.Add(SetupLookupList(50922524713265689L, EValueLookupTable.PLACEPARTS, false, false));
                 autofillList.Add(SetupLookupList(50922524713647603L, EValueLookupTable.PLACEPARTS, false, false));
                 autofillList.Add(SetupLookupList(50922524713571722L, EValueLookupTable.PLACEPARTS, false, false));
-                autofillList.Add(SetupLookupList(200729335670194580L, EValueLookupTable.LISTVALUE, false, false));
+                autofillList.Add(SetupLookupList(200729335670194580L, EValueLookupTable.ListValue, false, false));
             }
             else
             {
@@ -414,7 +414,7 @@ namespace Fenvalix.DataService
             if (groupIncl)
             {
                 autofillList.Add(SetupLookupList(200732512290985530L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(200729387923433806L, EValueLookupTable.LISTVALUE, false, false));
+                autofillList.Add(SetupLookupList(200729387923433806L, EValueLookupTable.ListValue, false, false));
             }
             else
             {
@@ -427,7 +427,7 @@ namespace Fenvalix.DataService
                 autofillList.Add(SetupLookupList(200732604127353960L, EValueLookupTable.None, false, false));
                 autofillList.Add(SetupLookupList(200732625134553461L, EValueLookupTable.None, false, false));
                 autofillList.Add(SetupLookupList(200732657043759779L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(200729414757766841L, EValueLookupTable.LISTVALUE, false, false));
+                autofillList.Add(SetupLookupList(200729414757766841L, EValueLookupTable.ListValue, false, false));
             }
             else
             {
@@ -636,13 +636,13 @@ namespace Fenvalix.DataService
                         };
                     }
                     break;
-                case EValueLookupTable.LISTVALUE:
+                case EValueLookupTable.ListValue:
                     result = ListValueList(infoTypeCode);
                     break;
                 case EValueLookupTable.PLACEPARTS:
                     result = PlacePartsList(infoTypeCode);
                     break;
-                case EValueLookupTable.ROLE:
+                case EValueLookupTable.Role:
                     result = RoleList(infoTypeCode);
                     break;
                 case EValueLookupTable.FAMILYWORD:
@@ -670,7 +670,7 @@ namespace Fenvalix.DataService
                     }
                     result = monthlist;
                     break;
-                case EValueLookupTable.EVENTTYPE:
+                case EValueLookupTable.EventType:
                     ObservableCollection<IndexedNameListItem> eventlist = new ObservableCollection<IndexedNameListItem>();
                     foreach (EVENTTYPELOOKUPVM item in GetEventTypes().EventTypes)
                     {

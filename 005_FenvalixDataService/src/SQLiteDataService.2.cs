@@ -978,16 +978,16 @@ namespace Fenvalix.DataService
             EResearchTargetType targetType = EResearchTargetType.NONE; ;
             switch(subjectVM.SUBJECT.SUBJECTTYPE)
             {
-                case (long)ESubjectType.SUBJECT:
-                    targetType = EResearchTargetType.SUBJECT;
+                case (long)ESubjectType.Subject:
+                    targetType = EResearchTargetType.Subject;
                     break;
-                case (long)ESubjectType.EVENT:
+                case (long)ESubjectType.Event:
                     targetType = EResearchTargetType.Event;
                     break;
                 case (long)ESubjectType.INITIATIVE:
                     targetType = EResearchTargetType.INITIATIVE;
                     break;
-                case (long)ESubjectType.PLACE:
+                case (long)ESubjectType.Place:
                     targetType = EResearchTargetType.PLACE;
                     break;
                 case (long)ESubjectType.UNIT:

@@ -371,7 +371,7 @@ namespace Fenvalix.DataService
 
                 // Asserted IDs for this subject are cleared for both the document and source
                 // target classes.
-                RemoveAssertedSubjectIDs(EAssertedTargetClass.DOCUMENT, SubjID);
+                RemoveAssertedSubjectIDs(EAssertedTargetClass.Document, SubjID);
                 RemoveAssertedSubjectIDs(EAssertedTargetClass.SOURCE, SubjID);
             }
         }

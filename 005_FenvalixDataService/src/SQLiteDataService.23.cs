@@ -352,7 +352,7 @@ namespace Fenvalix.DataService
             List<C3DOCTYPE> docTypes = new List<C3DOCTYPE>();
             if (FenvalixDBReady())
             {
-                List<Fenvalix.DataAccess.C3DOCTYPE>  daDocTypes = _SQLiteDataAccess.GetAllRecords<Fenvalix.DataAccess.C3DOCTYPE>();
+                List<Fenvalix.DataAccess.C3DOCTYPE>  daDocTypes = _SQLiteDataAccess.GetAllRecords<Fenvalix.DataAccess.C3DOCTYPE>().ToList();
                 foreach (DataAccess.C3DOCTYPE daDt in daDocTypes)
                 {
                     C3DOCTYPE mDt = new C3DOCTYPE()

@@ -89,7 +89,7 @@ namespace Fenvalix.DataService
                 LogUtil.Log("DataService.DeleteSource: Database not available. ", GetDbPath());
         }
 
-        public SOURCEVM GetSource(long sourceID, long? srcTemplateCode, EEditorContext editorContext)
+        public SOURCEVM GetSource(long sourceID, long? srcTemplateCode = null, EEditorContext editorContext = EEditorContext.Source)
         {
             // Process wizard edits go through DataContentLib3; every other context uses
             // DataContentLib. A sourceID of zero or less means a new source is created from the

@@ -39,7 +39,7 @@ namespace Fenvalix.DataService
 
                             break;
                         // Non-person subject types leave their sex untouched.
-                        case ESubjectType.ORGANIZATION:
+                        case ESubjectType.Organization:
                         case ESubjectType.HOUSEHOLD:
                         case ESubjectType.FILE:
                         case ESubjectType.NONPERSON:

@@ -33,7 +33,7 @@ public class TreeCellCtrlCol2TemplateSelector : DataTemplateSelector
                 return CellCtrl2Template;
             switch (grec.ControlType)
             {
-                case EInfoControlType.Combo:
+                case EInfoControlType.COMBO:
                     return CellCtrl2CboTemplate;
                 case EInfoControlType.ComboPC:
                     return Combo2PCTemplate;

@@ -23,7 +23,7 @@ public class TreeCellEditCol3TemplateSelector : DataTemplateSelector
         switch (grec.ControlType)
         {
             case EInfoControlType.String:
-            case EInfoControlType.Combo:
+            case EInfoControlType.COMBO:
             case EInfoControlType.Checkbox:
             case EInfoControlType.Button:
             case EInfoControlType.ComboPC:

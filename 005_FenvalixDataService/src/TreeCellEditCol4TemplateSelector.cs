@@ -22,7 +22,7 @@ public class TreeCellEditCol4TemplateSelector : DataTemplateSelector
         switch (grec.ControlType)
         {
             case EInfoControlType.String:
-            case EInfoControlType.Combo:
+            case EInfoControlType.COMBO:
             case EInfoControlType.Checkbox:
             case EInfoControlType.MemoO:
             case EInfoControlType.Button:

@@ -162,7 +162,7 @@ namespace Fenvalix.DataService {
             // Tables are positional: 0 holds people, 1 sources and 2 repositories. Any other type
             // gives an empty collection.
             switch (rootType) {
-                case ESyncType.PERSON:
+                case ESyncType.Person:
                     return new ChangeTrackingCollection<DTMGridModelVM>(BuildDTMSubjects());
                 case ESyncType.Source:
                     return new ChangeTrackingCollection<DTMGridModelVM>(BuildDTMSources());

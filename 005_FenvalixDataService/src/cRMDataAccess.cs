@@ -3592,7 +3592,7 @@ namespace Fenvalix.DataService
                 return _result;
             }
 
-            _dialogService.ShowErrorMessage(string.Format("{0}\r\nDoes not exist.", afilepath), "Data File Error", window: null);
+            _dialogService.ShowErrorMessage(string.Format("{0}\r\nDoes not exist.", afilepath), "Data File Error", ownerWindow: null);
             FilePath = "";
             return false;
         }

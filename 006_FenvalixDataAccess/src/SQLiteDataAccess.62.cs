@@ -22,7 +22,7 @@ namespace Fenvalix.DataAccess
 
             switch (recType)
             {
-                case ESyncType.Subject:
+                case ESyncType.Person:
                     if (fileType == EFileInterfaceType.Fenvalix)
                     {
                         // Name2 is filled only for subject type 1 and is empty for other subject
@@ -77,7 +77,7 @@ namespace Fenvalix.DataAccess
                     sql = "SELECT 0 AS IsSelected, REPOS.REPOSITORYNAME AS Name1, SY.*, '' AS Name2, REPOS.REPOSITORYID as ID, '' AS ALTID, '' AS FSFTID, '' AS SUBJUIDLIST, '' as Name1a,  '' As Evt1Date, '' as Evt2Date, '' as Evt3Date, '' As Evt1Loc, '' as Evt2Loc, '' as Evt3Loc FROM REPOSITORY REPOS LEFT JOIN EXTERNALSYNC SY ON(REPOS.REPOSITORYID = SY.CLOOZID AND SY.CLOOZRECTYPE = 5 AND SY.SYNCFILEID = @SYNCFILEID) WHERE REPOS.REPOSITORYID > 0;";
                     break;
 
-                case ESyncType.InfoRecord:
+                case ESyncType.Document:
                     // Name2 is built as "year eventtype; place", and any missing part becomes
                     // empty. The event-type and template joins can add rows, and GROUP BY keeps
                     // one row per document.

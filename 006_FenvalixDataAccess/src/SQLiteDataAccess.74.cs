@@ -56,7 +56,7 @@ namespace Fenvalix.DataAccess
                     RecordID = m.MEDIAID,
                     ThumbHeight = (double)(m.THUMBHEIGHT ?? (double) 0),
                     ThumbWidth = (double)(m.THUMBWIDTH ?? (double) 0),
-                    RecLinkType = EDataRecordTypes.InfoRecord,
+                    RecLinkType = EDataRecordTypes.Document,
                     SourceID = m.SOURCEID ?? 0,
                     ReposID = m.REPOSITORYID ?? 0,
                     SubEvent = m.SubEvent,

@@ -212,7 +212,7 @@ namespace Fenvalix.DataAccess
                 switch (objTargetType)
                 {
                     case EResearchTargetType.etGeneral:
-                    case EResearchTargetType.etSubject:
+                    case EResearchTargetType.Subject:
                     case EResearchTargetType.etDocument:
                     case EResearchTargetType.etTopicOrEvent:
                     case EResearchTargetType.etEventAssertion:

@@ -131,7 +131,7 @@ namespace Fenvalix.DataAccess
                 ReportingLabel = InfoType.REPORTINGLABEL ?? "",
                 ReportingPriority = InfoType.REPORTINGPRIORITY,
                 IsLookupTableType = true,
-                TableType = EContentListTable.ROLELOOKUP,
+                TableType = EContentListTable.Roles,
                 UseCount = null
             }).ToList();
         }

@@ -46,7 +46,7 @@ namespace Fenvalix.DataAccess
                 ReportingLabel = InfoType.REPORTINGLABEL ?? "",
                 ReportingPriority = InfoType.REPORTINGPRIORITY,
                 IsLookupTableType = true,
-                TableType = EContentListTable.ROLELOOKUP,
+                TableType = EContentListTable.Role,
                 UseCount = t.UseCount
 
             });
@@ -73,7 +73,7 @@ namespace Fenvalix.DataAccess
                 InfoTypeCode = t.INFOTYPECODE,
                 InfoTypeLabel = t.LABEL,
                 IsLookupTableType = true,
-                TableType = EContentListTable.ROLELOOKUP,
+                TableType = EContentListTable.Role,
                 UseCount = null
             }).ToList();
 

@@ -187,9 +187,9 @@ namespace Fenvalix.DataAccess
         /// </summary>
         private EContentListTable ConvertTableNameID(long infoTypeCode, long tablenameID, int isSourceField, int isDetail)
         {
-            switch ((ETableName)tablenameID)
+            switch ((EValueLookupTable)tablenameID)
             {
-                case ETableName.PRESETVALUES:
+                case EValueLookupTable.PRESETVALUES:
                     {
                         // For source fields the preset-value table is never used; party-like types
                         // go to PARTY, the superior organisation to its own list, and every other
@@ -240,9 +240,9 @@ namespace Fenvalix.DataAccess
                                 return EContentListTable.PRESETVALUE_BY_PAGE;
                             }
                         }
-                        return EContentListTable.UNKNOWN;
+                        return EContentListTable.Unknown;
                     }
-                case ETableName.SOURCETYPE:
+                case EValueLookupTable.SOURCETYPE:
                     {
                         // Court cases and panels list parties, so these two types are taken out of
                         // the organisation list.
@@ -253,35 +253,35 @@ namespace Fenvalix.DataAccess
                         }
                         return EContentListTable.ORGANIZATION;
                     }
-                case ETableName.PERSON:
+                case EValueLookupTable.PERSON:
                     {
                         return EContentListTable.PERSON;
                     }
-                case ETableName.BORROWER:
+                case EValueLookupTable.BORROWER:
                     {
                         return EContentListTable.BORROWER;
                     }
-                case ETableName.HOLDER:
+                case EValueLookupTable.HOLDER:
                     {
                         return EContentListTable.HOLDER;
                     }
-                case ETableName.INSTITUTION:
+                case EValueLookupTable.INSTITUTION:
                     {
                         return EContentListTable.INSTITUTION;
                     }
-                case ETableName.NOTES:
+                case EValueLookupTable.NOTES:
                     {
                         return EContentListTable.NOTES;
                     }
-                case ETableName.SUJECT:
+                case EValueLookupTable.Subject:
                     {
                         return EContentListTable.SUBJECT;
                     }
-                case ETableName.FORM:
+                case EValueLookupTable.FORM:
                     {
                         return EContentListTable.FORMS;
                     }
-                case ETableName.FORMPART:
+                case EValueLookupTable.FORMPART:
                     {
                         return EContentListTable.FORMPART;
                     }
@@ -290,9 +290,9 @@ namespace Fenvalix.DataAccess
                         break;
                     }
             }
-            // Table IDs with no case here, including out-of-range values cast to ETableName, give
+            // Table IDs with no case here, including out-of-range values cast to EValueLookupTable, give
             // UNKNOWN.
-            return EContentListTable.UNKNOWN;
+            return EContentListTable.Unknown;
         }
 
         public IEnumerable<ListEditorTreeModel> GetClassFieldTypes(long classCode)

@@ -14,6 +14,7 @@ using Fenvalix.Common;
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
+using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
 
 namespace Fenvalix.ReportService
 {

@@ -1577,7 +1577,7 @@ namespace Fenvalix.MainApp
 			long treeItemCode = SelectedTreeItem.ItemID;
 			// The saved custom layout row for this item is deleted, so the next refresh falls back
 			// to the default.
-			extractOk = _DataService.GetDataAccess().DeleteRecords<CUSTOMCOLUMNSET>("where COLUMNSETCODE = @TCode", new { TCode = treeItemCode });
+			_DataService.GetDataAccess().DeleteRecords<CUSTOMCOLUMNSET>("where COLUMNSETCODE = @TCode", new { TCode = treeItemCode });
 
 			_SelectedTreeItem.CustomGridColumns = "";
 

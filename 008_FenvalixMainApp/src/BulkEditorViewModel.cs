@@ -137,7 +137,7 @@ namespace Fenvalix.MainApp
         /// The fixed-text box is enabled only when the chosen source type has ID 7; a null
         /// selection disables it.
         /// </summary>
-        public object SubjectSrcTypeSelection
+        public dynamic SubjectSrcTypeSelection
         {
             get { return _SubjSrcTypeSelection; }
             set
@@ -158,7 +158,7 @@ namespace Fenvalix.MainApp
             }
         }
 
-        public object SubjectDestTypeSelection
+        public dynamic SubjectDestTypeSelection
         {
             get { return _SubjDestTypeSelection; }
             set
@@ -168,7 +168,7 @@ namespace Fenvalix.MainApp
             }
         }
 
-        public object DocSrcTypeSelection
+        public dynamic DocSrcTypeSelection
         {
             get { return _DocSrcTypeSelection; }
             set
@@ -178,7 +178,7 @@ namespace Fenvalix.MainApp
             }
         }
 
-        public object SourceReposSelection
+        public dynamic SourceReposSelection
         {
             get { return _SourceReposSelection; }
             set

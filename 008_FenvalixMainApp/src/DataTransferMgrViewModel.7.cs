@@ -109,7 +109,7 @@ namespace Fenvalix.MainApp
 				
 				if (!Directory.Exists(_BUFolderPath))
 				{
-					if (_DialogService.ShowYesNoMessage("The archive folder does not exist, create it?", "Archive Folder Does Not Exist",  MessageBoxButtonDefault.DefaultNo, OwnerWindow))
+					if (_DialogService.ShowYesNoMessage("The archive folder does not exist, create it?", "Archive Folder Does Not Exist",  MessageBoxButtonDefault.No, OwnerWindow))
 					{
 						System.IO.Directory.CreateDirectory(_BUFolderPath);
 					}
@@ -143,7 +143,7 @@ namespace Fenvalix.MainApp
 						// is faked so that BackupOperationCompleted reopens the database and runs
 						// the import on the same path a real backup takes. It is posted at Input
 						// priority, so it is handled after this method returns true.
-						if (_DialogService.ShowYesNoMessage($"Continue to import the external data without first making an archived copy?", "Import Without Archiving", MessageBoxButtonDefault.DefaultNo, OwnerWindow))
+						if (_DialogService.ShowYesNoMessage($"Continue to import the external data without first making an archived copy?", "Import Without Archiving", MessageBoxButtonDefault.No, OwnerWindow))
 						{
 							EBackupSvcOperation oType;
 

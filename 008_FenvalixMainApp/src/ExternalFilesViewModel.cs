@@ -447,7 +447,7 @@ namespace Fenvalix.MainApp
                     // bizarre performance problem someone else experienced: https://www.reddit.com/r/programming/comments/1bhndz/sqlite_is_slow/, 
                     //http://www.sqlite.org/faq.html
 
-                    DataTable tbl = _ExtDataService.GetExtOtherDataAccess().GetDTMGridData(ESyncType.Person, true, false);
+                    var tbl = _ExtDataService.GetExtOtherDataAccess().GetDTMGridData(ESyncType.Person, true, false);
                     // Get a handle to the External Sync Rec associated with the sync file selected                    
                     List<Models.EXTERNALSYNC> refsyncrecs = _DataService.GetDataAccess().GetSyncsByTypeandFile(ESyncType.Person, refSyncFileID);
 
@@ -543,7 +543,7 @@ namespace Fenvalix.MainApp
                     // speed up sync - this is faster, and also avoids the potential for this
                     // bizarre performance problem someone else experienced: https://www.reddit.com/r/programming/comments/1bhndz/sqlite_is_slow/, 
                     //http://www.sqlite.org/faq.html
-                    DataTable tbl = _ExtDataService.GetExtOtherDataAccess().GetDTMGridData(ESyncType.Source, true, false);
+                    var tbl = _ExtDataService.GetExtOtherDataAccess().GetDTMGridData(ESyncType.Source, true, false);
 
                     // Get a handle to the External Sync Rec associated with the sync file selected                    
                     List<Models.EXTERNALSYNC> refsyncrecs = _DataService.GetDataAccess().GetSyncsByTypeandFile(ESyncType.Source, refSyncFileID);
@@ -600,7 +600,7 @@ namespace Fenvalix.MainApp
                     // speed up sync - this is faster, and also avoids the potential for this
                     // bizarre performance problem someone else experienced: https://www.reddit.com/r/programming/comments/1bhndz/sqlite_is_slow/, 
                     //http://www.sqlite.org/faq.html
-                    DataTable tbl = _ExtDataService.GetExtOtherDataAccess().GetDTMGridData(ESyncType.Repository, true, false);
+                    var tbl = _ExtDataService.GetExtOtherDataAccess().GetDTMGridData(ESyncType.Repository, true, false);
 
                     List<Models.EXTERNALSYNC> refsyncrecs = _DataService.GetDataAccess().GetSyncsByTypeandFile(ESyncType.Repository, refSyncFileID);
 

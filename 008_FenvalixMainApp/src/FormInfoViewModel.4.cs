@@ -52,7 +52,7 @@ namespace Fenvalix.MainApp
                     // With no previous selection, the source is the last item whose COPYSOURCE
                     // flag is set, since the loop keeps overwriting on each match.
                     if (_prevSelectedSubject == null && (_subjectCollection!=null))
-                        foreach (var item in _subjectCollection)
+                        foreach (dynamic item in _subjectCollection)
                             if (item["COPYSOURCE"])
                                 _prevSelectedSubject = item;
                     if (_prevSelectedSubject != null)

@@ -37,7 +37,7 @@ namespace Fenvalix.MainApp
         private ObservableCollection<object> _selectedSubjects;
         private DelegateCommand _CopyAction;
         private SortComparers _SortComparers;
-        private object _prevSelectedSubject;
+        private dynamic _prevSelectedSubject;
         private bool _cleanupInProgress;
         private EFormViewTypes _CurrentViewType;
         private bool _EnableDisplayButton;

@@ -81,7 +81,7 @@ namespace Fenvalix.MainApp
 			}
 		}
 
-		public object ContentDataRecord
+		public dynamic ContentDataRecord
 		{
 			get { return _contentData; }
 			set

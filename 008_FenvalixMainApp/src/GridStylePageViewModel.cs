@@ -92,7 +92,7 @@ namespace Fenvalix.MainApp
             }
         }
 
-        public object SelectedSubject
+        public dynamic SelectedSubject
         {
             get { return _selectedSubject; }
             set

@@ -1000,7 +1000,7 @@ namespace Fenvalix.MainApp
             }
             // Only the first record in SourceContent is updated. Keys are the INFODESCCODE strings
             // used in CompareSourceFields.
-            var item = selSource.SourceContent.Records[0];   // assumes only one item in collection of Source Records
+            dynamic item = selSource.SourceContent.Records[0];   // assumes only one item in collection of Source Records
 
             // first update all the custom fields on selSource to values in ContentValues
             foreach (KeyValuePair<string, string> pair in ContentValues)
@@ -1272,7 +1272,7 @@ namespace Fenvalix.MainApp
 
             // Only the first record in CommonContent is updated, with keys matching the ones used
             // in CompareDocumentFields.
-            var item = selRec.CommonContent.Records[0];   // assumes only one item in collection of Source Records
+            dynamic item = selRec.CommonContent.Records[0];   // assumes only one item in collection of Source Records
 
             // first update all the custom fields on selRec to values in ContentValues
             foreach (KeyValuePair<string, string> pair in ContentValues)
@@ -1546,8 +1546,8 @@ namespace Fenvalix.MainApp
             List<FieldConflictModel> fldConflicts = new List<FieldConflictModel>();
 
             // fetch the Records array (should be a single item array)
-            var item1 = doc1.CommonContent.Records[0];
-            var item2 = doc2.CommonContent.Records[0];
+            dynamic item1 = doc1.CommonContent.Records[0];
+            dynamic item2 = doc2.CommonContent.Records[0];
 
             // get and look at document header fields - then compare the custom fields ... but exclude descriptions, create a custom cell in the record for it.
             _DescriptionKey = null;
@@ -1576,8 +1576,8 @@ namespace Fenvalix.MainApp
             List<FieldConflictModel> fldConflicts = new List<FieldConflictModel>();
 
             // fetch the Records array (should be a single item array)
-            var item1 = src1.SourceContent.Records[0];
-            var item2 = src2.SourceContent.Records[0];
+            dynamic item1 = src1.SourceContent.Records[0];
+            dynamic item2 = src2.SourceContent.Records[0];
 
             // get and look at document header fields - then compare the custom fields
             foreach (FieldModel field in _DataService.GetMergeSourceFields(1))

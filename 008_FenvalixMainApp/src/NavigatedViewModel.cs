@@ -2116,8 +2116,13 @@ namespace Fenvalix.MainApp
             }
         }
 
-        protected void ExtractGridColumnDetails(bool primaryWasPrevSet)
+        /// <summary>
+        /// Captures the current grid (or pivot) layout into the selected item's CustomGridColumns;
+        /// returns whether a layout was captured.
+        /// </summary>
+        protected bool ExtractGridColumnDetails(bool primaryWasPrevSet)
         {
+            bool extracted = false;
             if (SupportedViews.Count > 0 && _SelectedTreeItem != null)
             {
                 if (SupportedViews[0].ViewType == typeof(PivotGridView))
@@ -2127,6 +2132,7 @@ namespace Fenvalix.MainApp
                     {
                         // Pivot views save their full layout text instead of column settings.
                         _SelectedTreeItem.CustomGridColumns = gridView.SavePivotLayout();
+                        extracted = true;
                     }
                 }
                 else
@@ -2147,9 +2153,11 @@ namespace Fenvalix.MainApp
                     {
                         MainGridSettings msgv = new MainGridSettings() { Columns = _GridColSettings.ToList(), SortDescriptions = _GridSortSettings };
                         _SelectedTreeItem.CustomGridColumns = Serializer.Serialize(msgv);
+                        extracted = true;
                     }
                 }
             }
+            return extracted;
         }
         protected void ExtractCompositeColumnDetails(bool primaryWasPrevSet)
         {

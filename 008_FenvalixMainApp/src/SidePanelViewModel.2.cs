@@ -17,7 +17,7 @@ namespace Fenvalix.MainApp
         /// AllCapsForSURNAME option is on, and only then switches, so the change lands on the
         /// record being left.
         /// </summary>
-        public object SelectedSubject
+        public dynamic SelectedSubject
         {
             get => _selectedSubject;
             set

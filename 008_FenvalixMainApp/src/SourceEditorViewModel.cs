@@ -536,8 +536,8 @@ namespace Fenvalix.MainApp
             _ConfigService = configService;
             _MediaService = mediaService;
 
-            _SrcEditViewHgt = Properties.Settings.Default.SrcEditViewHgt.ConvertSettingsStrToGL();
-            _SrcTabCtrlWidth = Properties.Settings.Default.SrcTabCtrlWidth.ConvertSettingsStrToGL();
+            _SrcEditViewHgt = XTools.ConvertSettingsStrToGL(Properties.Settings.Default.SrcEditViewHgt);
+            _SrcTabCtrlWidth = XTools.ConvertSettingsStrToGL(Properties.Settings.Default.SrcTabCtrlWidth);
 
             _ShowDocumentButtons = true;
             NavClass = ENavigation_Class.ViewNavigation;
@@ -926,8 +926,8 @@ namespace Fenvalix.MainApp
 
         public void SaveHgtSettings()
         {
-            Properties.Settings.Default.SrcEditViewHgt = _SrcEditViewHgt.ConvertGLToSettingsStr(); 
-            Properties.Settings.Default.SrcTabCtrlWidth = _SrcTabCtrlWidth.ConvertGLToSettingsStr(); 
+            Properties.Settings.Default.SrcEditViewHgt = XTools.ConvertGLToSettingsStr(_SrcEditViewHgt); 
+            Properties.Settings.Default.SrcTabCtrlWidth = XTools.ConvertGLToSettingsStr(_SrcTabCtrlWidth); 
             this.DirtyHgtSettings = false;
         }
 

@@ -22,6 +22,16 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void PickListsShowLabelsAndOnlyTheListedMembers()
+        {
+            Assert.Equal("Real Estate", ESubjectType.Building.GetLabel());
+            Assert.Equal("Organization", ESubjectType.Organization.GetLabel());
+            Assert.Equal(new[] { "ALL", "Person", "Business", "Building", "Ship", "Artifact" },
+                EnumBindingExt.GetEnumList<ESubjectType>().Select(b => b.Name));
+            Assert.Equal(new[] { "High", "Medium", "Low", "None" }, EnumBindingExt.GetEnumListByDesc<EReportPriority>().Select(b => b.Name));
+        }
+
+        [Fact]
         public void FormattedGuidsGetHyphensInTheEightFourFourFourTwelveLayout()
         {
             Assert.Equal("01234567-89AB-CDEF-0123-456789ABCDEF", UIDUtils.GetFormattedGUIDs("0123456789ABCDEF0123456789ABCDEF", true));

@@ -12,7 +12,7 @@ namespace BRIRENEX.Common
         /// </summary>
         static DateTime UNIX_EPOCH = new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc);
 
-        public static DateTime WLToDate(string value)
+        public static DateTime WLToDate(this string value)
         {
             // Every '-' and ':' is dropped before parsing, e.g. "2017-05-08" becomes "20170508".
             return Utility.Iso8601ToDate(value.Replace("-", "").Replace(":", ""));
@@ -46,7 +46,7 @@ namespace BRIRENEX.Common
         /// <summary>
         /// The time of day is ignored, so the result is always midnight marked Z.
         /// </summary>
-        public static string DateToWL(DateTime value)
+        public static string DateToWL(this DateTime value)
         {
             // 2017-05-08T00:00:00Z
             return value.ToString("yyyy'-'MM'-'dd") + "T00:00:00Z";

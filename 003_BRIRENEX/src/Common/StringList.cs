@@ -59,12 +59,14 @@ namespace BRIRENEX.Common
             get
             {
                 StringBuilder s = new StringBuilder();
+                int count = 0;
 
                 foreach (string item in this)
                 {
                     StringBuilder tempStr = new StringBuilder();
                     bool tempBool = false;
-                    if (s.Length > 0) s.Append(Delimiter);
+                    // Counted, not taken from s.Length, so leading empty entries keep their place.
+                    if (count++ > 0) s.Append(Delimiter);
                     foreach (char tempChar in item)
                     {
                         if (tempChar == QuoteChar)

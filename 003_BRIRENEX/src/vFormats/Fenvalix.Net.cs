@@ -688,7 +688,7 @@ namespace BRIRENEX.vFormats
                         throw new ArgumentOutOfRangeException();
                 }
                 // The number is written without its sign, the sign coming only from Sign.
-                str.Append(((day.Sign == vSign.Ignore) ? "-" : ((day.Sign == vSign.PlusSign) ? "+" : "")) + (day.Day.HasValue ? Math.Abs(day.Day.Value).ToString() : "") + dayOfWeek);
+                str.Append(((day.Sign == vSign.MinusSign) ? "-" : ((day.Sign == vSign.PlusSign) ? "+" : "")) + (day.Day.HasValue ? Math.Abs(day.Day.Value).ToString() : "") + dayOfWeek);
             }
             return str.ToString();
         }

@@ -40,12 +40,12 @@ namespace BRIRENEX.vFormats
 			get 
 			{
 				// True when the Preferred bit is set in AddressType.
-				return (AddressType & vAddressType.Preferred) > 0;
+				return (AddressType & vAddressType.Pref) > 0;
 			}
 			set 
 			{
-                AddressType = value ? AddressType | vAddressType.Preferred :
-                                             AddressType & ~vAddressType.Preferred;
+                AddressType = value ? AddressType | vAddressType.Pref :
+                                             AddressType & ~vAddressType.Pref;
 			}
 		}
 
@@ -274,12 +274,12 @@ namespace BRIRENEX.vFormats
             {
                 // Preferred is stored as a bit inside PhoneType, so it is written with the phone
                 // type parameters.
-                return (PhoneType & vPhoneTypes.Preferred) > 0;
+                return (PhoneType & vPhoneTypes.Pref) > 0;
             }
             set
             {
-                PhoneType = value ? PhoneType | vPhoneTypes.Preferred :
-                                             PhoneType & ~vPhoneTypes.Preferred;
+                PhoneType = value ? PhoneType | vPhoneTypes.Pref :
+                                             PhoneType & ~vPhoneTypes.Pref;
             }
         }
     }

@@ -6,7 +6,8 @@ namespace BRIRENEX.vFormats
     public enum vSign
     {
         MinusSign,
-        PlusSign
+        PlusSign,
+        Ignore
     }
 
     /// <summary>

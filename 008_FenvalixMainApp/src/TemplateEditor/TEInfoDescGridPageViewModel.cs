@@ -399,14 +399,14 @@ namespace Fenvalix.MainApp.TemplateEditor {
                 GridSortSettings s = new GridSortSettings { MappingName = item.INFODESCCODE.ToString() };
                 if (item.COLSORTORDER > 0)
                 {
-                    s.SortDir = ColumnSortOrder.Ascending;
+                    s.SortDir = (int)System.ComponentModel.ListSortDirection.Ascending;
                     // Dictionary.Add throws if two fields share the same priority magnitude, for
                     // example 2 and -2.
                     settings.Add(index, s);
                 }
                 else if (item.COLSORTORDER < 0)
                 {
-                    s.SortDir = ColumnSortOrder.Descending;
+                    s.SortDir = (int)System.ComponentModel.ListSortDirection.Descending;
                     settings.Add(index, s);
                 }
             }

@@ -610,6 +610,31 @@ namespace BRIRENEX.Cloud.Base
         #region Open/Close/Get
 
         /// <summary>
+        /// Opens the connection unless it is open already or a BeforeOpen handler cancels; it is
+        /// active when OpenInit (the login check) succeeds.
+        /// </summary>
+        public virtual void Open()
+        {
+            if (Active || OnBeforeOpen()) return;
+            if (OpenInit())
+            {
+                _active = true;
+                OnAfterOpen();
+            }
+        }
+
+        /// <summary>
+        /// Services that cache server data reload it here; the base holds none.
+        /// </summary>
+        public virtual void Refresh()
+        {
+        }
+
+        public virtual void Sync()
+        {
+        }
+
+        /// <summary>
         /// Performs all actions require to logoff and disconnect from a server
         /// </summary>
         public virtual void Close()
@@ -915,6 +940,11 @@ namespace BRIRENEX.Cloud.Base
         {
             CheckCanExecute(HttpRequestMethods.Delete, true);
             return DoRequest("DELETE", serverPath, requestStream, responseStream, requestInfo);
+        }
+
+        public virtual String Delete(String serverPath, HttpRequestInfo requestInfo)
+        {
+            return Delete(serverPath, (String)null, requestInfo);
         }
 
         /// <summary>
@@ -1351,7 +1381,9 @@ namespace BRIRENEX.Cloud.Base
                 {
                     count = requestStream.Read(buf, 0, buf.Length);
                     total = total + count;
-                    stream.Write(buf, 0, count);
+                    // The last, empty read is not written: Mono sends the buffered body again on a
+                    // zero-length write.
+                    if (count > 0) stream.Write(buf, 0, count);
                     OnWorkingProgress(HttpWorkType.Sending, requestContext, total, requestStream.Length);
                 } while (count > 0);
             }

@@ -131,7 +131,7 @@ namespace BRIRENEX.Cloud.Base
         /// <summary>
         /// Serializes anObject as T; JSON nulls are removed unless removeNullObject is false.
         /// </summary>
-        public static string GetJsonFrom<T>(object anObject, bool removeNullObject = true) where T : class
+        public static string GetJsonFrom<T>(T anObject, bool removeNullObject = true) where T : class
 
         {
 

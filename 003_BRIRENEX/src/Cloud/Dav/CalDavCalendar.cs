@@ -1,4 +1,5 @@
 using System.Text;
+using BRIRENEX.Cloud.Base;
 using BRIRENEX.vFormats;
 
 namespace BRIRENEX.Cloud.Dav

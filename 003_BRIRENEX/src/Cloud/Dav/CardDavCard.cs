@@ -55,6 +55,7 @@ namespace BRIRENEX.Cloud.Dav
                 {
                     sb.Append(@"<D:sync-token />");
                 }
+                sb.Append(@"<D:prop><D:getetag/></D:prop></D:sync-collection>");
                 return sb.ToString();
             }
             else
@@ -65,8 +66,8 @@ namespace BRIRENEX.Cloud.Dav
             }
         }
         /// <summary>
-        /// Builds an addressbook-multiget body listing the href of every item whose state carries
-        /// all three flags tested below; with none matched, the request holds no href.
+        /// Builds an addressbook-multiget body listing the href of every item the server listed or
+        /// the client changed.
         /// </summary>
         private string ProvideItemDataRequest()
         {
@@ -76,8 +77,8 @@ namespace BRIRENEX.Cloud.Dav
 
             for (int i = 0; i < Items.Count; i++)
             {
-                if ((Items[i].ItemState & ItemState.UpdatedInClient) > 0 && (Items[i].ItemState & ItemState.UpdatedInServer) > 0
-                    && (Items[i].ItemState & ItemState.InsertedInServer) > 0)
+                if ((Items[i].ItemState & ItemState.UpdatedInClient) > 0 || (Items[i].ItemState & ItemState.UpdatedInServer) > 0
+                    || (Items[i].ItemState & ItemState.InsertedInServer) > 0)
                     sb.Append(@"<D:href xmlns:D=""DAV:"">" + Items[i].Referer + "</D:href>");
             }
 

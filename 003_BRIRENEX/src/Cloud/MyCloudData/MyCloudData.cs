@@ -7,7 +7,6 @@ namespace BRIRENEX.Cloud.MyCloudData
     using ServiceModel.Entities;
     using BRIRENEX.Cloud.MyCloudData.ServiceModel.MetaData;
     using BRIRENEX.Cloud.MyCloudData.ServiceModel.Users;
-    using BRIRENEX.Cloud.MyCloudData.SaveResults;
     using BRIRENEX.Cloud.MyCloudData.Serialization;
     using BRIRENEX.Cloud.MyCloudData.Shares;
     using BRIRENEX.Cloud.Base;
@@ -103,7 +102,7 @@ namespace BRIRENEX.Cloud.MyCloudData
                 // total, so a paged query costs two round trips.
                 return
                     query.PageSize == 0 ? new MyCloudDataEntityQueryResult(objs) :
-                    new MyCloudDataEntityQueryResult(objs, pageSize: query.PageSize, pageIndex: query.PageIndex, total: GetQueryCount(query));
+                    new MyCloudDataEntityQueryResult(objs, pageSize: query.PageSize, pageIndex: query.PageIndex, totalRecords: GetQueryCount(query));
             }
             catch (Exception exc)
             {
@@ -1146,7 +1145,7 @@ namespace BRIRENEX.Cloud.MyCloudData
                 var jsonResponse = Get(ApiBase + "/user", CreateAuthenticatedRequestInfo());
 
                 // The service user model is converted to MyCloudDataUser on return.
-                return JsonComponentUtil.LoadFromJson<UserModel>(jsonResponse);
+                return (MyCloudDataUser)JsonComponentUtil.LoadFromJson<UserModel>(jsonResponse);
             }
             catch (Exception exc)
             {
