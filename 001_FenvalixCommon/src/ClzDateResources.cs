@@ -754,7 +754,7 @@ namespace Fenvalix.Common
             return false;
         }
 
-        public static bool IsModifier(string aDate, EDateModifier aModifier, ref EDateModifier returnModifier, bool aPrefix)
+        public static bool IsModifier(string aDate, EDateModifier aModifier, ref EDateModifier returnModifier, bool aPrefix = false)
         {
             //see notes for function IsModifier(string, EDateModifier, bool)
             if (IsModifier(aDate, aModifier, aPrefix))

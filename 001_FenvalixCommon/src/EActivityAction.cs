@@ -20,13 +20,10 @@ namespace Fenvalix.Common
         CHANGED_1,
         CONVERTED_DOC,
         DELETED_DOC,
-        INSERT,
         Linked,
-        MERGECOMPLETED,
         MODIFIED_DOC,
         SAVE,
-        UPDATE_TEXT_ITEMS,
-        Update
+        UPDATE_TEXT_ITEMS
     }
 
 }

@@ -44,18 +44,13 @@ namespace Fenvalix.Common
         [Browsable(false)] TEXTBOX,
         [Browsable(false)] TXTREADONLY,
         [Browsable(false)] Text,
-        [Browsable(false)] ActionButton,
-        [Browsable(false)] ComboPC,
-        [Browsable(false)] DateTime,
         [Browsable(false)] MemoO,
         [Browsable(false)] MultiLine,
         [Browsable(false)] MultiLineText,
         [Browsable(false)] MultipleSelectBox,
         [Browsable(false)] NA,
-        [Browsable(false)] SingleLineText,
         [Browsable(false)] SingleSelectBox,
         [Browsable(false)] String,
-        [Browsable(false)] TextDisplay,
         [Browsable(false)] VerticalGrid
     }
 }

@@ -22,10 +22,8 @@ namespace Fenvalix.Common
         MUSIC,
         Text_OCR,
         Text_Transcript,
-        Wave,
         emtForm,
         emtLetter,
-        emtMovie,
         emtVital
     }
 }

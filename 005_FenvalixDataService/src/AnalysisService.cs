@@ -517,7 +517,7 @@ namespace Fenvalix.DataService
                 switch ((EListModelType)parentItem.ModelType)
                 {
                     case EListModelType.RECANALYSISEVENTSUBJECT:
-                    case EListModelType.RECANALYSISSUBJECT:
+                    case EListModelType.analysisSubject:
                         {
                         }
                         break;
@@ -607,12 +607,12 @@ namespace Fenvalix.DataService
                                 model.DocID = parentItem.DocID;
                                 model.AnalysisDataSourceType = parentItem.AnalysisDataSourceType;
                                 model.CHILDCOUNT = daccess.GetCountSubjectEvents(model) + daccess.GetCountSubjectFamilies(model);
-                                model.ModelType = (long)EListModelType.RECANALYSISSUBJECT;
+                                model.ModelType = (long)EListModelType.analysisSubject;
                                 list.Add(model);
                             }
                         }
                         break;
-                    case EListModelType.RECANALYSISEVENT:
+                    case EListModelType.analysisEvent:
                         {
                             // This one is used for Records from Event queries.
                             foreach (BaseListItemModel model in daccess.GetDrillDownSubjectsByEvent(parentItem, extFileID))
@@ -690,7 +690,7 @@ namespace Fenvalix.DataService
                             }
                         }
                         break;
-                    case EListModelType.RECANALYSISFAMILY:
+                    case EListModelType.analysisFamily:
                         {
                             foreach (BaseListItemModel model in daccess.GetDrillDownSubjectsByFamily(parentItem, extFileID))
                             {
@@ -719,7 +719,7 @@ namespace Fenvalix.DataService
                     model.AnalysisDataSourceType = document.AnalysisDataSourceType;
                     model.COLUMN0 = model.COLUMN0 + daccess.GetPrincipalSubjectsForEvent(model);
                     model.CHILDCOUNT = daccess.GetCountEventSubjects(model);
-                    model.ModelType = (long)EListModelType.RECANALYSISEVENT;
+                    model.ModelType = (long)EListModelType.analysisEvent;
                     list.Add(model);
                 }
             }
@@ -739,7 +739,7 @@ namespace Fenvalix.DataService
                     model.AnalysisDataSourceType = document.AnalysisDataSourceType;
                     model.CHILDCOUNT = daccess.GetCountFamilySubjects(model);
                     model.COLUMN1 = String.Format("{0} family group members", model.CHILDCOUNT);
-                    model.ModelType = (long)EListModelType.RECANALYSISFAMILY;
+                    model.ModelType = (long)EListModelType.analysisFamily;
                     list.Add(model);
                 }
             }
@@ -764,7 +764,7 @@ namespace Fenvalix.DataService
                     model.AnalysisDataSourceType = subj.AnalysisDataSourceType;
                     // event principal subjects
                     model.CHILDCOUNT = daccess.GetCountEventSubjects(model);
-                    model.ModelType = (long)EListModelType.RECANALYSISEVENT;
+                    model.ModelType = (long)EListModelType.analysisEvent;
                     model.COLUMN0 = model.COLUMN0 + daccess.GetPrincipalSubjectsForEvent(model, false, subj.ID);
                     list.Add(model);
                 }
@@ -774,7 +774,7 @@ namespace Fenvalix.DataService
                     model.AnalysisDataSourceType = subj.AnalysisDataSourceType;
                     model.CHILDCOUNT = daccess.GetCountFamilySubjects(model);
                     model.COLUMN1 = String.Format("{0} family group members", model.CHILDCOUNT);
-                    model.ModelType = (long)EListModelType.RECANALYSISFAMILY;
+                    model.ModelType = (long)EListModelType.analysisFamily;
                     list.Add(model);
                 }
             }
@@ -2641,7 +2641,7 @@ namespace Fenvalix.DataService
             List<CPerson> extPeople = GetPeople(extendedFamily);
             if (extPeople.Count == 0)
             {
-                LogUtil.Log("None of the extended family members in Fenvalix are linked to the external file.", ELogPriority.INFO , null);
+                LogUtil.Log("None of the extended family members in Fenvalix are linked to the external file.", ELogPriority.Information , null);
                 return;
             }
 
@@ -2651,18 +2651,18 @@ namespace Fenvalix.DataService
 
             if (results == null)
             {
-                LogUtil.Log("No related families identified in the external file.", ELogPriority.INFO , null);
+                LogUtil.Log("No related families identified in the external file.", ELogPriority.Information , null);
                 return;
             }
             foreach (Fenvalix.DataService.Wrappers.AssertedTargetModelVM result in results)
             {
                 if (result == null)
                 {
-                    LogUtil.Log("Building Ext Families: Null family", ELogPriority.PROBLM, null);
+                    LogUtil.Log("Building Ext Families: Null family", ELogPriority.Error, null);
                 }
                 if (result.SubGroups == null)
                 {
-                    LogUtil.Log("Building Ext Families: Null family.SubGroups", ELogPriority.PROBLM, null);
+                    LogUtil.Log("Building Ext Families: Null family.SubGroups", ELogPriority.Error, null);
                 }
                 if (result != null && result.SubGroups != null)
                 {
@@ -2758,7 +2758,7 @@ namespace Fenvalix.DataService
 
             if ((PrimaryExternalFileID == null) && (externalType == EFileInterfaceType.None))
             {
-                LogUtil.Log("External family load aborted, no Primary external file.", ELogPriority.INFO, null);
+                LogUtil.Log("External family load aborted, no Primary external file.", ELogPriority.Information, null);
                 return false;
             }
 
@@ -2769,7 +2769,7 @@ namespace Fenvalix.DataService
             }
             catch (Exception ex)
             {
-                LogUtil.Log(String.Format("Attempting to get family info related to external file ID {0}", (string)PrimaryExternalFileID.ToString()), ELogPriority.INFO, null);
+                LogUtil.Log(String.Format("Attempting to get family info related to external file ID {0}", (string)PrimaryExternalFileID.ToString()), ELogPriority.Information, null);
                 this._dialogService.ShowExceptionMessage("An error occurred while trying to retrieve information about the external file.",
                     "Contact support@helpdesk.example", ex, true, null);
                 PrimaryExternalFileID = null;
@@ -2789,7 +2789,7 @@ namespace Fenvalix.DataService
             bool keepAlive = PrimaryExternalFileID == null || externalType == EFileInterfaceType.XMLV2 || externalType == EFileInterfaceType.XMLV2BAK1;
             if (!_ExtDBService.Initialize(this, externalType, true, keepAlive, externalPath))
             {
-                LogUtil.Log(String.Format("ExtTrfrVM.InitExternalDataService: ExtDataService.Initialize failed. Type: {0}  File: {1}", externalType.ToString(), externalPath), ELogPriority.INFO, null);
+                LogUtil.Log(String.Format("ExtTrfrVM.InitExternalDataService: ExtDataService.Initialize failed. Type: {0}  File: {1}", externalType.ToString(), externalPath), ELogPriority.Information, null);
                 PrimaryExternalFileID = null;
                 externalType = EFileInterfaceType.None;
                 return false;

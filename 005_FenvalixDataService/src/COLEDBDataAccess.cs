@@ -58,7 +58,7 @@ namespace Fenvalix.DataService
             if (Connectionstring.Length == 0)
             {
 				var errorMessage = "OLEDBDataAccess connection string is zero length.";
-				LogUtil.Log($"Attempting to open a file connection.  {errorMessage}", ELogPriority.enmError);
+				LogUtil.Log($"Attempting to open a file connection.  {errorMessage}", ELogPriority.Error);
 				throw new Exception(errorMessage);
             }
             if (conMain.State == ConnectionState.Closed)
@@ -70,7 +70,7 @@ namespace Fenvalix.DataService
                 }
                 catch (Exception exception)
                 {
-                    LogUtil.Log("Attempting to open a closed file.", ELogPriority.enmError);
+                    LogUtil.Log("Attempting to open a closed file.", ELogPriority.Error);
                     LogUtil.LogException(exception);
                     throw exception;
                 }
@@ -90,7 +90,7 @@ namespace Fenvalix.DataService
             }
             catch (Exception exception)
             {
-                LogUtil.Log("Attempting to get connection state.", ELogPriority.enmError);
+                LogUtil.Log("Attempting to get connection state.", ELogPriority.Error);
                 LogUtil.LogException(exception);
                 throw exception;
             }
@@ -114,7 +114,7 @@ namespace Fenvalix.DataService
             }
             catch (Exception exception)
             {
-                LogUtil.Log("Attempting to close a file connection.", ELogPriority.enmError);
+                LogUtil.Log("Attempting to close a file connection.", ELogPriority.Error);
                 LogUtil.LogException(exception);
                 throw exception;
             }
@@ -190,13 +190,13 @@ namespace Fenvalix.DataService
             }
             catch (OleDbException exception)
             {
-                LogUtil.Log("Attempting to execute a query.", ELogPriority.enmError);
+                LogUtil.Log("Attempting to execute a query.", ELogPriority.Error);
                 LogUtil.LogException(exception);
                 throw exception;
             }
             catch (Exception exception)
             {
-                LogUtil.Log("Attempting to execute a query.", ELogPriority.enmError);
+                LogUtil.Log("Attempting to execute a query.", ELogPriority.Error);
                 LogUtil.LogException(exception);
                 throw exception;
             }
@@ -232,7 +232,7 @@ namespace Fenvalix.DataService
             }
 			catch (OleDbException exception)
 			{
-				LogUtil.Log("Attempting to execute a noquery.", ELogPriority.enmError);
+				LogUtil.Log("Attempting to execute a noquery.", ELogPriority.Error);
 				LogUtil.LogException(exception);
 
 				OleDbException oleDbException = exception;
@@ -242,7 +242,7 @@ namespace Fenvalix.DataService
 				}
 				catch (Exception exception2)
 				{
-					LogUtil.Log("Attempting to execute a noquery.", ELogPriority.enmError);
+					LogUtil.Log("Attempting to execute a noquery.", ELogPriority.Error);
 					LogUtil.LogException(exception2);
 				}
 				// Errors with this code are logged but not rethrown, so the caller receives 0
@@ -273,7 +273,7 @@ namespace Fenvalix.DataService
             }
             catch (Exception exception)
             {
-                LogUtil.Log("Attempting to execute a scalar.", ELogPriority.enmError);
+                LogUtil.Log("Attempting to execute a scalar.", ELogPriority.Error);
                 LogUtil.LogException(exception);
                 throw exception;
             }

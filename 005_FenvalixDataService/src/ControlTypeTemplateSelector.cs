@@ -193,15 +193,15 @@ namespace Fenvalix.DataService
                 {
                     return EditMemoTemplate;
                 }
-                else if (fm.FieldModel.CONTROLTYPE == EInfoControlType.ActionButton)
+                else if (fm.FieldModel.CONTROLTYPE == EInfoControlType.Button)
                 {
                     return ActionButtonTemplate;
                 }
-                else if (fm.FieldModel.CONTROLTYPE == EInfoControlType.DateTime)
+                else if (fm.FieldModel.CONTROLTYPE == EInfoControlType.DateEditor)
                 {
                     return DateEditorTemplate;
                 }
-                else if (fm.FieldModel.CONTROLTYPE == EInfoControlType.Rating)
+                else if (fm.FieldModel.CONTROLTYPE == EInfoControlType.RatingStars)
                 {
                     return RatingStarTemplate;
                 }

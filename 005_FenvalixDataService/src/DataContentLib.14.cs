@@ -112,7 +112,7 @@ namespace Fenvalix.DataService
             // used. The method returns null here, so callers must handle a null result.
             if (_TemplateLib.GetDetailsLayout() == null)
             {
-                LogUtil.Log("CreateNewSubjDocument: Template has not been loaded properly.", ELogPriority.Critical);
+                LogUtil.Log("CreateNewSubjDocument: Template has not been loaded properly.", ELogPriority.Error);
                 DataSvc.DialogService().ShowExceptionMessage("The template for this document has not been loaded properly.", "Contact Fenvalix support.");
                 return null;
             }
@@ -367,7 +367,7 @@ namespace Fenvalix.DataService
         {
             DOCUMENTDETAILSCONTENTVM docSubjLinkRow = docSubj.DetailContentRecs[idx];
 
-            if (docSubjLinkRow.VALUETYPE == EInfoValueType.ShortText)
+            if (docSubjLinkRow.VALUETYPE == EInfoValueType.String)
             {
                 if (docSubjLinkRow.VALUESTRING != null)
                 {

@@ -111,7 +111,7 @@ namespace Fenvalix.DataService
                         new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746649404, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
-                case EChildListTabType.Census:
+                case EChildListTabType.Censuses:
                     UpdateSubjDocDataModels(CurrentSubjectVM.CensusDocuments,
                         new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(82928144543919057, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
@@ -126,7 +126,7 @@ namespace Fenvalix.DataService
                         new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746476683, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
-                case EChildListTabType.Directory:
+                case EChildListTabType.Directories:
                     UpdateSubjDocDataModels(CurrentSubjectVM.Directories,
                         new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746299556, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
@@ -141,7 +141,7 @@ namespace Fenvalix.DataService
                         new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746392794, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
-                case EChildListTabType.Communication:
+                case EChildListTabType.Communications:
                     UpdateSubjDocDataModels(CurrentSubjectVM.CommunicationRecs,
                         new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746225440, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
@@ -155,7 +155,7 @@ namespace Fenvalix.DataService
                     UpdateSubjDocDataModels(CurrentSubjectVM.HistoricalRecs,
                         new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(84516745283697346, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
-                case EChildListTabType.Image:
+                case EChildListTabType.Images:
                     docList = new List<SubjectDocDataModelVM>();
                     // Image links are built one by one rather than by a Select, because THUMBNAIL
                     // is copied onto each view model after construction.
@@ -207,7 +207,7 @@ namespace Fenvalix.DataService
                     }
 
                     break;
-                case EChildListTabType.Families:
+                case EChildListTabType.Family:
                     SubjectDataModel newFamilySubj = new SubjectDataModel();
                     newFamilySubj.SUBJECT = CurrentSubjectVM.Model.SUBJECT;
                     newFamilySubj.GenericRecs = CurrentSubjectVM.Model.GenericRecs;
@@ -337,7 +337,7 @@ namespace Fenvalix.DataService
                         // A Long field starts at "0" rather than "", so TextToObject below gets a
                         // number. A Boolean default is never overwritten here, because VALUETYPE
                         // cannot be both.
-                        if (docContent.VALUETYPE == EInfoValueType.Long)
+                        if (docContent.VALUETYPE == EInfoValueType.Integer)
                         {
                             if (string.IsNullOrEmpty(docContent.VALUE))
                             {
@@ -374,7 +374,7 @@ namespace Fenvalix.DataService
                 EValueLookupTable lookupTable = (EValueLookupTable)commonItem.TABLENAMEID;
                 // A place lookup needs both ISPLACETYPE and the PLACEPART table; a PLACEPART field
                 // without ISPLACETYPE falls through to the branches below.
-                if (commonItem.ISPLACETYPE && lookupTable == EValueLookupTable.PLACEPART)
+                if (commonItem.ISPLACETYPE && lookupTable == EValueLookupTable.PLACE_PART)
                 {
                     try
                     {
@@ -405,7 +405,7 @@ namespace Fenvalix.DataService
                         foundValue = "";
                     }
                 }
-                else if (lookupTable == EValueLookupTable.LISTVALUELOOKUP)
+                else if (lookupTable == EValueLookupTable.LIST_VALUE_LOOKUP)
                 {
                     long lookupValue;
                     // Unlike the place and event branches, this lookup has no try/catch, so an
@@ -424,7 +424,7 @@ namespace Fenvalix.DataService
                     else
                         foundValue = "";
                 }
-                else if (lookupTable == EValueLookupTable.EVENTTYPELOOKUP)
+                else if (lookupTable == EValueLookupTable.EVENT_TYPE_LOOKUP)
                 {
                     try
                     {

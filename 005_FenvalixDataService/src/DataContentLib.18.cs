@@ -149,7 +149,7 @@ namespace Fenvalix.DataService
                         ISCONTENT = false
                     };
 
-                    if (rec.VALUETYPE == EInfoValueType.LookupId)
+                    if (rec.VALUETYPE == EInfoValueType.LookupIndex)
                     {
                         // A value that does not parse as a number keeps LOOKUPID null, and the raw
                         // text is shown instead of a looked-up name.
@@ -210,7 +210,7 @@ namespace Fenvalix.DataService
                 // The copy keeps the stored code in VALUE while value may be replaced below by the
                 // resolved lookup text, which is what the grid row shows.
                 string value = string.Copy(rec.VALUE);
-                if (rec.VALUETYPE == EInfoValueType.LookupId)
+                if (rec.VALUETYPE == EInfoValueType.LookupIndex)
                 {
                     if (long.TryParse(rec.VALUE, out long lookupId))
                     {
@@ -274,7 +274,7 @@ namespace Fenvalix.DataService
                     {
                         // Table 4 presets hold a month index; it is turned into the month name in
                         // the template language and the user's hyphen and capitals options.
-                        if (field.VALUETYPE == EInfoValueType.LookupId && field.TABLENAMEID == 4)
+                        if (field.VALUETYPE == EInfoValueType.LookupIndex && field.TABLENAMEID == 4)
                         {
                             bool isHyp = (DataSvc.ConfigService().GetOptions().MonthNameFormat == EDateNameFormat.NoHyphen);
                             bool isAllCaps = DataSvc.ConfigService().GetOptions().ShowMonthAllCaps;
@@ -351,12 +351,12 @@ namespace Fenvalix.DataService
 
                 // Check if the value is a LookUpId
                 if (docModelVM.CommonContentRecs[index].LOOKUPID.HasValue
-                    || docModelVM.CommonContentRecs[index].VALUETYPE == EInfoValueType.LookupId)
+                    || docModelVM.CommonContentRecs[index].VALUETYPE == EInfoValueType.LookupIndex)
                 {
                     docModelVM.CommonContentRecs[index].VALUESTRING = newVal;
                 }
 
-                if (docModelVM.CommonContentRecs[index].VALUETYPE == EInfoValueType.LookupId)
+                if (docModelVM.CommonContentRecs[index].VALUETYPE == EInfoValueType.LookupIndex)
                 {
                     UpdateLookupIndex(newVal, docModelVM.CommonContentRecs[index]);
                 }
@@ -371,7 +371,7 @@ namespace Fenvalix.DataService
                 {
                     // Deal with Sort date, etc.
                     ESortType sType = docModelVM.CommonContentRecs[index].SORTTYPE;
-                    if (sType != ESortType.None)
+                    if (sType != ESortType.stNone)
                     {
                         docModelVM.CommonContentRecs[index].SORTVALUE = GetSortValue(newVal, sType);
                     }

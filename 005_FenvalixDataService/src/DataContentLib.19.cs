@@ -279,7 +279,7 @@ namespace Fenvalix.DataService
                         if (!string.IsNullOrEmpty(contentValue))
                         {
                             // A YesNo value of "0" is treated as no value and is never inserted.
-                            if (contentItem.VALUETYPE == EInfoValueType.YesNo && contentItem.VALUE == "0") { }
+                            if (contentItem.VALUETYPE == EInfoValueType.Boolean && contentItem.VALUE == "0") { }
                             else
                             {
                                 try
@@ -321,7 +321,7 @@ namespace Fenvalix.DataService
                             return;
                         }
 
-                        if (contentItem.VALUETYPE == EInfoValueType.YesNo && contentItem.VALUE == "0")
+                        if (contentItem.VALUETYPE == EInfoValueType.Boolean && contentItem.VALUE == "0")
                         {
                             DeleteCommonContent(contentItem.CONTENTID);
                             return;

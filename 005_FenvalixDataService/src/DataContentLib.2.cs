@@ -521,7 +521,7 @@ namespace Fenvalix.DataService
                     // so rows missing either are logged and left out instead of being grouped
                     // under a bad key.
                     if (atm.SUBJECT1ID == null || atm.SUBJECT2ID == null || atm.DOCUMENTID == null) {
-                        LogUtil.Log("DataService.AssertionsData: Subject IDs or DocumentID were incomplete, so skipped.", ELogPriority.Low);
+                        LogUtil.Log("DataService.AssertionsData: Subject IDs or DocumentID were incomplete, so skipped.", ELogPriority.Information);
                         continue;
                     }
                     if (dictAssertedTargets.Keys.Contains((long)atm.SUBJECT2ID) == false) {

@@ -27,49 +27,49 @@ namespace Fenvalix.DataService {
             // group checks. Zero and positive ids are written as text.
             if (subjDocItem.SUBJDOCLINK.SUBJECTID < 0)
             {
-                detailContent.Add("SUBJECTID", TextToObject("", Fenvalix.Common.EInfoValueType.Text));
+                detailContent.Add("SUBJECTID", TextToObject("", Fenvalix.Common.EInfoValueType.String));
             }
             else
             {
-                detailContent.Add("SUBJECTID", TextToObject($"{subjDocItem.SUBJDOCLINK.SUBJECTID}", Fenvalix.Common.EInfoValueType.Text));
+                detailContent.Add("SUBJECTID", TextToObject($"{subjDocItem.SUBJDOCLINK.SUBJECTID}", Fenvalix.Common.EInfoValueType.String));
             }
             detailContent.Add("SUBJECTTYPE", TextToObject($"{subjDocItem.Subject.SUBJECTTYPE}", Fenvalix.Common.EInfoValueType.Num));
-            detailContent.Add("ALTERNATEID", TextToObject(subjDocItem.Subject.ALTERNATEID, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("NAME", TextToObject(subjDocItem.NAME, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ACTUALNAME", TextToObject(subjDocItem.ACTUALNAME, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ACTUALNAMEROLE", TextToObject(string.Empty, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("Name1", TextToObject(subjDocItem.Subject.Name1, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("Name2", TextToObject(subjDocItem.Subject.Name2, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("Name3", TextToObject(subjDocItem.Subject.Name3, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("Name4", TextToObject(subjDocItem.Subject.Name4, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ALIAS", TextToObject(subjDocItem.Subject.ALIAS, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("NICKNAME", TextToObject(subjDocItem.Subject.NICKNAME, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ALTFIELD1", TextToObject(subjDocItem.Subject.ALTFIELD1, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ALTFIELD2", TextToObject(subjDocItem.Subject.ALTFIELD2, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("EVENT1DATE", TextToObject(subjDocItem.Subject.EVENT1DATE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("EVENT1LOCATION", TextToObject(subjDocItem.Subject.EVENT1LOCATION, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("EVENT2DATE", TextToObject(subjDocItem.Subject.EVENT2DATE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("EVENT2LOCATION", TextToObject(subjDocItem.Subject.EVENT2LOCATION, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("EVENT3DATE", TextToObject(subjDocItem.Subject.EVENT3DATE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("EVENT3LOCATION", TextToObject(subjDocItem.Subject.EVENT3LOCATION, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ADM0PLACE", TextToObject(subjDocItem.Subject.ADM0PLACE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ADM1PLACE", TextToObject(subjDocItem.Subject.ADM1PLACE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ADM2PLACE", TextToObject(subjDocItem.Subject.ADM2PLACE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ADM3PLACE", TextToObject(subjDocItem.Subject.ADM3PLACE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ADM4PLACE", TextToObject(subjDocItem.Subject.ADM4PLACE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ADM5PLACE", TextToObject(subjDocItem.Subject.ADM5PLACE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("PLACELATITUDE", TextToObject(subjDocItem.Subject.PLACELATITUDE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("PLACELONGITUDE", TextToObject(subjDocItem.Subject.PLACELONGITUDE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("EXTRA1", TextToObject(subjDocItem.Subject.EXTRA1, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("EXTRA2", TextToObject(subjDocItem.Subject.EXTRA2, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("EXTRA3", TextToObject(subjDocItem.Subject.EXTRA3, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ENTITYTYPE", TextToObject(subjDocItem.Subject.ENTITYTYPE, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("DESCRIPTION", TextToObject(subjDocItem.Subject.DESCRIPTION, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("OTHERSURNAMES", TextToObject(subjDocItem.Subject.OTHERSURNAMES, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("MARRIEDNAMES", TextToObject(subjDocItem.Subject.MARRIEDNAMES, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("SEX", TextToObject(subjDocItem.Subject.SEX, Fenvalix.Common.EInfoValueType.Text));
-            detailContent.Add("ISLIVING", TextToObject(subjDocItem.Subject.ISLIVING ? "1" : "0", Fenvalix.Common.EInfoValueType.Bool));
-            detailContent.Add("REMARKS", TextToObject(subjDocItem.Subject.REMARKS, Fenvalix.Common.EInfoValueType.Text));
+            detailContent.Add("ALTERNATEID", TextToObject(subjDocItem.Subject.ALTERNATEID, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("NAME", TextToObject(subjDocItem.NAME, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ACTUALNAME", TextToObject(subjDocItem.ACTUALNAME, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ACTUALNAMEROLE", TextToObject(string.Empty, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("Name1", TextToObject(subjDocItem.Subject.Name1, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("Name2", TextToObject(subjDocItem.Subject.Name2, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("Name3", TextToObject(subjDocItem.Subject.Name3, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("Name4", TextToObject(subjDocItem.Subject.Name4, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ALIAS", TextToObject(subjDocItem.Subject.ALIAS, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("NICKNAME", TextToObject(subjDocItem.Subject.NICKNAME, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ALTFIELD1", TextToObject(subjDocItem.Subject.ALTFIELD1, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ALTFIELD2", TextToObject(subjDocItem.Subject.ALTFIELD2, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("EVENT1DATE", TextToObject(subjDocItem.Subject.EVENT1DATE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("EVENT1LOCATION", TextToObject(subjDocItem.Subject.EVENT1LOCATION, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("EVENT2DATE", TextToObject(subjDocItem.Subject.EVENT2DATE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("EVENT2LOCATION", TextToObject(subjDocItem.Subject.EVENT2LOCATION, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("EVENT3DATE", TextToObject(subjDocItem.Subject.EVENT3DATE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("EVENT3LOCATION", TextToObject(subjDocItem.Subject.EVENT3LOCATION, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ADM0PLACE", TextToObject(subjDocItem.Subject.ADM0PLACE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ADM1PLACE", TextToObject(subjDocItem.Subject.ADM1PLACE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ADM2PLACE", TextToObject(subjDocItem.Subject.ADM2PLACE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ADM3PLACE", TextToObject(subjDocItem.Subject.ADM3PLACE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ADM4PLACE", TextToObject(subjDocItem.Subject.ADM4PLACE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ADM5PLACE", TextToObject(subjDocItem.Subject.ADM5PLACE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("PLACELATITUDE", TextToObject(subjDocItem.Subject.PLACELATITUDE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("PLACELONGITUDE", TextToObject(subjDocItem.Subject.PLACELONGITUDE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("EXTRA1", TextToObject(subjDocItem.Subject.EXTRA1, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("EXTRA2", TextToObject(subjDocItem.Subject.EXTRA2, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("EXTRA3", TextToObject(subjDocItem.Subject.EXTRA3, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ENTITYTYPE", TextToObject(subjDocItem.Subject.ENTITYTYPE, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("DESCRIPTION", TextToObject(subjDocItem.Subject.DESCRIPTION, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("OTHERSURNAMES", TextToObject(subjDocItem.Subject.OTHERSURNAMES, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("MARRIEDNAMES", TextToObject(subjDocItem.Subject.MARRIEDNAMES, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("SEX", TextToObject(subjDocItem.Subject.SEX, Fenvalix.Common.EInfoValueType.String));
+            detailContent.Add("ISLIVING", TextToObject(subjDocItem.Subject.ISLIVING ? "1" : "0", Fenvalix.Common.EInfoValueType.Boolean));
+            detailContent.Add("REMARKS", TextToObject(subjDocItem.Subject.REMARKS, Fenvalix.Common.EInfoValueType.String));
             // ROWHEADER uses a looser test than SUBJECTID: a missing, zero or negative id all show
             // "New". For example, NAME "Smith" with id 0 gives "Smith  [New]", with two spaces
             // before the bracket.
@@ -78,7 +78,7 @@ namespace Fenvalix.DataService {
                 idText = "New";
             }
 
-            detailContent.Add("ROWHEADER", TextToObject($"{subjDocItem.NAME}  [{idText}]", Fenvalix.Common.EInfoValueType.Text));
+            detailContent.Add("ROWHEADER", TextToObject($"{subjDocItem.NAME}  [{idText}]", Fenvalix.Common.EInfoValueType.String));
             // This is a raw false, not wrapped by TextToObject like the other fields.
             detailContent.Add("COPYSOURCE", false);
             // These keys may already come from saved details, so they are added only when absent;
@@ -191,7 +191,7 @@ namespace Fenvalix.DataService {
                         // Bool details get "0" on the record so they never store an empty string.
                         // This does not change initialValue, which was taken earlier and may still
                         // be empty or a preset.
-                        if (contentRec.VALUETYPE == Fenvalix.Common.EInfoValueType.Bool && string.IsNullOrEmpty(contentRec.VALUE))
+                        if (contentRec.VALUETYPE == Fenvalix.Common.EInfoValueType.Boolean && string.IsNullOrEmpty(contentRec.VALUE))
                         {
                             contentRec.VALUE = "0";
                             contentRec.VALUESTRING = "0";
@@ -204,7 +204,7 @@ namespace Fenvalix.DataService {
 
             // This is added after the template loop so a template key cannot take this slot. It
             // still uses the value computed earlier, before fixed and template entries were added.
-            detailContent.Add("HASDETAILS", TextToObject(subjDocItem.HASDETAILS ? "1" : "0", Fenvalix.Common.EInfoValueType.Bool));
+            detailContent.Add("HASDETAILS", TextToObject(subjDocItem.HASDETAILS ? "1" : "0", Fenvalix.Common.EInfoValueType.Boolean));
             record = (ValidatingExpandoVM)subjDocDetailData.AddNewRecord(detailContent);
             // Only types 1, 2, 4, 8 and 16 get type-specific checks; any other type gets only the
             // general checks below. Person (1) puts both name parts in one group, so one filled

@@ -39,7 +39,7 @@ namespace Fenvalix.DataService
                {
                   // The place branch requires both the place flag and the PLACEPART table; a place
                   // flag on any other table falls through to the checks below.
-                  if (detailItem.ISPLACETYPE && LookupID == EValueLookupTable.PLACEPART)
+                  if (detailItem.ISPLACETYPE && LookupID == EValueLookupTable.PLACE_PART)
                   {
                      long pID;
                      if (long.TryParse(strRetVal, out pID))

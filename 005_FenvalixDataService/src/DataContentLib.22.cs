@@ -392,7 +392,7 @@ namespace Fenvalix.DataService
                             isMonthNames = true; // always names.
 
                         ELangType langCode = (ELangType)DataSvc.GetCurrentTemplate().LANGUAGE;
-                        langCode = ELangType.eLangEnglish;
+                        langCode = ELangType.English;
                       
                         string[] monthList = Constants.MonthLookup(
                                                 langCode,

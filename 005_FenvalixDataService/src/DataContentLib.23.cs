@@ -37,7 +37,7 @@ namespace Fenvalix.DataService
                 }
                 catch (Exception ex)
                 {
-                    LogUtil.Log(string.Format("Attempting to delete details content record ID: {0}", item.CONTENTID),  ELogPriority.DEBUG);
+                    LogUtil.Log(string.Format("Attempting to delete details content record ID: {0}", item.CONTENTID),  ELogPriority.Information);
                     LogUtil.LogException(ex);
                     // Clearing this flag marks the whole save as failed; the other failure paths
                     // in this class clear it the same way.
@@ -61,7 +61,7 @@ namespace Fenvalix.DataService
                         // A new row is only inserted when there is something to store: an empty
                         // value or a YESNO value of "0" is never written, so "no" and blank both
                         // mean "no row exists".
-                        if (!string.IsNullOrEmpty(value) && !(item.VALUETYPE == EInfoValueType.YesNo && item.VALUE == "0"))
+                        if (!string.IsNullOrEmpty(value) && !(item.VALUETYPE == EInfoValueType.Boolean && item.VALUE == "0"))
                         {
                             try
                             {
@@ -89,7 +89,7 @@ namespace Fenvalix.DataService
                             }
                         }
                     }
-                    else if (string.IsNullOrEmpty(value) || (item.VALUETYPE == EInfoValueType.YesNo && item.VALUE == "0"))
+                    else if (string.IsNullOrEmpty(value) || (item.VALUETYPE == EInfoValueType.Boolean && item.VALUE == "0"))
                     {
                         // Remove it
                         DeleteDetailContent(item.CONTENTID);
@@ -119,10 +119,10 @@ namespace Fenvalix.DataService
                         }
                         catch (Exception ex)
                         {
-                            LogUtil.Log("Attempting to update details:",  ELogPriority.DEBUG);
-                            LogUtil.Log(string.Format("SubjectDocID: {0}", item.SUBJECTDOCUMENTID), ELogPriority.DEBUG);
-                            LogUtil.Log(string.Format("InfoDescCode: {0}", item.INFODESCCODE), ELogPriority.DEBUG);
-                            LogUtil.Log(string.Format("InfoTypeCode: {0}", item.INFOTYPECODE), ELogPriority.DEBUG);
+                            LogUtil.Log("Attempting to update details:",  ELogPriority.Information);
+                            LogUtil.Log(string.Format("SubjectDocID: {0}", item.SUBJECTDOCUMENTID), ELogPriority.Information);
+                            LogUtil.Log(string.Format("InfoDescCode: {0}", item.INFODESCCODE), ELogPriority.Information);
+                            LogUtil.Log(string.Format("InfoTypeCode: {0}", item.INFOTYPECODE), ELogPriority.Information);
                             LogUtil.LogException(ex);
                             SaveFenvalixDBTransaction = false;
                             DataSvc.DialogService().ShowExceptionMessage("The detailed data content to be modified is missing from the database.", "Contact Fenvalix support.", ex.Message);
@@ -269,7 +269,7 @@ namespace Fenvalix.DataService
                     long LookupId;
                     // For lookup fields the stored value is an ID; the text shown comes from the
                     // lookup table and the ID is kept in LOOKUPID.
-                    if ( sourceItem.VALUETYPE == EInfoValueType.Lookup && long.TryParse(sourceItem.FIELDVALUE, out LookupId) )
+                    if ( sourceItem.VALUETYPE == EInfoValueType.LookupIndex && long.TryParse(sourceItem.FIELDVALUE, out LookupId) )
                     {
 
                             sourceItem.LOOKUPID = LookupId;
@@ -285,7 +285,7 @@ namespace Fenvalix.DataService
                     }
                     else
                     {
-                      LogUtil.Log("Source record field also in SourceContent: ", item.INFODESCCODE.ToString(), ELogPriority.CAUTION);
+                      LogUtil.Log("Source record field also in SourceContent: ", item.INFODESCCODE.ToString(), ELogPriority.Warning);
                       DataSvc.DialogService().ShowInfoMessage("Source Record field also has value in SourceContent table.  Notify Fenvalix support", "Internal issue");
 
                         // Replace odd duplicate adding it again
@@ -375,7 +375,7 @@ namespace Fenvalix.DataService
         {
             if (!DataSvc.FenvalixDBReady())
             {
-                LogUtil.Log("Attempted to change source type when database was not available", ELogPriority.CAUTION);
+                LogUtil.Log("Attempted to change source type when database was not available", ELogPriority.Warning);
                 return null;
             }
             try
@@ -386,7 +386,7 @@ namespace Fenvalix.DataService
                 // building of the new source below.
                 List<SOURCEFIELDCONTENTVM> oldContent = sourceVM.SourceContentRecs.ToList(); //Copy 
 
-                LogUtil.Log(string.Format("Change source fields: to STC {0} ", newCiteTemplateCode.ToString()), ELogPriority.DEBUG);
+                LogUtil.Log(string.Format("Change source fields: to STC {0} ", newCiteTemplateCode.ToString()), ELogPriority.Information);
                 // The template field set is switched before the new source is built so GetSource
                 // and NewSourceContent use the new template's layout.
                 _TemplateLib.ResetSourceFieldSet(newCiteTemplateCode);
@@ -535,7 +535,7 @@ namespace Fenvalix.DataService
                     {
                         // Any failure, including a record not being found, is logged and leaves
                         // the field empty instead of stopping the load.
-                        LogUtil.Log(string.Format("DataService.DynSourceData: Place Part {0} not found in database.",dataValue ), ELogPriority.SEVERE);
+                        LogUtil.Log(string.Format("DataService.DynSourceData: Place Part {0} not found in database.",dataValue ), ELogPriority.Error);
                         // Assume an Invalid Place Part.
                         dataValue = "";
                     }
@@ -558,12 +558,12 @@ namespace Fenvalix.DataService
                     }
                     catch (Exception)
                     {
-                        LogUtil.Log(string.Format("DataService.DynSourceData: Lookup Value {0} not found in database.",dataValue ), ELogPriority.SEVERE);
+                        LogUtil.Log(string.Format("DataService.DynSourceData: Lookup Value {0} not found in database.",dataValue ), ELogPriority.Error);
                         // Assume an Invalid Lookup Value.
                         dataValue = "";
                     }
                 }
-                else if (lookupTable == EValueLookupTable.EVENTTYPELOOKUP)  // 5  EventType TableNameID
+                else if (lookupTable == EValueLookupTable.EVENT_TYPE_LOOKUP)  // 5  EventType TableNameID
                 {
                     try
                     {
@@ -581,7 +581,7 @@ namespace Fenvalix.DataService
                     }
                     catch (Exception)
                     {
-                        LogUtil.Log(string.Format("DataService.DynSourceData: Event Type {0} not found in database.",dataValue ), ELogPriority.SEVERE);
+                        LogUtil.Log(string.Format("DataService.DynSourceData: Event Type {0} not found in database.",dataValue ), ELogPriority.Error);
                         // Assume an Invalid Value.
                         dataValue = "";
                     }
@@ -649,7 +649,7 @@ namespace Fenvalix.DataService
 
                 // Only lookup fields whose value parses as a number are resolved; a lookup field
                 // holding text keeps that text.
-                if (sourceItem.VALUETYPE == EInfoValueType.Lookup && long.TryParse(sourceItem.FIELDVALUE, out lookupCode))
+                if (sourceItem.VALUETYPE == EInfoValueType.LookupIndex && long.TryParse(sourceItem.FIELDVALUE, out lookupCode))
                 {
                     sourceItem.LOOKUPID = lookupCode;
                     fieldValue = GetLookupFieldValue(sourceItem);

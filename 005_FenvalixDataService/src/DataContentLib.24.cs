@@ -128,13 +128,13 @@ namespace Fenvalix.DataService
                         }
                         // The typed text is kept in FIELDVALUESTRING before a lookup replaces
                         // FIELDVALUE with an ID.
-                        if (srcModelVM.SourceContentRecs[index].LOOKUPID != null || srcModelVM.SourceContentRecs[index].VALUETYPE == EInfoValueType.Lookup)
+                        if (srcModelVM.SourceContentRecs[index].LOOKUPID != null || srcModelVM.SourceContentRecs[index].VALUETYPE == EInfoValueType.LookupIndex)
                         {
                             srcModelVM.SourceContentRecs[index].FIELDVALUESTRING = valueStr;
                         }
                         // For lookups FIELDVALUE becomes the resolved ID text, for example "42",
                         // or "" when nothing resolves; other types store the text as is.
-                        if (srcModelVM.SourceContentRecs[index].VALUETYPE == EInfoValueType.Lookup)
+                        if (srcModelVM.SourceContentRecs[index].VALUETYPE == EInfoValueType.LookupIndex)
                         {
                             UpdateLookupIndex(valueStr, srcModelVM.SourceContentRecs[index]);
                         }
@@ -163,7 +163,7 @@ namespace Fenvalix.DataService
             // FIELDVALUE. Nothing happens when the field has no lookup table or is not a lookup,
             // or when the text is empty and no ID was set before. An empty value with an existing
             // ID falls through so the ID can be cleared.
-            if (contentItem.TABLENAMEID > 0 && contentItem.VALUETYPE == EInfoValueType.Lookup && ((fieldValue != "") || (contentItem.LOOKUPID != null)))
+            if (contentItem.TABLENAMEID > 0 && contentItem.VALUETYPE == EInfoValueType.LookupIndex && ((fieldValue != "") || (contentItem.LOOKUPID != null)))
             {
                 EValueLookupTable lookupTable = (EValueLookupTable)contentItem.TABLENAMEID;
      
@@ -235,7 +235,7 @@ namespace Fenvalix.DataService
                     // The first pass uses the configured format (abbreviated or full, and
                     // capitals), although String.Compare with ignoreCase makes the capitals choice
                     // irrelevant to matching.
-                    Boolean abbrev = DataSvc.ConfigService().GetOptions().MonthNameFormat == EDateNameFormat.Abbreviate;
+                    Boolean abbrev = DataSvc.ConfigService().GetOptions().MonthNameFormat == EDateNameFormat.Abbreviated;
                     Boolean allCaps = DataSvc.ConfigService().GetOptions().ShowMonthAllCaps;
                     ELangType lang = (ELangType)DataSvc.GetCurrentTemplate().LANGUAGE;
                     string[] months = Constants.MonthLookup(lang, abbrev, allCaps);

@@ -596,7 +596,7 @@ namespace Fenvalix.DataService
             // priority and the model is left unchanged.
             if (!DataSvc.FenvalixDBReady())
             {
-                LogUtil.Log("DataService.ListValuesData.UpdateListValue: Database context not setup.  Data not updated.", ELogPriority.MedPri);
+                LogUtil.Log("DataService.ListValuesData.UpdateListValue: Database context not setup.  Data not updated.", ELogPriority.Information);
                 return;
             }
 

@@ -51,9 +51,9 @@ namespace Fenvalix.DataService
             switch (fileType)
             {
                 case EMediaType.Html:
-                case EMediaType.Image:
+                case EMediaType.Picture:
                 case EMediaType.Text:
-                case EMediaType.Wave:
+                case EMediaType.Audio:
                     useSystemViewer = false;
                     break;
                 case EMediaType.Video:
@@ -96,7 +96,7 @@ namespace Fenvalix.DataService
 
             // Web links skip the path check and the embedded metadata read, so their title, author
             // and tags come only from the copy message or an existing media record.
-            if (fileType != EMediaType.Uri)
+            if (fileType != EMediaType.URL)
             {
                 FileMetaData fileMetaDataTags;
                 // A non-empty path that fails the legitimacy check stops the add with an error
@@ -135,11 +135,11 @@ namespace Fenvalix.DataService
             {
                 // For files the title falls back to the file name. If that is empty, for example a
                 // path ending in a separator, the whole path is used.
-                if (fileType != EMediaType.Uri)
+                if (fileType != EMediaType.URL)
                     title = Path.GetFileName(filePath);
                 if (string.IsNullOrEmpty(title) && !string.IsNullOrEmpty(filePath))
                     title = filePath;
-                if (fileType == EMediaType.Uri && !string.IsNullOrEmpty(title))
+                if (fileType == EMediaType.URL && !string.IsNullOrEmpty(title))
                 {
                     // Get the website address, using the URL structure
                     title = title.Replace("//", @"><");

@@ -153,7 +153,7 @@ namespace Fenvalix.DataService {
                         nameId = DataSvc.GetDataAccess().InsertRecord<NAME4LOOKUP>(name4);
                         break;
                     default:
-                        LogUtil.Log("Dataservice.AddNewName: Invalid name table index value.", ELogPriority.critical);
+                        LogUtil.Log("Dataservice.AddNewName: Invalid name table index value.", ELogPriority.Error);
                         break;
 
                 }
@@ -197,7 +197,7 @@ namespace Fenvalix.DataService {
                         DataSvc.GetDataAccess().DeleteRecord<NAME4LOOKUP>(nameid);
                         break;
                     default:
-                        LogUtil.Log("Dataservice.DeleteName: Invalid name table index value.", ELogPriority.critical);
+                        LogUtil.Log("Dataservice.DeleteName: Invalid name table index value.", ELogPriority.Error);
                         break;
                 }
             }
@@ -260,7 +260,7 @@ namespace Fenvalix.DataService {
                         DataSvc.GetDataAccess().UpdateRecord(name4);
                         break;
                     default:
-                        LogUtil.Log("Dataservice.UpdateName: Invalid name table index value.", ELogPriority.critical);
+                        LogUtil.Log("Dataservice.UpdateName: Invalid name table index value.", ELogPriority.Error);
                         break;
                 }
             }

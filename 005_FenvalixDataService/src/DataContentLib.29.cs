@@ -402,13 +402,13 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send(new UserMessage() { Message = "" });
                         DataSvc.DialogService().ShowInfoMessage("The repository data was not saved.", "Repository Save Failure");
-                        LogUtil.Log("DataService: Repository Save apparently aborted.", ELogPriority.Info);
+                        LogUtil.Log("DataService: Repository Save apparently aborted.", ELogPriority.Information);
                     }
                     else if (SaveFenvalixDBTransaction ?? false)
                     {
                         Messenger.Default.Send(new UserMessage() { Message = "Repository Saved" });
                         DataSvc.GetDataAccess().CloseTransaction(true);
-                        LogUtil.Log("DataService: Repository Save Committed", ELogPriority.Info);
+                        LogUtil.Log("DataService: Repository Save Committed", ELogPriority.Information);
                         saved = true;
                     }
                     else
@@ -417,7 +417,7 @@ namespace Fenvalix.DataService
                         DataSvc.GetDataAccess().CloseTransaction(false);
                         DataSvc.DialogService().ShowInfoMessage("The repository was not saved, and any items changed in the database " +
                                                                 "were restored.", "Repository Save Failure");
-                        LogUtil.Log("DataService: Repository Save Rolled back.", ELogPriority.Info);
+                        LogUtil.Log("DataService: Repository Save Rolled back.", ELogPriority.Information);
                     }
                     SaveFenvalixDBTransaction = null;
                 }

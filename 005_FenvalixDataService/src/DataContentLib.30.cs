@@ -469,7 +469,7 @@ namespace Fenvalix.DataService
                     {
                     Messenger.Default.Send<UserMessage>(new UserMessage { Message = "" });
                     DataSvc.DialogService().ShowInfoMessage("The research objective was not saved.", "Objective Save Failure");
-                    LogUtil.Log("DataService: Objective Save apparently aborted.", ELogPriority.normal);
+                    LogUtil.Log("DataService: Objective Save apparently aborted.", ELogPriority.Information);
                     }
                 else
                     {
@@ -479,14 +479,14 @@ namespace Fenvalix.DataService
                         {
                         Messenger.Default.Send<UserMessage>(new UserMessage { Message = "Research Objective Saved" });
                         DataSvc.GetDataAccess().CloseTransaction(true);
-                        LogUtil.Log("DataService: Objective Save Committed", ELogPriority.normal);
+                        LogUtil.Log("DataService: Objective Save Committed", ELogPriority.Information);
                         }
                     else
                         {
                         Messenger.Default.Send<UserMessage>(new UserMessage { Message = "" });
                         DataSvc.GetDataAccess().CloseTransaction(false);
                         DataSvc.DialogService().ShowInfoMessage("The research objective was not saved, and any items changed in the database were restored.", "Objective Save Failure");
-                        LogUtil.Log("DataService: Objective Save Rolled back.", ELogPriority.normal);
+                        LogUtil.Log("DataService: Objective Save Rolled back.", ELogPriority.Information);
                         }
                     }
                 // Resetting to null marks that no save is pending. CancelRepositorySave checks for

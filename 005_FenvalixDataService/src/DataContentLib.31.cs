@@ -775,20 +775,20 @@ namespace Fenvalix.DataService
 					{
 						Messenger.Default.Send(new UserMessage() { Message = "" });
 						DataSvc.DialogService().ShowInfoMessage("The research task was not saved.", "Task Save Failure");
-						LogUtil.Log("DataService: Task Save apparently aborted.", ELogPriority.LOG_PRIORITY_NORMAL);
+						LogUtil.Log("DataService: Task Save apparently aborted.", ELogPriority.Information);
 					}
 					else if (SaveFenvalixDBTransaction == true)
 					{
 						Messenger.Default.Send(new UserMessage() { Message = "Research Task Saved" });
 						DataSvc.GetDataAccess().CloseTransaction(true);
-						LogUtil.Log("DataService: Task Save Committed", ELogPriority.LOG_PRIORITY_NORMAL);
+						LogUtil.Log("DataService: Task Save Committed", ELogPriority.Information);
 					}
 					else
 					{
 						Messenger.Default.Send(new UserMessage() { Message = "" });
 						DataSvc.GetDataAccess().CloseTransaction(false);
 						DataSvc.DialogService().ShowInfoMessage("The research task was not saved, and any items changed in the database were restored.", "Task Save Failure");
-						LogUtil.Log("DataService: Task Save Rolled back.", ELogPriority.LOG_PRIORITY_NORMAL);
+						LogUtil.Log("DataService: Task Save Rolled back.", ELogPriority.Information);
 					}
 
 					// The flag is reset to null after each save so a later call starts clean.
@@ -799,7 +799,7 @@ namespace Fenvalix.DataService
 				else
 				{
 					Messenger.Default.Send(new UserMessage() { Message = "" });
-					LogUtil.Log("DataService.SaveCurrentResearchTask: CurrentResearchTask was null.", ELogPriority.LOG_PRIORITY_ERROR);
+					LogUtil.Log("DataService.SaveCurrentResearchTask: CurrentResearchTask was null.", ELogPriority.Error);
 				}
 			}
 

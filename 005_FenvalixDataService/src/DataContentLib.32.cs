@@ -189,7 +189,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.CreateNewSource:  No source type was specified.", ELogPriority.DEBUG);
+                LogUtil.Log("DataService.CreateNewSource:  No source type was specified.", ELogPriority.Information);
             }
             return CurrentSourceVM;
         }
@@ -209,7 +209,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.LoadCurrentSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.DEBUG);
+                LogUtil.Log("DataService.LoadCurrentSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.Information);
             }
             return CurrentSourceVM;
         }
@@ -261,7 +261,7 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send(new UserMessage() { Message = "" });
                         DataSvc.DialogService().ShowInfoMessage("The subject data was not saved.", "Source Save Failure");
-                        LogUtil.Log("DataService: Source Save apparently aborted.", ELogPriority.INFO);
+                        LogUtil.Log("DataService: Source Save apparently aborted.", ELogPriority.Information);
                     }
                     else if (SaveFenvalixDBTransaction ?? true)
                     {
@@ -269,7 +269,7 @@ namespace Fenvalix.DataService
                         // Commit happens only when the flag is still true after both the relink
                         // and the model save.
                         DataSvc.GetDataAccess().CloseTransaction(true);
-                        LogUtil.Log("DataService: Source Save Committed", ELogPriority.INFO);
+                        LogUtil.Log("DataService: Source Save Committed", ELogPriority.Information);
                         bRetVal = true;
                     }
                     else
@@ -277,7 +277,7 @@ namespace Fenvalix.DataService
                         Messenger.Default.Send(new UserMessage() { Message = "" });
                         DataSvc.GetDataAccess().CloseTransaction(false);
                         DataSvc.DialogService().ShowInfoMessage("The source was not saved, and any items changed in the database were restored.", "Source Save Failure");
-                        LogUtil.Log("DataService: Source Save Rolled back.", ELogPriority.INFO);
+                        LogUtil.Log("DataService: Source Save Rolled back.", ELogPriority.Information);
                     }
                     // The flag is reset so a later save starts from the null state.
                     SaveFenvalixDBTransaction = null;
@@ -285,7 +285,7 @@ namespace Fenvalix.DataService
                 else
                 {
                     Messenger.Default.Send(new UserMessage() { Message = "" });
-                    LogUtil.Log("DataService.SaveCurrentSource: CurrentSource was null.", ELogPriority.DEBUG);
+                    LogUtil.Log("DataService.SaveCurrentSource: CurrentSource was null.", ELogPriority.Information);
                 }
             }
             catch (Exception ex)

@@ -435,7 +435,7 @@ namespace Fenvalix.DataService
     /// Saves the current subject.  Also called for external merges 
     /// </summary>
     /// <returns><c>true</c> if the subject was saved and committed, <c>false</c> otherwise</returns>
-    public bool SaveCurrentSubject(EAssertedTargetClass? targetClass, long? MergeSrcSubjectID)
+    public bool SaveCurrentSubject(EAssertedTargetClass? targetClass, long? MergeSrcSubjectID = null)
     {
       bool isSaved = false;
       try

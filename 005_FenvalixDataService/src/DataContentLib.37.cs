@@ -66,7 +66,7 @@ namespace Fenvalix.DataService
                 subjDataModel.OtherRecords = new List<SubjectDocDataModel>();
                 switch ((ESubjectType)SubjectType)
                 {
-                    case ESubjectType.INDIVIDUAL:
+                    case ESubjectType.Person:
                         subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherIndividual);
                         break;
                     case ESubjectType.HISTEVENT:
@@ -127,7 +127,7 @@ namespace Fenvalix.DataService
                     // because C# does not allow falling through from one case to the next. Without
                     // the goto, none of the images, columns, events, tasks or links below would
                     // load for that type.
-                    case ESubjectType.INDIVIDUAL:
+                    case ESubjectType.Person:
                         foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
@@ -201,7 +201,7 @@ namespace Fenvalix.DataService
                         // argument, as in the new-subject branch.
                         switch ((ESubjectType)SubjectType)
                         {
-                            case ESubjectType.INDIVIDUAL:
+                            case ESubjectType.Person:
                                 subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherIndividual);
                                 break;
                             case ESubjectType.HISTEVENT:
@@ -241,13 +241,13 @@ namespace Fenvalix.DataService
                         //  the recordtype is below 3 the query for undeleted records simply returns nothing
                         //  leading to a large number of duplicate tasks
                         //
-                        EResearchTargetType RecType = EResearchTargetType.NA;
+                        EResearchTargetType RecType = EResearchTargetType.Unspecified;
                         // This switch uses the stored SUBJECTTYPE, not the SubjectType argument.
                         // An unrecognised stored type leaves RecType as NA.
                         switch ((ESubjectType)subjDataModel.SUBJECT.SUBJECTTYPE)
                         {
-                            case ESubjectType.INDIVIDUAL:
-                                RecType = EResearchTargetType.Individual;
+                            case ESubjectType.Person:
+                                RecType = EResearchTargetType.Person;
                                 break;
                             case ESubjectType.HISTEVENT:
                                 RecType = EResearchTargetType.Event;
@@ -391,7 +391,7 @@ namespace Fenvalix.DataService
             // cases the call is logged and nothing is saved.
             if(subjModel == null || subjModel.SUBJECT == null)
             {
-                LogUtil.Log("SaveSubjectModel: Received null subjModel", ELogPriority.HIGH);
+                LogUtil.Log("SaveSubjectModel: Received null subjModel", ELogPriority.Warning);
                 return;
             }
 
@@ -425,13 +425,13 @@ namespace Fenvalix.DataService
                 // that collection's change state is left to the caller.
                 switch ((EAssertedTargetClass)targetClass)
                 {
-                    case EAssertedTargetClass.Event:
+                    case EAssertedTargetClass.Events:
                         SaveSubjectEvents(subjModel);
                         break;
-                    case EAssertedTargetClass.Family:
+                    case EAssertedTargetClass.Families:
                         SaveSubjectFamilies(subjModel);
                         break;
-                    case EAssertedTargetClass.Group:
+                    case EAssertedTargetClass.Groups:
                         SaveSubjectGroups(subjModel);
                         break;
                     // Any other target class saves nothing and is not logged.

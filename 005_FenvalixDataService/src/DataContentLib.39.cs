@@ -117,7 +117,7 @@ namespace Fenvalix.DataService
                 }
 
                 // fetch media items linked to this document
-                lModel.MediaLinks = DataSvc.GetMediaLinksForOwner((long)lModel.DOCUMENTID, EMediaOwnerType.eMediaOwnerTypeDocument);
+                lModel.MediaLinks = DataSvc.GetMediaLinksForOwner((long)lModel.DOCUMENTID, EMediaOwnerType.DOCUMENT);
                 // The check comes after the media fetch, so that lookup still runs for an
                 // already-linked subject.
                 if (lSubjectLinked)

@@ -397,17 +397,17 @@ namespace Fenvalix.DataService
         {
             switch (tClass)
             {
-                case EAssertedTargetClass.Event:
+                case EAssertedTargetClass.Events:
                     // Assumes a loaded document: CurrentDocumentVM is dereferenced without a null
                     // check, here and in the other Update and Remove methods.
                     foreach (AssertedTargetModelVM atm in CurrentDocumentVM.Events)
                         UpdateSubjectIDs(atm, origSubjID, newSubjID);
                     break;
-                case EAssertedTargetClass.Family:
+                case EAssertedTargetClass.Families:
                     foreach (AssertedTargetModelVM atm in CurrentDocumentVM.Families)
                         UpdateSubjectIDs(atm, origSubjID, newSubjID);
                     break;
-                case EAssertedTargetClass.Group:
+                case EAssertedTargetClass.Groups:
                     foreach (AssertedTargetModelVM atm in CurrentDocumentVM.Groups)
                         UpdateSubjectIDs(atm, origSubjID, newSubjID);
                     break;
@@ -429,7 +429,7 @@ namespace Fenvalix.DataService
         {
             switch (tClass)
             {
-                case EAssertedTargetClass.Event:
+                case EAssertedTargetClass.Events:
                     foreach (AssertedTargetModelVM atm in CurrentDocumentVM.Events)
                     {
                         // Top-level targets get the same null-or-nonpositive rule as their nested
@@ -439,7 +439,7 @@ namespace Fenvalix.DataService
                         UpdateDocumentIDs(atm, docID);
                     }
                     break;
-                case EAssertedTargetClass.Family:
+                case EAssertedTargetClass.Families:
                     foreach (AssertedTargetModelVM atm in CurrentDocumentVM.Families)
                     {
                         if (atm.DOCUMENTID == null || atm.DOCUMENTID <= 0)
@@ -447,7 +447,7 @@ namespace Fenvalix.DataService
                         UpdateDocumentIDs(atm, docID);
                     }
                     break;
-                case EAssertedTargetClass.Group:
+                case EAssertedTargetClass.Groups:
                     foreach (AssertedTargetModelVM atm in CurrentDocumentVM.Groups)
                     {
                         if (atm.DOCUMENTID == null || atm.DOCUMENTID <= 0)
@@ -480,7 +480,7 @@ namespace Fenvalix.DataService
         {
             switch (tClass)
             {
-                case EAssertedTargetClass.Event:
+                case EAssertedTargetClass.Events:
                     // Iterates a reversed copy via LINQ Reverse, so removing an emptied top-level
                     // target from Events inside the loop does not invalidate the enumeration.
                     foreach (AssertedTargetModelVM atm in CurrentDocumentVM.Events.Reverse())
@@ -493,9 +493,9 @@ namespace Fenvalix.DataService
                         if (atm.SubGroups.Count == 0 && atm.IsTargetItem && sgCnt > 0)
                             CurrentDocumentVM.Events.Remove(atm);
                     }
-                    Messenger.Default.Send<RefreshAssertedTreesMessage>(new RefreshAssertedTreesMessage() { TargetClass = EAssertedTargetClass.Event});
+                    Messenger.Default.Send<RefreshAssertedTreesMessage>(new RefreshAssertedTreesMessage() { TargetClass = EAssertedTargetClass.Events});
                     break;
-                case EAssertedTargetClass.Family:
+                case EAssertedTargetClass.Families:
                     foreach (AssertedTargetModelVM atm in CurrentDocumentVM.Families.Reverse())
                     {
                         Int32 sgCnt = atm.SubGroups.Count;
@@ -503,10 +503,10 @@ namespace Fenvalix.DataService
                         if (atm.SubGroups.Count == 0 && atm.IsTargetItem && sgCnt > 0)
                             CurrentDocumentVM.Families.Remove(atm);
                     }
-                    Messenger.Default.Send<RefreshAssertedTreesMessage>(new RefreshAssertedTreesMessage() { TargetClass = EAssertedTargetClass.Family });
+                    Messenger.Default.Send<RefreshAssertedTreesMessage>(new RefreshAssertedTreesMessage() { TargetClass = EAssertedTargetClass.Families });
                     break;
                 // Unlike Event and Family, this branch sends no RefreshAssertedTreesMessage.
-                case EAssertedTargetClass.Group:
+                case EAssertedTargetClass.Groups:
                     foreach (AssertedTargetModelVM atm in CurrentDocumentVM.Groups.Reverse())
                     {
                         Int32 sgCnt = atm.SubGroups.Count;

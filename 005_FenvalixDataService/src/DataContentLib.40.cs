@@ -64,7 +64,7 @@ namespace Fenvalix.DataService
         /// </summary>
         /// <param name="subjectId"></param>
         /// <returns></returns>
-        internal Fenvalix.Models.SUBJECT GetSubject(long? subjectId, int SubjectType)
+        internal Fenvalix.Models.SUBJECT GetSubject(long? subjectId, int SubjectType = 0)
         {
             Fenvalix.Models.SUBJECT subject = new Fenvalix.Models.SUBJECT()
             {

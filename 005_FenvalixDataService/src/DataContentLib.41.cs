@@ -61,7 +61,7 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send<UserMessage>(new UserMessage() { Message = "" });
                         DataSvc.DialogService().ShowInfoMessage("The research project was not saved.", "Project Save Failure");
-                        LogUtil.Log("DataService: Project Save apparently aborted.", ELogPriority.LOGINFO);
+                        LogUtil.Log("DataService: Project Save apparently aborted.", ELogPriority.Information);
                     }
                     else
                     {
@@ -70,7 +70,7 @@ namespace Fenvalix.DataService
                             Messenger.Default.Send<UserMessage>(new UserMessage() { Message = "Research Project Saved" });
                             if (needToReopenTransaction)
                                 DataSvc.GetDataAccess().CloseTransaction(true); // Commit
-                            LogUtil.Log("DataService: Project Save Committed", ELogPriority.LOGINFO);
+                            LogUtil.Log("DataService: Project Save Committed", ELogPriority.Information);
                         }
                         else
                         {
@@ -83,7 +83,7 @@ namespace Fenvalix.DataService
                             if (!needToReopenTransaction)
                                 DataSvc.GetDataAccess().BeginTransaction();
                             DataSvc.DialogService().ShowInfoMessage("The research project was not saved, and any items changed in the database were restored.", "Project Save Failure");
-                            LogUtil.Log("DataService: Project Save Rolled back.", ELogPriority.LOGINFO);
+                            LogUtil.Log("DataService: Project Save Rolled back.", ELogPriority.Information);
                         }
                     }
                     // The flag is reset so that a failure caught outside a save is not mistaken
@@ -93,7 +93,7 @@ namespace Fenvalix.DataService
                 else
                 {
                     Messenger.Default.Send<UserMessage>(new UserMessage() { Message = "" });
-                    LogUtil.Log("DataService.SaveCurrentResearchProject: CurrentResearchProject was null.", ELogPriority.LOGWARNING);
+                    LogUtil.Log("DataService.SaveCurrentResearchProject: CurrentResearchProject was null.", ELogPriority.Warning);
                 }
 
             }
@@ -717,7 +717,7 @@ namespace Fenvalix.DataService
 
             // This returns null when the database is not ready, as it does for a null objective or
             // a duplicate, so a null result does not tell the caller which case happened.
-            LogUtil.Log("DataService.LinkExistingTargetObj: Database not available. ", DataSvc.GetDbPath(), ELogPriority.LOGWARNING);
+            LogUtil.Log("DataService.LinkExistingTargetObj: Database not available. ", DataSvc.GetDbPath(), ELogPriority.Warning);
             return null;
         }
 

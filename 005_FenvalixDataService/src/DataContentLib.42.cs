@@ -314,9 +314,9 @@ namespace Fenvalix.DataService
                     modelLink.ToolTipText = tooltipText.ToString();
                     break;
 
-                case EResearchTargetType.Vessel:
-                    subject = DataSvc.GetSubject(modelLink.TARGETID, (int)ESubjectType.Vessel);
-                    modelLink.LinkTitle = DataSvc.BuildFullName(subject.Name1, subject.Name2, subject.Name3, subject.Name4, ESubjectType.Vessel);
+                case EResearchTargetType.Ship:
+                    subject = DataSvc.GetSubject(modelLink.TARGETID, (int)ESubjectType.Ship);
+                    modelLink.LinkTitle = DataSvc.BuildFullName(subject.Name1, subject.Name2, subject.Name3, subject.Name4, ESubjectType.Ship);
                     tooltipText = new System.Text.StringBuilder(modelLink.LinkTitle);
                     if (!String.IsNullOrEmpty(subject.Name2))
                     {
@@ -342,16 +342,16 @@ namespace Fenvalix.DataService
                         tooltipText.Append("Closed: ");
                         tooltipText.Append(subject.EVENT2DATE);
                     }
-                    modelLink.LinkTitle = DataSvc.BuildFullName(subject.Name1, subject.Name2, subject.Name3, subject.Name4, ESubjectType.Vessel);
+                    modelLink.LinkTitle = DataSvc.BuildFullName(subject.Name1, subject.Name2, subject.Name3, subject.Name4, ESubjectType.Ship);
                     modelLink.LinkAltID = subject.ALTERNATEID;
                     modelLink.AltField1 = subject.ALTFIELD1;
                     modelLink.AltField2 = subject.ALTFIELD2;
                     modelLink.ToolTipText = tooltipText.ToString();
                     break;
 
-                case EResearchTargetType.Possession:
-                    subject = DataSvc.GetSubject(modelLink.TARGETID, (int)ESubjectType.Possession);
-                    modelLink.LinkTitle = DataSvc.BuildFullName(subject.Name1, subject.Name2, subject.Name3, subject.Name4, ESubjectType.Possession);
+                case EResearchTargetType.Artifact:
+                    subject = DataSvc.GetSubject(modelLink.TARGETID, (int)ESubjectType.Artifact);
+                    modelLink.LinkTitle = DataSvc.BuildFullName(subject.Name1, subject.Name2, subject.Name3, subject.Name4, ESubjectType.Artifact);
                     tooltipText = new System.Text.StringBuilder(modelLink.LinkTitle);
                     if (!String.IsNullOrEmpty(subject.Name2))
                     {
@@ -387,7 +387,7 @@ namespace Fenvalix.DataService
                         tooltipText.Append("Lost/Disposed: ");
                         tooltipText.Append(subject.EVENT2DATE);
                     }
-                    modelLink.LinkTitle = DataSvc.BuildFullName(subject.Name1, subject.Name2, subject.Name3, subject.Name4, ESubjectType.Possession);
+                    modelLink.LinkTitle = DataSvc.BuildFullName(subject.Name1, subject.Name2, subject.Name3, subject.Name4, ESubjectType.Artifact);
                     modelLink.LinkAltID = subject.ALTERNATEID;
                     modelLink.AltField1 = subject.ALTFIELD1;
                     modelLink.AltField2 = subject.ALTFIELD2;

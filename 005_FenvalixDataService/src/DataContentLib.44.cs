@@ -15,7 +15,7 @@ namespace Fenvalix.DataService
         /// repository, or objective rows for a research target. Returns null for any other editor
         /// context and an empty list when nothing matches.
         /// </summary>
-        public List<TaskPanelRecord> GetTaskPanelData(long recordID, EEditorContext editorContext, EResearchTargetType targetType)
+        public List<TaskPanelRecord> GetTaskPanelData(long recordID, EEditorContext editorContext, EResearchTargetType targetType = EResearchTargetType.Unspecified)
         {
             List<TaskPanelRecord> rRecords = new List<TaskPanelRecord>();
 

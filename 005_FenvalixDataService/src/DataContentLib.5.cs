@@ -75,7 +75,7 @@ namespace Fenvalix.DataService
             // For now, treat as a failure...
             Messenger.Default.Send(new UserMessage() { Message = "" });   // Clear the activity message
             DataSvc.DialogService().ShowInfoMessage(@"The document was not saved.", @"Document Save Failure");
-            LogUtil.Log("DataService: Document Save apparently aborted.", ELogPriority.eMinimal);
+            LogUtil.Log("DataService: Document Save apparently aborted.", ELogPriority.Information);
           }
           else
           {
@@ -85,7 +85,7 @@ namespace Fenvalix.DataService
             {
               Messenger.Default.Send(new UserMessage() { Message = "Document Saved" });   // Tell the app the save is done
               DataSvc.GetDataAccess().CloseTransaction(true);   // commit document save transaction
-              LogUtil.Log("DataService: Document Save Committed", ELogPriority.eMinimal);
+              LogUtil.Log("DataService: Document Save Committed", ELogPriority.Information);
               // This runs after the commit, so the tracking-table writes are outside the document
               // transaction and a failure here cannot undo the saved document.
               UpdateAlternateTargetLinks(CurrentDocumentVM);
@@ -98,7 +98,7 @@ namespace Fenvalix.DataService
             Messenger.Default.Send(new UserMessage() { Message = "" });   // Clear the activity message
             DataSvc.GetDataAccess().CloseTransaction(false);   // roll back document save transaction
             DataSvc.DialogService().ShowInfoMessage("The document was not saved, and any items changed in the database were restored.", @"Document Save Failure");
-            LogUtil.Log("DataService: Document Save Rolled back.", ELogPriority.eMinimal);
+            LogUtil.Log("DataService: Document Save Rolled back.", ELogPriority.Information);
             // Clearing the flag lets a later save begin from a fresh state.
             SaveFenvalixDBTransaction = null;
           }
@@ -106,7 +106,7 @@ namespace Fenvalix.DataService
         else
         {
           Messenger.Default.Send(new UserMessage() { Message = "" });   // Clear the activity message
-          LogUtil.Log("DataService.SaveCurrentDocument: CurrentDocument was null.", ELogPriority.eNormal);
+          LogUtil.Log("DataService.SaveCurrentDocument: CurrentDocument was null.", ELogPriority.Information);
         }
       }
       catch (Exception ex)
@@ -173,7 +173,7 @@ namespace Fenvalix.DataService
         if (!SaveFenvalixDBTransaction.HasValue)
         {
           DataSvc.DialogService().ShowInfoMessage(@"The document was not deleted.", @"Document Deletion Failure");
-          LogUtil.Log("DataService: Document Deletion apparently aborted.", ELogPriority.eMinimal);
+          LogUtil.Log("DataService: Document Deletion apparently aborted.", ELogPriority.Information);
           Messenger.Default.Send(new UserMessage() { Message = "" });
         }
         else
@@ -182,14 +182,14 @@ namespace Fenvalix.DataService
           {
             DataSvc.GetDataAccess().CloseTransaction(true);   // commit document delete transaction
             Messenger.Default.Send(new UserMessage() { Message = "Document deleted." });   // Tell the app the delete is done
-            LogUtil.Log("DataService: Document Deletion Committed", ELogPriority.eMinimal);
+            LogUtil.Log("DataService: Document Deletion Committed", ELogPriority.Information);
           }
           else
           {
             // Rolled back somewhere, so recording an error message?
             DataSvc.GetDataAccess().CloseTransaction(false);   // roll back document delete transaction
             DataSvc.DialogService().ShowInfoMessage("The document was not deleted, and any items changed in the database were restored.", @"Document Deletion Failure");
-            LogUtil.Log("DataService: Document Deletion Rolled back.", ELogPriority.eMinimal);
+            LogUtil.Log("DataService: Document Deletion Rolled back.", ELogPriority.Information);
             Messenger.Default.Send(new UserMessage() { Message = "" });   // Clear the activity message
           }
         }
@@ -199,7 +199,7 @@ namespace Fenvalix.DataService
       }
       else
       {
-        LogUtil.Log("DataService.DeleteCurrentDocument: Database not available. ", DataSvc.GetDbPath(), ELogPriority.eNormal);
+        LogUtil.Log("DataService.DeleteCurrentDocument: Database not available. ", DataSvc.GetDbPath(), ELogPriority.Information);
         Messenger.Default.Send(new UserMessage() { Message = "" });
       }
     }
@@ -221,7 +221,7 @@ namespace Fenvalix.DataService
       }
       else
       {
-        LogUtil.Log("DataService.LoadCurrentDocument: Database not available. ", DataSvc.GetDbPath(), ELogPriority.eNormal);
+        LogUtil.Log("DataService.LoadCurrentDocument: Database not available. ", DataSvc.GetDbPath(), ELogPriority.Information);
         return null;
       }
     }
@@ -257,7 +257,7 @@ namespace Fenvalix.DataService
         }
         else
         {
-          LogUtil.Log("DataService.LoadCurrentDocument: Database not available. ", DataSvc.GetDbPath(), ELogPriority.eNormal);
+          LogUtil.Log("DataService.LoadCurrentDocument: Database not available. ", DataSvc.GetDbPath(), ELogPriority.Information);
         }
       }
       return null;
@@ -289,7 +289,7 @@ namespace Fenvalix.DataService
       }
       else
       {
-        LogUtil.Log("DataService.CreateNewSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.eNormal);
+        LogUtil.Log("DataService.CreateNewSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.Information);
       }
 
       return newSourceModel;
@@ -304,7 +304,7 @@ namespace Fenvalix.DataService
         // newSourceModel from being null when Tasks is set below.
         SOURCE newSourceModel = CreateNewSourceModel(srcTemplateCode, out DynDataSet sourceContentData);
         // a new SOURCE from a  template may or may not have system info to populate common columns - new source content relational info won't
-        newSourceModel.Tasks = GetTaskPanelData(newSourceModel.SOURCEID, EEditorContext.eSource);
+        newSourceModel.Tasks = GetTaskPanelData(newSourceModel.SOURCEID, EEditorContext.Source);
         // make the view model for SOURCE
         newSourceVM = new SOURCEVM(newSourceModel);
         newSourceVM.SourceContent = sourceContentData;
@@ -313,7 +313,7 @@ namespace Fenvalix.DataService
       }
       else
       {
-        LogUtil.Log("DataService.CreateNewSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.eNormal);
+        LogUtil.Log("DataService.CreateNewSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.Information);
       }
       return newSourceVM;
     }
@@ -327,11 +327,11 @@ namespace Fenvalix.DataService
         newSourceModel = GetSource(sourceID);
         // fill sourceContentData
         FillSourceContent(newSourceModel, sourceContentData);
-        newSourceModel.Tasks = GetTaskPanelData(newSourceModel.SOURCEID, EEditorContext.eSource);
+        newSourceModel.Tasks = GetTaskPanelData(newSourceModel.SOURCEID, EEditorContext.Source);
       }
       else
       {
-        LogUtil.Log("DataService.LoadSource: Database not available. ", ELogPriority.eNormal);
+        LogUtil.Log("DataService.LoadSource: Database not available. ", ELogPriority.Information);
       }
       return newSourceModel;
     }
@@ -350,7 +350,7 @@ namespace Fenvalix.DataService
       }
       else
       {
-        LogUtil.Log("DataService.LoadSource: Database not available. ", ELogPriority.eNormal);
+        LogUtil.Log("DataService.LoadSource: Database not available. ", ELogPriority.Information);
       }
       return newSourceVM;
     }
@@ -365,12 +365,12 @@ namespace Fenvalix.DataService
         }
         else
         {
-          LogUtil.Log("DataService.SaveCurrentSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.eNormal);
+          LogUtil.Log("DataService.SaveCurrentSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.Information);
         }
       }
       else
       { 
-        LogUtil.Log("DataService.SaveCurrentSource: Current Source was null.", ELogPriority.eNormal);
+        LogUtil.Log("DataService.SaveCurrentSource: Current Source was null.", ELogPriority.Information);
       }
     }
     public bool CancelSourceSave()
@@ -408,7 +408,7 @@ namespace Fenvalix.DataService
       }
       else
       {
-        LogUtil.Log("DataService.DeleteCurrentSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.eNormal);
+        LogUtil.Log("DataService.DeleteCurrentSource: Database not available. ", DataSvc.GetDbPath(), ELogPriority.Information);
       }
     }
 
@@ -562,10 +562,10 @@ namespace Fenvalix.DataService
 
       switch (stype)
       {
-        case ESortType.eNoSort:
+        case ESortType.NoSort:
           val = "";
           break;
-        case ESortType.eDateSort:
+        case ESortType.DateSort:
           val = GetSortDate(value);
           break;
         case ESortType.eStringSort:
@@ -587,19 +587,19 @@ namespace Fenvalix.DataService
       object obj = null;
       switch (valueType)
       {
-        case EInfoValueType.eText:
-        case EInfoValueType.eMemo:
+        case EInfoValueType.String:
+        case EInfoValueType.Memo:
         case EInfoValueType.eLongText:
         case EInfoValueType.ePhone:
         case EInfoValueType.eEmail:
           obj = str ?? string.Empty;
           break;
-        case EInfoValueType.eYesNo:
+        case EInfoValueType.Boolean:
           // Only "0", "F", or an empty string give false. Null and any other text, such as "no",
           // give true.
           obj = str != null && (str.Equals("0") || str.Equals("") || str.Equals("F")) ? false : true;
           break;
-        case EInfoValueType.eDate:
+        case EInfoValueType.Date:
           // A null or unparseable date string throws here. RoundtripKind keeps the DateTimeKind
           // shown in the text, such as a trailing Z for UTC.
           obj = DateTime.Parse(str, null, System.Globalization.DateTimeStyles.RoundtripKind);
@@ -617,15 +617,15 @@ namespace Fenvalix.DataService
       {
         switch (valueType)
         {
-          case EInfoValueType.eText:
-          case EInfoValueType.eMemo:
+          case EInfoValueType.String:
+          case EInfoValueType.Memo:
           case EInfoValueType.eLongText:
           case EInfoValueType.ePhone:
           case EInfoValueType.eEmail:
             // Text values are trimmed on the way out but not on the way in through TextToObject.
             value = valueObject.ToString().Trim();
             break;
-          case EInfoValueType.eYesNo:
+          case EInfoValueType.Boolean:
             // allow the "string <-> object" conversion to be called repeatedly (on text features etc)
             if (valueObject.GetType() == typeof(string))
             {
@@ -646,7 +646,7 @@ namespace Fenvalix.DataService
               value = (bool)valueObject == true ? "1" : "0";
             }
             break;
-          case EInfoValueType.eDate:
+          case EInfoValueType.Date:
             // This uses the current culture's default format, which does not match the round-trip
             // format that TextToObject expects.
             value = ((DateTime)valueObject).ToString();

@@ -110,7 +110,7 @@ namespace Fenvalix.DataService
         if (!doc.EVENTTYPECODE.HasValue)
           doc.EVENTTYPECODE = this._TemplateLib.GetTemplateVM().EVENTTYPECODE;
         doc.CUSTOMCOLUMNS = "";
-        doc.Tasks = this.GetTaskPanelData(doc.DocumentID, EEditorContext.DETAIL, EResearchTargetType.NA);
+        doc.Tasks = this.GetTaskPanelData(doc.DocumentID, EEditorContext.DETAIL, EResearchTargetType.Unspecified);
         this.NewCommonContent(doc, commonContent);
       }
       else
@@ -267,7 +267,7 @@ namespace Fenvalix.DataService
         doc.DISPLAYONEDIT = displayOnEditId;
         this.FillDocEvents(doc);
         this.FillDocFamilies(doc);
-        doc.Tasks = this.GetTaskPanelData(doc.DocumentID, EEditorContext.DETAIL, EResearchTargetType.NA);
+        doc.Tasks = this.GetTaskPanelData(doc.DocumentID, EEditorContext.DETAIL, EResearchTargetType.Unspecified);
       }
       DocumentDataModelVM documentModel = new DocumentDataModelVM(doc)
       {

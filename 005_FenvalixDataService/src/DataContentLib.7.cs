@@ -438,7 +438,7 @@ namespace Fenvalix.DataService
 
             if (doc == null)
             {
-                LogUtil.Log("Document Record not available", ELogPriority.DEBUG);
+                LogUtil.Log("Document Record not available", ELogPriority.Information);
             }
 
             DataSvc.GetDataAccess().UpdateRecord<FenvalixDataAccess.DOCUMENT>(doc);

@@ -10,46 +10,46 @@ namespace Fenvalix.DataService
         /// <summary>
         /// Copies one person record into the editable view. The target and the record must both be
         /// non-null, otherwise nothing is copied and an error is logged. Every text column goes
-        /// through ObjectToText as EInfoValueType.Text, including dates and coordinates.
+        /// through ObjectToText as EInfoValueType.String, including dates and coordinates.
         /// </summary>
         private void UnloadSubjectContent(DocumentSubjectModelVM subjDocModelVM, dynamic detailRec)
         {
             if (subjDocModelVM != null && subjDocModelVM.Subject != null && detailRec != null)
             {
-                subjDocModelVM.Subject.ALTERNATEID = ObjectToText(detailRec["ALTERNATEID"], EInfoValueType.Text);
-                subjDocModelVM.Subject.NAME = ObjectToText(detailRec["NAME"], EInfoValueType.Text);
-                subjDocModelVM.ACTUALNAME = ObjectToText(detailRec["ACTUALNAME"], EInfoValueType.Text);
-                subjDocModelVM.Subject.Name1 = ObjectToText(detailRec["Name1"], EInfoValueType.Text);
-                subjDocModelVM.Subject.Name2 = ObjectToText(detailRec["Name2"], EInfoValueType.Text);
-                subjDocModelVM.Subject.Name3 = ObjectToText(detailRec["Name3"], EInfoValueType.Text);
-                subjDocModelVM.Subject.Name4 = ObjectToText(detailRec["Name4"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ALIAS = ObjectToText(detailRec["ALIAS"], EInfoValueType.Text);
-                subjDocModelVM.Subject.NICKNAME = ObjectToText(detailRec["NICKNAME"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ALTFIELD1 = ObjectToText(detailRec["ALTFIELD1"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ALTFIELD2 = ObjectToText(detailRec["ALTFIELD2"], EInfoValueType.Text);
-                subjDocModelVM.Subject.EVENT1DATE = ObjectToText(detailRec["EVENT1DATE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.EVENT1LOCATION = ObjectToText(detailRec["EVENT1LOCATION"], EInfoValueType.Text);
-                subjDocModelVM.Subject.EVENT2DATE = ObjectToText(detailRec["EVENT2DATE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.EVENT2LOCATION = ObjectToText(detailRec["EVENT2LOCATION"], EInfoValueType.Text);
-                subjDocModelVM.Subject.EVENT3DATE = ObjectToText(detailRec["EVENT3DATE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.EVENT3LOCATION = ObjectToText(detailRec["EVENT3LOCATION"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ADM0PLACE = ObjectToText(detailRec["ADM0PLACE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ADM1PLACE = ObjectToText(detailRec["ADM1PLACE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ADM2PLACE = ObjectToText(detailRec["ADM2PLACE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ADM3PLACE = ObjectToText(detailRec["ADM3PLACE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ADM4PLACE = ObjectToText(detailRec["ADM4PLACE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ADM5PLACE = ObjectToText(detailRec["ADM5PLACE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.PLACELATITUDE = ObjectToText(detailRec["PLACELATITUDE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.PLACELONGITUDE = ObjectToText(detailRec["PLACELONGITUDE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.OTHERSURNAMES = ObjectToText(detailRec["OTHERSURNAMES"], EInfoValueType.Text);
-                subjDocModelVM.Subject.DESCRIPTION = ObjectToText(detailRec["DESCRIPTION"], EInfoValueType.Text);
-                subjDocModelVM.Subject.EXTRA1 = ObjectToText(detailRec["EXTRA1"], EInfoValueType.Text);
-                subjDocModelVM.Subject.EXTRA2 = ObjectToText(detailRec["EXTRA2"], EInfoValueType.Text);
-                subjDocModelVM.Subject.EXTRA3 = ObjectToText(detailRec["EXTRA3"], EInfoValueType.Text);
-                subjDocModelVM.Subject.ENTITYTYPE = ObjectToText(detailRec["ENTITYTYPE"], EInfoValueType.Text);
-                subjDocModelVM.Subject.MARRIEDNAMES = ObjectToText(detailRec["MARRIEDNAMES"], EInfoValueType.Text);
+                subjDocModelVM.Subject.ALTERNATEID = ObjectToText(detailRec["ALTERNATEID"], EInfoValueType.String);
+                subjDocModelVM.Subject.NAME = ObjectToText(detailRec["NAME"], EInfoValueType.String);
+                subjDocModelVM.ACTUALNAME = ObjectToText(detailRec["ACTUALNAME"], EInfoValueType.String);
+                subjDocModelVM.Subject.Name1 = ObjectToText(detailRec["Name1"], EInfoValueType.String);
+                subjDocModelVM.Subject.Name2 = ObjectToText(detailRec["Name2"], EInfoValueType.String);
+                subjDocModelVM.Subject.Name3 = ObjectToText(detailRec["Name3"], EInfoValueType.String);
+                subjDocModelVM.Subject.Name4 = ObjectToText(detailRec["Name4"], EInfoValueType.String);
+                subjDocModelVM.Subject.ALIAS = ObjectToText(detailRec["ALIAS"], EInfoValueType.String);
+                subjDocModelVM.Subject.NICKNAME = ObjectToText(detailRec["NICKNAME"], EInfoValueType.String);
+                subjDocModelVM.Subject.ALTFIELD1 = ObjectToText(detailRec["ALTFIELD1"], EInfoValueType.String);
+                subjDocModelVM.Subject.ALTFIELD2 = ObjectToText(detailRec["ALTFIELD2"], EInfoValueType.String);
+                subjDocModelVM.Subject.EVENT1DATE = ObjectToText(detailRec["EVENT1DATE"], EInfoValueType.String);
+                subjDocModelVM.Subject.EVENT1LOCATION = ObjectToText(detailRec["EVENT1LOCATION"], EInfoValueType.String);
+                subjDocModelVM.Subject.EVENT2DATE = ObjectToText(detailRec["EVENT2DATE"], EInfoValueType.String);
+                subjDocModelVM.Subject.EVENT2LOCATION = ObjectToText(detailRec["EVENT2LOCATION"], EInfoValueType.String);
+                subjDocModelVM.Subject.EVENT3DATE = ObjectToText(detailRec["EVENT3DATE"], EInfoValueType.String);
+                subjDocModelVM.Subject.EVENT3LOCATION = ObjectToText(detailRec["EVENT3LOCATION"], EInfoValueType.String);
+                subjDocModelVM.Subject.ADM0PLACE = ObjectToText(detailRec["ADM0PLACE"], EInfoValueType.String);
+                subjDocModelVM.Subject.ADM1PLACE = ObjectToText(detailRec["ADM1PLACE"], EInfoValueType.String);
+                subjDocModelVM.Subject.ADM2PLACE = ObjectToText(detailRec["ADM2PLACE"], EInfoValueType.String);
+                subjDocModelVM.Subject.ADM3PLACE = ObjectToText(detailRec["ADM3PLACE"], EInfoValueType.String);
+                subjDocModelVM.Subject.ADM4PLACE = ObjectToText(detailRec["ADM4PLACE"], EInfoValueType.String);
+                subjDocModelVM.Subject.ADM5PLACE = ObjectToText(detailRec["ADM5PLACE"], EInfoValueType.String);
+                subjDocModelVM.Subject.PLACELATITUDE = ObjectToText(detailRec["PLACELATITUDE"], EInfoValueType.String);
+                subjDocModelVM.Subject.PLACELONGITUDE = ObjectToText(detailRec["PLACELONGITUDE"], EInfoValueType.String);
+                subjDocModelVM.Subject.OTHERSURNAMES = ObjectToText(detailRec["OTHERSURNAMES"], EInfoValueType.String);
+                subjDocModelVM.Subject.DESCRIPTION = ObjectToText(detailRec["DESCRIPTION"], EInfoValueType.String);
+                subjDocModelVM.Subject.EXTRA1 = ObjectToText(detailRec["EXTRA1"], EInfoValueType.String);
+                subjDocModelVM.Subject.EXTRA2 = ObjectToText(detailRec["EXTRA2"], EInfoValueType.String);
+                subjDocModelVM.Subject.EXTRA3 = ObjectToText(detailRec["EXTRA3"], EInfoValueType.String);
+                subjDocModelVM.Subject.ENTITYTYPE = ObjectToText(detailRec["ENTITYTYPE"], EInfoValueType.String);
+                subjDocModelVM.Subject.MARRIEDNAMES = ObjectToText(detailRec["MARRIEDNAMES"], EInfoValueType.String);
 
-                subjDocModelVM.Subject.SEX = ObjectToText(detailRec["SEX"], EInfoValueType.Text);
+                subjDocModelVM.Subject.SEX = ObjectToText(detailRec["SEX"], EInfoValueType.String);
                 if (!String.IsNullOrEmpty(subjDocModelVM.Subject.SEX))
                 {
                     // Only the first character decides the mapping, so a full word such as
@@ -75,7 +75,7 @@ namespace Fenvalix.DataService
                 // ISLIVING value throws here. In that case the fields above are already filled in
                 // and REMARKS is not.
                 subjDocModelVM.Subject.ISLIVING = (bool)detailRec["ISLIVING"];
-                subjDocModelVM.Subject.REMARKS = ObjectToText(detailRec["REMARKS"], EInfoValueType.Text);
+                subjDocModelVM.Subject.REMARKS = ObjectToText(detailRec["REMARKS"], EInfoValueType.String);
             }
             else
             {

@@ -91,8 +91,8 @@ namespace Fenvalix.DataService
             UseGedcomModifiers = initForGEDCOM;
             if (initForGEDCOM)
             {
-                ModifierFormat =    EDateNameFormat.Abbreviation;
-                MonthNameFormat =   EDateNameFormat.Abbreviation; ;
+                ModifierFormat =    EDateNameFormat.Abbreviated;
+                MonthNameFormat =   EDateNameFormat.Abbreviated; ;
                 CapsForMonth =      ECapsUseage.AllCaps;
                 CapsForModifiers =  ECapsUseage.AllCaps;
                 StoredFormat = FormatDate(ModifierFormat, MonthNameFormat, CapsForMonth, CapsForModifiers);
@@ -197,7 +197,7 @@ namespace Fenvalix.DataService
 
         public string GetGEDCOMText()
         {
-            return FormatDate(EDateNameFormat.Abbreviation, EDateNameFormat.Abbreviation, ECapsUseage.AllCaps, ECapsUseage.AllCaps);
+            return FormatDate(EDateNameFormat.Abbreviated, EDateNameFormat.Abbreviated, ECapsUseage.AllCaps, ECapsUseage.AllCaps);
         }
         #region Date Parsing
 
@@ -210,15 +210,15 @@ namespace Fenvalix.DataService
             this.Dates.Clear();
             this.Dates.Add(new DateModelVM(new DateModel()));
             this.Dates.Add(new DateModelVM(new DateModel()));
-            this.DateType = EDateType.Unknown;
+            this.DateType = EDateType.dtUnknown;
             this.Text = "";
             // All-zero sort and start codes with a 99999999 end mean an unparsed date matches any
             // range.
             this.SortDate = "00000000";
             this.StartingMatchDate = "00000000";
             this.EndingMatchDate = "99999999";
-            this.Qualifier = EDateModifier.None;
-            this.Modifier = EDateModifier.None;
+            this.Qualifier = EDateModifier.dmNone;
+            this.Modifier = EDateModifier.dmNone;
             dateParts.Clear();
             PartTypes.Clear();
             PartValues.Clear();
@@ -270,7 +270,7 @@ namespace Fenvalix.DataService
         private void Parse(string aDate)
         {
             string theDate;
-            EDateModifier eOtherModifier = EDateModifier.None;
+            EDateModifier eOtherModifier = EDateModifier.dmNone;
             string prefixPhrase = "";
             Clear();
             DateSource = EDateSource.None;
@@ -296,33 +296,33 @@ namespace Fenvalix.DataService
             // no date codes are computed.
             if(ClzDateResources.IsPrefixPhrase(theDate, ref eOtherModifier, ref prefixPhrase))
             {
-                DateType = EDateType.Phrase;
+                DateType = EDateType.dtPhrase;
                 Modifier = eOtherModifier;
                 return;
             }
             if(theDate.IndexOf("@#DGREGORIAN@") >= 0)
             {
-                this.Calendar = EDateCalendar.Gregorian;
+                this.Calendar = EDateCalendar.dcGregorian;
                 theDate = theDate.Replace("@#DGREGORIAN@", "").Trim();
             }
             else if (theDate.IndexOf("@#DJULIAN@") >= 0)
             {
-                this.Calendar = EDateCalendar.Julien;
+                this.Calendar = EDateCalendar.dcJulian;
                 theDate = theDate.Replace("@#DJULIAN@", "").Trim();
             }
             else if (theDate.IndexOf("@#DHEBREW@") >= 0)
             {
-                this.Calendar = EDateCalendar.Hebrew;
+                this.Calendar = EDateCalendar.dcHebrew;
                 theDate = theDate.Replace("@#DHEBREW@", "").Trim();
             }
             else if (theDate.IndexOf("@#DFRENCH R@") >= 0)
             {
-                this.Calendar = EDateCalendar.French;
+                this.Calendar = EDateCalendar.dcFrench;
                 theDate = theDate.Replace("@#DFRENCH R@", "").Trim();
             }
             else
             {
-                this.Calendar = EDateCalendar.Gregorian;
+                this.Calendar = EDateCalendar.dcGregorian;
             }
             
             // StripQuestion only sets Qualifier; the "?" characters are removed here, after it has
@@ -385,7 +385,7 @@ namespace Fenvalix.DataService
                 EDateLanguage language = EDateLanguage.English_US;
                 if (SepIndex < 0)
                 {
-                    EDateModifier eModifier = EDateModifier.None;
+                    EDateModifier eModifier = EDateModifier.dmNone;
                     if (ClzDateResources.IsDigitsOnly(element))
                     { 
                         if (EndDDIndex < 0)
@@ -412,12 +412,12 @@ namespace Fenvalix.DataService
                         PartTypes[i] = DatePartType.MonthName;
                         PartValues[i] = intvalue;
                     }
-                    else if ((ClzDateResources.IsModifier(element, EDateModifier.ABT, ref eModifier)) ||
-                              ClzDateResources.IsModifier(element, EDateModifier.BET, ref eModifier) ||
+                    else if ((ClzDateResources.IsModifier(element, EDateModifier.dmAbout, ref eModifier)) ||
+                              ClzDateResources.IsModifier(element, EDateModifier.dmBetween, ref eModifier) ||
                               ClzDateResources.IsModifier(element, EDateModifier.BTW, ref eModifier) ||
-                              ClzDateResources.IsModifier(element, EDateModifier.CIR, ref eModifier) ||
-                              ClzDateResources.IsModifier(element, EDateModifier.BEF, ref eModifier) ||
-                              ClzDateResources.IsModifier(element, EDateModifier.Est, ref eModifier))    //modifier
+                              ClzDateResources.IsModifier(element, EDateModifier.dmCirca, ref eModifier) ||
+                              ClzDateResources.IsModifier(element, EDateModifier.dmBefore, ref eModifier) ||
+                              ClzDateResources.IsModifier(element, EDateModifier.dmEstimated, ref eModifier))    //modifier
                         {
                             Phrase = true;
                             this.Modifier = eModifier;
@@ -425,20 +425,20 @@ namespace Fenvalix.DataService
                             // BET, BTW, CIR, BEF and EST are tested in this branch.
                             switch (eModifier)
                             {
-                                case EDateModifier.BEF:
-                                case EDateModifier.Est:
+                                case EDateModifier.dmBefore:
+                                case EDateModifier.dmEstimated:
                                     this.DateType = EDateType.Range_Fuzzy;
                                     break;
-                                case EDateModifier.TO:
-                                case EDateModifier.AFT:
-                                case EDateModifier.OR:
+                                case EDateModifier.dmTo:
+                                case EDateModifier.dmAfter:
+                                case EDateModifier.dmOr:
                                     this.DateType = EDateType.Range_Fuzzy;
                                     break;
-                                case EDateModifier.CIR:
-                                case EDateModifier.ABT:
+                                case EDateModifier.dmCirca:
+                                case EDateModifier.dmAbout:
                                     this.DateType = EDateType.Range_Strict;
                                     break;
-                                case EDateModifier.BET:
+                                case EDateModifier.dmBetween:
                                 case EDateModifier.BTW:
                                     this.DateType = EDateType.Range_Strict;
                                     break;
@@ -446,26 +446,26 @@ namespace Fenvalix.DataService
                             PartTypes[i] = DatePartType.Modifier;
                             PartValues[i] = (int)eModifier;
                         }
-                    else if ((ClzDateResources.IsModifier(element, EDateModifier.AND, ref eModifier)) ||
-                              ClzDateResources.IsModifier(element, EDateModifier.HYPHEN, ref eModifier) ||
+                    else if ((ClzDateResources.IsModifier(element, EDateModifier.dmAnd, ref eModifier)) ||
+                              ClzDateResources.IsModifier(element, EDateModifier.dmHyphen, ref eModifier) ||
                               ClzDateResources.IsModifier(element, EDateModifier.MAR, ref eModifier) ||
-                              ClzDateResources.IsModifier(element, EDateModifier.TO, ref eModifier) ||
-                              ClzDateResources.IsModifier(element, EDateModifier.OR, ref eModifier))    //separator
+                              ClzDateResources.IsModifier(element, EDateModifier.dmTo, ref eModifier) ||
+                              ClzDateResources.IsModifier(element, EDateModifier.dmOr, ref eModifier))    //separator
                     {
                         // A separator sets Modifier only when no leading modifier was seen, so
                         // "BEF 1820 TO 1830" keeps BEF until the TO/OR handling rewrites it to
                         // AFT.
-                        if (this.Modifier == EDateModifier.None)
+                        if (this.Modifier == EDateModifier.dmNone)
                             this.Modifier = eModifier;
                         SepIndex = i;
                         Phrase = true;
                         switch (eModifier)
                         {
-                            case EDateModifier.TO:
-                            case EDateModifier.OR:
+                            case EDateModifier.dmTo:
+                            case EDateModifier.dmOr:
                                 this.DateType = EDateType.Range_Fuzzy;
-                                if (this.Modifier == EDateModifier.BEF)
-                                    this.Modifier = EDateModifier.AFT;
+                                if (this.Modifier == EDateModifier.dmBefore)
+                                    this.Modifier = EDateModifier.dmAfter;
                                 else if (this.Modifier == EDateModifier.BTW)
                                 {
                                     LogUtil.Log("Contradicting date formats used:  Between X TO Y", ELogPriority.Warning);
@@ -475,40 +475,40 @@ namespace Fenvalix.DataService
                             case EDateModifier.MAR:
                                 this.DateType = EDateType.Either;
                                 break;
-                            case EDateModifier.AND:
+                            case EDateModifier.dmAnd:
                                 this.DateType = EDateType.Range_Strict;
                                 if (this.Modifier == EDateModifier.BTW)
                                     this.DateType = EDateType.Range_Strict;
-                                else if(this.Modifier == EDateModifier.AND)
+                                else if(this.Modifier == EDateModifier.dmAnd)
                                 {
                                     LogUtil.Log("Questionable date format,  X AND Y", ELogPriority.Warning);
                                     DateType = EDateType.Undetermined;                                    
                                 }
                                 break;
-                            case EDateModifier.HYPHEN:
+                            case EDateModifier.dmHyphen:
                                 // A hyphen is rewritten in dateParts into the word that matches
                                 // the leading modifier: BEF becomes TO (as AFT … TO) and BTW
                                 // becomes AND. A bare hyphen range becomes AFT when digits came
                                 // first, otherwise TO.
-                                if (this.Modifier == EDateModifier.BEF)
+                                if (this.Modifier == EDateModifier.dmBefore)
                                 {
                                     this.dateParts[i] = "TO";
-                                    this.Modifier = EDateModifier.AFT;
-                                    eModifier = EDateModifier.TO;
+                                    this.Modifier = EDateModifier.dmAfter;
+                                    eModifier = EDateModifier.dmTo;
                                     this.DateType = EDateType.Range_Fuzzy;
                                 } 
                                 else if (this.Modifier == EDateModifier.BTW)
                                 {
                                     this.dateParts[i] = "AND";
-                                    eModifier = EDateModifier.AND;
+                                    eModifier = EDateModifier.dmAnd;
                                     this.DateType = EDateType.Range_Strict;
                                 }
-                                else if (this.Modifier == EDateModifier.HYPHEN)
+                                else if (this.Modifier == EDateModifier.dmHyphen)
                                 {
                                     if (EndDDIndex >= 0)
-                                        this.Modifier = EDateModifier.AFT;
+                                        this.Modifier = EDateModifier.dmAfter;
                                     else
-                                        this.Modifier = EDateModifier.TO;
+                                        this.Modifier = EDateModifier.dmTo;
                                     this.dateParts[i] = "TO";
                                     eModifier = this.Modifier;
                                     this.DateType = EDateType.Range_Fuzzy;
@@ -568,8 +568,8 @@ namespace Fenvalix.DataService
                             EndMMIndex = -1;
                             StartDDIndex = -1;
                             SepIndex = -1;
-                            Modifier = EDateModifier.None;
-                            Qualifier = EDateModifier.None;
+                            Modifier = EDateModifier.dmNone;
+                            Qualifier = EDateModifier.dmNone;
                             Phrase = false;
                             this.DateType = EDateType.Undetermined;
                         }
@@ -577,7 +577,7 @@ namespace Fenvalix.DataService
                 }
                 else  //SepIndex >= 0
                 {
-                    EDateModifier eModifier = EDateModifier.None;
+                    EDateModifier eModifier = EDateModifier.dmNone;
                     if (ClzDateResources.IsDigitsOnly(element))
                     {
                         if (EndMMIndex < 0)
@@ -632,7 +632,7 @@ namespace Fenvalix.DataService
                         {
                             EndMMIndex = -1;
                             StartDDIndex = -1;
-                            Qualifier = EDateModifier.None;
+                            Qualifier = EDateModifier.dmNone;
                             this.DateType = EDateType.Undetermined;
                         }
                     }
@@ -646,10 +646,10 @@ namespace Fenvalix.DataService
             // single index is moved into the slot the span calculation below reads for that side.
             switch (Modifier)
             {
-                case EDateModifier.TO:
-                case EDateModifier.OR:
-                case EDateModifier.CIR:
-                case EDateModifier.ABT:
+                case EDateModifier.dmTo:
+                case EDateModifier.dmOr:
+                case EDateModifier.dmCirca:
+                case EDateModifier.dmAbout:
                     if (EndMMIndex == -1 && EndDDIndex >= 0)
                     {
                         EndMMIndex = EndDDIndex;
@@ -663,7 +663,7 @@ namespace Fenvalix.DataService
                     break;
                 // A bare "X AND Y" with no BET/BTW is not treated as a range. Trailing numbers and
                 // the second month name are ignored, and the result is Undetermined.
-                case EDateModifier.AND:
+                case EDateModifier.dmAnd:
                     if(EndMMIndex >= 0)
                     {
                         for(int x = EndMMIndex; x < PartTypes.Count-1; x++)
@@ -678,7 +678,7 @@ namespace Fenvalix.DataService
                         PartTypes[StartDDIndex] = DatePartType.Ignore;
                         StartDDIndex = -1;
                     }
-                    Modifier = EDateModifier.None;
+                    Modifier = EDateModifier.dmNone;
                     DateType = EDateType.Undetermined;
                     Phrase = false;
                     break;
@@ -847,13 +847,13 @@ namespace Fenvalix.DataService
             EDateModifier theModifier = Modifier;
             // AND on its own is not shown as a modifier word, and a leftover HYPHEN is shown as
             // AFT.
-            if(theModifier == EDateModifier.AND)
+            if(theModifier == EDateModifier.dmAnd)
             {
-                theModifier = EDateModifier.None;
+                theModifier = EDateModifier.dmNone;
             }
 
-            if (theModifier == EDateModifier.HYPHEN)
-                theModifier = EDateModifier.AFT;
+            if (theModifier == EDateModifier.dmHyphen)
+                theModifier = EDateModifier.dmAfter;
 
             string Qual = "";       // To Format real qualifier instead of modifier
 
@@ -992,7 +992,7 @@ namespace Fenvalix.DataService
 
             switch (this.DateType)
             {
-                case EDateType.Unknown:
+                case EDateType.dtUnknown:
                     theDate = "";
                     break;
                 case EDateType.Undetermined:
@@ -1008,7 +1008,7 @@ namespace Fenvalix.DataService
                 case EDateType.Range_Strict:  // strict range
                     theDate = Qual + " " + Mod + " " + FormDate + " " + Sep + " " + ToDate;
                     break;
-                case EDateType.Phrase:     // text string, invalid or not recognized date
+                case EDateType.dtPhrase:     // text string, invalid or not recognized date
                     theDate = "(" + Text + ")";
                     theDate = theDate.Replace("((", "(");
                     theDate = theDate.Replace("))", ")");
@@ -1143,7 +1143,7 @@ namespace Fenvalix.DataService
 
             // Hebrew dates allow 13 months of up to 30 days. These limits drive both the day/month
             // guessing below and range clamping in CodeDate.
-            if (this.Calendar == EDateCalendar.Hebrew)
+            if (this.Calendar == EDateCalendar.dcHebrew)
             {
                 this.NumMonths = 13;
                 this.MaxDaysInMonth = 30;

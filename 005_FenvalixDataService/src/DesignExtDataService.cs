@@ -119,7 +119,7 @@ namespace Fenvalix.DataService
         /// </summary>
         public EFileInterfaceType GetExternalFileType()
         {
-            return EFileInterfaceType.FenvalixDB;
+            return EFileInterfaceType.Fenvalix;
         }
 
         public bool GetExportOnlyMode()

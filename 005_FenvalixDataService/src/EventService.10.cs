@@ -150,7 +150,7 @@ namespace Fenvalix.DataService
             if (_DocDataVM == null)
             {
                 LogUtil.Log("EventService: Attempt made to build internal list of events without designating DocumentDataModel.",
-                    ELogPriority.DEBUG);
+                    ELogPriority.Information);
                 return VitalEvents;
             }
             _dataService.UpdateDocSubjectsContent(_DocDataVM);
@@ -501,7 +501,7 @@ namespace Fenvalix.DataService
                 if(parentOfPartRec.ExportTypeCode!=10)
                 {
                     /* External Access Action */
-                    LogUtil.Log("External Access: Removing Event Participant found incorrect parent.", ELogPriority.INFO);
+                    LogUtil.Log("External Access: Removing Event Participant found incorrect parent.", ELogPriority.Information);
                     return;
                 }
                     
@@ -736,7 +736,7 @@ namespace Fenvalix.DataService
                         if (placeFormatLink.LEVEL != null && placeFormatLink.LEVEL.Value >= 0 && placeFormatLink.LEVEL.Value < 6)
                         {
                             string placeStr = content.VALUESTRING;
-                            if (content.VALUETYPE != EInfoValueType.TextType)
+                            if (content.VALUETYPE != EInfoValueType.String)
                             {
                                 placeStr = content.VALUE;
                             }

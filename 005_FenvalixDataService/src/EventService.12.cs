@@ -19,7 +19,7 @@ namespace Fenvalix.DataService
         private bool BuildDeathOnVoyageEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent, out AssertedTargetModelVM newEvent)
         {
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             bool HadChanges;
@@ -109,7 +109,7 @@ namespace Fenvalix.DataService
         private bool BuildDeathByBurialEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent, out AssertedTargetModelVM newEvent)
         {
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent == null)
@@ -181,7 +181,7 @@ namespace Fenvalix.DataService
         /// </summary>
         private bool BuildEducationEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent)
         {
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent == null)
@@ -238,7 +238,7 @@ namespace Fenvalix.DataService
         /// </summary>
         private bool BuildGenericEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent)
         {
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent == null)
@@ -282,7 +282,7 @@ namespace Fenvalix.DataService
         /// </summary>
         private bool BuildLandEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent)
         {
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent == null)
@@ -337,7 +337,7 @@ namespace Fenvalix.DataService
         /// </summary>
         private bool BuildTaxEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent)
         {
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent == null)
@@ -377,7 +377,7 @@ namespace Fenvalix.DataService
         private bool BuildNaturalizationEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent, bool UseMainEvent, out AssertedTargetModelVM newEvent)
         {
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent != null)
@@ -447,7 +447,7 @@ namespace Fenvalix.DataService
         private bool BuildImmigrationEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent, bool UseMainEvent, out AssertedTargetModelVM newEvent)
         {
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent != null)
@@ -511,7 +511,7 @@ namespace Fenvalix.DataService
         /// </summary>
         private bool BuildTravelEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent)
         {
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             string TravelDate;
@@ -582,7 +582,7 @@ namespace Fenvalix.DataService
         /// </summary>
         private bool BuildEmigrationEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent)
         {
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent == null)
@@ -636,7 +636,7 @@ namespace Fenvalix.DataService
         private bool BuildMilitaryServiceEvent(DocumentSubjectModelVM docSubj, AssertedTargetModelVM mainEvent, bool UseMainEvent, out AssertedTargetModelVM newEvent)
         {
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Parsona)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent != null)

@@ -24,7 +24,7 @@ namespace Fenvalix.DataService
             // using newEvent.
             newEvent = null;
             //Ensure the subject is a person
-            if (docSubj.Subject.SUBJECTTYPE != (long)SUBJECTTYPE.PERSON)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
 
             if (mainEvent != null)
@@ -233,7 +233,7 @@ namespace Fenvalix.DataService
         {
             newEvent = null;
             //Ensure the subject is a person
-            if (docSubj.Subject.SUBJECTTYPE != (long)SUBJECTTYPE.PERSON)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
 
             if (mainEvent != null)
@@ -375,7 +375,7 @@ namespace Fenvalix.DataService
         {
             newEvent = null;
             //Ensure the subject is a person
-            if (docSubj.Subject.SUBJECTTYPE != (long)SUBJECTTYPE.PERSON)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
 
             if (mainEvent != null)
@@ -517,7 +517,7 @@ namespace Fenvalix.DataService
         {
             newEvent = null;
             //Ensure the subject is a person
-            if (docSubj.Subject.SUBJECTTYPE != (long)SUBJECTTYPE.PERSON)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
 
             ETemplateGroupClass grpClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
@@ -718,7 +718,7 @@ namespace Fenvalix.DataService
         {
             newEvent = null;
             //Ensure the subject is a person
-            if (docSubj.Subject.SUBJECTTYPE != (long)SUBJECTTYPE.PERSON)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
                 return false;
 
             ETemplateGroupClass grpClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;

@@ -571,7 +571,7 @@ namespace Fenvalix.DataService
             EventSvc.UpdateATMSequence(this, value);
         }
 
-        public EventGridModel(IEventService eventService, object srcObj, int? parentRowID)
+        public EventGridModel(IEventService eventService, object srcObj, int? parentRowID = null)
         {
             // Each row gets a new Guid, so two rows built from the same source object still
             // differ.

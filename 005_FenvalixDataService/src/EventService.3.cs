@@ -8,7 +8,7 @@ using Fenvalix.DataAccess;
 using Fenvalix.Models;
 using Fenvalix.DataService.Wrappers;
 using EVENTTYPELOOKUP = Fenvalix.Models.EVENTTYPELOOKUP;
-using ROLELOOKUP = Fenvalix.Models.ROLELOOKUP;
+using ROLELOOKUP = Fenvalix.DataAccess.ROLELOOKUP;
 
 namespace Fenvalix.DataService
 {
@@ -788,7 +788,7 @@ namespace Fenvalix.DataService
             }
             eventTarget.TITLE2 = this.GetEventTitleWithName(eventTarget);
         }
-        private TreeGridRecordVM BuildEventTree(AssertedTargetModelVM eventTarget, bool forExport)
+        private TreeGridRecordVM BuildEventTree(AssertedTargetModelVM eventTarget, bool forExport = false)
         {
             EventGridModel egm = new EventGridModel(this, eventTarget)
             {
@@ -832,7 +832,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                Fenvalix.Common.LogUtil.Log(String.Format("ExtAccess:EventModelSupport: ATM item out of order {0}", eventTarget.ItemID), ELogPriority.Medium);
+                Fenvalix.Common.LogUtil.Log(String.Format("ExtAccess:EventModelSupport: ATM item out of order {0}", eventTarget.ItemID), ELogPriority.Information);
                 return tgr;
             }
 

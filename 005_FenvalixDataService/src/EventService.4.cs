@@ -80,7 +80,7 @@ namespace Fenvalix.DataService
 
                 egmVM.Children.Add(
                     BuildDetailItem(egmVM, true, false, true, ETreeRecordType.Detail, 
-                        231, EInfoControlType.Rating, 
+                        231, EInfoControlType.RatingStars, 
                         "Confidence Rating:", 
                         (tgEvent.INFORATING ?? -1).ToString(), ""));
             }
@@ -221,7 +221,7 @@ namespace Fenvalix.DataService
             {
                 egmVM.Children.Add(
                     BuildDetailItem(egmVM, true, false, true, ETreeRecordType.Detail,
-                        110, EInfoControlType.Check, "Private?", "F", ""));
+                        110, EInfoControlType.Checkbox, "Private?", "F", ""));
 
                 // Export assumes a document is loaded; _DocDataVM is dereferenced here without a
                 // null check.
@@ -519,7 +519,7 @@ namespace Fenvalix.DataService
             {
                 parentEGM.Children.Add(
                     BuildDetailItem(parentEGM, true, false, true, ETreeRecordType.DetailChild,
-                        211, EInfoControlType.Check, 
+                        211, EInfoControlType.Checkbox, 
                         "Primary?", 
                         assertedSubject.ISPRINCIPAL ? "T" : "F", ""));
             }
@@ -589,7 +589,7 @@ namespace Fenvalix.DataService
 
                 parentEGM.Children.Add(
                     BuildDetailItem(parentEGM, true, false, true, ETreeRecordType.DetailChild,
-                        231, EInfoControlType.Rating,
+                        231, EInfoControlType.RatingStars,
                         "Confidence Rating:", 
                         (assertedSubject.INFORATING ?? -1).ToString(), ""));
             }

@@ -612,7 +612,7 @@ namespace Fenvalix.DataService
                 int nextMonthAlt = (int)this.GetCommonIntForInfoType(50922524713693617);
                 // The month name comes from the numeric month, and the result is laid out as day,
                 // month name, then the other field. Trim removes the spaces when parts are empty.
-                String tmp = String.Format("{0} {1} {2}", nextDay, ClzDateResources.GetMonthName(nextMonthAlt, EDateLanguage.English), nextMonth).Trim();
+                String tmp = String.Format("{0} {1} {2}", nextDay, ClzDateResources.GetMonthName(nextMonthAlt, EDateLanguage.dlEnglish), nextMonth).Trim();
                 string storedFormat2;
                 evt.TargetDATE = this.FormatDate(tmp, out tmpSort, out storedFormat2);
                 // A sort key of 0 means the text could not be parsed, so the key is kept at 0

@@ -172,8 +172,8 @@ namespace Fenvalix.DataService
                 else if (str2.ToUpper().Contains("INFANT") && iyear > 0)
                 {
                     fld.DateType = EDateType.Approximate;
-                    fld.Qualifier = EDateModifier.By;
-                    fld.Modifier = EDateModifier.None;
+                    fld.Qualifier = EDateModifier.dmBy;
+                    fld.Modifier = EDateModifier.dmNone;
                     fld.Dates[0].Day = 0;
                     fld.Dates[0].Month = imonth;
                     fld.Dates[0].Year = iyear;
@@ -292,9 +292,9 @@ namespace Fenvalix.DataService
                         calcYear = calcYear - 5 + 1;
                     }
 
-                    fld.DateType = EDateType.Range;
-                    fld.Qualifier = EDateModifier.None;
-                    fld.Modifier = EDateModifier.Between;
+                    fld.DateType = EDateType.dtRange;
+                    fld.Qualifier = EDateModifier.dmNone;
+                    fld.Modifier = EDateModifier.dmBetween;
                     fld.Dates[0].Day = 0;
                     fld.Dates[0].Month = 0;
                     fld.Dates[0].Year = calcYear;
@@ -317,7 +317,7 @@ namespace Fenvalix.DataService
                     {
                         fld.DateType = EDateType.Approximate;
                         fld.Qualifier = EDateModifier.During;
-                        fld.Modifier = EDateModifier.None;
+                        fld.Modifier = EDateModifier.dmNone;
                         fld.Dates[0].Day = 0;
                         fld.Dates[0].Month = expMon;
                         fld.Dates[0].Year = calcYear;
@@ -328,16 +328,16 @@ namespace Fenvalix.DataService
                     {
                         fld.DateType = EDateType.Approximate;
                         fld.Qualifier = EDateModifier.During;
-                        fld.Modifier = EDateModifier.None;
+                        fld.Modifier = EDateModifier.dmNone;
                         fld.Dates[0].Day = 0;
                         fld.Dates[0].Month = expMon;
                         fld.Dates[0].Year = expectedYear;
                     }
                     else
                     {
-                        fld.DateType = EDateType.Range;
-                        fld.Qualifier = EDateModifier.None;
-                        fld.Modifier = EDateModifier.Between;
+                        fld.DateType = EDateType.dtRange;
+                        fld.Qualifier = EDateModifier.dmNone;
+                        fld.Modifier = EDateModifier.dmBetween;
                         fld.Dates[0].Day = 0;
                         fld.Dates[0].Month = expMon;
                         fld.Dates[0].Year = calcYear;
@@ -365,7 +365,7 @@ namespace Fenvalix.DataService
                     {
                         fld.DateType = EDateType.Approximate;
                         fld.Qualifier = EDateModifier.During;
-                        fld.Modifier = EDateModifier.None;
+                        fld.Modifier = EDateModifier.dmNone;
                         fld.Dates[0].Day = 0;
                         fld.Dates[0].Month = expMon;
                         fld.Dates[0].Year = calcYear;
@@ -376,16 +376,16 @@ namespace Fenvalix.DataService
                     {
                         fld.DateType = EDateType.Approximate;
                         fld.Qualifier = EDateModifier.During;
-                        fld.Modifier = EDateModifier.None;
+                        fld.Modifier = EDateModifier.dmNone;
                         fld.Dates[0].Day = 0;
                         fld.Dates[0].Month = expMon;
                         fld.Dates[0].Year = expectedYear;
                     }
                     else
                     {
-                        fld.DateType = EDateType.Range;
-                        fld.Qualifier = EDateModifier.None;
-                        fld.Modifier = EDateModifier.Between;
+                        fld.DateType = EDateType.dtRange;
+                        fld.Qualifier = EDateModifier.dmNone;
+                        fld.Modifier = EDateModifier.dmBetween;
                         fld.Dates[0].Day = 0;
                         fld.Dates[0].Month = calcMon;
                         fld.Dates[0].Year = calcYear;
@@ -457,7 +457,7 @@ namespace Fenvalix.DataService
             }
 
             int defaultBirthMonth = 0;
-            EDateLanguage birthMoLanguage = EDateLanguage.English;
+            EDateLanguage birthMoLanguage = EDateLanguage.dlEnglish;
             if (!string.IsNullOrEmpty(birthMonth))
             {
                 // An unrecognized birth month leaves defaultBirthMonth at 0, meaning no default
@@ -475,17 +475,17 @@ namespace Fenvalix.DataService
             int iyear2 = 0;
             switch (doc_qual_fld.Modifier)
             {
-                case EDateModifier.None:
+                case EDateModifier.dmNone:
                 case EDateModifier.During:
-                case EDateModifier.After:
-                case EDateModifier.About:
-                case EDateModifier.Before:
-                case EDateModifier.Circa:
+                case EDateModifier.dmAfter:
+                case EDateModifier.dmAbout:
+                case EDateModifier.dmBefore:
+                case EDateModifier.dmCirca:
                 case EDateModifier.AfterBD:
                 case EDateModifier.BeforeBD:
-                case EDateModifier.Prob:
+                case EDateModifier.dmProbably:
                 case EDateModifier.Spec:
-                case EDateModifier.Est:
+                case EDateModifier.dmEstimated:
                 case EDateModifier.EstBD:
                 case EDateModifier.NextBD:
                     {
@@ -500,7 +500,7 @@ namespace Fenvalix.DataService
                         break;
                     }
 
-                case EDateModifier.By:
+                case EDateModifier.dmBy:
                     {
                         if (doc_qual_fld.Dates.Count > 1 && doc_qual_fld.Dates[1].Year > 0)
                         {
@@ -511,21 +511,21 @@ namespace Fenvalix.DataService
                         break;
                     }
 
-                case EDateModifier.Hyphen:
+                case EDateModifier.dmHyphen:
                     {
                         doc_qual_fld.DateType = EDateType.Approximate;
                         break;
                     }
 
-                case EDateModifier.Between:
-                case EDateModifier.To:
-                case EDateModifier.From:
-                case EDateModifier.Or:
+                case EDateModifier.dmBetween:
+                case EDateModifier.dmTo:
+                case EDateModifier.dmFrom:
+                case EDateModifier.dmOr:
                     {
                         if (doc_qual_fld.Dates.Count > 1 && doc_qual_fld.Dates[1].Year > 0)
                         {
                             iyear2 = doc_qual_fld.Dates[1].Year;
-                            doc_qual_fld.DateType = EDateType.Range;
+                            doc_qual_fld.DateType = EDateType.dtRange;
                         }
 
                         break;
@@ -538,18 +538,18 @@ namespace Fenvalix.DataService
                 case EDateModifier.Signed:
                 case EDateModifier.Deposed:
                 case EDateModifier.Preached:
-                case EDateModifier.Calculated:
+                case EDateModifier.dmCalculated:
                 case EDateModifier.Delivered:
                 case EDateModifier.Recorded:
-                case EDateModifier.Submitted:
+                case EDateModifier.dpSubmitted:
                 case EDateModifier.Updated:
                 case EDateModifier.OrEarlier:
                 case EDateModifier.OrSlightlyEarlier:
                 case EDateModifier.OrLater:
                 case EDateModifier.OrSlightlyLater:
                 case EDateModifier.OrCirca:
-                case EDateModifier.Infant:
-                case EDateModifier.Child:
+                case EDateModifier.dpInfant:
+                case EDateModifier.dpChild:
                 case EDateModifier.EstPlus:
                 case EDateModifier.EstMinus:
                 case EDateModifier.Written:
@@ -571,7 +571,7 @@ namespace Fenvalix.DataService
             switch (doc_qual_fld.DateType)
             {
                 case EDateType.Blank:
-                case EDateType.Unknown:
+                case EDateType.dtUnknown:
                 case EDateType.Expanded:
                 case EDateType.Hidden:
                 case EDateType.Recurring:
@@ -593,7 +593,7 @@ namespace Fenvalix.DataService
                         break;
                     }
 
-                case EDateType.Range:
+                case EDateType.dtRange:
                     {
                         var bfld = CalcEstdBirthDate(imonth, iyear, defaultBirthMonth, age, out ErrorString, rounded, nextBD);
                         if (bfld == null)
@@ -656,7 +656,7 @@ namespace Fenvalix.DataService
             {
                 if (string.IsNullOrEmpty(rFld.StoredFormat))
                 {
-                    dFld.Modifier = EDateModifier.Hyphen;
+                    dFld.Modifier = EDateModifier.dmHyphen;
                     sDateEntry = dFld.GetFormatedText();
                 }
                 else
@@ -665,19 +665,19 @@ namespace Fenvalix.DataService
                     dFld.Dates[1].Month = rFld.Dates[0].Month;
                     dFld.Dates[1].Year = rFld.Dates[0].Year;
                     dFld.DateType = EDateType.TimeSpan;
-                    dFld.Modifier = EDateModifier.From;
+                    dFld.Modifier = EDateModifier.dmFrom;
                     sDateEntry = dFld.GetFormatedText();
                 }
             }
             else if (!string.IsNullOrEmpty(rFld.StoredFormat))
             {
-                rFld.Modifier = EDateModifier.By;
+                rFld.Modifier = EDateModifier.dmBy;
                 sDateEntry = rFld.GetFormatedText();
             }
             else if (!string.IsNullOrEmpty(strPkDate))
             {
                 dFld = new DateField(strPkDate, _configService, _dialogService, false);
-                dFld.Modifier = EDateModifier.By;
+                dFld.Modifier = EDateModifier.dmBy;
                 sDateEntry = dFld.GetFormatedText();
             }
 
@@ -698,8 +698,8 @@ namespace Fenvalix.DataService
             {
                 if (!string.IsNullOrEmpty(dFld.StoredFormat) && !string.IsNullOrEmpty(evFld.StoredFormat))
                 {
-                    dFld.DateType = EDateType.Range;
-                    dFld.Modifier = EDateModifier.Between;
+                    dFld.DateType = EDateType.dtRange;
+                    dFld.Modifier = EDateModifier.dmBetween;
                     dFld.Dates[1].Day = evFld.Dates[0].Day;
                     dFld.Dates[1].Month = evFld.Dates[0].Month;
                     dFld.Dates[1].Year = evFld.Dates[0].Year;
@@ -707,12 +707,12 @@ namespace Fenvalix.DataService
                 }
                 else if (!string.IsNullOrEmpty(dFld.StoredFormat) && string.IsNullOrEmpty(evFld.StoredFormat))
                 {
-                    dFld.Modifier = EDateModifier.Hyphen;
+                    dFld.Modifier = EDateModifier.dmHyphen;
                     sDateEntry = dFld.GetFormatedText();
                 }
                 else if (!string.IsNullOrEmpty(evFld.StoredFormat))
                 {
-                    evFld.Modifier = EDateModifier.By;
+                    evFld.Modifier = EDateModifier.dmBy;
                     sDateEntry = evFld.GetFormatedText();
                 }
             }
@@ -735,7 +735,7 @@ namespace Fenvalix.DataService
             // as stored.
             if (string.IsNullOrEmpty(dFld.StoredFormat) && !string.IsNullOrEmpty(rFld.StoredFormat))
             {
-                rFld.Modifier = EDateModifier.By;
+                rFld.Modifier = EDateModifier.dmBy;
                 sDateEntry = rFld.GetFormatedText();
             }
             else if (!string.IsNullOrEmpty(dFld.StoredFormat))
@@ -762,7 +762,7 @@ namespace Fenvalix.DataService
             {
                 LogUtil.Log(
                     $"EvtFactory.BuildNewEvent called to create a new AssertedTarget for eventcode:  {(!eventTypeCode.HasValue ? "null" : eventTypeCode.ToString())}  which is not in database. ",
-                    ELogPriority.LogPriorityALWAYS, null);
+                    ELogPriority.Information, null);
             }
 
             evt.TargetTypeName = evt.TargetTitle;
@@ -789,7 +789,7 @@ namespace Fenvalix.DataService
         {
             // Only person subjects get a default event; the caller gets false and no event is
             // built.
-            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.SubjectTypePERSON)
+            if (docSubj.Subject.SUBJECTTYPE != (long)ESubjectType.Person)
             {
                 return false; // no events associated with anything but a person.
             }
@@ -1106,7 +1106,7 @@ namespace Fenvalix.DataService
                 {
                     // An unparsable integer record is skipped so a later record of the same info
                     // type may supply the value.
-                    if (comrec.VALUETYPE == EInfoValueType.integerValue ||
+                    if (comrec.VALUETYPE == EInfoValueType.Integer ||
                         comrec.VALUETYPE == EInfoValueType.LookupValue)
                     {
                         int i;

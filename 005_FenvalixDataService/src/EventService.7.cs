@@ -295,7 +295,7 @@ namespace Fenvalix.DataService
 			if (_DocDataVM == null)
 			{
 				LogUtil.Log(@"EventService/Operations: Attempt made to build internal list of events without designating DocumentDataModel.",
-					ELogPriority.Alert);
+					ELogPriority.Warning);
 				return;
 			}
 
@@ -347,7 +347,7 @@ namespace Fenvalix.DataService
 
 			// This directory is built from the first subject. It is reused by whichever builder
 			// handles the first subject, because NeedsReset is still false at that point.
-			ContentDir.BuildContentDirectory(ESubjectType.Individual, _DocDataVM.DocSubjects[0], _DocDataVM);
+			ContentDir.BuildContentDirectory(ESubjectType.Person, _DocDataVM.DocSubjects[0], _DocDataVM);
 
 			int numPrimaryPersons = GetNumberOfPrimaryPersons();
 			int numNonPrimaryPersons = _DocDataVM.DocSubjects.Count - numPrimaryPersons;
@@ -460,7 +460,7 @@ namespace Fenvalix.DataService
                         if (ContentDir.NeedsReset)
                         {
                             ContentDir = new DocContentDir();
-                            ContentDir.BuildContentDirectory(ESubjectType.Individual, docSubj, _DocDataVM);
+                            ContentDir.BuildContentDirectory(ESubjectType.Person, docSubj, _DocDataVM);
                         }
 
                         ContentDir.NeedsReset = true;
@@ -623,12 +623,12 @@ namespace Fenvalix.DataService
             if (ContentDir.NeedsReset)
             {
                 ContentDir = new DocContentDir();
-                ContentDir.BuildContentDirectory(ESubjectType.Individual, docSubj, _DocDataVM);
+                ContentDir.BuildContentDirectory(ESubjectType.Person, docSubj, _DocDataVM);
             }
 
             ContentDir.NeedsReset = true;
 
-            if (docSubj.Subject.SUBJECTTYPE != (int)ESubjectType.Individual)
+            if (docSubj.Subject.SUBJECTTYPE != (int)ESubjectType.Person)
                 return;
 
             bool missingDate = false;

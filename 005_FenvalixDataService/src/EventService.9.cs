@@ -523,7 +523,7 @@ namespace Fenvalix.DataService
                     aEvent.DESCRIPTION = aEvent.DESCRIPTION + (String.Format("This event involved a business: {0}.", docSubj.NAME) + System.Environment.NewLine);
                     break;
 
-                case ESubjectType.RealEstate:
+                case ESubjectType.Building:
 
                     if (aEvent.DESCRIPTION.Length > 0)
                         aEvent.DESCRIPTION = aEvent.DESCRIPTION + System.Environment.NewLine;

@@ -301,7 +301,7 @@ namespace Fenvalix.DataService
                 LISTVALUELOOKUP item;
                 // Only database imports use the id cache. Other file types build a fresh list
                 // value from the given info type and text, using a placeholder id of -1.
-                if (_fileType == EFileInterfaceType.eFenvalixDb && _fenvalix2DataService != null)
+                if (_fileType == EFileInterfaceType.Fenvalix && _fenvalix2DataService != null)
                 {
                     if (ListValueDict.ContainsKey(extID))
                     {
@@ -321,7 +321,7 @@ namespace Fenvalix.DataService
                 var newID = _dataService.SaveFenvalixLookup(item);
                 // Values built from plain text are never cached, because their placeholder id
                 // would collide across calls. Each such call saves another row.
-                if (_fileType == EFileInterfaceType.eFenvalixDb && newID != null)
+                if (_fileType == EFileInterfaceType.Fenvalix && newID != null)
                     ListValueDict.Add(externalID, newID.GetValueOrDefault());
                 return result = newID;
 
@@ -352,7 +352,7 @@ namespace Fenvalix.DataService
                         // Each case follows the same pattern. Database imports check the per-table
                         // cache and then load the source row. Other imports build a new name row
                         // from the given text with a placeholder id.
-                        if (_fileType == EFileInterfaceType.eFenvalixDb && _fenvalix2DataService != null)
+                        if (_fileType == EFileInterfaceType.Fenvalix && _fenvalix2DataService != null)
                         {
                             if (Name1Dict.ContainsKey(extID))
                             {
@@ -371,12 +371,12 @@ namespace Fenvalix.DataService
                         var externalID1 = name1.NAMEID.GetValueOrDefault();
                         name1.NAMEID = null;
                         newID = _dataService.SaveFenvalixLookup(name1);
-                        if (_fileType == EFileInterfaceType.eFenvalixDb && newID != null)
+                        if (_fileType == EFileInterfaceType.Fenvalix && newID != null)
                             Name1Dict.Add(externalID1, newID.GetValueOrDefault());
                         return result = newID;
                     case 2:
                         NAME2LOOKUP name2;
-                        if (_fileType == EFileInterfaceType.eFenvalixDb && _fenvalix2DataService != null)
+                        if (_fileType == EFileInterfaceType.Fenvalix && _fenvalix2DataService != null)
                         {
                             if (Name2Dict.ContainsKey(extID))
                             {
@@ -393,12 +393,12 @@ namespace Fenvalix.DataService
                         var externalID2 = name2.NAMEID.GetValueOrDefault();
                         name2.NAMEID = null;
                         newID = _dataService.SaveFenvalixLookup(name2);
-                        if (_fileType == EFileInterfaceType.eFenvalixDb && newID != null)
+                        if (_fileType == EFileInterfaceType.Fenvalix && newID != null)
                             Name2Dict.Add(externalID2, newID.GetValueOrDefault());
                         return result = newID;
                     case 3:
                         NAME3LOOKUP name3;
-                        if (_fileType == EFileInterfaceType.eFenvalixDb && _fenvalix2DataService != null)
+                        if (_fileType == EFileInterfaceType.Fenvalix && _fenvalix2DataService != null)
                         {
                             if (Name3Dict.ContainsKey(extID))
                             {
@@ -415,13 +415,13 @@ namespace Fenvalix.DataService
                         var externalID3 = name3.NAMEID.GetValueOrDefault();
                         name3.NAMEID = null;
                         newID = _dataService.SaveFenvalixLookup(name3);
-                        if (_fileType == EFileInterfaceType.eFenvalixDb && newID != null)
+                        if (_fileType == EFileInterfaceType.Fenvalix && newID != null)
                             Name3Dict.Add(externalID3, newID.GetValueOrDefault());
                         return result = newID;
 
                     case 4:
                         NAME4LOOKUP name4;
-                        if (_fileType == EFileInterfaceType.eFenvalixDb && _fenvalix2DataService != null)
+                        if (_fileType == EFileInterfaceType.Fenvalix && _fenvalix2DataService != null)
                         {
                             if (Name4Dict.ContainsKey(extID))
                             {
@@ -439,7 +439,7 @@ namespace Fenvalix.DataService
                         var externalID4 = name4.NAMEID.GetValueOrDefault();
                         name4.NAMEID = null;
                         newID = _dataService.SaveFenvalixLookup(name4);
-                        if (_fileType == EFileInterfaceType.eFenvalixDb && newID != null)
+                        if (_fileType == EFileInterfaceType.Fenvalix && newID != null)
                             Name4Dict.Add(externalID4, newID.GetValueOrDefault());
                         return result = newID;
 
@@ -452,7 +452,7 @@ namespace Fenvalix.DataService
                 LogUtil.LogException(ex);
                 // The table number is logged separately because the user-facing message does not
                 // say which name table failed.
-                LogUtil.Log("Exception was with Name table: ", tableNo.ToString(), ELogPriority.eMedium);
+                LogUtil.Log("Exception was with Name table: ", tableNo.ToString(), ELogPriority.Information);
                 _dialogService.ShowExceptionMessage("An error occurred while transferring Name records.",
                     "Contact Fenvalix support.", ex.Message, true);
                 return result = null;
@@ -478,7 +478,7 @@ namespace Fenvalix.DataService
                     return AltMediaDict[mediaRec.FilePath];
                 }
 
-                if (_fileType == EFileInterfaceType.eFenvalixDb && _fenvalix2DataService != null)
+                if (_fileType == EFileInterfaceType.Fenvalix && _fenvalix2DataService != null)
                 {
                     // Media is typically only transferred as part of another object, so not handled
                     newMedia = _fenvalix2DataService.GetFenvalixEntity<Fenvalix.DataAccess.MEDIA>(externalID);
@@ -572,7 +572,7 @@ namespace Fenvalix.DataService
             {
                 // Non-database sources have no researcher ids, so every call collapses onto key 1.
                 // All their records then map to the same researcher.
-                if (_fileType != EFileInterfaceType.eFenvalixDb)
+                if (_fileType != EFileInterfaceType.Fenvalix)
                     ID = 1;
 
                 if (ResearcherDict.ContainsKey(ID))
@@ -580,7 +580,7 @@ namespace Fenvalix.DataService
                     return result = ResearcherDict[ID];
                 }
  
-                if (_fileType == EFileInterfaceType.eFenvalixDb && _fenvalix2DataService != null)
+                if (_fileType == EFileInterfaceType.Fenvalix && _fenvalix2DataService != null)
                 {                   
                     researcher = _fenvalix2DataService.GetFenvalixEntity<Fenvalix.DataAccess.RESEARCHER>(ID);
                 }   

@@ -45,7 +45,7 @@ namespace Fenvalix.DataService
                     // rejected with a message.
                     if (row == null || row.SOURCETEMPLATECODE == null || (row.SOURCETEMPLATECODE == 0))
                     {
-                        LogUtil.Log("XFerInSource: Missing source or source type", ELogPriority.eHigh);
+                        LogUtil.Log("XFerInSource: Missing source or source type", ELogPriority.Warning);
                         _dialogService.ShowErrorMessage(
                             "A source is missing a source type designation in the external file.",
                             "Error Reading External Source");

@@ -274,14 +274,14 @@ namespace Fenvalix.DataService
                     {
                         // A missing project is only logged. The null return tells the caller there
                         // is no target project.
-                        LogUtil.Log("SetupProjectForExternalImport: ProjectID not found.", ELogPriority.MEDIUM);
+                        LogUtil.Log("SetupProjectForExternalImport: ProjectID not found.", ELogPriority.Information);
                     }
                 }
                 return projectID;
             }
             catch (Exception e)
             {
-                LogUtil.Log("Error in SetupProjectForExternalImport", ELogPriority.HIGH);
+                LogUtil.Log("Error in SetupProjectForExternalImport", ELogPriority.Warning);
                 LogUtil.LogException(e);
                 _dialogService.ShowExceptionMessage("An error occurred while setting up Project record for imported data.", "Contact Fenvalix support.", e.Message);
                 return null;
@@ -317,7 +317,7 @@ namespace Fenvalix.DataService
                     // objective is needed, so the source is skipped.
                     if (researchImportParameters.OnlyCreateObjectivesUndocumentedSource && _dataService.IsFullyDocumented(srcTObj.CurrentID, srcTObj.Links))
                     {
-                        LogUtil.XLog(string.Format("Import: Source and ALL related subjects are document; Skipped source {0}", srcTObj.CurrentID.ToString()), ELogPriority.HIGH);
+                        LogUtil.XLog(string.Format("Import: Source and ALL related subjects are document; Skipped source {0}", srcTObj.CurrentID.ToString()), ELogPriority.Warning);
                         return null;
                     }
                     else if (researchImportParameters.UseExistingObjectives)
@@ -405,7 +405,7 @@ namespace Fenvalix.DataService
             catch (Exception e)
             {
                 LogUtil.LogException(e);
-                LogUtil.Log(string.Format("Adding research objective with ProjectID {0}", projectID), ELogPriority.HIGH);
+                LogUtil.Log(string.Format("Adding research objective with ProjectID {0}", projectID), ELogPriority.Warning);
                 _dialogService.ShowExceptionMessage("An error occurred while setting up Objective record for imported data.", "Contact Fenvalix support.", e.Message);
                 return null;
             }

@@ -58,7 +58,7 @@ namespace Fenvalix.DataService
                     // skipped entirely below; Text and any unknown type fall here.
                     long DocTemplate = 0;
                     switch (MediaType) {
-                        case EMediaType.Image:
+                        case EMediaType.Picture:
                             DocTemplate = 50922030588982680L;
                             break;
                         case EMediaType.Audio:

@@ -52,7 +52,7 @@ namespace Fenvalix.DataService
                         Conflicts.Add(new Conflict() { FieldName = "Birth date", SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         Conflicts.Add(new Conflict() { FieldName = "Birth location", SourceValue = extSubject.EVENT1LOCATION, TargetValue = fenvalixSubject.EVENT1LOCATION });
                         break;
-                    case ESubjectType.CORPORATION:
+                    case ESubjectType.Business:
                         Conflicts.Add(new Conflict() { FieldName = "Opening date", SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         Conflicts.Add(new Conflict() { FieldName = "Opening location", SourceValue = extSubject.EVENT1LOCATION, TargetValue = fenvalixSubject.EVENT1LOCATION });
                         break;
@@ -60,7 +60,7 @@ namespace Fenvalix.DataService
                         Conflicts.Add(new Conflict() { FieldName = "Date built", SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         Conflicts.Add(new Conflict() { FieldName = "Location" , SourceValue = extSubject.EVENT1LOCATION, TargetValue = fenvalixSubject.EVENT1LOCATION });
                         break;
-                    case ESubjectType.VESSEL:
+                    case ESubjectType.Ship:
                         Conflicts.Add(new Conflict() { FieldName = "Date first voyage" , SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         break;
                     case ESubjectType.Vehicle:
@@ -80,14 +80,14 @@ namespace Fenvalix.DataService
                         Conflicts.Add(new Conflict() { FieldName = "Marriage date(s)",	SourceValue = extSubject.EVENT2DATE	,   TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         Conflicts.Add(new Conflict() { FieldName = "Marriage location(s)",	SourceValue = extSubject.EVENT2LOCATION,    TargetValue = fenvalixSubject.EVENT2LOCATION	});
                         break;
-                    case ESubjectType.CORPORATION:
+                    case ESubjectType.Business:
                         Conflicts.Add(new Conflict() { FieldName = "Date closed",	        SourceValue = extSubject.EVENT2DATE,	    TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         Conflicts.Add(new Conflict() { FieldName = "Final location(s)",		SourceValue = extSubject.EVENT2LOCATION,    TargetValue = fenvalixSubject.EVENT2LOCATION	});
                         break;
                     case ESubjectType.Building:
                         Conflicts.Add(new Conflict() { FieldName = "Date destroyed",	    SourceValue = extSubject.EVENT2DATE	,       TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         break;
-                    case ESubjectType.VESSEL:
+                    case ESubjectType.Ship:
                         Conflicts.Add(new Conflict() { FieldName = "Date last voyage",	    SourceValue = extSubject.EVENT2DATE,	    TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         break;
                     case ESubjectType.Vehicle:

@@ -95,7 +95,7 @@ namespace Fenvalix.DataService
                                 _dialogService.ShowErrorMessage(string.Format("Project Record {0} is linked to multiple projects in the external file.", _projectTransfers.GetCurrentID(prjPKID)), "External Link Conflicts", null);
                                 // This is logged as an error, not a critical failure, so one
                                 // conflicting link does not stop the rest of the import.
-                                LogUtil.Log(string.Format("ProcessProjects: Project Conflicts {0}", _projectTransfers.GetCurrentID(prjPKID)), ELogPriority.eError_1);
+                                LogUtil.Log(string.Format("ProcessProjects: Project Conflicts {0}", _projectTransfers.GetCurrentID(prjPKID)), ELogPriority.Error);
                                 LogUtil.LogException(ex);
                             }
                         }
@@ -110,7 +110,7 @@ namespace Fenvalix.DataService
                             var newPKNbr = _dataService.AddFenvalixEntity<PROJECT>(prj);
 
                             // Set the syncLinkRecordID in the translation. Even without a link we need to track this link id.
-                            _projectTransfers.UpdateID(prjPKID, this.AddNewExtSyncLink(newPKNbr, ESyncType.eProject_12, prjPKID.ToString(), prjPKID.ToString()));
+                            _projectTransfers.UpdateID(prjPKID, this.AddNewExtSyncLink(newPKNbr, ESyncType.Project, prjPKID.ToString(), prjPKID.ToString()));
                         }
                     } // Project objects for loop.
                 } // Paging-Loop
@@ -120,7 +120,7 @@ namespace Fenvalix.DataService
                 // Any other failure is sent to the import log listeners as critical and stops the
                 // project transfer. Later steps that look up projects through the translation
                 // table then only see the records handled before the failure.
-                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.eCritical_3, Description = "An error occurred while transferring Project records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
+                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.Error, Description = "An error occurred while transferring Project records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
                 LogUtil.LogException(ex);
                 return false;
             }
@@ -187,7 +187,7 @@ namespace Fenvalix.DataService
             catch (Exception ex)
             {
                 // A failure here leaves MediaDict only partly filled.
-                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.eCritical_3, Description = "An error occurred while transferring Media records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
+                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.Error, Description = "An error occurred while transferring Media records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
                 LogUtil.LogException(ex);
                 return false;
             }
@@ -246,7 +246,7 @@ namespace Fenvalix.DataService
             {
                 // If researchers fail, the later remapping through ResearcherDict has no complete
                 // set of keys to work from.
-                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.eCritical_3, Description = "An error occurred while transferring Researcher records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
+                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.Error, Description = "An error occurred while transferring Researcher records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
                 LogUtil.LogException(ex);
                 return false;
             }
@@ -380,7 +380,7 @@ namespace Fenvalix.DataService
                                 _dialogService.ShowErrorMessage(string.Format("Subject Record {0} is linked to multiple subjects in the external file.", _subjectTransfers.GetCurrentID(trPKID)), "External Link Conflicts", null);
                                 // Conflicts are logged as errors, and the subject stays updated
                                 // from the external file.
-                                LogUtil.Log(string.Format("ProcessSubjects: Subject Conflicts {0}", _subjectTransfers.GetCurrentID(trPKID)), ELogPriority.eError_1);
+                                LogUtil.Log(string.Format("ProcessSubjects: Subject Conflicts {0}", _subjectTransfers.GetCurrentID(trPKID)), ELogPriority.Error);
                                 LogUtil.LogException(ex);
                             }
                         }
@@ -395,7 +395,7 @@ namespace Fenvalix.DataService
                             var newPKNbr = _dataService.AddFenvalixEntity<SUBJECT>(tr);
 
                             // Set the syncLinkRecordID in the translation. Even without a link we need to track this link id.
-                            _subjectTransfers.UpdateID(trPKID, this.AddNewExtSyncLink(newPKNbr, ESyncType.eSubject_1, trPKID.ToString(), trPKID.ToString()));
+                            _subjectTransfers.UpdateID(trPKID, this.AddNewExtSyncLink(newPKNbr, ESyncType.Subject, trPKID.ToString(), trPKID.ToString()));
                         }
                     } // Subject objects for loop.
                 } // Paging-Loop
@@ -404,7 +404,7 @@ namespace Fenvalix.DataService
             {
                 // A failure here stops the subject transfer. Subjects saved before the failure are
                 // kept as they are.
-                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.eCritical_3, Description = "An error occurred while transferring Subject records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
+                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.Error, Description = "An error occurred while transferring Subject records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
                 LogUtil.LogException(ex);
                 return false;
             }
@@ -492,7 +492,7 @@ namespace Fenvalix.DataService
                                 _dialogService.ShowErrorMessage(string.Format("Repository Record {0} is linked to multiple repositories in the external file.", _repositoryTransfers.GetCurrentID(rpPKID)), "External Link Conflicts", null);
                                 // Duplicate links are logged as errors, and the import goes on
                                 // with the next repository.
-                                LogUtil.Log(string.Format("ProcessRepositories: Repository Conflicts {0}", _repositoryTransfers.GetCurrentID(rpPKID)), ELogPriority.eError_1);
+                                LogUtil.Log(string.Format("ProcessRepositories: Repository Conflicts {0}", _repositoryTransfers.GetCurrentID(rpPKID)), ELogPriority.Error);
                                 LogUtil.LogException(ex);
                             }
                         }
@@ -510,7 +510,7 @@ namespace Fenvalix.DataService
                                 var newPKNbr = _dataService.AddFenvalixEntity<REPOSITORY>(rp);
 
                                 // Set the syncLinkRecordID in the translation. Even without a link we need to track this link id.
-                                _repositoryTransfers.UpdateID(rpPKID, this.AddNewExtSyncLink(newPKNbr, ESyncType.eRepository_5, rpPKID.ToString(), rpPKID.ToString()));
+                                _repositoryTransfers.UpdateID(rpPKID, this.AddNewExtSyncLink(newPKNbr, ESyncType.Repository, rpPKID.ToString(), rpPKID.ToString()));
                             }
                         }
                     }
@@ -519,7 +519,7 @@ namespace Fenvalix.DataService
             catch (Exception ex)
             {
                 // Failure stops the repository transfer and is reported as critical.
-                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.eCritical_3, Description = "An error occurred while transferring Repository records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
+                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.Error, Description = "An error occurred while transferring Repository records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
                 LogUtil.LogException(ex);
                 return false;
             }
@@ -605,7 +605,7 @@ namespace Fenvalix.DataService
                                 _dialogService.ShowErrorMessage(string.Format("Research Objective Record {0} is linked to multiple objectives in the external file.", _objectiveTransfers.GetCurrentID(roPKID)), "External Link Conflicts", null);
                                 // Logged as an error, and processing continues with the next
                                 // objective.
-                                LogUtil.Log(string.Format("ProcessResearchObjectives: Objectives Conflicts {0}", _objectiveTransfers.GetCurrentID(roPKID)), ELogPriority.eError_1);
+                                LogUtil.Log(string.Format("ProcessResearchObjectives: Objectives Conflicts {0}", _objectiveTransfers.GetCurrentID(roPKID)), ELogPriority.Error);
                                 LogUtil.LogException(ex);
                             }
                         }
@@ -619,7 +619,7 @@ namespace Fenvalix.DataService
                             var newPKNbr = _dataService.AddFenvalixEntity<RESEARCHOBJECTIVE>(ro);
 
                             // Set the syncLinkRecordID in the translation. Even without a link we need to track this link id.
-                            _objectiveTransfers.UpdateID(roPKID, this.AddNewExtSyncLink(newPKNbr, ESyncType.eObjective_13, roPKID.ToString(), roPKID.ToString()));
+                            _objectiveTransfers.UpdateID(roPKID, this.AddNewExtSyncLink(newPKNbr, ESyncType.Objective, roPKID.ToString(), roPKID.ToString()));
                         }
                     }
                 } // Paging-Loop
@@ -627,7 +627,7 @@ namespace Fenvalix.DataService
             catch (Exception ex)
             {
                 // Failure stops the objective transfer and is reported as critical.
-                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.eCritical_3, Description = "An error occurred while transferring Objective records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
+                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.Error, Description = "An error occurred while transferring Objective records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
                 LogUtil.LogException(ex);
                 return false;
             }
@@ -684,7 +684,7 @@ namespace Fenvalix.DataService
             catch (Exception ex)
             {
                 // A failure here leaves SyncFileDict only partly filled.
-                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.eCritical_3, Description = "An error occurred while transferring External Sync File records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
+                MessengerExtensions.Send(Messenger.Default, new ImportExportLogMessage { Priority = ELogPriority.Error, Description = "An error occurred while transferring External Sync File records.", TechInfo = string.Empty, exception = ex, TransferMode = EDataTransferType.eDataExternal_0 });
                 LogUtil.LogException(ex);
                 return false;
             }

@@ -93,7 +93,7 @@ namespace Fenvalix.DataService
                                 _dialogService.ShowErrorMessage(
                                     $"Source Record {cur} is linked to multiple sources in the external file.",
                                     "External Link Conflicts");
-                                LogUtil.Log($"ProcessSources: Source Conflicts {cur}", ELogPriority.ePriorityWarning);
+                                LogUtil.Log($"ProcessSources: Source Conflicts {cur}", ELogPriority.Warning);
                                 LogUtil.LogException(e);
                             }
                         }
@@ -108,7 +108,7 @@ namespace Fenvalix.DataService
                             item.SOURCEID = null;
                             var extID = _dataService.AddFenvalixEntity(item);
                             // The old identifier is passed twice as the link's text values.
-                            _sourceTransfers.UpdateID((long)oldSourceID, AddNewExtSyncLink(extID, ESyncType.eSrc,
+                            _sourceTransfers.UpdateID((long)oldSourceID, AddNewExtSyncLink(extID, ESyncType.Source,
                                 oldSourceID.ToString(), oldSourceID.ToString()));
                         }
                     }
@@ -119,9 +119,9 @@ namespace Fenvalix.DataService
                 MessengerExtensions.Send(Messenger.Default,
                     new ImportExportLogMessage
                     {
-                        Priority = ELogPriority.ePriorityError,
+                        Priority = ELogPriority.Error,
                         Description = "An error occurred while transferring Source records.",
-                        TechInfo = "", exception = e, TransferMode = EDataTransferType.eImport
+                        TechInfo = "", exception = e, TransferMode = EDataTransferType.Import
                     });
                 LogUtil.LogException(e);
                 return false;
@@ -209,7 +209,7 @@ namespace Fenvalix.DataService
                                 _dialogService.ShowErrorMessage(
                                     $"Information Record {cur} is linked to multiple records in the external file.",
                                     "External Link Conflicts");
-                                LogUtil.Log($"ProcessInfoRecs: InfoRec Conflicts {cur}", ELogPriority.ePriorityWarning);
+                                LogUtil.Log($"ProcessInfoRecs: InfoRec Conflicts {cur}", ELogPriority.Warning);
                                 LogUtil.LogException(e);
                             }
                         }
@@ -220,7 +220,7 @@ namespace Fenvalix.DataService
                             // DOCUMENTID is cleared so the insert receives a new identifier.
                             item.DOCUMENTID = null;
                             var extID = _dataService.AddFenvalixEntity(item);
-                            _documentTransfers.UpdateID((long)oldDocumentID, AddNewExtSyncLink(extID, ESyncType.eInfo,
+                            _documentTransfers.UpdateID((long)oldDocumentID, AddNewExtSyncLink(extID, ESyncType.InfoRecord,
                                 oldDocumentID.ToString(), oldDocumentID.ToString()));
                         }
                     }
@@ -231,9 +231,9 @@ namespace Fenvalix.DataService
                 MessengerExtensions.Send(Messenger.Default,
                     new ImportExportLogMessage
                     {
-                        Priority = ELogPriority.ePriorityError,
+                        Priority = ELogPriority.Error,
                         Description = "An error occurred while transferring Information Records.",
-                        TechInfo = "", exception = e, TransferMode = EDataTransferType.eImport
+                        TechInfo = "", exception = e, TransferMode = EDataTransferType.Import
                     });
                 LogUtil.LogException(e);
                 return false;
@@ -301,7 +301,7 @@ namespace Fenvalix.DataService
                                 _dialogService.ShowErrorMessage(
                                     $"Research Task Record {cur} is linked to multiple tasks in the external file.",
                                     "External Link Conflicts");
-                                LogUtil.Log($"ProcessResearchTasks: Task Conflicts {cur}", ELogPriority.ePriorityWarning);
+                                LogUtil.Log($"ProcessResearchTasks: Task Conflicts {cur}", ELogPriority.Warning);
                                 LogUtil.LogException(e);
                             }
                         }
@@ -311,7 +311,7 @@ namespace Fenvalix.DataService
                             // TASKID is cleared so the insert receives a new identifier.
                             item.TASKID = null;
                             var extID = _dataService.AddFenvalixEntity(item);
-                            _taskTransfers.UpdateID((long)oldTaskID, AddNewExtSyncLink(extID, ESyncType.eTask,
+                            _taskTransfers.UpdateID((long)oldTaskID, AddNewExtSyncLink(extID, ESyncType.Task,
                                 oldTaskID.ToString(), oldTaskID.ToString()));
                         }
                     }
@@ -322,9 +322,9 @@ namespace Fenvalix.DataService
                 MessengerExtensions.Send(Messenger.Default,
                     new ImportExportLogMessage
                     {
-                        Priority = ELogPriority.ePriorityError,
+                        Priority = ELogPriority.Error,
                         Description = "An error occurred while transferring Task records.",
-                        TechInfo = "", exception = e, TransferMode = EDataTransferType.eImport
+                        TechInfo = "", exception = e, TransferMode = EDataTransferType.Import
                     });
                 LogUtil.LogException(e);
                 return false;
@@ -374,7 +374,7 @@ namespace Fenvalix.DataService
                                     item.FIELDVALUE = ListValueDict[tempID].ToString();
                                 break;
 
-                            case EValueLookupTable.ePlaceParts:
+                            case EValueLookupTable.PLACEPARTS:
                                 if (long.TryParse(item.FIELDVALUE, out var tempPartID))
                                     item.FIELDVALUE = PlacePartDict[tempPartID].ToString();
                                 break;
@@ -410,9 +410,9 @@ namespace Fenvalix.DataService
                 MessengerExtensions.Send(Messenger.Default,
                     new ImportExportLogMessage
                     {
-                        Priority = ELogPriority.ePriorityError,
+                        Priority = ELogPriority.Error,
                         Description = "An error occurred while transferring Source content records.",
-                        TechInfo = "", exception = e, TransferMode = EDataTransferType.eImport
+                        TechInfo = "", exception = e, TransferMode = EDataTransferType.Import
                     });
                 LogUtil.LogException(e);
                 return false;

@@ -579,7 +579,7 @@ namespace Fenvalix.DataService
                             // Identifies the skipped row by its codes and its already remapped
                             // link ID, because its own key has been cleared by this point.
                             string s = $"Doc DetailContent Issue: {ex.Message} InfoDesc {item.INFODESCCODE.ToString()}   InfoType {item.INFOTYPECODE.ToString()}   SubDocID  {item.SUBJECTDOCUMENTID.ToString()} ";
-                            LogUtil.XLog(s, ELogPriority.Warn);
+                            LogUtil.XLog(s, ELogPriority.Warning);
                             LogUtil.XLog($"Import of Document detail item has been skipped.");
                         }
 

@@ -15,7 +15,7 @@ using System.Windows.Input;
 using System.IO;
 using MEDIA = Fenvalix.Models.MEDIA;
 using OWNERMEDIALINK = Fenvalix.Models.OWNERMEDIALINK;
-using RESEARCHTARGETLINK = Fenvalix.Models.RESEARCHTARGETLINK;
+using RESEARCHTARGETLINK = Fenvalix.DataAccess.RESEARCHTARGETLINK;
 using SOURCE = Fenvalix.Models.SOURCE;
 
 namespace Fenvalix.DataService

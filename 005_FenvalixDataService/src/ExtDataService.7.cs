@@ -486,7 +486,7 @@ namespace Fenvalix.DataService
 
 				Messenger.Default.Send(new UserMessage() { Message = "Data export successful!" });
 
-				LogUtil.XLog("Completing Fenvalix Export Transfer", ELogPriority.logNORMAL);
+				LogUtil.XLog("Completing Fenvalix Export Transfer", ELogPriority.Information);
 
 				// group needs to be refreshed if name has changed. ...
 				Messenger.Default.Send("REFRESH THE EXTERNAL FILES LIST");
@@ -810,14 +810,14 @@ namespace Fenvalix.DataService
 
 							if (!extok)
 							{
-								LogUtil.Log($"ExtDataService.Initialize;  Invalid external file selection: {extFilePath}", ELogPriority.logERROR);
+								LogUtil.Log($"ExtDataService.Initialize;  Invalid external file selection: {extFilePath}", ELogPriority.Error);
 								_dialogService.ShowErrorMessage("The file selected does not appear to be the correct type.", "Invalid External File Selection");
 								return false;
 							}
 						}
 						else
 						{
-							LogUtil.Log("ExtDataService.Initialize - Open File Dialog cancelled or failed.", ELogPriority.logNORMAL);
+							LogUtil.Log("ExtDataService.Initialize - Open File Dialog cancelled or failed.", ELogPriority.Information);
 							return false;
 						}
 						break;
@@ -833,7 +833,7 @@ namespace Fenvalix.DataService
 						}
 						else
 						{
-							LogUtil.Log("ExtDataService.Initialize - Family Historian Project selection cancelled or failed.", ELogPriority.logNORMAL);
+							LogUtil.Log("ExtDataService.Initialize - Family Historian Project selection cancelled or failed.", ELogPriority.Information);
 							return false;
 						}
 						break;
@@ -951,7 +951,7 @@ namespace Fenvalix.DataService
 				// check is still needed.
 				if (_ExtDBAccess == null)
 				{
-					LogUtil.Log("ExtDataService: Null ExtDBAccess Failure", ELogPriority.logNORMAL);
+					LogUtil.Log("ExtDataService: Null ExtDBAccess Failure", ELogPriority.Information);
 					return false;
 				}
 
@@ -959,11 +959,11 @@ namespace Fenvalix.DataService
 			}
 			else
 			{
-				LogUtil.Log("ExtDataService: Failed to open db during Initialize.", ELogPriority.logNORMAL);
+				LogUtil.Log("ExtDataService: Failed to open db during Initialize.", ELogPriority.Information);
 				return false;
 			}
 
-			LogUtil.Log("ExtDataService: Initialization Completed.", ELogPriority.logNORMAL);
+			LogUtil.Log("ExtDataService: Initialization Completed.", ELogPriority.Information);
 			return true;
 		}
 

@@ -91,7 +91,7 @@ namespace Fenvalix.DataService
                 Messenger.Default.Send("REFRESH THE EXTERNAL FILES LIST");
             }
 
-            LogUtil.Log("ExtDataService.ResetTransferStructures: Setting up Fenvalix transfer objects", ELogPriority.eDebug);
+            LogUtil.Log("ExtDataService.ResetTransferStructures: Setting up Fenvalix transfer objects", ELogPriority.Information);
             // All transfer dictionaries are rebuilt, so a second call does not carry over mappings
             // from an earlier run.
             SetupFenvalixXferDicts();                      // if ResetTransferStructures is called twice, need to reset 
@@ -115,21 +115,21 @@ namespace Fenvalix.DataService
             {
                 case EFileInterfaceType.eFenvalixExtFile:
                 case EFileInterfaceType.eFenvalixPersonalFile:
-                case EFileInterfaceType.eGEDCOMfile:
+                case EFileInterfaceType.GEDCOMFile:
                     toReturn = false;
                     break;
                 case EFileInterfaceType.eAnki:
-                case EFileInterfaceType.eRootsMagic:
-                case EFileInterfaceType.eGrampsXML:
+                case EFileInterfaceType.RootsMagic:
+                case EFileInterfaceType.GrampsXml:
                     toReturn = true;
                     break;
                 case EFileInterfaceType.eHeredis:
                     toReturn = _configService.GetOptions().ExportUIDTargets.UntargetedGedcoms;
                     break;
-                case EFileInterfaceType.eFamilyHistorian:
+                case EFileInterfaceType.FHist:
                     toReturn = _configService.GetOptions().ExportUIDTargets.FamilyHistorian;
                     break;
-                case EFileInterfaceType.eFamilyTreeMaker:
+                case EFileInterfaceType.FTM:
                     toReturn = _configService.GetOptions().ExportUIDTargets.FamilyTreeMaker;
                     break;
                 default:
@@ -217,12 +217,12 @@ namespace Fenvalix.DataService
                 {
                     _dialogService.ShowWarningMessage("Fenvalix was unable to resynchronize links with this external file." 
                                     + Environment.NewLine + "Links have been cleared.", "Link Issue Warning ");
-                    LogUtil.Log("SetupTransferObjects: Links could not be reestablished with external file.  ", ELogPriority.eDebug);
+                    LogUtil.Log("SetupTransferObjects: Links could not be reestablished with external file.  ", ELogPriority.Information);
                     LogUtil.LogException(e);
                 }
                 else
                 {
-                    LogUtil.Log("SetupTransferObjects received null ExternalLinkModelVM collection.", ELogPriority.eDebug);
+                    LogUtil.Log("SetupTransferObjects received null ExternalLinkModelVM collection.", ELogPriority.Information);
                     LogUtil.LogException(e);
                     _dialogService.ShowExceptionMessage("Fenvalix is unable to process links with the external file.", 
                         "Contact Fenvalix support.", e.Message);
@@ -261,18 +261,18 @@ namespace Fenvalix.DataService
         {
             switch (_fileType)
             {
-                case EFileInterfaceType.eRootsMagic:
+                case EFileInterfaceType.RootsMagic:
                     break;
                 case EFileInterfaceType.eAnki:
                     break;
-                case EFileInterfaceType.eGEDCOMfile:
+                case EFileInterfaceType.GEDCOMFile:
                 case EFileInterfaceType.eHeredis:
                     break;
-                case EFileInterfaceType.eFamilyHistorian:
+                case EFileInterfaceType.FHist:
                     break;
-                case EFileInterfaceType.eGrampsXML:
+                case EFileInterfaceType.GrampsXml:
                     break;
-                case EFileInterfaceType.eFamilyTreeMaker:
+                case EFileInterfaceType.FTM:
                     break;
             }
         }
@@ -474,7 +474,7 @@ namespace Fenvalix.DataService
                 }
                 // A SYNCID that is not in the list is logged, and the code then falls through and
                 // adds a new link for the same Fenvalix record.
-                LogUtil.Log(("External Sync Link was not found in model list    " + syncID.ToString() + "    " + recType.ToString()), ELogPriority.eWarning);
+                LogUtil.Log(("External Sync Link was not found in model list    " + syncID.ToString() + "    " + recType.ToString()), ELogPriority.Warning);
             }
 
             // .. no sync link was found; create a new one ..
@@ -520,14 +520,14 @@ namespace Fenvalix.DataService
             {
                 case EFileInterfaceType.eFenvalixExtFile:
                 case EFileInterfaceType.eFenvalixPersonalFile:
-                case EFileInterfaceType.eGEDCOMfile:
+                case EFileInterfaceType.GEDCOMFile:
                 case EFileInterfaceType.eHeredis:
-                case EFileInterfaceType.eFamilyTreeMaker:
-                case EFileInterfaceType.eRootsMagic:
-                case EFileInterfaceType.eFamilyHistorian:
+                case EFileInterfaceType.FTM:
+                case EFileInterfaceType.RootsMagic:
+                case EFileInterfaceType.FHist:
                     return;
                 case EFileInterfaceType.eAnki:
-                case EFileInterfaceType.eGrampsXML:
+                case EFileInterfaceType.GrampsXml:
                     break;
                 default:
                     return;

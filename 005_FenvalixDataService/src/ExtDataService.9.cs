@@ -519,7 +519,7 @@ namespace Fenvalix.DataService {
                 case ELogPriority.Error:
                     _errorCount++;
                     break;
-                case ELogPriority.Info:
+                case ELogPriority.Information:
                     break;
             }
             // Once any message asks for restoration, the flag stays set for the rest of the run.
@@ -680,7 +680,7 @@ namespace Fenvalix.DataService {
 
                 if (inclMedia) {
                     if ((transferObj.IsNew || transferObj.NeedsUpdate) && lastXfer.HasValue && lastXfer > 0) {
-                        XferInOwnerMediaLinks(repositoryId, lastXfer.Value, transferObj.IsNew, EMediaOwnerType.Repos);
+                        XferInOwnerMediaLinks(repositoryId, lastXfer.Value, transferObj.IsNew, EMediaOwnerType.REPOSITORY);
                     }
                 }
                 if (transferObj.IsNew || transferObj.NeedsUpdate) {

@@ -64,7 +64,7 @@ namespace Fenvalix.DataService
                         switch ((EResearchTargetType)tl.TARGETTYPE)
                         {
                             // Older research object types (0) have this value
-                            case EResearchTargetType.NoTargetSelected: continue;
+                            case EResearchTargetType.Unspecified: continue;
 
                             // What used to be Contacts	//SUBJECTS
                             case EResearchTargetType.Subject: break;
@@ -868,7 +868,7 @@ namespace Fenvalix.DataService
                 var showBackup = false;
                 Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage()
                 {
-                    Priority = ELogPriority.LogPriorityHigh,
+                    Priority = ELogPriority.Warning,
                     Description = $"Error exporting source record {writeRec.SourceID} (LegacyID: {writeRec.ExternalID}).",
                     TechInfo = "",
                     exception = ex,
@@ -966,7 +966,7 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage()
                 {
-                    Priority = ELogPriority.LogPriorityHigh,
+                    Priority = ELogPriority.Warning,
                     Description = $"An error occurred while transferring repository records.",
                     TechInfo = "",
                     exception = ex,

@@ -96,7 +96,7 @@ namespace Fenvalix.DataService
                         const string actionText = "Data Transfer in progress...";
                         double barValue = 0;
 
-                        LogUtil.XLog("Beginning Fenvalix to Fenvalix Full Merge", ELogPriority.Minimal);
+                        LogUtil.XLog("Beginning Fenvalix to Fenvalix Full Merge", ELogPriority.Information);
 
                         _errorCount = 0;
                         SendStatusMessage(actionText, 0);
@@ -503,7 +503,7 @@ namespace Fenvalix.DataService
                         // -1 hides the bar when the merge completes.
                         SendStatusMessage(actionText, -1);
 
-                        LogUtil.XLog("Completing Fenvalix to Fenvalix Full Merge", ELogPriority.Minimal);
+                        LogUtil.XLog("Completing Fenvalix to Fenvalix Full Merge", ELogPriority.Information);
 
                         // The refresh requests go out only on full success. Every failure path
                         // returns before reaching them.
@@ -587,7 +587,7 @@ namespace Fenvalix.DataService
                                 // then to the general log.
                                 Messenger.Default.Send(new ImportExportLogMessage
                                 {
-                                        Priority = ELogPriority.Production,
+                                        Priority = ELogPriority.Information,
                                         Description = $"An error occurred while transferring Place Part records.",
                                         TechInfo = "",
 
@@ -638,7 +638,7 @@ namespace Fenvalix.DataService
                         {
                                 Messenger.Default.Send(new ImportExportLogMessage
                                 {
-                                        Priority = ELogPriority.Production,
+                                        Priority = ELogPriority.Information,
                                         Description = $"An error occurred while transferring Event Type records.",
                                         TechInfo = "",
 
@@ -687,7 +687,7 @@ namespace Fenvalix.DataService
                         {
                                 Messenger.Default.Send(new ImportExportLogMessage
                                 {
-                                        Priority = ELogPriority.Production,
+                                        Priority = ELogPriority.Information,
                                         Description = $"An error occurred while transferring Role records.",
                                         TechInfo = "",
 
@@ -734,7 +734,7 @@ namespace Fenvalix.DataService
                         {
                                 Messenger.Default.Send(new ImportExportLogMessage
                                 {
-                                        Priority = ELogPriority.Production,
+                                        Priority = ELogPriority.Information,
                                         Description = $"An error occurred while transferring Group Type records.",
                                         TechInfo = "",
 
@@ -783,7 +783,7 @@ namespace Fenvalix.DataService
                         {
                                 Messenger.Default.Send(new ImportExportLogMessage
                                 {
-                                        Priority = ELogPriority.Production,
+                                        Priority = ELogPriority.Information,
                                         Description = $"An error occurred while transferring List Value records.",
                                         TechInfo = "",
 
@@ -890,7 +890,7 @@ namespace Fenvalix.DataService
                                 // is not in the description.
                                 Messenger.Default.Send(new ImportExportLogMessage
                                 {
-                                        Priority = ELogPriority.Production,
+                                        Priority = ELogPriority.Information,
                                         Description = $"An error occurred while transferring Name records.",
                                         TechInfo = "",
 

@@ -42,7 +42,7 @@ namespace Fenvalix.DataService
 			FamilySvc.UpdateATMSequence(this, value);
 		}
 
-		public FamilyGridModel(IFamilyService familyService, object srcObj, int? parentRowID)
+		public FamilyGridModel(IFamilyService familyService, object srcObj, int? parentRowID = null)
 		{
 			// A new Guid per instance, so two rows built from the same source object still differ.
 			Guid = Guid.NewGuid();

@@ -95,7 +95,7 @@ namespace Fenvalix.DataService
         private bool _familyATMsEditable = true;
         private void SidePanelATMStatusChange(SidePanelEditStatusMessage obj)
         {
-            if (obj.ScreenType == EClzScreenTypes.DocumentTree && obj.AssertedTargetClass == EAssertedTargetClass.Family)
+            if (obj.ScreenType == EClzScreenTypes.DocumentTree && obj.AssertedTargetClass == EAssertedTargetClass.Families)
             {
                 _familyATMsEditable = obj.InEditableState;
             }
@@ -594,7 +594,7 @@ namespace Fenvalix.DataService
                 familyRec.ParentRec = null;
             else
             {
-                LogUtil.Log($"ExtAccess:FamilyModelSupport: ATM item out of order {familyTarget.ItemID}", ELogPriority.Info);
+                LogUtil.Log($"ExtAccess:FamilyModelSupport: ATM item out of order {familyTarget.ItemID}", ELogPriority.Information);
                 return familyRec;
             }
 
@@ -615,7 +615,7 @@ namespace Fenvalix.DataService
                 familyRec.Children.Add(BuildDetailItem(familyRec, true, false, true, ETreeRecordType.DetailItem, 230,
                     EInfoControlType.MultiLineText, "Rationale:", familyTarget.RATIONALE));
                 familyRec.Children.Add(BuildDetailItem(familyRec, true, false, true, ETreeRecordType.DetailItem, 233,
-                    EInfoControlType.SingleLineText, "Informant:", familyTarget.INFORMANT));
+                    EInfoControlType.Editbox, "Informant:", familyTarget.INFORMANT));
                 familyRec.Children.Add(BuildDetailItem(familyRec, true, false, true, ETreeRecordType.DetailItem, 232,
                     EInfoControlType.MultiLineText, "Evidence Assessment:", familyTarget.EVIDENCEASSESSMENT));
                 familyRec.Children.Add(BuildDetailItem(familyRec, true, false, true, ETreeRecordType.DetailItem, 231,
@@ -623,7 +623,7 @@ namespace Fenvalix.DataService
 
                 string familyMembers = GetFamilyMemberCount(familyTarget);
                 familyRec.Children.Add(BuildDetailItem(familyRec, false, false, true, ETreeRecordType.DetailItem, 10,
-                    EInfoControlType.SingleLineText, "Family Members:", familyMembers));
+                    EInfoControlType.Editbox, "Family Members:", familyMembers));
                 if (familyRec.Children.Count > 0)
                     expandTree = familyRec.Children[familyRec.Children.Count - 1];
             }
@@ -961,7 +961,7 @@ namespace Fenvalix.DataService
                 parentFGM.Children.Add(BuildDetailItem(parentFGM, true, false, true, ETreeRecordType.EventWrapperWithData, 230,
                            EInfoControlType.MultiLineText, "Rationale:", assertedSubject.RATIONALE));
                 parentFGM.Children.Add(BuildDetailItem(parentFGM, true, false, true, ETreeRecordType.EventWrapperWithData, 233,
-                           EInfoControlType.SingleLineText, "Informant:", assertedSubject.INFORMANT));
+                           EInfoControlType.Editbox, "Informant:", assertedSubject.INFORMANT));
                 parentFGM.Children.Add(BuildDetailItem(parentFGM, true, false, true, ETreeRecordType.EventWrapperWithData, 232,
                            EInfoControlType.MultiLineText, "Evidence Assessment:", assertedSubject.EVIDENCEASSESSMENT));
                 parentFGM.Children.Add(BuildDetailItem(parentFGM, true, false, true, ETreeRecordType.EventWrapperWithData, 231,
@@ -1011,7 +1011,7 @@ namespace Fenvalix.DataService
                     }
                 }
                 parentFGM.Children.Add(BuildDetailItem(parentFGM, true, true, true, ETreeRecordType.EventSource, 222,
-                        EInfoControlType.SingleLineText, "Source Detail Filing Ref:", filingRef));
+                        EInfoControlType.Editbox, "Source Detail Filing Ref:", filingRef));
 
             if (forExport)
             {
@@ -1021,7 +1021,7 @@ namespace Fenvalix.DataService
                 if (_DocDataVM.MediaLinks.Count == 0)
                     attachedItems = "No items are attached to the document.";
                 parentFGM.Children.Add(BuildDetailItem(parentFGM, false, true, true, ETreeRecordType.TreeOnly, 950,
-                        EInfoControlType.SingleLineText, "Source Detail Media:", attachedItems));
+                        EInfoControlType.Editbox, "Source Detail Media:", attachedItems));
                 if (parentFGM.Children.Count > 0)
                 {
                     TreeGridRecordVM mediaFolder = parentFGM.Children[parentFGM.Children.Count - 1];
@@ -1064,7 +1064,7 @@ namespace Fenvalix.DataService
                 {
                     Column1Text = fileName,
                     Column2Text = path,
-                    SourceType = ETreeSourceType.MediaLink,
+                    SourceType = ETreeSourceType.MediaLinkModel,
                     IsForExport = true,
                     Editable2 = false,
                     RowID = GetNextRowID(),
@@ -1079,11 +1079,11 @@ namespace Fenvalix.DataService
             TreeGridRecordVM mediaFolder = famRec;
 
             mediaFolder.Children.Add(BuildDetailItem(mediaFolder, true, true, true, ETreeRecordType.MediaLink, 961,
-                        EInfoControlType.SingleLineText, "Caption:", mediaItem.Media.TITLE));
+                        EInfoControlType.Editbox, "Caption:", mediaItem.Media.TITLE));
             mediaFolder.Children.Add(BuildDetailItem(mediaFolder, true, true, true, ETreeRecordType.MediaLink, 962,
                         EInfoControlType.MultiLineText, "Description:", mediaItem.MediaLink.DESCRIPTION));
             mediaFolder.Children.Add(BuildDetailItem(mediaFolder, true, true, true, ETreeRecordType.MediaLink, 963,
-                        EInfoControlType.SingleLineText, "Filing Ref:", mediaItem.Media.FILINGREF));
+                        EInfoControlType.Editbox, "Filing Ref:", mediaItem.Media.FILINGREF));
 
             return mediaFolder;
         }
@@ -1297,7 +1297,7 @@ namespace Fenvalix.DataService
                 CPerson tmpPerson = new CPerson() { LinkedID = person.Column4Text, UniqueID = "", PersonID = person.SubjectID };
                 people.Add(tmpPerson);
             }
-            LogUtil.Log("BuildFamiliesForExport: Adding families already part of ext file.", ELogPriority.Info);
+            LogUtil.Log("BuildFamiliesForExport: Adding families already part of ext file.", ELogPriority.Information);
             if (_extDataAccess != null && people.Count >0)                                        //add known families
             {
                 var exFamilies = _extDataAccess.AddFamiliesToList(people);
@@ -1332,7 +1332,7 @@ namespace Fenvalix.DataService
                 }
                 FillinFamilyList();
             }
-            LogUtil.Log("BuildFamiliesForExport: Final cycle", ELogPriority.Info);
+            LogUtil.Log("BuildFamiliesForExport: Final cycle", ELogPriority.Information);
             foreach (TreeGridRecordVM pendingFamily in pendingFamilies)
             {
                 bool matchFound = false;
@@ -2579,7 +2579,7 @@ namespace Fenvalix.DataService
 
             if (_DocDataVM == null)
             {
-                LogUtil.Log("FamilyService: Attempt made to build internal list of families without designating DocumentDataModel.", ELogPriority.Info);
+                LogUtil.Log("FamilyService: Attempt made to build internal list of families without designating DocumentDataModel.", ELogPriority.Information);
                 return;
             }
             ReadyToGenEventsMessage readyToGenEvent = new ReadyToGenEventsMessage();

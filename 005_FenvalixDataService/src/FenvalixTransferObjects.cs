@@ -177,7 +177,7 @@ namespace Fenvalix.DataService
                     // leaves CurrentID unchanged. NeedsUpdate has already been set above.
                     if (extSyncVM.SYNCUNIQUEID.Length > 31)
                     {
-                        LogUtil.Log("DIAGL TrasnferobjectModel Update syncUniqueid=" + extSyncVM.SYNCUNIQUEID + "  currentid " + transferObj.CurrentID.ToString(), ELogPriority.DEBUG, null);
+                        LogUtil.Log("DIAGL TrasnferobjectModel Update syncUniqueid=" + extSyncVM.SYNCUNIQUEID + "  currentid " + transferObj.CurrentID.ToString(), ELogPriority.Information, null);
                         return;
                     }
                     long syncID;

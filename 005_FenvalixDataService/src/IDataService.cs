@@ -766,7 +766,7 @@ namespace Fenvalix.DataService {
         void UpdateExternalLinkInList(ExternalLinkModelVM extLinkModel, long fenvalixID, ESyncType syncType, string syncUniqID, string syncID1, string syncID2 = "", string syncID3 = "", string syncID4 = "", string uidList = "");
         void DeleteExternalLinkModel(ExternalLinkModelVM extLinkModelVM);
         void DeleteExternalFile(long extFileId);
-        void SaveExternalLinks(ChangeTrackingCollection<EXTERNALSYNCVM> syncList, long? syncFileID);
+        void SaveExternalLinks(ChangeTrackingCollection<EXTERNALSYNCVM> syncList, long? syncFileID = null);
         void SaveExternalLinkModel(ExternalLinkModelVM extLinkModelVM);
         EXTERNALSYNCFILE NewExternalFile();
         void SaveExternalFile(EXTERNALSYNCFILEVM extFileVM);

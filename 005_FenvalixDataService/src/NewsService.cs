@@ -80,7 +80,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("No news file found.  Creating new one.", ELogPriority.Warn);
+                LogUtil.Log("No news file found.  Creating new one.", ELogPriority.Warning);
                 _newsItems = new ChangeTrackingCollection<NewsItemModelVM>(new List<NewsItemModelVM>());
             }
             _directorPath = filePath;

@@ -556,7 +556,7 @@ namespace Fenvalix.DataService
         public void AddPersonMedia(TreeGridRecordVM parentPGM, DocumentDataModelVM currentDoc, bool defChkd)
         {
             ChangeTrackingCollection<MediaLinkModelVM> mediaItems = currentDoc.MediaLinks;
-            string strDate = ClzDateResources.FormatSingleDate((int)currentDoc.MONTH.GetValueOrDefault(), Common.EDateLanguage.English, this._configService.GetOptions().MonthNameFormat, this._configService.GetOptions().ShowMonthAllCaps, currentDoc.DAY, currentDoc.YEAR);
+            string strDate = ClzDateResources.FormatSingleDate((int)currentDoc.MONTH.GetValueOrDefault(), Common.EDateLanguage.dlEnglish, this._configService.GetOptions().MonthNameFormat, this._configService.GetOptions().ShowMonthAllCaps, currentDoc.DAY, currentDoc.YEAR);
 
             string strText = $"{mediaItems.Count} item(s) is/are attached to the Information Record.";
             if (mediaItems.Count == 0)
@@ -778,10 +778,10 @@ namespace Fenvalix.DataService
             // The caption, date, description and filing ref rows start checked only if the media
             // row is. LoadExportMedia reads only the checked ones, by codes 961 to 963. The date
             // row, 964, is not read there, because the date comes from DateTaken.
-            mediaGm.Children.Add(BuildMediaItem(mediaGm, true, true, mediaGm.IsChecked, ETreeRecordType.Media, 961, EInfoControlType.Edit, "Caption:", captionV.ToString()));
-            mediaGm.Children.Add(BuildMediaItem(mediaGm, true, true, mediaGm.IsChecked, ETreeRecordType.Media, 964, EInfoControlType.Edit, "Date:", mediaItem.DateTaken));
-            mediaGm.Children.Add(BuildMediaItem(mediaGm, true, true, mediaGm.IsChecked, ETreeRecordType.Media, 962, EInfoControlType.MemoEdit, "Description:", descriptionV.ToString()));
-            mediaGm.Children.Add(BuildMediaItem(mediaGm, true, true, mediaGm.IsChecked, ETreeRecordType.Media, 963, EInfoControlType.Edit, "Filing Ref:", mediaItem.Media.FILINGREF));
+            mediaGm.Children.Add(BuildMediaItem(mediaGm, true, true, mediaGm.IsChecked, ETreeRecordType.Media, 961, EInfoControlType.Editbox, "Caption:", captionV.ToString()));
+            mediaGm.Children.Add(BuildMediaItem(mediaGm, true, true, mediaGm.IsChecked, ETreeRecordType.Media, 964, EInfoControlType.Editbox, "Date:", mediaItem.DateTaken));
+            mediaGm.Children.Add(BuildMediaItem(mediaGm, true, true, mediaGm.IsChecked, ETreeRecordType.Media, 962, EInfoControlType.EditMemo, "Description:", descriptionV.ToString()));
+            mediaGm.Children.Add(BuildMediaItem(mediaGm, true, true, mediaGm.IsChecked, ETreeRecordType.Media, 963, EInfoControlType.Editbox, "Filing Ref:", mediaItem.Media.FILINGREF));
 
             return mediaGm;
         }

@@ -134,7 +134,7 @@ namespace Fenvalix.DataService
             }
             if (docItems == null)
             {
-                LogUtil.Log("DocumentLists:  BuildDocumentsList returned null document set", ELogPriority.DIAG);
+                LogUtil.Log("DocumentLists:  BuildDocumentsList returned null document set", ELogPriority.Information);
                 docItems = new ObservableCollection<DocListItemModel>();
             }
             return docItems;
@@ -269,7 +269,7 @@ namespace Fenvalix.DataService
                 if (extFile != null)
                     extPath = extFile.SYNCFILEPATH;
                 else
-                    LogUtil.Log(string.Format("ExternalLinks operation failed to find the external file path, ID:{0}", extFileID), ELogPriority.DIAG);
+                    LogUtil.Log(string.Format("ExternalLinks operation failed to find the external file path, ID:{0}", extFileID), ELogPriority.Information);
             }
             return extPath;
         }
@@ -317,7 +317,7 @@ namespace Fenvalix.DataService
             DeleteExternalFile(extLinkModelVM.ExternalFile.SYNCFILEID); 
         }
 
-        public void SaveExternalLinks(DVOC.ChangeTrackingCollection<DVOC.EXTERNALSYNCVM> syncList, long? syncFileID)
+        public void SaveExternalLinks(DVOC.ChangeTrackingCollection<DVOC.EXTERNALSYNCVM> syncList, long? syncFileID = null)
         {
             {
                 // first remove the removed items from the database
@@ -540,7 +540,7 @@ namespace Fenvalix.DataService
                     } catch (Exception ee)
                     {
                         _dialogService.ShowErrorMessage(string.Format("Subject Record {0} is linked to multiple people in the external file.", fenvalixID), "External Link Conflicts");
-                        LogUtil.Log(string.Format("UpdateExternalLinks: Subject Conflicts {0}", fenvalixID), ELogPriority.WARN);
+                        LogUtil.Log(string.Format("UpdateExternalLinks: Subject Conflicts {0}", fenvalixID), ELogPriority.Warning);
                         LogUtil.LogException(ee);
                     }
 
@@ -562,7 +562,7 @@ namespace Fenvalix.DataService
                     } catch (Exception ee)
                     {
                         _dialogService.ShowErrorMessage(string.Format("Source Record {0} is linked to multiple sources in the external file.", fenvalixID), "External Link Conflicts");
-                        LogUtil.Log(string.Format("UpdateExternalLinks: Source Conflicts {0}", fenvalixID), ELogPriority.WARN);
+                        LogUtil.Log(string.Format("UpdateExternalLinks: Source Conflicts {0}", fenvalixID), ELogPriority.Warning);
                         LogUtil.LogException(ee);
                     }
                     break;
@@ -583,7 +583,7 @@ namespace Fenvalix.DataService
                     } catch (Exception ee)
                     {
                         _dialogService.ShowErrorMessage(string.Format("Repository Record {0} is linked to multiple repositories in the external file.", fenvalixID), "External Link Conflicts");
-                        LogUtil.Log(string.Format("UpdateExternalLinks: Repository Conflicts {0}", fenvalixID), ELogPriority.WARN);
+                        LogUtil.Log(string.Format("UpdateExternalLinks: Repository Conflicts {0}", fenvalixID), ELogPriority.Warning);
                         LogUtil.LogException(ee);
                     }
                     break;
@@ -603,7 +603,7 @@ namespace Fenvalix.DataService
                     } catch (Exception ee)
                     {
                         _dialogService.ShowErrorMessage(string.Format("Information Record {0} is linked to multiple records in the external file.", fenvalixID), "External Link Conflicts");
-                        LogUtil.Log(string.Format("UpdateExternalLinks: InfoRec Conflicts {0}", fenvalixID), ELogPriority.WARN);
+                        LogUtil.Log(string.Format("UpdateExternalLinks: InfoRec Conflicts {0}", fenvalixID), ELogPriority.Warning);
                         LogUtil.LogException(ee);
                     }
                     break;

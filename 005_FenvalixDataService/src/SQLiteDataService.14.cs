@@ -12,7 +12,7 @@ using System.Windows;
 using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
 using EXTERNALSYNCFILE = Fenvalix.DataAccess.EXTERNALSYNCFILE;
 using EVENTTYPELOOKUP = Fenvalix.Models.EVENTTYPELOOKUP;
-using INFOCLASSLOOKUP = Fenvalix.Models.INFOCLASSLOOKUP;
+using INFOCLASSLOOKUP = Fenvalix.DataAccess.INFOCLASSLOOKUP;
 using LISTVALUELOOKUP = Fenvalix.Models.LISTVALUELOOKUP;
 using MEDIA = Fenvalix.DataAccess.MEDIA;
 using PLACEPART = Fenvalix.Models.PLACEPART;

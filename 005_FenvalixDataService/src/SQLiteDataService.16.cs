@@ -98,34 +98,34 @@ namespace Fenvalix.DataService
                                         switch (key)
                                         {
                                             case EContentListTable.Name1:
-                                                NAME1LOOKUP record1 = _SQLiteDataAccess.GetRecord<NAME1LOOKUP>((object)mergeItem.LookupID);
+                                                NAME1LOOKUP record1 = _SQLiteDataAccess.GetRecord<NAME1LOOKUP>(mergeItem.LookupID);
                                                 record1.NAMETEXT = keyText;
                                                 _SQLiteDataAccess.UpdateRecord<NAME1LOOKUP>(record1);
                                                 // Inside the switch, continue moves on to the next
                                                 // merge item.
                                                 continue;
                                             case EContentListTable.Name2:
-                                                NAME2LOOKUP record2 = _SQLiteDataAccess.GetRecord<NAME2LOOKUP>((object)mergeItem.LookupID);
+                                                NAME2LOOKUP record2 = _SQLiteDataAccess.GetRecord<NAME2LOOKUP>(mergeItem.LookupID);
                                                 record2.NAMETEXT = keyText;
                                                 _SQLiteDataAccess.UpdateRecord<NAME2LOOKUP>(record2);
                                                 continue;
                                             case EContentListTable.Name3:
-                                                NAME3LOOKUP record3 = _SQLiteDataAccess.GetRecord<NAME3LOOKUP>((object)mergeItem.LookupID);
+                                                NAME3LOOKUP record3 = _SQLiteDataAccess.GetRecord<NAME3LOOKUP>(mergeItem.LookupID);
                                                 record3.NAMETEXT = keyText;
                                                 _SQLiteDataAccess.UpdateRecord<NAME3LOOKUP>(record3);
                                                 continue;
                                             case EContentListTable.Name4:
-                                                NAME4LOOKUP record4 = _SQLiteDataAccess.GetRecord<NAME4LOOKUP>((object)mergeItem.LookupID);
+                                                NAME4LOOKUP record4 = _SQLiteDataAccess.GetRecord<NAME4LOOKUP>(mergeItem.LookupID);
                                                 record4.NAMETEXT = keyText;
                                                 _SQLiteDataAccess.UpdateRecord<NAME4LOOKUP>(record4);
                                                 continue;
                                             case EContentListTable.ListValue:
-                                                LISTVALUELOOKUP record5 = _SQLiteDataAccess.GetRecord<LISTVALUELOOKUP>((object)mergeItem.LookupID);
+                                                LISTVALUELOOKUP record5 = _SQLiteDataAccess.GetRecord<LISTVALUELOOKUP>(mergeItem.LookupID);
                                                 record5.VALUE = keyText;
                                                 _SQLiteDataAccess.UpdateRecord<LISTVALUELOOKUP>(record5);
                                                 continue;
                                             case EContentListTable.PLACEPART:
-                                                PLACEPART record6 = _SQLiteDataAccess.GetRecord<PLACEPART>((object)mergeItem.LookupID);
+                                                PLACEPART record6 = _SQLiteDataAccess.GetRecord<PLACEPART>(mergeItem.LookupID);
                                                 record6.PLACENAME = keyText;
                                                 _SQLiteDataAccess.UpdateRecord<PLACEPART>(record6);
                                                 continue;
@@ -140,12 +140,12 @@ namespace Fenvalix.DataService
                                                 _SQLiteDataAccess.UpdateRecord<EVENTTYPELOOKUP>(eventTypeByCode);
                                                 continue;
                                             case EContentListTable.GroupType:
-                                                GROUPTYPELOOKUP record7 = _SQLiteDataAccess.GetRecord<GROUPTYPELOOKUP>((object)mergeItem.LookupID);
+                                                GROUPTYPELOOKUP record7 = _SQLiteDataAccess.GetRecord<GROUPTYPELOOKUP>(mergeItem.LookupID);
                                                 record7.GROUPTYPENAME = keyText;
                                                 _SQLiteDataAccess.UpdateRecord<GROUPTYPELOOKUP>(record7);
                                                 continue;
                                             default:
-                                                LogUtil.Log("Unexpected table type found in merge of lookuptable values.", ELogPriority.crystal);
+                                                LogUtil.Log("Unexpected table type found in merge of lookuptable values.", ELogPriority.Error);
                                                 continue;
                                         }
                                     }
@@ -163,19 +163,19 @@ namespace Fenvalix.DataService
                                             // parts is being repointed, matching the Name1 to
                                             // Name4 tables.
                                             _SQLiteDataAccess.UpdateSubjectNameID(mergeItem.LookupID, targetLookupID, (long)mergeItem.SubjectType, 1);
-                                            _SQLiteDataAccess.DeleteRecord<NAME1LOOKUP>((object)mergeItem.LookupID);
+                                            _SQLiteDataAccess.DeleteRecord<NAME1LOOKUP>(mergeItem.LookupID);
                                             continue;
                                         case EContentListTable.Name2:
                                             _SQLiteDataAccess.UpdateSubjectNameID(mergeItem.LookupID, targetLookupID, (long)mergeItem.SubjectType, 2);
-                                            _SQLiteDataAccess.DeleteRecord<NAME2LOOKUP>((object)mergeItem.LookupID);
+                                            _SQLiteDataAccess.DeleteRecord<NAME2LOOKUP>(mergeItem.LookupID);
                                             continue;
                                         case EContentListTable.Name3:
                                             _SQLiteDataAccess.UpdateSubjectNameID(mergeItem.LookupID, targetLookupID, (long)mergeItem.SubjectType, 3);
-                                            _SQLiteDataAccess.DeleteRecord<NAME3LOOKUP>((object)mergeItem.LookupID);
+                                            _SQLiteDataAccess.DeleteRecord<NAME3LOOKUP>(mergeItem.LookupID);
                                             continue;
                                         case EContentListTable.Name4:
                                             _SQLiteDataAccess.UpdateSubjectNameID(mergeItem.LookupID, targetLookupID, (long)mergeItem.SubjectType, 4);
-                                            _SQLiteDataAccess.DeleteRecord<NAME4LOOKUP>((object)mergeItem.LookupID);
+                                            _SQLiteDataAccess.DeleteRecord<NAME4LOOKUP>(mergeItem.LookupID);
                                             continue;
                                         case EContentListTable.ListValue:
                                             // List values are referenced from the SOURCE table's
@@ -187,7 +187,7 @@ namespace Fenvalix.DataService
                                             // Content records hold the id as text, so both ids are
                                             // passed as strings along with the new sort value.
                                             UpdateContentRecords(mergeItem.LookupID.ToString(), targetLookupID.ToString(), mergeItem.InfoTypeCode, sortValue);
-                                            _SQLiteDataAccess.DeleteRecord<LISTVALUELOOKUP>((object)mergeItem.LookupID);
+                                            _SQLiteDataAccess.DeleteRecord<LISTVALUELOOKUP>(mergeItem.LookupID);
                                             continue;
                                         case EContentListTable.PLACEPART:
                                             // A place part can sit in any of slots 0 to 5 on both
@@ -206,7 +206,7 @@ namespace Fenvalix.DataService
                                             _SQLiteDataAccess.UpdateDocumentPlPartID(mergeItem.LookupID, targetLookupID, 5);
                                             _SQLiteDataAccess.UpdateSubjectPlPartID(mergeItem.LookupID, targetLookupID, 5);
                                             UpdateContentRecords(mergeItem.LookupID.ToString(), targetLookupID.ToString(), mergeItem.InfoTypeCode, sortValue);
-                                            _SQLiteDataAccess.DeleteRecord<PLACEPART>((object)mergeItem.LookupID);
+                                            _SQLiteDataAccess.DeleteRecord<PLACEPART>(mergeItem.LookupID);
                                             continue;
                                         case EContentListTable.Role:
                                             // Role codes are referenced from these four tables.
@@ -229,10 +229,10 @@ namespace Fenvalix.DataService
                                             // SUBJECTGROUPASSERTION.
                                             _SQLiteDataAccess.UpdateFieldValueInTable(mergeItem.LookupID, targetLookupID, "GROUPTYPECODE", "SUBJECTGROUP");
                                             _SQLiteDataAccess.UpdateFieldValueInTable(mergeItem.LookupID, targetLookupID, "GROUPTYPECODE", "SUBJECTGROUPASSERTION");
-                                            _SQLiteDataAccess.DeleteRecord<GROUPTYPELOOKUP>((object)mergeItem.LookupID);
+                                            _SQLiteDataAccess.DeleteRecord<GROUPTYPELOOKUP>(mergeItem.LookupID);
                                             continue;
                                         default:
-                                            LogUtil.Log("Unexpected table type found in merge of lookuptable values.", ELogPriority.crystal);
+                                            LogUtil.Log("Unexpected table type found in merge of lookuptable values.", ELogPriority.Error);
                                             continue;
                                     }
                                 }
@@ -331,22 +331,22 @@ namespace Fenvalix.DataService
                         switch (deleteItem.TableType)
                         {
                             case EContentListTable.Name1:
-                                _SQLiteDataAccess.DeleteRecord<NAME1LOOKUP>((object)lookupId);
+                                _SQLiteDataAccess.DeleteRecord<NAME1LOOKUP>(lookupId);
                                 break;
                             case EContentListTable.Name2:
-                                _SQLiteDataAccess.DeleteRecord<NAME2LOOKUP>((object)lookupId);
+                                _SQLiteDataAccess.DeleteRecord<NAME2LOOKUP>(lookupId);
                                 break;
                             case EContentListTable.Name3:
-                                _SQLiteDataAccess.DeleteRecord<NAME3LOOKUP>((object)lookupId);
+                                _SQLiteDataAccess.DeleteRecord<NAME3LOOKUP>(lookupId);
                                 break;
                             case EContentListTable.Name4:
-                                _SQLiteDataAccess.DeleteRecord<NAME4LOOKUP>((object)lookupId);
+                                _SQLiteDataAccess.DeleteRecord<NAME4LOOKUP>(lookupId);
                                 break;
                             case EContentListTable.ListValue:
-                                _SQLiteDataAccess.DeleteRecord<LISTVALUELOOKUP>((object)lookupId);
+                                _SQLiteDataAccess.DeleteRecord<LISTVALUELOOKUP>(lookupId);
                                 break;
                             case EContentListTable.PLACEPART:
-                                _SQLiteDataAccess.DeleteRecord<PLACEPART>((object)lookupId);
+                                _SQLiteDataAccess.DeleteRecord<PLACEPART>(lookupId);
                                 break;
                             case EContentListTable.Role:
                                 _SQLiteDataAccess.DeleteRoleByCode(lookupId);
@@ -355,7 +355,7 @@ namespace Fenvalix.DataService
                                 _SQLiteDataAccess.DeleteEventTypeByCode(lookupId);
                                 break;
                             case EContentListTable.GroupType:
-                                _SQLiteDataAccess.DeleteRecord<GROUPTYPELOOKUP>((object)lookupId);
+                                _SQLiteDataAccess.DeleteRecord<GROUPTYPELOOKUP>(lookupId);
                                 break;
                         }
                     }
@@ -473,7 +473,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.CloseTransaction(true);
                 // The activity is recorded after the commit, labelled with the item's information
                 // type.
-                AddActivity(EActivityAction.INSERT, (object)string.Format("List content ({0})", (object)addedItem.InfoTypeLabel));
+                AddActivity(EActivityAction.Added, (object)string.Format("List content ({0})", (object)addedItem.InfoTypeLabel));
                 long? nullable = ID;
                 long minimumID = 0;
                 // Only negative ids become null. An id of 0 is returned as is. For example, an id

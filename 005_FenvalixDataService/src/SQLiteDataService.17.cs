@@ -31,7 +31,7 @@ namespace Fenvalix.DataService
             // These two hold the sort type of the most recent info type code, so the information
             // type is read only when the code changes between consecutive items.
             long currentInfotypeCode = 0;
-            ESortType currentInfotypeSortType = ESortType.NONE;
+            ESortType currentInfotypeSortType = ESortType.stNone;
             bool isReloadNeeded = false;
             // Records whether this call opened the transaction, so that commit and rollback happen
             // only here when it did. A transaction opened by a caller is left for that caller to
@@ -252,7 +252,7 @@ namespace Fenvalix.DataService
                                 }
                                 else
                                 {
-                                    LogUtil.Log("Unexpected value of tabletype as NONE applying edits to ContentTextList", ELogPriority.WARN);
+                                    LogUtil.Log("Unexpected value of tabletype as NONE applying edits to ContentTextList", ELogPriority.Warning);
                                 }
                                 break;
 
@@ -267,11 +267,11 @@ namespace Fenvalix.DataService
                             // Source and repository edits are not applied here. They are only
                             // logged as warnings and the item is skipped.
                             case EContentListTable.SOURCE:
-                                LogUtil.Log("Unexpected value of tabletype as SOURCE applying edits to ContentTextList", ELogPriority.WARN);
+                                LogUtil.Log("Unexpected value of tabletype as SOURCE applying edits to ContentTextList", ELogPriority.Warning);
                                 break;
 
                             case EContentListTable.REPOSITORY:
-                                LogUtil.Log("Unexpected value of tabletype as REPOSITORY applying edits to ContentTextList", ELogPriority.WARN);
+                                LogUtil.Log("Unexpected value of tabletype as REPOSITORY applying edits to ContentTextList", ELogPriority.Warning);
                                 break;
 
                             case EContentListTable.DOCUMENTINFO:
@@ -658,7 +658,7 @@ namespace Fenvalix.DataService
                         capMonth = true;
                     }
                     ELangType language = (ELangType)GetCurrentTemplate().LANGUAGE;
-                    language = ELangType.EN;
+                    language = ELangType.English;
                     ObservableCollection<IndexedNameListItem> monthlist = new ObservableCollection<IndexedNameListItem>();
                     // Each month's ID is its zero-based position in the list returned by
                     // Constants.MonthLookup.
@@ -785,7 +785,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.RoleList: Database not available. ", GetDbPath(), ELogPriority.WARN);
+                LogUtil.Log("DataService.RoleList: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return result;
         }
@@ -805,7 +805,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.RoleList: Database not available. ", GetDbPath(), ELogPriority.WARN);
+                LogUtil.Log("DataService.RoleList: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
 
             return result;
@@ -827,7 +827,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.RoleList: Database not available. ", GetDbPath(), ELogPriority.WARN);
+                LogUtil.Log("DataService.RoleList: Database not available. ", GetDbPath(), ELogPriority.Warning);
             }
             return result;
         }

@@ -474,7 +474,7 @@ namespace Fenvalix.DataService
                 // DeleteMRUListItem call this method directly.
                 int mxmru = _configService.GetOptions().UserMaxMRUFiles;
 
-                LogUtil.Log("DataService: Saving MRU List, Count: ", _MostRecentFiles.Count, ELogPriority.Debug);
+                LogUtil.Log("DataService: Saving MRU List, Count: ", _MostRecentFiles.Count, ELogPriority.Information);
 
                 while (_MostRecentFiles.Count > mxmru)
                 {
@@ -597,7 +597,7 @@ namespace Fenvalix.DataService
                         break;
                 }
             }
-            LogUtil.Log("DataService: Loaded MRU List, Count: ", _MostRecentFiles.Count, ELogPriority.Debug);
+            LogUtil.Log("DataService: Loaded MRU List, Count: ", _MostRecentFiles.Count, ELogPriority.Information);
         }
 
         // Read the most recently used files list from file into the _MostRecentFiles collection.
@@ -632,7 +632,7 @@ namespace Fenvalix.DataService
                 Directory.CreateDirectory(Path.GetDirectoryName(_MRUPath));
             }
 
-            LogUtil.Log("DataService: Saving MRU List, FilePath: ", _MRUPath, ELogPriority.Debug);
+            LogUtil.Log("DataService: Saving MRU List, FilePath: ", _MRUPath, ELogPriority.Information);
             // Exceptions are left to propagate so that the retry loop in SaveMRUList can try
             // again.
             File.WriteAllLines(_MRUPath, _MostRecentFiles);
@@ -645,7 +645,7 @@ namespace Fenvalix.DataService
         public void ResetMRUList()
         {
             _MostRecentFiles.Clear();
-            LogUtil.Log("DataService: Reset MRU List", ELogPriority.Debug);
+            LogUtil.Log("DataService: Reset MRU List", ELogPriority.Information);
             UpdateMRUList();
         }
 

@@ -72,7 +72,7 @@ namespace Fenvalix.DataService
                 // The record is wrapped before deleting so the activity entry can still describe
                 // the repository after it is gone from disk.
                 REPOSITORYVM reposVM = new REPOSITORYVM(DataContentLib.GetRepository(reposID));
-                AddActivity(EActivityAction.DELETE, reposVM);
+                AddActivity(EActivityAction.Deleted, reposVM);
                 DataContentLib.DeleteRepository(reposVM);
                 Messenger.Default.Send<string>("REFRESH THE REPOSITORIES LIST");
             }
@@ -258,7 +258,7 @@ namespace Fenvalix.DataService
             // before the save so the first save of a new project still counts as an addition.
             EActivityAction action = EActivityAction.SAVE;
             if (DataContentLib3.CurrentResearchProject().IsNew)
-                action = EActivityAction.ADD;
+                action = EActivityAction.Added;
             DataContentLib3.SaveCurrentResearchProject();
 
             if (isChanged)
@@ -286,7 +286,7 @@ namespace Fenvalix.DataService
             // project is not reopened next time. This uses the current project's title, not the
             // record for projectID, so the two are expected to match.
             ResetLastProjectName(DataContentLib3.CurrentResearchProject().TITLE);
-            AddActivity(EActivityAction.DELETE, DataContentLib3.CurrentResearchProject());
+            AddActivity(EActivityAction.Deleted, DataContentLib3.CurrentResearchProject());
             DataContentLib3.DeleteProject(projectID);
         }
 
@@ -656,16 +656,16 @@ namespace Fenvalix.DataService
                     // still available.
                     Fenvalix.DataAccess.PROJECT project = GetDataAccess().GetRecord<Fenvalix.DataAccess.PROJECT>(planningListItem.ID);
                     ResetLastProjectName(project.TITLE);
-                    AddActivity(EActivityAction.DELETE, project);
+                    AddActivity(EActivityAction.Deleted, project);
                     DataContentLib.DeleteProject(planningListItem.ID);
                     break;
-                case EListModelType.OBJECTIVE:
+                case EListModelType.researchobj:
                     DataContentLib.DeleteResearchObjective(planningListItem.ID);
                     break;
                 case EListModelType.task:
                     DataContentLib.DeleteTask(planningListItem.ID);
                     break;
-                case EListModelType.SEARCHRESULT:
+                case EListModelType.srchresult:
                     DataContentLib.DeleteSearchResult(planningListItem.ID);
                     break;
             }
@@ -679,7 +679,7 @@ namespace Fenvalix.DataService
         {
             // The activity is logged before the null check, so AddActivity can be called with a
             // null project.
-            AddActivity(EActivityAction.DELETE, DataContentLib3.CurrentResearchProject());
+            AddActivity(EActivityAction.Deleted, DataContentLib3.CurrentResearchProject());
             if (DataContentLib3.CurrentResearchProject() != null)
                 DataContentLib3.DeleteProjectModel(DataContentLib3.CurrentResearchProject());
         }
@@ -915,7 +915,7 @@ namespace Fenvalix.DataService
             // the reload does not count as an edit. A null list from the data layer leaves the
             // panel empty.
             docVM.Tasks.Clear();
-            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(docVM.DocumentID, EEditorContext.Document, EResearchTargetType.NONE);
+            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(docVM.DocumentID, EEditorContext.Document, EResearchTargetType.Unspecified);
             if (list != null)
                 foreach (TaskPanelRecord tpr in list)
                 {
@@ -934,7 +934,7 @@ namespace Fenvalix.DataService
             if (sourceVM == null)
                 return;
             sourceVM.Tasks.Clear();
-            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(sourceVM.SOURCEID, EEditorContext.Source, EResearchTargetType.NONE);
+            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(sourceVM.SOURCEID, EEditorContext.Source, EResearchTargetType.Unspecified);
             if (list != null)
                 foreach (TaskPanelRecord tpr in list)
                 {
@@ -949,7 +949,7 @@ namespace Fenvalix.DataService
             if (reposVM == null)
                 return;
             reposVM.Tasks.Clear();
-            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(reposVM.REPOSITORYID, EEditorContext.Repository, EResearchTargetType.NONE);
+            List<TaskPanelRecord> list = DataContentLib.GetTaskPanelData(reposVM.REPOSITORYID, EEditorContext.Repository, EResearchTargetType.Unspecified);
             if (list != null)
                 foreach (TaskPanelRecord tpr in list)
                 {
@@ -975,22 +975,22 @@ namespace Fenvalix.DataService
             subjectVM.Tasks.Clear();
 
             // Subject types not listed below keep NONE.
-            EResearchTargetType targetType = EResearchTargetType.NONE; ;
+            EResearchTargetType targetType = EResearchTargetType.Unspecified; ;
             switch(subjectVM.SUBJECT.SUBJECTTYPE)
             {
-                case (long)ESubjectType.Subject:
+                case (int)ESubjectType.Subject:
                     targetType = EResearchTargetType.Subject;
                     break;
-                case (long)ESubjectType.Event:
+                case (int)ESubjectType.Event:
                     targetType = EResearchTargetType.Event;
                     break;
-                case (long)ESubjectType.INITIATIVE:
+                case (int)ESubjectType.INITIATIVE:
                     targetType = EResearchTargetType.INITIATIVE;
                     break;
-                case (long)ESubjectType.Place:
+                case (int)ESubjectType.Place:
                     targetType = EResearchTargetType.PLACE;
                     break;
-                case (long)ESubjectType.UNIT:
+                case (int)ESubjectType.UNIT:
                     targetType = EResearchTargetType.UNIT;
                     break;
             }

@@ -76,7 +76,7 @@ namespace Fenvalix.DataService
                         if (datarec != null)
                         {
                             EValueLookupTable tableName = (EValueLookupTable)datarec.TABLENAMEID;
-                            if (datarec.ISPLACETYPE && tableName == EValueLookupTable.LISTVALUELOOKUP)
+                            if (datarec.ISPLACETYPE && tableName == EValueLookupTable.LIST_VALUE_LOOKUP)
                             {
                                 linkModel.PLACEFORMATCODE = placeFormatCode;
                                 linkModel.INFOTYPECODE = datarec.INFOTYPECODE;
@@ -166,7 +166,7 @@ namespace Fenvalix.DataService
                     // No null check on datarec here, unlike UpdatePlaceSummary, so every key in
                     // the records is expected to have a matching common content record.
                     EValueLookupTable tableName = (EValueLookupTable)datarec.TABLENAMEID;
-                    if (datarec.ISPLACETYPE && tableName == EValueLookupTable.LISTVALUELOOKUP)
+                    if (datarec.ISPLACETYPE && tableName == EValueLookupTable.LIST_VALUE_LOOKUP)
                     {
                         linkModel.PLACEFORMATCODE = placeFormatCode;
                         linkModel.INFOTYPECODE = datarec.INFOTYPECODE;

@@ -45,7 +45,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                LogUtil.Log("DataService.CreateNewDocument: Database not available. ", GetDbPath(), ELogPriority.Critical);
+                LogUtil.Log("DataService.CreateNewDocument: Database not available. ", GetDbPath(), ELogPriority.Error);
             }
         }
 
@@ -252,7 +252,7 @@ namespace Fenvalix.DataService
                             }
                         }
                         yPosd++;
-                        FieldModelVM newfm = GetNewField(ETemplateLevelType.Detail, CurrentTemplateCode(), infoTypeCode);
+                        FieldModelVM newfm = GetNewField(ETemplateLevelType.Details, CurrentTemplateCode(), infoTypeCode);
                         newfm.YPOSITION = yPosd;
                         newfm.XPOSITION = 1;
                         newfm.ISDETAIL = true;
@@ -704,10 +704,10 @@ namespace Fenvalix.DataService
 
             switch (navClass)
             {
-                case ENavigation_Class.Document: DataContentLib1.LoadCurrentDocument(idset[0]); DataContentLib2.LoadCurrentDocument(idset[1]); break;
-                case ENavigation_Class.Subject: DataContentLib1.LoadCurrentSubject(idset[0], ESubjectType.NoValue); DataContentLib2.LoadCurrentSubject(idset[1], ESubjectType.NoValue); break;
+                case ENavigation_Class.ncDocument: DataContentLib1.LoadCurrentDocument(idset[0]); DataContentLib2.LoadCurrentDocument(idset[1]); break;
+                case ENavigation_Class.ncSubject: DataContentLib1.LoadCurrentSubject(idset[0], ESubjectType.ALL); DataContentLib2.LoadCurrentSubject(idset[1], ESubjectType.ALL); break;
                 case ENavigation_Class.Source: DataContentLib1.LoadCurrentSource(idset[0]); DataContentLib2.LoadCurrentSource(idset[1]); break;
-                case ENavigation_Class.Repository: DataContentLib1.LoadCurrentRepository(idset[0]); DataContentLib2.LoadCurrentRepository(idset[1]); break;
+                case ENavigation_Class.ncRepository: DataContentLib1.LoadCurrentRepository(idset[0]); DataContentLib2.LoadCurrentRepository(idset[1]); break;
             }
 
             // Checks only that the libs exist; it does not check whether the loads succeeded.
@@ -727,19 +727,19 @@ namespace Fenvalix.DataService
             ShutDownMergeLibs();
 
             if (TemplateLib1 == null) TemplateLib1 = new TemplateLib(this);
-            if (TemplateLib2 == null && navClass == ENavigation_Class.Document) TemplateLib2 = new TemplateLib(this);
+            if (TemplateLib2 == null && navClass == ENavigation_Class.ncDocument) TemplateLib2 = new TemplateLib(this);
 
             if (DataContentLib1 == null) DataContentLib1 = new DataContentLib(this, TemplateLib1);
-            if (DataContentLib2 == null) DataContentLib2 = new DataContentLib(this, navClass == ENavigation_Class.Document ? TemplateLib2 : TemplateLib1);
+            if (DataContentLib2 == null) DataContentLib2 = new DataContentLib(this, navClass == ENavigation_Class.ncDocument ? TemplateLib2 : TemplateLib1);
 
             TemplateLib1.ClearTemplate();
 
             switch (navClass)
             {
-                case ENavigation_Class.Document: { DataContentLib1.LoadCurrentDocument(idsrc); };  break;
-                case ENavigation_Class.Subject: DataContentLib1.LoadCurrentSubject(idsrc, ESubjectType.NoValue); break;
+                case ENavigation_Class.ncDocument: { DataContentLib1.LoadCurrentDocument(idsrc); };  break;
+                case ENavigation_Class.ncSubject: DataContentLib1.LoadCurrentSubject(idsrc, ESubjectType.ALL); break;
                 case ENavigation_Class.Source: DataContentLib1.LoadCurrentSource(idsrc); break;
-                case ENavigation_Class.Repository: DataContentLib1.LoadCurrentRepository(idsrc); break;
+                case ENavigation_Class.ncRepository: DataContentLib1.LoadCurrentRepository(idsrc); break;
             }
 
             if (DataContentLib1 != null && DataContentLib2 != null && TemplateLib1 != null)

@@ -94,13 +94,13 @@ namespace Fenvalix.DataService
         {
             switch (navClass)
             {
-                case ENavigation_Class.Document:
+                case ENavigation_Class.ncDocument:
                     if (libNum == 1)
                         DataContentLib1.DeleteCurrentDocument();
                     else if (libNum == 2)
                         DataContentLib2.DeleteCurrentDocument();
                     break;
-                case ENavigation_Class.Subject:
+                case ENavigation_Class.ncSubject:
                     if (libNum == 1)
                         DataContentLib1.DeleteCurrentSubject();
                     else if (libNum == 2)
@@ -112,7 +112,7 @@ namespace Fenvalix.DataService
                     else if (libNum == 2)
                         DataContentLib2.DeleteCurrentSource(DataContentLib2.GetCurrentSource());
                     break;
-                case ENavigation_Class.Repository:
+                case ENavigation_Class.ncRepository:
                     if (libNum == 1)
                         DataContentLib1.DeleteCurrentRepository();
                     else if (libNum == 2)
@@ -131,7 +131,7 @@ namespace Fenvalix.DataService
             object origItem = null;
             switch (navClass)
             {
-                case ENavigation_Class.Document:
+                case ENavigation_Class.ncDocument:
                     bool okDocAdd = false;
                     if (libNum == 1)
                     {
@@ -152,13 +152,13 @@ namespace Fenvalix.DataService
                         // The source item is deleted only after the save succeeded and the merge
                         // was logged; on failure both items remain.
                         AddActivity(EActivityAction.Merged, origItem, mergeItemID);
-                        DeleteMergeItem(srcLibNum, ENavigation_Class.Document);
+                        DeleteMergeItem(srcLibNum, ENavigation_Class.ncDocument);
                     }
 
                     // The refresh messages are sent whether or not the merge succeeded.
                     Messenger.Default.Send("REFRESH THE DOCUMENTS LIST");
                     return okDocAdd;
-                case ENavigation_Class.Subject:
+                case ENavigation_Class.ncSubject:
                     bool okSubjAdd = false;
                     if (libNum == 1)
                     {
@@ -175,7 +175,7 @@ namespace Fenvalix.DataService
                     if (okSubjAdd)
                     {
                         AddActivity(EActivityAction.Merged, origItem, mergeItemID);
-                        DeleteMergeItem(srcLibNum, ENavigation_Class.Subject);
+                        DeleteMergeItem(srcLibNum, ENavigation_Class.ncSubject);
                     }
 
                     Messenger.Default.Send("REFRESH THE DOCUMENTS LIST");
@@ -205,7 +205,7 @@ namespace Fenvalix.DataService
                     Messenger.Default.Send("REFRESH THE DOCUMENTS LIST");
                     Messenger.Default.Send("REFRESH THE REPOSITORIES LIST");
                     return okSourceAdd;
-                case ENavigation_Class.Repository:
+                case ENavigation_Class.ncRepository:
                     bool okReposAdd = false;
                     if (libNum == 1)
                     {
@@ -222,7 +222,7 @@ namespace Fenvalix.DataService
                     if (okReposAdd)
                     {
                         AddActivity(EActivityAction.Merged, origItem, mergeItemID);
-                        DeleteMergeItem(srcLibNum, ENavigation_Class.Repository);
+                        DeleteMergeItem(srcLibNum, ENavigation_Class.ncRepository);
                     }
 
                     // Merging repositories changes the sources that point at them, so the sources
@@ -246,7 +246,7 @@ namespace Fenvalix.DataService
             switch (subjType)
             {
                 case ESubjectType.None:
-                case ESubjectType.Individual:
+                case ESubjectType.Person:
                     rTType = EResearchTargetType.Subject;
                     break;
                 case ESubjectType.Family:
@@ -315,7 +315,7 @@ namespace Fenvalix.DataService
         {
             // DataContentLib1 holds the subject being cloned and is read for its link lists;
             // DataContentLib2 does the inserts.
-            SetupCloneLibs(subjectID, ENavigation_Class.Subject);
+            SetupCloneLibs(subjectID, ENavigation_Class.ncSubject);
             // A transaction is only opened when none is active, so a caller's transaction is
             // joined; the commit or rollback below depends on okClone.
             if (!GetDataAccess().HasTransaction())
@@ -496,7 +496,7 @@ namespace Fenvalix.DataService
         {
             // DataContentLib1 supplies the document to copy, whose view model is then changed in
             // place to become the clone.
-            SetupCloneLibs(documentID, ENavigation_Class.Document);
+            SetupCloneLibs(documentID, ENavigation_Class.ncDocument);
             if (!GetDataAccess().HasTransaction())
                 GetDataAccess().BeginTransaction();
 

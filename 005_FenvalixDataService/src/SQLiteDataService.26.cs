@@ -361,28 +361,28 @@ namespace Fenvalix.DataService
                 }
                 catch (PathTooLongException ex)
                 {
-                    LogUtil.Log(ex.Message, TryNum, ELogPriority.lpError);
+                    LogUtil.Log(ex.Message, TryNum, ELogPriority.Error);
                     ErrorMessage = "The file path is too long.  Relocate the file or rename directories/file.";
                     _dialogService.ShowErrorMessage(ErrorMessage, "File Error");
                     return false;
                 }
                 catch (DirectoryNotFoundException ex)
                 {
-                    LogUtil.Log(ex.Message, TryNum, ELogPriority.lpError);
+                    LogUtil.Log(ex.Message, TryNum, ELogPriority.Error);
                     ErrorMessage = "The directory specified does not exist.  Verify the file path for the file.";
                     _dialogService.ShowErrorMessage(ErrorMessage, "File Error");
                     return false;
                 }
                 catch (FileNotFoundException ex)
                 {
-                    LogUtil.Log(ex.Message, TryNum, ELogPriority.lpError);
+                    LogUtil.Log(ex.Message, TryNum, ELogPriority.Error);
                     ErrorMessage = "The file is missing.  Verify the existance and name of the file.";
                     _dialogService.ShowErrorMessage(ErrorMessage, "File Error");
                     return false;
                 }
                 catch (UnauthorizedAccessException ex)
                 {
-                    LogUtil.Log(ex.Message, TryNum, ELogPriority.lpError);
+                    LogUtil.Log(ex.Message, TryNum, ELogPriority.Error);
                     ErrorMessage = "Fenvalix does not have authorized read/write access to this file location," + Environment.NewLine +
                                         "or is tempoarily blocked by another process on your computer " + Environment.NewLine +
                                         "(such as another instance of Fenvalix running or system backup software backing up the file).";
@@ -404,7 +404,7 @@ namespace Fenvalix.DataService
                 }
                 catch (Exception ex)
                 {
-                    LogUtil.Log(ex.Message, TryNum, ELogPriority.lpError);
+                    LogUtil.Log(ex.Message, TryNum, ELogPriority.Error);
                     ErrorMessage = ex.Message;
                     TryNum = TryNum + 1;
                     if (TryNum > 5)
@@ -777,7 +777,7 @@ namespace Fenvalix.DataService
                                     if (trackChanges && !this.EditingMasterDB)
                                     {
                                         StartActivityTracker();
-                                        AddActivity(EActivityAction.aaOpen);
+                                        AddActivity(EActivityAction.Opened);
                                     }
 
                                     return true;
@@ -819,7 +819,7 @@ namespace Fenvalix.DataService
                             if (tryCnt <= 5)
                             {
                                 LogUtil.Log(string.Format("Exception Type: {0}", ex.GetType().ToString()));
-                                LogUtil.Log(ex.Message, tryCnt - 1, ELogPriority.lpError);
+                                LogUtil.Log(ex.Message, tryCnt - 1, ELogPriority.Error);
                                 System.Threading.Thread.Sleep(1000); //sleep and next try for 1000 ms before opening database
                             }
                             else
@@ -847,7 +847,7 @@ namespace Fenvalix.DataService
                 else
                 {
                     _dialogService.ShowErrorMessage("Can not open Fenvalix database. Invalid filename extension.", "Database Failed to Open");
-                    LogUtil.Log(string.Format("BuildFenvalixConnectionString:  Invalid filename extension: {0}", Path.GetExtension(_DbPath)), ELogPriority.lpError);
+                    LogUtil.Log(string.Format("BuildFenvalixConnectionString:  Invalid filename extension: {0}", Path.GetExtension(_DbPath)), ELogPriority.Error);
                     if (!_IsExternalDatabase)
                     {
                         var msg2 = new EnableMainTabsMessage() { EnableMainTabs = false };
@@ -946,7 +946,7 @@ namespace Fenvalix.DataService
 
             if (_activityTracker != null)
             { 
-                AddActivity(EActivityAction.aaClose);
+                AddActivity(EActivityAction.Closed);
                 EndActivityTracker();
             }
 

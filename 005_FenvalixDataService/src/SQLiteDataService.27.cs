@@ -236,7 +236,7 @@ namespace Fenvalix.DataService
                         // come from _DbPath rather than the candidate built above.
                         v4FilePath = _DbPath;   // set v4FilePath here based on _DBPath that has been set in CreateNewDatabase, as it may have been cleaned of unsupporte chars
 
-                        ConversionLogMessage(string.Format("Filename to be used for Fenvalix 5 file: {0}", v4FilePath), ELogPriority.High, true);
+                        ConversionLogMessage(string.Format("Filename to be used for Fenvalix 5 file: {0}", v4FilePath), ELogPriority.Warning, true);
                         EndConversionTask();
 
                         // A cancelled upgrade returns before any data is copied, leaving the new,
@@ -677,7 +677,7 @@ namespace Fenvalix.DataService
             }
 
             EndConversionTask();
-            ConversionLogMessage(string.Format("Conversion of {0} People completed.", XRefPeople.Count), ELogPriority.High, true);
+            ConversionLogMessage(string.Format("Conversion of {0} People completed.", XRefPeople.Count), ELogPriority.Warning, true);
         }
 
         /// <summary>
@@ -765,7 +765,7 @@ namespace Fenvalix.DataService
             }
 
             EndConversionTask();
-            ConversionLogMessage(string.Format("Conversion of {0} Businesses completed.", XRefBusinesses.Count), ELogPriority.High, true);
+            ConversionLogMessage(string.Format("Conversion of {0} Businesses completed.", XRefBusinesses.Count), ELogPriority.Warning, true);
         }
 
         /// <summary>
@@ -902,7 +902,7 @@ namespace Fenvalix.DataService
             }
 
             EndConversionTask();
-            ConversionLogMessage(string.Format("Conversion of {0} buildings completed.", XRefBuildingSubjects.Count), ELogPriority.High, true);
+            ConversionLogMessage(string.Format("Conversion of {0} buildings completed.", XRefBuildingSubjects.Count), ELogPriority.Warning, true);
         }
         #endregion Setup people subjects
     }

@@ -19,7 +19,7 @@ namespace Fenvalix.DataService
         private void ProcessBuildingDocs(V3Migration v3Data)
         {
             List<Dictionary<string, string>> bldgDocs = v3Data.BuildingDocs;
-            ConversionLogMessage($"Found {bldgDocs.Count} Building Documents in version 3 database.", ELogPriority.Info, true);
+            ConversionLogMessage($"Found {bldgDocs.Count} Building Documents in version 3 database.", ELogPriority.Information, true);
             BeginConversionTask("Generating Building documents...", bldgDocs.Count);
             DocumentDataModelVM doc = null;
             long? tCode = null;
@@ -82,7 +82,7 @@ namespace Fenvalix.DataService
                                 }
                                 else
                                 {
-                                    LogUtil.Log($"Version 3 source {v3SourceID} missing in v3 document {v3DocIdForNullCheck}.", ELogPriority.Info);
+                                    LogUtil.Log($"Version 3 source {v3SourceID} missing in v3 document {v3DocIdForNullCheck}.", ELogPriority.Information);
                                     ConversionLogMessage($"Source missing in version 3 database for version 3 document ID {v3DocIdForNullCheck}.", ELogPriority.Warning, true);
                                     doc.SOURCEID = null;
                                 }
@@ -235,7 +235,7 @@ namespace Fenvalix.DataService
                 }
             }
             EndConversionTask();
-            ConversionLogMessage($"Conversion of {XRefDocuments.Count} documents completed.", ELogPriority.Info, true);
+            ConversionLogMessage($"Conversion of {XRefDocuments.Count} documents completed.", ELogPriority.Information, true);
             ClearCurrentDocument();
         }
 
@@ -277,12 +277,12 @@ namespace Fenvalix.DataService
                 EndRowConversion(XRefRepositories.Count);
             }
             EndConversionTask();
-            ConversionLogMessage($"Conversion of {XRefRepositories.Count} repositories completed.", ELogPriority.Info, true);
+            ConversionLogMessage($"Conversion of {XRefRepositories.Count} repositories completed.", ELogPriority.Information, true);
         }
         private void ProcessResearchDocs(V3Migration v3Data)
         {
             List<Dictionary<string, string>> rDocs = v3Data.ResearchDocs;
-            ConversionLogMessage($"Found {rDocs.Count} research documents in version 3 database.", ELogPriority.Info, true);
+            ConversionLogMessage($"Found {rDocs.Count} research documents in version 3 database.", ELogPriority.Information, true);
             BeginConversionTask("Processing document records...", rDocs.Count);
             DocumentDataModelVM doc = null;
             long? tCode = null;
@@ -397,7 +397,7 @@ namespace Fenvalix.DataService
                                 }
                                 else
                                 {
-                                    LogUtil.Log($"Version 3 source {v3SourceID} missing in v3 document {v3DocIdForNullCheck}.", ELogPriority.Info);
+                                    LogUtil.Log($"Version 3 source {v3SourceID} missing in v3 document {v3DocIdForNullCheck}.", ELogPriority.Information);
                                     ConversionLogMessage($"Source missing in version 3 database for version 3 document ID {v3DocIdForNullCheck}.", ELogPriority.Warning, true);
                                     doc.SOURCEID = null;
                                 }
@@ -528,7 +528,7 @@ namespace Fenvalix.DataService
             }
 
             EndConversionTask();
-            ConversionLogMessage($"Conversion of {XRefDocuments.Count} documents completed.", ELogPriority.Info, true);
+            ConversionLogMessage($"Conversion of {XRefDocuments.Count} documents completed.", ELogPriority.Information, true);
             ClearCurrentDocument();
         }
         private void ProcessMedia(V3Migration v3Data)
@@ -673,7 +673,7 @@ namespace Fenvalix.DataService
                 EndRowConversion(XRefMedia.Count);
             }
             EndConversionTask();
-            ConversionLogMessage($"Conversion of {XRefMedia.Count} media completed.", ELogPriority.Info, true);
+            ConversionLogMessage($"Conversion of {XRefMedia.Count} media completed.", ELogPriority.Information, true);
         }
     }
 }

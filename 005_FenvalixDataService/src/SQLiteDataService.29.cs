@@ -44,12 +44,12 @@ namespace Fenvalix.DataService
                 photoDescriptors = fieldDescs.ToList();
                 if (photoDescriptors.Count == 0)
                 {
-                    ConversionLogMessage($"Empty set of descriptors for templatecode {photoTemplateCode}.", ELogPriority.MEDIUM, true);
+                    ConversionLogMessage($"Empty set of descriptors for templatecode {photoTemplateCode}.", ELogPriority.Information, true);
                 }
             }
             else
             {
-                ConversionLogMessage($"Version 3 has unidentified templatecode {photoTemplateCode}.", ELogPriority.VERYHIGH, true);
+                ConversionLogMessage($"Version 3 has unidentified templatecode {photoTemplateCode}.", ELogPriority.Error, true);
                 // If either template code is unknown, no documents are created and the progress
                 // task begun above is left open. An empty descriptor set only logs and the run
                 // continues.
@@ -62,12 +62,12 @@ namespace Fenvalix.DataService
                 mapDescriptors = fieldDescs.ToList();
                 if (mapDescriptors.Count == 0)
                 {
-                    ConversionLogMessage($"Empty set of descriptors for templatecode {mapTemplateCode}.", ELogPriority.MEDIUM, true);
+                    ConversionLogMessage($"Empty set of descriptors for templatecode {mapTemplateCode}.", ELogPriority.Information, true);
                 }
             }
             else
             {
-                ConversionLogMessage($"Version 3 has unidentified templatecode {mapTemplateCode}.", ELogPriority.VERYHIGH, true);
+                ConversionLogMessage($"Version 3 has unidentified templatecode {mapTemplateCode}.", ELogPriority.Error, true);
                 return;
             }
 
@@ -104,8 +104,8 @@ namespace Fenvalix.DataService
                         }
                         else
                         { // This will be a true database integrity issue in v4
-                            LogUtil.Log($"Version 3 source {media.SourceID} missing in v3 photo/map {v3_photoFileID}.", ELogPriority.LOW);
-                            ConversionLogMessage($"Source missing in version 3 database for version 3 document ID {v3_photoFileID}.", ELogPriority.MEDIUM, true);
+                            LogUtil.Log($"Version 3 source {media.SourceID} missing in v3 photo/map {v3_photoFileID}.", ELogPriority.Information);
+                            ConversionLogMessage($"Source missing in version 3 database for version 3 document ID {v3_photoFileID}.", ELogPriority.Information, true);
                         }
                     }
 
@@ -175,7 +175,7 @@ namespace Fenvalix.DataService
                             {   // This should never happen
                                 ConversionLogMessage(
                                     $"A person has no subject record (Fenvalix ID {v3_personid}) (linked to Photo/Map Document {media.PhotoFileID}).",
-                                    ELogPriority.MEDIUM, true);
+                                    ELogPriority.Information, true);
                             }
                         }
                     }
@@ -214,7 +214,7 @@ namespace Fenvalix.DataService
                                 {   // This should never happen
                                     ConversionLogMessage(
                                         $"A business has no subject record (Fenvalix ID {v3_businessid}) (linked to Photo/Map Document {media.PhotoFileID}).",
-                                        ELogPriority.MEDIUM, true);
+                                        ELogPriority.Information, true);
                                 }
                             }
                         }
@@ -238,7 +238,7 @@ namespace Fenvalix.DataService
                 EndRowConversion(recordCount);
             }
             EndConversionTask();
-            ConversionLogMessage($"Conversion of {mediaDocCount} Photo/Map Documents completed.", ELogPriority.LOW, true);
+            ConversionLogMessage($"Conversion of {mediaDocCount} Photo/Map Documents completed.", ELogPriority.Information, true);
             ClearCurrentDocument();
         }
 
@@ -269,7 +269,7 @@ namespace Fenvalix.DataService
                     // The link is only written if mediaID is found below.
                     if (!XRefPhotoIDMedia.ContainsKey(link.PhotoFileID))
                     {
-                        LogUtil.Log($"Processing Media Links: PhotoFileID {link.PhotoFileID.ToString()} missing in Version 3 database.", ELogPriority.MEDIUM);
+                        LogUtil.Log($"Processing Media Links: PhotoFileID {link.PhotoFileID.ToString()} missing in Version 3 database.", ELogPriority.Information);
                         path = "";
                         useViewer = 0;
                     }
@@ -286,7 +286,7 @@ namespace Fenvalix.DataService
                                 useViewer = 0;
                                 break;
 
-                            case EMediaType.IMAGE:
+                            case EMediaType.Picture:
                             case EMediaType.MUSIC:
                             case EMediaType.MSOFFICE:
                             case EMediaType.PDF:
@@ -382,7 +382,7 @@ namespace Fenvalix.DataService
                             useViewer = 0;
                             break;
 
-                        case EMediaType.IMAGE:
+                        case EMediaType.Picture:
                         case EMediaType.MUSIC:
                         case EMediaType.MSOFFICE:
                         case EMediaType.PDF:
@@ -420,7 +420,7 @@ namespace Fenvalix.DataService
             }
             EndConversionTask();
             // recordCount is never incremented, so this message always reports 0.
-            ConversionLogMessage($"Conversion of {recordCount} Photo/Map Links completed.", ELogPriority.LOW, true);
+            ConversionLogMessage($"Conversion of {recordCount} Photo/Map Links completed.", ELogPriority.Information, true);
         }
 
         long? GetPrimaryMediaID(string filepath)
@@ -490,7 +490,7 @@ namespace Fenvalix.DataService
             int count = 500;
 
             AccessDatesDict = new Dictionary<long, long>();
-            ConversionLogMessage($"Found {v3Sources.Count} sources in version 3 database.", ELogPriority.LOW, true);
+            ConversionLogMessage($"Found {v3Sources.Count} sources in version 3 database.", ELogPriority.Information, true);
             BeginConversionTask("Processing source (citation data) records...", v3Sources.Count);
 
             long? cachedSrcTmplCode = null;
@@ -665,7 +665,7 @@ namespace Fenvalix.DataService
                             {
                                 lastAccess += "V3 last access day: " + value;
                                 ConversionLogMessage($"Last Access Date in {title} was not a valid date.  See Remarks of the source.",
-                                    ELogPriority.MEDIUM, true);
+                                    ELogPriority.Information, true);
                             }
                         }
                     }
@@ -681,7 +681,7 @@ namespace Fenvalix.DataService
                             {
                                 lastAccess += "V3 last access year: " + value;
                                 ConversionLogMessage($"Last Access Date in {title} was not a valid date.  See Remarks of the source.",
-                                    ELogPriority.MEDIUM, true);
+                                    ELogPriority.Information, true);
                             }
                             // The year gets no fallback. It stays 0, which blocks the access date
                             // check further down.
@@ -803,7 +803,7 @@ namespace Fenvalix.DataService
                 EndRowConversion(XRefSources.Count);
             }
             EndConversionTask();
-            ConversionLogMessage($"Conversion of {XRefSources.Count} sources completed.", ELogPriority.LOW, true);
+            ConversionLogMessage($"Conversion of {XRefSources.Count} sources completed.", ELogPriority.Information, true);
         }
 
         /// <summary>

@@ -52,9 +52,9 @@ namespace Fenvalix.DataService
             // The change flag and IsNew are both read before the save call, because they describe
             // the state being saved. An unchanged source is still saved but records no activity.
             bool IsChanged = CurrentSourceIsChanged();
-            EActivityAction action = EActivityAction.Update;
+            EActivityAction action = EActivityAction.Modified;
             if (GetCurrentSource().IsNew)
-                action = EActivityAction.Add;
+                action = EActivityAction.Added;
             
             DataContentLib.SaveCurrentSource();
 
@@ -423,9 +423,9 @@ namespace Fenvalix.DataService
             // As with sources, the change flag and IsNew are captured before saving, so the
             // activity entry reflects the pre-save state.
             bool IsChanged = CurrentSubjectIsChanged();
-            EActivityAction action = EActivityAction.Update;
+            EActivityAction action = EActivityAction.Modified;
             if (GetCurrentSubject().IsNew)
-                action = EActivityAction.Add;
+                action = EActivityAction.Added;
             
             DataContentLib.SaveCurrentSubject(targetClass);
 
@@ -445,7 +445,7 @@ namespace Fenvalix.DataService
         {
             // The activity is recorded before the delete, while the current subject can still be
             // read.
-            AddActivity(EActivityAction.Delete, GetCurrentSubject());
+            AddActivity(EActivityAction.Deleted, GetCurrentSubject());
             DataContentLib.DeleteCurrentSubject();
 
             //notify other lists to refresh
@@ -463,9 +463,9 @@ namespace Fenvalix.DataService
             // Activity is always recorded here, with no check for changes.
             DataContentLib.UpdateSubjectNameFields(subjectVM);
 
-            EActivityAction action = EActivityAction.Update;
+            EActivityAction action = EActivityAction.Modified;
             if (subjectVM.IsNew)
-                action = EActivityAction.Add;
+                action = EActivityAction.Added;
 
             DataContentLib.SaveSubject(subjectVM);
 

@@ -23,7 +23,7 @@ namespace Fenvalix.DataService
         {
             List<Dictionary<string, string>> v3Docs = v3Data.Documents;
             int nextMsg = 500;
-            this.ConversionLogMessage(string.Format("Found {0} documents in version 3 database.", v3Docs.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} documents in version 3 database.", v3Docs.Count), ELogPriority.Information, true);
 
             this.BeginConversionTask("Processing document records...", v3Docs.Count);
             DocumentDataModelVM v4DataModelVM;
@@ -89,7 +89,7 @@ namespace Fenvalix.DataService
                             }
                             else
                             {
-                                LogUtil.Log(string.Format("Version 3 source {0} missing in v3 document {1}.", titleID_v3, docIDv3), ELogPriority.Normal);
+                                LogUtil.Log(string.Format("Version 3 source {0} missing in v3 document {1}.", titleID_v3, docIDv3), ELogPriority.Information);
                                 this.ConversionLogMessage(string.Format("Source missing in version 3 database for version 3 document ID {0}.", docIDv3), ELogPriority.Error, true);
                                 v4DataModelVM.SOURCEID = null;
                             }
@@ -260,7 +260,7 @@ namespace Fenvalix.DataService
                     // Any exception rolls back only the current document, and the loop goes on
                     // with the next one.
                     this._SQLiteDataAccess.CloseTransaction(false);
-                    this.ConversionLogMessage(string.Format("Error while converting version 3 document {0}. [{1}]", docIDv3, ex.Message), ELogPriority.Critical, true);
+                    this.ConversionLogMessage(string.Format("Error while converting version 3 document {0}. [{1}]", docIDv3, ex.Message), ELogPriority.Error, true);
                     LogUtil.LogException(ex);
                     this._dialogService.ShowExceptionMessage(
                         "An error occurred while upgrading your Fenvalix database file.",
@@ -280,7 +280,7 @@ namespace Fenvalix.DataService
             }
             
             this.EndConversionTask();
-            this.ConversionLogMessage(string.Format("Conversion of {0} documents completed.", this.XRefDocuments.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Conversion of {0} documents completed.", this.XRefDocuments.Count), ELogPriority.Information, true);
             this.ClearCurrentDocument();
         }
 
@@ -296,40 +296,40 @@ namespace Fenvalix.DataService
             // converted.
             this.XRefCities = new Dictionary<long, long>();
             this.EndRowConversion(1);
-            this.ConversionLogMessage(string.Format("Found {0} city names in version 3 database.", this.cityDict.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} city names in version 3 database.", this.cityDict.Count), ELogPriority.Information, true);
             this.countryDict = v3Data.GetLookupDict("tblCountry");
             this.XRefCountries = new Dictionary<long, long>();
             this.EndRowConversion(2);
-            this.ConversionLogMessage(string.Format("Found {0} country names in version 3 database.", this.countryDict.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} country names in version 3 database.", this.countryDict.Count), ELogPriority.Information, true);
             this.countyDict = v3Data.GetLookupDict("tblCounty");
             this.XRefCounties = new Dictionary<long, long>();
             this.EndRowConversion(3);
-            this.ConversionLogMessage(string.Format("Found {0} county names in version 3 database.", this.countyDict.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} county names in version 3 database.", this.countyDict.Count), ELogPriority.Information, true);
             this.parishDict = v3Data.GetLookupDict("tblParish");
             this.XRefParishes = new Dictionary<long, long>();
             this.EndRowConversion(4);
-            this.ConversionLogMessage(string.Format("Found {0} parish names in version 3 database.", this.parishDict.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} parish names in version 3 database.", this.parishDict.Count), ELogPriority.Information, true);
             this.stateDict = v3Data.GetLookupDict("tblState");
             this.XRefStates = new Dictionary<long, long>();
             this.EndRowConversion(5);
-            this.ConversionLogMessage(string.Format("Found {0} state names in version 3 database.", this.stateDict.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} state names in version 3 database.", this.stateDict.Count), ELogPriority.Information, true);
             this.townshipDict = v3Data.GetLookupDict("tblTownship");
             this.XRefTownships = new Dictionary<long, long>();
             this.EndRowConversion(6);
-            this.ConversionLogMessage(string.Format("Found {0} township names in version 3 database.", this.townshipDict.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} township names in version 3 database.", this.townshipDict.Count), ELogPriority.Information, true);
             this.villageDict = v3Data.GetLookupDict("tblVillage");
             this.XRefVillages = new Dictionary<long, long>();
             this.EndRowConversion(7);
-            this.ConversionLogMessage(string.Format("Found {0} village names in version 3 database.", this.villageDict.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} village names in version 3 database.", this.villageDict.Count), ELogPriority.Information, true);
             this.streetDict = v3Data.GetLookupDict("tblStreet");
             this.XRefStreets = new Dictionary<long, long>();
             this.EndRowConversion(8);
-            this.ConversionLogMessage(string.Format("Found {0} street names in version 3 database.", this.streetDict.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} street names in version 3 database.", this.streetDict.Count), ELogPriority.Information, true);
             this.farmDict = v3Data.GetLookupDict("tblFarm");
             this.XRefFarms = new Dictionary<long, long>();
             this.EndRowConversion(9);
             this.EndConversionTask();
-            this.ConversionLogMessage(string.Format("Found {0} farm names in version 3 database.", this.farmDict.Count), ELogPriority.Normal, true);
+            this.ConversionLogMessage(string.Format("Found {0} farm names in version 3 database.", this.farmDict.Count), ELogPriority.Information, true);
         }
 
         /// <summary>
@@ -502,7 +502,7 @@ namespace Fenvalix.DataService
                                         // Normalizing happens only for yes/no descriptors whose
                                         // field name lacks "Yes/No" and whose value is not already
                                         // "0" or "1".
-                                        if (idesc.VALUETYPE == (long)EInfoValueType.YesNo && !v3FieldName.Contains("Yes/No") && v3Value != "0" && v3Value != "1")
+                                        if (idesc.VALUETYPE == (long)EInfoValueType.Boolean && !v3FieldName.Contains("Yes/No") && v3Value != "0" && v3Value != "1")
                                         {
                                             switch (v3FieldName)
                                             {

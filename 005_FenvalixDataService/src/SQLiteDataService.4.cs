@@ -27,7 +27,7 @@ namespace Fenvalix.DataService
                     {
                         case ESubjectType.Grouping:
                             break;
-                        case ESubjectType.Individual:
+                        case ESubjectType.Person:
                             // string.Copy throws on null, so an individual's name parts must be
                             // non-null strings here.
                             subjectDetail["Name1"] = string.Copy(subjectDetail.Surname);
@@ -45,9 +45,9 @@ namespace Fenvalix.DataService
                                 subjectDetail["SEX"] = surname;
                             }
                             break;
-                        case ESubjectType.Organisation:
+                        case ESubjectType.Organization:
                         case ESubjectType.Vehicle:
-                        case ESubjectType.WatercraftVessel:
+                        case ESubjectType.Ship:
                         case ESubjectType.Location:
                             subjectDetail["Name1"] = string.Copy(subjectDetail.Surname);
 

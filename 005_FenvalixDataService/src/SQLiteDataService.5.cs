@@ -111,7 +111,7 @@ namespace Fenvalix.DataService
             }
             // For these two types, Dates is indexed at both 0 and 1, so it must hold at least two
             // entries.
-            if (datefield.DateType == EDateType.Range || datefield.DateType == EDateType.BetweenInclusive)
+            if (datefield.DateType == EDateType.dtRange || datefield.DateType == EDateType.BetweenInclusive)
             {
                 if (datefield.Dates[0].Year > 0 && datefield.Dates[0].Year < 9999 && datefield.Dates[1].Year > 0 && datefield.Dates[1].Year < 9999)
                 {
@@ -195,7 +195,7 @@ namespace Fenvalix.DataService
                 int yr2 = 0;
                 int mn2 = 0;
                 int day2 = 0;
-                modifier = (parseEventDate.Modifier != EDateModifier.none || parseBirthDate.Modifier != EDateModifier.none || parseEventDate.Qualifier != EDateModifier.none || parseBirthDate.Qualifier != EDateModifier.none);
+                modifier = (parseEventDate.Modifier != EDateModifier.dmNone || parseBirthDate.Modifier != EDateModifier.dmNone || parseEventDate.Qualifier != EDateModifier.dmNone || parseBirthDate.Qualifier != EDateModifier.dmNone);
                 if ((!string.IsNullOrEmpty(eventDateFieldParsed)) && (!string.IsNullOrEmpty(birthDateFieldParsed)))
                 {
                     GetDatePieces(parseEventDate, out yr1, out mn1, out day1);
@@ -524,7 +524,7 @@ namespace Fenvalix.DataService
             {
                 _V3Service = new AccessService(ref _dialogService);
             }
-            LogUtil.Log("In UPgradeDatabase3To4", ELogPriority.Debug);
+            LogUtil.Log("In UPgradeDatabase3To4", ELogPriority.Information);
 
             bool success;
             string fileExt = Path.GetExtension(dbPath).ToLower();
@@ -533,7 +533,7 @@ namespace Fenvalix.DataService
             if (fileExt != ".cdb" && fileExt != ".cdbt")
             {
                 UpgradeStatusMessage msg = new UpgradeStatusMessage();
-                msg.Action = EConvMsgType.Error;
+                msg.Action = EConvMsgType.cvError;
                 msg.Message = "The database upgrade could not be completed.";
                 msg.ExceptionMsg = "File to upgrade was not .cdb (Fenvalix 3) type.";
 
@@ -548,16 +548,16 @@ namespace Fenvalix.DataService
             if (success)
             {
                 Vers4DbPath = newDbPath;
-                ConversionLogMessage(String.Format("************** Conversion Complete: {0} ***************", DateTime.Now.ToString()), ELogPriority.Debug, true);
-                ConversionLogMessage("Your version 5 Fenvalix database has been successfully prepared.", ELogPriority.Debug, true);
+                ConversionLogMessage(String.Format("************** Conversion Complete: {0} ***************", DateTime.Now.ToString()), ELogPriority.Information, true);
+                ConversionLogMessage("Your version 5 Fenvalix database has been successfully prepared.", ELogPriority.Information, true);
             }
             else if (_V3Service.CancelDBUpgrade)
             {
-                ConversionLogMessage("Database upgrade was cancelled by the user.", ELogPriority.Debug, true);
+                ConversionLogMessage("Database upgrade was cancelled by the user.", ELogPriority.Information, true);
             }
             else
             {
-                ConversionLogMessage("Database upgrade failed.   Contact support@helpdesk.example for guidance.", ELogPriority.Debug, true);
+                ConversionLogMessage("Database upgrade failed.   Contact support@helpdesk.example for guidance.", ELogPriority.Information, true);
             }
 
             _V3Service.CloseV3File();
@@ -579,7 +579,7 @@ namespace Fenvalix.DataService
             string convertedPath = "";
             string fileExt = Path.GetExtension(dbPath);
 
-            LogUtil.Log(String.Format("Upgrading {0}  [UpgradeDatabaseTo3]", dbPath), ELogPriority.Debug);
+            LogUtil.Log(String.Format("Upgrading {0}  [UpgradeDatabaseTo3]", dbPath), ELogPriority.Information);
             switch (fileExt.ToLower())
             {
                 case ".cdb":
@@ -598,7 +598,7 @@ namespace Fenvalix.DataService
                     break;
                 default:
                     UpgradeStatusMessage msg = new UpgradeStatusMessage();
-                    msg.Action = EConvMsgType.Error;
+                    msg.Action = EConvMsgType.cvError;
                     msg.Message = "The database upgrade could not be completed.";
                     msg.ExceptionMsg = "File to upgrade was not a Fenvalix type.";
 
@@ -630,7 +630,7 @@ namespace Fenvalix.DataService
         /// </summary>
         protected bool DbVersionCheck()
         {
-            LogUtil.Log("Performing d/b version check.", ELogPriority.Debug);
+            LogUtil.Log("Performing d/b version check.", ELogPriority.Information);
 
             //ensure any cached values are fresh
             _SQLiteDataAccess.GetDBDate();
@@ -708,12 +708,12 @@ namespace Fenvalix.DataService
                             {
                                 // Saves the higher of the schema and content versions.
                                 newDbVersion = Math.Max(newDbVersion, updatedDBVersion);
-                                LogUtil.Log("Updating database system info.", ELogPriority.Debug);
+                                LogUtil.Log("Updating database system info.", ELogPriority.Information);
                                 _SQLiteDataAccess.SetSystemValue("DB_VERSION", newDbVersion.ToString());
                                 _SQLiteDataAccess.SetDBDate(DateTime.Now);
-                                LogUtil.Log("Database version number updated to: ", newDbVersion.ToString(), ELogPriority.Debug);
+                                LogUtil.Log("Database version number updated to: ", newDbVersion.ToString(), ELogPriority.Information);
                                 _SQLiteDataAccess.CloseTransaction(true);
-                                LogUtil.Log("Update completed and transaction closed.", ELogPriority.Debug);
+                                LogUtil.Log("Update completed and transaction closed.", ELogPriority.Information);
                                 // Triggers are added only after the commit, outside the
                                 // transaction.
                                 AddTriggers();
@@ -724,7 +724,7 @@ namespace Fenvalix.DataService
                                 {
                                     DeleteDbBackup();
                                 }, System.Windows.Threading.DispatcherPriority.Background);
-                                LogUtil.Log("Backup database copy deleted.", ELogPriority.Debug);
+                                LogUtil.Log("Backup database copy deleted.", ELogPriority.Information);
                             }
                             
                             Messenger.Default.Send<string>("DB Upgrade has completed");
@@ -733,7 +733,7 @@ namespace Fenvalix.DataService
                         {
                             Mouse.OverrideCursor = null;
                             _dialogService.ShowErrorMessage("Update aborted.  Backup file could not be setup.", "Database Update Failed");
-                            LogUtil.Log(String.Format("Attempted update of DB rejected.  DB Version {0}", currentDbVersion), ELogPriority.Debug); 
+                            LogUtil.Log(String.Format("Attempted update of DB rejected.  DB Version {0}", currentDbVersion), ELogPriority.Information); 
                             return false;
                         }
                     }
@@ -778,7 +778,7 @@ namespace Fenvalix.DataService
                 _dialogService.ShowErrorMessage("Database has been used with a later version of Fenvalix.  Update your Fenvalix software.", "Incompatible Database Version");
                 return false;
             }
-            LogUtil.Log(String.Format("Current database version: {0}", newDbVersion.ToString()), ELogPriority.Debug);
+            LogUtil.Log(String.Format("Current database version: {0}", newDbVersion.ToString()), ELogPriority.Information);
             // On the no-upgrade path newDbVersion stays at MASTER_CLOOZDBVERSION, so this returns
             // true. After an upgrade it is true only when the highest version reached equals the
             // master version.

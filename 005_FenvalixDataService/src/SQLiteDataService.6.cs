@@ -41,7 +41,7 @@ namespace Fenvalix.DataService
                 {
                     _SQLiteDataAccess.AddColumn("SOURCE", "ACCESSDATE INTEGER");
                     CurrentVersion = 26;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -66,7 +66,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL(sql);
                     _SQLiteDataAccess.AddColumn("INFORMATIONTYPE", "CONTENTTYPE INTEGER NOT NULL DEFAULT 0");
                     CurrentVersion = 29;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -94,7 +94,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.AddColumn("SUBJECT", "PLACELONGITUDE TEXT NOT NULL DEFAULT ''");
                     _SQLiteDataAccess.AddColumn("SUBJECT", "ALIAS TEXT NOT NULL DEFAULT ''");
                     CurrentVersion = 30;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -196,7 +196,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 31;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -317,7 +317,7 @@ namespace Fenvalix.DataService
                     // The step ends at 34, not 36. The <36 step that follows therefore sees 34 and
                     // takes its else branch, not the branch for files that start at 35.
                     CurrentVersion = 34;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -493,7 +493,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL(updateExternalSyncId);
 
                     CurrentVersion = 36;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -515,7 +515,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL(sql);
 
                     CurrentVersion = 37;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -541,7 +541,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 38;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -567,7 +567,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.DeleteRecords<EXTERNALSYNC>($"Where {nameof(EXTERNALSYNC.CLOOZRECTYPE)} = @CRT", new { CRT = 4 });
 
                     CurrentVersion = 40;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -592,7 +592,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 41;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -617,7 +617,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 45;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -649,7 +649,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 46;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -672,7 +672,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL(sql);
 
                     CurrentVersion = 51;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -702,7 +702,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 52;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -730,7 +730,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 59;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -767,7 +767,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 61;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -834,7 +834,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 76;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -892,7 +892,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL(updateTable);
 
                     CurrentVersion = 77;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -975,7 +975,7 @@ namespace Fenvalix.DataService
                     // This runs on both paths, after the content refresh.
                     _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(50923311272877595, 77446432680513854, 50922524714002578);
 
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1004,7 +1004,7 @@ namespace Fenvalix.DataService
 
                     _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(100459830945197275, 50922524713751600, 50922524714726524);
 
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1077,7 +1077,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ReplaceTable("DOCUMENT", "NEWDOC", createDocumentSQL, "", true, columnsDocuments);
 
                     CurrentVersion = 85;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1105,7 +1105,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ClearDocumentCustomColumns();
 
                     CurrentVersion = 88;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1131,7 +1131,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 90;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1159,7 +1159,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ClearDocumentCustomColumns(50922030587102069);
 
                     CurrentVersion = 91;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1217,7 +1217,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ClearDocumentCustomColumns(50922030587582698);
 
                     CurrentVersion = 92;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1249,7 +1249,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 93;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1273,7 +1273,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(100456181297025219, 50922524714002578, 226067049658966845);
 
                     CurrentVersion = 95;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1337,7 +1337,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.UpdateSourceFields96();
 
                     CurrentVersion = 96;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1388,7 +1388,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 97;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1467,7 +1467,7 @@ namespace Fenvalix.DataService
                     updateReports = true;
 
                     CurrentVersion = 102;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1512,7 +1512,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 103;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1536,7 +1536,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 117267338762739724 });
 
                     CurrentVersion = 104;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1565,7 +1565,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 106;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1598,7 +1598,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 107;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1631,7 +1631,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL("UPDATE DOCUMENTDETAILSCONTENT SET INFOTYPECODE = 237740637638184532 WHERE INFODESCCODE = 207072287486427393;");
 
                     CurrentVersion = 109;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1714,7 +1714,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL(sql);
 
                     CurrentVersion = 112;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1738,7 +1738,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ClearDocumentCustomColumns();
 
                     CurrentVersion = 113;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1772,7 +1772,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.UpdateSubjectDocLinkEntityTypes(ESubjectType.Person);
                     _SQLiteDataAccess.UpdateSubjectDocLinkEntityTypes(ESubjectType.Entity);
                     _SQLiteDataAccess.UpdateSubjectDocLinkEntityTypes(ESubjectType.EntityGroup);
-                    _SQLiteDataAccess.UpdateSubjectDocLinkEntityTypes(ESubjectType.Belonging);
+                    _SQLiteDataAccess.UpdateSubjectDocLinkEntityTypes(ESubjectType.Artifact);
 
                     // Both tables are created without an existence check.
                     _SQLiteDataAccess.CreateTable(createLastSourceSQL);
@@ -1783,7 +1783,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 114;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1805,7 +1805,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL("UPDATE ROLELOOKUP SET ROLEDESCRIPTOR = 'Sealed' WHERE ROLECODE = 6;");
                     _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 113472437378033361 }); // remove old standard sets        
                     CurrentVersion = 115;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1825,7 +1825,7 @@ namespace Fenvalix.DataService
                 {
                     _SQLiteDataAccess.UpdateDeedTownshipIDs();
                     CurrentVersion = 116;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1847,7 +1847,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.UpdateSubjectDocLinkDetailLineIDs();
 
                     CurrentVersion = 117;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1870,7 +1870,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL("UPDATE CUSTOMCOLUMNSET SET COMPOSITECOLUMNS = '';");
 
                     CurrentVersion = 118;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1897,7 +1897,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ConvertDeedTypeToSubEventID();
 
                     CurrentVersion = 119;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1918,7 +1918,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ExecuteSQL("UPDATE CUSTOMCOLUMNSET SET COMPOSITECOLUMNS = '';");
 
                     CurrentVersion = 120;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1957,7 +1957,7 @@ namespace Fenvalix.DataService
                     // guaranteed to exist.
                     _SQLiteDataAccess.UpdateSequenceNo();
                     CurrentVersion = 121;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -1982,7 +1982,7 @@ namespace Fenvalix.DataService
                     }
 
                     CurrentVersion = 123;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2009,7 +2009,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.UpdateEventSubjNames();
 
                     CurrentVersion = 129;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2037,7 +2037,7 @@ namespace Fenvalix.DataService
                     UpdateDocSortDates();
                     
                     CurrentVersion = 130;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2057,7 +2057,7 @@ namespace Fenvalix.DataService
                 {
                     // This step only raises the revision number. The <135 step does the same.
                     CurrentVersion = 132;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2103,7 +2103,7 @@ namespace Fenvalix.DataService
                     
 
                     CurrentVersion = 134;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2122,7 +2122,7 @@ namespace Fenvalix.DataService
                 try
                 {                    
                     CurrentVersion = 135;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2218,25 +2218,25 @@ namespace Fenvalix.DataService
                         if (item.UseCount == 0) DataContentLib.DeleteName(item.LookupID, 4);
                     }
 
-                    foreach (var item in GetNameContentList(1, ESubjectType.Belonging, 0L))
+                    foreach (var item in GetNameContentList(1, ESubjectType.Artifact, 0L))
                     {
                         if (item.UseCount == 0) DataContentLib.DeleteName(item.LookupID, 1);
                     }
-                    foreach (var item in GetNameContentList(2, ESubjectType.Belonging, 0L))
+                    foreach (var item in GetNameContentList(2, ESubjectType.Artifact, 0L))
                     {
                         if (item.UseCount == 0) DataContentLib.DeleteName(item.LookupID, 2);
                     }
-                    foreach (var item in GetNameContentList(3, ESubjectType.Belonging, 0L))
+                    foreach (var item in GetNameContentList(3, ESubjectType.Artifact, 0L))
                     {
                         if (item.UseCount == 0) DataContentLib.DeleteName(item.LookupID, 3);
                     }
-                    foreach (var item in GetNameContentList(4, ESubjectType.Belonging, 0L))
+                    foreach (var item in GetNameContentList(4, ESubjectType.Artifact, 0L))
                     {
                         if (item.UseCount == 0) DataContentLib.DeleteName(item.LookupID, 4);
                     }
 
                     CurrentVersion = 136;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2260,7 +2260,7 @@ namespace Fenvalix.DataService
                     }
                     
                     CurrentVersion = 137;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2281,7 +2281,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.ClearDocumentCustomColumns(50922030587446627);
                     _SQLiteDataAccess.ClearDocumentCustomColumns(50922030587892389);
                     CurrentVersion = 143;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2306,7 +2306,7 @@ namespace Fenvalix.DataService
                     this.GetDataAccess().RegenerateMediaThumbnails(list, _mediaService);
 
                     CurrentVersion = 146;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2339,7 +2339,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.DeleteAll<CUSTOMCOLUMNSET>(); // Allow default sets to be saved next load.
 
                     CurrentVersion = 149;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {
@@ -2360,7 +2360,7 @@ namespace Fenvalix.DataService
                 try
                 {
                     CurrentVersion = MASTER_CLOOZDBVERSION;
-                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Normal);
+                    LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
                 catch (Exception ex)
                 {

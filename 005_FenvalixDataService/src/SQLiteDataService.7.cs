@@ -58,11 +58,11 @@ namespace Fenvalix.DataService
                     if (_SQLiteDataAccess.OpenMasterConnection())
                     {
                         LogUtil.Log("Performing template update of version: ", CurrentVersion.ToString(),
-                            ELogPriority.DebugError);
+                            ELogPriority.Error);
 
                         int MasterVersion = _SQLiteDataAccess.GetDBVersion(true);
 
-                        LogUtil.Log("Master version: ", MasterVersion.ToString(), ELogPriority.DebugError);
+                        LogUtil.Log("Master version: ", MasterVersion.ToString(), ELogPriority.Error);
 
                         // Template rows are copied only when the user's file is older than the
                         // master.
@@ -188,7 +188,7 @@ namespace Fenvalix.DataService
                 Current_BackupFilePath = fileName + ext + "bu";
             }
 
-            LogUtil.Log("[Version Upgrade] Backing up file: ", _DbPath, ELogPriority.DebugError);
+            LogUtil.Log("[Version Upgrade] Backing up file: ", _DbPath, ELogPriority.Error);
 
             // An existing backup is never overwritten, so the first copy taken is the one kept.
             if (!System.IO.File.Exists(Current_BackupFilePath))
@@ -196,7 +196,7 @@ namespace Fenvalix.DataService
                 System.IO.File.Copy(_DbPath, Current_BackupFilePath);
             }
 
-            LogUtil.Log("[Version Upgrade] Backup file set: ", Current_BackupFilePath, ELogPriority.DebugError);
+            LogUtil.Log("[Version Upgrade] Backup file set: ", Current_BackupFilePath, ELogPriority.Error);
 
             if (!string.IsNullOrEmpty(Current_BackupFilePath) && System.IO.File.Exists(Current_BackupFilePath))
             {
@@ -235,7 +235,7 @@ namespace Fenvalix.DataService
                     System.IO.File.Move(Current_BackupFilePath, _DbPath);
 
                     LogUtil.Log("[Version Upgrade] DB Restored using backup file: ", Current_BackupFilePath,
-                        ELogPriority.DebugError);
+                        ELogPriority.Error);
 
                     DBUtils.DoEvents();
                 }
@@ -264,7 +264,7 @@ namespace Fenvalix.DataService
             // name is gone.
             if (File.Exists(_DbPath) && !File.Exists(Current_BackupFilePath))
             {
-                LogUtil.Log("[Version Upgrade] DB backup file cleared: ", Current_BackupFilePath, ELogPriority.DebugError);
+                LogUtil.Log("[Version Upgrade] DB backup file cleared: ", Current_BackupFilePath, ELogPriority.Error);
 
                 Current_BackupFilePath = "";
 

@@ -34,11 +34,11 @@ namespace Fenvalix.DataService
                 {
                     // Only the abbreviated or full form follows the options. The language here is
                     // always English.
-                    monthName = ClzDateResources.GetMonthAbbr(month, EDateLanguage.English);
+                    monthName = ClzDateResources.GetMonthAbbr(month, EDateLanguage.dlEnglish);
                 }
                 else
                 {
-                    monthName = ClzDateResources.GetMonthName(month, EDateLanguage.English);
+                    monthName = ClzDateResources.GetMonthName(month, EDateLanguage.dlEnglish);
                 }
                 // The separators give "5 March 1900" with a day and "March 1900" without one.
                 if (sb.Length > 0)

@@ -229,7 +229,7 @@ namespace Fenvalix.DataService
             sb.Append("[");
             if (mergingID > 0)
             {
-                if (action == EActivityAction.MERGECOMPLETED)
+                if (action == EActivityAction.Merged)
                 {
                     sb.Append(mergingID.ToString());
                     sb.Append(" into ");
@@ -300,7 +300,7 @@ namespace Fenvalix.DataService
             sb.Append("[");
             if (mergingID > 0)
             {
-                if (action == EActivityAction.MERGECOMPLETED)
+                if (action == EActivityAction.Merged)
                 {
                     sb.Append(mergingID.ToString());
                     sb.Append(" into ");
@@ -335,7 +335,7 @@ namespace Fenvalix.DataService
             sb.Append("[");
             if (mergingID > 0)
             {
-                if (action == EActivityAction.MERGECOMPLETED)
+                if (action == EActivityAction.Merged)
                 {
                     sb.Append(mergingID.ToString());
                     sb.Append(" into ");
@@ -375,7 +375,7 @@ namespace Fenvalix.DataService
             sb.Append("[");
             if (mergingID > 0)
             {
-                if (action == EActivityAction.MERGECOMPLETED)
+                if (action == EActivityAction.Merged)
                 {
                     sb.Append(mergingID.ToString());
                     sb.Append(" into ");
@@ -510,7 +510,7 @@ namespace Fenvalix.DataService
                     }
                     else
                     {
-                        Fenvalix.Common.LogUtil.Log("Unexpected record type in Activity Tracker", ELogPriority.Debug, null);
+                        Fenvalix.Common.LogUtil.Log("Unexpected record type in Activity Tracker", ELogPriority.Information, null);
                     }
 
                     if (_activityTracker != null && type != null) // save new activities in DB

@@ -135,7 +135,7 @@ namespace Fenvalix.DataService
             // vertical-grid editors.
             if (typeCode == 302 || typeCode == 304 || typeCode == 305)
             {
-                gm.ControlType = EInfoControlType.TextDisplay;
+                gm.ControlType = EInfoControlType.Label;
             }
 
             return new TreeGridRecordVM(gm) { ParentRec = pgm, ExternalDataAccess = _extDataAccess };
@@ -255,7 +255,7 @@ namespace Fenvalix.DataService
             // Only the notes row uses a text display.
             if (typeCode == 412)
             {
-                gm.ControlType = EInfoControlType.TextDisplay;
+                gm.ControlType = EInfoControlType.Label;
             }
 
             return new TreeGridRecordVM(gm) { ParentRec = pgm, ExternalDataAccess = _extDataAccess };

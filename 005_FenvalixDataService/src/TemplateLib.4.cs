@@ -878,18 +878,18 @@ namespace Fenvalix.DataService
                 if (SaveTemplateTransaction == null)
                 {
                     DataSvc.DialogService().ShowInfoMessage("The template was not saved.", "Template Save Failure");
-                    LogUtil.Log("DataService: Template Save apparently aborted.", ELogPriority.Verbose);
+                    LogUtil.Log("DataService: Template Save apparently aborted.", ELogPriority.Information);
                 }
                 else if (SaveTemplateTransaction!.Value)
                 {
                     GetDataAccess().CloseTransaction(true);
-                    LogUtil.Log("DataService: Template Save Committed", ELogPriority.Verbose);
+                    LogUtil.Log("DataService: Template Save Committed", ELogPriority.Information);
                 }
                 else
                 {
                     GetDataAccess().CloseTransaction(false);
                     DataSvc.DialogService().ShowInfoMessage("The template was not saved, and any items changed in the database were restored.", "Template Save Failure");
-                    LogUtil.Log("DataService: Template Save Rolled back.", ELogPriority.Verbose);
+                    LogUtil.Log("DataService: Template Save Rolled back.", ELogPriority.Information);
                 }
                 // The flag is reset so that CancelTemplateSave does not treat a finished save as
                 // still open.

@@ -56,7 +56,7 @@ namespace Fenvalix.DataService
 				// still true.
 				SaveTemplateTransaction = true;
 				DataSvc.GetDataAccess().BeginTransaction();
-				Common.LogUtil.Log(String.Format("Beginning to delete TemplateCode: {0}", _TemplateVM.TEMPLATECODE), ELogPriority.Info);
+				Common.LogUtil.Log(String.Format("Beginning to delete TemplateCode: {0}", _TemplateVM.TEMPLATECODE), ELogPriority.Information);
 
 				// Detail pages are deleted before the common set, and both before the template
 				// record. A failure part way through stops the remaining steps.
@@ -90,18 +90,18 @@ namespace Fenvalix.DataService
 				if (SaveTemplateTransaction == null)
 				{
 					DataSvc.DialogService().ShowInfoMessage("The template was not deleted.", "Template Deletion Failure");
-					Common.LogUtil.Log("DataService: Template Deletion apparently aborted.", ELogPriority.Info);
+					Common.LogUtil.Log("DataService: Template Deletion apparently aborted.", ELogPriority.Information);
 				}
 				else if (SaveTemplateTransaction.GetValueOrDefault(true) == true)
 				{
 					DataSvc.GetDataAccess().CloseTransaction(true);
-					Common.LogUtil.Log("DataService: Template Deletion Committed ({0})", _TemplateVM.TEMPLATECODE, ELogPriority.Info);
+					Common.LogUtil.Log("DataService: Template Deletion Committed ({0})", _TemplateVM.TEMPLATECODE, ELogPriority.Information);
 				}
 				else
 				{
 					DataSvc.GetDataAccess().CloseTransaction(false);
 					DataSvc.DialogService().ShowInfoMessage("The template was not deleted, and any items changed in the database were restored.", "Template Deletion Failure");
-					Common.LogUtil.Log("DataService: Template Deletion Rolled back.", ELogPriority.Info);
+					Common.LogUtil.Log("DataService: Template Deletion Rolled back.", ELogPriority.Information);
 				}
 
 				// Resets the flag so later saves outside this deletion do not inherit its state.
@@ -128,7 +128,7 @@ namespace Fenvalix.DataService
             if (dbFromTemplate != null)
             {
                 TEMPLATEVM sourceTemplateVM = new TEMPLATEVM(dbFromTemplate);
-                LogUtil.Log($"DataService: Clone operation from {FromID.ToString()} to {ToID.ToString()}; common: {CopyCommon.ToString()} details: {CopyDetails.ToString()}", ELogPriority.Info);
+                LogUtil.Log($"DataService: Clone operation from {FromID.ToString()} to {ToID.ToString()}; common: {CopyCommon.ToString()} details: {CopyDetails.ToString()}", ELogPriority.Information);
 
                 if (CopyCommon)
                 {
@@ -239,7 +239,7 @@ namespace Fenvalix.DataService
                         _TemplateVM.BANDHEADERS = new BandHeaderBlockVM(_TemplateVM.Model.BANDHEADERS);
                     }
                 }
-                LogUtil.Log($"DataService: Cloning completed. CurrentTemplate: {_TemplateVM.TEMPLATECODE}", ELogPriority.Info);
+                LogUtil.Log($"DataService: Cloning completed. CurrentTemplate: {_TemplateVM.TEMPLATECODE}", ELogPriority.Information);
             }
         }
 
@@ -445,7 +445,7 @@ namespace Fenvalix.DataService
         {
             if (infoTypeCode <= 0)
             {
-                LogUtil.Log("DataService: Attempted to add InfoType to Field;  no InfoTypeCode", ELogPriority.Info);
+                LogUtil.Log("DataService: Attempted to add InfoType to Field;  no InfoTypeCode", ELogPriority.Information);
                 return;
             }
             if (DataSvc.FenvalixDBReady())
@@ -501,7 +501,7 @@ namespace Fenvalix.DataService
         {
             if (Field == null || infoTypeCode <= 0)
             {
-                LogUtil.Log("DataService: Attempted to add InfoType to Field;  Null Field value.", ELogPriority.Info);
+                LogUtil.Log("DataService: Attempted to add InfoType to Field;  Null Field value.", ELogPriority.Information);
                 return;
             }
             try
@@ -709,7 +709,7 @@ namespace Fenvalix.DataService
                 {
                     LogUtil.LogException(exc);
                     SaveTemplateTransaction = false;
-                    LogUtil.Log($"Current TemplateCode: {_TemplateVM.TEMPLATECODE}   InfoDesc: {FieldDescCode}", ELogPriority.Info);
+                    LogUtil.Log($"Current TemplateCode: {_TemplateVM.TEMPLATECODE}   InfoDesc: {FieldDescCode}", ELogPriority.Information);
                     DataSvc.DialogService().ShowExceptionMessage("There was a problem when deleting a template field from the database.", "Contact Fenvalix support.", exc.Message);
                 }
             }

@@ -20,7 +20,7 @@ namespace Fenvalix.DataService
 		{
 			// Only Common and Detail are accepted. Any other level returns null rather than an
 			// empty list, so callers must handle null as well as an empty result.
-			if (!(Level == ETemplateLevelType.Common || Level == ETemplateLevelType.Detail))
+			if (!(Level == ETemplateLevelType.Common || Level == ETemplateLevelType.Details))
 			{
 				LogUtil.Log(string.Format("DataService: GetFields: Invalid level: {0}", Level.ToString()));
 				return null;
@@ -38,7 +38,7 @@ namespace Fenvalix.DataService
 			{
 				// Detail maps to stored level 1 and Common to 0. The check above means no other
 				// level reaches this line.
-				var level = (short)((Level == ETemplateLevelType.Detail) ? 1 : 0);
+				var level = (short)((Level == ETemplateLevelType.Details) ? 1 : 0);
 
 				var offset = 0;
 
@@ -144,7 +144,7 @@ namespace Fenvalix.DataService
 					{
 						switch (fieldDescModel.VALUETYPE)
 						{
-							case EInfoValueType.Edt_Text:
+							case EInfoValueType.String:
 								{
 									string defVal = "";
 									if (!String.IsNullOrEmpty(fieldDescModel.PRESETVALUE))
@@ -164,7 +164,7 @@ namespace Fenvalix.DataService
 									_CommonDefs.Add(fieldDescModel.INFODESCCODE.ToString(), defVal);
 									break;
 								}
-							case EInfoValueType.Edt_Date:
+							case EInfoValueType.Date:
 								{
 									string defVal = "";
 									_CommonDefs.Add(fieldDescModel.INFODESCCODE.ToString(), defVal);
@@ -214,7 +214,7 @@ namespace Fenvalix.DataService
                             // never collide in _DetailDefs.
                             switch (fieldDescModel.VALUETYPE)
                             {
-                                case EInfoValueType.Edt_Text:
+                                case EInfoValueType.String:
                                     {
                                         string defVal = "";
                                         _DetailDefs.Add(fieldDescModel.INFODESCCODE.ToString(), defVal);
@@ -226,7 +226,7 @@ namespace Fenvalix.DataService
                                         _DetailDefs.Add(fieldDescModel.INFODESCCODE.ToString(), defVal);
                                         break;
                                     }
-                                case EInfoValueType.Edt_Date:
+                                case EInfoValueType.Date:
                                     {
                                         string defVal = "";
                                         _DetailDefs.Add(fieldDescModel.INFODESCCODE.ToString(), defVal);
@@ -351,7 +351,7 @@ namespace Fenvalix.DataService
 
 					switch (fieldDescModel.VALUETYPE)
 					{
-						case EInfoValueType.Edt_Text:
+						case EInfoValueType.String:
 							{
 								string defVal = "";
 								if (!String.IsNullOrEmpty(fieldDescModel.PRESETVALUE))
@@ -371,7 +371,7 @@ namespace Fenvalix.DataService
 								_CommonDefs.Add(fieldDescModel.INFODESCCODE.ToString(), defVal);
 								break;
 							}
-						case EInfoValueType.Edt_Date:
+						case EInfoValueType.Date:
 							{
 								string defVal = "";
 								_CommonDefs.Add(fieldDescModel.INFODESCCODE.ToString(), defVal);
@@ -828,7 +828,7 @@ namespace Fenvalix.DataService
 
 					switch (fieldDescModel.VALUETYPE)
 					{
-						case EInfoValueType.Edt_Text:
+						case EInfoValueType.String:
 							{
 								string defVal = "";
 								// PRESETVALUE is always "" for source fields, so the text default
@@ -850,7 +850,7 @@ namespace Fenvalix.DataService
 								_SourceDefs.Add(fieldDescModel.INFODESCCODE.ToString(), defVal);
 								break;
 							}
-						case EInfoValueType.Edt_Date:
+						case EInfoValueType.Date:
 							{
 								string defVal = "";
 								_SourceDefs.Add(fieldDescModel.INFODESCCODE.ToString(), defVal);

@@ -117,7 +117,7 @@ namespace Fenvalix.DataService
                     else
                     {
                         DataSvc.DialogService().ShowWarningMessage("Something went wrong here!  Template missing from database.  Contact Fenvalix support.", "Missing Template", null);
-                        LogUtil.Log("TemplatePanelData: TemplateCode not found in database!", ELogPriority.eDebug);
+                        LogUtil.Log("TemplatePanelData: TemplateCode not found in database!", ELogPriority.Information);
                         // A TEMPLATECODE of 0 tells callers that no record was loaded. Both the
                         // not-found branch and the exception branch use this signal instead of
                         // returning null.

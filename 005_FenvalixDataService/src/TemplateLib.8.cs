@@ -26,7 +26,7 @@ namespace Fenvalix.DataService
                 {
                     // A read failure is logged and shown to the user, and whatever models were
                     // built so far are returned rather than throwing.
-                    List<TemplateGroupNavItem> availableTemplates = DataSvc.GetDataAccess().GetLayoutTreeItemGroups();
+                    List<TemplateGroupNavItem> availableTemplates = DataSvc.GetDataAccess().GetLayoutTreeItemGroups().ToList();
 
                     foreach (TemplateGroupNavItem t in availableTemplates)
                     {

@@ -35,7 +35,7 @@ public class TreeCellCtrlCol2TemplateSelector : DataTemplateSelector
             {
                 case EInfoControlType.COMBO:
                     return CellCtrl2CboTemplate;
-                case EInfoControlType.ComboPC:
+                case EInfoControlType.PCRCombobox:
                     return Combo2PCTemplate;
                 case EInfoControlType.Checkbox:
                     return Checkbox2Template;

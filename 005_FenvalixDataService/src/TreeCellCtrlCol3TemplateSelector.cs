@@ -26,7 +26,7 @@ public class TreeCellCtrlCol3TemplateSelector : DataTemplateSelector
             case EInfoControlType.COMBO:
             case EInfoControlType.Checkbox:
             case EInfoControlType.Button:
-            case EInfoControlType.ComboPC:
+            case EInfoControlType.PCRCombobox:
                 return CellCtrl3Template;
             default:
                 return CellCtrl3Template;

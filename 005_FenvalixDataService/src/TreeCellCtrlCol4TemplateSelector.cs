@@ -26,7 +26,7 @@ public class TreeCellCtrlCol4TemplateSelector : DataTemplateSelector
             case EInfoControlType.COMBO:
             case EInfoControlType.Checkbox:
             case EInfoControlType.Button:
-            case EInfoControlType.ComboPC:
+            case EInfoControlType.PCRCombobox:
                 return CellCtrl4Template;
             default:
                 return CellCtrl4Template;

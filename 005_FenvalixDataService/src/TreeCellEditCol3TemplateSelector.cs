@@ -26,7 +26,7 @@ public class TreeCellEditCol3TemplateSelector : DataTemplateSelector
             case EInfoControlType.COMBO:
             case EInfoControlType.Checkbox:
             case EInfoControlType.Button:
-            case EInfoControlType.ComboPC:
+            case EInfoControlType.PCRCombobox:
                 return Edit3Template;
             // MemoO rows get the memo editor; every other control type gets the single-line
             // editor.

@@ -26,7 +26,7 @@ public class TreeCellEditCol4TemplateSelector : DataTemplateSelector
             case EInfoControlType.Checkbox:
             case EInfoControlType.MemoO:
             case EInfoControlType.Button:
-            case EInfoControlType.ComboPC:
+            case EInfoControlType.PCRCombobox:
                 return Edit4Template;
             default:
                 return Edit4Template;

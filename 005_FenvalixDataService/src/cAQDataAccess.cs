@@ -934,7 +934,7 @@ namespace Fenvalix.DataService
                 }
                 return result;
             }
-            LogUtil.Log("Reading file: ", filePath, ELogPriority.Info);
+            LogUtil.Log("Reading file: ", filePath, ELogPriority.Information);
             result = true;
             return result;
         }
@@ -963,7 +963,7 @@ namespace Fenvalix.DataService
             if (File.Exists(afilepath))
             {
                 this.FilePath = afilepath;
-                this.ExtFileType = EFileInterfaceType.AncestralQuest;
+                this.ExtFileType = EFileInterfaceType.AncQuest;
                 return ConnectionOpen(FilePath);
             }
             else
@@ -2414,7 +2414,7 @@ namespace Fenvalix.DataService
                     string month= "";
                     if (iMonth1 <= A16_INDIVS_PER_BLOCK)
                     {
-                        month = DateTimeUtils.FirstCharToUpper(ClzDateResources.GetMonthName(iMonth1, EDateLanguage.English, monthNameFormat));
+                        month = DateTimeUtils.FirstCharToUpper(ClzDateResources.GetMonthName(iMonth1, EDateLanguage.dlEnglish, monthNameFormat));
 					}
 					else
 					{
@@ -3641,28 +3641,28 @@ namespace Fenvalix.DataService
                 BuildFSIDDictionary();
                 BuildCiteLinkDictionary();
                 BuildCitationDictionary();
-                LogUtil.Log("ExtDataService: AQ Dictionaries built.", ELogPriority.Info);
+                LogUtil.Log("ExtDataService: AQ Dictionaries built.", ELogPriority.Information);
 
                 LoadDataSetTable("tblGUID");
                 LoadDataSetTable("tblNotes");
-                LogUtil.Log("ExtDataService: AQ GUID/Notes tables read.", ELogPriority.Info);
+                LogUtil.Log("ExtDataService: AQ GUID/Notes tables read.", ELogPriority.Information);
 
                 LoadDataSetTable("tblRepos");
                 LoadDataSetTable("tblSource");
-                LogUtil.Log("ExtDataService: AQ Repos/Source tables read.", ELogPriority.Info);
+                LogUtil.Log("ExtDataService: AQ Repos/Source tables read.", ELogPriority.Information);
 
                 LoadDataSetTable("tblPeople");
-                LogUtil.Log("ExtDataService: AQ People tables read.", ELogPriority.Info);
+                LogUtil.Log("ExtDataService: AQ People tables read.", ELogPriority.Information);
                 
                 LoadDataSetTable("tblMarriages");
-                LogUtil.Log("ExtDataService: AQ Marriage table read.", ELogPriority.Info);
+                LogUtil.Log("ExtDataService: AQ Marriage table read.", ELogPriority.Information);
 
                 FillMarriages();
                 
                 SetINDIXREF();
                 SetSOURXREF();
                 SetREPOXREF();
-                LogUtil.Log("ExtDataService: AQ Marriages Filled / FillDTMgrDataSet completed.", ELogPriority.Info);
+                LogUtil.Log("ExtDataService: AQ Marriages Filled / FillDTMgrDataSet completed.", ELogPriority.Information);
 			}
 			catch (Exception ex)
 			{
@@ -4539,7 +4539,7 @@ namespace Fenvalix.DataService
 			int recordPos = 0;
 			switch (attachType)
 			{
-				case EMediaOwnerType.OWNER_SOURCE:
+				case EMediaOwnerType.SOURCE:
 					{
                         recordPos = FindRecordPosition(recPos, (int)TRecID.A16_SOURCE_RECORD, A16_SOURCE_SIZE, A16_SOURCES_PER_BLOCK);
                         aq_source retSource = ReadSource(recordPos);

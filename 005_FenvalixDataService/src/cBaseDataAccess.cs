@@ -166,7 +166,7 @@ namespace Fenvalix.DataService {
                     return new ChangeTrackingCollection<DTMGridModelVM>(BuildDTMSubjects());
                 case ESyncType.Source:
                     return new ChangeTrackingCollection<DTMGridModelVM>(BuildDTMSources());
-                case ESyncType.REPOS:
+                case ESyncType.Repository:
                     return new ChangeTrackingCollection<DTMGridModelVM>(BuildDTMRepositories());
                 default:
                     return new ChangeTrackingCollection<DTMGridModelVM>(new List<DTMGridModelVM>());
@@ -459,7 +459,7 @@ namespace Fenvalix.DataService {
                     }
                 } catch (Exception ex) {
                     Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() {
-                        Priority = ELogPriority.Exception,
+                        Priority = ELogPriority.Error,
                         Description = String.Format("Error checking repository ({0}) in external file.", addrName),
                         TechInfo = "",
                         exception = ex,
@@ -491,7 +491,7 @@ namespace Fenvalix.DataService {
                     }
                 } catch (Exception ex) {
                     Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() {
-                        Priority = ELogPriority.Exception,
+                        Priority = ELogPriority.Error,
                         Description = String.Format("Error checking source ({0}) in external file.", gridItem.NameCol1),
                         TechInfo = "",
                         exception = ex,

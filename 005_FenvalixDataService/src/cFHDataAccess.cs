@@ -436,12 +436,12 @@ namespace Fenvalix.DataService
                 {
                     Messenger.Default.Send(new ImportExportLogMessage()
                     {
-                        Priority = ELogPriority.eWarningLog,
+                        Priority = ELogPriority.Warning,
                         Description = "Your original project file was modified by Family Historian, which cancels this export operation.",
                         TechInfo = "",
                         exception = null,
                         fileStatusMsg = loginMsg
-                        , TransferMode = mbDocumentExportInProgress ? EDataTransferType.eExport : EDataTransferType.eRepository
+                        , TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.eRepository
                     });
                     return retval;
                 }
@@ -469,12 +469,12 @@ namespace Fenvalix.DataService
                     loginMsg = $"{System.IO.Path.GetFileName(FilePath)} has been updated.";
                     Messenger.Default.Send(new ImportExportLogMessage()
                       {
-                        Priority = ELogPriority.msgUserAlert,
+                        Priority = ELogPriority.Warning,
                         Description = loginMsg + Environment.NewLine + restoreMsg,
                         TechInfo = "",
                         exception = null,
                         fileStatusMsg = "",
-                        TransferMode = mbDocumentExportInProgress ? EDataTransferType.eExport : EDataTransferType.eRepository
+                        TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.eRepository
                       });
 
                     retval = true;
@@ -484,12 +484,12 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send(new ImportExportLogMessage()
                 {
-                    Priority = ELogPriority.logError,
+                    Priority = ELogPriority.Error,
                     Description = "Error writing gedfile.  Your original project file has not been modified.",
                     TechInfo = "",
                     exception = ex,
                     fileStatusMsg = loginMsg,
-                    TransferMode = mbDocumentExportInProgress ? EDataTransferType.eExport : EDataTransferType.eRepository
+                    TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.eRepository
                 }); 
             }
             return retval;

@@ -167,14 +167,14 @@ namespace Fenvalix.DataService
             if (SyncExport.IncRepos)
             {
                 LogUtil.XLog(string.Format("Exporting Repository -- Name: '{0}'.",
-                    SyncExport.Repository.AddrName), ELogPriority.xlgtInfo);
+                    SyncExport.Repository.AddrName), ELogPriority.Information);
 
                 lnRepoID = ExportRepository(SyncExport, ref RepoRec);
 
                 LogUtil.XLog(string.Format("Repository Exported ID={0} - Name: '{1}' .",
                     lnRepoID,
                     SyncExport.Repository.AddrName),
-                    ELogPriority.xlgtInfo);
+                    ELogPriority.Information);
             }
             #endregion
 
@@ -189,20 +189,20 @@ namespace Fenvalix.DataService
 
                 LogUtil.XLog(string.Format("Exporting Source: '{0}'.",
                     aSource.SourceTitle),
-                    ELogPriority.xlgtInfo);
+                    ELogPriority.Information);
 
                 lnSourceID = ExportSource(SyncExport, ref SourceRec);
 
                 LogUtil.XLog(string.Format("Source Exported ID={0} - Name: '{1}'",
                     lnSourceID,
                     aSource.SourceTitle),
-                    ELogPriority.xlgtInfo);
+                    ELogPriority.Information);
             }
             #endregion
             #endregion
 
             #region Export Families
-            LogUtil.XLog(string.Format("---Processing FamilyList---"), ELogPriority.xlgtInfo);
+            LogUtil.XLog(string.Format("---Processing FamilyList---"), ELogPriority.Information);
             iEventCount = 0;
             dictNewFAM.Clear();
             dictModifiedFAM.Clear();
@@ -217,11 +217,11 @@ namespace Fenvalix.DataService
                 }
             }
 
-            LogUtil.XLog(string.Format("---{0} families processed", iEventCount), ELogPriority.xlgtInfo);
+            LogUtil.XLog(string.Format("---{0} families processed", iEventCount), ELogPriority.Information);
             #endregion
 
             #region Export Marraige By Married People
-            LogUtil.XLog(string.Format("---Processing Marriage Events---"), ELogPriority.xlgtInfo);
+            LogUtil.XLog(string.Format("---Processing Marriage Events---"), ELogPriority.Information);
             iEventCount = 0;
             // Only included marriage events with persons are handled here. The type name must be
             // exactly "Marriage", since the compare is case-sensitive, and the people loop skips
@@ -336,7 +336,7 @@ namespace Fenvalix.DataService
                     if (!HasPrimaryPerson)
                     {
                         LogUtil.XLog(string.Format("Using family for marriage event -- F{0}, HUSB: {1}   WIFE: {2}",
-                            FamRec.XREF, FamRec.SpouseID_1, FamRec.SpouseID_2), ELogPriority.xlgtInfo);
+                            FamRec.XREF, FamRec.SpouseID_1, FamRec.SpouseID_2), ELogPriority.Information);
                     }
                     else
                     {
@@ -344,7 +344,7 @@ namespace Fenvalix.DataService
                         // couple reuses it instead of creating another.
                         Int64 iNextXREF = TextUtils.ObjectToLong(GetNextFAMXREF());
                         LogUtil.XLog(string.Format("Created new family for marriage event -- F{0}, HUSB: {1}   WIFE: {2}",
-                           iNextXREF, fID, sPersonID), ELogPriority.xlgtInfo);
+                           iNextXREF, fID, sPersonID), ELogPriority.Information);
 
                         //Person not found, New family is needed
                         FamRec = new cGedcomFamRecord(
@@ -395,12 +395,12 @@ namespace Fenvalix.DataService
                             iEventCount += 1;
                         }
                     }
-                    LogUtil.XLog("Marriage event export was skipped when the husband, wife, or both were not included in the export.", ELogPriority.xlgtInfo);
-                    LogUtil.XLog("Both persons must be marked Primary people in Fenvalix marriage event, with roles defined.", ELogPriority.xlgtInfo);
+                    LogUtil.XLog("Marriage event export was skipped when the husband, wife, or both were not included in the export.", ELogPriority.Information);
+                    LogUtil.XLog("Both persons must be marked Primary people in Fenvalix marriage event, with roles defined.", ELogPriority.Information);
                 }
             }
 
-            LogUtil.XLog(string.Format("---{0} families processed", iEventCount), ELogPriority.xlgtInfo);
+            LogUtil.XLog(string.Format("---{0} families processed", iEventCount), ELogPriority.Information);
             #endregion
 
             #region Export People
@@ -530,7 +530,7 @@ namespace Fenvalix.DataService
                 }
                 LogUtil.XLog(string.Format("Exporting events for: {0} {1}",
                               p.Given,
-                              p.Surname), ELogPriority.xlgtInfo);
+                              p.Surname), ELogPriority.Information);
 
                 foreach (DocumentEventModel De in SyncExport.Events)
                 {
@@ -626,7 +626,7 @@ namespace Fenvalix.DataService
                 LogUtil.XLog(string.Format("{0} Events exported for: {1} {2}",
                             Person.Events.Count,
                             p.Given,
-                            p.Surname), ELogPriority.xlgtInfo);
+                            p.Surname), ELogPriority.Information);
 
                 // Links are matched on the person's XREF with a case-sensitive compare; null
                 // entries are skipped.

@@ -84,7 +84,7 @@ namespace Fenvalix.DataService
                 person.MarriageYear = "";
 
 
-            LogUtil.XLog(string.Format("Exporting Person: {0} {1}", person.Given, person.Surname), ELogPriority.Minimum);
+            LogUtil.XLog(string.Format("Exporting Person: {0} {1}", person.Given, person.Surname), ELogPriority.Information);
 
             //Build a Model from person....
 
@@ -95,13 +95,13 @@ namespace Fenvalix.DataService
             if (!dictINDIXREF.ContainsKey(person.PersonID))
             {
                 INDIXREF = GetINDIXREF(person.LinkedID, (int)person.PersonID, person).ToString();
-                LogUtil.XLog(string.Format("Exporting Person... Not in Dictionary.  Added ID: {0}", INDIXREF), ELogPriority.Minimum);
+                LogUtil.XLog(string.Format("Exporting Person... Not in Dictionary.  Added ID: {0}", INDIXREF), ELogPriority.Information);
                 dictINDIXREF.Add(person.PersonID, INDIXREF);
             }
             else
             {
                 INDIXREF = dictINDIXREF[person.PersonID];
-                LogUtil.XLog(string.Format("Exporting Person... ID Found in Dict: {0}", INDIXREF), ELogPriority.Minimum);
+                LogUtil.XLog(string.Format("Exporting Person... ID Found in Dict: {0}", INDIXREF), ELogPriority.Information);
             }
 
             cGedcomIndividualEventStructure tEvent;
@@ -245,7 +245,7 @@ namespace Fenvalix.DataService
                     //Print a Debug message here, if DocumentExportInProgress == true
                     if (mbDocumentExportInProgress)
                     {
-                        LogUtil.XLog(string.Format("Repository added as: {0}", tIDAR), ELogPriority.Minimum);
+                        LogUtil.XLog(string.Format("Repository added as: {0}", tIDAR), ELogPriority.Information);
                     }
 
                 }
@@ -257,7 +257,7 @@ namespace Fenvalix.DataService
                     //Print a Debug message here, if DocumentExportInProgress == true
                     if (mbDocumentExportInProgress)
                     {
-                        LogUtil.XLog(string.Format("Existing Repository used: {0}", tIDAR), ELogPriority.Minimum);
+                        LogUtil.XLog(string.Format("Existing Repository used: {0}", tIDAR), ELogPriority.Information);
                     }
 
                 }
@@ -340,7 +340,7 @@ namespace Fenvalix.DataService
                 //Print a Debug message here, if DocumentExportInProgress == true
                 if (mbDocumentExportInProgress)
                 {
-                    LogUtil.XLog(string.Format("Source added as: {0} -- {1}", tEXID, SORLABL), ELogPriority.Minimum);
+                    LogUtil.XLog(string.Format("Source added as: {0} -- {1}", tEXID, SORLABL), ELogPriority.Information);
                 }
 
                 SOUR = new cGedcomSourceRecord(0, tEXID, SORPUBL, SORTITL, SORLABL, SORPUBR, SORREFR, "");

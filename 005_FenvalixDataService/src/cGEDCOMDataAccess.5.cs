@@ -679,7 +679,7 @@ namespace Fenvalix.DataService
                                                     Messenger.Default.Send(
                                                 new ImportExportLogMessage
                                                 {
-                                                    Priority = Common.ELogPriority.High,
+                                                    Priority = Common.ELogPriority.Warning,
                                                     Description = "Error reading GEDCOM.  Invalid object reference.",
                                                     TechInfo = String.Format("OBJE Record; objID: {0}", objID),
                                                     exception = new System.Exception(),
@@ -959,7 +959,7 @@ namespace Fenvalix.DataService
                                                     Messenger.Default.Send(
                                                 new ImportExportLogMessage
                                                 {
-                                                    Priority = Common.ELogPriority.High,
+                                                    Priority = Common.ELogPriority.Warning,
                                                     Description = "Error reading GEDCOM.  Invalid object reference.",
                                                     TechInfo = String.Format("OBJE Record; objID: {0}", objID),
                                                     exception = new System.Exception(),
@@ -1309,7 +1309,7 @@ namespace Fenvalix.DataService
                                                     Messenger.Default.Send(
                                                         new ImportExportLogMessage
                                                         {
-                                                            Priority = Common.ELogPriority.High,
+                                                            Priority = Common.ELogPriority.Warning,
                                                             Description = "GEDCOM Parsing Issue: Major node of SOUR with no ID value",
                                                             TechInfo = string.Empty,
                                                             exception = null,
@@ -1366,7 +1366,7 @@ namespace Fenvalix.DataService
                                                     Messenger.Default.Send(
                                                         new ImportExportLogMessage
                                                         {
-                                                            Priority = Common.ELogPriority.High,
+                                                            Priority = Common.ELogPriority.Warning,
                                                             Description = "GEDCOM Parsing Issue: Major node of OBJE with no ID value",
                                                             TechInfo = string.Empty,
                                                             exception = null,
@@ -1387,7 +1387,7 @@ namespace Fenvalix.DataService
                                                     Messenger.Default.Send(
                                             new ImportExportLogMessage
                                             {
-                                                Priority = Common.ELogPriority.High,
+                                                Priority = Common.ELogPriority.Warning,
                                                 Description = "Error reading GEDCOM.  Invalid object reference.",
                                                 TechInfo = String.Format("OBJE Record; objID: {0}", objID),
                                                 exception = new System.Exception(),

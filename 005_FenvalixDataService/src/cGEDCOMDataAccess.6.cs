@@ -136,7 +136,7 @@ namespace Fenvalix.DataService
                             else
                             if (!long.TryParse(sourXrefID, out xrefVal))
                             {
-                                Messenger.Default.Send(new ImportExportLogMessage() { Priority = ELogPriority.eHigh, Description = "Error reading GEDCOM.  Invalid object reference.", TechInfo = string.Format("OBJE Record; objID: {0}", sourXrefID),
+                                Messenger.Default.Send(new ImportExportLogMessage() { Priority = ELogPriority.Warning, Description = "Error reading GEDCOM.  Invalid object reference.", TechInfo = string.Format("OBJE Record; objID: {0}", sourXrefID),
                                                                     exception = new Exception(), TransferMode = EDataTransferType.eGEDCOM });
                             }
                             nextXrefStr = OBJExrefChar + xrefVal.ToString();
@@ -563,7 +563,7 @@ namespace Fenvalix.DataService
                 {
                     retVal = "CLZ" + pFMember.FenvalixID.ToString();
                     if (this.mbDocumentExportInProgress)
-                        LogUtil.XLog(string.Format("---Warning--- Exporting family member as {0}", retVal), ELogPriority.eDebugOnly);
+                        LogUtil.XLog(string.Format("---Warning--- Exporting family member as {0}", retVal), ELogPriority.Information);
                 }
             }
             else
@@ -900,7 +900,7 @@ namespace Fenvalix.DataService
                 {
                     // Errors are logged, not rethrown. The caller receives the default repository
                     // with IDAR 0.
-                    Messenger.Default.Send(new ImportExportLogMessage() { Priority = ELogPriority.eHigh, Description = string.Format("Error getting repository ({0}) from GEDCOM.", IDAR), TechInfo = "", exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.eExport : EDataTransferType.eImport });
+                    Messenger.Default.Send(new ImportExportLogMessage() { Priority = ELogPriority.Warning, Description = string.Format("Error getting repository ({0}) from GEDCOM.", IDAR), TechInfo = "", exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 }
             }
             return retRepo;

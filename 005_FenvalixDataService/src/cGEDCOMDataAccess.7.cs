@@ -66,7 +66,7 @@ namespace Fenvalix.DataService
                     // The error is logged through the messenger instead of thrown, tagged export
                     // or import by the current transfer mode. The method then falls through to
                     // return the empty repository.
-                    Messenger.Default.Send(new ImportExportLogMessage { Priority = ELogPriority.cLogFileErrors, Description = string.Format("Error checking repository ({0}) in external file.", aName), TechInfo = "", exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.cExport : EDataTransferType.cImport });
+                    Messenger.Default.Send(new ImportExportLogMessage { Priority = ELogPriority.Error, Description = string.Format("Error checking repository ({0}) in external file.", aName), TechInfo = "", exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 }
             }
             else
@@ -87,7 +87,7 @@ namespace Fenvalix.DataService
                 case EMediaOwnerType.cMediaMarriage:
                     idType = @"S";
                     break;
-                case EMediaOwnerType.cMediaRepository:
+                case EMediaOwnerType.REPOSITORY:
                     idType = @"R";
                     break;
                 case EMediaOwnerType.cMediaIndividual:
@@ -606,7 +606,7 @@ namespace Fenvalix.DataService
             CPerson X;
             int i = 0;
 
-            LogUtil.XLog(string.Format($"---Processing Families Before Export---"), ELogPriority.cLogFileDetail);
+            LogUtil.XLog(string.Format($"---Processing Families Before Export---"), ELogPriority.Information);
 
             if (Families.Count > 0)
             {
@@ -624,39 +624,39 @@ namespace Fenvalix.DataService
                     // family is kept with its child list pruned.
                     if (dictNewFAM.ContainsKey(Families[i].XREF))
                     {
-                        LogUtil.XLog(string.Format($"New Family will be exported - {Families[i].XREF}"), ELogPriority.cLogFileDetail);
-                        LogUtil.XLog(string.Format($"   Spouse 1 - {Families[i].SpouseTag_1}: {Families[i].SpouseID_1}"), ELogPriority.cLogFileDetail);
-                        LogUtil.XLog(string.Format($"   Spouse 2 - {Families[i].SpouseTag_2}: {Families[i].SpouseID_2}"), ELogPriority.cLogFileDetail);
+                        LogUtil.XLog(string.Format($"New Family will be exported - {Families[i].XREF}"), ELogPriority.Information);
+                        LogUtil.XLog(string.Format($"   Spouse 1 - {Families[i].SpouseTag_1}: {Families[i].SpouseID_1}"), ELogPriority.Information);
+                        LogUtil.XLog(string.Format($"   Spouse 2 - {Families[i].SpouseTag_2}: {Families[i].SpouseID_2}"), ELogPriority.Information);
 
                         i++;
                     }
                     else if (Families[i].Events.Count == 0 && !dictModifiedFAM.ContainsKey(Families[i].XREF))
                     {
-                        LogUtil.XLog(string.Format($"Removing family from list - {Families[i].XREF}"), ELogPriority.cLogFileDetail);
-                        LogUtil.XLog(string.Format($"   Spouse 1 - {Families[i].SpouseTag_1}: {Families[i].SpouseID_1}"), ELogPriority.cLogFileDetail);
-                        LogUtil.XLog(string.Format($"   Spouse 2 - {Families[i].SpouseTag_2}: {Families[i].SpouseID_2}"), ELogPriority.cLogFileDetail);
+                        LogUtil.XLog(string.Format($"Removing family from list - {Families[i].XREF}"), ELogPriority.Information);
+                        LogUtil.XLog(string.Format($"   Spouse 1 - {Families[i].SpouseTag_1}: {Families[i].SpouseID_1}"), ELogPriority.Information);
+                        LogUtil.XLog(string.Format($"   Spouse 2 - {Families[i].SpouseTag_2}: {Families[i].SpouseID_2}"), ELogPriority.Information);
 
                         Families.RemoveAt(i);
                     }
                     else
                     {
-                        LogUtil.XLog(string.Format($"Existing family with modifications will be exported - {Families[i].XREF}"), ELogPriority.cLogFileDetail);
-                        LogUtil.XLog(string.Format($"   Spouse 1 - {Families[i].SpouseTag_1}: {Families[i].SpouseID_1}"), ELogPriority.cLogFileDetail);
-                        LogUtil.XLog(string.Format($"   Spouse 2 - {Families[i].SpouseTag_2}: {Families[i].SpouseID_2}"), ELogPriority.cLogFileDetail);
+                        LogUtil.XLog(string.Format($"Existing family with modifications will be exported - {Families[i].XREF}"), ELogPriority.Information);
+                        LogUtil.XLog(string.Format($"   Spouse 1 - {Families[i].SpouseTag_1}: {Families[i].SpouseID_1}"), ELogPriority.Information);
+                        LogUtil.XLog(string.Format($"   Spouse 2 - {Families[i].SpouseTag_2}: {Families[i].SpouseID_2}"), ELogPriority.Information);
 
                         //Check to see if the person has been already included in the person list for export
                         long fenvalixID = GetIndiFenvalixIDFromDict(Families[i].SpouseID_1);
                         if (fenvalixID == 0)
                         {
                             X = ForceIncludePerson(fenvalixID, ref SyncExport);
-                            LogUtil.XLog(string.Format($"   Forced inclusion of person (Spouse #1) in GEDCOM FAM: {Families[i].XREF}  FenvalixID: {X.PersonID.ToString()}"), ELogPriority.cLogFileDetail);
+                            LogUtil.XLog(string.Format($"   Forced inclusion of person (Spouse #1) in GEDCOM FAM: {Families[i].XREF}  FenvalixID: {X.PersonID.ToString()}"), ELogPriority.Information);
                         }
 
                         fenvalixID = GetIndiFenvalixIDFromDict(Families[i].SpouseID_2);
                         if (fenvalixID == 0)
                         {
                             X = ForceIncludePerson(fenvalixID, ref SyncExport);
-                            LogUtil.XLog(string.Format($"   Forced inclusion of person (Spouse #2) in GEDCOM FAM: {Families[i].XREF}  FenvalixID: {X.PersonID.ToString()}"), ELogPriority.cLogFileDetail);
+                            LogUtil.XLog(string.Format($"   Forced inclusion of person (Spouse #2) in GEDCOM FAM: {Families[i].XREF}  FenvalixID: {X.PersonID.ToString()}"), ELogPriority.Information);
                         }
 
 
@@ -670,7 +670,7 @@ namespace Fenvalix.DataService
                             if (GetIndiFenvalixIDFromDict(ID) == 0)
                             {
                                 Families[i].ChildIDs.Remove(ID);
-                                LogUtil.XLog(string.Format($"   Removed child from GEDCOM FAM (not in document): {Families[i].XREF}  FenvalixID: {ID}"), ELogPriority.cLogFileDetail);
+                                LogUtil.XLog(string.Format($"   Removed child from GEDCOM FAM (not in document): {Families[i].XREF}  FenvalixID: {ID}"), ELogPriority.Information);
                             }
                         }
                         i++;
@@ -683,26 +683,26 @@ namespace Fenvalix.DataService
                     if (!String.IsNullOrEmpty(F.SpouseID_1))
                     {
                         SpouseLinks.Add(new familySpouseLink(F.XREF, F.SpouseID_1));
-                        LogUtil.XLog(string.Format($"Adding link FAM: {F.XREF}  Spouse 1: {F.SpouseID_1}"), ELogPriority.cLogFileDetail);
+                        LogUtil.XLog(string.Format($"Adding link FAM: {F.XREF}  Spouse 1: {F.SpouseID_1}"), ELogPriority.Information);
                     }
                     if (!String.IsNullOrEmpty(F.SpouseID_2))
                     {
                         SpouseLinks.Add(new familySpouseLink(F.XREF, F.SpouseID_2));
-                        LogUtil.XLog(string.Format($"Adding link FAM: {F.XREF}  Spouse 2: {F.SpouseID_2}"), ELogPriority.cLogFileDetail);
+                        LogUtil.XLog(string.Format($"Adding link FAM: {F.XREF}  Spouse 2: {F.SpouseID_2}"), ELogPriority.Information);
                     }
                     foreach (string ID in F.ChildIDs)
                     {
                         ChildLinks.Add(new familyChildLink(F.XREF, ID));
-                        LogUtil.XLog(string.Format($"Adding link FAM: {F.XREF}  Child: {ID}"), ELogPriority.cLogFileDetail);
+                        LogUtil.XLog(string.Format($"Adding link FAM: {F.XREF}  Child: {ID}"), ELogPriority.Information);
                     }
                 }
             }
             else
             {
-                LogUtil.XLog(string.Format($"   No family records"), ELogPriority.cLogFileDetail);
+                LogUtil.XLog(string.Format($"   No family records"), ELogPriority.Information);
             }
 
-            LogUtil.XLog(string.Format($"---Finished Processing Families Before Export---"), ELogPriority.cLogFileDetail); ;
+            LogUtil.XLog(string.Format($"---Finished Processing Families Before Export---"), ELogPriority.Information); ;
 
         }
         #endregion methods

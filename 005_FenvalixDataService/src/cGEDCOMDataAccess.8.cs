@@ -190,7 +190,7 @@ namespace Fenvalix.DataService
         else
         {
           DevExpress.Mvvm.MessengerExtensions.Send<ImportExportLogMessage>(
-            DevExpress.Mvvm.Messenger.Default, new ImportExportLogMessage() { Priority = ELogPriority.mHigh, Description = "Fenvalix had an internal issue parsing the GEDCOM.", TechInfo = "Found malformed ParentID for media object (under source).", exception = null, TransferMode = this.mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+            DevExpress.Mvvm.Messenger.Default, new ImportExportLogMessage() { Priority = ELogPriority.Warning, Description = "Fenvalix had an internal issue parsing the GEDCOM.", TechInfo = "Found malformed ParentID for media object (under source).", exception = null, TransferMode = this.mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
         }
       }
       foreach (cGEDCOMDataAccess.OBJE obje in this.ObjectStructs)
@@ -565,7 +565,7 @@ namespace Fenvalix.DataService
           else
           {
             DevExpress.Mvvm.MessengerExtensions.Send<ImportExportLogMessage>(
-              DevExpress.Mvvm.Messenger.Default, new ImportExportLogMessage() { Priority = ELogPriority.mHigh, Description = "Fenvalix had an internal issue parsing the GEDCOM.", TechInfo = "AccumSourceStruct had unexpected positive XREF.", exception = null, TransferMode = this.mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+              DevExpress.Mvvm.Messenger.Default, new ImportExportLogMessage() { Priority = ELogPriority.Warning, Description = "Fenvalix had an internal issue parsing the GEDCOM.", TechInfo = "AccumSourceStruct had unexpected positive XREF.", exception = null, TransferMode = this.mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
           }
         }
       }
@@ -592,7 +592,7 @@ namespace Fenvalix.DataService
         else
         {
           DevExpress.Mvvm.MessengerExtensions.Send<ImportExportLogMessage>(
-            DevExpress.Mvvm.Messenger.Default, new ImportExportLogMessage() { Priority = ELogPriority.mHigh, Description = "Fenvalix had an internal issue parsing the GEDCOM.", TechInfo = "AccumObjectStruct had unexpected positive XREF.", exception = null, TransferMode = this.mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+            DevExpress.Mvvm.Messenger.Default, new ImportExportLogMessage() { Priority = ELogPriority.Warning, Description = "Fenvalix had an internal issue parsing the GEDCOM.", TechInfo = "AccumObjectStruct had unexpected positive XREF.", exception = null, TransferMode = this.mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
         }
       }
       //  Fix links

@@ -371,7 +371,7 @@ namespace Fenvalix.DataService
 
                 if (mbDocumentExportInProgress)
                 {
-                    LogUtil.XLog(string.Format("Source added as: {0}", szLabel), ELogPriority.Debug);
+                    LogUtil.XLog(string.Format("Source added as: {0}", szLabel), ELogPriority.Information);
                 }
 
                 myRecord = new cGedcomSourceRecord(0, szRef, szAuthor, szTitle, szLabel, szPublisher, szReference, "");
@@ -501,7 +501,7 @@ namespace Fenvalix.DataService
                 bRetVal = true;
                 if (mbDocumentExportInProgress)
                 {
-                    LogUtil.XLog(string.Format("Repository added as: {0}", udtRepos.IDAR), ELogPriority.Debug);
+                    LogUtil.XLog(string.Format("Repository added as: {0}", udtRepos.IDAR), ELogPriority.Information);
                 }
             }
             catch (Exception ex)

@@ -222,7 +222,7 @@ namespace Fenvalix.DataService
                 // Input ended before HEAD closed, so the header is treated as malformed.
                 if (!mbReadComplete)
                 {
-                    LogUtil.Log("Error reading GEDCOM file header.  Invalid format.", ELogPriority.High);
+                    LogUtil.Log("Error reading GEDCOM file header.  Invalid format.", ELogPriority.Warning);
                     HeaderSuccessful = false;
 
                 }
@@ -230,7 +230,7 @@ namespace Fenvalix.DataService
             }
             catch (System.Exception excep)
             {
-                LogUtil.Log("Error reading GEDCOM file header", ELogPriority.High);
+                LogUtil.Log("Error reading GEDCOM file header", ELogPriority.Warning);
                 LogUtil.LogException(excep);
                 HeaderSuccessful = false;
             }

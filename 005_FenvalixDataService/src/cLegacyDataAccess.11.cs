@@ -830,7 +830,7 @@ namespace Fenvalix.DataService
                                     bChanged = true;
                                 }
                                 break;
-                            case (int)EMediaType.emtMovie:
+                            case (int)EMediaType.Video:
                                 if (string.IsNullOrEmpty(picsoundurl))
                                 {
                                     picsoundurl = picsoundname;
@@ -935,7 +935,7 @@ namespace Fenvalix.DataService
                             }
                             Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage
                             {
-                                Priority = ELogPriority.Debug,
+                                Priority = ELogPriority.Information,
                                 Description = $"Event media added to Legacy Db: {mediaRecModel.FilePath + mediaRecModel.FileName}",
                                 TechInfo = "",
                                 exception = null,
@@ -949,7 +949,7 @@ namespace Fenvalix.DataService
                         {
                             Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage
                             {
-                                Priority = ELogPriority.Debug,
+                                Priority = ELogPriority.Information,
                                 Description = $"Media added to Legacy Db: {mediaRecModel.FilePath}",
                                 TechInfo = "",
                                 exception = null,

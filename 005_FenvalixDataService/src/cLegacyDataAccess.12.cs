@@ -216,7 +216,7 @@ namespace Fenvalix.DataService
                 strCommand.ExecuteNonQuery();
                 Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage()
                 {
-                    Priority = ELogPriority.DEBUG,
+                    Priority = ELogPriority.Information,
                     Description = "Marriage record updated for MRIN " + mrin + "  (" + ptype + "/" + idir + ").",
                     TechInfo = "",
                     exception = null,
@@ -633,7 +633,7 @@ namespace Fenvalix.DataService
                         // In Title mode the title is preferred and the label is the fallback.
                         // Otherwise the label comes first. For example, an empty title with label
                         // "L" gives "L" in Title mode.
-                        if (sourceTitleMode == ESourceTitlingMode.Title)  
+                        if (sourceTitleMode == ESourceTitlingMode.SourceTitle)  
                         {
                             strSourceName = strSourceTitle;
                             if (string.IsNullOrEmpty(strSourceName))

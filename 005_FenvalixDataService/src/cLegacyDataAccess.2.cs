@@ -47,11 +47,11 @@ namespace Fenvalix.DataService
                 try {
                     AddCom.ExecuteNonQuery();
                 } catch (Exception ex) {
-                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.PRIORITY_ERROR, Description = String.Format("Adding event type.  {0}", sType), TechInfo = String.Format("Adding event type.  SQL String: {0}", SQLString), exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Error, Description = String.Format("Adding event type.  {0}", sType), TechInfo = String.Format("Adding event type.  SQL String: {0}", SQLString), exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 }
                 // The info message is sent only while a document export is running.
                 if (mbDocumentExportInProgress) {
-                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.PRIORITY_INFO, Description = string.Format("Event Type added: {0}", sType), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Event Type added: {0}", sType), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 }
                 retValue = LegacyIdentityGet();
             }
@@ -342,7 +342,7 @@ namespace Fenvalix.DataService
             try {
                 AddCom.ExecuteNonQuery();
             } catch (Exception ex) {
-                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.PRIORITY_ERROR, Description = String.Format("Adding digital file path.  {0}", PicPath), TechInfo = String.Format("Adding digital file path.  SQL String: {0}", SQLString), exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Error, Description = String.Format("Adding digital file path.  {0}", PicPath), TechInfo = String.Format("Adding digital file path.  SQL String: {0}", SQLString), exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 return 0;
             }
             return LegacyIdentityGet();
@@ -360,7 +360,7 @@ namespace Fenvalix.DataService
             // AVIF and HEIC files are skipped with a warning before any media processing or
             // database write happens.
             if (FileType == ".AVIF" || FileType == ".HEIC") {
-                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.PRIORITY_WARNING, Description = string.Format("Media export skipped: {0} files not supported in Legacy -- {1}", FileType, media.FilePath), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Warning, Description = string.Format("Media export skipped: {0} files not supported in Legacy -- {1}", FileType, media.FilePath), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 return false;
             }
 
@@ -389,7 +389,7 @@ namespace Fenvalix.DataService
             PicPath = SetFilePath(MediaStoredPath);
             if (PicPath == 0) { //this means PicPath was empty or too long
                 if (mbDocumentExportInProgress) {
-                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.PRIORITY_INFO, Description = string.Format("File '{0}' was not added due to path error.", MediaOriginalPath), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("File '{0}' was not added due to path error.", MediaOriginalPath), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 }
                 return false;
             }
@@ -636,10 +636,10 @@ namespace Fenvalix.DataService
                 if (PicType >= 4 && mDBMajorVersion < 7) {
 
                     if (mbDocumentExportInProgress) {
-                        Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.PRIORITY_WARNING, Description = string.Format("Media export skipped: URL not supported-- {0}", media.FilePath), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+                        Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Warning, Description = string.Format("Media export skipped: URL not supported-- {0}", media.FilePath), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                     }
                     else {
-                        LogUtil.Log(string.Format("Media export skipped: URL not supported-- {0}", media.FilePath), "", ELogPriority.PRIORITY_WARNING);
+                        LogUtil.Log(string.Format("Media export skipped: URL not supported-- {0}", media.FilePath), "", ELogPriority.Warning);
                     }
                     return false;
                 }
@@ -651,7 +651,7 @@ namespace Fenvalix.DataService
                 try {
                     AddCom.ExecuteNonQuery();
                 } catch (Exception ex) {
-                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.PRIORITY_ERROR, Description = string.Format("Adding digital file.  {0}", media.FilePath), TechInfo = string.Format("Adding digital file.  SQL String: {0}", SQLString.ToString()), exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Error, Description = string.Format("Adding digital file.  {0}", media.FilePath), TechInfo = string.Format("Adding digital file.  SQL String: {0}", SQLString.ToString()), exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 }
                 return true;
             }
@@ -693,7 +693,7 @@ namespace Fenvalix.DataService
             }
             catch (Exception ex)
             {
-                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.PRIORITY_ERROR, Description = String.Format("Adding Location:  {0}", location), TechInfo = String.Format("Adding Location.  SQL String: {0}", SQLString), exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Error, Description = String.Format("Adding Location:  {0}", location), TechInfo = String.Format("Adding Location.  SQL String: {0}", SQLString), exception = ex, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 retValue = 1;
             }
 
@@ -787,7 +787,7 @@ namespace Fenvalix.DataService
             }
             else
             {
-                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.PRIORITY_ERROR, Description = "Could not determine the two partners for the marriage/union." + System.Environment.NewLine + "(Need 2 primary persons, with roles: husband/wife, groom/bride, partner1/partner2, principal1/principal2)" + System.Environment.NewLine + "Edit the Marriage event in the Information Record." + System.Environment.NewLine + "Marriage event aborted.", TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
+                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Error, Description = "Could not determine the two partners for the marriage/union." + System.Environment.NewLine + "(Need 2 primary persons, with roles: husband/wife, groom/bride, partner1/partner2, principal1/principal2)" + System.Environment.NewLine + "Edit the Marriage event in the Information Record." + System.Environment.NewLine + "Marriage event aborted.", TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Export : EDataTransferType.Import });
                 retValue = 0;
             }
 

@@ -169,7 +169,7 @@ namespace Fenvalix.DataService
 
                     Messenger.Default.Send(new ImportExportLogMessage
                                                         {
-                                                            Priority = ELogPriority.Status,
+                                                            Priority = ELogPriority.Information,
                                                             Description =
                                                                 string.Format("New marriage record (family) established ({0}), Husb: {1}  Wife: {2}.", idmr, idirHusb, idirWife),
                                                             TechInfo = "",
@@ -204,7 +204,7 @@ namespace Fenvalix.DataService
                                         }
                                         Messenger.Default.Send(new ImportExportLogMessage
                                                                            {
-                                                                               Priority = ELogPriority.Status,
+                                                                               Priority = ELogPriority.Information,
                                                                                Description =
                                                                                    string.Format("Marriage media added: {0}",
                                                                                                  (m.FilePath + m.FileName)),
@@ -221,7 +221,7 @@ namespace Fenvalix.DataService
                                     {
                                         Messenger.Default.Send(new ImportExportLogMessage
                                                                            {
-                                                                               Priority = ELogPriority.Status,
+                                                                               Priority = ELogPriority.Information,
                                                                                Description =
                                                                                    string.Format("Marriage media added: {0}",
                                                                                                  (m.FilePath)),
@@ -301,7 +301,7 @@ namespace Fenvalix.DataService
                                         }
                                         Messenger.Default.Send(new ImportExportLogMessage
                                             {
-                                                Priority = ELogPriority.Status,
+                                                Priority = ELogPriority.Information,
                                                 Description =
                                                     string.Format("Marriage media added: {0}", (m.FilePath + m.FileName)),
                                                 TechInfo = "",
@@ -316,7 +316,7 @@ namespace Fenvalix.DataService
                                     {
                                         Messenger.Default.Send(new ImportExportLogMessage
                                             {
-                                                Priority = ELogPriority.Status,
+                                                Priority = ELogPriority.Information,
                                                 Description =
                                                     string.Format("Marriage media added: {0}", (m.FilePath + m.FileName)),
                                                 TechInfo = "",
@@ -769,7 +769,7 @@ namespace Fenvalix.DataService
                             retval = LegacyIdentityGet();
                             Messenger.Default.Send(new ImportExportLogMessage
                             {
-                                Priority = ELogPriority.Status,
+                                Priority = ELogPriority.Information,
                                 Description = string.Format("Added {1}source detail.  IDSX: {0}", retval, srctypestr),
                                 TechInfo = "",
                                 exception = null,
@@ -806,7 +806,7 @@ namespace Fenvalix.DataService
                                     {
                                         Messenger.Default.Send(new ImportExportLogMessage
                                             {
-                                                Priority = ELogPriority.Status,
+                                                Priority = ELogPriority.Information,
                                                 Description =
                                                     string.Format("Added {2}source detail media: {0}\\{1}", media.FilePath, media.FileName,srctypestr),
                                                 TechInfo = "",
@@ -897,7 +897,7 @@ namespace Fenvalix.DataService
                     }
                     Messenger.Default.Send(new ImportExportLogMessage
                         {
-                            Priority = ELogPriority.Status,
+                            Priority = ELogPriority.Information,
                             Description =  string.Format("Source type added: {0}", sType),
                             TechInfo = "",
                             exception = null,

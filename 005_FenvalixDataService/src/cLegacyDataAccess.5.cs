@@ -38,7 +38,7 @@ namespace Fenvalix.DataService
 
             if (SyncExport.IncRepos == true)
             {
-                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Debug, Description = string.Format("Exporting Repository: '{0}'.", SyncExport.Repository.AddrName), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
+                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Exporting Repository: '{0}'.", SyncExport.Repository.AddrName), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                 lngRepoID = ExportRepository(SyncExport);
             }
             else
@@ -55,7 +55,7 @@ namespace Fenvalix.DataService
                 // has to be exported first. The value is 0 when no repository is included.
                 xSource.IDAR = lngRepoID;
                 SyncExport.Source = xSource;
-                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Debug, Description = string.Format("Exporting Source: '{0}'.", xSource.SourceTitle), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
+                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Exporting Source: '{0}'.", xSource.SourceTitle), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                 lngSourceID = ExportSource(SyncExport);
             }
             else
@@ -72,7 +72,7 @@ namespace Fenvalix.DataService
                 mupdated = false;
                 if (xPerson.Include == true)
                 {
-                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Debug, Description = string.Format("Exporting: {0} {1}", xPerson.Given, xPerson.Surname), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
+                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Exporting: {0} {1}", xPerson.Given, xPerson.Surname), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                     // ExternalDBPeople is read by the same position as People, using cntr. cntr
                     // goes up for every person, included or not, so both lists must be the same
                     // length and in the same order. Otherwise the person is merged with the wrong
@@ -757,12 +757,12 @@ namespace Fenvalix.DataService
                             // itself. Every other type is exported by its index.
                             if (ididt != (byte)ETypeRef.Marriage)
                             {
-                                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Debug, Description = string.Format("Exporting Event: {0}", SyncExport.Events[intEventIndex].EventTypeName), TechInfo = string.Format("EIndex: {0}, IDType: {1}, IDET: {2}, IDSR: {3}", intEventIndex, ididt, lngIDET, lngSourceID), TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
+                                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Exporting Event: {0}", SyncExport.Events[intEventIndex].EventTypeName), TechInfo = string.Format("EIndex: {0}, IDType: {1}, IDET: {2}, IDSR: {3}", intEventIndex, ididt, lngIDET, lngSourceID), TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                                 ExportEvent(SyncExport, intEventIndex, lngIDET, ididt, lngSourceID);
                             }
                             else
                             {
-                                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Debug, Description = string.Format("Exporting Marriage Event: {0}", SyncExport.Events[intEventIndex].EventTypeName), TechInfo = string.Format("EIndex: {0}, IDType: {1}, IDET: {2}, IDSR: {3}", intEventIndex, ididt, lngIDET, lngSourceID), TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
+                                Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Exporting Marriage Event: {0}", SyncExport.Events[intEventIndex].EventTypeName), TechInfo = string.Format("EIndex: {0}, IDType: {1}, IDET: {2}, IDSR: {3}", intEventIndex, ididt, lngIDET, lngSourceID), TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                                 var ere = SyncExport.Events[intEventIndex] as DocumentEventModel;
                                 ExportMarriage(SyncExport, ere, lngIDET, ididt, lngSourceID);
                             }
@@ -783,11 +783,11 @@ namespace Fenvalix.DataService
                 // spouse prompt is shown.
                 if (xFamily.Count > 1)
                 {
-                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Debug, Description = string.Format("Setting up Marriages and Parent/Child relationships (families) for '{0}'.", TextUtils.QuoteDoubler(xFamily.FamilyName)), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
+                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Setting up Marriages and Parent/Child relationships (families) for '{0}'.", TextUtils.QuoteDoubler(xFamily.FamilyName)), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                 }
                 else
                 {
-                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Debug, Description = string.Format("Skipped Family '{0}' due to insufficient number of family members ({1}).", TextUtils.QuoteDoubler(xFamily.FamilyName), xFamily.Count), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
+                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Skipped Family '{0}' due to insufficient number of family members ({1}).", TextUtils.QuoteDoubler(xFamily.FamilyName), xFamily.Count), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                 }
                 // llngFather1 and llngFather2 are simply the first and second "Parent" members,
                 // whatever their sex. lngFather and lngMother are the same IDs sorted by the sex
@@ -810,7 +810,7 @@ namespace Fenvalix.DataService
                 // and wife are filled in or checked, never replaced.
                 if (xFamily.MRIN > 0)
                 {
-                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Debug, Description = string.Format("{0} family is already in Legacy.", xFamily.FamilyName), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
+                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("{0} family is already in Legacy.", xFamily.FamilyName), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                     /* at least one parent already exists, so use existing one */
                     foreach (FamilyMember xMember in xFamily)
                     {
@@ -989,7 +989,7 @@ namespace Fenvalix.DataService
                 }
                 else
                 {
-                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Debug, Description = string.Format("Starting new {0} family.", TextUtils.QuoteDoubler(xFamily.FamilyName)), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
+                    Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Starting new {0} family.", TextUtils.QuoteDoubler(xFamily.FamilyName)), TechInfo = "", TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                     /* brand new family */
                     int iFatherIndex = 0, iMotherIndex = 0;
 

@@ -44,7 +44,7 @@ namespace Fenvalix.DataService
                             {
                                 Messenger.Default.Send(new ImportExportLogMessage()
                                 {
-                                    Priority = ELogPriority.Info,
+                                    Priority = ELogPriority.Information,
                                     Description = $"Individual event not added: {evt.EventTypeName}" + "(Person was not selected for exporting.)",
                                     TechInfo = "",
                                     exception = null,
@@ -135,7 +135,7 @@ namespace Fenvalix.DataService
                                 // any of them skips this line and goes to the catch block.
                                 Messenger.Default.Send(new ImportExportLogMessage()
                                 {
-                                    Priority = ELogPriority.Info,
+                                    Priority = ELogPriority.Information,
                                     Description = $"Updated vital event: IDType: { iderType}, {evt.EventTypeName}, RIN: {linkID}",
                                     TechInfo = "",
                                     exception = null,
@@ -171,7 +171,7 @@ namespace Fenvalix.DataService
                                             // and linkEvtID shown here is always 0.
                                             Messenger.Default.Send(new ImportExportLogMessage()
                                             {
-                                                Priority = ELogPriority.Info,
+                                                Priority = ELogPriority.Information,
                                                 Description = $"Added shared event: IDER: { linkEvtID}, IDType: { iderType}, { evt.EventTypeName}",
                                                 TechInfo = "",
                                                 exception = null,
@@ -237,7 +237,7 @@ namespace Fenvalix.DataService
                                         SaveMediaLinks(evt.Media, iderType, linkEvtID, linkID);
                                     Messenger.Default.Send(new ImportExportLogMessage()
                                     {
-                                        Priority = ELogPriority.Info,
+                                        Priority = ELogPriority.Information,
                                         Description = $"Added event: IDER: { linkEvtID}, IDType: { iderType}, { evt.EventTypeName}, RIN: { linkID}",
                                         TechInfo = "",
                                         exception = null,
@@ -261,7 +261,7 @@ namespace Fenvalix.DataService
                                             SaveMediaLinks(evt.Media, iderType, linkEvtID, linkID);
                                         Messenger.Default.Send(new ImportExportLogMessage()
                                         {
-                                            Priority = ELogPriority.Info,
+                                            Priority = ELogPriority.Information,
                                             Description = $"Added event: IDER: { linkEvtID}, IDType: { iderType}, { evt.EventTypeName}, RIN: { linkID}",
                                             TechInfo = "",
                                             exception = null,
@@ -283,7 +283,7 @@ namespace Fenvalix.DataService
                                                 AddEventLinkRecord(evt, iderType, oPerson2, linkEvtID, linkID2, (byte)roleType);
                                                 Messenger.Default.Send(new ImportExportLogMessage()
                                                 {
-                                                    Priority = ELogPriority.Info,
+                                                    Priority = ELogPriority.Information,
                                                     Description = $"Added shared event: IDER: { linkEvtID}, IDType: { iderType}, { evt.EventTypeName}",
                                                     TechInfo = "",
                                                     exception = null,
@@ -310,7 +310,7 @@ namespace Fenvalix.DataService
                                         SaveMediaLinks(evt.Media, iderType, linkEvtID, linkID);
                                     Messenger.Default.Send(new ImportExportLogMessage()
                                     {
-                                        Priority = ELogPriority.Info,
+                                        Priority = ELogPriority.Information,
                                         Description = $"Added event: IDER: { linkEvtID}, IDType: { iderType}, { evt.EventTypeName}, RIN: { linkID}",
                                         TechInfo = "",
                                         exception = null,
@@ -383,7 +383,7 @@ namespace Fenvalix.DataService
                             {
                                 Messenger.Default.Send(new ImportExportLogMessage()
                                 {
-                                    Priority = ELogPriority.Info,
+                                    Priority = ELogPriority.Information,
                                     Description = $"Marriage event not added: { MarrEvent.EventTypeName}" + "  (Person was not selected for exporting.)",
                                     TechInfo = "",
                                     exception = null,
@@ -464,7 +464,7 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send(new ImportExportLogMessage()
                         {
-                            Priority = ELogPriority.Info,
+                            Priority = ELogPriority.Information,
                             Description = $"Added to Legacy: Fenvalix ID {udtPerson.PersonID.ToString()}, RIN {udtPerson.LinkedID}.",
                             TechInfo = "",
                             exception = null,
@@ -481,7 +481,7 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send(new ImportExportLogMessage()
                         {
-                            Priority = ELogPriority.Info,
+                            Priority = ELogPriority.Information,
                             Description = $"Update completed for Fenvalix ID {udtPerson.PersonID.ToString()}, RIN {udtPerson.LinkedID}.",
                             TechInfo = "",
                             exception = null,
@@ -505,7 +505,7 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send(new ImportExportLogMessage()
                         {
-                            Priority = ELogPriority.Info,
+                            Priority = ELogPriority.Information,
                             Description = $"No update of Legacy was required for Fenvalix ID {udtPerson.PersonID.ToString()}, RIN {udtPerson.LinkedID}.",
                             TechInfo = "",
                             exception = null,
@@ -544,7 +544,7 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send(new ImportExportLogMessage()
                         {
-                            Priority = ELogPriority.Info,
+                            Priority = ELogPriority.Information,
                             Description = $"Repository added: {udtReposID}",
                             TechInfo = "",
                             exception = null,
@@ -561,7 +561,7 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send(new ImportExportLogMessage()
                         {
-                            Priority = ELogPriority.Info,
+                            Priority = ELogPriority.Information,
                             Description = $"Existing Repository used: {udtReposID}",
                             TechInfo = "",
                             exception = null,
@@ -599,7 +599,7 @@ namespace Fenvalix.DataService
                                     }
                                     Messenger.Default.Send(new ImportExportLogMessage()
                                     {
-                                        Priority = ELogPriority.Info,
+                                        Priority = ELogPriority.Information,
                                         Description = $"Repository media added: {udtMedia.FilePath + udtMedia.FileName}",
                                         TechInfo = "",
                                         exception = null,
@@ -611,7 +611,7 @@ namespace Fenvalix.DataService
                                 {
                                     Messenger.Default.Send(new ImportExportLogMessage()
                                     {
-                                        Priority = ELogPriority.Info,
+                                        Priority = ELogPriority.Information,
                                         Description = $"Repository media added: {udtMedia.FilePath}",
                                         TechInfo = "",
                                         exception = null,
@@ -670,7 +670,7 @@ namespace Fenvalix.DataService
                         {
                             Messenger.Default.Send(new ImportExportLogMessage()
                             {
-                                Priority = ELogPriority.Info,
+                                Priority = ELogPriority.Information,
                                 Description = $"Source added as: {udtSourceID}",
                                 TechInfo = "",
                                 exception = null,
@@ -699,7 +699,7 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send(new ImportExportLogMessage()
                         {
-                            Priority = ELogPriority.Info,
+                            Priority = ELogPriority.Information,
                             Description = $"Existing Source used: {udtSourceID}",
                             TechInfo = "",
                             exception = null,
@@ -725,7 +725,7 @@ namespace Fenvalix.DataService
                                 if (!udtMedia.FilePath.EndsWith("\\")) { udtMedia.FilePath = udtMedia.FilePath + "\\"; };
                                 Messenger.Default.Send(new ImportExportLogMessage()
                                 {
-                                    Priority = ELogPriority.Info,
+                                    Priority = ELogPriority.Information,
                                     Description = $"Source media added: {udtMedia.FilePath + udtMedia.FileName}",
                                     TechInfo = "",
                                     exception = null,
@@ -738,7 +738,7 @@ namespace Fenvalix.DataService
                             {
                                 Messenger.Default.Send(new ImportExportLogMessage()
                                 {
-                                    Priority = ELogPriority.Info,
+                                    Priority = ELogPriority.Information,
                                     Description = $"Source media added: {udtMedia.FilePath}",
                                     TechInfo = "",
                                     exception = null,

@@ -655,7 +655,7 @@ namespace Fenvalix.DataService
                             case -2:
                                 Messenger.Default.Send(new ImportExportLogMessage
                                 {
-                                    Priority = ELogPriority.OK,
+                                    Priority = ELogPriority.Information,
                                     Description = String.Format("User chose to skip {0} event.", evt.EventTypeName),
                                     TechInfo = "",
                                     exception = null,

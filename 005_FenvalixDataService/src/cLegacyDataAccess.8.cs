@@ -510,7 +510,7 @@ namespace Fenvalix.DataService
 				result = TextUtils.ObjectToLong(oleDbCommand.ExecuteScalar());
 				Messenger.Default.Send(new ImportExportLogMessage
 				{
-					Priority = ELogPriority.Info,
+					Priority = ELogPriority.Information,
 					Description = $"Checking file use for ({fileName}) in Legacy.  IDIR: {idir}  IDType: {idtype} Cnt:{result}",
 					TechInfo = "",
 					exception = null,

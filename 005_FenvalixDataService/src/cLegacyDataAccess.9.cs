@@ -398,7 +398,7 @@ namespace Fenvalix.DataService
             {
                 var msg = new ImportExportLogMessage()
                 {
-                    Priority = ELogPriority.High,
+                    Priority = ELogPriority.Warning,
                     Description = "Error getting location ID from Legacy.",
                     TechInfo = $"Get Location ID Error... SQL String: {strSQL}",
                     exception = ex,
@@ -449,7 +449,7 @@ namespace Fenvalix.DataService
             {
                 var msg = new ImportExportLogMessage()
                 {
-                    Priority = ELogPriority.High,
+                    Priority = ELogPriority.Warning,
                     Description = "Error checking marriage count in Legacy.",
                     TechInfo = "",
                     exception = ex,
@@ -594,7 +594,7 @@ namespace Fenvalix.DataService
             {
                 var msg = new ImportExportLogMessage()
                 {
-                    Priority = ELogPriority.High,
+                    Priority = ELogPriority.Warning,
                     Description = $"Error checking file path list ({PicPath}) in Legacy.",
                     TechInfo = "",
                     exception = ex,

@@ -79,8 +79,8 @@ namespace Fenvalix.DataService
 				case EFenvalixEventType.Marriage: res = AltLegacyEventNames[3]; break;
 				case EFenvalixEventType.Death: res = AltLegacyEventNames[4]; break;
 				case EFenvalixEventType.Burial: res = AltLegacyEventNames[6]; break;
-				case EFenvalixEventType.Baptism: res = AltLegacyEventNames[19]; break;
-				case EFenvalixEventType.Christening: res = AltLegacyEventNames[20]; break;
+				case EFenvalixEventType.Bapt: res = AltLegacyEventNames[19]; break;
+				case EFenvalixEventType.Chr: res = AltLegacyEventNames[20]; break;
 			}
 			return res;
 
@@ -333,11 +333,11 @@ namespace Fenvalix.DataService
 					OleDbCommand NameComm = new OleDbCommand(strSQL, conMain);
 					NameComm.ExecuteNonQuery();
 					namID = LegacyIdentityGet();
-					Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage { Priority = ELogPriority.Normal, Description = String.Format("Added Alt Name: {0} - {1} {2}", namID, ePerson.ActualGiven, ePerson.ActualSurname), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Document : EDataTransferType.SingleRecord });
+					Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage { Priority = ELogPriority.Information, Description = String.Format("Added Alt Name: {0} - {1} {2}", namID, ePerson.ActualGiven, ePerson.ActualSurname), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Document : EDataTransferType.SingleRecord });
 
 				}
 				else {
-					Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage { Priority = ELogPriority.Normal, Description = String.Format("Added Alt Name: {0} - {1} {2}", namID, ePerson.ActualGiven, ePerson.ActualSurname), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Document : EDataTransferType.SingleRecord });
+					Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage { Priority = ELogPriority.Information, Description = String.Format("Added Alt Name: {0} - {1} {2}", namID, ePerson.ActualGiven, ePerson.ActualSurname), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Document : EDataTransferType.SingleRecord });
 
 					return namID;
 				}
@@ -459,7 +459,7 @@ namespace Fenvalix.DataService
 			comCRUpdate = new OleDbCommand(strSQL, conMain);
 			try {
 				comCRUpdate.ExecuteNonQuery();
-				Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage { Priority = ELogPriority.Normal, Description = String.Format("Child with RIN {0} added to family (MRIN {1}).", idir, mrin), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Document : EDataTransferType.SingleRecord });
+				Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage { Priority = ELogPriority.Information, Description = String.Format("Child with RIN {0} added to family (MRIN {1}).", idir, mrin), TechInfo = "", exception = null, TransferMode = mbDocumentExportInProgress ? EDataTransferType.Document : EDataTransferType.SingleRecord });
 
 			}
 			catch (Exception ex) {

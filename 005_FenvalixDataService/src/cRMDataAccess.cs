@@ -468,7 +468,7 @@ namespace Fenvalix.DataService
             {
                 // The failing connection string, which holds the file path, is logged at critical
                 // priority to help with support.
-                Fenvalix.Common.LogUtil.Log(string.Format("Failed RootsMagic connection string: {0}", Connectionstring), ELogPriority.logCRITICAL);
+                Fenvalix.Common.LogUtil.Log(string.Format("Failed RootsMagic connection string: {0}", Connectionstring), ELogPriority.Error);
                 Fenvalix.Common.LogUtil.LogException(_exception);
                 _dialogService.ShowExceptionMessage("An error occurred while attempting to open a connection to the RootsMagic file.", "Contact Fenvalix Support", _exception.Message, true, null);
                 return false;
@@ -1360,7 +1360,7 @@ namespace Fenvalix.DataService
         {
             if(udtSource == null)
             {
-                LogUtil.Log("RMDataAccess.FillSourceInfo was given a null udtSource.", ELogPriority.logCRITICAL);
+                LogUtil.Log("RMDataAccess.FillSourceInfo was given a null udtSource.", ELogPriority.Error);
                 return;
             }
             long srcID = udtSource.ExternalID;
@@ -1375,11 +1375,11 @@ namespace Fenvalix.DataService
                     DataRow[] rows = DataSet.Tables["tblSource"].Select(string.Format("SourceID = '{0}'", srcID));
                     if (rows == null || rows.Length == 0)
                     {
-                        LogUtil.XLog(string.Format("Source ID {0} missing from source table.", srcID), ELogPriority.logWARNING);
+                        LogUtil.XLog(string.Format("Source ID {0} missing from source table.", srcID), ELogPriority.Warning);
                     }
                     else if (rows.Length > 1)
                     {
-                        LogUtil.XLog(string.Format("Multiple records for source ID {0} exist in source table.", srcID), ELogPriority.logWARNING);
+                        LogUtil.XLog(string.Format("Multiple records for source ID {0} exist in source table.", srcID), ELogPriority.Warning);
                     }
                     else
                     {
@@ -1396,7 +1396,7 @@ namespace Fenvalix.DataService
                                 sFields = GetStringFromBlob(fieldabl);
                                 if (string.IsNullOrEmpty(sFields))
                                 {
-                                    LogUtil.XLog(string.Format("Fields blob item in source ID {0} was empty.", srcID), ELogPriority.logWARNING);
+                                    LogUtil.XLog(string.Format("Fields blob item in source ID {0} was empty.", srcID), ELogPriority.Warning);
                                 }
                                 else
                                 {
@@ -1629,7 +1629,7 @@ namespace Fenvalix.DataService
                         catch (Exception _exception)
                         {
                             Fenvalix.Common.LogUtil.LogException(_exception);
-                            LogUtil.Log(string.Format("XML fields: {0}", sFields), ELogPriority.logCRITICAL);
+                            LogUtil.Log(string.Format("XML fields: {0}", sFields), ELogPriority.Error);
                             _dialogService.ShowExceptionMessage(string.Format("An error occurred while attempting to read imported source ID: {0}.", srcID.ToString()), "Contact Fenvalix Support", _exception, true, null);
                         }
                     }
@@ -2272,7 +2272,7 @@ namespace Fenvalix.DataService
                 {
                     Messenger.Default.Send(new ImportExportLogMessage()
                     {
-                        Priority = ELogPriority.logERROR,
+                        Priority = ELogPriority.Error,
                         Description = string.Format("Error getting source from RootsMagic.   {0}", compID.ToString()),
                         TechInfo = "",
                         exception = soEx,
@@ -2285,7 +2285,7 @@ namespace Fenvalix.DataService
                 {
                     Messenger.Default.Send(new ImportExportLogMessage()
                     {
-                        Priority = ELogPriority.logERROR,
+                        Priority = ELogPriority.Error,
                         Description = string.Format("Error getting source from RootsMagic.   {0}", compID.ToString()),
                         TechInfo = "",
                         exception = _exception,
@@ -2358,7 +2358,7 @@ namespace Fenvalix.DataService
                 {
                     Messenger.Default.Send(new ImportExportLogMessage()
                     {
-                        Priority = ELogPriority.logERROR,
+                        Priority = ELogPriority.Error,
                         Description = string.Format("Error getting source IDs from RootsMagic.   {0}", srcName),
                         TechInfo = "",
                         exception = soEx,
@@ -2370,7 +2370,7 @@ namespace Fenvalix.DataService
                 {
                     Messenger.Default.Send(new ImportExportLogMessage()
                     {
-                        Priority = ELogPriority.logERROR,
+                        Priority = ELogPriority.Error,
                         Description = string.Format("Error getting source IDs from RootsMagic.   {0}", srcName),
                         TechInfo = "",
                         exception = _exception,
@@ -2722,7 +2722,7 @@ namespace Fenvalix.DataService
             {
                 Messenger.Default.Send(new ImportExportLogMessage()
                 {
-                    Priority = ELogPriority.logERROR,
+                    Priority = ELogPriority.Error,
                     Description = string.Format("Error reading repository link for source ({0}) from RootsMagic.", IDSR),
                     TechInfo = "",
                     exception = ex,
@@ -2833,7 +2833,7 @@ namespace Fenvalix.DataService
                     filePath = baseMediaPath.Replace("?", customMediaFolder ?? string.Empty);
                     if(string.IsNullOrEmpty(customMediaFolder))
                     {
-                        LogUtil.Log("RootsMagic Import Media Filepath Issue: " + FilePath + "  " + file, ELogPriority.logCRITICAL);
+                        LogUtil.Log("RootsMagic Import Media Filepath Issue: " + FilePath + "  " + file, ELogPriority.Error);
                         if (!_mediaFolderWarningShown)
                         {
                             _dialogService.ShowAlertMessage("Default RootsMagic Media folder not found for RM user on this computer.", "Imported Media Filepath Issue", null);
@@ -3621,7 +3621,7 @@ namespace Fenvalix.DataService
                         start = sConfigblob.IndexOf("<Version>");
                         if (start == -1)
                         {
-                            LogUtil.Log("Invalid RootsMagic Version string", ELogPriority.logWARNING);
+                            LogUtil.Log("Invalid RootsMagic Version string", ELogPriority.Warning);
                             return retval;
                         }
                         // 9 is the length of "<Version>".
@@ -3631,7 +3631,7 @@ namespace Fenvalix.DataService
                         end = sConfigblob.IndexOf("</Version>");
                         if (end == -1)
                         {
-                            LogUtil.Log("Invalid RootsMagic Version string", ELogPriority.logWARNING);
+                            LogUtil.Log("Invalid RootsMagic Version string", ELogPriority.Warning);
                             return retval;
                         }
                         // Compute the length of the embedded data
@@ -3652,12 +3652,12 @@ namespace Fenvalix.DataService
 
                         if (int.TryParse(sVal, out retval))
                         {
-                            LogUtil.Log(string.Format("RootsMagic File Version: {0}", retval), ELogPriority.logCRITICAL);
+                            LogUtil.Log(string.Format("RootsMagic File Version: {0}", retval), ELogPriority.Error);
                         }
                         else
                         {
                             retval = 0;
-                            LogUtil.Log("Invalid RootsMagic Version string", ELogPriority.logWARNING);
+                            LogUtil.Log("Invalid RootsMagic Version string", ELogPriority.Warning);
                         }
                     }
                 }
@@ -3665,7 +3665,7 @@ namespace Fenvalix.DataService
             }
             catch (Exception _exception)
             {
-                LogUtil.Log("An exception occurred while reading version of RootsMagic data.", ELogPriority.logERROR);
+                LogUtil.Log("An exception occurred while reading version of RootsMagic data.", ELogPriority.Error);
                 Fenvalix.Common.LogUtil.LogException(_exception);
                 _dialogService.ShowAlertMessage("Fenvalix could not determine version of RootsMagic file.", "Error Reading RootsMagic File", null);
             }
@@ -3749,7 +3749,7 @@ namespace Fenvalix.DataService
                 }
                 catch (Exception _exception)
                 {
-                    LogUtil.Log("An exception occurred while deserializing RootsMagic data.", ELogPriority.logERROR);
+                    LogUtil.Log("An exception occurred while deserializing RootsMagic data.", ELogPriority.Error);
                     Fenvalix.Common.LogUtil.LogException(_exception);
                     return "";
                 }

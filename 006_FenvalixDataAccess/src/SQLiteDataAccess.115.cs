@@ -453,7 +453,7 @@ namespace Fenvalix.DataAccess
         }
 
         /// <summary>
-        /// Missing, invalid or non-positive values fall back to SetByFenvalix. Positive numbers are
+        /// Missing, invalid or non-positive values fall back to None. Positive numbers are
         /// cast with no range check, so an unknown number gives an enum value with no name.
         /// </summary>
         public EAltIDHandling GetImportAltID()

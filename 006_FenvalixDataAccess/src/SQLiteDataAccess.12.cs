@@ -29,8 +29,8 @@ namespace Fenvalix.DataAccess
             sql += "INNER JOIN TEMPLATE ON TEMPLATE.TEMPLATECODE = doc.TEMPLATECODE ";
             // LEFT JOINs keep the row when a relationship code has no lookup entry or the subject
             // row is absent; those columns then come back null.
-            sql += "LEFT JOIN FAMILYRELATIONSHIPLOOKUP frl1 ON fa.RELATION1CODE = frl1.RELATIONSHIPCODE ";
-            sql += "LEFT JOIN FAMILYRELATIONSHIPLOOKUP frl2 ON fa.RELATION2CODE = frl2.RELATIONSHIPCODE ";
+            sql += "LEFT JOIN FAMILYRELATIONSHIPLOOKUP frl1 ON fa.RELATION1CODE = frl1.RELATIIONSHIPCODE ";
+            sql += "LEFT JOIN FAMILYRELATIONSHIPLOOKUP frl2 ON fa.RELATION2CODE = frl2.RELATIIONSHIPCODE ";
             sql += "LEFT JOIN SUBJECT s on fa.SUBJECTID = s.SUBJECTID ";
             sql += "WHERE fa.SUBJECTID = @SubjId";
             if (!useAll)

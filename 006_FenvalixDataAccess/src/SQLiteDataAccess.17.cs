@@ -103,8 +103,8 @@ namespace Fenvalix.DataAccess
                                       (
                                         S.SUBJECTID = SY.CLOOZID AND SY.CLOOZRECTYPE = 1 AND SY.SYNCFILEID = @PRIMEID
                                       )
-                                      LEFT JOIN FAMILYRELATIONSHIPLOOKUP frl1 ON fa.RELATION1CODE = frl1.RELATIONSHIPCODE
-                                      LEFT JOIN FAMILYRELATIONSHIPLOOKUP frl2 ON fa.RELATION2CODE = frl2.RELATIONSHIPCODE
+                                      LEFT JOIN FAMILYRELATIONSHIPLOOKUP frl1 ON fa.RELATION1CODE = frl1.RELATIIONSHIPCODE
+                                      LEFT JOIN FAMILYRELATIONSHIPLOOKUP frl2 ON fa.RELATION2CODE = frl2.RELATIIONSHIPCODE
                                       LEFT JOIN DOCUMENT doc ON fa.DOCUMENTID = doc.DOCUMENTID AND fam.DOCUMENTID = doc.DOCUMENTID
                                       LEFT JOIN SUBJECTDOCUMENTLINK SD ON fa.DOCUMENTID = SD.DOCUMENTID AND fa.SUBJECTID = SD.SUBJECTID
                                       LEFT JOIN NAME1LOOKUP NP1 ON SD.ACTUALNAME1 = NP1.NAMEID

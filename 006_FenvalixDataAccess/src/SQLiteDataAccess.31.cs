@@ -102,7 +102,7 @@ namespace Fenvalix.DataAccess
 
         public IEnumerable<SUBJECTGROUPASSERTION> GetSubjGroupAssertions(long? subjGroupID)
         {
-            return _ClzConnection.GetList<SUBJECTGROUPASSERTION>("where SUBJECTGROUPID = @SubjGroupId", new { SubjGroupId = subjGroupID });
+            return _ClzConnection.GetList<SUBJECTGROUPASSERTION>("where GROUPID = @SubjGroupId", new { SubjGroupId = subjGroupID });
         }
 
         public IEnumerable<SUBJECTGROUPASSERTION> GetSubjectSubjGroupAssertions(long? subjectID)
@@ -122,12 +122,10 @@ namespace Fenvalix.DataAccess
                     const string strEVSQLCmd = "SELECT HIGHEREVENTID AS ITEMID FROM EVENT WHERE HIGHEREVENTID = @ParentId";
                     return _ClzConnection.Query(strEVSQLCmd, new { ParentId = parentid }).Count();
                 case EAssertionSubjType.Family:
-                    const string strFGSQLCmd = "SELECT HIGHERFAMILYID AS ITEMID FROM FAMILY WHERE HIGHERFAMILYID = @ParentId";
+                    const string strFGSQLCmd = "SELECT HIGHERFAMILYID AS ITEMID FROM FAMILYGROUP WHERE HIGHERFAMILYID = @ParentId";
                     return _ClzConnection.Query(strFGSQLCmd, new { ParentId = parentid }).Count();
                 case EAssertionSubjType.Group:
-                    // GROUP is a reserved word in SQLite, and this table name is not quoted,
-                    // unlike [ROLELOOKUP] in GetAssociatedSubjectsList.
-                    const string strSGSQLCmd = "SELECT HIGHERGROUPID AS ITEMID FROM GROUP WHERE HIGHERGROUPID = @ParentId";
+                    const string strSGSQLCmd = "SELECT HIGHERGROUPID AS ITEMID FROM SUBJECTGROUP WHERE HIGHERGROUPID = @ParentId";
                     return _ClzConnection.Query(strSGSQLCmd, new { ParentId = parentid }).Count();
             }
             // Any other target type gives 0, the same result as a parent with no children.

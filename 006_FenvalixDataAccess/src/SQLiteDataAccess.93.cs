@@ -148,7 +148,7 @@ namespace Fenvalix.DataAccess
         {
             // ISPARENT is stored as 1 or 0, and only non-standard relationship types are listed.
             long parentVal = isParent ? 1 : 0;
-            string sql = "SELECT RELATIONSHIPCODE as RCode, DESCRIPTION FROM FAMILYRELATIONSHIPLOOKUP WHERE ISPARENT = @IsParent and STANDARD = 0 ORDER By DESCRIPTION;";
+            string sql = "SELECT RELATIIONSHIPCODE as RCode, DESCRIPTION FROM FAMILYRELATIONSHIPLOOKUP WHERE ISPARENT = @IsParent and STANDARD = 0 ORDER By DESCRIPTION;";
             return _ClzConnection.Query(sql, new { IsParent = parentVal }).Select(t => new IndexedNameListItem() { ID = t.RCode, Name = t.DESCRIPTION });
         }
         #endregion

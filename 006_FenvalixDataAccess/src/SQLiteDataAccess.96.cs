@@ -24,7 +24,7 @@ namespace Fenvalix.DataAccess
 		{
 			// First() throws InvalidOperationException when no row matches. When several match,
 			// the query has no ORDER BY, so which one is returned is not fixed.
-			return _ClzConnection.GetList<SOURCEFIELDCONTENT>("where SOURCEID = @SId and FIELDDESCODE = @FDC ", new { SId = sourceID, FDC = fieldDescCode }).First();
+			return _ClzConnection.GetList<SOURCEFIELDCONTENT>("where SOURCEID = @SId and FIELDDESCCODE = @FDC ", new { SId = sourceID, FDC = fieldDescCode }).First();
 		}
 
 		public SOURCETEMPLATE GetSourceTemplateByCode(Int64 sourceTemplateCode)
@@ -50,11 +50,11 @@ namespace Fenvalix.DataAccess
 
 		public SOURCECATEGORYFORMLOOKUP GetSrcCatFormLookupByCode(Int64 catFormCode)
 		{
-			return _ClzConnection.GetList<SOURCECATEGORYFORMLOOKUP>("where CATEORYTYPECODE = @CTC ", new { CTC = catFormCode }).First();
+			return _ClzConnection.GetList<SOURCECATEGORYFORMLOOKUP>("where CATEGORYFORMCODE = @CTC ", new { CTC = catFormCode }).First();
 		}
 		public void DeleteSrcCatFormLookupbyCode(Int64 catFormCode)
 		{
-			_ClzConnection.DeleteList<SOURCECATEGORYFORMLOOKUP>("where CATEORYTYPECODE = @CTC ", new { CTC = catFormCode });
+			_ClzConnection.DeleteList<SOURCECATEGORYFORMLOOKUP>("where CATEGORYFORMCODE = @CTC ", new { CTC = catFormCode });
 		}
 
 		public SOURCETYPELOOKUP GetSourceTypeByCode(long srcTypeCode)

@@ -7,6 +7,7 @@ using System.Windows;
 using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
+using Fenvalix.Models;
 using Fenvalix.ReportService;
 using DevExpress.Mvvm;
 

@@ -1133,7 +1133,7 @@ namespace Fenvalix.MainApp
             SelectedFamily = null;
             FamilyItemsSet = null;    //refresh it
             _FamilyService.SetExtFilePath(_ExportFilePath);
-            FamilyItemsSet = _FamilyService.GetFamilyTree(ReconcileFamily: true, _ExtDBAccess, _ExtDBService);
+            FamilyItemsSet = _FamilyService.GetFamilyTree(forExport: true, _ExtDBAccess, _ExtDBService);
         }
 
         private bool CanExportSettingsCommand()
@@ -2072,7 +2072,7 @@ namespace Fenvalix.MainApp
             int fCount = _FamilyService.UpdateDocDataModelFamilies();
             SelectedFamily = null;
             _FamilyService.SetExtFilePath(_ExportFilePath);
-            FamilyItemsSet = _FamilyService.GetFamilyTree(ReconcileFamily: true, _ExtDBAccess, _ExtDBService);
+            FamilyItemsSet = _FamilyService.GetFamilyTree(forExport: true, _ExtDBAccess, _ExtDBService);
             // The family tree is rebuilt before the messages. A null or empty tree means nothing
             // was found. A count of 0 from the update means no new families were added to those
             // already there.
@@ -2402,7 +2402,7 @@ namespace Fenvalix.MainApp
 
         private void ExecutesAddFamilyCommand()
         {
-            TreeGridRecordVM famTreeRec = _FamilyService.AddNewFamily(reconcileFamily: true);
+            TreeGridRecordVM famTreeRec = _FamilyService.AddNewFamily(forExport: true);
             RaisePropertyChanged("FamilyItemsSet");
             // The field is set directly to skip the setter's handler hookup and command refresh.
             // The manage command only needs the row.
@@ -2946,7 +2946,7 @@ namespace Fenvalix.MainApp
 
                             SelectedEvent = null;
                             _FamilyService.SetExtFilePath(_ExportFilePath);
-                            _FamilyItemsSet = _FamilyService.GetFamilyTree(ReconcileFamily: true, _ExtDBAccess, _ExtDBService);
+                            _FamilyItemsSet = _FamilyService.GetFamilyTree(forExport: true, _ExtDBAccess, _ExtDBService);
                             if (_FamilyItemsSet.Count == 0)
                                 _FamilyItemsSet = null;
                             RaisePropertyChanged("FamilyItemsSet");

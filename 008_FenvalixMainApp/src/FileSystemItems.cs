@@ -77,7 +77,11 @@ namespace Fenvalix.MainApp
         public DateTime LastAccessDate { get; private set; }
         public DateTime LastWriteDate { get; private set; }
         public bool IsHidden { get; private set; }
-        public virtual long? FenvalixMediaID { get { return null; } }
+        /// <summary>
+        /// ID of the media record that already uses this file, if any (set again when the file is
+        /// attached).
+        /// </summary>
+        public long? FenvalixMediaID { get; set; }
         /// <summary>
         /// True for a file that a media record already uses.
         /// </summary>
@@ -102,19 +106,12 @@ namespace Fenvalix.MainApp
 
     public class FileSystemItemModel : FileSystemItemModelBase
     {
-        readonly long? _FenvalixMediaID;
-
         public FileSystemItemModel(string name, EItemType itemType, FileSystemItemSize size, string fullName,
             DateTime creationDate, DateTime lastAccessDate, DateTime lastWriteDate, bool isHidden, long? fenvalixMediaID)
             : base(name, itemType, size, fullName, creationDate, lastAccessDate, lastWriteDate, isHidden)
         {
-            _FenvalixMediaID = fenvalixMediaID;
+            FenvalixMediaID = fenvalixMediaID;
         }
-
-        /// <summary>
-        /// ID of the media record that already uses this file, if any.
-        /// </summary>
-        public override long? FenvalixMediaID { get { return _FenvalixMediaID; } }
     }
 
     /// <summary>

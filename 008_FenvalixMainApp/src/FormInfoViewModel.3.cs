@@ -105,7 +105,7 @@ namespace Fenvalix.MainApp
                 // SubjectCollection, the items still to visit keep their positions.
                 for (int i = SelectedSubjects.Count - 1; i >= 0; i--)
                 {
-                    var subj = SelectedSubjects[i];
+                    dynamic subj = SelectedSubjects[i];
                     // The link is removed in the data service before the subject leaves the list,
                     // so if the call throws, that subject stays visible and the loop stops with
                     // the rest still linked.

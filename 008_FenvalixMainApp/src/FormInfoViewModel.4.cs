@@ -24,7 +24,7 @@ namespace Fenvalix.MainApp
                 _isNewMode = true;
                 // Assumes the collection is non-empty; an empty collection makes Count - 1
                 // negative and the indexer throws.
-                var subjectModel = SubjectCollection[SubjectCollection.Count - 1].Model;
+                var subjectModel = ((dynamic)SubjectCollection[SubjectCollection.Count - 1]).Model;
                 SelectedSubject = SubjectCollection[SubjectCollection.Count - 1];
                 ((ValidatingExpandoVM)SelectedSubject).Validations.Clear();
                 // Validation rules come only from the first page of the details layout; a field

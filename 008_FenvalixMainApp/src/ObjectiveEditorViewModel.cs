@@ -596,7 +596,7 @@ namespace Fenvalix.MainApp
             { // Nulls and zeros are new objectives.
 
                 _OriginalID = -1;  // flag that this is a new object
-                _DataService.CreateNewResearchObjective(ResearchObjectiveID: projectID, IsCleanObjective: true);
+                _DataService.CreateNewResearchObjective(projectID: projectID, immediateSave: true);
             }
             else
             {  // if we we are cancelling a new object, it should still be defined at this point

@@ -60,7 +60,7 @@ namespace Fenvalix.MainApp {
                             }
                             //then open editor window to display item.
                             if (SelectedGridItem != null && w.DisplayRecord)
-                                _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                                Messenger.Default.Send(new EditRecordRequestMessage() {
                                     RecordClass = EOverlayScreenType.Repository,
                                     RecordID = w.RecordID,
                                     RecordType = null,
@@ -84,7 +84,7 @@ namespace Fenvalix.MainApp {
 
                             //then open editor window to display item.
                             if (SelectedCompItem != null && SelectedCompItem.GetType() == typeof(ReposListItemModel) && w.DisplayRecord)
-                                _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                                Messenger.Default.Send(new EditRecordRequestMessage() {
                                     RecordClass = EOverlayScreenType.Repository,
                                     RecordID = w.RecordID,
                                     RecordType = null,
@@ -96,7 +96,7 @@ namespace Fenvalix.MainApp {
                 }
                 // This refresh message is sent even when the wizard is closed without a merged
                 // RecordID, so the list always reloads after the dialog.
-                _ = Messenger.Default.Send("REFRESH THE REPOSITORIES LIST");
+                Messenger.Default.Send("REFRESH THE REPOSITORIES LIST");
                 // RefreshDataList reloads the data but does not refresh the selection;
                 // SelectedGridItem above was set from the list as it stood before the reload.
                 RefreshDataList();
@@ -161,7 +161,7 @@ namespace Fenvalix.MainApp {
                             SelectedGridItem = null;
                             //then open editor window to display item.
                             if (w.DisplayRecord)
-                                _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                                Messenger.Default.Send(new EditRecordRequestMessage() {
                                     RecordClass = EOverlayScreenType.Document,
                                     RecordID = w.RecordID,
                                     RecordType = temp,
@@ -173,7 +173,7 @@ namespace Fenvalix.MainApp {
                             SelectedGridItem = null;
                             //then open editor window to display item.
                             if (w.DisplayRecord)
-                                _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                                Messenger.Default.Send(new EditRecordRequestMessage() {
                                     RecordClass = EOverlayScreenType.Subject,
                                     RecordID = w.RecordID,
                                     RecordType = temp,
@@ -185,7 +185,7 @@ namespace Fenvalix.MainApp {
                             SelectedGridItem = null;
                             //then open editor window to display item.
                             if (w.DisplayRecord)
-                                _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                                Messenger.Default.Send(new EditRecordRequestMessage() {
                                     RecordClass = EOverlayScreenType.Source,
                                     RecordID = w.RecordID,
                                     RecordType = temp,
@@ -205,7 +205,7 @@ namespace Fenvalix.MainApp {
                             }                            
                             //then open editor window to display item.
                             if (SelectedGridItem != null && w.DisplayRecord)
-                                _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                                Messenger.Default.Send(new EditRecordRequestMessage() {
                                     RecordClass = EOverlayScreenType.Repository,
                                     RecordID = w.RecordID,
                                     RecordType = null,
@@ -250,7 +250,7 @@ namespace Fenvalix.MainApp {
                             spIDs.Add(item.ID);
                         }
                         //build a report and display the result...
-                        _ = Messenger.Default.Send(new RunReportMessage() {
+                        Messenger.Default.Send(new RunReportMessage() {
                             ForceAllRecords = false,
                             RecordSelections = spIDs.ToArray(),
                             ReportID = null,
@@ -308,7 +308,7 @@ namespace Fenvalix.MainApp {
                             spIDs.Add(row.ID);
                         }
                         //build a report..
-                        _ = Messenger.Default.Send(new RunReportMessage() {
+                        Messenger.Default.Send(new RunReportMessage() {
                             ForceAllRecords = false,
                             RecordSelections = spIDs.ToArray(),
                             ReportID = null,
@@ -374,7 +374,7 @@ namespace Fenvalix.MainApp {
         /// Tells listeners whether a filter is on, tagged with the same repository template group
         /// used for grid reports.
         /// </summary>
-        protected override void SendFilterActivityMessage(bool filterActive) { _ = Messenger.Default.Send(new FilterActivityMessage() { FilterActive = filterActive, ReportTemplateGroupCode = 222189833739529908L, SpecialTemplateGroup = 0 }); }
+        protected override void SendFilterActivityMessage(bool filterActive) { Messenger.Default.Send(new FilterActivityMessage() { FilterActive = filterActive, ReportTemplateGroupCode = 222189833739529908L, SpecialTemplateGroup = 0 }); }
 
         /// <summary>
         /// Finds the saved repository search option by name and stores its position in the option
@@ -669,7 +669,7 @@ namespace Fenvalix.MainApp {
                                 "Selection Warning");
                                     return;
                         }
-                        _ = Messenger.Default.Send(new ExportRecordRequestMessage() {
+                        Messenger.Default.Send(new ExportRecordRequestMessage() {
                             RecordClass = EOverlayScreenType.Repository,
                             RecordID = SelectedGridItem.ID,
                             RecordType = null,
@@ -687,7 +687,7 @@ namespace Fenvalix.MainApp {
                             return;
                         }
                         if (SelectedCompItem.GetType() == typeof(ReposListItemModel)) {
-                            _ = Messenger.Default.Send(new ExportRecordRequestMessage() {
+                            Messenger.Default.Send(new ExportRecordRequestMessage() {
                                 RecordClass = EOverlayScreenType.Repository,
                                 RecordID = SelectedCompItem.ID,
                                 RecordType = null,
@@ -695,7 +695,7 @@ namespace Fenvalix.MainApp {
                                 LastUpdate = ((ReposListItemModel)SelectedCompItem).UPDATEDDATE
                             });
                         } else if (SelectedCompItem.GetType() == typeof(SourceListItemModel)) {
-                            _ = Messenger.Default.Send(new ExportRecordRequestMessage() {
+                            Messenger.Default.Send(new ExportRecordRequestMessage() {
                                 RecordClass = EOverlayScreenType.Source,
                                 RecordID = SelectedCompItem.ID,
                                 RecordType = ((SourceListItemModel)SelectedCompItem).SOURCETEMPLATECODE,
@@ -703,7 +703,7 @@ namespace Fenvalix.MainApp {
                                 LastUpdate = ((SourceListItemModel)SelectedCompItem).UPDATEDDATE
                             });
                         } else if (SelectedCompItem.GetType() == typeof(DocListItemModel)) {
-                            _ = Messenger.Default.Send(new ExportRecordRequestMessage() {
+                            Messenger.Default.Send(new ExportRecordRequestMessage() {
                                 RecordClass = EOverlayScreenType.Document,
                                 RecordID = SelectedCompItem.ID,
                                 RecordType = ((DocListItemModel)SelectedCompItem).TEMPLATECODE,
@@ -715,7 +715,7 @@ namespace Fenvalix.MainApp {
                             // other subject type as a business or real estate.
                             if (((SubjListItemModel)SelectedCompItem).SUBJECTTYPE == 1L) {
 
-                                _ = Messenger.Default.Send(new ExportRecordRequestMessage() {
+                                Messenger.Default.Send(new ExportRecordRequestMessage() {
                                     RecordClass = EOverlayScreenType.Subject,
                                     RecordID = SelectedCompItem.ID,
                                     RecordType = ((SubjListItemModel)SelectedCompItem).SUBJECTTYPE,
@@ -737,7 +737,7 @@ namespace Fenvalix.MainApp {
         /// <summary>
         /// A null RecordID with IsNewItem set asks the editor for a blank new repository.
         /// </summary>
-        protected override void AddNewItem() { _ = Messenger.Default.Send(new EditRecordRequestMessage() { RecordClass = EOverlayScreenType.Repository, RecordID = null, RecordType = null, IsNewItem = true }); }
+        protected override void AddNewItem() { Messenger.Default.Send(new EditRecordRequestMessage() { RecordClass = EOverlayScreenType.Repository, RecordID = null, RecordType = null, IsNewItem = true }); }
 
         /// <summary>
         /// Opens the editor for the selected row, passing the template code or subject type for
@@ -747,7 +747,7 @@ namespace Fenvalix.MainApp {
             switch (_CurrentListType) {
                 case EListControlTypes.Grid: {
                     if (SelectedGridItem != null) {
-                        _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                        Messenger.Default.Send(new EditRecordRequestMessage() {
                             RecordClass = EOverlayScreenType.Repository,
                             RecordID = SelectedGridItem.REPOSITORYID,
                             RecordType = null,
@@ -760,28 +760,28 @@ namespace Fenvalix.MainApp {
                     if (SelectedCompItem != null) {
 
                         if (SelectedCompItem.GetType() == typeof(ReposListItemModel)) {
-                            _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                            Messenger.Default.Send(new EditRecordRequestMessage() {
                                 RecordClass = EOverlayScreenType.Repository,
                                 RecordID = SelectedCompItem.ID,
                                 RecordType = null,
                                 IsNewItem = false
                             });
                         } else if (SelectedCompItem.GetType() == typeof(SourceListItemModel)) {
-                            _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                            Messenger.Default.Send(new EditRecordRequestMessage() {
                                 RecordClass = EOverlayScreenType.Source,
                                 RecordID = SelectedCompItem.ID,
                                 RecordType = ((SourceListItemModel)SelectedCompItem).SOURCETEMPLATECODE,
                                 IsNewItem = false
                             });
                         } else if (SelectedCompItem.GetType() == typeof(DocListItemModel)) {
-                            _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                            Messenger.Default.Send(new EditRecordRequestMessage() {
                                 RecordClass = EOverlayScreenType.Document,
                                 RecordID = SelectedCompItem.ID,
                                 RecordType = ((DocListItemModel)SelectedCompItem).TEMPLATECODE,
                                 IsNewItem = false
                             });
                         } else if (SelectedCompItem.GetType() == typeof(SubjListItemModel)) {
-                            _ = Messenger.Default.Send(new EditRecordRequestMessage() {
+                            Messenger.Default.Send(new EditRecordRequestMessage() {
                                 RecordClass = EOverlayScreenType.Subject,
                                 RecordID = SelectedCompItem.ID,
                                 RecordType = ((SubjListItemModel)SelectedCompItem).SUBJECTTYPE,
@@ -839,7 +839,7 @@ namespace Fenvalix.MainApp {
             if (deleteThis) {
                 // The result of DeleteRepository is ignored, so a failed delete is not reported
                 // here.
-                _ = _DataService.DeleteRepository(selectedItem.REPOSITORYID);
+                _DataService.DeleteRepository(selectedItem.REPOSITORYID);
             }
         }
 

@@ -108,7 +108,7 @@ namespace Fenvalix.MainApp
 
             // also fill event type list
             _EventTypeFillList = new List<string>();
-            List<IndexedNameListItem> typeList = _EventService.GetEventTypeList(true);
+            var typeList = _EventService.GetEventTypeList(true);
             foreach (IndexedNameListItem inli in typeList)
             {
                 _EventTypeFillList.Add(inli.Name);

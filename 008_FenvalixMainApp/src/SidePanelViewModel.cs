@@ -22,7 +22,7 @@ namespace Fenvalix.MainApp
         private readonly IMediaService _MediaService;
         private readonly IConfigService _ConfigService;
 
-        private object _selectedSubject;
+        private dynamic _selectedSubject;
         private DocumentDataModelVM _CurrentDocument;
 
         private List<string> _EventTypeFillList;

@@ -632,7 +632,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void UnlinkSubjDocDataModel(SubjectDocDataModelVM targetItem, ChangeTrackingCollection<SubjectDocDataModelVM> targetList)
         {
-            long subjDocID = targetItem.SUBJECTDOCUMENTID.GetValueOrDefault();
+            long subjDocID = targetItem.SUBJECTDOCUMENTID;
             long subjectID = targetItem.SUBJECTID.GetValueOrDefault();
             long docID = targetItem.DOCUMENTID.GetValueOrDefault();
 

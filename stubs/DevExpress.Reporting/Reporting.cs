@@ -302,6 +302,7 @@ namespace DevExpress.Spreadsheet
         public WorksheetCollection(IWorkbook owner) { this.owner = owner; }
         public Worksheet Add() { var w = new Worksheet(owner); Add(w); return w; }
         public Worksheet ActiveWorksheet { get; set; }
+        public Worksheet this[string name] => Find(w => w.Name == name);
     }
     public class BeforePrintSheetEventArgs : EventArgs { public int Index { get; set; } public bool Cancel { get; set; } }
     public class Workbook : IWorkbook, IDisposable

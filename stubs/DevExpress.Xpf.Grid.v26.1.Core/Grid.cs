@@ -32,6 +32,7 @@ namespace DevExpress.Xpf.Grid
         public bool InColumnPanel { get; set; }
         public bool InGroupPanel { get; set; }
         public bool InRow => RowHandle != int.MinValue;
+        public bool InRowCell => InRow && Column != null;
     }
 
     public class TableViewHitInfo : GridViewHitInfoBase { }
@@ -90,13 +91,20 @@ namespace DevExpress.Xpf.Grid
         public int VisibleIndex { get; set; }
     }
 
-    public class ColumnBase : BaseColumn { }
+    public class ColumnBase : BaseColumn
+    {
+        public string FieldName { get; set; }
+    }
 
-    public class GridColumnCollection : ObservableCollection<GridColumn> { }
+    public class GridColumnCollection : ObservableCollection<GridColumn>
+    {
+        public GridColumn this[string fieldName] { get { foreach (var c in this) if (c.FieldName == fieldName) return c; return null; } }
+    }
 
     public class GridSortInfo
     {
         public string FieldName { get; set; }
+        public int SortIndex { get; set; }
         public Data.ColumnSortOrder SortOrder { get; set; }
     }
 
@@ -110,6 +118,7 @@ namespace DevExpress.Xpf.Grid
     public class EditGridCellData : GridColumnData
     {
         public object Row { get; set; }
+        public RowData RowData { get; set; }
         public object Value { get; set; }
     }
 
@@ -119,8 +128,8 @@ namespace DevExpress.Xpf.Grid
 
     public class GridColumn : ColumnBase
     {
-        public string FieldName { get; set; }
         public object Header { get; set; }
+        public double ActualHeaderWidth => Width.Value;
         public object HeaderCaption => Header ?? FieldName;
         public object HeaderToolTip { get; set; }
         public DataTemplate HeaderTemplate { get; set; }
@@ -141,6 +150,8 @@ namespace DevExpress.Xpf.Grid
 
     public class DataViewBase : Control
     {
+        public int FocusedRowHandle { get; set; }
+        public void ScrollIntoView(int rowHandle) { }
         public System.Collections.Generic.IList<GridColumn> VisibleColumns { get; } = new System.Collections.Generic.List<GridColumn>();
         public bool AllowEditing { get; set; } = true;
         public bool AllowPerPixelScrolling { get; set; }
@@ -160,7 +171,10 @@ namespace DevExpress.Xpf.Grid
         public event EventHandler<CompleteRecordDragDropEventArgs> CompleteRecordDragDrop;
     }
 
-    public class GridViewBase : DataViewBase { }
+    public class GridViewBase : DataViewBase
+    {
+        public bool ShowGroupPanel { get; set; } = true;
+    }
 
     public class TableView : GridViewBase
     {
@@ -171,7 +185,12 @@ namespace DevExpress.Xpf.Grid
         public bool PrintSelectedRowsOnly { get; set; }
         public double RowMinHeight { get; set; }
         public bool ShowCheckBoxSelectorColumn { get; set; }
-        public bool ShowGroupPanel { get; set; }
+        public double FixedNoneContentWidth { get; set; }
+        public void CommitEditing() { }
+        public void SelectCell(int rowHandle, GridColumn column) { }
+        public void ShowEditor() { }
+        public void MoveFocusedRow(int visibleIndex) => FocusedRowHandle = visibleIndex;
+        public TableViewHitInfo CalcHitInfo(DependencyObject d) => new TableViewHitInfo();
         public bool ShowIndicator { get; set; }
         public bool RetainSelectionOnClickOutsideCheckBoxSelector { get; set; }
         public double CheckBoxSelectorColumnWidth { get; set; }
@@ -185,8 +204,14 @@ namespace DevExpress.Xpf.Grid
         public event EventHandler<ShowingEditorEventArgs> ShowingEditor;
     }
 
-    public class CardView : DataViewBase
+    public class CardView : GridViewBase
     {
+        readonly System.Collections.Generic.HashSet<int> collapsed = new System.Collections.Generic.HashSet<int>();
+        public bool IsCardExpanded(int rowHandle) => !collapsed.Contains(rowHandle);
+        public void CollapseCard(int rowHandle) => collapsed.Add(rowHandle);
+        public void ExpandCard(int rowHandle) => collapsed.Remove(rowHandle);
+        public void CollapseAllCards() { }
+        public void ExpandAllCards() => collapsed.Clear();
         public DataTemplate CardTemplate { get; set; }
         public CardViewHitInfo CalcHitInfo(Point point) => new CardViewHitInfo();
     }
@@ -207,11 +232,25 @@ namespace DevExpress.Xpf.Grid
         public bool ShowCheckboxes { get; set; }
         public bool ShowValidationAttributeErrors { get; set; }
         public TreeDerivationMode TreeDerivationMode { get; set; }
+        public double RowMinHeight { get; set; }
+        public bool PrintSelectedRowsOnly { get; set; }
+        public bool PrintColumnHeaders { get; set; } = true;
+        public System.Windows.Input.ICommand CustomNodeFilterCommand { get; set; }
+        public TreeListNode FocusedNode { get; set; }
+        public TreeListNode GetNodeByContent(object content) => All().Find(n => Equals(n.Content, content));
+        public int GetNodeVisibleIndex(TreeListNode node) => All().IndexOf(node);
+        public void ExpandAllNodes() { foreach (var n in Nodes) n.ExpandAll(); }
+        public void CollapseAllNodes() { foreach (var n in Nodes) n.CollapseAll(); }
+        public void CheckAllNodes() => All().ForEach(n => n.IsChecked = true);
+        public void UncheckAllNodes() => All().ForEach(n => n.IsChecked = false);
+        public void SelectCell(int rowHandle, GridColumn column) { }
+        public void PostEditor() { }
+        public void ExportToXlsx(string filePath, XtraPrinting.XlsxExportOptions options) => throw new NotSupportedException("Export is not available in this build");
         public IChildNodesSelector ChildNodesSelector { get; set; }
         public TreeListNodeCollection Nodes { get; } = new TreeListNodeCollection();
         public RowData FocusedRowData { get; } = new RowData();
         public int TopRowIndex { get; set; }
-        System.Collections.Generic.List<TreeListNode> All() { var l = new System.Collections.Generic.List<TreeListNode>(); void Add(Collection<TreeListNode> ns) { foreach (var n in ns) { l.Add(n); Add(n.Nodes); } } Add(Nodes); return l; }
+        System.Collections.Generic.List<TreeListNode> All() { var l = new System.Collections.Generic.List<TreeListNode>(); void Add(TreeListNodeCollection ns) { foreach (var n in ns) { l.Add(n); Add(n.Nodes); } } Add(Nodes); return l; }
         public TreeListNode GetNodeByRowHandle(int rowHandle) => All().Find(n => n.RowHandle == rowHandle);
         public TreeListNode GetNodeByVisibleIndex(int visibleIndex) { var l = All(); return visibleIndex >= 0 && visibleIndex < l.Count ? l[visibleIndex] : null; }
         public void ExpandNode(int rowHandle) { var n = GetNodeByRowHandle(rowHandle); if (n != null) n.IsExpanded = true; }
@@ -251,7 +290,22 @@ namespace DevExpress.Xpf.Grid
         public object CurrentItem { get => GetValue(CurrentItemProperty); set => SetValue(CurrentItemProperty, value); }
         public IEnumerable ColumnsSource { get => (IEnumerable)GetValue(ColumnsSourceProperty); set => SetValue(ColumnsSourceProperty, value); }
         public GridColumnCollection Columns { get; } = new GridColumnCollection();
-        public ObservableCollection<object> SelectedItems { get; } = new ObservableCollection<object>();
+        public IList SelectedItems { get; set; } = new ObservableCollection<object>();
+        public System.Windows.Input.ICommand CustomRowFilterCommand { get => (System.Windows.Input.ICommand)GetValue(CustomRowFilterCommandProperty); set => SetValue(CustomRowFilterCommandProperty, value); }
+        public void RefreshData() { }
+        public void UnselectAll() => SelectedItems.Clear();
+        public void SelectAll() { SelectedItems.Clear(); if (ItemsSource is IEnumerable e) foreach (var r in e) SelectedItems.Add(r); }
+        public void BeginDataUpdate() { }
+        public void EndDataUpdate() { }
+        public bool IsValidRowHandle(int rowHandle) => GetRow(rowHandle) != null;
+        public int GetRowHandleByListIndex(int listIndex) => listIndex;
+        public int FindRowByValue(string fieldName, object value)
+        {
+            if (ItemsSource is IList l) for (int i = 0; i < l.Count; i++) if (Equals(TypeDescriptor.GetProperties(l[i])[fieldName]?.GetValue(l[i]), value)) return i;
+            return int.MinValue;
+        }
+        public int FindRowByValue(GridColumn column, object value) => FindRowByValue(column.FieldName, value);
+        public void SetCellValue(int rowHandle, string fieldName, object value) { var r = GetRow(rowHandle); if (r != null) TypeDescriptor.GetProperties(r)[fieldName]?.SetValue(r, value); }
         public GridSortInfoCollection SortInfo { get; } = new GridSortInfoCollection();
         public GridColumn CurrentColumn { get; set; }
         public DataViewBase View { get; set; }
@@ -280,10 +334,14 @@ namespace DevExpress.Xpf.Grid
 
     public class GridControl : DataControlBase
     {
+        public new GridViewBase View { get => (GridViewBase)base.View; set => base.View = value; }
         public ObservableCollection<GridControlBand> Bands { get; } = new ObservableCollection<GridControlBand>();
     }
 
-    public class TreeListControl : DataControlBase { }
+    public class TreeListControl : DataControlBase
+    {
+        public new TreeListView View { get => (TreeListView)base.View; set => base.View = value; }
+    }
 
     public class BandBase : FrameworkContentElement
     {
@@ -304,6 +362,13 @@ namespace DevExpress.Xpf.Grid
         public object SelectedItem { get => GetValue(SelectedItemProperty); set => SetValue(SelectedItemProperty, value); }
         public string ChildNodesPath { get; set; }
         public TreeListNode CurrentNode { get; set; }
+        public TreeListNodeCollection Nodes { get; } = new TreeListNodeCollection();
+        System.Collections.Generic.List<TreeListNode> All() { var l = new System.Collections.Generic.List<TreeListNode>(); void Add(TreeListNodeCollection ns) { foreach (var n in ns) { l.Add(n); Add(n.Nodes); } } Add(Nodes); return l; }
+        public void ExpandAllNodes() { foreach (var n in Nodes) n.ExpandAll(); }
+        public void CollapseAllNodes() { foreach (var n in Nodes) n.CollapseAll(); }
+        public int FindRow(object row) => All().FindIndex(n => Equals(n.Content, row));
+        public void ScrollIntoView(int rowHandle) { }
+        public TreeListNode GetNodeByRowHandle(int rowHandle) => All().Find(n => n.RowHandle == rowHandle);
     }
 
     public class TreeListNodeCollection : Collection<TreeListNode> { }
@@ -559,9 +624,17 @@ namespace DevExpress.Xpf.Gantt
     public class GanttView : Grid.DataViewBase
     {
         public DataTemplate TaskContentTemplate { get; set; }
-        public Mvvm.DateTimeRange PrintDateRange { get; set; }
+        public Mvvm.DateTimeRange? PrintDateRange { get; set; }
+        public TimeSpan Zoom { get; set; } = TimeSpan.FromDays(1);
+        public void ZoomIn() => Zoom = TimeSpan.FromTicks(Zoom.Ticks / 2);
+        public void ZoomOut() => Zoom = TimeSpan.FromTicks(Zoom.Ticks * 2);
+        public void FitRangeToWidth(DateTime start, DateTime end) { }
+        public void ExportToImage(string path) => throw new NotSupportedException("Export is not available in this build");
         public event EventHandler<RequestTimescaleRulersEventArgs> RequestTimescaleRulers;
     }
 
-    public class GanttControl : Grid.DataControlBase { }
+    public class GanttControl : Grid.DataControlBase
+    {
+        public new GanttView View { get => (GanttView)base.View; set => base.View = value; }
+    }
 }

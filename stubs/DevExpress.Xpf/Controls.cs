@@ -83,7 +83,7 @@ namespace DevExpress.Xpf.Editors
     {
         public bool IsPopupOpen { get; set; }
         protected Popups.EditorPopupBase Popup { get; set; }
-        protected FrameworkElement PopupElement { get; set; }
+        public FrameworkElement PopupElement { get; protected set; }
         public void ClosePopup() => IsPopupOpen = false;
         protected virtual void OnPopupOpened() { }
         protected virtual void OnPopupClosed() { }
@@ -99,6 +99,7 @@ namespace DevExpress.Xpf.Editors
 
     public class ComboBoxEdit : LookUpEditBase
     {
+        public int SelectedIndex { get; set; } = -1;
         public string SeparatorString { get; set; }
     }
     public class DateEdit : PopupBaseEdit { }
@@ -262,7 +263,10 @@ namespace DevExpress.Xpf.Bars
     }
 
     public class BarButtonItem : BarItem { }
-    public class BarCheckItem : BarItem { }
+    public class BarCheckItem : BarItem
+    {
+        public bool? IsChecked { get; set; }
+    }
     public class BarSplitButtonItem : BarItem { }
     public class BarItemSeparator : BarItem { }
 
@@ -306,6 +310,7 @@ namespace DevExpress.Xpf.Bars
     [ContentProperty("Gallery")]
     public class GalleryControl : Control
     {
+        public void ScrollToGroupByIndex(int index) { }
         public Gallery Gallery { get; set; }
     }
 
@@ -315,7 +320,10 @@ namespace DevExpress.Xpf.Bars
         public event EventHandler<GalleryItemEventArgs> ItemClick;
     }
 
-    public class GalleryItemControl : Control { }
+    public class GalleryItemControl : Control
+    {
+        public object ActualCaption { get; set; }
+    }
 
     public class GalleryItemCollection : ObservableCollection<GalleryItem>
     {
@@ -355,6 +363,7 @@ namespace DevExpress.Xpf.Accordion
 
     public class AccordionControl : ItemsControl
     {
+        public object SelectedItem { get; set; }
         public static readonly DependencyProperty IsExpandedProperty = DependencyProperty.Register("IsExpanded", typeof(bool), typeof(AccordionControl), new PropertyMetadata(true));
         public bool IsExpanded { get => (bool)GetValue(IsExpandedProperty); set => SetValue(IsExpandedProperty, value); }
         public void BringItemIntoView(object item) { }
@@ -386,6 +395,7 @@ namespace DevExpress.Xpf.Controls
 
     public class Wizard : ItemsControl
     {
+        public object SelectedItem { get; set; }
         public event CancelEventHandler Cancel;
         public event CancelEventHandler Finish;
         public event CancelEventHandler Next;
@@ -468,6 +478,8 @@ namespace DevExpress.Xpf.PdfViewer
     {
         public PdfAttachmentsViewerSettings AttachmentsViewerSettings { get; set; }
         public DocumentViewer.ZoomMode ZoomMode { get; set; }
+        public ICommand CloseDocumentCommand { get; } = new Mvvm.DelegateCommand(() => { });
+        public void OpenDocument(string path) { if (!System.IO.File.Exists(path)) throw new System.IO.FileNotFoundException(path); }
         public DocumentViewer.PageDisplayMode PageDisplayMode { get; set; }
         public event EventHandler<ExceptionMessageEventArgs> ExceptionMessage;
     }
@@ -543,6 +555,23 @@ namespace DevExpress.Xpf.PivotGrid
 
     public class PivotGridControl : Control
     {
+        public System.Drawing.Point FocusedCell { get; set; }
+        public bool DrawFocusedCellRect { get; set; }
+        public int ColumnCount => 0;
+        public void BeginUpdate() { }
+        public void EndUpdate() { }
+        public void RefreshData() { }
+        public void ShowFieldList() { }
+        public void HideFieldList() { }
+        public void ExpandAllRows() { }
+        public void CollapseAllRows() { }
+        public void ExpandAllColumns() { }
+        public void CollapseAllColumns() { }
+        public void BestFit() { }
+        public void BestFit(FieldArea area) { }
+        public void SaveLayoutToStream(System.IO.Stream stream) { }
+        public void RestoreLayoutFromStream(System.IO.Stream stream) { }
+        public void ExportToXlsx(string filePath) => throw new NotSupportedException("Export is not available in this build");
         public FieldBestFitArea BestFitArea { get; set; }
         public ObservableCollection<PivotGridField> Fields { get; } = new ObservableCollection<PivotGridField>();
         public CellInfo SelectedCellInfo { get; set; }
@@ -567,6 +596,7 @@ namespace DevExpress.Xpf.Printing
 
     public class DocumentPreviewControl : Control
     {
+        public bool RequestDocumentCreation { get; set; }
         public object DocumentSource { get; set; }
     }
 }
@@ -584,6 +614,7 @@ namespace DevExpress.Xpf.PropertyGrid
     {
         public Collection<PropertyDefinition> PropertyDefinitions { get; } = new Collection<PropertyDefinition>();
         public string SelectedPropertyPath { get; set; }
+        public void ScrollIntoView(string rowPath) { }
         public void SetRowValueByRowPath(string rowPath, object value) { }
         public event EventHandler<CellValueChangedEventArgs> CellValueChanged;
         public event EventHandler<CustomExpandEventArgs> CustomExpand;
@@ -612,8 +643,12 @@ namespace DevExpress.Xpf.PropertyGrid
 
 namespace DevExpress.Xpf.RichEdit
 {
-    public class RichEditControl : Control
+    public class RichEditControl : Control, IDisposable
     {
+        public event EventHandler<XtraRichEdit.RichEditInvalidFormatExceptionEventArgs> InvalidFormatException;
+        public void CreateNewDocument() { }
+        public void LoadDocument(string fileName) { if (!System.IO.File.Exists(fileName)) throw new System.IO.FileNotFoundException(fileName); }
+        public void Dispose() { }
         public event EventHandler<PopupMenuShowingEventArgs> PopupMenuShowing;
         public event EventHandler<XtraRichEdit.RichEditUnhandledExceptionEventArgs> UnhandledException;
     }
@@ -646,8 +681,13 @@ namespace DevExpress.Xpf.Spreadsheet
         public SpreadsheetBehaviorOptions Behavior { get; } = new SpreadsheetBehaviorOptions();
     }
 
-    public class SpreadsheetControl : Control
+    public class SpreadsheetControl : Control, IDisposable
     {
+        public void CreateNewDocument() { }
+        public void LoadDocument(string fileName) { if (!System.IO.File.Exists(fileName)) throw new System.IO.FileNotFoundException(fileName); }
+        public void SaveDocument(string fileName) => throw new NotSupportedException("Spreadsheet saving is not available in this build");
+        public DevExpress.Spreadsheet.Cell GetCellFromPoint(System.Drawing.Point point) => null;
+        public void Dispose() { }
         public SpreadsheetControlOptions Options { get; } = new SpreadsheetControlOptions();
         public DevExpress.Spreadsheet.IWorkbook Document { get; } = new DevExpress.Spreadsheet.Workbook();
         public OptionsBehavior OptionsBehavior { get; set; } = new OptionsBehavior();
@@ -691,8 +731,15 @@ namespace DevExpress.Xpf.Reports.UserDesigner
         string Save(string reportID, IReportProvider reportProvider, bool saveAs, string reportTitle, IReportDesignerUI designer);
     }
 
+    public class ReportDesignerDocument
+    {
+        public void Close(bool force) { }
+    }
+
     public class ReportDesigner : Control
     {
+        public ObservableCollection<ReportDesignerDocument> Documents { get; } = new ObservableCollection<ReportDesignerDocument>();
+        public void OpenDocument(XtraReports.UI.XtraReport report) => Documents.Add(new ReportDesignerDocument());
         public static void RegisterControl<T>() where T : XtraReports.UI.XRControl { }
         public IReportStorage ReportStorage { get; set; }
         public event EventHandler<ReportDesignerDocumentEventArgs> DocumentClosed;

@@ -44,6 +44,7 @@ namespace DevExpress.Xpf.Core
     public class DXTabControl : TabControl
     {
         public TabContentCacheMode TabContentCacheMode { get; set; }
+        public void RemoveTabItem(object item) { if (item is int i) Items.RemoveAt(i); else Items.Remove(item); }
         public new event EventHandler<TabControlSelectionChangedEventArgs> SelectionChanged;
         public event EventHandler<TabControlTabHiddenEventArgs> TabHidden;
     }

@@ -66,7 +66,22 @@ namespace Devart.Data.SQLite
         public override string ServerVersion => Inner.ServerVersion;
         public override ConnectionState State => Inner.State;
         public override void ChangeDatabase(string databaseName) => Inner.ChangeDatabase(databaseName);
-        public override DataTable GetSchema(string collectionName) => Inner.GetSchema(collectionName);
+        public override DataTable GetSchema(string collectionName)
+        {
+            bool columns = string.Equals(collectionName, "Columns", StringComparison.OrdinalIgnoreCase);
+            if (!columns && !string.Equals(collectionName, "Tables", StringComparison.OrdinalIgnoreCase)) return Inner.GetSchema(collectionName);
+            var t = new DataTable(collectionName);
+            t.Columns.Add("Name");
+            if (columns) t.Columns.Add("Table");
+            var tables = new List<string>();
+            using (var r = new SQLiteCommand("select name from sqlite_master where type = 'table'", this).ExecuteReader())
+                while (r.Read()) tables.Add(r.GetString(0));
+            foreach (var table in tables)
+                if (!columns) t.Rows.Add(table);
+                else using (var r = new SQLiteCommand($"pragma table_info(\"{table.Replace("\"", "\"\"")}\")", this).ExecuteReader())
+                        while (r.Read()) t.Rows.Add(r["name"], table);
+            return t;
+        }
         public override void Close() => Inner.Close();
 
         public override void Open()

@@ -7,8 +7,12 @@ using System.Text;
 using System.Threading.Tasks;
 using BRIRENEX.Cloud.Authentication;
 using BRIRENEX.Cloud.Base;
+using BRIRENEX.Cloud.Box;
 using BRIRENEX.Cloud.Dav;
+using BRIRENEX.Cloud.Dropbox;
 using BRIRENEX.Cloud.GoogleCalendar;
+using BRIRENEX.Cloud.GoogleDrive;
+using BRIRENEX.Cloud.OneDrive;
 using BRIRENEX.vFormats;
 using Xunit;
 
@@ -287,6 +291,160 @@ namespace Fenvalix.Tests
                     "PROPFIND /dav/ann/family/ 1 " + auth, "REPORT /dav/ann/family/ 1 " + auth
                 }, requests);
             }
+        }
+    
+        // The storage clients, pointed at a listener on 127.0.0.1 instead of the service.
+        private class LoopbackBox : BoxDrive { public LoopbackBox(string url) { Url = url; UploadUrl = url; } }
+        private class LoopbackOneDrive : OneDrive { public LoopbackOneDrive(string url) { Url = url; } }
+        private class LoopbackDropbox : Dropbox { public LoopbackDropbox(string url) { Url = url; } }
+        private class LoopbackGoogleDrive : GoogleDrive { public LoopbackGoogleDrive(string url) { Url = url; } }
+
+        /// <summary>
+        /// Answers each request with the JSON given for "METHOD /path" (in order for repeats) while
+        /// the client runs; gives "METHOD /path?query Authorization[ body]" of each request.
+        /// </summary>
+        private static List<string> ServeJson(string root, string[][] replies, Action<string> client)
+        {
+            ServicePointManager.Expect100Continue = false;
+            var requests = new List<string>();
+            using (var listener = new HttpListener())
+            {
+                listener.Prefixes.Add(root);
+                listener.Start();
+                Task server = Task.Run(() =>
+                {
+                    foreach (string[] reply in replies)
+                    {
+                        HttpListenerContext context = listener.GetContext();
+                        string body = new StreamReader(context.Request.InputStream).ReadToEnd();
+                        requests.Add(context.Request.HttpMethod + " " + Uri.UnescapeDataString(context.Request.Url.PathAndQuery) + " " + context.Request.Headers["Authorization"] + (body.Length > 0 ? " " + body : ""));
+                        byte[] bytes = Encoding.UTF8.GetBytes(context.Request.HttpMethod + " " + context.Request.Url.AbsolutePath == reply[0] ? reply[1] : "{}");
+                        context.Response.ContentType = "application/json";
+                        context.Response.OutputStream.Write(bytes, 0, bytes.Length);
+                        context.Response.Close();
+                    }
+                });
+                client(root);
+                server.Wait(10000);
+            }
+            return requests;
+        }
+
+        private static string Root(string name)
+        {
+            return "http://127.0.0.1:" + new Random().Next(20000, 40000) + "/" + name + "/";
+        }
+
+        [Fact]
+        public void BoxDrive_OpensAccountListsRootFolderAndUploadsFile()
+        {
+            BoxItemCollection items = null;
+            BoxDrive box = null;
+            List<string> requests = ServeJson(Root("box"), new[]
+            {
+                new[] { "GET /box/users/me", "{\"type\":\"user\",\"id\":\"11\",\"name\":\"Ann\"}" },
+                new[] { "GET /box/folders/0/items", "{\"total_count\":2,\"entries\":[{\"type\":\"folder\",\"id\":\"5\",\"name\":\"Photos\"},{\"type\":\"file\",\"id\":\"7\",\"name\":\"tree.ged\",\"size\":120}]}" },
+                new[] { "POST /box/files/content", "{\"total_count\":1,\"entries\":[{\"type\":\"file\",\"id\":\"9\",\"name\":\"notes.txt\",\"size\":5}]}" }
+            }, root =>
+            {
+                box = new LoopbackBox(root);
+                box.Authenticator.SetTokens("access_token=tok");
+                box.Open();
+                items = box.Folders[0].Items;
+                items.InsertFile("notes.txt", new MemoryStream(Encoding.UTF8.GetBytes("hello")));
+                items.Post();
+            });
+
+            Assert.Equal("Ann", box.User.Name);
+            Assert.Equal("Default", box.Folders.Single().DisplayText);
+            Assert.Equal(new[] { "Photos", "tree.ged", "notes.txt" }, items.Select(i => i.Name));
+            Assert.Equal(new[] { ItemType.Folder, ItemType.File, ItemType.File }, items.Select(i => i.ItemType).ToArray());
+            Assert.Equal(120, items[1].Size);
+            Assert.Equal("0", items[1].ParentId);
+            Assert.Equal("GET /box/users/me Bearer tok", requests[0]);
+            Assert.StartsWith("GET /box/folders/0/items?limit=1000&fields=type,id,", requests[1]);
+            Assert.Equal("9", items[2].MetaData.Id);
+            Assert.Equal(ItemState.UpdatedInServer, items[2].ItemState);
+            Assert.StartsWith("POST /box/files/content Bearer tok --", requests[2]);
+            Assert.Contains("name=\"attributes\"\r\n\r\n{\"name\":\"notes.txt\",\"parent\":{\"id\":\"0\"}}", requests[2]);
+            Assert.Contains("filename=\"notes.txt\"\r\nContent-Type: application/octet-stream\r\n\r\nhello\r\n", requests[2]);
+        }
+
+        [Fact]
+        public void OneDrive_OpensUserAndListsDriveFolder()
+        {
+            OneDrive drive = null;
+            OneDriveItemCollection items = null;
+            List<string> requests = ServeJson(Root("live"), new[]
+            {
+                new[] { "GET /live/me", "{\"id\":\"u1\",\"name\":\"Ann Lee\"}" },
+                new[] { "GET /live/me/skydrive/files", "{\"data\":[{\"id\":\"folder.1\",\"name\":\"Photos\",\"type\":\"album\",\"created_time\":\"2024-01-02T03:04:05+0000\"},{\"id\":\"file.2\",\"name\":\"tree.ged\",\"type\":\"file\",\"size\":120}]}" }
+            }, root =>
+            {
+                drive = new LoopbackOneDrive(root);
+                drive.Authenticator.SetTokens("access_token=tok");
+                drive.Open();
+                items = ((OneDriveFolder)drive.Folders[0]).Items;
+            });
+
+            Assert.Equal("u1", drive.User.Id);
+            Assert.Equal(new[] { "me/skydrive", "me/skydrive/shared" }, drive.Folders.Select(f => f.Referer));
+            Assert.Equal(new[] { "Photos", "tree.ged" }, items.Select(i => i.Referer));
+            Assert.Equal(new[] { ItemType.Folder, ItemType.File }, items.Select(i => i.ItemType).ToArray());
+            Assert.Equal(120, items[1].Size);
+            Assert.Equal(new DateTime(2024, 1, 2), items[0].CreationDateTime.Value.Date);
+            Assert.Equal(new[] { "GET /live/me?access_token=tok ", "GET /live/me/skydrive/files?access_token=tok " }, requests);
+        }
+
+        [Fact]
+        public void Dropbox_OpensAccountAndBrowsesFolders()
+        {
+            Dropbox dropbox = null;
+            DropboxItemCollection photos = null;
+            DropboxItemCollection top = null;
+            List<string> requests = ServeJson(Root("dbx"), new[]
+            {
+                new[] { "GET /dbx/account/info", "{\"uid\":\"12\",\"display_name\":\"Ann\",\"quota_info\":{\"shared\":1,\"quota\":100,\"normal\":2}}" },
+                new[] { "GET /dbx/metadata/auto/", "{\"path\":\"/\",\"is_dir\":true,\"contents\":[{\"path\":\"/My Photos\",\"is_dir\":true},{\"path\":\"/tree.ged\",\"is_dir\":false,\"bytes\":120,\"rev\":\"a1\",\"modified\":\"Tue, 19 Jul 2011 21:55:38 +0000\"}]}" },
+                new[] { "GET /dbx/metadata/auto/My%20Photos", "{\"path\":\"/My Photos\",\"is_dir\":true,\"contents\":[{\"path\":\"/My Photos/a.jpg\",\"is_dir\":false,\"bytes\":5}]}" }
+            }, root =>
+            {
+                dropbox = new LoopbackDropbox(root);
+                dropbox.Authenticator.SetTokens("access_token=tok");
+                dropbox.Open();
+                top = dropbox.Folders[0].Items;
+                photos = top[0].Items;
+            });
+
+            Assert.Equal(100, dropbox.Account.QuoteInfo.Quota);
+            Assert.Equal(new[] { "My Photos", "tree.ged" }, top.Select(i => i.Name));
+            Assert.Equal("a1", top[1].Revision);
+            Assert.Equal(new DateTime(2011, 7, 19, 21, 55, 38), top[1].LastModifiedDateTime);
+            Assert.Equal("/My Photos/a.jpg", photos.Single().Path);
+            Assert.Equal(new[] { "GET /dbx/account/info Bearer tok", "GET /dbx/metadata/auto/?list=true Bearer tok", "GET /dbx/metadata/auto/My Photos?list=true Bearer tok" }, requests);
+        }
+
+        [Fact]
+        public void GoogleDrive_ListsFolderOverAllPages()
+        {
+            FilesMetaDataCollection files = null;
+            var drive = default(GoogleDrive);
+            List<string> requests = ServeJson(Root("drive"), new[]
+            {
+                new[] { "GET /drive/files", "{\"nextPageToken\":\"p2\",\"items\":[{\"id\":\"f1\",\"title\":\"tree.ged\",\"mimeType\":\"text/plain\",\"fileSize\":\"120\",\"parents\":[{\"id\":\"root\"}]}]}" },
+                new[] { "GET /drive/files", "{\"items\":[{\"id\":\"d1\",\"title\":\"Photos\",\"mimeType\":\"application/vnd.google-apps.folder\"}]}" }
+            }, root =>
+            {
+                drive = new LoopbackGoogleDrive(root);
+                drive.Authenticator.SetTokens("access_token=tok");
+                files = drive.GetFiles();
+            });
+
+            Assert.Equal(new[] { "tree.ged", "Photos" }, files.Select(f => f.Title));
+            Assert.Equal(new[] { false, true }, files.Select(drive.IsFolder));
+            Assert.Equal("root", files[0].FileParents.Single().Id);
+            Assert.Equal("GET /drive/files?maxResults=1000&q='root' in parents and trashed=false Bearer tok", requests[0]);
+            Assert.Equal("GET /drive/files?maxResults=1000&q='root' in parents and trashed=false&pageToken=p2 Bearer tok", requests[1]);
         }
     }
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using Dapper;
@@ -12,6 +13,7 @@ namespace Fenvalix.Tests
     /// Data-access jobs through SQLiteDataAccess on a real SQLite file in a temporary folder; each
     /// test creates just the tables its calls need.
     /// </summary>
+    [Collection("DataAccess")]
     public class DataAccessTests : IDisposable
     {
         readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-da-" + Guid.NewGuid().ToString("N"));
@@ -131,6 +133,124 @@ namespace Fenvalix.Tests
             var sorts = da.GetSQLiteConnection().Query<string>("SELECT SORTDATE FROM DOC ORDER BY YEAR").ToList();
             Assert.Equal(new[] { "1890|3|5", "1901|-1|" }, sorts);
             Assert.ThrowsAny<Exception>(() => da.ExecuteSQL("SELECT GetSortDate('1', 1, '1900')"));
+        }
+    }
+    /// <summary>
+    /// List, lookup and merge jobs through SQLiteDataAccess on a copy of the master database
+    /// (Fenvalix5D.dbm, built beside the tests), with a few rows of their own.
+    /// </summary>
+    [Collection("DataAccess")]
+    public class DataAccessMasterDatabaseTests : IDisposable
+    {
+        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-dm-" + Guid.NewGuid().ToString("N"));
+        readonly SQLiteDataAccess da;
+
+        public DataAccessMasterDatabaseTests()
+        {
+            Directory.CreateDirectory(dir);
+            string file = Path.Combine(dir, "test.fvx");
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Fenvalix5D.dbm"), file);
+            var dialogs = (IFenvalixDialogService)Activator.CreateInstance(typeof(IFenvalixDialogService).Assembly.GetType("Fenvalix.Common.MockDialogService"));
+            da = new SQLiteDataAccess(file, dialogs);
+            // Group 100 (census class) holds template 200 and subgroup 101 (images class) with
+            // template 201; group 102 is a source-analysis group. Documents 10, 11, 12 use them.
+            da.ExecuteSQL("INSERT INTO TEMPLATEGROUP (TEMPLATEGROUPCODE, GROUPTITLE, GROUPCLASS, PARENTGROUPCODE) VALUES (100, 'G', 1, 0), (101, 'Sub', 3, 100), (102, 'Other', 4, 0);" +
+                          "INSERT INTO TEMPLATE (TEMPLATECODE, SHORTLABEL, TEMPLATEGROUPCODE) VALUES (200, 'Census', 100), (201, 'Map', 101), (202, 'Analysis', 102);" +
+                          "INSERT INTO REPOSITORY (REPOSITORYID, REPOSITORYNAME) VALUES (1, 'Archive');" +
+                          "INSERT INTO SOURCE (SOURCEID, SOURCETITLE, REPOSITORYID) VALUES (1, 'Parish book', 1), (2, 'Copy', 1);" +
+                          "INSERT INTO DOCUMENT (DOCUMENTID, TEMPLATECODE, SOURCEID, YEAR, DESCRIPTION) VALUES (10, 200, 1, '1890', ''), (11, 201, 1, '1901', ''), (12, 202, 2, '1911', '');");
+        }
+
+        public void Dispose()
+        {
+            da.GetSQLiteConnection()?.Dispose();
+            try { Directory.Delete(dir, true); } catch (IOException) { }
+        }
+
+        static long[] Ids(IEnumerable<DocListItemModel> docs) => docs.Select(d => d.DOCUMENTID).OrderBy(i => i).ToArray();
+
+        [Fact]
+        public void DocumentsListOfAGroupTakesItsSubgroupsAndAllDocumentsTakesTheDocumentClasses()
+        {
+            Assert.Equal(new long[] { 10, 11 }, Ids(da.GetDocumentsList(100)));
+            Assert.Equal(new long[] { 11 }, Ids(da.GetDocumentsList(0, 201)));
+            Assert.Equal(new long[] { 10, 11 }, Ids(da.GetDocumentsList(Constants.ALL_DOCUMENTS)));
+            DocListItemModel doc = da.GetDocumentsList(0, 200).Single();
+            Assert.Equal("Parish book", doc.SourceTitle);
+            Assert.Equal("Archive", doc.RepositoryName);
+        }
+
+        [Fact]
+        public void FavouritesListTheDocumentsOfEachFavouriteTemplateInOrder()
+        {
+            var favourites = new Favorites();
+            favourites.FavNavItems.Add(new FavNavItem { TemplateCode = 201 });
+            favourites.FavNavItems.Add(new FavNavItem { TemplateCode = 200 });
+            da.SetFavorites(favourites);
+
+            Assert.Equal(new long[] { 11, 10 }, da.GetDocumentsList(Constants.FAVORITE_RECS_GROUP).Select(d => d.DOCUMENTID).ToArray());
+        }
+
+        [Fact]
+        public void PrimaryExternalIdIsStoredAndNonPositiveMeansNone()
+        {
+            Assert.Null(da.GetPrimaryExternalID());
+            da.SetPrimaryExternalID("42");
+            Assert.Equal(42, da.GetPrimaryExternalID());
+            da.SetPrimaryExternalID("0");
+            Assert.Null(da.GetPrimaryExternalID());
+        }
+
+        [Fact]
+        public void SourceAndRepositoryListsCountWhatTheyHold()
+        {
+            ReposListItemModel repos = da.GetRepositoryListModels().Single();
+            Assert.Equal("Archive", repos.REPOSITORYNAME);
+            Assert.Equal(2, repos.CHILDCOUNT);
+
+            var sources = da.GetSourceListModels(null).ToDictionary(s => s.SOURCEID);
+            Assert.Equal(2, sources[1].CHILDCOUNT);
+            Assert.Equal(1, sources[2].CHILDCOUNT);
+        }
+
+        [Fact]
+        public void MergingSourcesMovesTheDocumentsToTheKeptSource()
+        {
+            Assert.True(da.RelinkDocumentSourceLinks(1, 2));
+
+            Assert.Empty(da.GetDocumentListForSourceID(1));
+            Assert.Equal(new long[] { 10, 11, 12 }, da.GetDocumentListForSourceID(2).Select(d => d.DOCUMENTID).ToArray());
+        }
+
+        [Fact]
+        public void NameLookupStoresANameOncePerSubjectType()
+        {
+            long? id = da.AddActualToNameLookups("Mary Rose", (int)ESubjectType.Ship, 1);
+
+            Assert.True(id > 0);
+            Assert.Equal(id, da.AddActualToNameLookups("Mary Rose", (int)ESubjectType.Ship, 1));
+            Assert.Equal(id, da.GetNameIDfromText("Mary Rose", (int)ESubjectType.Ship, 1));
+            Assert.Null(da.GetNameIDfromText("Mary Rose", (int)ESubjectType.Person, 1));
+        }
+
+        [Fact]
+        public void ParentChildRelationshipListHoldsTheUserDefinedTypes()
+        {
+            da.ExecuteSQL("INSERT INTO FAMILYRELATIONSHIPLOOKUP (RELATIIONSHIPCODE, DESCRIPTION, ISPARENT, STANDARD) VALUES (7, 'Step', 1, 0), (8, 'Birth', 1, 1), (9, 'Foster', 0, 0);");
+
+            IndexedNameListItem item = da.GetIndexedParentChildRelationshipList(true).Single();
+            Assert.Equal(7, item.ID);
+            Assert.Equal("Step", item.Name);
+        }
+
+        [Fact]
+        public void ClassFieldTypesListTheAutofilledFieldsOfTheClassByLabel()
+        {
+            da.ExecuteSQL("INSERT INTO INFORMATIONTYPE (INFOTYPECODE, CLASSCODE, LABEL, AUTOFILL, TABLENAMEID, ISSOURCEFIELD, SORTORDER) VALUES " +
+                          "(501, 7, 'Occupation', 1, 1, 0, 1), (502, 7, 'Age', 1, 0, 0, 2), (503, 7, 'Role', 1, 3, 0, 3), (504, 7, 'Notes', 0, 0, 0, 4), (505, 8, 'Other', 1, 0, 0, 1);");
+
+            Assert.Equal(new[] { "Age", "Occupation" }, da.GetClassFieldTypes(7).Select(t => t.Text).ToArray());
+            Assert.Equal("Occupation", da.GetInformationTypeByCode(501).LABEL);
         }
     }
 }

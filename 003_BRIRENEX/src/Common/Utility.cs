@@ -169,7 +169,7 @@ namespace BRIRENEX.Common
             return value.ToString("d MMM yyyy HH:mm:ss", culture);
         }
 
-        public static DateTime Iso8601ToDateTime(string value)
+        public static DateTime Iso8601ToDateTime(this string value)
         {
             // Empty input gives DateTime.MinValue rather than throwing.
             if (string.IsNullOrEmpty(value))

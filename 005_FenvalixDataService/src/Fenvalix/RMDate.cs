@@ -279,7 +279,7 @@ namespace Fenvalix
             }
             catch (Exception e)
             {
-                LogUtil.Log("Error decoding RM date:  ", PackedDate, ELogPriority.EXCEPTION);
+                LogUtil.Log("Error decoding RM date:  ", PackedDate, ELogPriority.Error);
                 LogUtil.LogException(e);
                 throw e;
             }
@@ -649,7 +649,7 @@ namespace Fenvalix
 			}
 			catch (Exception ex)
 			{
-				LogUtil.Log("Error building RM date string.", ELogPriority.EXCEPTION);
+				LogUtil.Log("Error building RM date string.", ELogPriority.Error);
 				LogUtil.LogException(ex);
 				throw ex;
 			}

@@ -1023,7 +1023,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             //  only the nodes under Information Classes - filtering out the
             //  "other" items.
             this._FullNavTree = new NavTreeModel();
-            List<NavTreeModel> ppNavTreeItems = _DataService.GetInfoClassNavTreeItems(true);
+            var ppNavTreeItems = _DataService.GetInfoClassNavTreeItems(true);
 
             foreach (NavTreeModel navTreeItem in ppNavTreeItems)
             {

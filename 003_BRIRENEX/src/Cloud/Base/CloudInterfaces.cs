@@ -98,6 +98,24 @@ namespace BRIRENEX.Cloud.Base
         UpdatedInServer = 128
     }
 
+    /// <summary>
+    /// How a paged list counts its pages: not known until the last page, or given by the service.
+    /// </summary>
+    public enum CursorPageCountType
+    {
+        Unknown,
+        Known
+    }
+
+    /// <summary>
+    /// Whether a page that is read replaces the loaded items or is added to them.
+    /// </summary>
+    public enum CursorLoadType
+    {
+        Replace,
+        Append
+    }
+
     public enum TokensValidation
     {
         TokensAreValid,
@@ -186,6 +204,23 @@ namespace BRIRENEX.Cloud.Base
     public interface ICloudLoadInfo
     {
         bool LoadedFromServer { get; set; }
+    }
+
+    /// <summary>
+    /// A list read from the service page by page.
+    /// </summary>
+    public interface ICursorSupport
+    {
+        int PageSize { get; set; }
+        CursorPageCountType CursorPageCountType { get; set; }
+        CursorLoadType CursorLoadType { get; set; }
+        Dictionary<string, object> CursorObjects { get; set; }
+        int CurrentPage { get; set; }
+        bool More();
+        bool Next();
+        bool Prior();
+        bool HaveNext();
+        bool HavePrior();
     }
 
     public interface ISynchronizable

@@ -37,6 +37,17 @@ namespace BRIRENEX.Cloud.Base
         protected internal override CloudBase CloudObject { get; set; }
 
         /// <summary>
+        /// The content is the file itself (ContentStream): there is no document to write or read.
+        /// </summary>
+        protected override void SaveToStream()
+        {
+        }
+
+        protected override void LoadFromStream()
+        {
+        }
+
+        /// <summary>
         /// Copies the local file's dates and size into the item; nothing happens when no local file
         /// is set.
         /// </summary>

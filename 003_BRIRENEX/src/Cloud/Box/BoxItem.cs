@@ -1,11 +1,7 @@
 using System;
 using System.Collections.Generic;
 using BRIRENEX.Cloud.Base;
-using BRIRENEX.Cloud.Interface;
 using BRIRENEX.Common;
-using BRIRENEX.Common.Interface;
-using BRIRENEX.Serialization;
-using BRIRENEX.Specialized.SpecialString;
 
 namespace BRIRENEX.Cloud.Box
 {

@@ -1,8 +1,5 @@
 using BRIRENEX.Cloud.Base;
-using BRIRENEX.Cloud.Interface;
 using BRIRENEX.Common;
-using BRIRENEX.Common.Interface;
-using BRIRENEX.Common.Utils.Serialization;
 
 namespace BRIRENEX.Cloud.Box
 {

@@ -1,13 +1,6 @@
 using System;
 using BRIRENEX.Cloud.Base;
-using BRIRENEX.Cloud.Net;
 using BRIRENEX.Common;
-using BRIRENEX.Serialization;
-using BRIRENEX.Specialized.SpecialString;
-using BRIRENEX.Cloud.Provider;
-using BRIRENEX.Cloud.Interface;
-using BRIRENEX.Common.Interface;
-using BRIRENEX.Cloud.Proxies;
 
 namespace BRIRENEX.Cloud.Box
 {

@@ -49,6 +49,15 @@ namespace BRIRENEX.Cloud.OneDrive
                 return _items;
             }
         }
+
+        /// <summary>
+        /// The items are read again on the next use of Items.
+        /// </summary>
+        public override void Refresh(bool synchronizing)
+        {
+            _items.Clear();
+            _items.LoadedFromServer = false;
+        }
         #endregion
     }
 }

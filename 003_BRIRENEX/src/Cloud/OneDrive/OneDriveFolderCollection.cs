@@ -29,6 +29,17 @@ namespace BRIRENEX.Cloud.OneDrive
             Add(item);
             return item;
         }
+
+        internal override void DispatchFolderList(string xmlData)
+        {
+            throw new NotSupportedException();
+        }
+
+        public override void Refresh(bool synchronizing)
+        {
+            foreach (OneDriveFolder folder in this)
+                folder.Refresh(synchronizing);
+        }
         #endregion
     }
 }

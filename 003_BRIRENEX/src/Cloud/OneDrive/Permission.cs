@@ -8,6 +8,7 @@ namespace BRIRENEX.Cloud.OneDrive
     [Flags]
     public enum Permission
     {
+        None = 0,
         BirthDay = 1,
         Calendars = 2,
         CalendarsUpdate = 4,
@@ -28,7 +29,7 @@ namespace BRIRENEX.Cloud.OneDrive
         PostalAddresses = 8192,
         Share = 16384,
         OneDrive = 32768,
-        OneDriveUpdate = 64436,
+        OneDriveUpdate = 65536,
         WorkProfile = 131072,
         ContactsPhotos = 262144
     }

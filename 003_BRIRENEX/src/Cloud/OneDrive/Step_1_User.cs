@@ -12,9 +12,33 @@ namespace BRIRENEX.Cloud.OneDrive
     /// </summary>
     [Serializable]
     [DataContract]
-    public class LiveItemBase
+    public class LiveItemBase : ILiveComponent
     {
         public LiveItemBase() { }
+
+        protected object Parent { get; set; }
+
+        object ICloudComponent.Parent
+        {
+            get { return Parent; }
+            set { Parent = value; }
+        }
+
+        OneDrive ILiveComponent.OneDrive
+        {
+            get { return FindOneDrive(Parent); }
+        }
+
+        /// <summary>
+        /// Walks up the parent links to the OneDrive; null when the chain ends first.
+        /// </summary>
+        internal static OneDrive FindOneDrive(object parent)
+        {
+            for (object p = parent; p != null; p = ((ICloudComponent)p).Parent)
+                if (p is OneDrive)
+                    return (OneDrive)p;
+            return null;
+        }
     }
     #endregion
 
@@ -25,11 +49,7 @@ namespace BRIRENEX.Cloud.OneDrive
     {
         [DataMember(Name = "name")]
         public string Name { get; set; }
-        /// <summary>
-        /// The member name is "Id" with a capital I, unlike the other lower-case names, so matching
-        /// depends on that exact key.
-        /// </summary>
-        [DataMember(Name = "Id")]
+        [DataMember(Name = "id")]
         public string Id { get; set; }
         public UserBase() { }
     }
@@ -243,7 +263,7 @@ namespace BRIRENEX.Cloud.OneDrive
 
         /// <summary>
         /// Combines the granted scopes into flags; for example BirthDay = 1 and Photos = 1 give
-        /// BirthDay | Photo, while null or 0 adds nothing.
+        /// BirthDay | Photos, while null or 0 adds nothing.
         /// </summary>
         public Permission Permission
         {
@@ -252,19 +272,19 @@ namespace BRIRENEX.Cloud.OneDrive
                 return
                 (
                    (BirthDay == 1 ? Permission.BirthDay : Permission.None) |
-                   (Calendars == 1 ? Permission.Calendar : Permission.None) |
-                   (CalendarsUpdate == 1 ? Permission.CalendarUpdate : Permission.None) |
-                   (ContactsBirthDay == 1 ? Permission.ContactBirthDay : Permission.None) |
-                   (ContactsCreate == 1 ? Permission.ContactCreate : Permission.None) |
-                   (ContactsCalendars == 1 ? Permission.ContactCalendar : Permission.None) |
-                   (ContactsPhotos == 1 ? Permission.ContactPhotos : Permission.None) |
-                   (ContactsSkydrive == 1 ? Permission.ContactOneDrive : Permission.None) |
-                   (Emails == 1 ? Permission.Email : Permission.None) |
-                   (EventsCreate == 1 ? Permission.EventCreate : Permission.None) |
+                   (Calendars == 1 ? Permission.Calendars : Permission.None) |
+                   (CalendarsUpdate == 1 ? Permission.CalendarsUpdate : Permission.None) |
+                   (ContactsBirthDay == 1 ? Permission.ContactsBirthDay : Permission.None) |
+                   (ContactsCreate == 1 ? Permission.ContactsCreate : Permission.None) |
+                   (ContactsCalendars == 1 ? Permission.ContactsCalendars : Permission.None) |
+                   (ContactsPhotos == 1 ? Permission.ContactsPhotos : Permission.None) |
+                   (ContactsSkydrive == 1 ? Permission.ContactsSkydrive : Permission.None) |
+                   (Emails == 1 ? Permission.Emails : Permission.None) |
+                   (EventsCreate == 1 ? Permission.EventsCreate : Permission.None) |
                   (IMap == 1 ? Permission.IMap : Permission.None) |
-                  (PhoneNumbers == 1 ? Permission.PhoneNumber : Permission.None) |
-                   (Photos == 1 ? Permission.Photo : Permission.None) |
-                   (PostalAddresses == 1 ? Permission.PostalAddress : Permission.None) |
+                  (PhoneNumbers == 1 ? Permission.PhoneNumbers : Permission.None) |
+                   (Photos == 1 ? Permission.Photos : Permission.None) |
+                   (PostalAddresses == 1 ? Permission.PostalAddresses : Permission.None) |
                    (Share == 1 ? Permission.Share : Permission.None) |
                    (OneDrive == 1 ? Permission.OneDrive : Permission.None) |
                    (OneDriveUpdate == 1 ? Permission.OneDriveUpdate : Permission.None) |
