@@ -616,7 +616,7 @@ namespace Fenvalix.Common
                 return "";
         }
 
-        public static string GetMonthAbbr(int aMonthNum, EDateLanguage aLanguage)
+        public static string GetMonthAbbr(int aMonthNum, EDateLanguage aLanguage = EDateLanguage.dlEnglish)
         {
             int aMonthLen = MonthNameLen;
             // This range test uses MonthNameLen (12) as the number of months, which holds only
@@ -694,7 +694,7 @@ namespace Fenvalix.Common
             return mapString.Substring(mPos, mLen).Trim();
         }
 
-        public static int GetMonthNumByName(string mnName, EDateLanguage aLanguage)
+        public static int GetMonthNumByName(string mnName, EDateLanguage aLanguage = EDateLanguage.dlEnglish)
         {
             // Only abbreviations are compared, so a full name such as "january" returns 0.
             if (string.IsNullOrEmpty(mnName) || mnName.Length < 3)

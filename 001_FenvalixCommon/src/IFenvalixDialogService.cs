@@ -26,7 +26,7 @@ namespace Fenvalix.Common
         bool ShowOKCancelMessage(string msg, string title, Window ownerWindow = null);
         bool ShowRetrySkipBackupMessage(string msg, string title, Window ownerWindow = null);
         void ShowNonCriticalExceptionMessage(string msg, string instruction, string emsg, bool showSupport = true, Window ownerWindow = null);
-        void ShowExceptionMessage(string msg, string instruction, string emsg, bool showSupport = true, Window ownerWindow = null);
+        void ShowExceptionMessage(string msg, string instruction, string emsg = null, bool showSupport = true, Window ownerWindow = null);
         /// <summary>
         /// This overload takes the exception itself; the other takes its message as text.
         /// </summary>

@@ -4,7 +4,6 @@ using Fenvalix.DataService;
 using Fenvalix.ReportService;
 using DevExpress.Mvvm;
 using DevExpress.Mvvm.Native;
-using DevExpress.Utils.Filtering;
 using DevExpress.Xpf.Dialogs;
 using DevExpress.Xpf.Grid;
 using DevExpress.Xpf.PivotGrid;

@@ -1,4 +1,3 @@
-using DevExpress.Xpf.Layout.Core;
 using System;
 using System.Windows;
 using System.Windows.Data;

@@ -6,12 +6,9 @@ using DevExpress.Mvvm;
 using DevExpress.Mvvm.Native;
 using DevExpress.Data.Filtering;
 using DevExpress.Xpf.Core;
-using DevExpress.Xpf.Core.FilteringUI;
 using DevExpress.Xpf.Editors;
-using DevExpress.Xpf.Editors.Filtering;
 using DevExpress.Xpf.Editors.EditStrategy;
 using DevExpress.Xpf.Editors.Popups;
-using DevExpress.Xpf.Core.Internal;
 
 
 namespace Fenvalix.MainApp {

@@ -16,7 +16,6 @@ using DevExpress.Xpf.Core;
 using DevExpress.Xpf.Editors;
 using DevExpress.Xpf.Editors.Settings;
 using DevExpress.Xpf.Grid;
-using DevExpress.Xpf.Grid.HitTesting;
 using DevExpress.XtraGrid;
 using Fenvalix.Common;
 using Fenvalix.Common.Ioc;

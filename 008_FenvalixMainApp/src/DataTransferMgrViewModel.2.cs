@@ -3,7 +3,6 @@ using System.Collections.ObjectModel;
 using System.Windows;
 
 using DevExpress.Mvvm;
-using DevExpress.Mvvm.DataAnnotations;
 using DevExpress.Mvvm.UI;
 using DevExpress.Xpf.Grid;
 using DevExpress.Xpf.Spreadsheet;

@@ -6,7 +6,6 @@ using System.IO;
 using System.Windows;
 using System.Windows.Input;
 using DevExpress.Xpf.Core;
-using DevExpress.Mvvm.POCO;
 using DevExpress.Mvvm;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;

@@ -1,5 +1,4 @@
 using DevExpress.Mvvm;
-using DevExpress.Mvvm.POCO;
 using DevExpress.Utils;
 using DevExpress.Xpf.Grid;
 using DevExpress.Xpf.Dialogs;
@@ -16,11 +15,8 @@ using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using System.Windows.Input;
 using System.Windows.Interop;
-using DevExpress.Xpf.Core.Native;
 using System.Windows.Threading;
 using System.Windows.Media.Effects;
-using DevExpress.Data.Async;
-using DevExpress.Xpf.Charts.Model;
 using DevExpress.Xpf.RichEdit;
 
 

@@ -2,7 +2,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Media.Converters;
 using DevExpress.Xpf.Grid;
-using DevExpress.Xpf.Core.Converters;
 using LogUtil = Fenvalix.Common.LogUtil;
 using ELogPriority = Fenvalix.Common.ELogPriority;
 using Fenvalix.DataService.Wrappers;

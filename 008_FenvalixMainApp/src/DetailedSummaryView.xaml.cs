@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Windows.Media.Converters;
 using DevExpress.Xpf.Grid;
-using DevExpress.Xpf.Core.Converters;
 using LogUtil = Fenvalix.Common.LogUtil;
 using ELogPriority = Fenvalix.Common.ELogPriority;
 using Fenvalix.DataService.Wrappers;

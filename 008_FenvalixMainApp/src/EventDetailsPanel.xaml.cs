@@ -8,9 +8,7 @@ using System.Windows.Controls;
 using System.Windows.Input;
 using DevExpress.Xpf.Editors;
 using DevExpress.Xpf.Grid;
-using DevExpress.Mvvm.POCO;
 using DevExpress.Xpf.Grid.TreeList;
-using DevExpress.Xpf.Grid.TreeList.Native;
 using DevExpress.Xpf.Bars;
 using DevExpress.Xpf.Docking;
 

@@ -3,7 +3,6 @@ using Fenvalix.Common.Ioc;
 using Fenvalix.DataService;
 using DevExpress.Xpf.Editors;
 using DevExpress.Xpf.Editors.Settings;
-using DevExpress.Xpf.Grid.Model;
 using DevExpress.Mvvm;
 using System.Diagnostics;
 using System.Windows;

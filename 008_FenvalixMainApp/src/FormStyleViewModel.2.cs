@@ -10,8 +10,6 @@ using Fenvalix.DataService.Wrappers;
 using Fenvalix.DataService;
 using System.Dynamic;
 using System.Security.Policy;
-using DevExpress.Office.Utils;
-using Kjs.AppLife.Logging;
 using Fenvalix.MainApp;
 using static System.Windows.Forms.VisualStyles.VisualStyleElement.TrackBar;
 using System.Security.Cryptography;

@@ -2,7 +2,6 @@ using System.Dynamic;
 using System.Windows;
 
 using DevExpress.Mvvm;
-using DevExpress.Xpf.Editors.Validation.Native;
 
 using Fenvalix.Common;
 using Fenvalix.DataService;

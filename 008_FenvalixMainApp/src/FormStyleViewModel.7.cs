@@ -8,8 +8,6 @@ using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 
 using DevExpress.Mvvm;
-using DevExpress.Mvvm.DataAnnotations;
-using DevExpress.Mvvm.POCO;
 
 using WindowsInput;
 

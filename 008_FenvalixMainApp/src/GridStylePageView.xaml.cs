@@ -3,7 +3,6 @@ using Fenvalix.DataService;
 using DevExpress.Mvvm;
 using DevExpress.Xpf.Bars;
 using DevExpress.Xpf.Editors;
-using DevExpress.Xpf.Editors.Helpers;
 using System;
 using System.Collections;
 using System.Collections.Generic;

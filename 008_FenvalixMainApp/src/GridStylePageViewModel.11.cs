@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using DevExpress.Mvvm;
-using DevExpress.Mvvm.DataAnnotations;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using Microsoft.CSharp.RuntimeBinder;

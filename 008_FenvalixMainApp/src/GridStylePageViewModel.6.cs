@@ -19,7 +19,6 @@ using Fenvalix.Common;
 using DevExpress.Spreadsheet;
 using DevExpress.Xpf.Spreadsheet;
 
-using DevExpress.Xpf.ReportDesigner;
 using DevExpress.XtraReports.UI;
 using DevExpress.XtraPrinting;
 using DevExpress.Xpf.Printing;

@@ -15,8 +15,6 @@ using Kjs.AppLife.Update;
 using Fenvalix.Common;
 using DevExpress.Data;
 using Microsoft.Win32;
-using DevExpress.Xpf.ReportDesigner;
-using DevExpress.Xpf.Printing.Xps;
 using DevExpress.Xpf.PropertyGrid;
 using System.Windows.Threading;
 using Fenvalix.AccessSupport;

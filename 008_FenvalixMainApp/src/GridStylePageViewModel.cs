@@ -17,7 +17,6 @@ namespace Fenvalix.MainApp
     using DevExpress.Data;
     using DevExpress.Data.Filtering;
     using DevExpress.Mvvm;
-    using DevExpress.Mvvm.DataAnnotations;
     using DevExpress.Xpf.Grid;
 
     public partial class GridStylePageViewModel : FenvalixPanelViewModel

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using DevExpress.Data.ExpressionEditor;
 using DevExpress.Mvvm;
 using Fenvalix.Common;
 using System.Collections.ObjectModel;
@@ -11,7 +10,6 @@ using System.Windows.Documents;
 using System.Windows.Input;
 using System.Windows.Threading;
 using DevExpress.Mvvm.Native;
-using DevExpress.Office.Commands;
 using Fenvalix.Models;
 using WindowsInput;
 using System.Linq;

@@ -3,7 +3,6 @@ using Fenvalix.DataService.Wrappers;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
-using DevExpress.Office.Utils;
 
 namespace Fenvalix.MainApp
     {

@@ -10,9 +10,6 @@ using System.Media;
 
 using DevExpress.Xpf.Bars;
 using DevExpress.Xpf.Core;
-using DevExpress.XtraRichEdit.Forms;
-using DevExpress.XtraRichEdit.Services;
-using DevExpress.ReportServer.ServiceModel.DataContracts;
 using Fenvalix.Common;
 using Fenvalix.DataAccess;
 

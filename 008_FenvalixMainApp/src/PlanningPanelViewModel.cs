@@ -16,7 +16,6 @@ using DevExpress.XtraPrinting;
 using DevExpress.Mvvm.Xpf;
 using DevExpress.Mvvm;
 using DevExpress.Xpf.Dialogs;
-using DevExpress.Mvvm.POCO;
 
 namespace Fenvalix.MainApp
 {

@@ -3,7 +3,6 @@ using System;
 using System.Windows;
 using DevExpress.Xpf.Editors;
 using DevExpress.Xpf.Editors.Settings;
-using DevExpress.Xpf.Editors.Helpers;
 using System.Security.Policy;
 
 namespace Fenvalix.MainApp

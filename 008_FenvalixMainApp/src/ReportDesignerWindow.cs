@@ -3,8 +3,6 @@ using Fenvalix.Common.Ioc;
 using Fenvalix.ReportService;
 using DevExpress.Mvvm;
 using DevExpress.Xpf.Reports.UserDesigner;
-using DevExpress.Xpf.Printing.Customization;
-using DevExpress.XtraPrinting.DataNodes;
 using DevExpress.XtraReports.UI;
 using System;
 using System.Collections.Generic;

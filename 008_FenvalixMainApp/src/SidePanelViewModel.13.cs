@@ -1,6 +1,5 @@
 using Fenvalix.Common;
 using Fenvalix.DataService;
-using DevExpress.Mvvm.POCO;
 
 namespace Fenvalix.MainApp
 {

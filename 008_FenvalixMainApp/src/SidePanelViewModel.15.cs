@@ -6,7 +6,6 @@ using DevExpress.Mvvm;
 using Fenvalix.Common;
 using Fenvalix.Models;
 using DevExpress.Mvvm.UI;
-using DevExpress.XtraPrinting.Native;
 using System.Collections;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;

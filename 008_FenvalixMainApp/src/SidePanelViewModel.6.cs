@@ -11,7 +11,6 @@ using DevExpress.Mvvm;
 using DevExpress.Xpf.Bars;
 using DevExpress.Xpf.Editors;
 using DevExpress.Xpf.Printing;
-using DevExpress.Xpf.Printing.Native;
 using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;

@@ -2,7 +2,6 @@ using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.ReportService;
 using DevExpress.Mvvm;
-using DevExpress.Mvvm.DataAnnotations;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

@@ -9,7 +9,6 @@ using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using DevExpress.Mvvm;
 using DevExpress.Mvvm.Xpf;
-using DevExpress.Mvvm.DataAnnotations;
 using DevExpress.Xpf.Grid;
 using Fenvalix.Models;
 using System.Collections.Generic;

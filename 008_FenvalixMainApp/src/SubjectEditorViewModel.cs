@@ -14,7 +14,6 @@ using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using DevExpress.Data.Filtering;
 using DevExpress.Mvvm;
-using DevExpress.Data.Filtering.Exceptions;
 using DevExpress.Mvvm.Native;
 using DevExpress.Mvvm.UI;
 using DevExpress.Xpf.Grid;

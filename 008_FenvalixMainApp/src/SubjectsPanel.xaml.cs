@@ -1,5 +1,4 @@
 using Fenvalix.DataService.Wrappers;
-using DevExpress.Xpo;
 using System.Collections.ObjectModel;
 using System.Windows;
 using System.Windows.Controls;
@@ -8,15 +7,11 @@ using System.Windows.Threading;
 using System.Diagnostics.CodeAnalysis;
 using Fenvalix.Common;
 using DevExpress.Mvvm;
-using DevExpress.XtraSpellChecker;
 using Colors = System.Windows.Media.Colors;
 using Brushes = System.Windows.Media.Brushes;
 using Fenvalix.DataService;
-using DevExpress.Xpo.DB.Exceptions;
 using Microsoft.Win32;
-using DevExpress.Data.Helpers;
 using System.Linq.Expressions;
-using DevExpress.Data.Linq.Helpers;
 using DevExpress.Xpf.Grid;
 
 namespace Fenvalix.MainApp

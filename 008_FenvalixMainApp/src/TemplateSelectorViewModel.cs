@@ -2,7 +2,6 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
 using Fenvalix.Common;
-using DevExpress.Data.Linq.Helpers;
 using Fenvalix.DataService;
 
 namespace Fenvalix.MainApp

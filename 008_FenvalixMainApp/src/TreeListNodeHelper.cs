@@ -1,5 +1,4 @@
 using DevExpress.Xpf.Grid;
-using DevExpress.Xpf.Grid.Native;
 
 namespace Fenvalix.MainApp
 {

@@ -14,7 +14,6 @@ using Fenvalix.DataService;
 using Fenvalix.Common;
 using DevExpress.Xpf.Dialogs;
 using Fenvalix.DataAccess;
-using DevExpress.Xpf.WindowsUI;
 using WindowsInput.Native;
 using System.Windows.Input;
 namespace Fenvalix.MainApp

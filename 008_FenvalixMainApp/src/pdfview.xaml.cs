@@ -2,8 +2,6 @@ using System.Windows;
 using System.Windows.Controls;
 using Fenvalix.Common;
 using DevExpress.Mvvm;
-using DevExpress.Mvvm.DataAnnotations;
-using DevExpress.Mvvm.POCO;
 using DevExpress.Xpf.DocumentViewer;
 using DevExpress.Xpf.PdfViewer;
 

@@ -201,6 +201,7 @@ namespace DevExpress.Spreadsheet
         public static implicit operator CellValue(double v) => new CellValue(v);
         public static implicit operator CellValue(DateTime v) => new CellValue(v);
         public static implicit operator CellValue(bool v) => new CellValue(v);
+        public string TextValue => value as string;
         public override string ToString() => value?.ToString() ?? "";
     }
     public class SpreadsheetFont { public double Size { get; set; } public string Name { get; set; } public bool Bold { get; set; } public bool Italic { get; set; } public Color Color { get; set; } public SpreadsheetFontStyle FontStyle { get; set; } }

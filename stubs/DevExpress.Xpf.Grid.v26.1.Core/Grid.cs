@@ -35,7 +35,11 @@ namespace DevExpress.Xpf.Grid
         public bool InRowCell => InRow && Column != null;
     }
 
-    public class TableViewHitInfo : GridViewHitInfoBase { }
+    public class TableViewHitInfo : GridViewHitInfoBase
+    {
+        public bool InBandPanel { get; set; }
+        public GridControlBand Band { get; set; }
+    }
     public class CardViewHitInfo : GridViewHitInfoBase { }
     public class TreeListViewHitInfo : GridViewHitInfoBase { }
 
@@ -151,6 +155,7 @@ namespace DevExpress.Xpf.Grid
     public class DataViewBase : Control
     {
         public int FocusedRowHandle { get; set; }
+        public bool ShowGroupPanel { get; set; } = true;
         public void ScrollIntoView(int rowHandle) { }
         public System.Collections.Generic.IList<GridColumn> VisibleColumns { get; } = new System.Collections.Generic.List<GridColumn>();
         public bool AllowEditing { get; set; } = true;
@@ -171,10 +176,7 @@ namespace DevExpress.Xpf.Grid
         public event EventHandler<CompleteRecordDragDropEventArgs> CompleteRecordDragDrop;
     }
 
-    public class GridViewBase : DataViewBase
-    {
-        public bool ShowGroupPanel { get; set; } = true;
-    }
+    public class GridViewBase : DataViewBase { }
 
     public class TableView : GridViewBase
     {
@@ -191,6 +193,7 @@ namespace DevExpress.Xpf.Grid
         public void ShowEditor() { }
         public void MoveFocusedRow(int visibleIndex) => FocusedRowHandle = visibleIndex;
         public TableViewHitInfo CalcHitInfo(DependencyObject d) => new TableViewHitInfo();
+        public TableViewHitInfo CalcHitInfo(Point point) => new TableViewHitInfo();
         public bool ShowIndicator { get; set; }
         public bool RetainSelectionOnClickOutsideCheckBoxSelector { get; set; }
         public double CheckBoxSelectorColumnWidth { get; set; }
@@ -245,6 +248,7 @@ namespace DevExpress.Xpf.Grid
         public void UncheckAllNodes() => All().ForEach(n => n.IsChecked = false);
         public void SelectCell(int rowHandle, GridColumn column) { }
         public void PostEditor() { }
+        public void ScrollIntoView(TreeListNode node) { }
         public void ExportToXlsx(string filePath, XtraPrinting.XlsxExportOptions options) => throw new NotSupportedException("Export is not available in this build");
         public IChildNodesSelector ChildNodesSelector { get; set; }
         public TreeListNodeCollection Nodes { get; } = new TreeListNodeCollection();
@@ -334,7 +338,6 @@ namespace DevExpress.Xpf.Grid
 
     public class GridControl : DataControlBase
     {
-        public new GridViewBase View { get => (GridViewBase)base.View; set => base.View = value; }
         public ObservableCollection<GridControlBand> Bands { get; } = new ObservableCollection<GridControlBand>();
     }
 

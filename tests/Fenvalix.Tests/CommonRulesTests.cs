@@ -74,6 +74,10 @@ namespace Fenvalix.Tests
             Assert.Equal(2, ioc.GetAllCreatedInstances<GreetingViewModel>().Count());
             ioc.Unregister(keyed);
             Assert.NotSame(keyed, ioc.GetInstance<GreetingViewModel>("KeyDocument"));
+            keyed = ioc.GetInstance<GreetingViewModel>("KeyDocument");
+            ioc.Unregister<GreetingViewModel>("KeyDocument");
+            Assert.NotSame(keyed, ioc.GetInstance<GreetingViewModel>("KeyDocument"));
+            Assert.Same(vm, ioc.GetInstance<GreetingViewModel>());
 
             // Unregistering the type leaves nothing to resolve until it is registered again.
             ioc.Unregister<GreetingViewModel>();

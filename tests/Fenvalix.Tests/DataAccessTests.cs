@@ -158,7 +158,7 @@ namespace Fenvalix.Tests
                           "INSERT INTO TEMPLATE (TEMPLATECODE, SHORTLABEL, TEMPLATEGROUPCODE) VALUES (200, 'Census', 100), (201, 'Map', 101), (202, 'Analysis', 102);" +
                           "INSERT INTO REPOSITORY (REPOSITORYID, REPOSITORYNAME) VALUES (1, 'Archive');" +
                           "INSERT INTO SOURCE (SOURCEID, SOURCETITLE, REPOSITORYID) VALUES (1, 'Parish book', 1), (2, 'Copy', 1);" +
-                          "INSERT INTO DOCUMENT (DOCUMENTID, TEMPLATECODE, SOURCEID, YEAR, DESCRIPTION) VALUES (10, 200, 1, '1890', ''), (11, 201, 1, '1901', ''), (12, 202, 2, '1911', '');");
+                          "INSERT INTO DOCUMENT (DOCUMENTID, TEMPLATECODE, SOURCEID, YEAR, MONTH, DESCRIPTION) VALUES (10, 200, 1, '1890', 3, ''), (11, 201, 1, '1901', NULL, ''), (12, 202, 2, '1911', NULL, '');");
         }
 
         public void Dispose()
@@ -178,6 +178,7 @@ namespace Fenvalix.Tests
             DocListItemModel doc = da.GetDocumentsList(0, 200).Single();
             Assert.Equal("Parish book", doc.SourceTitle);
             Assert.Equal("Archive", doc.RepositoryName);
+            Assert.Equal("Mar", doc.MonthName);
         }
 
         [Fact]

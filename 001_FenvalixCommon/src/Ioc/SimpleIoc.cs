@@ -89,6 +89,19 @@ namespace Fenvalix.Common.Ioc
             }
         }
 
+        /// <summary>
+        /// Forgets the instance created under key; the registration stays.
+        /// </summary>
+        public void Unregister<TClass>(string key) where TClass : class
+        {
+            lock (_syncLock)
+            {
+                Dictionary<string, object> instances;
+                if (_instancesRegistry.TryGetValue(typeof(TClass), out instances))
+                    instances.Remove(string.IsNullOrEmpty(key) ? _defaultKey : key);
+            }
+        }
+
         public IEnumerable<TService> GetAllCreatedInstances<TService>()
         {
             lock (_syncLock)

@@ -2,7 +2,6 @@ using Fenvalix.Common;
 using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using DevExpress.Mvvm;
-using DevExpress.Mvvm.POCO;
 using System;
 using System.Collections.ObjectModel;
 using System.Windows;

@@ -9,7 +9,6 @@ using System.Windows.Media;
 using DevExpress.Mvvm;
 using DevExpress.Mvvm.Xpf;
 using System.Linq;
-using DevExpress.Mvvm.DataAnnotations;
 using Fenvalix.Common;
 using Fenvalix.Models;
 

@@ -3,10 +3,7 @@ using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using DevExpress.Mvvm;
-using DevExpress.Xpf.Grid.ConditionalFormattingDialog;
-using DevExpress.Mvvm.POCO;
 using DevExpress.Mvvm.UI.Interactivity;
-using DevExpress.Xpf.PivotGrid.Native;
 using DevExpress.Xpf.RichEdit;
 using System;
 using System.Windows.Threading;
@@ -16,16 +13,9 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Forms;
 using SelectionMode = System.Windows.Controls.SelectionMode;
-using DevExpress.Xpf.DataPresentation.Native;
 using System.Windows.Input;
 using DevExpress.Xpf.Grid;
-using DevExpress.Xpf.Grid.LookUp;
-using DevExpress.XtraRichEdit.Internal;
 using System.Windows.Controls;
-using DevExpress.Xpf.Editors.Helpers;
-using DevExpress.XtraPrinting.Export;
-using DevExpress.Xpf.Grid.Native;
-using DevExpress.Xpf.Core.ConditionalFormatting;
 namespace Fenvalix.MainApp.TemplateEditor {
     /// <summary>
     /// View model for one grid page of the template editor. It keeps the band header tree (Bands),

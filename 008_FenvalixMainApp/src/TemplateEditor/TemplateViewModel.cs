@@ -8,7 +8,6 @@ using System.IO;
 using System.Linq;
 using DevExpress.Mvvm;
 using DevExpress.Mvvm.Native;
-using DevExpress.Mvvm.POCO;
 using DevExpress.Mvvm.UI;
 using DevExpress.XtraReports.UI;
 using DevExpress.Xpf.Gantt;
@@ -23,7 +22,6 @@ using Fenvalix.Common;
 using DevExpress.Xpf.Dialogs;
 using System.IO.Compression;
 using Fenvalix.ReportService;
-using DevExpress.Xpf.ReportDesigner;
 using DevExpress.Xpf.Printing;
 
 namespace Fenvalix.MainApp.TemplateEditor
