@@ -717,7 +717,7 @@ namespace Fenvalix.DataService
                 foreach (BaseListItemModel model in daccess.GetDrillDownEventsByDocument(document))
                 {
                     model.AnalysisDataSourceType = document.AnalysisDataSourceType;
-                    model.COLUMN0 = model.COLUMN0 + daccess.GetPrincipalSubjectsForEvent(model);
+                    model.COLUMN0 = model.COLUMN0 + daccess.GetPrincipalSubjectsForEvent(model, false, 0);
                     model.CHILDCOUNT = daccess.GetCountEventSubjects(model);
                     model.ModelType = (long)EListModelType.analysisEvent;
                     list.Add(model);

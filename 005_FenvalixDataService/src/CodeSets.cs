@@ -243,4 +243,436 @@ namespace Fenvalix.DataService
         public const long INFORMATION_URL = Constants.DOC_URL;
         public const long FENVALIX_TYPE_BOOK_GROUP_ID = Constants.SOURCE_TEMPLATE_BOOK;
     }
+
+    // The info types below are read by GetDetailStringValue at the DocContentDir index kept for
+    // the same info type, so each stands for the InfoType member that fills that index.
+    public static class ECauseOfDeath
+    {
+        public const long Contributing_Cause = InfoType.ContribCauseDeath;
+        public const long Primary_Cause = InfoType.CauseOfDeath;
+    }
+
+    public static class EDocumentDetailContentType
+    {
+        public const long EvdPersonRemarks = InfoType.Remarks;
+        public const long ImmigrationYear = InfoType.ImmigrationYear;
+        public const long IndividualRole = InfoType.CensusRole;
+        public const long Industry = InfoType.Industry;
+        public const long NaturalizationStatus = InfoType.Naturalization;
+        public const long NaturalizationYear = InfoType.NaturalizationYear;
+        public const long Occupation = InfoType.Occupation;
+        public const long Address = InfoType.BurialAddress;
+        public const long PersonRemarks = InfoType.Remarks;
+        public const long PlaceName = InfoType.LocationName;
+        public const long Relationship = InfoType.CensusRelation;
+    }
+
+    public static class EINFOTYPES
+    {
+        // Passed as the role code of BuildDocSubjPlaceSummary, which picks the place list by role.
+        public const long BirthPlaceGeneral = Constants.ROLECODE_BIRTHPLACE;
+        public const long DeathPlaceGeneral = Constants.ROLECODE_DEATHPLACE;
+        public const long FuneralPlaceGeneral = Constants.ROLECODE_FUNERALPLACE;
+        public const long Residence = Constants.ROLECODE_RESIDENCE;
+        public const long AgeAtDeath = InfoType.AgeAtDeath;
+        public const long BirthDate = InfoType.BirthDateFull;
+        public const long BirthDay = InfoType.BirthDate;
+        public const long BirthMonth = InfoType.Birth_Month;
+        public const long BirthYear = InfoType.Birth_Year;
+        public const long BurialDate = InfoType.BurialDate;
+        public const long BurialPlaceName = InfoType.BurialLocation;
+        public const long CauseOfDeath = InfoType.CauseOfDeath;
+        public const long ContribCauseDeath = InfoType.ContribCauseDeath;
+        public const long DeathDate = InfoType.DeathDate;
+        public const long DeathDay = InfoType.DeathDay;
+        public const long DeathMonth = InfoType.DeathMonth;
+        public const long DeathPlaceName = InfoType.DeathNameLocation;
+        public const long DeathYear = InfoType.DeathYear;
+        public const long FuneralDate = InfoType.FuneralDate;
+        public const long FuneralPlaceName = InfoType.FuneralLocation;
+    }
+
+    public static class ETemplateCommonInfoType
+    {
+        public const long ARRIVAL_PT = InfoType.ArrivalPort;
+        public const long DEPARTURE_PT = InfoType.DeparturePort;
+        public const long SCHOOL_NAME = InfoType.SchoolName;
+        public const long SHIPNAME = InfoType.ShipName;
+    }
+
+    public static class ETemplateDetailType
+    {
+        public const long CourtName = InfoType.CourtName;
+        public const long DeathDate = InfoType.DeathDate;
+        public const long DiedOnVoyage = InfoType.DiedOnVoyageYN;
+        public const long DischargeDate = InfoType.DischargeDate;
+        public const long EnlistmentDate = InfoType.EnlistmentDate;
+        public const long MilitarySvcBranch = InfoType.MilitarySvcBranch;
+        public const long OptionValue = InfoType.MilitaryMeansOfEntry;
+        public const long WhichWar = InfoType.WhichWar;
+        public const long YesNoValue = InfoType.Veteran;
+    }
+
+    public static class ETemplateGroupType
+    {
+        public const long USBLM = InfoType.PropertyDesc;
+        public const long USHomestead = InfoType.PropertyDesc;
+        public const long USPatentRights = InfoType.PropertyDesc;
+    }
+
+    public static class PERSONDETAILREFLOOKUP
+    {
+        public const long PREFIXDETAILINFOTYPE = InfoType.TitleActual;
+        public const long SUFFIXDETAILINFOTYPE = InfoType.SuffixActual;
+    }
+
+    public static class PERSONDETAILREFVIEW
+    {
+        public const long GENDER_RECORD = InfoType.Sex;
+        public const long AGEATNEXTBIRTHDAY = InfoType.AgeNxt;
+        public const long AGEROUNDEDDOWN = InfoType.Age5;
+        public const long AGE_RECORD = InfoType.Age;
+        public const long COLUMNNUM_RECORD = InfoType.Column;
+        public const long DIR_AGEMONTHS = InfoType.AgeMonths;
+        public const long DIR_AGEYEARS = InfoType.AgeYears;
+        public const long GIVEN_RECORD = InfoType.GivenActual;
+        public const long LINENUM_RECORD = InfoType.Line;
+        public const long MARITALSTATUS_RECORD = InfoType.MaritalStatus;
+        public const long RECORDPAGE_RECORD = InfoType.Page;
+        public const long SURNAME_RECORD = InfoType.SurnameActual;
+    }
+
+    public static class PHYSDESCTYPECODE
+    {
+        public const long APPAREL = InfoType.PhysDescGeneral;
+        public const long COMPLEXION = InfoType.PhysDescComplex;
+        public const long EYES = InfoType.PhysDescEye;
+        public const long HAIR = InfoType.PhysDescHair;
+        public const long HEIGHT = InfoType.PhysDescHeight;
+        public const long HEIGHTFT = InfoType.PhysDescHgtFt;
+        public const long HEIGHTINCH = InfoType.PhysDescHgtIn;
+        public const long MARKS = InfoType.PhysDescMarks;
+        public const long WEIGHT = InfoType.PhysDescWeight;
+    }
+
+    public static class PLACESINFOTYPES
+    {
+        public const long HOUSENUM = InfoType.HouseNumber;
+        public const long STREET = InfoType.Street;
+    }
+
+    public static class RELIGIONINFOTYPES
+    {
+        public const long CHURCHNAME = InfoType.ChurchName;
+        public const long RELIGION = InfoType.Religion;
+    }
+
+    public static class SSDETAILSINFOTYPES
+    {
+        public const long SSN = InfoType.SSN;
+    }
+
+    /// <summary>Template groups of the document tables a subject's documents are read from (as DataContentLib.17 reads them).</summary>
+    public static class EDocTableType
+    {
+        public const long Generic = Constants.GENERIC_GROUP;
+        public const long Census = Constants.ALL_CENSUSES;
+        public const long Civil = Constants.CIVIL_RECORDS_GROUP;
+        public const long Religious = Constants.RELIGIOUS_RECS_GROUP;
+        public const long Directory = Constants.DIRECTORIES_GROUP;
+        public const long LandRecord = Constants.LAND_PROP_GROUP;
+        public const long News = Constants.NEWSPAPERS_GROUP;
+        public const long Communication = Constants.CORRESPONDENCE_GROUP;
+        public const long Business = Constants.BUSINESS_RECS_GROUP;
+        public const long Historical = Constants.HISTORICAL_RECS_GROUP;
+        public const long Image = Constants.IMAGES_GROUP;
+    }
+
+    /// <summary>Column set codes of a subject's lists (GetCustomColumns; tasks use PLANNING_TASKS_LIST the same way).</summary>
+    public static class ECustomColTableMapping
+    {
+        public const long CustomCensus = Constants.SUBJECT_CENSUSES_LIST;
+        public const long CustomDirectory = Constants.SUBJECT_DIRECTORIES_LIST;
+        public const long CustomCivil = Constants.SUBJECT_CIVIL_LIST;
+        public const long CustomGeneric = Constants.SUBJECT_GENERIC_LIST;
+        public const long CustomCommunication = Constants.SUBJECT_COMMUNICATIONS_LIST;
+        public const long CustomReligious = Constants.SUBJECT_RELIGIOUS_LIST;
+        public const long CustomLandRecords = Constants.SUBJECT_LAND_LIST;
+        public const long CustomNews = Constants.SUBJECT_NEWS_LIST;
+        public const long CustomBusiness = Constants.SUBJECT_BUSINESS_LIST;
+        public const long CustomHistorical = Constants.SUBJECT_HISTORICAL_LIST;
+        public const long CustomImage = Constants.SUBJECT_IMAGES_LIST;
+        public const long CustomEvent = Constants.SUBJECT_EVENTS_LIST;
+        public const long CustomFamily = Constants.SUBJECT_FAMILY_LIST;
+        public const long CustomGroup = Constants.SUBJECT_GROUPS_LIST;
+        public const long CustomResearchPlan = Constants.SUBJECT_TASKS_LIST;
+        public const long CustomLinkedFile = Constants.SUBJECT_LINKS_LIST;
+        public const long CustomOtherIndividual = Constants.SUBJECT_P_OTHER_LIST;
+        public const long CustomOtherBusinessHousehold = Constants.SUBJECT_BUS_OTHER_LIST;
+        public const long CustomOtherHouse = Constants.SUBJECT_BLDG_OTHER_LIST;
+    }
+
+    /// <summary>Role codes that pick a place list in BuildDocSubjPlaceSummary (the lists DocContentDir fills by role).</summary>
+    public static class EDocumentAssertionType
+    {
+        public const long Born = Constants.ROLECODE_BIRTHPLACE;
+        public const long Buried = Constants.ROLECODE_BURIALPLACE;
+        public const long Died = Constants.ROLECODE_DEATHPLACE;
+        public const long FuneralOf = Constants.ROLECODE_FUNERALPLACE;
+        public const long Married = Constants.ROLECODE_MARRIAGEPLACE;
+        public const long Father = Constants.ROLECODE_FATHERRESIDENCE;
+        public const long Mother = Constants.ROLECODE_MOTHERRESIDENCE;
+        public const long Original_Address = Constants.ROLECODE_PREVRESIDENCE;
+        public const long Resident_of = Constants.ROLECODE_RESIDENCE;
+        public const long Resided_in = Constants.ROLECODE_1935RESIDENCE;
+    }
+
+    /// <summary>Standard event types and roles the document-to-event builders use (EventService.11).</summary>
+    public static class Data
+    {
+        public static class ETypesOfStandardEvent
+        {
+            public const long Birth = Constants.BIRTH_EVENTTYPE;
+            public const long Death = Constants.DEATH_EVENTTYPE;
+            public const long Burial = Constants.BURIAL_EVENTTYPE;
+            public const long Funeral = Constants.FUNERAL_EVENTTYPE;
+            public const long Will = Constants.WILL_EVENTTYPE;
+        }
+        public static class ERoles
+        {
+            public const long Deceased = Constants.ROLECODE_DECEASED;
+            public const long Testator = Constants.ROLECODE_TESTATOR;
+        }
+        public static class EKnownTemplates
+        {
+            public const long VitalRecord_Birth = Constants.DOC_BIRTH_TEMPLATECODE;
+            public const long VitalRecord_Death = Constants.DOC_DEATH_TEMPLATECODE;
+        }
+    }
+
+    public static class ERoles
+    {
+        public const long Principal = Constants.ROLECODE_PRINCIPAL;
+    }
+
+    public static class EEventRole
+    {
+        public const long Principal = Constants.ROLECODE_PRINCIPAL;
+        public const long Deceased = Constants.ROLECODE_DECEASED;
+    }
+
+    public static class Special_ContentValues
+    {
+        public const long Role_Principal = Constants.ROLECODE_PRINCIPAL;
+    }
+
+    public static class EEventType
+    {
+        public const long Travel = Constants.TRAVEL_EVENTTYPE;
+        public const long DiedDate = Constants.DEATH_EVENTTYPE;
+        public const long Naturalization = Constants.NATURALIZATION_EVENTTYPE;
+        public const long Immigration = Constants.IMMIGRATION_EVENTTYPE;
+        public const long MilitaryService = Constants.MILITARY_SERVICE_EVENTTYPE;
+    }
+
+    public static class EMasterEventType
+    {
+        public const long BirthEvents = Constants.BIRTH_EVENTTYPE;
+        public const long MarriageEvents = Constants.MARRIAGE_EVENTTYPE;
+        public const long DeathEvents = Constants.DEATH_EVENTTYPE;
+    }
+
+    /// <summary>Info types read with GetCommonStringForInfoType / GetDetailStringForInfoType (EventService.9).</summary>
+    public static class EInformationType
+    {
+        public const long CensusEnumDistrict = Constants.SUBJ_DOC_ENUMDISTR_INFOTYPECODE;
+        public const long VesselName = Constants.DOC_SHIP_NAME_INFOTYPECODE;
+        public const long LotNumber = Constants.SUBJ_DOC_LOTNO_INFOTYPECODE;
+        public const long IdionlineMemorialId = Constants.SUBJ_DOC_ONLINE_GRAVEID_INFOTYPECODE;
+        public const long RangeNumber = Constants.SUBJ_DOC_RANGENO_INFOTYPECODE;
+        public const long TownshipNumber = Constants.SUBJ_DOC_TOWNSHIPNO_INFOTYPECODE;
+        public const long SectionNumber = Constants.SUBJ_DOC_SECTIONNO_INFOTYPECODE;
+        public const long DwellingNumber = Constants.SUBJ_DOC_DWELLINGNUM_INFOTYPECODE;
+        public const long FamilyNumber = Constants.SUBJ_DOC_FAMILYNO_INFOTYPECODE;
+        public const long PetitionNo = Constants.SUBJ_DOC_PETITIONNUM_INFOTYPECODE;
+        public const long FolioNumber = Constants.SUBJ_DOC_UKFOLIO_INFOTYPECODE;
+        public const long ScheduleNumber = Constants.SUBJ_DOC_SCHEDULE_NO_INFOTYPECODE;
+        public const long Sex = Constants.SUBJ_DOC_SEX_INFOTYPECODE;
+    }
+
+    /// <summary>Subject type compared with SUBJECT.SUBJECTTYPE (EventService.11).</summary>
+    public static class ETARGETTYPES
+    {
+        public const long Person = (long)ESubjectType.Person;
+    }
+
+    public static class OCCUPATIONTYPECODE
+    {
+        public const long PRINCIPAL = Constants.ROLECODE_PRINCIPAL;
+    }
+
+    /// <summary>Event types the document-to-event builders of EventService.13 make.</summary>
+    public static class TARGETTYPES
+    {
+        public const long CIVILOCCUPATION = Constants.OCCUPATION_EVENTTYPE;
+        public const long EMPLOYMENT = Constants.EMPLOYMENT_EVENTTYPE;
+        public const long PHYSDESCRIPTION = Constants.PHYSICAL_DESCRIPTION_EVENTTYPE;
+        public const long SSSCARD = Constants.SSDI_EVENTTYPE;
+        public const long RELIGION = Constants.RELIGION_EVENTTYPE;
+        public const long RESIDENCE = Constants.RESIDENCE_EVENTTYPE;
+    }
+
+    public static class PLACETYPE
+    {
+        public const long RESIDENCE = Constants.ROLECODE_RESIDENCE;   // a role code of BuildDocSubjPlaceSummary
+    }
+
+    public static class WILLPLACEINFOTYPES
+    {
+        public const long RESSTREET = Constants.SUBJ_DOC_STREET_INFOTYPECODE;
+    }
+
+    /// <summary>
+    /// ExportTypeCode of the rows of an event tree (the numbers EventService.4 builds them with).
+    /// Rows of the calculated and AKA detail kinds are not built yet; they have values of their own.
+    /// </summary>
+    public enum ExportColumnTypes
+    {
+        SubjectRole = 11,
+        DetailDate = 101,
+        DetailPlaceSummary = 102,
+        DetailPlaceDetail = 103,
+        DetailDescription = 104,
+        AkaNoteSet = 210,
+        SubjectPrincipal = 211,
+        DetailRemarks = 212,
+        SubjectCause = 213,
+        SubjectAge = 214,
+        DetailSrcDetail = 220,
+        DetailSourceNotes = 221,
+        DetailFileRef = 222,
+        DetailRationale = 230,
+        DetailInfoRating = 231,
+        DetailEvidenceAssessment = 232,
+        DetailInformant = 233,
+        PrimarySex = 240,
+        SubjectSex = 241,
+        PrimaryBirthDate = 242,
+        PrimaryBirthPlace = 243,
+        PrimaryBirthLocation = 244,
+        AkaNote = 905,
+        AkaNameLocation = 906,
+        AkaNameClassification = 907,
+        AkaNoteDate = 908,
+        AkaNoteEvidenceAssessment = 909,
+    }
+
+    /// <summary>ExportTypeCode of the rows of a person export tree (the numbers PeopleService builds them with).</summary>
+    public static class ETreeGridExportItemType
+    {
+        public const int SEX = 12;
+        public const int BIRTHYEAR = 13;
+        public const int BIRTHLOC = 14;
+        public const int DEATHYEAR = 15;
+        public const int DEATHLOC = 16;
+        public const int USERID = 17;
+        public const int AFN = 18;
+        public const int FSID = 19;
+        public const int ALTERNATEID = 20;
+        public const int UF1 = 21;
+        public const int UF2 = 22;
+        public const int CANADASCENSUS = 23;   // no row is built with it; a value of its own
+        public const int PREFIX = 901;
+        public const int GIVEN = 902;
+        public const int SURNAME = 903;
+        public const int SUFFIX = 904;
+        public const int NICKNAME = 906;
+        public const int MEDIA = 950;
+    }
+
+    /// <summary>RootsMagic file versions (cRMDataAccess; a file of unknown version counts as 7).</summary>
+    public enum ERMVersion
+    {
+        RM7 = 7,
+        RM8 = 8,
+    }
+
+    /// <summary>RootsMagic's Sex column (an empty one reads as 2, unknown).</summary>
+    public enum ERMSex
+    {
+        Male = 0,
+        Female = 1,
+    }
+
+    /// <summary>AdvancedExport: which field the alternate person id goes to (1 RefNo, 2 AFN, 3 FSID; cLegacyDataAccess.6).</summary>
+    public enum EFenvalixAdvExport
+    {
+        RecnumIsAFN = 1,
+        RecnumIsAncFile = 2,
+        RecnumIsFamSearch = 3,
+    }
+
+    /// <summary>Place part types of a subject's ADM0-ADM5 slots (the codes DataContentLib.40 saves them under).</summary>
+    public static class EPlacePartField
+    {
+        public const long Country = Constants.PLACE_INFOTYPE_COUNTRY;
+        public const long State = Constants.PLACE_INFOTYPE_1STADMIN;
+        public const long County = Constants.PLACE_INFOTYPE_2NDADMIN;
+        public const long Parish = Constants.PLACE_INFOTYPE_PARISH;
+        public const long Township = Constants.PLACE_INFOTYPE_TOWNSHIP;
+        public const long City = Constants.PLACE_INFOTYPE_LOCALITY;   // the ADM5 slot
+    }
+
+    /// <summary>Place part types of a repository's address (as DataContentLib.30 saves them).</summary>
+    public static class ESystemPlacePart
+    {
+        public const long City = Constants.PLACE_INFOTYPE_CITY;
+        public const long State = Constants.PLACE_INFOTYPE_1STADMIN;
+        public const long Country = Constants.PLACE_INFOTYPE_COUNTRY;
+    }
+
+    /// <summary>Name lookup table numbers of XferInName (NAME1LOOKUP ... NAME4LOOKUP, as NAMEID1 ... NAMEID4 use them).</summary>
+    public enum ESubjectNameType
+    {
+        Surname = 1,
+        Given = 2,
+        Prefix = 3,
+        Suffix = 4,
+    }
+
+    /// <summary>Info types of the detail fields SaveDocSubjectContent treats apart (DataContentLib.22).</summary>
+    public static class TemplateLibStatic
+    {
+        public const long ATSLINEINFOTYPECODE = Constants.SUBJ_DOC_LINE_INFOTYPECODE;
+        public const long ATSPAGEINFOTYPECODE = Constants.SUBJ_DOC_PAGE_INFOTYPECODE;
+        public const long DOCCOLPGEINFOTYPECODE = Constants.SUBJ_DOC_COLUMN_INFOTYPECODE;
+        public const long NAMEUNIQUEInfoTypeCode = Constants.SUBJ_DOC_PRINCIPAL_INFOTYPECODE;
+        public const long ROLEINFOTYPECODE = Constants.SUBJ_DOC_ROLE_INFOTYPECODE;
+        public const long PERSONANCESTRALINFOTYPECODE = Constants.SUBJ_DOC_RELATION_INFOTYPECODE;
+        public const long BIRTHDATEInfoTypeCode = Constants.SUBJ_DOC_BIRTHDATE_INFOTYPECODE;
+        public const long DEATHDATEInfoTypeCode = Constants.SUBJ_DOC_DEATHDATE_INFOTYPECODE;
+        public const long EVENTDATEInfoTypeCode = Constants.DOC_EVENT_DATE_INFOTYPECODE;
+    }
+
+    /// <summary>Name info types of a document's detail fields (DataContentLib.7).</summary>
+    public static class EDocumentInfoType
+    {
+        public const long FullName = Constants.SUBJ_DOC_FULLNAME_INFOTYPECODE;
+        public const long FirstName = Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE;
+        public const long LastName = Constants.SUBJ_DOC_SURNAME_INFOTYPECODE;
+        public const long Prefix = Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE;
+        public const long Suffix = Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE;
+        public const long Sex = Constants.SUBJ_DOC_SEX_INFOTYPECODE;
+    }
+
+    public static class EInfoEntityType
+    {
+        public const long Person = (long)ESubjectType.Person;   // compared with SUBJECTTYPE
+    }
+
+    public static class ETemplateInfoType
+    {
+        public const long EmigrationPortDestn = Constants.ROLECODE_DESTINATION;   // a role code of BuildDocSubjPlaceSummary
+        public const long EmigrationLastResidence = Constants.SUBJ_DOC_LAST_RESIDENCE_INFOTYPECODE;
+    }
 }

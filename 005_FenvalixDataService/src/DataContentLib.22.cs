@@ -350,7 +350,7 @@ namespace Fenvalix.DataService
                         // The role text is saved or found by SaveRole, and its id becomes the
                         // item's value.
                         if (!string.IsNullOrEmpty(fieldValue))
-                            lookupId = SaveRole(fieldValue, contentItem.INFOTYPECODE);
+                            lookupId = SaveRole(fieldValue, contentItem.INFOTYPECODE, false);
 
                         if (lookupId != null)
                         {

@@ -17,7 +17,7 @@ namespace Fenvalix.DataService
             if (subjDocModelVM != null && subjDocModelVM.Subject != null && detailRec != null)
             {
                 subjDocModelVM.Subject.ALTERNATEID = ObjectToText(detailRec["ALTERNATEID"], EInfoValueType.String);
-                subjDocModelVM.Subject.NAME = ObjectToText(detailRec["NAME"], EInfoValueType.String);
+                subjDocModelVM.NAME = ObjectToText(detailRec["NAME"], EInfoValueType.String);
                 subjDocModelVM.ACTUALNAME = ObjectToText(detailRec["ACTUALNAME"], EInfoValueType.String);
                 subjDocModelVM.Subject.Name1 = ObjectToText(detailRec["Name1"], EInfoValueType.String);
                 subjDocModelVM.Subject.Name2 = ObjectToText(detailRec["Name2"], EInfoValueType.String);

@@ -256,7 +256,7 @@ namespace Fenvalix.DataService
             var popup = "";
             // An empty result means no birth event is created. popup is read here but not applied
             // to the event.
-            var DBirthVal = EstBirthFromAge(tAge, tdate, "", out popup);
+            var DBirthVal = EstBirthFromAge(tAge, tdate, "", out popup, false, false);
 
             string placeVal = GetBirthPlaceDetails(docSubj);
 

@@ -574,9 +574,9 @@ namespace Fenvalix.DataService
             Events.Clear();
             foreach (TreeGridRecordVM item in events)
             {
-                // Events are renumbered 1..N in sorted order. renumber: false is passed so each
-                // item gets its number without neighbours being renumbered during the rebuild.
-                SetSequenceNo(item, (long)count, events.Count, renumber: false);
+                // Events are renumbered 1..N in sorted order. isPersonType is false: these are
+                // event rows, so the number is not carried down into their participant rows.
+                SetSequenceNo(item, (long)count, events.Count, false);
                 Events.Add(item);
                 count++;
             }

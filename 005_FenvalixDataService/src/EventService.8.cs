@@ -446,7 +446,7 @@ namespace Fenvalix.DataService
                 return this.FixedResult;
             }
             bool addNew;
-            ATMOverrideView aov = new ATMOverrideView(newATM, existingATM);
+            ATMOverrideView aov = new ATMOverrideView(newATM, existingATM, newATM.AssertType);
             aov.Owner = System.Windows.Application.Current.MainWindow;
             aov.ShowDialog();
             overwrite = aov.Overwrite;

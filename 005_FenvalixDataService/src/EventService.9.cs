@@ -678,7 +678,7 @@ namespace Fenvalix.DataService
             {
                 return null;
             }
-            AssertedTargetModel person = this._dataService.GetNewAssertedTargetModel(evt.DOCUMENTID, false, evt.ItemID);
+            AssertedTargetModel person = this._dataService.GetNewAssertedTargetModel(evt.DOCUMENTID, false, evt.ItemID, evt.AssertType);
             person.TargetTypeCode = evt.TargetTypeCode;
             person.TargetTitle = evt.TargetTitle;
             person.SUBJECT1TYPE = docSubj.Subject.SUBJECTTYPE;

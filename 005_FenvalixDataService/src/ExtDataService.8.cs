@@ -535,7 +535,7 @@ namespace Fenvalix.DataService
 
             // Do the external subject list here because we need to know more about the read than the external
             // data access will know, i.e. which subject types were included in the scope of subjects:
-            GetExtOtherDataAccess().GetDTMGridData(rules.SelectingType, true);
+            GetExtOtherDataAccess().GetDTMGridData(rules.SelectingType, true, false);
             // For sources, repository links can also be filled in, when the rules ask for
             // repositories to be included with sources.
             UpdateExternalLinkModel(rules.SelectingType);

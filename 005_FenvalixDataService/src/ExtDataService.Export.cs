@@ -970,7 +970,7 @@ namespace Fenvalix.DataService
                     Description = $"An error occurred while transferring repository records.",
                     TechInfo = "",
                     exception = ex,
-                    TransferMode = rules.SelectingType
+                    TransferMode = EDataTransferType.Export
                 });
 
                 return null;

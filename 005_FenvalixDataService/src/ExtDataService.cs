@@ -106,7 +106,7 @@ namespace Fenvalix.DataService
                         // throw on the repeated old keys. The structures are therefore reset
                         // first.
                         if (IsDirty)
-                                ResetTransferStructures();
+                                ResetTransferStructures(false, false);
 
                         IsDirty = true;
 

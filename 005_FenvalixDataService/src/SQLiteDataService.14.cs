@@ -603,7 +603,7 @@ namespace Fenvalix.DataService
     public ChangeTrackingCollection<ListItemContentModelVM> GetEventTypeList(int userDefined)
     {
       return new ChangeTrackingCollection<ListItemContentModelVM>(
-         from e in _SQLiteDataAccess.GetEventTypeContentList(userDefined)
+         from e in _SQLiteDataAccess.GetEventTypeContentList(userDefined, 0)
          select new ListItemContentModelVM(e)
       );
     }

@@ -91,9 +91,9 @@ namespace Fenvalix.DataService
             }
             break;
 
-          // Equals passes the text through unchanged, so any % the user typed still acts as a
+          // Exact passes the text through unchanged, so any % the user typed still acts as a
           // wildcard.
-          case EListEditorSearchMode.Equals:
+          case EListEditorSearchMode.Exact:
             break;
         }
         // The second argument selects the name kind. The same 1 to 4 mapping (first, last,

@@ -12,7 +12,7 @@ using EVENTTYPELOOKUP = Fenvalix.DataAccess.EVENTTYPELOOKUP;
 using GROUPTYPELOOKUP = Fenvalix.Models.GROUPTYPELOOKUP;
 using LISTVALUELOOKUP = Fenvalix.DataAccess.LISTVALUELOOKUP;
 using PLACEPART = Fenvalix.DataAccess.PLACEPART;
-using ROLELOOKUP = Fenvalix.Models.ROLELOOKUP;
+using ROLELOOKUP = Fenvalix.DataAccess.ROLELOOKUP;
 
 namespace Fenvalix.DataService
 {
@@ -195,7 +195,7 @@ namespace Fenvalix.DataService
                                 ROLELOOKUP rolelookup = _SQLiteDataAccess.GetRoleByCode(lookupid.GetValueOrDefault());
                                 rolelookup.ROLEDESCRIPTOR = newText;
                                 _SQLiteDataAccess.UpdateRecord(rolelookup);
-                                IList<ListItemContentModel> roles = _SQLiteDataAccess.GetRolesFromText(newText, infotypecode);
+                                IList<ListItemContentModel> roles = _SQLiteDataAccess.GetRolesFromText(newText, infotypecode, false);
                                 if (roles != null && roles.Count() > 1)
                                 {
                                     isReloadNeeded = MergeContentListItems(roles, newText);

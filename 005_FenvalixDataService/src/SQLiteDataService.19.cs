@@ -41,7 +41,7 @@ namespace Fenvalix.DataService
                     {
                         if (primaryFileID == null || primaryFileID <= 0)
                         {
-                            List<SourceListItemModel> tmp = _SQLiteDataAccess.GetSourceListModels().ToList();
+                            List<SourceListItemModel> tmp = _SQLiteDataAccess.GetSourceListModels(null).ToList();
                             // The first row returned is a dummy record and is dropped; the list
                             // must hold at least one row or RemoveAt throws.
                             tmp.RemoveAt(0);
@@ -250,7 +250,7 @@ namespace Fenvalix.DataService
                     {
                         if (primaryLinkfileID == null || primaryLinkfileID <= 0)
                         {
-                            SubjListItems = new ObservableCollection<SubjListItemModel>(_SQLiteDataAccess.GetSubjectListModels());
+                            SubjListItems = new ObservableCollection<SubjListItemModel>(_SQLiteDataAccess.GetSubjectListModels(null));
                         }
                         else
                         {

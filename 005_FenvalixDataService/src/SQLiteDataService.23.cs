@@ -199,12 +199,12 @@ namespace Fenvalix.DataService
         public void InsertSourceDetailURLinALLTemplates(long infoTypeCode, long commonFieldCode = -1, long detailFieldCode = -1, double maxControlHgt = 0)
         {
             IEnumerable<NavTreeModel> templateNavItems = TemplateLib.GetTemplateNavTreeItems(false);
-            TemplateLib.GetInformationType(infoTypeCode);
+            TemplateLib.GetInformationType(infoTypeCode, 0);
             foreach (NavTreeModel tream in templateNavItems)
             {
                 // Makes this template current, so the layout getters, CurrentTemplateCode() and
                 // SaveCurrentTemplate() below all act on it; the order of these calls matters.
-                ResetCurrentTemplate(tream.ItemID);
+                ResetCurrentTemplate(tream.ItemID, 0, true);
                 FieldSetModelVM commonFields = GetCurrentCommonLayout();
                 FieldPagesSetModelVM detailFields = GetCurrentDetailsLayout();
                 int yPos = 0;
@@ -278,11 +278,11 @@ namespace Fenvalix.DataService
         public void InsertUserFieldsinALLTemplates(long infoTypeCode1, long infoTypeCode2, long commonFieldCode = -1)
         {
             IEnumerable<NavTreeModel> templateNavItems = TemplateLib.GetTemplateNavTreeItems(false);
-            TemplateLib.GetInformationType(infoTypeCode1);
-            TemplateLib.GetInformationType(infoTypeCode2);
+            TemplateLib.GetInformationType(infoTypeCode1, 0);
+            TemplateLib.GetInformationType(infoTypeCode2, 0);
             foreach (NavTreeModel tream in templateNavItems)
             {
-                ResetCurrentTemplate(tream.ItemID);
+                ResetCurrentTemplate(tream.ItemID, 0, true);
                 FieldSetModelVM commonFields = GetCurrentCommonLayout();
                 int yPos = -1;
                 int xPos = -1;

@@ -702,7 +702,7 @@ namespace Fenvalix.DataService
                 catch (Exception ex)
                 {
                     this.DataSvc.DialogService().ShowExceptionMessage("The template information is missing from the database for this request.",
-                        "Contact Fenvalix support.  Database may be corrupt.", ex.Message, isError: true);
+                        "Contact Fenvalix support.  Database may be corrupt.", ex.Message, true);
                     result = null;
                 }
             }

@@ -123,7 +123,7 @@ namespace Fenvalix.DataService
             // Get the sourceTemplateVM
             ResetDefaultFieldsDictionary();
             FillFieldsLayouts();
-            TEMPLATE dbFromTemplate = GetTemplate(FromID);
+            TEMPLATE dbFromTemplate = GetTemplate(FromID, 0);
 
             if (dbFromTemplate != null)
             {

@@ -57,7 +57,7 @@ namespace Fenvalix.DataService
                 PLACEFORMATCODE = null,
                 TEMPLATEGROUPCODE = tmplGroupCode,
                 C3DOCTYPE = 0,
-                LANGUAGE = (long)CZ3LANGUAGE.English,
+                LANGUAGE = (long)ELangType.English,
                 ISMULTISUBJTYPE = false,
                 SUBJECTTYPE = (long)SUBJTYPE.SINGLE,
                 BANDHEADERS = new BandHeaderBlock(),

@@ -1994,7 +1994,7 @@ namespace Fenvalix.DataService
                 {
                     return _parentService.GetCurrentFenvalixDataService().BuildFullName(dr[i]["Surname"].ToString(), 
                         dr[i]["Given"].ToString(), dr[i]["Prefix"].ToString(),
-                        dr[i]["Suffix"].ToString());
+                        dr[i]["Suffix"].ToString(), ESubjectType.Person);
                 }
             }
             catch (Exception ex)
@@ -2021,7 +2021,7 @@ namespace Fenvalix.DataService
                         GetNameFromFile(retData.given2, nameType.Name) + " " +
                         GetNameFromFile(retData.given3, nameType.Name)).Trim(),
                         GetNameFromFile(retData.titlepre, nameType.Name),
-                        GetNameFromFile(retData.title, nameType.Name));
+                        GetNameFromFile(retData.title, nameType.Name), ESubjectType.Person);
                 }
             }
             catch (Exception ex)

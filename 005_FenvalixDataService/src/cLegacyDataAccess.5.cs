@@ -690,11 +690,11 @@ namespace Fenvalix.DataService
                         // individual-event type.
                         if (string.Compare(xEvent.EventTypeName, "Birth", false) == 0)
                         {
-                            ididt = (byte)ETypeRef.Birth;
+                            ididt = (byte)IDERTYPE_BIRTH;
                         }
                         else if (string.Compare(xEvent.EventTypeName, "Death", false) == 0)
                         {
-                            ididt = (byte)ETypeRef.Death;
+                            ididt = (byte)IDERTYPE_DEATH;
                         }
                         else if (string.Compare(xEvent.EventTypeName, "Christening", false) == 0
                             || string.Compare(xEvent.EventTypeName, "Baptism", false) == 0)
@@ -706,7 +706,7 @@ namespace Fenvalix.DataService
                                 if (mbLegacyUseBaptism)
                                 {
                                     // Use Legacy Baptism.
-                                    ididt = (byte)ETypeRef.Baptism;
+                                    ididt = (byte)IDERTYPE_BAPTISM;
                                 }
                                 else
                                 {
@@ -727,18 +727,18 @@ namespace Fenvalix.DataService
                                 else
                                 {
                                     // Use Legacy Baptism.
-                                    ididt = (byte)ETypeRef.Baptism;
+                                    ididt = (byte)IDERTYPE_BAPTISM;
                                 }
                             }
                         }
                         else if (string.Compare(xEvent.EventTypeName, "Burial", false) == 0
                             || string.Compare(xEvent.EventTypeName, "Buried", false) == 0)
                         {
-                            ididt = (byte)ETypeRef.Burial;
+                            ididt = (byte)IDERTYPE_BURIAL;
                         }
                         else if (string.Compare(xEvent.EventTypeName, "Marriage", false) == 0)
                         {
-                            ididt = (byte)ETypeRef.Marriage;
+                            ididt = (byte)IDERTYPE_MARRIAGE;
                         }
                         else
                         {
@@ -755,7 +755,7 @@ namespace Fenvalix.DataService
                         {
                             // Marriage events go through ExportMarriage with the event object
                             // itself. Every other type is exported by its index.
-                            if (ididt != (byte)ETypeRef.Marriage)
+                            if (ididt != (byte)IDERTYPE_MARRIAGE)
                             {
                                 Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Exporting Event: {0}", SyncExport.Events[intEventIndex].EventTypeName), TechInfo = string.Format("EIndex: {0}, IDType: {1}, IDET: {2}, IDSR: {3}", intEventIndex, ididt, lngIDET, lngSourceID), TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                                 ExportEvent(SyncExport, intEventIndex, lngIDET, ididt, lngSourceID);

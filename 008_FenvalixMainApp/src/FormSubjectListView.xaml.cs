@@ -1,4 +1,5 @@
 using Fenvalix.Common;
+using Fenvalix.DataService;
 using DevExpress.Mvvm;
 using DevExpress.Xpf.Bars;
 using DevExpress.Xpf.Grid;

@@ -61,7 +61,7 @@ namespace Fenvalix.MainApp
                         // The grid binds columns as "RowData.Row.<key>", so the prefix is stripped
                         // to get the subject's own field key.
                         var keyStr = colLeaving.FieldName.Replace("RowData.Row.", "");
-                        if (ClzDateResources.IsMonth(SelectedSubject[keyStr], out monthIx, out lang))
+                        if (ClzDateResources.IsMonth(SelectedSubject[keyStr], ref monthIx, ref lang))
                         {
                             // A month already stored as a three-letter English abbreviation is
                             // left as it is. A longer English name or any other language is

@@ -1966,7 +1966,7 @@ namespace Fenvalix.MainApp
                 ImageSource = null;
                 ImageStretch = Stretch.Uniform;
 
-                BitmapFrame bFrame = _MediaService.GetBitmapFrame(FilePath, mediaType, desiredHeight, out corrupt);
+                BitmapFrame bFrame = _MediaService.GetBitmapFrame(FilePath, mediaType, desiredHeight, ref corrupt);
                 if (bFrame != null)
                 {
                     // When both sides are under 200 pixels the image is shown at its own size

@@ -38,6 +38,7 @@ namespace DevExpress.Xpf.Grid
     public class TableViewHitInfo : GridViewHitInfoBase
     {
         public bool InBandPanel { get; set; }
+        public bool InColumnHeader { get; set; }
         public GridControlBand Band { get; set; }
     }
     public class CardViewHitInfo : GridViewHitInfoBase { }

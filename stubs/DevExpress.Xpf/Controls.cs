@@ -647,6 +647,7 @@ namespace DevExpress.Xpf.RichEdit
     {
         public event EventHandler<XtraRichEdit.RichEditInvalidFormatExceptionEventArgs> InvalidFormatException;
         public void CreateNewDocument() { }
+        public bool CreateNewDocument(bool raiseDocumentClosing) => true;
         public void LoadDocument(string fileName) { if (!System.IO.File.Exists(fileName)) throw new System.IO.FileNotFoundException(fileName); }
         public void Dispose() { }
         public event EventHandler<PopupMenuShowingEventArgs> PopupMenuShowing;
