@@ -193,13 +193,16 @@ namespace Fenvalix.DataService
         public const long Place_Latitude = Constants.DOC_PLACELAT_INFOTYPECODE;
         public const long Place_Longitude = Constants.DOC_PLACELONG_INFOTYPECODE;
         public const long Place_Country = Constants.PLACE_INFOTYPE_COUNTRY;
+        public const long Event_VenueName1ID = Constants.SUBJ_DOC_NAMECHURCH_INFOTYPECODE;      // 50922524721152629L = Venue1 (SQLiteDataAccess.118)
+        public const long Event_VenueName2ID = Constants.SUBJ_DOC_NAMEBURIALPLACE_INFOTYPECODE;  // 50922524714527011L = Venue2
     }
 
     /// <summary>Info type codes of a research task's fields (DataContentLib.Tasks).</summary>
     public static class ETInfoObject
     {
         public const long NONE = 0;   // the ID of a model item not saved yet
-        public const long RESEARCH_ID = Constants.RESEARCH_ID_INFOTYPECODE;
+        public const long RESEARCH_ID = Constants.RESEARCH_ALTID_INFOTYPECODE;    // shows the task's ALTERNATEID
+        public const long RESEARCH_TASKID = Constants.RESEARCH_ID_INFOTYPECODE;  // shows its TASKID
         public const long RESEARCH_TITLE = Constants.RESEARCH_TITLE_INFOTYPECODE;
         public const long RESEARCH_STATUS = Constants.RESEARCH_STATUS_INFOTYPECODE;
         public const long RESEARCH_DESCRIPTION = Constants.RESEARCH_DESC_INFOTYPECODE;
@@ -242,6 +245,7 @@ namespace Fenvalix.DataService
         public const long INFORMATION_UPDATE_DATE = Constants.DATE_UPDATED_INFOTYPECODE;
         public const long INFORMATION_URL = Constants.DOC_URL;
         public const long FENVALIX_TYPE_BOOK_GROUP_ID = Constants.SOURCE_TEMPLATE_BOOK;
+        public const long FENVALIX_DOCUMENT_GROUP_ID = Constants.DOCUMENT_OVERVIEW_GROUP;   // DocumentGroup
     }
 
     // The info types below are read by GetDetailStringValue at the DocContentDir index kept for
@@ -469,7 +473,6 @@ namespace Fenvalix.DataService
     public static class EEventType
     {
         public const long Travel = Constants.TRAVEL_EVENTTYPE;
-        public const long DiedDate = Constants.DEATH_EVENTTYPE;
         public const long Naturalization = Constants.NATURALIZATION_EVENTTYPE;
         public const long Immigration = Constants.IMMIGRATION_EVENTTYPE;
         public const long MilitaryService = Constants.MILITARY_SERVICE_EVENTTYPE;
@@ -488,6 +491,7 @@ namespace Fenvalix.DataService
         public const long CensusEnumDistrict = Constants.SUBJ_DOC_ENUMDISTR_INFOTYPECODE;
         public const long VesselName = Constants.DOC_SHIP_NAME_INFOTYPECODE;
         public const long LotNumber = Constants.SUBJ_DOC_LOTNO_INFOTYPECODE;
+        public const long CreditCourtName = Constants.SUBJ_DOC_NAMECOURT_INFOTYPECODE;   // "Court Name:"
         public const long IdionlineMemorialId = Constants.SUBJ_DOC_ONLINE_GRAVEID_INFOTYPECODE;
         public const long RangeNumber = Constants.SUBJ_DOC_RANGENO_INFOTYPECODE;
         public const long TownshipNumber = Constants.SUBJ_DOC_TOWNSHIPNO_INFOTYPECODE;
@@ -497,6 +501,7 @@ namespace Fenvalix.DataService
         public const long PetitionNo = Constants.SUBJ_DOC_PETITIONNUM_INFOTYPECODE;
         public const long FolioNumber = Constants.SUBJ_DOC_UKFOLIO_INFOTYPECODE;
         public const long ScheduleNumber = Constants.SUBJ_DOC_SCHEDULE_NO_INFOTYPECODE;
+        public const long RollNumber = Constants.SUBJ_DOC_ELECTORALROLLNUM_INFOTYPECODE;   // "roll (Elector) number"
         public const long Sex = Constants.SUBJ_DOC_SEX_INFOTYPECODE;
     }
 
@@ -674,5 +679,36 @@ namespace Fenvalix.DataService
     {
         public const long EmigrationPortDestn = Constants.ROLECODE_DESTINATION;   // a role code of BuildDocSubjPlaceSummary
         public const long EmigrationLastResidence = Constants.SUBJ_DOC_LAST_RESIDENCE_INFOTYPECODE;
+    }
+
+    /// <summary>Legacy's tblIR Gender column (read back as 0 M, 1 F, 2 ? in cLegacyDataAccess.8).</summary>
+    public enum Gender
+    {
+        Male = 0,
+        Female = 1,
+        Neuter = 2,
+    }
+
+    public static class ECensusEventRoles
+    {
+        public const long Resident = Constants.ROLECODE_PRINCIPAL;   // the principal labelled "Resident", as EventService.13 sets it
+    }
+
+    public static class IMMIGRATIONTREERECKEYWRAPPER
+    {
+        public const long IMMIGRANT = Constants.SUBJ_DOC_TREAT_IMMIGRANT_INFOTYPECODE;
+    }
+
+    /// <summary>Detail info types GetRoleForPerson reads: the person's role and the relation to the head of household.</summary>
+    public static class EDocumentFieldCode
+    {
+        public const long INDVROLE = Constants.SUBJ_DOC_ROLE_INFOTYPECODE;
+        public const long RELTOHH = Constants.SUBJ_DOC_RELATION_INFOTYPECODE;
+    }
+
+    /// <summary>Merge library numbers: a template conversion keeps the source document in library 1 and builds the target in 2.</summary>
+    public static class ETemplateType
+    {
+        public const int Source = 1;
     }
 }

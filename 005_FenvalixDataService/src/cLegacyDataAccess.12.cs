@@ -416,7 +416,7 @@ namespace Fenvalix.DataService
             };
 
             // if person has a linked record, we must also check tblNX for this record and update as well
-            long linkid = person.LinkedID;
+            long linkid = TextUtils.ObjectToLong(person.LinkedID);
             {
                 // This block runs for every person, whatever LinkedID holds. It needs newnameid
                 // from the step above, so it must come after the surname lookup.

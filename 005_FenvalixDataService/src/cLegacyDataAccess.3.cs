@@ -123,7 +123,7 @@ namespace Fenvalix.DataService
                         // The stored date is used only when a display date exists. Otherwise MarD
                         // is written as an empty string.
                         sDate = TextUtils.QuoteDoubler(TextUtils.ObjectToString(docevent.EventStoredDate));
-                        string SortDate = docevent.EventSortDate;
+                        string SortDate = docevent.EventSortDate.ToString();
                     }
 
                     idlrDB = AddLocation(docevent.EventLocation,0); // empty locations skipped in AddLocation()
@@ -252,7 +252,7 @@ namespace Fenvalix.DataService
                         if (mDBMajorVersion >= 8 && ep.Include && !(ep.Primary) && mtransPersIDtoIDIR.ContainsKey(ep.FenvalixPersonID))
                         {
                             long idir = mtransPersIDtoIDIR[ep.FenvalixPersonID];
-                            AddEventLinkRecord(docevent, IDERTYPE_MARR_WITNESS, ep, id, idir);
+                            AddEventLinkRecord(docevent, IDERTYPE_MARR_WITNESS, ep, id, idir, IDTYPE_INDIV);
                         }
                     }
                 }
@@ -344,7 +344,7 @@ namespace Fenvalix.DataService
                         if (mDBMajorVersion >= 8 && ep.Include && !ep.Primary && mtransPersIDtoIDIR[ep.FenvalixPersonID] != 0)
                         {
                             long idir = mtransPersIDtoIDIR[ep.FenvalixPersonID];
-                            AddEventLinkRecord(docevent, 20, ep, idime, idir);
+                            AddEventLinkRecord(docevent, 20, ep, idime, idir, IDTYPE_INDIV);
                         }
                     }
                 }
@@ -837,7 +837,7 @@ namespace Fenvalix.DataService
         /// </summary>
         private void AddSourceToLegacy(ref CSource Source)
         {
-            string sqlstr = TextUtils.ObjectToString(GetLegacySrcSQLString(Source));
+            string sqlstr = TextUtils.ObjectToString(GetLegacySrcSQLString(Source, false));
             OleDbCommand odcmdcom = new OleDbCommand(sqlstr, conMain);
             {
                 try

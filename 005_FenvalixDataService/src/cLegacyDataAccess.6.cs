@@ -90,7 +90,7 @@ namespace Fenvalix.DataService
                                     iderType = IDERTYPE_INDIV_EVENTS; // change to event in Individ table
                                     // Types above 1 look up an alternate name. Otherwise the
                                     // document's own event type name is used as it is.
-                                    sEvtType = (evt.FenvalixEventType > 1 ? GetAltLegacyEventName(evt.FenvalixEventType) : evt.EventTypeName);
+                                    sEvtType = (evt.FenvalixEventType > EFenvalixEventType.UserDefined ? GetAltLegacyEventName(evt.FenvalixEventType) : evt.EventTypeName);
                                     if (string.IsNullOrEmpty(sEvtType))
                                     {
                                         Messenger.Default.Send(new ImportExportLogMessage()

@@ -186,14 +186,14 @@ namespace Fenvalix.DataService
             // The soundex code is built from Person.Surname as given; it is not passed through
             // QuoteDoubler before it goes into the statement.
             strSoundedSurname = MCommon.GetSoundex(soundedSurName, ref strSoundedSurname);
-            int intLiving = Person.Living ? 1 : 0;
+            int intLiving = Person.IsLiving ? 1 : 0;
 
             strBirthD = LimitStringLength(strBirthD, 100);
             strDeathD = LimitStringLength(strDeathD, 100);
 
             // Both locations are handed to AddLocation before the insert is built.
-            long idlrlBirth = AddLocation(Person.BirthLoc);
-            long idlrlDeath = AddLocation(Person.DeathLoc);
+            long idlrlBirth = AddLocation(Person.BirthLoc, 0);
+            long idlrlDeath = AddLocation(Person.DeathLoc, 0);
 
             DateTime currDateTime = DateTime.Now;
             // Added and Updated both get the same current date and time, so a new person starts
@@ -201,7 +201,7 @@ namespace Fenvalix.DataService
             int iCurrentDateAsInt = TextUtils.MakeDateInt(currDateTime, EDateOrder.Hungarian, false);
             string strCurrentTime = $"{currDateTime.Hour.ToString("D2") }:{ currDateTime.Minute.ToString("D2")}";
 
-            return " INSERT INTO tblIR (  IDIR,  Surname,  GivenName,  Prefix,  Title,  SoundsLike,  Gender,  BirthD,  BirthSD,  IDLRBirth,  DeathD,  DeathSD,  IDLRDeath,  Notes,  UserRef,  AncestralRef,  Added,  AddedTime,  Updated,  UpdatedTime,  Living )  Values (  " + TextUtils.ObjectToString(Person.IDIR) + ",\"" + TextUtils.QuoteDoubler(Person.Surname) + "\", \"" + TextUtils.QuoteDoubler(Person.Given) + "\", \"" + TextUtils.QuoteDoubler(Person.Prefix) + "\", \"" + TextUtils.QuoteDoubler(Person.Title) + "\", \"" + strSoundedSurname + "\", " + TextUtils.ObjectToString(gender) + ", \"" + strBirthD + "\", " + TextUtils.ObjectToString(birthDate) + ", " + idlrlBirth + ", \"" + strDeathD + "\", " + TextUtils.ObjectToString(deathDate) + ", " + idlrlDeath + ", \"" + TextUtils.QuoteDoubler(Person.Remarks) + "\", \"" + TextUtils.QuoteDoubler(Person.RefNo) + "\", \"" + TextUtils.QuoteDoubler(Person.AFN) + "\", " + TextUtils.ObjectToString(iCurrentDateAsInt) + ", \"" + strCurrentTime + "\", " + TextUtils.ObjectToString(iCurrentDateAsInt) + ", \"" + strCurrentTime + "\", " + TextUtils.ObjectToString(intLiving) + ") ";
+            return " INSERT INTO tblIR (  IDIR,  Surname,  GivenName,  Prefix,  Title,  SoundsLike,  Gender,  BirthD,  BirthSD,  IDLRBirth,  DeathD,  DeathSD,  IDLRDeath,  Notes,  UserRef,  AncestralRef,  Added,  AddedTime,  Updated,  UpdatedTime,  Living )  Values (  " + TextUtils.ObjectToString(Person.IDIR) + ",\"" + TextUtils.QuoteDoubler(Person.Surname) + "\", \"" + TextUtils.QuoteDoubler(Person.Given) + "\", \"" + TextUtils.QuoteDoubler(Person.Prefix) + "\", \"" + TextUtils.QuoteDoubler(Person.Suffix) + "\", \"" + strSoundedSurname + "\", " + TextUtils.ObjectToString(gender) + ", \"" + strBirthD + "\", " + TextUtils.ObjectToString(birthDate) + ", " + idlrlBirth + ", \"" + strDeathD + "\", " + TextUtils.ObjectToString(deathDate) + ", " + idlrlDeath + ", \"" + TextUtils.QuoteDoubler(Person.Remarks) + "\", \"" + TextUtils.QuoteDoubler(Person.RefNo) + "\", \"" + TextUtils.QuoteDoubler(Person.AFN) + "\", " + TextUtils.ObjectToString(iCurrentDateAsInt) + ", \"" + strCurrentTime + "\", " + TextUtils.ObjectToString(iCurrentDateAsInt) + ", \"" + strCurrentTime + "\", " + TextUtils.ObjectToString(intLiving) + ") ";
         }
 
         /// <summary>
