@@ -6,7 +6,7 @@ using Fenvalix.Common;
 namespace Fenvalix.DataService
 {
     /// <summary>Info type codes of a document's common and detail records (DocContentDir).</summary>
-    public static class InfoType
+    public static partial class InfoType
     {
         public const long Accomplishment = Constants.SUBJ_DOC_ACCOMPLISHMENT_INFOTYPECODE;
         public const long Acres = Constants.SUBJ_DOC_ACRES_INFOTYPECODE;
@@ -171,7 +171,7 @@ namespace Fenvalix.DataService
     }
 
     /// <summary>Info type codes of a document's common fields (DataContentLib.18).</summary>
-    public static class InfoTypeCodes
+    public static partial class InfoTypeCodes
     {
         public const long Event_Description = Constants.DOC_DESC_INFOTYPECODE;
         public const long Event_ID = Constants.PERSFILEID_INFOTYPECODE;
@@ -271,7 +271,7 @@ namespace Fenvalix.DataService
         public const long Relationship = InfoType.CensusRelation;
     }
 
-    public static class EINFOTYPES
+    public static partial class EINFOTYPES
     {
         // Passed as the role code of BuildDocSubjPlaceSummary, which picks the place list by role.
         public const long BirthPlaceGeneral = Constants.ROLECODE_BIRTHPLACE;
@@ -393,7 +393,7 @@ namespace Fenvalix.DataService
     }
 
     /// <summary>Column set codes of a subject's lists (GetCustomColumns; tasks use PLANNING_TASKS_LIST the same way).</summary>
-    public static class ECustomColTableMapping
+    public static partial class ECustomColTableMapping
     {
         public const long CustomCensus = Constants.SUBJECT_CENSUSES_LIST;
         public const long CustomDirectory = Constants.SUBJECT_DIRECTORIES_LIST;
@@ -432,7 +432,7 @@ namespace Fenvalix.DataService
     }
 
     /// <summary>Standard event types and roles the document-to-event builders use (EventService.11).</summary>
-    public static class Data
+    public static partial class Data
     {
         public static class ETypesOfStandardEvent
         {
@@ -447,7 +447,7 @@ namespace Fenvalix.DataService
             public const long Deceased = Constants.ROLECODE_DECEASED;
             public const long Testator = Constants.ROLECODE_TESTATOR;
         }
-        public static class EKnownTemplates
+        public static partial class EKnownTemplates
         {
             public const long VitalRecord_Birth = Constants.DOC_BIRTH_TEMPLATECODE;
             public const long VitalRecord_Death = Constants.DOC_DEATH_TEMPLATECODE;
@@ -470,7 +470,7 @@ namespace Fenvalix.DataService
         public const long Role_Principal = Constants.ROLECODE_PRINCIPAL;
     }
 
-    public static class EEventType
+    public static partial class EEventType
     {
         public const long Travel = Constants.TRAVEL_EVENTTYPE;
         public const long Naturalization = Constants.NATURALIZATION_EVENTTYPE;
@@ -486,7 +486,7 @@ namespace Fenvalix.DataService
     }
 
     /// <summary>Info types read with GetCommonStringForInfoType / GetDetailStringForInfoType (EventService.9).</summary>
-    public static class EInformationType
+    public static partial class EInformationType
     {
         public const long CensusEnumDistrict = Constants.SUBJ_DOC_ENUMDISTR_INFOTYPECODE;
         public const long VesselName = Constants.DOC_SHIP_NAME_INFOTYPECODE;
@@ -646,7 +646,7 @@ namespace Fenvalix.DataService
     }
 
     /// <summary>Info types of the detail fields SaveDocSubjectContent treats apart (DataContentLib.22).</summary>
-    public static class TemplateLibStatic
+    public static partial class TemplateLibStatic
     {
         public const long ATSLINEINFOTYPECODE = Constants.SUBJ_DOC_LINE_INFOTYPECODE;
         public const long ATSPAGEINFOTYPECODE = Constants.SUBJ_DOC_PAGE_INFOTYPECODE;
@@ -660,7 +660,7 @@ namespace Fenvalix.DataService
     }
 
     /// <summary>Name info types of a document's detail fields (DataContentLib.7).</summary>
-    public static class EDocumentInfoType
+    public static partial class EDocumentInfoType
     {
         public const long FullName = Constants.SUBJ_DOC_FULLNAME_INFOTYPECODE;
         public const long FirstName = Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE;
@@ -711,4 +711,34 @@ namespace Fenvalix.DataService
     {
         public const int Source = 1;
     }
+
+    // The first commit does not hold the values of the codes below (no constant, literal or stored row
+    // names them), so they are placeholders: each is distinct within its set and matches no stored data.
+    // Negative, or above every real code where a caller compares with ">" or needs a byte.
+    public static partial class InfoType { public const long EventLocation = -1, BirthLocationYear = -2, BirthLocationState = -3, BirthLocationCountry = -4, BirthLocationPriorTo1935 = -5, MarriageDay = -6; }
+    public static partial class InfoTypeCodes { public const long Date_Year = -1, Date_Month = -2, Date_Day = -3, Source_Recipient = -4, Source_Subject2 = -5; }
+    public static partial class ECustomColTableMapping { public const long CustomOtherHistEvent = -1, CustomOtherHousehold = -2; }
+    public static partial class Data { public static partial class EKnownTemplates { public const long Inscriptions_Gravestone = -1; } }
+    public static partial class EEventType { public const long DiedDate = -1; }
+    public static partial class EInformationType { public const long CensusSubRegDistrict = -1, CensusRegDistrict = -2, CensusRegistrarDistrict = -3, CensusSubDistrict = -4, ArticlePlot = -5, ArticleContributor = -6, DescriptionS = -7, JudicialRecordDescr = -8, DeathProbDocType = -9, DeathProbDocNo = -10; }
+    public static partial class EINFOTYPES { public const long DirectionsExtended = -1; }
+    public static partial class TemplateLibStatic { public const long ENTRYDATEInfoTypeCode = -1, REPORTEDDATEInfoTypeCode = -2; }
+    public static partial class EDocumentInfoType { public const long NickName = -1, MiddleName = -2, ReligiousName = -3, GroupName = -4; }
+    public static class EDetailInfoTypes { public const long Connection = -1, ConnectionName = -2, Company = -3, Company_C = -4, Person = -5, Person_C = -6, Prospect = -7, Prospect_C = -8, InvoiceInfo = -9, InvoiceInfo_C = -10, SalesOrderInfo = -11, SalesOrderInfo_C = -12, GoodsDevice = -13, ResultDefRefLinks = -14; }
+    public static class EInfoRegistered { public const long infoRegisUserProv = -1, infoRegisUserKab = -2, infoRegisUserKec = -3, infoRegisUserKel = -4, infoRegisUserAddress = -5, infoRegisUserRT = -6; }
+    public static class EInformationInfoType { public const long CI_WW1DRAFT_ATSIGNING_STREET = -1, CI_WW1D_STREET = -2; public const long CI_STREET = Constants.SUBJ_DOC_STREET_INFOTYPECODE; }
+    public static class TEMPLATECODE { public const long LISTHISTORY = -1, RELIGION = -2; }
+    public static class SubjectType { public const long BalanceSheet = int.MaxValue, Nobility = int.MaxValue - 1, CASenate = int.MaxValue - 2; }
+    public static class ESubject { public const long KXTREATMENT = -1, CLOOZDOC = -2; }
+    public static class EContentTypes { public const long ContentTable = -1, ContentPanel = -2; }
+    public static class EFormatType { public const long Rtf = -1; }
+    public static class EBirthDateFieldType { public const long LookupAbbrev = -1; }
+    public static class SUBJTYPE { public const long SINGLE = -1; }
+    public static class EGroup_Level { public const int eNavLevel1 = -1; }
+    public static class FREEDMANCOMMON_XREF { public const long MOTHERSUPPRESSIONSWITCH = -1; }
+    public static class ESummaryType { public const int District = -1; }
+    public static class EAssertionType { public const long Finds = -1; }
+    public static class DBIdSelfDefine { public const int Event = -1; }
+    public static class EFenvalixSOType { public const byte Source = 255, Repository = 254; }   // a byte owner type (AddFileToLegacy)
+    public static class ETypeRefDetail { public const int CaesareanSection = -1, Common = -2, Unclassified = -3, Consanguinity = -4, LiveBirth = -5, FetalDeath = -6, MultipleBirth = -7, IllegitimateBirth = -8, Miscarriage = -9, StillBirth = -10, DoT = -11, LegalBirthEvent = -12, Adoption = -13, MarriageIntention = -14, MarriageSettlement = -15, MarriageContract = -16, Banns = -17, Licence = -18, Trothal = -19, Wedding = -20, Divorce = -21, Coroners = -22, Burial = -23, Inquest = -24, Cremation = -25, Probate = -26, Graduation = -27, Dictionary = -28; }
 }

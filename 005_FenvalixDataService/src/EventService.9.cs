@@ -96,7 +96,7 @@ namespace Fenvalix.DataService
             // district, registrar's district, sub-district, enumeration district.
             if (tClass == ETemplateGroupClass.Census)
             {
-                string censusLocation = this._dataService.GetPartialPlaceSummary(this._DocDataVM, (long)ESummaryType.District, 1);
+                string censusLocation = this._dataService.GetPartialPlaceSummary(this._DocDataVM, (int)ESummaryType.District, 1);
                 if (!String.IsNullOrEmpty(censusLocation))
                 {
                     sDetail.Append(censusLocation + ", ");

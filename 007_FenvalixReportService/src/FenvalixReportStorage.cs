@@ -87,7 +87,7 @@ namespace Fenvalix.ReportService {
                     reportIdVal = reportIdtmp;
                 }
             }
-            ReportModelVM reportInfo = _dataService.GetReport(reportIdVal);
+            ReportModelVM reportInfo = _dataService.GetReport(reportIdVal, 0);
             // A record with ID 0 or below is treated as not found, and the blank report keeps a
             // null Tag.
             if (reportInfo != null && reportInfo.ID > 0) {
@@ -129,7 +129,7 @@ namespace Fenvalix.ReportService {
 
         public ReportSelectorView CreateForm() {
             ReportSelectorView result = new ReportSelectorView();
-            result.LoadReportList(_dataService.ListAllReports());
+            result.LoadReportList(_dataService.ListAllReports(EReportTypes.Unspecified, 0));
             return result;
         }
 

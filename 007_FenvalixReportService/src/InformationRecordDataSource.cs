@@ -315,8 +315,8 @@ namespace Fenvalix.ReportService
             else if (mediaItem.THUMBNAIL != null) //file doesn't exist, use thumbnail if available
             {
                 rptImage.Image = mediaItem.THUMBNAIL;
-                rptImage.ImageWidth = mediaItem.THUMBWIDTH ?? 0;
-                rptImage.ImageHeight = mediaItem.THUMBHEIGHT ?? 0;
+                rptImage.ImageWidth = (float)mediaItem.THUMBWIDTH;
+                rptImage.ImageHeight = (float)mediaItem.THUMBHEIGHT;
             }
             else
             {

@@ -272,7 +272,7 @@ namespace Fenvalix.ReportService
                     // sheet uses whatever headers the user has configured.
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField1Header, subject.SUBJECT.ALTFIELD1);
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField2Header, subject.SUBJECT.ALTFIELD2);
-                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", subject.SUBJECT.UPDATEDDATE.DateTimeString());
+                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", DateTimeUtils.DateTimeString(subject.SUBJECT.UPDATEDDATE));
                     // A bare increment leaves a blank row between groups.
                     nextRow++;
 
@@ -316,7 +316,7 @@ namespace Fenvalix.ReportService
                     nextRow = AddRow(worksheet, nextRow, "Alternate ID", subject.SUBJECT.ALTERNATEID);
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField1Header, subject.SUBJECT.ALTFIELD1);
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField2Header, subject.SUBJECT.ALTFIELD2);
-                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", subject.SUBJECT.UPDATEDDATE.DateTimeString());
+                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", DateTimeUtils.DateTimeString(subject.SUBJECT.UPDATEDDATE));
                     nextRow++;
 
                     // Name
@@ -342,7 +342,7 @@ namespace Fenvalix.ReportService
                     nextRow = AddRow(worksheet, nextRow, "Alternate ID", subject.SUBJECT.ALTERNATEID);
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField1Header, subject.SUBJECT.ALTFIELD1);
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField2Header, subject.SUBJECT.ALTFIELD2);
-                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", subject.SUBJECT.UPDATEDDATE.DateTimeString());
+                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", DateTimeUtils.DateTimeString(subject.SUBJECT.UPDATEDDATE));
                     nextRow++;
 
                     // Name
@@ -381,7 +381,7 @@ namespace Fenvalix.ReportService
                     nextRow = AddRow(worksheet, nextRow, "Alternate ID", subject.SUBJECT.ALTERNATEID);
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField1Header, subject.SUBJECT.ALTFIELD1);
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField2Header, subject.SUBJECT.ALTFIELD2);
-                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", subject.SUBJECT.UPDATEDDATE.DateTimeString());
+                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", DateTimeUtils.DateTimeString(subject.SUBJECT.UPDATEDDATE));
                     nextRow++;
 
                     // Name
@@ -406,7 +406,7 @@ namespace Fenvalix.ReportService
                     nextRow = AddRow(worksheet, nextRow, "Alternate ID", subject.SUBJECT.ALTERNATEID);
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField1Header, subject.SUBJECT.ALTFIELD1);
                     nextRow = AddRow(worksheet, nextRow, _configService.GetOptions().UserField2Header, subject.SUBJECT.ALTFIELD2);
-                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", subject.SUBJECT.UPDATEDDATE.DateTimeString());
+                    nextRow = AddRow(worksheet, nextRow, "Date Last Updated", DateTimeUtils.DateTimeString(subject.SUBJECT.UPDATEDDATE));
                     nextRow++;
 
                     // Name

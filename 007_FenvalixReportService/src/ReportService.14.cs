@@ -172,7 +172,7 @@ namespace Fenvalix.ReportService
                     string fieldName = field.INFODESCCODE.ToString();
                     // Values always come from the first content record, looked up by the field's
                     // INFODESCCODE as the column name.
-                    TaskWorksheet.Cells[headerRows, 1].Value = task.TaskContent.Records[0][fieldName].ToString();
+                    TaskWorksheet.Cells[headerRows, 1].Value = ((dynamic)task.TaskContent.Records[0])[fieldName].ToString();
                 }
             }
         }

@@ -581,7 +581,7 @@ namespace Fenvalix.ReportService
                 if (reportID > 0)
                 {
                     // update existing report
-                    var existingReport = _dataService.GetReport(reportID);
+                    var existingReport = _dataService.GetReport(reportID, 0);
 
                     report.Tag = existingReport;
 

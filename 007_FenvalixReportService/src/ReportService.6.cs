@@ -241,7 +241,7 @@ namespace Fenvalix.ReportService
                     // Значение из БД
                     string propName = f.INFODESCCODE.ToString();
                     // Записываем в столбец B значение этого поля
-                    commonSheet.Cells[RowNumIdx, 1].Value = (CellValue)commonData.Records[0][propName].ToString();
+                    commonSheet.Cells[RowNumIdx, 1].Value = (CellValue)((dynamic)commonData.Records[0])[propName].ToString();
                 }
             }
         }
@@ -319,7 +319,7 @@ namespace Fenvalix.ReportService
                     // Значение из БД
                     string propName = f.INFODESCCODE.ToString();
                     // Записываем в столбец B значение этого поля
-                    detailsSheet.Cells[RowNumIdx, 1].Value = (CellValue)detailsData.Records[0][propName].ToString();
+                    detailsSheet.Cells[RowNumIdx, 1].Value = (CellValue)((dynamic)detailsData.Records[0])[propName].ToString();
                 }
             }
         }

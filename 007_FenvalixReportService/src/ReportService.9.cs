@@ -81,7 +81,7 @@ namespace Fenvalix.ReportService
 					++row;
 					ws.Cells[row, 0].Value = f.LABEL;
 					string nm = f.INFODESCCODE.ToString();
-					ws.Cells[row, 1].Value = (CellValue)ds.Records[0][nm].ToString();
+					ws.Cells[row, 1].Value = (CellValue)((dynamic)ds.Records[0])[nm].ToString();
 				}
 			}
 			// Skips one row, leaving a blank row between the last field and the Repository row.
@@ -253,7 +253,7 @@ namespace Fenvalix.ReportService
 					++row;
 					ws.Cells[row, 0].Value = f.LABEL;
 					string nm = f.INFODESCCODE.ToString();
-					ws.Cells[row, 1].Value = (CellValue)objective.ObjectiveContent.Records[0][nm].ToString();
+					ws.Cells[row, 1].Value = (CellValue)((dynamic)objective.ObjectiveContent.Records[0])[nm].ToString();
 				}
 			}
 		}

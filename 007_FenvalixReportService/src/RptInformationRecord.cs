@@ -400,63 +400,63 @@ namespace Fenvalix.ReportService
           case 80964300511058584L:
             {
               tempStrResult = xCrec.INFODESCCODE.ToString();
-              ChurchName = docDataModelVM.CommonContent.Records[0][tempStrResult].ToString();
+              ChurchName = ((dynamic)docDataModelVM.CommonContent.Records[0])[tempStrResult].ToString();
               break;
             }
           // special case 8a: School Name
           case 50922524721156305L:
             {
               tempStrResult = xCrec.INFODESCCODE.ToString();
-              SchoolName = docDataModelVM.CommonContent.Records[0][tempStrResult].ToString();
+              SchoolName = ((dynamic)docDataModelVM.CommonContent.Records[0])[tempStrResult].ToString();
               break;
             }
           // special case 9a: Burial Name
           case 50922524714527011L:
             {
               tempStrResult = xCrec.INFODESCCODE.ToString();
-              BurialName = docDataModelVM.CommonContent.Records[0][tempStrResult].ToString();
+              BurialName = ((dynamic)docDataModelVM.CommonContent.Records[0])[tempStrResult].ToString();
               break;
             }
           // special case 13: Ship Name
           case 60483484773791206L:
             {
               tempStrResult = xCrec.INFODESCCODE.ToString();
-              ShipName = docDataModelVM.CommonContent.Records[0][tempStrResult].ToString();
+              ShipName = ((dynamic)docDataModelVM.CommonContent.Records[0])[tempStrResult].ToString();
               break;
             }
           // special case 14: Departure Port
           case 60483534371286898L:
             {
               tempStrResult = xCrec.INFODESCCODE.ToString();
-              DeparturePort = docDataModelVM.CommonContent.Records[0][tempStrResult].ToString();
+              DeparturePort = ((dynamic)docDataModelVM.CommonContent.Records[0])[tempStrResult].ToString();
               break;
             }
           // special case 15: Departure Date
           case 118752617940303518L:
             {
               tempStrResult = xCrec.INFODESCCODE.ToString();
-              DepartureDate = docDataModelVM.CommonContent.Records[0][tempStrResult].ToString();
+              DepartureDate = ((dynamic)docDataModelVM.CommonContent.Records[0])[tempStrResult].ToString();
               break;
             }
           // special case 16: Arrival Port
           case 60483550983443676L:
             {
               tempStrResult = xCrec.INFODESCCODE.ToString();
-              ArrivalPort = docDataModelVM.CommonContent.Records[0][tempStrResult].ToString();
+              ArrivalPort = ((dynamic)docDataModelVM.CommonContent.Records[0])[tempStrResult].ToString();
               break;
             }
           // special case 17: Arrival Date
           case 50922524721187123L:
             {
               tempStrResult = xCrec.INFODESCCODE.ToString();
-              ArrivalDate = docDataModelVM.CommonContent.Records[0][tempStrResult].ToString();
+              ArrivalDate = ((dynamic)docDataModelVM.CommonContent.Records[0])[tempStrResult].ToString();
               break;
             }
           // special case 22: Religion
           case 50922524720552453L:
             {
               tempStrResult = xCrec.INFODESCCODE.ToString();
-              Religion = docDataModelVM.CommonContent.Records[0][tempStrResult].ToString();
+              Religion = ((dynamic)docDataModelVM.CommonContent.Records[0])[tempStrResult].ToString();
               break;
             }
         }

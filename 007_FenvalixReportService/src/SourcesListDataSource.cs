@@ -119,7 +119,7 @@ namespace Fenvalix.ReportService
                     {
                         templateGroup = 96511117867637844;
                     }
-                    SourceList = _DataService.GetReportSourceListItems(templateGroup);  // Use sourcelist when no grid vm
+                    SourceList = _DataService.GetReportSourceListItems(templateGroup, true);  // Use sourcelist when no grid vm
                 }
             }
 

@@ -138,7 +138,7 @@ namespace Fenvalix.ReportService
                         }
                         else
                         {
-                            foundList = _DataService.GetReportSubjectListItems();
+                            foundList = _DataService.GetReportSubjectListItems(null);
                         }
                     }
                     catch (Exception ex)

@@ -116,5 +116,27 @@ namespace Fenvalix.Tests
             objective.HIDDEN = true;
             Assert.True(objective.IsValid);
         }
+
+        [Fact]
+        public void GedcomHeaderIsReadInTheCharacterSetItDeclares()
+        {
+            // An ANSI (Windows-1252) file: "é" is the single byte 0xE9, which UTF-8 cannot read.
+            string path = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "fenvalix-" + Guid.NewGuid().ToString("N") + ".ged");
+            string text = "0 HEAD\r\n1 SOUR GENEA\r\n2 NAME G\u00e9n\u00e9alogie\r\n2 VERS 3.1\r\n1 CHAR ANSI\r\n1 GEDC\r\n2 VERS 5.5.1\r\n0 @I1@ INDI\r\n1 NAME Ren\u00e9 /Dupr\u00e9/\r\n0 TRLR\r\n";
+            System.IO.File.WriteAllBytes(path, System.Text.Encoding.GetEncoding(1252).GetBytes(text));
+            try
+            {
+                var header = new Fenvalix.DataService.cGEDHeader(path);
+                Assert.Equal("ANSI", header.CharEncoding);
+                Assert.Equal("GENEA", header.Source);
+                Assert.Equal("G\u00e9n\u00e9alogie", header.Name);
+                Assert.Equal("3.1", header.Version);
+                Assert.Equal("5.5.1", header.GedcomVers);
+            }
+            finally
+            {
+                System.IO.File.Delete(path);
+            }
+        }
     }
 }
