@@ -10,6 +10,14 @@ using System.Collections.ObjectModel;
 using System.Linq;
 using System.Windows;
 using System.Windows.Input;
+using DOCUMENT = Fenvalix.Models.DOCUMENT;
+using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
+using PROJECT = Fenvalix.Models.PROJECT;
+using REPOSITORY = Fenvalix.Models.REPOSITORY;
+using RESEARCHOBJECTIVE = Fenvalix.Models.RESEARCHOBJECTIVE;
+using RESEARCHTASK = Fenvalix.Models.RESEARCHTASK;
+using SOURCE = Fenvalix.Models.SOURCE;
+using SUBJECT = Fenvalix.Models.SUBJECT;
 
 namespace Fenvalix.MainApp
 {

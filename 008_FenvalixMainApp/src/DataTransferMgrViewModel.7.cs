@@ -14,6 +14,7 @@ using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.DataAccess;
 using Fenvalix.Models;
+using PROJECT = Fenvalix.Models.PROJECT;
 
 namespace Fenvalix.MainApp
 {

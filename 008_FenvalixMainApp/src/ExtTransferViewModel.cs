@@ -18,6 +18,11 @@ using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using System.Runtime.CompilerServices;
+using DOCUMENTDETAILSCONTENT = Fenvalix.Models.DOCUMENTDETAILSCONTENT;
+using EVENTTYPELOOKUP = Fenvalix.Models.EVENTTYPELOOKUP;
+using EXTERNALSYNC = Fenvalix.Models.EXTERNALSYNC;
+using EXTERNALSYNCFILE = Fenvalix.DataAccess.EXTERNALSYNCFILE;
+using SUBJECTDOCUMENTLINK = Fenvalix.Models.SUBJECTDOCUMENTLINK;
 
 namespace Fenvalix.MainApp
 {
@@ -648,7 +653,7 @@ namespace Fenvalix.MainApp
             }
         }
 
-        public int SelectedLineType { get; set; }
+        public long SelectedLineType { get; set; }
 
         public string SelectedLineText { get; set; } = string.Empty;
 

@@ -1,5 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
+using DevExpress.Xpf.PivotGrid.Internal;
 
 namespace Fenvalix.MainApp
 {

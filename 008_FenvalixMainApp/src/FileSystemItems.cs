@@ -327,3 +327,22 @@ namespace Fenvalix.MainApp
         public static ImageSource FileImage { get; } = ExplorerIconManager.GetIcon("file", 0x80, Small | UseAttributes);
     }
 }
+
+namespace Fenvalix.MainApp
+{
+    /// <summary>
+    /// The folders that hold the database's media files (the media explorer looks up only files under them).
+    /// </summary>
+    public static class MediaFolderExtensions
+    {
+        public static List<string> GetUniqueMediaFolders(this Fenvalix.DataAccess.SQLiteDataAccess dataAccess)
+        {
+            return dataAccess.GetAllRecords<Fenvalix.DataAccess.MEDIA>()
+                .Where(m => !string.IsNullOrEmpty(m.FILEPATH))
+                .Select(m => Path.GetDirectoryName(m.FILEPATH))
+                .Where(d => !string.IsNullOrEmpty(d))
+                .Distinct(StringComparer.OrdinalIgnoreCase)
+                .ToList();
+        }
+    }
+}

@@ -24,6 +24,7 @@ using DevExpress.Mvvm;
 using DevExpress.Utils;
 
 using Fenvalix.DataAccess;
+using RESEARCHER = Fenvalix.Models.RESEARCHER;
 
 namespace Fenvalix.MainApp
     {

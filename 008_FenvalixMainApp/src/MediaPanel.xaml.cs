@@ -447,7 +447,7 @@ namespace Fenvalix.MainApp
 
         private void compressedGlyphMenuItem_ItemClick(object sender, DevExpress.Xpf.Bars.ItemClickEventArgs e)
         {
-            ((MediaPanelViewModel)this.DataContext).CompressedGlyphMode = this.compressedGlyphMenuItem.IsChecked.GetValueOrDefault();
+            ((MediaPanelViewModel)this.DataContext).CompressedGlyphMode = ((DevExpress.Xpf.Bars.BarCheckItem)e.Item).IsChecked.GetValueOrDefault();
         }
 
 

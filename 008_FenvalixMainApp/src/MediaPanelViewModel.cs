@@ -14,6 +14,7 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Data;
 using System.Windows.Media;
+using MEDIA = Fenvalix.Models.MEDIA;
 
 namespace Fenvalix.MainApp
 {

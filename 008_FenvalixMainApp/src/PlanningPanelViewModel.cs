@@ -16,6 +16,7 @@ using DevExpress.XtraPrinting;
 using DevExpress.Mvvm.Xpf;
 using DevExpress.Mvvm;
 using DevExpress.Xpf.Dialogs;
+using TextAlignment = System.Windows.TextAlignment;
 
 namespace Fenvalix.MainApp
 {

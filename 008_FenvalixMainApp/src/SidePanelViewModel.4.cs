@@ -71,7 +71,7 @@ namespace Fenvalix.MainApp
                     _TargetATM.IsUserdefineable = true;
                     _FamilyService.AddFamilyMember(_TargetATM, iid, EParentChild.Child);
 
-                    FamilyItemsSet = _FamilyService.GetFamilyTree();
+                    FamilyItemsSet = _FamilyService.GetFamilyTree(false, null, null);
 
                     _familyItemsFresh = true;
                     RaisePropertyChanged("FamilyItemsSet");

@@ -50,8 +50,8 @@ namespace Fenvalix.MainApp
 						_TargetATM = ((FamilyGridModel)parent.Model).SourceObject as AssertedTargetModelVM;
 					// A null descriptor from either lookup becomes 0 through GetValueOrDefault
 					// before being passed to FindRoleText.
-					long? role1Desc = _CurrentDocument.GetContentInfoDesc(50922524714726524L);
-					long? role2Desc = _CurrentDocument.GetContentInfoDesc(50922524720807730L);
+					long? role1Desc = _CurrentDocument.GetContentInfoDesc(50922524714726524L, true);
+					long? role2Desc = _CurrentDocument.GetContentInfoDesc(50922524720807730L, true);
 					foreach (dynamic itm in _Participants)
 					{
 						// An empty or whitespace role leaves the plain name; otherwise the name
@@ -80,7 +80,7 @@ namespace Fenvalix.MainApp
 				// Clears the owner once the modal dialog returns so the view keeps no reference to
 				// the main window.
 				pview.Owner = null;
-				FamilyItemsSet = _FamilyService.GetFamilyTree();
+				FamilyItemsSet = _FamilyService.GetFamilyTree(false, null, null);
 				_familyItemsFresh = true;
 				// Tests the backing field, not the FamilyItemsSet property, so the count read here
 				// may differ from the tree just assigned; an empty result is replaced by null.
@@ -167,7 +167,7 @@ namespace Fenvalix.MainApp
 
 				SelectedFamily = null;
 
-				FamilyItemsSet = _FamilyService.GetFamilyTree();
+				FamilyItemsSet = _FamilyService.GetFamilyTree(false, null, null);
 				_familyItemsFresh = true;
 				if (FamilyItemsSet.Count == 0)
 				{

@@ -247,7 +247,7 @@ namespace Fenvalix.MainApp
                     break;
                 case EAssertedTargetClass.Families:
                     if (!_familyItemsFresh)
-                        FamilyItemsSet = _FamilyService.GetFamilyTree(false);
+                        FamilyItemsSet = _FamilyService.GetFamilyTree(false, null, null);
                     _TargetATM = null;
                     break;
                 case EAssertedTargetClass.Groups:

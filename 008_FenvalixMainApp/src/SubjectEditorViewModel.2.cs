@@ -10,6 +10,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Windows;
+using SUBJECT = Fenvalix.Models.SUBJECT;
 
 namespace Fenvalix.MainApp
 {
@@ -544,7 +545,7 @@ namespace Fenvalix.MainApp
                 // reload it from.
                 if (subj != null && subj.SUBJECT.SUBJECTID > 0)
                 {
-                    _DataService.LoadCurrentSubject(subj.SUBJECT.SUBJECTID);
+                    _DataService.LoadCurrentSubject(subj.SUBJECT.SUBJECTID, ESubjectType.ALL);
                     subj = _DataService.GetCurrentSubject();
                     _EventService.FillSubjEventTree(false);
                     _FamilyService.FillSubjFamilyTree(false);

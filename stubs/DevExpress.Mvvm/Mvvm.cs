@@ -108,6 +108,7 @@ namespace DevExpress.Mvvm
 
     public abstract class ViewModelBase : BindableBase
     {
+        public static bool IsInDesignMode => false;
         protected T GetService<T>() where T : class => null;
     }
 

@@ -225,6 +225,7 @@ namespace DevExpress.Spreadsheet
         public Alignment Alignment { get; } = new Alignment();
         public Borders Borders { get; } = new Borders();
         public Cell this[int row, int column] => new Cell();
+        public Cell this[string reference] => new Cell();
         public Formatting BeginUpdateFormatting() => new Formatting();
         public void EndUpdateFormatting(Formatting formatting) { }
         public string GetReferenceA1() => "";
@@ -302,6 +303,7 @@ namespace DevExpress.Spreadsheet
         readonly IWorkbook owner;
         public WorksheetCollection(IWorkbook owner) { this.owner = owner; }
         public Worksheet Add() { var w = new Worksheet(owner); Add(w); return w; }
+        public Worksheet Add(string name) { var w = Add(); w.Name = name; return w; }
         public Worksheet ActiveWorksheet { get; set; }
         public Worksheet this[string name] => Find(w => w.Name == name);
     }

@@ -110,7 +110,7 @@ namespace DevExpress.Xpf.Grid
     {
         public string FieldName { get; set; }
         public int SortIndex { get; set; }
-        public Data.ColumnSortOrder SortOrder { get; set; }
+        public ListSortDirection SortOrder { get; set; }
     }
 
     public class GridSortInfoCollection : ObservableCollection<GridSortInfo> { }

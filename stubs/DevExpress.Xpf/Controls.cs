@@ -531,12 +531,6 @@ namespace DevExpress.Xpf.PivotGrid
         public PivotGridField Field { get; set; }
     }
 
-    public class FieldValueItem
-    {
-        public bool IsColumn { get; set; }
-        public bool IsLastLevelItem { get; set; }
-    }
-
     public class CellInfo
     {
         public System.Collections.IEnumerable DrillDownDataSource { get; set; }
@@ -816,5 +810,14 @@ namespace DevExpress.Xpf.Dialogs
         public bool CheckFileExists { get; set; } = true;
         public bool Multiselect { get; set; }
         protected override Microsoft.Win32.FileDialog Create() => new Microsoft.Win32.OpenFileDialog { CheckFileExists = CheckFileExists, Multiselect = Multiselect };
+    }
+}
+
+namespace DevExpress.Xpf.PivotGrid.Internal
+{
+    public class FieldValueItem
+    {
+        public bool IsColumn { get; set; }
+        public bool IsLastLevelItem { get; set; }
     }
 }

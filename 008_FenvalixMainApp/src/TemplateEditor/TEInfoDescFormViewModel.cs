@@ -474,7 +474,7 @@ namespace Fenvalix.MainApp.TemplateEditor
           }
           else if (msg.C3FieldInfo != null)
           {
-            Int64 c3FieldCode = msg.C3FieldInfo.NavTreeItem.ItemID;
+            Int64 c3FieldCode = msg.C3FieldInfo.ID;
             GetNewColumnRecordWithC3Fie3ld(c3FieldCode);
             ReloadFormFields();
           }
@@ -489,7 +489,7 @@ namespace Fenvalix.MainApp.TemplateEditor
           }
           else if (msg.C3FieldInfo != null && SelectedFieldModel != null)
           {
-            Int64 c3FieldCode = msg.C3FieldInfo.NavTreeItem.ItemID;
+            Int64 c3FieldCode = msg.C3FieldInfo.ID;
             ((FieldModelVM)SelectedFieldModel).C3FIELDID = c3FieldCode;
           }
         }

@@ -254,7 +254,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             NavTreeTitle = "Full Navigation Tree";
             // The current template is reset and an empty group (code 0, parent 0) is loaded before
             // any selection exists, so the editors have something to bind to.
-            _DataService.ResetCurrentTemplate(0, 0);
+            _DataService.ResetCurrentTemplate(0, 0, true);
             TemplateGroup = new TEMPLATEGROUPVM(_DataService.GetTemplateGroup(0,0));
 
             LogUtil.Log("TemplateViewModel: DataService Loaded.  " + Guid.NewGuid().ToString(), ELogPriority.Information);
@@ -762,18 +762,18 @@ namespace Fenvalix.MainApp.TemplateEditor
             if (_selectedItem == null && newParentID == null)
             {
                 this.TemplateViews[0].NavigateExecute();
-                _DataService.ResetCurrentTemplate(0, 0);
+                _DataService.ResetCurrentTemplate(0, 0, true);
                 return false;
             }
             NavTreeViewModel ntm = _selectedItem;
             LogUtil.Log(string.Format("Main Template VM: Reset data editor to {0}", ntm.NavTreeItem.ItemID.ToString()), ELogPriority.Information);
             if (newParentID == null)
             {
-                _DataService.ResetCurrentTemplate(ntm.NavTreeItem.ItemID, ntm.NavTreeItem.ParentItemID);
+                _DataService.ResetCurrentTemplate(ntm.NavTreeItem.ItemID, ntm.NavTreeItem.ParentItemID, true);
             }
             else
             {
-                _DataService.ResetCurrentTemplate(0, (long)newParentID);
+                _DataService.ResetCurrentTemplate(0, (long)newParentID, true);
             }
 
             Template = _DataService.GetCurrentTemplate();
