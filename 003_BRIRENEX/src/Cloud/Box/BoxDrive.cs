@@ -146,7 +146,7 @@ namespace BRIRENEX.Cloud.Box
     /// </summary>
     [DesignTimeVisible(true)]
     [ToolboxBitmap(typeof(BoxDrive))]
-    public class BoxDrive : CloudStorageBase<BoxItem, BoxFolder>
+    public class BoxDrive : CloudAccountStorageBase<BoxItem, BoxFolder>
     {
         private const string Fields = "type,id,etag,name,sequence_id,description,size,created_at,modified_at,content_created_at,content_modified_at,sha1,version_number,parent,shared_link,item_status";
 
@@ -230,46 +230,15 @@ namespace BRIRENEX.Cloud.Box
             return User;
         }
 
-        protected override bool OpenInit()
+        protected override void ReadAccount()
         {
-            if (OnBeforeOpen()) return true;
-            if (base.OpenInit())
-            {
-                _active = true;
-                GetUser();
-                OnAfterOpen();
-                return true;
-            }
-            return false;
-        }
-
-        public override void Open()
-        {
-            try
-            {
-                if (CantOpen) return;
-                BeginOpen();
-                if (Active) return;
-                if (OpenInit())
-                    _active = true;
-            }
-            finally
-            {
-                EndOpen();
-            }
+            GetUser();
         }
 
         public override void Close()
         {
             User = null;
-            _folders = null;
             base.Close();
-        }
-
-        public override void Refresh()
-        {
-            if (_folders != null)
-                _folders.Refresh(false);
         }
 
         #endregion

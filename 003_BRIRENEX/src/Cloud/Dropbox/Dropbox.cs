@@ -257,7 +257,7 @@ namespace BRIRENEX.Cloud.Dropbox
     /// </summary>
     [DesignTimeVisible(true)]
     [ToolboxBitmap(typeof(Dropbox))]
-    public class Dropbox : CloudStorageBase<DropboxItem, DropboxFolder>
+    public class Dropbox : CloudAccountStorageBase<DropboxItem, DropboxFolder>
     {
         /// <summary>
         /// Where file contents are read and written; the other requests go to Url.
@@ -344,46 +344,15 @@ namespace BRIRENEX.Cloud.Dropbox
             return Account;
         }
 
-        protected override bool OpenInit()
+        protected override void ReadAccount()
         {
-            if (OnBeforeOpen()) return true;
-            if (base.OpenInit())
-            {
-                _active = true;
-                GetAccount();
-                OnAfterOpen();
-                return true;
-            }
-            return false;
-        }
-
-        public override void Open()
-        {
-            try
-            {
-                if (CantOpen) return;
-                BeginOpen();
-                if (Active) return;
-                if (OpenInit())
-                    _active = true;
-            }
-            finally
-            {
-                EndOpen();
-            }
+            GetAccount();
         }
 
         public override void Close()
         {
             Account = null;
-            _folders = null;
             base.Close();
-        }
-
-        public override void Refresh()
-        {
-            if (_folders != null)
-                _folders.Refresh(false);
         }
 
         #endregion

@@ -136,7 +136,7 @@ namespace BRIRENEX.Cloud.OneDrive
     /// </summary>
     [DesignTimeVisible(true)]
     [ToolboxBitmap(typeof(OneDrive))]
-    public class OneDrive : CloudStorageBase<OneDriveItem, OneDriveFolder>
+    public class OneDrive : CloudAccountStorageBase<OneDriveItem, OneDriveFolder>
     {
         public OneDrive()
         {
@@ -228,46 +228,15 @@ namespace BRIRENEX.Cloud.OneDrive
             return JsonComponentUtil.LoadFromJson<DriveInfo>(Get((string.IsNullOrEmpty(userId) ? "me" : userId) + "/skydrive/quota"), this);
         }
 
-        protected override bool OpenInit()
+        protected override void ReadAccount()
         {
-            if (OnBeforeOpen()) return true;
-            if (base.OpenInit())
-            {
-                _active = true;
-                GetUser();
-                OnAfterOpen();
-                return true;
-            }
-            return false;
-        }
-
-        public override void Open()
-        {
-            try
-            {
-                if (CantOpen) return;
-                BeginOpen();
-                if (Active) return;
-                if (OpenInit())
-                    _active = true;
-            }
-            finally
-            {
-                EndOpen();
-            }
+            GetUser();
         }
 
         public override void Close()
         {
             User = null;
-            _folders = null;
             base.Close();
-        }
-
-        public override void Refresh()
-        {
-            if (_folders != null)
-                _folders.Refresh(false);
         }
 
         #endregion
