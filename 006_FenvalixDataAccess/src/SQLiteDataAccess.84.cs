@@ -56,8 +56,8 @@ public partial class SQLiteDataAccess
          STATEPROVINCEUKCOUNTY = t.StateName,
          POSTALCODE = t.POSTALCODE,
          COUNTRY = t.CountryName,
-         RepositoryPlace = TextUtils.BuildPlaceName(t.COUNTRY, t.STATEPROVINCEUKCOUNTY, t.CITY, "", "", ""),
-         RepositoryPlaceRev = TextUtils.BuildPlaceName(t.CITY, t.STATEPROVINCEUKCOUNTY, t.COUNTRY, "", "", ""),
+         RepositoryPlace = TextUtils.BuildPlaceName(t.CountryName, t.StateName, t.CityName, "", "", ""),
+         RepositoryPlaceRev = TextUtils.BuildPlaceName(t.CityName, t.StateName, t.CountryName, "", "", ""),
          PHONE1 = t.PHONE1,
          PHONE2 = t.PHONE2,
          EMAIL = t.EMAIL,
@@ -75,7 +75,7 @@ public partial class SQLiteDataAccess
          COLUMN0 = t.REPOSITORYID.ToString("F0", CultureInfo.InvariantCulture),
          COLUMN1 = t.REPOSITORYNAME,
          COLUMN2 = t.ADDRESS1,
-         COLUMN3 = StringBuilderHelpers.BuildLocationStr(t.CITY, t.STATEPROVINCEUKCOUNTY, t.COUNTRY),
+         COLUMN3 = StringBuilderHelpers.BuildLocationStr(t.CityName, t.StateName, t.CountryName),
          FILENAME = t.HOMEPAGEURL,
       });
    }

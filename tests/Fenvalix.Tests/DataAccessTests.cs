@@ -156,7 +156,8 @@ namespace Fenvalix.Tests
             // template 201; group 102 is a source-analysis group. Documents 10, 11, 12 use them.
             da.ExecuteSQL("INSERT INTO TEMPLATEGROUP (TEMPLATEGROUPCODE, GROUPTITLE, GROUPCLASS, PARENTGROUPCODE) VALUES (100, 'G', 1, 0), (101, 'Sub', 3, 100), (102, 'Other', 4, 0);" +
                           "INSERT INTO TEMPLATE (TEMPLATECODE, SHORTLABEL, TEMPLATEGROUPCODE) VALUES (200, 'Census', 100), (201, 'Map', 101), (202, 'Analysis', 102);" +
-                          "INSERT INTO REPOSITORY (REPOSITORYID, REPOSITORYNAME) VALUES (1, 'Archive');" +
+                          "INSERT INTO PLACEPART (PLACEPARTID, PLACENAME) VALUES (1, 'Leeds'), (2, 'England');" +
+                          "INSERT INTO REPOSITORY (REPOSITORYID, REPOSITORYNAME, CITYID, COUNTRYID) VALUES (1, 'Archive', 1, 2);" +
                           "INSERT INTO SOURCE (SOURCEID, SOURCETITLE, REPOSITORYID) VALUES (1, 'Parish book', 1), (2, 'Copy', 1);" +
                           "INSERT INTO DOCUMENT (DOCUMENTID, TEMPLATECODE, SOURCEID, YEAR, MONTH, DESCRIPTION) VALUES (10, 200, 1, '1890', 3, ''), (11, 201, 1, '1901', NULL, ''), (12, 202, 2, '1911', NULL, '');");
         }
@@ -208,6 +209,7 @@ namespace Fenvalix.Tests
             ReposListItemModel repos = da.GetRepositoryListModels().Single();
             Assert.Equal("Archive", repos.REPOSITORYNAME);
             Assert.Equal(2, repos.CHILDCOUNT);
+            Assert.Equal("Leeds, England", repos.COLUMN3);
 
             var sources = da.GetSourceListModels(null).ToDictionary(s => s.SOURCEID);
             Assert.Equal(2, sources[1].CHILDCOUNT);
