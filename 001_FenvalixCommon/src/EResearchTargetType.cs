@@ -18,7 +18,6 @@ namespace Fenvalix.Common
         EventTrip,
         OutcomeRole,
         ServiceOutcome,
-        Subject,
         Account,
         Address,
         ConceptsIdeas,
@@ -43,6 +42,10 @@ namespace Fenvalix.Common
         etDocument,
         etTopicOrEvent,
         etEventAssertion,
-        etFamilyAssertion
+        etFamilyAssertion,
+        /// <summary>
+        /// A person subject: the name some parts give Person.
+        /// </summary>
+        Subject = Person
     }
 }

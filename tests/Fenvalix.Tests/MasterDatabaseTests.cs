@@ -83,6 +83,17 @@ namespace Fenvalix.Tests
             Assert.Equal(path, service.GetMostRecentFiles().First());
         }
 
+        [Fact]
+        public void MergingTwoPersonsMovesTheResearchLinksOfTheMergedOne()
+        {
+            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "merge.clz"), false));
+            // TARGETTYPE 1 (Person), as the import writes a person target.
+            long id = service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.RESEARCHTARGETLINK { RESEARCHOBJECTIVEID = 1, TARGETID = 5, TARGETTYPE = 1 });
+
+            Assert.True(service.RelinkSubject(5, 6, ESubjectType.Person));
+            Assert.Equal(6, service.GetDataAccess().GetRecord<Fenvalix.DataAccess.RESEARCHTARGETLINK>(id).TARGETID);
+        }
+
         /// <summary>
         /// Answers as the first commit's MockDialogService does (Yes/OK, no file chosen), but records
         /// each call and can answer No to Yes/No questions; the mock itself is internal to
