@@ -181,7 +181,7 @@ namespace BRIRENEX.Cloud.Box
 
         #region OAuth
 
-        private void StoreTokens(OAuth oauth, string tokenRequest)
+        protected override void StoreTokens(OAuth oauth, string tokenRequest)
         {
             var token = JsonComponentUtil.LoadFromJson<OAuthToken>(Post("https://api.box.com/oauth2/token", tokenRequest,
                 new HttpRequestInfo { DontSendAuthorization = true, ContentType = "application/x-www-form-urlencoded" }));
@@ -190,30 +190,15 @@ namespace BRIRENEX.Cloud.Box
             oauth.Values["expires_in"] = token.ExpiresIn.ToString();
         }
 
-        protected void InternalBeforeGetOAuth(object sender, string url, ref bool handled)
+        protected override RequestParameters RefreshTokenRequest()
         {
-            StoreTokens((OAuth)sender, url.Substring(1));
-            handled = true;
-        }
-
-        protected override bool InternalRefreshAccess()
-        {
-            try
+            return new RequestParameters
             {
-                var args = new RequestParameters
-                {
-                    ["grant_type"] = "refresh_token",
-                    ["refresh_token"] = Authenticator.GetValues("refresh_token"),
-                    ["client_id"] = Authenticator.OAuthApplication.Key,
-                    ["client_secret"] = Authenticator.OAuthApplication.Secret
-                };
-                StoreTokens(Authenticator, args.Text);
-                return true;
-            }
-            catch
-            {
-                return false;
-            }
+                ["grant_type"] = "refresh_token",
+                ["refresh_token"] = Authenticator.GetValues("refresh_token"),
+                ["client_id"] = Authenticator.OAuthApplication.Key,
+                ["client_secret"] = Authenticator.OAuthApplication.Secret
+            };
         }
 
         #endregion

@@ -290,7 +290,7 @@ namespace BRIRENEX.Cloud.Dropbox
 
         #region OAuth
 
-        private void StoreTokens(OAuth oauth, string tokenRequest)
+        protected override void StoreTokens(OAuth oauth, string tokenRequest)
         {
             OAuthToken token = JsonComponentUtil.LoadFromJson<OAuthToken>(Post("https://api.dropbox.com/1/oauth2/token", tokenRequest,
                 new HttpRequestInfo { DontSendAuthorization = true, ContentType = "application/x-www-form-urlencoded" }));
@@ -299,35 +299,20 @@ namespace BRIRENEX.Cloud.Dropbox
             oauth.Values["expires_in"] = token.ExpiresIn;
         }
 
-        protected void InternalBeforeGetOAuth(object sender, string url, ref bool handled)
-        {
-            StoreTokens((OAuth)sender, url.Substring(1));
-            handled = true;
-        }
-
         /// <summary>
         /// Only a token that came with a refresh token can be renewed.
         /// </summary>
-        protected override bool InternalRefreshAccess()
+        protected override RequestParameters RefreshTokenRequest()
         {
-            try
+            if (string.IsNullOrEmpty(Authenticator.GetValues("refresh_token")))
+                return null;
+            return new RequestParameters
             {
-                if (string.IsNullOrEmpty(Authenticator.GetValues("refresh_token")))
-                    return false;
-                var args = new RequestParameters
-                {
-                    ["grant_type"] = "refresh_token",
-                    ["refresh_token"] = Authenticator.GetValues("refresh_token"),
-                    ["client_id"] = Authenticator.OAuthApplication.Key,
-                    ["client_secret"] = Authenticator.OAuthApplication.Secret
-                };
-                StoreTokens(Authenticator, args.Text);
-                return true;
-            }
-            catch
-            {
-                return false;
-            }
+                ["grant_type"] = "refresh_token",
+                ["refresh_token"] = Authenticator.GetValues("refresh_token"),
+                ["client_id"] = Authenticator.OAuthApplication.Key,
+                ["client_secret"] = Authenticator.OAuthApplication.Secret
+            };
         }
 
         #endregion

@@ -167,7 +167,7 @@ namespace BRIRENEX.Cloud.OneDrive
 
         #region OAuth
 
-        private void StoreTokens(OAuth oauth, string tokenRequest)
+        protected override void StoreTokens(OAuth oauth, string tokenRequest)
         {
             OAuthToken token = JsonComponentUtil.LoadFromJson<OAuthToken>(Post("https://login.live.com/oauth20_token.srf", tokenRequest,
                 new HttpRequestInfo { DontSendAuthorization = true, ContentType = "application/x-www-form-urlencoded" }));
@@ -177,31 +177,16 @@ namespace BRIRENEX.Cloud.OneDrive
             oauth.Values["authentication_token"] = token.AuthenticationToken;
         }
 
-        protected void InternalBeforeGetOAuth(object sender, string url, ref bool handled)
+        protected override RequestParameters RefreshTokenRequest()
         {
-            StoreTokens((OAuth)sender, url.Substring(1));
-            handled = true;
-        }
-
-        protected override bool InternalRefreshAccess()
-        {
-            try
+            return new RequestParameters
             {
-                var requestParameters = new RequestParameters
-                {
-                    ["client_id"] = Authenticator.OAuthApplication.Key,
-                    ["client_secret"] = Authenticator.OAuthApplication.Secret,
-                    ["redirect_uri"] = Authenticator.CallBackUrl,
-                    ["refresh_token"] = Authenticator.GetValues("refresh_token"),
-                    ["grant_type"] = "refresh_token"
-                };
-                StoreTokens(Authenticator, requestParameters.Text);
-                return true;
-            }
-            catch
-            {
-                return false;
-            }
+                ["client_id"] = Authenticator.OAuthApplication.Key,
+                ["client_secret"] = Authenticator.OAuthApplication.Secret,
+                ["redirect_uri"] = Authenticator.CallBackUrl,
+                ["refresh_token"] = Authenticator.GetValues("refresh_token"),
+                ["grant_type"] = "refresh_token"
+            };
         }
 
         #endregion
