@@ -319,34 +319,16 @@ namespace BRIRENEX.Cloud.Box
             return true;
         }
 
-        public override bool DownloadFrom(string path, string fileName)
-        {
-            using (var stream = new FileStream(fileName, FileMode.Create, FileAccess.Write, FileShare.None))
-                return DownloadFrom(path, stream);
-        }
-
         public override bool UploadTo(string path, Stream stream)
         {
             UploadContent(null, ExtractFolderId(path) ?? "0", ExtractFileName(path), stream);
             return true;
         }
 
-        public override bool UploadTo(string path, string filename)
-        {
-            using (var stream = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read))
-                return UploadTo(path, stream);
-        }
-
         public override bool Edit(string path, Stream stream)
         {
             UploadContent(Id(path), null, ExtractFileName(path), stream);
             return true;
-        }
-
-        public override bool Edit(string path, string filename)
-        {
-            using (var stream = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read))
-                return Edit(path, stream);
         }
 
         public override bool DeleteFile(string path)

@@ -264,32 +264,15 @@ namespace BRIRENEX.Cloud.Dav
             return true;
         }
 
-        public override bool DownloadFrom(string path, string fileName)
-        {
-            using (var stream = new FileStream(fileName, FileMode.Create, FileAccess.Write, FileShare.None))
-                return DownloadFrom(path, stream);
-        }
-
         public override bool UploadTo(string path, Stream stream)
         {
             Send("PUT", path, stream, new HttpRequestInfo { ContentType = DavContentType });
             return true;
         }
 
-        public override bool UploadTo(string path, string filename)
-        {
-            using (var stream = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read))
-                return UploadTo(path, stream);
-        }
-
         public override bool Edit(string path, Stream stream)
         {
             return UploadTo(path, stream);
-        }
-
-        public override bool Edit(string path, string filename)
-        {
-            return UploadTo(path, filename);
         }
 
         public override bool DeleteFile(string path)

@@ -304,32 +304,15 @@ namespace BRIRENEX.Cloud.OneDrive
             return true;
         }
 
-        public override bool DownloadFrom(string path, string fileName)
-        {
-            using (var stream = new FileStream(fileName, FileMode.Create, FileAccess.Write, FileShare.None))
-                return DownloadFrom(path, stream);
-        }
-
         public override bool UploadTo(string path, Stream stream)
         {
             PutFile(ExtractFolderId(path) ?? "me/skydrive", ExtractFileName(path), stream);
             return true;
         }
 
-        public override bool UploadTo(string path, string filename)
-        {
-            using (var stream = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read))
-                return UploadTo(path, stream);
-        }
-
         public override bool Edit(string path, Stream stream)
         {
             return UploadTo(path, stream);
-        }
-
-        public override bool Edit(string path, string filename)
-        {
-            return UploadTo(path, filename);
         }
 
         public override bool DeleteFile(string path)
