@@ -329,9 +329,20 @@ namespace BRIRENEX.Cloud.Dav
             return item;
         }
 
+        /// <summary>
+        /// A new item's Referer is its bare file name ("42.vcf"): the resource goes into the
+        /// item's folder, and the item keeps that path.
+        /// </summary>
+        private static string InFolder(TItemType item)
+        {
+            if (item.Referer.IndexOf('/') < 0 && item.ParentFolder != null)
+                item.Referer = MergerPath(item.ParentFolder.Referer, item.Referer);
+            return item.Referer;
+        }
+
         public override TItemType Upload(TItemType item)
         {
-            UploadTo(item.Referer, item.LoadStream);
+            UploadTo(InFolder(item), item.LoadStream);
             return item;
         }
 
@@ -359,7 +370,7 @@ namespace BRIRENEX.Cloud.Dav
 
         public override TItemType DeleteFile(TItemType item)
         {
-            DeleteFile(item.Referer);
+            DeleteFile(InFolder(item));
             return item;
         }
     }
