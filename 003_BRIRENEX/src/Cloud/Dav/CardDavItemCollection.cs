@@ -1,3 +1,4 @@
+using System.Net;
 using System.Xml;
 using BRIRENEX.Cloud.Base;
 using BRIRENEX.vFormats;
@@ -42,9 +43,9 @@ namespace BRIRENEX.Cloud.Dav
         /// <param name="synchronizing">Determines whether existing items are updated.</param>
         protected internal override void DispatchList(string xmlData, bool synchronizing)
         {
-            // The list is cleared first, so the sync lookup below can only find items added
-            // earlier in this same reply; an empty reply leaves the collection empty.
-            Clear();
+            // A full listing replaces the items; a sync reply lists only the changes since the
+            // folder's token, so the items already read stay.
+            if (!synchronizing) Clear();
             if (string.IsNullOrEmpty(xmlData)) return;
             XmlDocument doc = new XmlDocument();
             doc.LoadXml(xmlData);
@@ -72,11 +73,20 @@ namespace BRIRENEX.Cloud.Dav
                                 if (string.IsNullOrEmpty(
                                     CloudBase.GetFileName(doc.DocumentElement.ChildNodes[i].ChildNodes[j].InnerText)))
                                     break;
+                                // A member the server removed (a sync reply lists it as 404 Not
+                                // Found) marks its item deleted, which CleanUp drops, and makes none.
+                                CloudStatus status = ResponseStatus(doc.DocumentElement.ChildNodes[i]);
+                                if (status != null && status.StatusCode == HttpStatusCode.NotFound)
+                                {
+                                    if (Exists(doc.DocumentElement.ChildNodes[i].ChildNodes[j].InnerText))
+                                        this[doc.DocumentElement.ChildNodes[i].ChildNodes[j].InnerText].ItemState = Base.ItemState.DeletedInServer;
+                                    break;
+                                }
                                 if (synchronizing)
                                 {
                                     // When synchronizing, a matching href is marked as changed on
                                     // the server instead of adding a duplicate entry.
-                                    item = this[doc.DocumentElement.ChildNodes[i].ChildNodes[j].InnerText];
+                                    item = Exists(doc.DocumentElement.ChildNodes[i].ChildNodes[j].InnerText) ? this[doc.DocumentElement.ChildNodes[i].ChildNodes[j].InnerText] : null;
                                     if (item != null)
                                         item.ItemState = Base.ItemState.UpdatedInServer;
                                     else
@@ -101,9 +111,7 @@ namespace BRIRENEX.Cloud.Dav
                                     item.Referer = doc.DocumentElement.ChildNodes[i].ChildNodes[j].InnerText;
                                     break;
                                 case "status":
-                                    // Value of an element node is null in System.Xml, so this
-                                    // assigns null rather than the status text.
-                                    item.Status = doc.DocumentElement.ChildNodes[i].ChildNodes[j].Value;
+                                    item.Status = doc.DocumentElement.ChildNodes[i].ChildNodes[j].InnerText;
                                     break;
                                 case "propstat":
                                     for (int k = 0; k < doc.DocumentElement.ChildNodes[i].ChildNodes[j].ChildNodes.Count; k++)
@@ -177,6 +185,17 @@ namespace BRIRENEX.Cloud.Dav
                         break;
                 }
             }
+        }
+
+        /// <summary>
+        /// The status a response gives for the member itself (not one of a propstat), or null.
+        /// </summary>
+        private static CloudStatus ResponseStatus(XmlNode response)
+        {
+            foreach (XmlNode node in response.ChildNodes)
+                if (node.LocalName == "status")
+                    return CloudBase.SeparateStatus(node.InnerText);
+            return null;
         }
 
         /// <summary>
