@@ -701,11 +701,12 @@ namespace BRIRENEX.vFormats
             decodeString.Text = "RRULE;" + Value + ":";
             decodeString.PropertyName = "";
 
-            // Unknown FREQ values, including WEEKLY, leave Frequency unchanged.
+            // Unknown FREQ values leave Frequency unchanged.
             if (!string.IsNullOrEmpty(decodeString.Params["FREQ"].Value))
                 switch (decodeString.Params["FREQ"].Value)
                 {
                     case "DAILY": Frequency = vCalendarRecurrenceFrequency.Daily; break;
+                    case "WEEKLY": Frequency = vCalendarRecurrenceFrequency.Weekly; break;
                     case "MONTHLY": Frequency = vCalendarRecurrenceFrequency.Monthly; break;
                     case "YEARLY": Frequency = vCalendarRecurrenceFrequency.Yearly; break;
                     case "HOURLY": Frequency = vCalendarRecurrenceFrequency.Hourly; break;
@@ -748,6 +749,7 @@ namespace BRIRENEX.vFormats
                     case vCalendarRecurrenceFrequency.Minutely: encodeString.Params["FREQ"].Value = "MINUTELY"; break;
                     case vCalendarRecurrenceFrequency.Hourly: encodeString.Params["FREQ"].Value = "HOURLY"; break;
                     case vCalendarRecurrenceFrequency.Daily: encodeString.Params["FREQ"].Value = "DAILY"; break;
+                    case vCalendarRecurrenceFrequency.Weekly: encodeString.Params["FREQ"].Value = "WEEKLY"; break;
                     case vCalendarRecurrenceFrequency.Monthly: encodeString.Params["FREQ"].Value = "MONTHLY"; break;
                     case vCalendarRecurrenceFrequency.Yearly: encodeString.Params["FREQ"].Value = "YEARLY"; break;
                     default:

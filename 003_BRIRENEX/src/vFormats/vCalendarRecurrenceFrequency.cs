@@ -12,6 +12,7 @@ namespace BRIRENEX.vFormats
         Minutely,
         Hourly,
         Daily,
+        Weekly,
         Monthly,
         Yearly
     }
