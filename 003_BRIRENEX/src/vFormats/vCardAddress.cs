@@ -176,7 +176,8 @@ namespace BRIRENEX.vFormats
 
 
     /// <summary>
-    /// N value: five ';'-separated name parts; Encode and Decode use the same positions.
+    /// N value: five ';'-separated name parts, family;given;additional;prefix;suffix; Encode and
+    /// Decode use the same positions.
     /// </summary>
     public class vCardName : vTypeBase
     {
@@ -198,8 +199,8 @@ namespace BRIRENEX.vFormats
 	    {
 	        var stringList = new StringList { Delimiter = ';', };
 
-	        stringList.Add(FirstName);
 	        stringList.Add(LastName);
+	        stringList.Add(FirstName);
 	        stringList.Add(MiddleName);
 	        stringList.Add(NamePrefix);
 	        stringList.Add(NameSuffix);
@@ -215,10 +216,10 @@ namespace BRIRENEX.vFormats
 
 	        // Missing trailing parts leave the matching properties unchanged.
 	        if (stringList.Count > 0)
-	            FirstName = stringList[0];
+	            LastName = stringList[0];
 
 	        if (stringList.Count > 1)
-	            LastName = stringList[1];
+	            FirstName = stringList[1];
 
 	        if (stringList.Count > 2)
 	            MiddleName = stringList[2];
