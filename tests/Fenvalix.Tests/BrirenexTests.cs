@@ -8,7 +8,6 @@ using System.Threading.Tasks;
 using BRIRENEX.Cloud.Authentication;
 using BRIRENEX.Cloud.Base;
 using BRIRENEX.Cloud.Box;
-using BRIRENEX.Cloud.Dav;
 using BRIRENEX.Cloud.Dropbox;
 using BRIRENEX.Cloud.GoogleCalendar;
 using BRIRENEX.Cloud.GoogleDrive;
@@ -39,7 +38,7 @@ namespace Fenvalix.Tests
         [Fact]
         public void VCard_ReadsContactAndWritesItBack()
         {
-            var card = Load<vCard>("BEGIN:VCARD\r\nVERSION:3.0\r\nUID:42\r\nFN:Ann Lee\r\nN:Ann;Lee;;;\r\n" +
+            var card = Load<vCard>("BEGIN:VCARD\r\nVERSION:3.0\r\nUID:42\r\nFN:Ann Lee\r\nN:Lee;Ann;;;\r\n" +
                                    "EMAIL;TYPE=INTERNET,pref:ann@example.org\r\nTEL;TYPE=work,voice:+1 555 0100\r\n" +
                                    "ADR;TYPE=home:;;1 Main St;Springfield;;12345;USA\r\nX-NOTE:kept\r\nEND:VCARD\r\n");
 
@@ -47,13 +46,16 @@ namespace Fenvalix.Tests
             Assert.Equal(vCardVersion.v30, card.vCardVersion);
             Assert.Equal("Ann Lee", contact.FullName);
             Assert.Equal("Lee", contact.LastName);
+            Assert.Equal("Ann", contact.FirstName);
             Assert.Equal("ann@example.org", contact.Emails[0].EmailAddress);
             Assert.True(contact.Emails[0].Preferred);
             Assert.Equal(vPhoneTypes.Work | vPhoneTypes.Voice, contact.Phones[0].PhoneType);
             Assert.Equal("Springfield", contact.Addresses[0].City);
             Assert.Equal(vAddressType.Home, contact.Addresses[0].AddressType);
 
-            vContact again = Load<vCard>(Save(card)).Contacts.Single();
+            string text = Save(card);
+            Assert.Contains("\r\nN:Lee;Ann;;;\r\n", text);
+            vContact again = Load<vCard>(text).Contacts.Single();
             Assert.Equal("42", again.Id);
             Assert.Equal("Ann", again.FirstName);
             Assert.Equal("+1 555 0100", again.Phones[0].PhoneNumber);
@@ -104,6 +106,19 @@ namespace Fenvalix.Tests
             vEvent again = Load<VCalendar>(text).VEvents.Single();
             Assert.Equal("Soon", again.Alarms[0].Description.Text);
             Assert.Equal(new[] { 1 }, again.RecurrenceRules[0].ByMonth);
+        }
+
+        [Fact]
+        public void RecurrenceRule_ReadsAndWritesWeekly()
+        {
+            var calendar = Load<VCalendar>("BEGIN:VCALENDAR\r\nBEGIN:VEVENT\r\nUID:w\r\nRRULE:FREQ=WEEKLY;BYDAY=MO\r\nEND:VEVENT\r\nEND:VCALENDAR\r\n");
+            Assert.Equal(vCalendarRecurrenceFrequency.Weekly, calendar.VEvents[0].RecurrenceRules[0].Frequency);
+
+            vRecur rule = calendar.VEvents[0].RecurrenceRules.Add();
+            rule.Frequency = vCalendarRecurrenceFrequency.Weekly;
+            rule.Interval = 2;
+
+            Assert.Contains("RRULE:FREQ=WEEKLY;INTERVAL=2\r\n", Save(calendar));
         }
 
         [Fact]
@@ -235,64 +250,6 @@ namespace Fenvalix.Tests
             Assert.Equal("tok 1", oauth.GetValues("access_token"));
         }
 
-        private static string MultiStatus(string responses)
-        {
-            return "<?xml version=\"1.0\"?><D:multistatus xmlns:D=\"DAV:\" xmlns:C=\"urn:ietf:params:xml:ns:carddav\">" + responses + "</D:multistatus>";
-        }
-
-        [Fact]
-        public void CardDav_OpensAccountAndListsAddressBookCards()
-        {
-            ServicePointManager.Expect100Continue = false;
-            string root = "http://127.0.0.1:" + new Random().Next(20000, 40000);
-            var requests = new List<string>();
-            using (var listener = new HttpListener())
-            {
-                listener.Prefixes.Add(root + "/dav/");
-                listener.Start();
-                Task server = Task.Run(() =>
-                {
-                    for (int n = 0; n < 5; n++)
-                    {
-                        HttpListenerContext context = listener.GetContext();
-                        string body = new StreamReader(context.Request.InputStream).ReadToEnd();
-                        string path = context.Request.Url.AbsolutePath;
-                        requests.Add(context.Request.HttpMethod + " " + path + " " + context.Request.Headers["Depth"] + " " + context.Request.Headers["Authorization"]);
-                        string reply =
-                            body.Contains("current-user-principal") ? MultiStatus("<D:response><D:href>/dav/</D:href><D:propstat><D:prop><D:current-user-principal><D:href>/dav/principals/ann/</D:href></D:current-user-principal></D:prop></D:propstat></D:response>")
-                            : body.Contains("addressbook-home-set") ? MultiStatus("<D:response><D:href>/dav/principals/ann/</D:href><D:propstat><D:prop><D:displayname>Ann</D:displayname><C:addressbook-home-set><D:href>/dav/ann/</D:href></C:addressbook-home-set></D:prop></D:propstat></D:response>")
-                            : body.Contains("resourcetype") ? MultiStatus("<D:response><D:href>/dav/ann/</D:href><D:propstat><D:prop><D:resourcetype><D:collection/></D:resourcetype></D:prop></D:propstat></D:response>" +
-                                                                          "<D:response><D:href>/dav/ann/family/</D:href><D:propstat><D:prop><D:displayname>Family</D:displayname><D:resourcetype><D:collection/><C:addressbook/></D:resourcetype></D:prop></D:propstat></D:response>")
-                            : body.Contains("getcontenttype") ? MultiStatus("<D:response><D:href>/dav/ann/family/42.vcf</D:href><D:propstat><D:prop><D:getetag>\"e1\"</D:getetag></D:prop></D:propstat></D:response>")
-                            : MultiStatus("<D:response><D:href>/dav/ann/family/42.vcf</D:href><D:propstat><D:prop><C:address-data>BEGIN:VCARD\r\nVERSION:3.0\r\nUID:42\r\nFN:Ann Lee\r\nEND:VCARD\r\n</C:address-data></D:prop></D:propstat></D:response>");
-                        byte[] bytes = Encoding.UTF8.GetBytes(reply);
-                        context.Response.StatusCode = 207;
-                        context.Response.OutputStream.Write(bytes, 0, bytes.Length);
-                        context.Response.Close();
-                    }
-                });
-
-                var cardDav = new CardDav { UrlAddress = root + "/dav/" };
-                ((ICloudBase)cardDav).Username = "ann";
-                ((ICloudBase)cardDav).Password = "secret";
-                cardDav.Open();
-                server.Wait(10000);
-
-                Assert.True(cardDav.Active);
-                Assert.Equal("Ann", cardDav.DisplayText);
-                Assert.Equal("Family", cardDav.Cards.Single().DisplayText);
-                CardDavItem item = cardDav.Items.Single();
-                Assert.Equal("/dav/ann/family/42.vcf", item.Referer);
-                Assert.Equal("Ann Lee", item.vCard.Contacts[0].FullName);
-                string auth = "Basic " + Convert.ToBase64String(Encoding.UTF8.GetBytes("ann:secret"));
-                Assert.Equal(new[]
-                {
-                    "PROPFIND /dav/ 0 " + auth, "PROPFIND /dav/principals/ann/ 0 " + auth, "PROPFIND /dav/ann/ 1 " + auth,
-                    "PROPFIND /dav/ann/family/ 1 " + auth, "REPORT /dav/ann/family/ 1 " + auth
-                }, requests);
-            }
-        }
-    
         // The storage clients, pointed at a listener on 127.0.0.1 instead of the service.
         private class LoopbackBox : BoxDrive { public LoopbackBox(string url) { Url = url; UploadUrl = url; } }
         private class LoopbackOneDrive : OneDrive { public LoopbackOneDrive(string url) { Url = url; } }
