@@ -120,15 +120,36 @@ namespace Fenvalix.DataService
       return new ChangeTrackingCollection<ListItemContentModelVM>(sourceList.OrderBy(o => o.Text).Select(e => new ListItemContentModelVM(e)));
     }
 
+    /// <summary>
+    /// The entries of the lookup lists that SearchForContentList covers (searched with "%", so
+    /// every entry) that no record uses, that is whose GetUsageCount is 0. Values read from the
+    /// content tables come from records, so only lookup entries are checked.
+    /// </summary>
     public ChangeTrackingCollection<ListItemContentModelVM> SearchForOrphansList()
     {
       List<ListItemContentModel> sourceList = new List<ListItemContentModel>();
+      foreach (ListItemContentModelVM item in SearchForContentList("%", EListEditorSearchMode.Exact))
+      {
+        if (item.IsLookupTableType && GetUsageCount(item, item.InfoTypeCode) == 0)
+        {
+          sourceList.Add(item.Model);
+        }
+      }
       return new ChangeTrackingCollection<ListItemContentModelVM>(sourceList.OrderBy(o => o.Text).Select(e => new ListItemContentModelVM(e)));
     }
 
+    /// <summary>
+    /// The entries whose text matches another entry's in the same list, ignoring case, as the list
+    /// editor's own duplicates view groups them: "oak" and "OAK" of one field are both listed.
+    /// </summary>
     public ChangeTrackingCollection<ListItemContentModelVM> SearchForDuplicatesList()
     {
       List<ListItemContentModel> sourceList = new List<ListItemContentModel>();
+      sourceList.AddRange(SearchForContentList("%", EListEditorSearchMode.Exact)
+          .GroupBy(e => new { Name = e.Text.ToUpper(), e.InfoTypeCode, e.TableType })
+          .Where(g => g.Count() > 1)
+          .SelectMany(g => g)
+          .Select(e => e.Model));
       return new ChangeTrackingCollection<ListItemContentModelVM>(sourceList.OrderBy(o => o.Text).Select(e => new ListItemContentModelVM(e)));
     }
 
