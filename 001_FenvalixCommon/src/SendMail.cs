@@ -20,7 +20,7 @@ namespace Fenvalix.Common
         const string ClzMailTo = "bugreports@helpdesk.example";
         const string ClzMailHost = "https://helpdesk.example/";
         const string ClzMailScript = "wp-content/plugins/mail-endpoint/error_report_sender.php";
-        const string ClzMailKey = "YOUR_MAIL_KEY";
+        internal const string ClzMailKey = "YOUR_MAIL_KEY";
 
 
         /// <summary>

@@ -145,7 +145,7 @@ namespace Fenvalix.Common
                     // still exists.
                     using (var ml = new SendMail())
                     {
-                        string resmsg = "", key = "<SUPPORT_MAIL_KEY>";
+                        string resmsg = "", key = SendMail.ClzMailKey;
                         resmsg = ml.TransmitSupportMessage(_emailFrom, "", key, txtSubject.Text, txtMessage.Text, _attachPath).ToString();
                         // Only the exact text "OK" counts as success; any other result is shown as
                         // the error message.
