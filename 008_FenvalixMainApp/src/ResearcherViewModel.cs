@@ -5,6 +5,7 @@ namespace Fenvalix.MainApp
     using Fenvalix.DataService.Wrappers;
     using DevExpress.Mvvm;
     using System.Collections.ObjectModel;
+    using System.Linq;
     using System.Windows.Controls;
 
     /// <summary>
@@ -18,8 +19,8 @@ namespace Fenvalix.MainApp
         IConfigService _ConfigService;
 
         /// <summary>
-        /// ResearcherSet and SelectedResearcherItem are filled only through their setters, which
-        /// are expected to be set by binding.
+        /// ResearcherSet is refilled from the data service when the external files list is
+        /// refreshed; SelectedResearcherItem is set by binding.
         /// </summary>
         private ObservableCollection<RESEARCHERVM>  _ResearcherSet;
         private RESEARCHERVM                        _SelectedResearcherItem;
@@ -79,11 +80,12 @@ namespace Fenvalix.MainApp
         #region Messenger Registration
         private void MsgMonitor(string msg)
         {
-            // The match is exact and case-sensitive; the refresh message is recognised, but no
-            // action is taken for it.
+            // The match is exact and case-sensitive; the refresh message reloads the researcher
+            // list.
             switch (msg)
             {
                 case "REFRESH THE EXTERNAL FILES LIST":
+                    ResearcherSet = new ObservableCollection<RESEARCHERVM>(_DataService.GetResearchersList().Select(r => new RESEARCHERVM(r)));
                     break;
             }
         }
