@@ -302,6 +302,12 @@ namespace Fenvalix.ReportService
         void SetupWorkbookPrintingSettings(Workbook workbook, RecordOutputOptions options)
         {
             System.Drawing.Printing.PrinterSettings printerSettings = new System.Drawing.Printing.PrinterSettings();
+            // With no printer installed there is no paper to fit the sheets to; unless printing was asked for, the
+            // output goes on without the page set-up.
+            if (!printerSettings.IsValid && !options.OutputToPrinter)
+            {
+                return;
+            }
             // The workbook's paper kind follows the default printer's current paper.
             System.Drawing.Printing.PaperKind kind = (System.Drawing.Printing.PaperKind)printerSettings.DefaultPageSettings.PaperSize.RawKind;
             bool bFitToPage = options.FitToPage;
