@@ -1,0 +1,196 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using ClosedXML.Excel;
+using DevExpress.DataAccess.ObjectBinding;
+using DevExpress.Spreadsheet;
+using DevExpress.XtraReports.UI;
+using Fenvalix.Common;
+using Fenvalix.DataService;
+using Fenvalix.DataService.Wrappers;
+using Fenvalix.MainApp;
+using Fenvalix.ReportService;
+using Xunit;
+
+namespace Fenvalix.Tests
+{
+    /// <summary>
+    /// Report jobs as the report designer, the report selector and a record's workbook output run them, with the
+    /// services the program registers, on a new file. Steps that open a WPF window (the report details dialog, the
+    /// file dialogs) cannot run under Mono: the calls beneath them are driven in the handler's order.
+    /// </summary>
+    [Collection("DataAccess")]
+    public class ReportJobTests : IDisposable
+    {
+        // The repositories list report's template group (ReportService.GetDataSourceType).
+        const long RepositoriesGroup = 223458927595998034L;
+
+        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-reportjob-" + Guid.NewGuid().ToString("N"));
+        readonly IFenvalixDialogService dialogs = (IFenvalixDialogService)new MasterDatabaseTests.Dialogs().GetTransparentProxy();
+        readonly ConfigService config;
+        readonly MediaService media;
+        readonly SQLiteDataService service;
+        readonly ReportService.ReportService reports;
+
+        public ReportJobTests()
+        {
+            Directory.CreateDirectory(dir);
+            config = MasterDatabaseTests.Config(dir, dialogs);
+            media = new MediaService(dialogs);
+            service = new SQLiteDataService(dialogs, config, media);
+            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "reports.clz"), false));
+            reports = new ReportService.ReportService(dialogs, config, media, service, new SourceService(dialogs, config, media, service));
+        }
+
+        public void Dispose()
+        {
+            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
+            try { Directory.Delete(dir, true); } catch (IOException) { }
+        }
+
+        long AddRepository(string name, string address = null, string email = null) =>
+            service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.REPOSITORY { REPOSITORYNAME = name, ADDRESS1 = address, EMAIL = email });
+
+        ReportEditorViewModel OpenDesigner()
+        {
+            var designer = new ReportEditorViewModel(service, dialogs, config, media, reports);
+            designer.Initialize();
+            return designer;
+        }
+
+        static object Call(object target, string method, params object[] args) =>
+            target.GetType().GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(target, args);
+
+        /// <summary>
+        /// FenvalixReportStorage.SetData's steps, less its details dialog (a WPF window): the layout goes into the report
+        /// model, which is saved as a new report.
+        /// </summary>
+        ReportModelVM SaveNewReport(XtraReport report, string title)
+        {
+            var model = (ReportModelVM)report.Tag;
+            var stream = new MemoryStream();
+            report.SaveLayoutToXml(stream);
+            stream.Seek(0, SeekOrigin.Begin);
+            model.REPX = new StreamReader(stream).ReadToEnd();
+            model.REPORTNAME = title;
+            model.ID = -1;
+            model.REPORTCODE = UniqueID.NewID();
+            model.LANDSCAPE = report.Landscape;
+            model.PAPERKIND = (long)report.PaperKind;
+            service.SaveReport(model);
+            return model;
+        }
+
+        static void AssertBoundAsTheRepositoriesList(XtraReport report)
+        {
+            var source = Assert.IsType<ObjectDataSource>(report.DataSource);
+            Assert.Equal("RepositoryRecordsDS", source.Name);
+            Assert.Equal(typeof(RepositoriesListDataSource), source.DataSource);
+            Assert.Equal("GetRecordsList", source.DataMember);
+            Assert.Equal(new[] { "filterMode:?FilterMode", "templateGroup:?SpecialTemplateCode" },
+                source.Parameters.Select(p => p.Name + ":" + ((DevExpress.DataAccess.Expression)p.Value).ExpressionString));
+            Assert.Equal(new[] { "FilterMode", "SpecialTemplateCode" }, report.Parameters.Select(p => p.Name));
+            Assert.Equal(0, report.Parameters["FilterMode"].Value);
+        }
+
+        [Fact(Skip = "needs the starting rows of issue 18")]
+        public void NewRepositoriesListReportIsBoundToItsDataSourceAndListsBothRepositories()
+        {
+            AddRepository("County Archive");
+            AddRepository("State Library");
+
+            XtraReport report = OpenDesigner().OpenReport(0, RepositoriesGroup);
+
+            AssertBoundAsTheRepositoriesList(report);
+            var rows = ((ObjectDataSource)report.DataSource).Cast<ReposListItemModel>().Select(r => r.REPOSITORYNAME).OrderBy(n => n);
+            Assert.Equal(new[] { "County Archive", "State Library" }, rows);
+        }
+
+        [Fact(Skip = "needs the starting rows of issue 18")]
+        public void ListReportRowsFollowTheFilterModeParameter()
+        {
+            long first = AddRepository("County Archive");
+            AddRepository("State Library");
+            reports.SelectedRecords = new[] { first };
+
+            XtraReport report = OpenDesigner().OpenReport(0, RepositoriesGroup);
+            var source = (ObjectDataSource)report.DataSource;
+            // FilterMode 0: the selected records; 2: all records.
+            Assert.Equal(new[] { "County Archive" }, source.Cast<ReposListItemModel>().Select(r => r.REPOSITORYNAME));
+            report.Parameters["FilterMode"].Value = 2;
+            source.Fill();
+            Assert.Equal(2, source.Cast<ReposListItemModel>().Count());
+        }
+
+        [Fact]
+        public void SavedReportLoadsAndExportedReportImportsBoundToTheSameDataSource()
+        {
+            var designer = OpenDesigner();
+            XtraReport report = designer.OpenReport(0, RepositoriesGroup);
+            ReportModelVM saved = SaveNewReport(report, "Repositories");
+
+            XtraReport loaded = designer.OpenReport(saved.ID, RepositoriesGroup);
+            Assert.Equal("Repositories", loaded.DisplayName);
+            Assert.Equal(saved.ID, ((ReportModelVM)loaded.Tag).ID);
+            AssertBoundAsTheRepositoriesList(loaded);
+            Assert.Equal(RepositoriesGroup, reports.GetTemplateGroupCode(saved.REPX, (long)EReportTypes.Table));
+
+            // ExportReports and ImportReport, past their file dialogs: the stored report to a .repx file and back.
+            string file = Path.Combine(dir, "Repositories.repx");
+            Call(reports, "StoreReportToFile", reports.LoadExistingReport(saved.ID), file, true);
+            var imported = (XtraReport)Call(reports, "LoadReportFromFile", file, true);
+            AssertBoundAsTheRepositoriesList(imported);
+        }
+
+        [Fact(Skip = "needs the starting rows of issue 18")]
+        public void ReportSelectorOffersTheSavedReportsOfTheDataType()
+        {
+            ReportModelVM saved = SaveNewReport(OpenDesigner().OpenReport(0, RepositoriesGroup), "Repositories");
+
+            var selector = new ReportSelectorViewModel(service, dialogs, config, reports);
+            selector.Initialize(RepositoriesGroup, 0, EReportTypes.Table);
+
+            var offered = Assert.Single(selector.ReportItemsSet);
+            Assert.Equal(saved.ID, offered.ID);
+            Assert.Equal("Repositories", offered.ReportName);
+        }
+
+        [Fact]
+        public void RepositoryWorkbookSavedToXlsxHoldsTheRepositoryNameAndFields()
+        {
+            long id = AddRepository("County Archive", "12 Court Street", "archive@example.org");
+            // The repository editor's OpenRepository loads the record as the current repository; MainViewModel.PrintRecord
+            // hands it to OutputRepositoryWorkbook, whose ExportExcel asks for the file in a WPF SaveFileDialog. Its steps:
+            REPOSITORYVM repository = service.LoadCurrentRepository(id);
+            RecordOutputOptions options = reports.GetOutputOptions(EEditorContext.Repository);
+            options.ExportToExcel = true;
+            string file = Path.Combine(dir, "repository.xlsx");
+
+            var workbook = new Workbook();
+            workbook.BeginUpdate();
+            workbook.Unit = DevExpress.Office.DocumentUnit.Inch;
+            Call(reports, "BuildRepositoryWorksheet", workbook, repository);
+            reports.BuildSyncLinksWorksheet(workbook, repository.REPOSITORYID, ESyncType.Repository);
+            workbook.Worksheets.ActiveWorksheet = workbook.Worksheets[0];
+            workbook.EndUpdate();
+            workbook.Calculate();
+            workbook.SaveDocument(file, DevExpress.Spreadsheet.DocumentFormat.Xlsx);
+            // No printer is installed here and none is asked for: the page set-up must let the output go on.
+            Call(reports, "SetupWorkbookPrintingSettings", workbook, options);
+
+            using (var saved = new XLWorkbook(file))
+            {
+                var sheet = saved.Worksheet("Repository");
+                Assert.Equal("Repository:  County Archive", sheet.Cell("A1").GetString());
+                Assert.True(sheet.Cell("A1").IsMerged());
+                var fields = sheet.RangeUsed().Rows().Where(r => !r.Cell(1).IsEmpty() && r.RowNumber() > 1)
+                    .ToDictionary(r => r.Cell(1).GetString(), r => r.Cell(2).GetString());
+                Assert.Equal(id.ToString(), fields["Repository ID"]);
+                Assert.Equal("12 Court Street", fields["Address"]);
+                Assert.Equal("archive@example.org", fields["EMail"]);
+                Assert.Equal("No external links for this Repository.", saved.Worksheet("External Links").Cell("A1").GetString());
+            }
+        }
+    }
+}
