@@ -286,6 +286,8 @@ namespace DevExpress.Xpf.Grid
         public static readonly DependencyProperty CurrentItemProperty = P.Register<DataControlBase, object>("CurrentItem");
         public static readonly DependencyProperty ColumnsSourceProperty = P.Register<DataControlBase, IEnumerable>("ColumnsSource");
         public static readonly DependencyProperty CustomRowFilterCommandProperty = P.Register<DataControlBase, System.Windows.Input.ICommand>("CustomRowFilterCommand");
+        public static readonly DependencyProperty SelectedItemsProperty = P.Register<DataControlBase, IList>("SelectedItems");
+        public DataControlBase() { SelectedItems = new ObservableCollection<object>(); }
         public string FilterString { get; set; }
         public void ClearColumnFilter(string fieldName) { }
         public void ClearColumnFilter(GridColumn column) { }
@@ -295,7 +297,7 @@ namespace DevExpress.Xpf.Grid
         public object CurrentItem { get => GetValue(CurrentItemProperty); set => SetValue(CurrentItemProperty, value); }
         public IEnumerable ColumnsSource { get => (IEnumerable)GetValue(ColumnsSourceProperty); set => SetValue(ColumnsSourceProperty, value); }
         public GridColumnCollection Columns { get; } = new GridColumnCollection();
-        public IList SelectedItems { get; set; } = new ObservableCollection<object>();
+        public IList SelectedItems { get => (IList)GetValue(SelectedItemsProperty); set => SetValue(SelectedItemsProperty, value); }
         public System.Windows.Input.ICommand CustomRowFilterCommand { get => (System.Windows.Input.ICommand)GetValue(CustomRowFilterCommandProperty); set => SetValue(CustomRowFilterCommandProperty, value); }
         public void RefreshData() { }
         public void UnselectAll() => SelectedItems.Clear();

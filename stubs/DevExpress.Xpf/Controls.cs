@@ -104,7 +104,12 @@ namespace DevExpress.Xpf.Editors
     }
     public class DateEdit : PopupBaseEdit { }
     public class MemoEdit : PopupBaseEdit { }
-    public class AutoSuggestEdit : TextEdit { }
+    public class AutoSuggestEdit : TextEdit
+    {
+        public static readonly DependencyProperty ItemsSourceProperty = P.Register<AutoSuggestEdit, object>("ItemsSource");
+        public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
+        public string DisplayMember { get; set; }
+    }
     public class ListBoxEdit : BaseEdit { }
     public class SearchControl : Control { }
     public class CheckEdit : CheckBox { }
@@ -606,6 +611,8 @@ namespace DevExpress.Xpf.PropertyGrid
     [ContentProperty("PropertyDefinitions")]
     public class PropertyGridControl : Control
     {
+        public static readonly DependencyProperty SelectedObjectProperty = DependencyProperty.Register("SelectedObject", typeof(object), typeof(PropertyGridControl));
+        public object SelectedObject { get => GetValue(SelectedObjectProperty); set => SetValue(SelectedObjectProperty, value); }
         public Collection<PropertyDefinition> PropertyDefinitions { get; } = new Collection<PropertyDefinition>();
         public string SelectedPropertyPath { get; set; }
         public void ScrollIntoView(string rowPath) { }

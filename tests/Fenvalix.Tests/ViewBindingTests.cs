@@ -123,7 +123,8 @@ namespace Fenvalix.Tests
             ("LayoutNameEditView", typeof(AnalysisViewModel), "LayoutNameText LayoutHelpText"),
             ("AdvancedSearchView", typeof(SubjectsViewModel), "SearchParametersList IsAllMatchS"),
             ("AdvancedFilterView", typeof(SubjectsViewModel), "FilterParametersList IsAllMatchF"),
-            ("UserNameView", typeof(MainViewModel), "CurrentUserName"),
+            ("UserNameView", typeof(MainViewModel), "CurrentUserName UserNameCollection"),
+            ("OptionsView", typeof(HomePageViewModel), "FenvalixOptionsSet"),
             ("ListEditorToolView", typeof(ListEditorToolViewModel), "MergeValuesCommand DeleteValueCommand EditItemCommand AddNewItemCommand SelectedTextItems"),
             ("ResearcherView", typeof(ResearcherViewModel), "ResearcherSet SetCurrentResearcherCommand"),
         };
@@ -132,7 +133,7 @@ namespace Fenvalix.Tests
         /// Views whose view model their code-behind sets, the view hosting them gives, or the code
         /// opening them (AnalysisViewModel, NavigatedViewModel) hands over.
         /// </summary>
-        static readonly string[] GivenDataContext = { "MainWindow", "HomePageView", "HelpView", "MediaPanel", "LayoutNameEditView", "AdvancedSearchView", "AdvancedFilterView", "UserNameView" };
+        static readonly string[] GivenDataContext = { "MainWindow", "HomePageView", "HelpView", "MediaPanel", "LayoutNameEditView", "AdvancedSearchView", "AdvancedFilterView", "UserNameView", "OptionsView" };
 
         [Fact]
         public void NamedViewsGetTheirViewModelAndBindOnlyItsCommands()
