@@ -206,7 +206,8 @@ namespace Fenvalix.Tests
         [Fact]
         public void SourceAndRepositoryListsCountWhatTheyHold()
         {
-            ReposListItemModel repos = da.GetRepositoryListModels().Single();
+            // Repository 0 is the master database's dummy record, which the lists drop.
+            ReposListItemModel repos = da.GetRepositoryListModels().Single(r => r.REPOSITORYID > 0);
             Assert.Equal("Archive", repos.REPOSITORYNAME);
             Assert.Equal(2, repos.CHILDCOUNT);
             Assert.Equal("Leeds, England", repos.COLUMN3);
