@@ -17,8 +17,10 @@ namespace Fenvalix.MainApp
     {
     }
 
-    // The database codes of the groups below are not known to this program: the values are ones no
-    // record carries, so the tests against them never match and the plain path is taken.
+    // The database codes of the groups below are not known to this program, except the subjects
+    // navigation groups (Constants.SUBJECTS_SCREEN, PEOPLE_GROUP, BUSINESSES_GROUP, BUILDINGS_GROUP):
+    // the other values are ones no record carries, so the tests against them never match and the
+    // plain path is taken.
 
     /// <summary>
     /// Special (navigation class) template groups of reports.
@@ -37,7 +39,7 @@ namespace Fenvalix.MainApp
     /// </summary>
     public enum ENavCategory : long
     {
-        Subjects = -1
+        Subjects = 50919782746522858L
     }
 
     /// <summary>
@@ -45,9 +47,9 @@ namespace Fenvalix.MainApp
     /// </summary>
     public enum ENavGroup : long
     {
-        Individual = -1,
-        Organization = -2,
-        Location = -3,
+        Individual = 50919782746606561L,
+        Organization = 50919782746344993L,
+        Location = 50919782746533625L,
         Group = -4,
         Incident = -5
     }
