@@ -202,5 +202,17 @@ namespace Fenvalix.Tests
             Assert.Empty(panel.ExtFilesSet);
             Assert.Empty(dialogProxy.Calls);
         }
+    
+        [Fact]
+        public void SourceCitationReadsTheSourceFieldsByTheirInfoTypes()
+        {
+            var source = service.CreateNewCurrentSource(Constants.SOURCE_TEMPLATE_BOOK);
+            source.SourceContentRecs.Add(new Fenvalix.DataService.Wrappers.SOURCEFIELDCONTENTVM(new Fenvalix.Models.SOURCEFIELDCONTENT { INFOTYPECODE = Constants.SOURCE_PUBLYEAR_INFOTYPECODE, FIELDVALUE = "1851" }));
+            source.SourceContentRecs.Add(new Fenvalix.DataService.Wrappers.SOURCEFIELDCONTENTVM(new Fenvalix.Models.SOURCEFIELDCONTENT { INFOTYPECODE = Constants.SOURCE_VOLUMENUMBER_INFOTYPECODE, FIELDVALUE = "2" }));
+
+            CSource citation = new SourceService(dialogs, config, media, service).BuildCSource(source);
+            Assert.Equal("1851", citation.Year);
+            Assert.Equal("2", citation.VolumeNumber);
+        }
     }
 }
