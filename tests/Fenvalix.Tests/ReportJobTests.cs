@@ -94,7 +94,7 @@ namespace Fenvalix.Tests
             Assert.Equal(0, report.Parameters["FilterMode"].Value);
         }
 
-        [Fact(Skip = "needs the starting rows of issue 18")]
+        [Fact]
         public void NewRepositoriesListReportIsBoundToItsDataSourceAndListsBothRepositories()
         {
             AddRepository("County Archive");
@@ -107,7 +107,7 @@ namespace Fenvalix.Tests
             Assert.Equal(new[] { "County Archive", "State Library" }, rows);
         }
 
-        [Fact(Skip = "needs the starting rows of issue 18")]
+        [Fact]
         public void ListReportRowsFollowTheFilterModeParameter()
         {
             long first = AddRepository("County Archive");
@@ -143,7 +143,7 @@ namespace Fenvalix.Tests
             AssertBoundAsTheRepositoriesList(imported);
         }
 
-        [Fact(Skip = "needs the starting rows of issue 18")]
+        [Fact]
         public void ReportSelectorOffersTheSavedReportsOfTheDataType()
         {
             ReportModelVM saved = SaveNewReport(OpenDesigner().OpenReport(0, RepositoriesGroup), "Repositories");

@@ -46,15 +46,12 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// A new file with the Country place field and the given places in it.
+        /// A new file with the given places in its Country place field.
         /// </summary>
         private long[] NewFileWithCountries(params string[] names)
         {
             Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
             SQLiteDataAccess data = service.GetDataAccess();
-            // The place search reads the field's label; the master file may not hold the field yet.
-            if (data.GetInformationTypeByCode(Constants.PLACE_INFOTYPE_COUNTRY).LABEL == null)
-                data.InsertRecord(new INFORMATIONTYPE { INFOTYPECODE = Constants.PLACE_INFOTYPE_COUNTRY, LABEL = "Country", ISPLACETYPE = 1 });
             return names.Select(n => data.InsertRecord(new PLACEPART { PLACENAME = n, INFOTYPECODE = Constants.PLACE_INFOTYPE_COUNTRY })).ToArray();
         }
 
