@@ -382,7 +382,7 @@ namespace Fenvalix.MainApp
             NavClass = navClass;
             switch (navClass)
             {
-                case ENavigation_Class.Source:
+                case ENavigation_Class.ncDocument:
                 ///...use only the Sources repository
                     SourcesList = _DataService.GetSourceTitlesList();
 
@@ -453,7 +453,7 @@ namespace Fenvalix.MainApp
         {
             switch (NavClass)
             {
-                case ENavigation_Class.Source:
+                case ENavigation_Class.ncDocument:
                     HeaderText = string.Format("To change the {0} Information Record(s) you have selected, check the box for each field to be changed and enter the new value: ", RecordCount.ToString());
                     break;
                 case ENavigation_Class.ncSubject:
@@ -539,9 +539,9 @@ namespace Fenvalix.MainApp
         {
             switch (NavClass)
             {
-                case ENavigation_Class.Source:
+                case ENavigation_Class.ncDocument:
                     IncludeUserID = UserIDChecked;
-                    // In Source mode UserID carries the document text even when the user ID box is
+                    // In document mode UserID carries the document text even when the user ID box is
                     // unchecked; IncludeUserID tells the caller whether to apply it.
                     UserID = FixedDocText;
                     IncludeRecordID = SrcChgChecked;

@@ -397,11 +397,11 @@ namespace Fenvalix.MainApp
                 }
                 else if (targetPath.ToLower().EndsWith(".fdb"))
                 {
-                    _targetType = EFileInterfaceType.AncQuest;
+                    _targetType = EFileInterfaceType.Legacy;
                 }
                 else if (targetPath.ToLower().Contains(".aq"))
                 {
-                    _targetType = EFileInterfaceType.Legacy;
+                    _targetType = EFileInterfaceType.AncQuest;
                 }
 
 

@@ -214,16 +214,16 @@ namespace Fenvalix.MainApp
                             // templates.
                             switch (type)
                             {
-                                case EListModelType.document:
+                                case EListModelType.repos:
                                     templatey = 222189833739529908L;
                                     break;
-                                case EListModelType.subject:
+                                case EListModelType.source:
                                     templatey = 222189724222748428L;
                                     break;
-                                case EListModelType.repos:
+                                case EListModelType.document:
                                     templatey = 222189675071699035L;
                                     break;
-                                case EListModelType.project:
+                                case EListModelType.subject:
                                     templatey = 222189547906090553L;
                                     break;
                                 case EListModelType.PlanProject:

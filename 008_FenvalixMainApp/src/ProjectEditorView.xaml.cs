@@ -47,7 +47,7 @@ namespace Fenvalix.MainApp
             ((ProjectEditorViewModel)DataContext).Initialize();
 
             projectView = new FormStyleView(ETemplateLevelType.Project
-                     , EEditorContext.Task);
+                     , EEditorContext.Project);
             projContentFrame.Content = projectView;
  
         }
@@ -77,7 +77,7 @@ namespace Fenvalix.MainApp
             }
 
             //create and setup the Objectives grid
-            ((ProjectEditorViewModel)DataContext).SupportedViews[0].View = new InfoGridView(EEditorContext.Task);
+            ((ProjectEditorViewModel)DataContext).SupportedViews[0].View = new InfoGridView(EEditorContext.Project);
 
             _ObjectivesList = (InfoGridView)((ProjectEditorViewModel)DataContext).SupportedViews[0].View;
             _ObjectivesList.DataContext = DataContext;
@@ -101,7 +101,7 @@ namespace Fenvalix.MainApp
             // sending it last means the grid and its bindings already exist when the form fills.
             EditorDataLoadedMessage edLMsg = new EditorDataLoadedMessage
             {
-                EditorContext = EEditorContext.Task
+                EditorContext = EEditorContext.Project
                 ,
                 TemplateCode = 130148875943155461
                 ,
@@ -118,9 +118,9 @@ namespace Fenvalix.MainApp
 
         private void FillContentFrames(EditorDataLoadedMessage msg)
         {
-            if (msg.EditorContext == EEditorContext.Task)
+            if (msg.EditorContext == EEditorContext.Project)
             {
-                projectView.LoadData(ETemplateLevelType.Project, EEditorContext.Task);
+                projectView.LoadData(ETemplateLevelType.Project, EEditorContext.Project);
             }
         }
 
@@ -219,7 +219,7 @@ namespace Fenvalix.MainApp
 
         private void RefreshEditor(EditorRefreshMessage msg)
         {
-            if (msg.EditorContext == EEditorContext.Task)
+            if (msg.EditorContext == EEditorContext.Project)
             {
                 // The old form is cleaned up before it is replaced, so it does not keep handlers
                 // that would react together with the new form.
@@ -228,9 +228,9 @@ namespace Fenvalix.MainApp
                     projectView.Cleanup();
                     projectView = null;
                 }
-                projectView = new FormStyleView(ETemplateLevelType.Project, EEditorContext.Task);
+                projectView = new FormStyleView(ETemplateLevelType.Project, EEditorContext.Project);
                 projContentFrame.Content = projectView;
-                projectView.LoadData(ETemplateLevelType.Project, EEditorContext.Task);
+                projectView.LoadData(ETemplateLevelType.Project, EEditorContext.Project);
             }
         }
 

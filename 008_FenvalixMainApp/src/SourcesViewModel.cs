@@ -350,15 +350,13 @@ namespace Fenvalix.MainApp
 						case EListModelType.Places:
 							templateGroup = 222188855211987091L;
 							break;
-						case EListModelType.repos:
+						case EListModelType.researchobj:
 							templateGroup = 222188919774534357L;
 							break;
 						case EListModelType.task:
 							templateGroup = 222189144048679426L;
 							break;
 						case EListModelType.People:
-							break;
-						case EListModelType.source:
 							break;
 						case EListModelType.Information:
 							break;

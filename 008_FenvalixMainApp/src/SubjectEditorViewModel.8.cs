@@ -272,13 +272,12 @@ namespace Fenvalix.MainApp
                     case EChildListTabType.Planning:
                         if (SelectedPlanningItem != null)
                         {
-                            // Planning rows open a different screen by level: Objective opens a
-                            // Project, Task opens a ResearchObjective, and ResearchEvent opens a
-                            // Task. Any other level sends nothing.
+                            // Planning rows open the editor of their level. Any other level
+                            // sends nothing.
                             switch (SelectedPlanningItem.LevelType)
                             {
                                 // project
-                                case ETemplateLevelType.Objective:
+                                case ETemplateLevelType.Project:
                                     Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
                                     {
                                         RecordClass = EOverlayScreenType.Project,
@@ -291,7 +290,7 @@ namespace Fenvalix.MainApp
                                     break;
 
                                 // RO
-                                case ETemplateLevelType.Task:
+                                case ETemplateLevelType.Objective:
                                     Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
                                     {
                                         RecordClass = EOverlayScreenType.Objective,

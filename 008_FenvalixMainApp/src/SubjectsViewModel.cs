@@ -237,13 +237,13 @@ namespace Fenvalix.MainApp
 						case EListModelType.subject:
 							reportTemplateGroup = 222189547906090553L;
 							break;
-						case EListModelType.document:
+						case EListModelType.project:
 							reportTemplateGroup = 222188855211987091L;
 							break;
-						case EListModelType.source:
+						case EListModelType.researchobj:
 							reportTemplateGroup = 222188919774534357L;
 							break;
-						case EListModelType.repos:
+						case EListModelType.task:
 							reportTemplateGroup = 222189144048679426L;
 							break;
 						// Task views leave the template group at 0.
