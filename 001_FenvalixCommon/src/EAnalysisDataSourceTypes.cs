@@ -10,10 +10,11 @@ namespace Fenvalix.Common
         [EnumLabel("Subject-IR Pivot")] SubjIRPivot,
         [EnumLabel("Events Pivot")]     EventsPivot,
         [EnumLabel("Families Pivot")]   FamiliesPivot,
-        EVENTINFORECS,
-        FAMILYINFORECS,
-        INFORECS,
-        NONE,
-        SUBJECTINFORECS
+        // Names other parts give the members above.
+        NONE = EmptyDisplay,
+        INFORECS = SrcIRPivot,
+        SUBJECTINFORECS = SubjIRPivot,
+        EVENTINFORECS = EventsPivot,
+        FAMILYINFORECS = FamiliesPivot
     }
 }

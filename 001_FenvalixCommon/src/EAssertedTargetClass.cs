@@ -12,12 +12,13 @@ namespace Fenvalix.Common
         Groups,
         DocSummary,
         Document,
-        EVENTTYPE,
         Person,
         Place,
         Placename,
         SOURCE,
         Subject,
-        Thing
+        Thing,
+        // Names other parts give the members above.
+        EVENTTYPE = Events
     }
 }

@@ -8,9 +8,10 @@ namespace Fenvalix.Common
         Event = 0,
         Family,
         Group,
-        Cemetery,
         Individual,
-        PersonGroup,
-        SUBJECT
+        // Names other parts give the members above.
+        SUBJECT = Event,
+        Cemetery = Family,
+        PersonGroup = Family
     }
 }

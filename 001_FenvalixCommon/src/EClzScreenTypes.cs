@@ -21,22 +21,23 @@ namespace Fenvalix.Common
         /// </summary>
         DrillDown = 11,
         EventListEditor,
-        MEDIALIST,
-        NoteBook,
         SentDetailView,
         Undefined,
-        ctCTRecord,
         sctFiles,
         sctNone,
         sctPositions,
         sctSections,
-        DOCUMENTLIST,
-        DocumentTree,
-        EventInfoAsCover,
-        ListData,
-        RepositoryManagement,
-        SourceManagement,
-        SubjectManagement,
-        sctSources
+        sctSources,
+        // Names other parts give the members above.
+        MEDIALIST = Subjects,
+        NoteBook = Subjects,
+        ctCTRecord = Information_Records,
+        DOCUMENTLIST = Information_Records,
+        DocumentTree = Information_Records,
+        EventInfoAsCover = Information_Records,
+        ListData = Planning,
+        RepositoryManagement = Repositories,
+        SourceManagement = Sources,
+        SubjectManagement = Subjects
     }
 }

@@ -14,6 +14,7 @@ namespace Fenvalix.Common
         dlDanish,
         dlFinnish,
         dlSwedish,
-        English_US
+        // Names other parts give the members above.
+        English_US = dlEnglish
     }
 }

@@ -33,12 +33,13 @@ namespace Fenvalix.Common
         e_Research,
         e_Seetawhare,
         e_Smallworld,
-        DETAIL,
-        DocumentEditor,
-        NewResearchPlan,
         ProcessWizard,
-        ResearchTarget,
         STANDALONE,
-        Transfer
+        Transfer,
+        // Names other parts give the members above.
+        DETAIL = Document,
+        NewResearchPlan = Subject,
+        ResearchTarget = Subject,
+        DocumentEditor = Document
     }
 }

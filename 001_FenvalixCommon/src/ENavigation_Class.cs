@@ -35,14 +35,15 @@ namespace Fenvalix.Common
         ncDTMClzGrid,
         [EnumLabel("Media Explorer Grid")]
         ncMediaExplrGrid,
-        [Browsable(false)] Source,
-        [Browsable(false)] SourceReposSelection,
         [Browsable(false)] SpecialColumns,
         [Browsable(false)] ViewNavigation,
         [Browsable(false)] Census,
         [Browsable(false)] ClassExternal,
         [Browsable(false)] Template_Group,
         [Browsable(false)] eNavSourceTemplate,
-        [Browsable(false)] eNavUser
+        [Browsable(false)] eNavUser,
+        // Names other parts give the members above.
+        [Browsable(false)] Source = ncSource,
+        [Browsable(false)] SourceReposSelection = ncSource
     }
 }

@@ -22,13 +22,10 @@ namespace Fenvalix.Common
         Address,
         ConceptsIdeas,
         DocumentSubject,
-        Facility,
         House,
         Household,
         INITIATIVE,
-        Location,
         Objective,
-        Organization,
         PLACE,
         PlaceNames,
         RepositorySubject,
@@ -46,6 +43,10 @@ namespace Fenvalix.Common
         /// <summary>
         /// A person subject: the name some parts give Person.
         /// </summary>
-        Subject = Person
+        Subject = Person,
+        // Names other parts give the members above.
+        Organization = Business,
+        Facility = Building,
+        Location = Building
     }
 }

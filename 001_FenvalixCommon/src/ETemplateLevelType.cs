@@ -12,18 +12,19 @@ namespace Fenvalix.Common
         Objective,
         Task,
         Repository,
-        CaseOfficers,
-        Cases,
         Common,
         Location,
         None,
-        Reference,
-        ResearchEvent,
         InnerLevel2,
-        Investigation,
-        InvestigationReport,
-        Journal,
-        ObjectReference,
-        ResearchTask
+        // Names other parts give the members above.
+        ResearchTask = Task,
+        ResearchEvent = Task,
+        ObjectReference = Objective,
+        Reference = Project,
+        Cases = Objective,
+        CaseOfficers = Task,
+        Journal = Project,
+        Investigation = Objective,
+        InvestigationReport = Task
     }
 }

@@ -13,16 +13,16 @@ namespace Fenvalix.Common
         public static String GetLabel(this Enum @enum)
         {
             string descr = null;
-            var field = @enum.GetType().GetField(@enum.ToString());
+            var field = MemberField(@enum);
             var customAttribute = field.GetCustomAttributes(typeof(EnumLabelAttribute), false);
             // Only the first attribute is used.
             if (customAttribute is EnumLabelAttribute[] attrs)
             {
-                descr = attrs.Length > 0 ? attrs[0].Label : @enum.ToString();
+                descr = attrs.Length > 0 ? attrs[0].Label : field.Name;
             }
             else
             {
-                descr = @enum.ToString();
+                descr = field.Name;
             }
 
             return descr;
@@ -34,8 +34,29 @@ namespace Fenvalix.Common
         /// </summary>
         private static bool IsListed(Enum value)
         {
-            var field = value.GetType().GetField(value.ToString());
+            var field = MemberField(value);
             return field == null || !field.IsDefined(typeof(System.ComponentModel.BrowsableAttribute), false);
+        }
+
+        /// <summary>
+        /// The field of the member a value stands for. A name other parts use for an existing
+        /// member is an alias (Name = Existing), and ToString may give either name, so the member
+        /// with a label is taken, else the first declared. Null when no member has the value.
+        /// </summary>
+        internal static System.Reflection.FieldInfo MemberField(Enum value)
+        {
+            var fields = value.GetType().GetFields(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Static)
+                .Where((f) => value.Equals(f.GetValue(null))).ToList();
+            return fields.FirstOrDefault((f) => f.IsDefined(typeof(EnumLabelAttribute), false)) ?? fields.FirstOrDefault();
+        }
+
+        /// <summary>
+        /// The name of the member a value stands for (see MemberField), where ToString may give an
+        /// alias; ToString's digits for a value no member has.
+        /// </summary>
+        public static string MemberName(this Enum value)
+        {
+            return MemberField(value)?.Name ?? value.ToString();
         }
 
         /// <summary>
@@ -48,12 +69,12 @@ namespace Fenvalix.Common
             if (enumType.IsEnum)
             {
                 // Convert.ToInt64 widens any underlying type to long. Members sharing a value are
-                // listed once for each value.
-                return System.Enum.GetValues(enumType).Cast<System.Enum>().Where(IsListed).Select((value) => new EnumLabelBinder()
+                // listed once, under the member the value stands for.
+                return System.Enum.GetValues(enumType).Cast<System.Enum>().Distinct().Where(IsListed).Select((value) => new EnumLabelBinder()
                 {
                     IntValue = Convert.ToInt64(value),
                     Desc = GetLabel(value),
-                    Name = value.ToString()
+                    Name = MemberField(value).Name
                 }).OrderBy((Func<EnumLabelBinder, string>)((item) => item.Desc)).ToList();
             }
             else
@@ -71,11 +92,11 @@ namespace Fenvalix.Common
             Type enumType = typeof(T);
             if (enumType.IsEnum)
             {
-                return System.Enum.GetValues(enumType).Cast<System.Enum>().Where(IsListed).Select((value) => new EnumLabelBinder()
+                return System.Enum.GetValues(enumType).Cast<System.Enum>().Distinct().Where(IsListed).Select((value) => new EnumLabelBinder()
                 {
                     IntValue = Convert.ToInt64(value),
                     Desc = GetLabel(value),
-                    Name = value.ToString()
+                    Name = MemberField(value).Name
                 }).OrderBy((Func<EnumLabelBinder, long>)((item) => item.IntValue)).ToList();
             }
             else

@@ -13,15 +13,15 @@ namespace Fenvalix.Common
         public static string GetLabel(System.Enum @enum)
         {
             string descr = null;
-            var field = @enum.GetType().GetField(@enum.ToString());
+            var field = EnumBindingExt.MemberField(@enum);
             var customAttribute = field.GetCustomAttributes(typeof(EnumLabelAttribute), false);
             if (customAttribute is EnumLabelAttribute[] attrs)
             {
-                descr = 0 < attrs.Length ? attrs[0].Label : @enum.ToString();
+                descr = 0 < attrs.Length ? attrs[0].Label : field.Name;
             }
             else
             {
-                descr = @enum.ToString();
+                descr = field.Name;
             }
 
             return descr;

@@ -272,7 +272,7 @@ namespace Fenvalix.DataService
                             // The cast assumes every stored SYNCFILETYPE value is defined in
                             // EFileInterfaceType. An undefined value makes ToString produce
                             // digits.
-                            linked.ExternalFileType = ((EFileInterfaceType)linked.SYNCFILETYPE).ToString();
+                            linked.ExternalFileType = ((EFileInterfaceType)linked.SYNCFILETYPE).MemberName();
                         }
                         break;
                 }  // end document types

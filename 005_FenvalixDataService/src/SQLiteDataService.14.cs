@@ -254,7 +254,7 @@ namespace Fenvalix.DataService
                        {
                          SubjectId = subj.SUBJECTID,
                          Name = FormatName(subj.Name1, subj.Name2, subj.Name3, subj.Name4, ((ESubjectType)subj.SUBJECTTYPE)),
-                         Category = ((ESubjectType)subj.SUBJECTTYPE).ToString()
+                         Category = ((ESubjectType)subj.SUBJECTTYPE).MemberName()
                        })
                             .OrderBy(subj => subj.Name)
                             .ToList();
@@ -266,7 +266,7 @@ namespace Fenvalix.DataService
                        {
                          SubjectId = subj.SUBJECTID,
                          Name = FormatName(subj.Name1, subj.Name2, subj.Name3, subj.Name4, ((ESubjectType)subj.SUBJECTTYPE)),
-                         Category = ((ESubjectType)subj.SUBJECTTYPE).ToString()
+                         Category = ((ESubjectType)subj.SUBJECTTYPE).MemberName()
                        })
                             .OrderBy(subj => subj.Name)
                             .ToList();

@@ -32,7 +32,7 @@ namespace Fenvalix.DataAccess
                             RecType = EUsageTableType.SUBJECT,
                             ID = t.SUBJECTID,
                             UserLabel = t.ALTERNATEID,
-                            Type = ((ESubjectType)t.SUBJECTTYPE).ToString(),
+                            Type = ((ESubjectType)t.SUBJECTTYPE).MemberName(),
                             Year = this.BuildSubjectYear(t.EVENT1SORTDATE),
                             Desc = BuildSubjectDesc(t.NAMETEXT1, t.NAMETEXT2, t.NAMETEXT3, t.NAMETEXT4, t.EVENT1DATE, t.EVENT2DATE, t.EVENT3DATE, (ESubjectType)t.SUBJECTTYPE, t.OTHERSURNAMES)
                         }).ToList();

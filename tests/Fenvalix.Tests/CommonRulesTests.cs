@@ -25,7 +25,7 @@ namespace Fenvalix.Tests
         public void PickListsShowLabelsAndOnlyTheListedMembers()
         {
             Assert.Equal("Real Estate", ESubjectType.Building.GetLabel());
-            Assert.Equal("Organization", ESubjectType.Organization.GetLabel());
+            Assert.Equal("Vehicle", ESubjectType.Vehicle.GetLabel());
             Assert.Equal(new[] { "ALL", "Person", "Business", "Building", "Ship", "Artifact" },
                 EnumBindingExt.GetEnumList<ESubjectType>().Select(b => b.Name));
             Assert.Equal(new[] { "High", "Medium", "Low", "None" }, EnumBindingExt.GetEnumListByDesc<EReportPriority>().Select(b => b.Name));
