@@ -15,15 +15,16 @@ namespace Fenvalix.Common
         Cloned,
         Imported,
         Exported,
-        ADDED_DOC,
-        ADDED_INFOREC,
-        CHANGED_1,
-        CONVERTED_DOC,
-        DELETED_DOC,
         Linked,
-        MODIFIED_DOC,
-        SAVE,
-        UPDATE_TEXT_ITEMS
+        // Names other parts give the members above.
+        MODIFIED_DOC = Modified,
+        CHANGED_1 = Modified,
+        SAVE = Modified,
+        UPDATE_TEXT_ITEMS = Modified,
+        ADDED_DOC = Added,
+        ADDED_INFOREC = Added,
+        CONVERTED_DOC = Converted,
+        DELETED_DOC = Deleted
     }
 
 }

@@ -10,18 +10,19 @@ namespace Fenvalix.Common
         [EnumLabel("User/Reference ID")]            UserID,
         [EnumLabel("Ancestral File Number (AFN)")]  AFN,
         [EnumLabel("FamilySearch Family Tree ID")]  FSFTID,
-        [Browsable(false)] AltIDToAFN,
-        [Browsable(false)] AltIDToFSID,
-        [Browsable(false)] AltIDToRefNo,
-        [Browsable(false)] FSID,
-        [Browsable(false)] FamilySearchID,
-        [Browsable(false)] FullID,
         [Browsable(false)] Sibling,
-        [Browsable(false)] UNASSIGNED,
         [Browsable(false)] UseCAFormat,
-        [Browsable(false)] UseIDOnly,
-        [Browsable(false)] export_primary_fstreeid,
-        [Browsable(false)] export_primary_person_afn,
-        [Browsable(false)] export_primary_person_id
+        // Names other parts give the members above.
+        [Browsable(false)] FullID = UserID,
+        [Browsable(false)] AltIDToRefNo = UserID,
+        [Browsable(false)] export_primary_person_id = UserID,
+        [Browsable(false)] AltIDToAFN = AFN,
+        [Browsable(false)] export_primary_person_afn = AFN,
+        [Browsable(false)] FamilySearchID = FSFTID,
+        [Browsable(false)] FSID = FSFTID,
+        [Browsable(false)] AltIDToFSID = FSFTID,
+        [Browsable(false)] export_primary_fstreeid = FSFTID,
+        [Browsable(false)] UseIDOnly = None,
+        [Browsable(false)] UNASSIGNED = None
     }
 }

@@ -18,10 +18,11 @@ namespace Fenvalix.Common
         [EnumLabel("Information Record")]
         InfoRecord,
         Report,
-        Document,
         File,
         Media,
         MediaLinks,
-        MediaTrans
+        MediaTrans,
+        // Names other parts give the members above.
+        Document = InfoRecord
     }
 }

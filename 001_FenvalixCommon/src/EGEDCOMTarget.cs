@@ -10,6 +10,7 @@ namespace Fenvalix.Common
         Generic,
         [EnumLabel("FamilyTreeMaker")]
         FamilyTreeMaker,
-        [Browsable(false)] ExcelXML
+        // Names other parts give the members above.
+        [Browsable(false)] ExcelXML = FamilyTreeMaker
     }
 }

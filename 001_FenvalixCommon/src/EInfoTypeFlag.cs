@@ -10,7 +10,8 @@ namespace Fenvalix.Common
         itSourceDetail,
         itSourceField,
         Places,
-        SourceDefiningOrPrimaryRole,
-        m_bIsPlace
+        // Names other parts give the members above.
+        m_bIsPlace = itPlacePart,
+        SourceDefiningOrPrimaryRole = itSourceField
     }
 }

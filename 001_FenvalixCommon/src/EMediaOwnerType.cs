@@ -25,9 +25,10 @@ namespace Fenvalix.Common
         ResearchTarget,
         cMediaIndividual,
         cMediaMarriage,
-        eInfoRecord,
         Credentials,
         Asset,
-        Medical
+        Medical,
+        // Names other parts give the members above.
+        eInfoRecord = DOCUMENT
     }
 }

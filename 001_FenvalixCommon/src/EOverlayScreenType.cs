@@ -15,7 +15,8 @@ namespace Fenvalix.Common
         Links,
         Report,
         Analysis,
-        Activity,
-        eEventMgt
+        eEventMgt,
+        // Names other parts give the members above.
+        Activity = Task
     }
 }
