@@ -47,7 +47,7 @@ namespace Fenvalix.DataAccess
               var comparisonValueUpper = (string)row.sync2.ToString();
 							var path = (string)row.filepath.ToString();
 
-							returnValue.Add($"Conflicting external Record IDs (RINs) for {syncType.ToString()}: {comparisonValueLower} [{rinLower.ToString()}] / {comparisonValueUpper} [{rinUpper.ToString()}] in {path}.");
+							returnValue.Add($"Conflicting external Record IDs (RINs) for {syncType.MemberName()}: {comparisonValueLower} [{rinLower.ToString()}] / {comparisonValueUpper} [{rinUpper.ToString()}] in {path}.");
 						}
 					}
 
@@ -68,7 +68,7 @@ namespace Fenvalix.DataAccess
 								var comparisonValueUpper = (string)row.sync2.ToString();
 								var path = (string)row.filepath.ToString();
 
-								returnValue.Add($"Conflicting external IDs for {syncType.ToString()}s  {id1.ToString()} & {id2.ToString()} in {path}.");
+								returnValue.Add($"Conflicting external IDs for {syncType.MemberName()}s  {id1.ToString()} & {id2.ToString()} in {path}.");
 							}
 						}
 					}
@@ -88,7 +88,7 @@ namespace Fenvalix.DataAccess
               var comparisonValueUpper = (string)row.sync2.ToString();
 							var path = (string)row.filepath.ToString();
 
-							returnValue.Add($"Conflicting external User IDs for {syncType.ToString()}s: {comparisonValueLower} [{uidLower.ToString()}] / {comparisonValueUpper} [{uidUpper.ToString()}] in {path}.");
+							returnValue.Add($"Conflicting external User IDs for {syncType.MemberName()}s: {comparisonValueLower} [{uidLower.ToString()}] / {comparisonValueUpper} [{uidUpper.ToString()}] in {path}.");
 						}
 					}
 
@@ -105,7 +105,7 @@ namespace Fenvalix.DataAccess
               var comparisonValueUpper = (string)row.sync2.ToString();
 							var path = (string)row.filepath.ToString();
 
-							returnValue.Add($"Conflicting AFN values for {syncType.ToString()}s: {comparisonValueLower} [{afnLower.ToString()}] / {comparisonValueUpper} [{afnUpper.ToString()}] in {path}.");
+							returnValue.Add($"Conflicting AFN values for {syncType.MemberName()}s: {comparisonValueLower} [{afnLower.ToString()}] / {comparisonValueUpper} [{afnUpper.ToString()}] in {path}.");
 						}
 					}
 
@@ -123,7 +123,7 @@ namespace Fenvalix.DataAccess
               var comparisonValueUpper = (string)row.sync2.ToString();
 							var path = (string)row.filepath.ToString();
 
-							returnValue.Add($"Conflicting FSFT IDs for {syncType.ToString()}s: {comparisonValueLower} [{idLower.ToString()}] / {comparisonValueUpper} [{idUpper.ToString()}] in {path}.");
+							returnValue.Add($"Conflicting FSFT IDs for {syncType.MemberName()}s: {comparisonValueLower} [{idLower.ToString()}] / {comparisonValueUpper} [{idUpper.ToString()}] in {path}.");
 						}
 					}
 
@@ -143,7 +143,7 @@ namespace Fenvalix.DataAccess
               var comparisonValueUpper = (string)row.sync2.ToString();
               var path = (string)row.filepath.ToString();
 
-							returnValue.Add($"Conflicting UIDs for {syncType.ToString()}s: {comparisonValueLower} [{idLower.ToString()}] / {comparisonValueUpper} [{idUpper.ToString()}] in {path}.");
+							returnValue.Add($"Conflicting UIDs for {syncType.MemberName()}s: {comparisonValueLower} [{idLower.ToString()}] / {comparisonValueUpper} [{idUpper.ToString()}] in {path}.");
 						}
 					}
 				}

@@ -201,7 +201,7 @@ namespace Fenvalix.ReportService
             if(syncLinks.Count == 0)
             {
                 // The message names the sync type by its enum member name.
-                syncLinksWS.Cells[0,0].Value = $"No external links for this {syncType.ToString()}.";
+                syncLinksWS.Cells[0,0].Value = $"No external links for this {syncType.MemberName()}.";
                 return;
             }
 

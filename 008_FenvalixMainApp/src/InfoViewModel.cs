@@ -816,8 +816,8 @@ namespace Fenvalix.MainApp
                         // the chart rebinds one time with all five points rather than after each
                         // Add.
                         this._subjectTypeCollection = new ObservableCollection<SeriesPoint>();
-                        this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Person.ToString(), (double)PeopleCount));
-                        this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Organization.ToString(), (double)BusinessCount));
+                        this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Person.MemberName(), (double)PeopleCount));
+                        this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Organization.MemberName(), (double)BusinessCount));
                         // Building takes its label from GetLabel while the other types use the
                         // enum name.
                         this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Building.GetLabel(), (double)BuildingsCount));

@@ -156,7 +156,7 @@ namespace Fenvalix.Tests
         /// An existing person opened in the subject editor (OpenSubject with the person's ID) loads
         /// with the event it takes part in.
         /// </summary>
-        [Fact(Skip = "needs the starting rows of issue 18")]
+        [Fact]
         public void ExistingPersonWithAnEventLoads()
         {
             var data = service.GetDataAccess();

@@ -21,7 +21,12 @@ namespace Fenvalix.Tests
 
         public MainAppTests() { Directory.CreateDirectory(dir); }
 
-        public void Dispose() { try { Directory.Delete(dir, true); } catch (IOException) { } }
+        public void Dispose()
+        {
+            // The panels stay registered with the messenger; a new one forgets them.
+            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
+            try { Directory.Delete(dir, true); } catch (IOException) { }
+        }
 
         [Fact]
         public void LicencePanelShowsTheLicenceInvalidAndRefusesATypedSerial()

@@ -125,9 +125,7 @@ namespace Fenvalix.Tests
             Assert.Equal(2, service.GetSourceGridList().Count);
         }
 
-        // A new record's task panel: GetDocumentModel asks GetTaskPanelData for EEditorContext.DETAIL,
-        // which it does not handle (null Tasks, ArgumentException), until DETAIL = Document.
-        [Fact(Skip = "needs the enum aliases of issue 17")]
+        [Fact]
         public void DocumentsTreeOffersATemplateAndANewRecordSavesAFieldValue()
         {
             var documents = new DocumentsViewModel(service, dialogs, config, media, null);

@@ -55,7 +55,7 @@ namespace Fenvalix.Tests
             return names.Select(n => data.InsertRecord(new PLACEPART { PLACENAME = n, INFOTYPECODE = Constants.PLACE_INFOTYPE_COUNTRY })).ToArray();
         }
 
-        [Fact(Skip = "needs the enum aliases of issue 17")]
+        [Fact]
         public void OrphansListHoldsThePlaceThatNoRecordUses()
         {
             long[] ids = NewFileWithCountries("France", "Spain", "Italy");
