@@ -21,7 +21,6 @@ namespace Fenvalix.Common
         ECTX_NONE,
         Event,
         HierarchyPanel,
-        MainTrackingEditor,
         Raw,
         ReadOnly,
         TypesAndTreatmentsUI,
@@ -40,6 +39,7 @@ namespace Fenvalix.Common
         DETAIL = Document,
         NewResearchPlan = Subject,
         ResearchTarget = Subject,
-        DocumentEditor = Document
+        DocumentEditor = Document,
+        MainTrackingEditor = Document
     }
 }
