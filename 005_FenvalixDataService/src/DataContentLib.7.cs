@@ -214,11 +214,11 @@ namespace Fenvalix.DataService
                     InsertDocumentRec(document);
 
                     // update a new ATMDOCUMENTID columns in db to this new document's id
-                    UpdateATMDocumentID( EAssertedTargetClass.Person, docModel.DocumentID );
+                    UpdateATMDocumentID( EAssertedTargetClass.Events, docModel.DocumentID );
 
-                    UpdateATMDocumentID( EAssertedTargetClass.Place, docModel.DocumentID );
+                    UpdateATMDocumentID( EAssertedTargetClass.Families, docModel.DocumentID );
 
-                    UpdateATMDocumentID( EAssertedTargetClass.Thing, docModel.DocumentID );
+                    UpdateATMDocumentID( EAssertedTargetClass.Groups, docModel.DocumentID );
                          
                     StepName = "While saving common content";
                     SaveCommonContent(document);

@@ -72,7 +72,7 @@ namespace Fenvalix.MainApp
 				// participants.
 				ReorderParticipants();
 				
-				ParticipantManagerView pview = new ParticipantManagerView(EAssertedTargetClass.Person);
+				ParticipantManagerView pview = new ParticipantManagerView(EAssertedTargetClass.Families);
 				pview.DataContext = this;
 				pview.SupportingExportWindow = false;
 				pview.Owner = System.Windows.Application.Current.MainWindow;
@@ -92,7 +92,7 @@ namespace Fenvalix.MainApp
 				_TargetATM = null;
 				// The fresh flag is set only for the span of this send; receivers handling the
 				// message synchronously can see it set, and it is cleared straight after.
-				Messenger.Default.Send<RefreshAssertedTreesMessage>(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Person });
+				Messenger.Default.Send<RefreshAssertedTreesMessage>(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Families });
 				_familyItemsFresh = false;
 			}
 			catch (Exception ex)
