@@ -535,9 +535,9 @@ namespace Fenvalix.DataService
             if (CurrentDocumentVM != null && oldSubId < 0)
             {
                 // if the subject id assigned changed, the local asserted subject id will need to have been changed as well
-                this.UpdateAssertedSubjectIDs(EAssertedTargetClass.Subject, oldSubId, subject.SUBJECTID);
-                this.UpdateAssertedSubjectIDs(EAssertedTargetClass.Person, oldSubId, subject.SUBJECTID);
-                this.UpdateAssertedSubjectIDs(EAssertedTargetClass.Placename, oldSubId, subject.SUBJECTID);
+                this.UpdateAssertedSubjectIDs(EAssertedTargetClass.Events, oldSubId, subject.SUBJECTID);
+                this.UpdateAssertedSubjectIDs(EAssertedTargetClass.Families, oldSubId, subject.SUBJECTID);
+                this.UpdateAssertedSubjectIDs(EAssertedTargetClass.Groups, oldSubId, subject.SUBJECTID);
               
             }
         }

@@ -369,10 +369,10 @@ namespace Fenvalix.DataService
                 // by DeleteSubjDocLink.
                 docModelVM.DocSubjects.Remove(docSubject);
 
-                // Asserted IDs for this subject are cleared for both the document and source
-                // target classes.
-                RemoveAssertedSubjectIDs(EAssertedTargetClass.Document, SubjID);
-                RemoveAssertedSubjectIDs(EAssertedTargetClass.SOURCE, SubjID);
+                // Asserted IDs for this subject are cleared from the record's events and
+                // families.
+                RemoveAssertedSubjectIDs(EAssertedTargetClass.Events, SubjID);
+                RemoveAssertedSubjectIDs(EAssertedTargetClass.Families, SubjID);
             }
         }
 

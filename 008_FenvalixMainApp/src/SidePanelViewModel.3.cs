@@ -386,9 +386,9 @@ namespace Fenvalix.MainApp {
 					_eventItemsFresh = !_EventService.UpdateSubjectTitle(parent);
 				}
 				RaisePropertyChanged(nameof(EventItemsSet));
-				// Participant order affects the asserted person trees, so those views are told to
+				// Participant order affects the asserted event trees, so those views are told to
 				// refresh.
-				Messenger.Default.Send(new RefreshAssertedTreesMessage { TargetClass=EAssertedTargetClass.Person });
+				Messenger.Default.Send(new RefreshAssertedTreesMessage { TargetClass=EAssertedTargetClass.Events });
 			} catch (Exception ex) {
 				_CommandInProgress = false;
 				LogUtil.LogException(ex);
@@ -426,7 +426,7 @@ namespace Fenvalix.MainApp {
 					_eventItemsFresh = !_EventService.UpdateSubjectTitle(parent);
 				}
 				RaisePropertyChanged(nameof(EventItemsSet));
-				Messenger.Default.Send(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Person });
+				Messenger.Default.Send(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Events });
 			} catch (Exception ex) {
 				_CommandInProgress = false;
 				LogUtil.LogException(ex);

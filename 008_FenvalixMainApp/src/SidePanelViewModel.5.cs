@@ -186,7 +186,7 @@ namespace Fenvalix.MainApp
 					if(!_FamilyService.CheckForMergedFamilies(FamilyItemsSet))
 						_DialogService.ShowInfoMessage("Too many parents in the family have been identified." + Environment.NewLine +
 							"Correct this family and build additional families manually if you can identify them.", "Invalid Families Need Correction");
-					Messenger.Default.Send<RefreshAssertedTreesMessage>(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Person });
+					Messenger.Default.Send<RefreshAssertedTreesMessage>(new RefreshAssertedTreesMessage { TargetClass = EAssertedTargetClass.Families });
 					_familyItemsFresh = false;
 				}
 			}
