@@ -452,12 +452,12 @@ namespace Fenvalix.DataAccess
 
         private string _MasterDBPath = "";
         /// <summary>
-        /// The master path is relative to the program folder. BaseDirectory ends with a separator,
-        /// so _MasterDBPath must not start with one. The connection is opened read-only.
+        /// The master path is relative to the program folder (BaseDirectory, which may or may not
+        /// end with a separator). The connection is opened read-only.
         /// </summary>
         public bool OpenMasterConnection()
         {
-            string sName = AppDomain.CurrentDomain.BaseDirectory + _MasterDBPath;
+            string sName = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, _MasterDBPath);
             if (File.Exists(sName))
             {
                 try
@@ -517,7 +517,7 @@ namespace Fenvalix.DataAccess
         /// </summary>
         public bool AttachMaster()
         {
-            string sName = AppDomain.CurrentDomain.BaseDirectory + this._MasterDBPath;
+            string sName = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, this._MasterDBPath);
             if (File.Exists(sName))
             {
                 try

@@ -201,7 +201,7 @@ namespace Fenvalix.DataAccess
             // Only master rows past the highest local rowid are fetched. That rowid is used as the
             // starting point because local rows are assumed to match the master's first N rows in
             // order.
-            IEnumerable<T> ieRecs = _MasterConnection.GetList<T>("WHERE rowid > @RowID ORDER BY rowid", new { RowID = lastRowID }, _ClzTransaction);
+            IEnumerable<T> ieRecs = _MasterConnection.GetList<T>("WHERE rowid > @RowID ORDER BY rowid", new { RowID = lastRowID });
             int added = 0;
             var t = typeof(T);
             var uniqPropInfo = GetUniqueIDProperties(t).ToList();
@@ -249,7 +249,7 @@ namespace Fenvalix.DataAccess
             // compare against UPDATEDDATE follows date order. This holds only if the stored dates
             // use the same layout.
             strDate = lastDate.ToString("u");
-            IEnumerable<T> ieRolesRecs = _MasterConnection.GetList<T>("WHERE UPDATEDDATE > @UpdDate ORDER BY UPDATEDDATE DESC", new { UpdDate = strDate }, _ClzTransaction);
+            IEnumerable<T> ieRolesRecs = _MasterConnection.GetList<T>("WHERE UPDATEDDATE > @UpdDate ORDER BY UPDATEDDATE DESC", new { UpdDate = strDate });
             int added = 0, updated = 0;
             #region Find Unique a and optional Unique B fields
             var t = typeof(T);
@@ -384,7 +384,7 @@ namespace Fenvalix.DataAccess
                     if (uniqueBPropInfo != null)
                     {
                         object uniqueB = uniqueBPropInfo.GetValue(oRec);
-                        if (_MasterConnection.GetList<T>(sqlWhereClause, new { UniqueCodeA = uniqueA, UniqueCodeB = uniqueB }, _ClzTransaction).FirstOrDefault() == null)
+                        if (_MasterConnection.GetList<T>(sqlWhereClause, new { UniqueCodeA = uniqueA, UniqueCodeB = uniqueB }).FirstOrDefault() == null)
                         {
                             int del = _ClzConnection.DeleteList<T>(sqlWhereClause, new { UniqueCodeA = uniqueA, UniqueCodeB = uniqueB }, _ClzTransaction);
                             // curTotalRecs is lowered by the actual delete count, so the mismatch
@@ -403,7 +403,7 @@ namespace Fenvalix.DataAccess
                     }
                     else
                     {
-                        if (_MasterConnection.GetList<T>(sqlWhereClause, new { UniqueCodeA = uniqueA }, _ClzTransaction).FirstOrDefault() == null)
+                        if (_MasterConnection.GetList<T>(sqlWhereClause, new { UniqueCodeA = uniqueA }).FirstOrDefault() == null)
                         {
                             int del = _ClzConnection.DeleteList<T>(sqlWhereClause, new { UniqueCodeA = uniqueA }, _ClzTransaction);
                             curTotalRecs -= del;
