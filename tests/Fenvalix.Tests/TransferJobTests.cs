@@ -1,0 +1,339 @@
+using System;
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using Dapper;
+using Fenvalix.Common;
+using Fenvalix.DataService;
+using Fenvalix.DataService.Wrappers;
+using Fenvalix.MainApp;
+using Xunit;
+
+namespace Fenvalix.Tests
+{
+    /// <summary>
+    /// The data transfer jobs (issue 20), from the transfer manager's view model as ViewModelLocator
+    /// registers it, through ExtDataService into a new file made by CreateNewDatabase.
+    /// Under Mono the WPF steps on this path cannot run: ExtDataService.Initialize names WPF's
+    /// OpenFileDialog (Mono cannot compile it), and the wait cursor (Mouse, Cursors), the progress
+    /// messages (SendStatusMessage pumps WPF through DBUtils.DoEvents) and the wizard window throw.
+    /// So each test makes the calls beneath them in the handler's order; the private steps are
+    /// reached by reflection.
+    /// </summary>
+    [Collection("DataAccess")]
+    public class TransferJobTests : IDisposable
+    {
+        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-xfer-" + Guid.NewGuid().ToString("N"));
+        readonly MasterDatabaseTests.Dialogs dialogProxy = new MasterDatabaseTests.Dialogs();
+        readonly IFenvalixDialogService dialogs;
+        readonly ConfigService config;
+        readonly MediaService media;
+        readonly SQLiteDataService service;
+
+        public TransferJobTests()
+        {
+            Directory.CreateDirectory(dir);
+            dialogs = (IFenvalixDialogService)dialogProxy.GetTransparentProxy();
+            config = MasterDatabaseTests.Config(dir, dialogs);
+            media = new MediaService(dialogs);
+            service = new SQLiteDataService(dialogs, config, media);
+            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
+        }
+
+        public void Dispose()
+        {
+            // The view models and services stay registered with the messenger; a new one forgets them.
+            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
+            // CloseFenvalixDatabase pumps WPF messages (DBUtils.DoEvents), which cannot run here.
+            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
+            try { Directory.Delete(dir, true); } catch (IOException) { }
+        }
+
+        /// <summary>
+        /// A GEDCOM 5.5.1 file: John Smith born 12 MAR 1850 in Leeds citing the parish register at
+        /// page 12, Mary Jones, their family (married 5 JUN 1875 in Leeds) with their son William.
+        /// </summary>
+        string WriteGedcom(string name, string sour)
+        {
+            string path = Path.Combine(dir, name);
+            File.WriteAllText(path, string.Join("\r\n", new[] {
+                "0 HEAD", "1 SOUR " + sour, "1 GEDC", "2 VERS 5.5.1", "2 FORM LINEAGE-LINKED", "1 CHAR UTF-8",
+                "0 @I1@ INDI", "1 NAME John /Smith/", "1 SEX M", "1 BIRT", "2 DATE 12 MAR 1850", "2 PLAC Leeds, Yorkshire, England",
+                "2 SOUR @S1@", "3 PAGE p. 12", "1 FAMS @F1@",
+                "0 @I2@ INDI", "1 NAME Mary /Jones/", "1 SEX F", "1 FAMS @F1@",
+                "0 @I3@ INDI", "1 NAME William /Smith/", "1 SEX M", "1 FAMC @F1@",
+                "0 @F1@ FAM", "1 HUSB @I1@", "1 WIFE @I2@", "1 CHIL @I3@", "1 MARR", "2 DATE 5 JUN 1875", "2 PLAC Leeds, Yorkshire, England",
+                "0 @S1@ SOUR", "1 TITL Leeds Parish Register", "1 NOTE Baptisms 1840-1860",
+                "0 TRLR", "" }));
+            return path;
+        }
+
+        const BindingFlags Members = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance | BindingFlags.DeclaredOnly;
+
+        static MemberInfo Member(Type type, string name)
+        {
+            for (; type != null; type = type.BaseType)
+            {
+                MemberInfo member = type.GetMember(name, Members).FirstOrDefault();
+                if (member != null) return member;
+            }
+            throw new MissingMemberException(name);
+        }
+
+        static object Get(object o, string name)
+        {
+            MemberInfo m = Member(o.GetType(), name);
+            return m is FieldInfo f ? f.GetValue(o) : ((PropertyInfo)m).GetValue(o);
+        }
+
+        static void Set(object o, string name, object value) => ((FieldInfo)Member(o.GetType(), name)).SetValue(o, value);
+
+        static object Call(object o, string name, params object[] args)
+        {
+            try { return ((MethodInfo)Member(o.GetType(), name)).Invoke(o, args); }
+            catch (TargetInvocationException e) { throw e.InnerException; }
+        }
+
+        /// <summary>
+        /// The transfer manager as DataTransferMgrView's constructor sets it up for a file:
+        /// its properties, then InitExternalDataService's ExtDataService.Initialize for a given path
+        /// (the type, the file's link record through ResetTransferStructures when the file exists,
+        /// then the reader), then Initialize, which builds the rule lists and stops at the
+        /// RootRecordType setter's wait cursor; the setter's grid load (ResetGridData) follows.
+        /// </summary>
+        DataTransferMgrViewModel OpenTransferManager(EFileInterfaceType type, string path, bool exportOnly)
+        {
+            var manager = new DataTransferMgrViewModel(service, dialogs, config, media, new BackupService(dialogs));
+            manager.ExportOnlyMode = exportOnly;
+            manager.OtherFilename = path;
+            manager.OtherFileType = type;
+            manager.FenvalixFilename = service.GetDbPath();
+
+            var external = new ExtDataService(dialogs, service, config, media);
+            Set(external, "_fileType", type);
+            Set(external, "_exportOnlyMode", exportOnly);
+            Set(external, "_externalFilePath", path);
+            if (File.Exists(path))
+                external.ResetTransferStructures(false, true, manager, false);
+            Assert.True(external.CreateExternalDBAccess(type, exportOnly, path));
+            Set(manager, "_ExtDataService", external);
+
+            Assert.False(manager.Initialize());
+            Assert.Contains("Cursors:get_Wait", dialogProxy.Calls.Last());
+            dialogProxy.Calls.Clear();
+            Set(manager, "_rootRecordType", ESyncType.Subject);
+            Call(manager, "ResetGridData");
+            return manager;
+        }
+
+        static ExtDataService External(DataTransferMgrViewModel manager) => (ExtDataService)Get(manager, "_ExtDataService");
+
+        static FenvalixTransferObjects Transfers(ExtDataService external, string list) => (FenvalixTransferObjects)Get(external, list);
+
+        /// <summary>
+        /// The import command with every person of the file selected: PerformDataImport's rules,
+        /// then ExecuteActualImport's SetupImportFromExternal (SetupTransferOfSelectedExtItems: each
+        /// person queued, with the sources its information cites), then DoImportFromExternal's
+        /// steps in one transaction (DoSubjectsImport, DoRepositoriesImport, DoSourcesImport, then,
+        /// when research planning is asked for, the project, objective, targets and task of each
+        /// selected source). The research parameters come from the wizard (ShowResearchImportWizard).
+        /// </summary>
+        TransferRules Import(DataTransferMgrViewModel manager, Action<DataTransferMgrViewModel, ExtDataService> wizard = null)
+        {
+            foreach (DTMGridModelVM person in manager.OtherGridItemsSet)
+                manager.SelectedOtherGridItems.Add(person);
+            ObservableCollection<RecordRule> ruleSet = ((List<ObservableCollection<RecordRule>>)Get(manager, "RuleList"))[(int)ESyncType.Subject];
+            var rules = new TransferRules
+            {
+                SelectingType = ESyncType.Subject, RuleSet = ruleSet,
+                AlwaysIncludeReposForSources = ruleSet[0].SubRules[0].IsChecked, AlwaysIncludeMedia = ruleSet[1].IsChecked
+            };
+
+            ExtDataService external = External(manager);
+            Set(external, "IsDirty", true);
+            Set(external, "_ImportResearchPlanningItems", ruleSet[0].SubRules[1].IsChecked);
+            foreach (DTMGridModelVM person in manager.SelectedOtherGridItems)
+            {
+                Transfers(external, "_subjectTransfers").AddObject(person.ID, true, "", 0);
+                if (ruleSet[0].IsChecked)
+                    Call(external, "ExpandExternalSubjectWithSources", rules, person.ID, true);
+            }
+            wizard?.Invoke(manager, external);
+            var research = (ResearchImportParameters)Get(manager, "_ResearchImportParams");
+
+            service.GetDataAccess().BeginTransaction();
+            foreach (var person in Transfers(external, "_subjectTransfers").XferDict)
+                Assert.True((long?)Call(external, "XferInSubject", person.Key, null) > 0);
+            foreach (var repository in Transfers(external, "_repositoryTransfers").XferDict)
+                Assert.True((long?)Call(external, "XferInRepositories", repository.Key, null) > 0);
+            foreach (var source in Transfers(external, "_sourceTransfers").XferDict)
+                Assert.True((long?)Call(external, "XferInSources", source.Key, null, rules) > 0);
+            if ((bool)Get(external, "_ImportResearchPlanningItems") && research != null)
+            {
+                var projectID = (long?)Call(external, "SetupProjectForExternalImport", research);
+                foreach (long sourceID in research.SelectedSources)
+                {
+                    TransferObj source = Transfers(external, "_sourceTransfers").XferDict[sourceID];
+                    var objectiveID = (long?)Call(external, "SetupResearchObjectiveForExternalImport", source, (long)projectID, research);
+                    var targets = Call(external, "SetupResearchTargetForExternalImport", (long)objectiveID, source, research);
+                    string search = (string)Call(external, "SetupSearchParamsStr", targets, null);
+                    Call(external, "SetupResearchTaskForExternalImport", (long)objectiveID, source, false, research, search);
+                }
+            }
+            service.SaveExternalLinkModel((ExternalLinkModelVM)Get(external, "ExternalLinkModelVM"));
+            service.GetDataAccess().CloseTransaction(true);
+            // Then the grids are reloaded.
+            Call(manager, "ResetFenvalixGridData");
+            return rules;
+        }
+
+        static List<string> Names(IEnumerable<DTMGridModelVM> grid) => grid.Select(p => p.NameCol2 + " " + p.NameCol1).OrderBy(n => n).ToList();
+
+        /// <summary>
+        /// The source's fields (its title among them) are not checked: the source field list's
+        /// models start with a WPF Thickness, which cannot be made here.
+        /// </summary>
+        [Fact]
+        public void GedcomFileImportedIntoANewFileGivesItsPersonsFamilyBirthAndSource()
+        {
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.GEDCOM, WriteGedcom("tree.ged", "TEST"), false);
+            Assert.Equal(new[] { "John Smith", "Mary Jones", "William Smith" }, Names(manager.OtherGridItemsSet));
+
+            Import(manager);
+
+            Assert.Equal(new[] { "John Smith", "Mary Jones", "William Smith" }, Names(manager.FenvalixGridItemsSet));
+            var people = service.GetDataAccess().GetAllRecords<Fenvalix.DataAccess.SUBJECT>().ToDictionary(p => p.SEX == "F" ? "Mary" : p.EVENT1DATE != null && p.EVENT1DATE != "" ? "John" : "William");
+            Assert.Equal("12 Mar 1850", people["John"].EVENT1DATE);
+            Assert.Equal("Leeds, Yorkshire, England", people["John"].EVENT1LOCATION);
+            // The family: the partners' marriage, the wife's married name.
+            Assert.Equal("5 Jun 1875", people["John"].EVENT2DATE);
+            Assert.Equal("5 Jun 1875", people["Mary"].EVENT2DATE);
+            Assert.Equal("Smith", people["Mary"].MARRIEDNAMES);
+            // The source, brought in by John's citation.
+            Fenvalix.DataAccess.SOURCE source = service.GetDataAccess().GetAllRecords<Fenvalix.DataAccess.SOURCE>().Single(s => s.SOURCEID > 0);
+            Assert.Equal("Baptisms 1840-1860", source.REMARKS);
+            Assert.Empty(dialogProxy.Calls.Where(c => !c.Contains("Thickness")));
+        }
+
+        /// <summary>
+        /// The external files screen's new GEDCOM (ExecuteCreateNewGedcom opens the transfer manager
+        /// for GEDCOM in export-only mode with no file), every person selected, then the export
+        /// command: the people rules, the output path the save dialog would give, PerformDataExport's
+        /// SetupExportToExternal (the link record; each person queued) and DoExportToExternal's
+        /// steps (DoSubjectsExport writes each person; there are no sources or repositories to
+        /// export), then FlushOutput. The file is read back with the program's GEDCOM reader.
+        /// </summary>
+        [Fact]
+        public void ImportedDatabaseExportedToGedcomReadsBackWithItsPersons()
+        {
+            Import(OpenTransferManager(EFileInterfaceType.GEDCOM, WriteGedcom("tree.ged", "TEST"), false));
+            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
+            string output = Path.Combine(dir, "export.ged");
+
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.GEDCOM, "", true);
+            foreach (DTMGridModelVM person in manager.FenvalixGridItemsSet)
+                manager.SelectedFenvalixGridItems.Add(person);
+            ExtDataService external = External(manager);
+            Assert.True(string.IsNullOrEmpty(external.GetExternalFilePath())); // so the command asks for a path
+            external.GetExtOtherDataAccess().ExportDataType = "People";
+            external.GetExtOtherDataAccess().OutputFilePath = output;
+
+            external.ResetTransferStructures(true, true, null, false);
+            Set(external, "IsDirty", true);
+            foreach (DTMGridModelVM person in manager.SelectedFenvalixGridItems)
+                Transfers(external, "_subjectTransfers").AddObject(person.ID, true, "", 0);
+            foreach (string list in new[] { "_subjectTransfers", "_sourceTransfers", "_repositoryTransfers" })
+                Transfers(external, list).IsExportMode = true;
+            foreach (var person in Transfers(external, "_subjectTransfers").XferDict)
+                Call(external, "XferOutSubject", person.Key, person.Value);
+            Assert.True(external.GetExtOtherDataAccess().FlushOutput());
+
+            // Opened again in the transfer manager, as the external files screen opens a linked file.
+            Assert.Equal(new[] { "John Smith", "Mary Jones", "William Smith" }, Names(OpenTransferManager(EFileInterfaceType.GEDCOM, output, false).OtherGridItemsSet));
+            Assert.Empty(dialogProxy.Calls.Where(c => !c.Contains("Thickness")));
+        }
+
+        /// <summary>
+        /// Files of the other family-tree programs, each opened in the transfer manager: a Family
+        /// Tree Maker GEDCOM, a Family Historian GEDCOM and a small RootsMagic file (SQLite, made
+        /// here from SQL). Family Historian's reader first clears the WPF wait cursor and reminds
+        /// the user to save the project; beneath that it opens the file with the GEDCOM reader
+        /// (called here past the override) and keeps its path.
+        /// </summary>
+        [Fact]
+        public void OtherFamilyTreeFilesListTheirPersons()
+        {
+            string[] persons = { "John Smith", "Mary Jones", "William Smith" };
+            Assert.Equal(persons, Names(OpenTransferManager(EFileInterfaceType.FTM, WriteGedcom("ftm.ged", "FTM"), false).OtherGridItemsSet));
+
+            string fhFile = WriteGedcom("fh.ged", "FAMILY_HISTORIAN");
+            var fh = new ExtDataService(dialogs, service, config, media);
+            Set(fh, "_fileType", EFileInterfaceType.FHist);
+            Set(fh, "_externalFilePath", fhFile);
+            fh.ResetTransferStructures(false, true, null, false);
+            Assert.True(fh.CreateExternalDBAccess(EFileInterfaceType.FHist, false, ""));
+            var reader = (cFHDataAccess)fh.GetExtOtherDataAccess();
+            var gedcomOpen = new System.Reflection.Emit.DynamicMethod("GedcomOpen", typeof(bool), new[] { typeof(cGEDCOMDataAccess), typeof(string) }, GetType().Module, true);
+            System.Reflection.Emit.ILGenerator il = gedcomOpen.GetILGenerator();
+            il.Emit(System.Reflection.Emit.OpCodes.Ldarg_0);
+            il.Emit(System.Reflection.Emit.OpCodes.Ldarg_1);
+            il.Emit(System.Reflection.Emit.OpCodes.Call, typeof(cGEDCOMDataAccess).GetMethod("Open"));
+            il.Emit(System.Reflection.Emit.OpCodes.Ret);
+            Assert.True((bool)gedcomOpen.Invoke(null, new object[] { reader, fhFile }));
+            reader.FilePath = fhFile;
+            Assert.Equal(persons, Names(reader.GetDTMGridData(ESyncType.Subject, true, false)));
+
+            string rmFile = Path.Combine(dir, "tree.rmtree");
+            using (var file = new Devart.Data.SQLite.SQLiteConnection("Data Source=" + rmFile))
+            {
+                file.Open();
+                file.Execute(@"CREATE TABLE ConfigTable (RecID INTEGER PRIMARY KEY, RecType INTEGER, Title TEXT, DataRec BLOB);
+                    CREATE TABLE PersonTable (PersonID INTEGER PRIMARY KEY, UniqueID TEXT, Sex INTEGER, Note TEXT);
+                    CREATE TABLE NameTable (NameID INTEGER PRIMARY KEY, OwnerID INTEGER, Surname TEXT, Given TEXT, Prefix TEXT, Suffix TEXT, Nickname TEXT, NameType INTEGER, IsPrimary INTEGER);
+                    CREATE TABLE FactTypeTable (FactTypeID INTEGER PRIMARY KEY, Name TEXT);
+                    CREATE TABLE PlaceTable (PlaceID INTEGER PRIMARY KEY, Name TEXT);
+                    CREATE TABLE EventTable (EventID INTEGER PRIMARY KEY, EventType INTEGER, OwnerType INTEGER, OwnerID INTEGER, FamilyID INTEGER, PlaceID INTEGER, Date TEXT, SortDate INTEGER, IsPrimary INTEGER, Details TEXT);
+                    CREATE TABLE FamilyTable (FamilyID INTEGER PRIMARY KEY, FatherID INTEGER, MotherID INTEGER, HusbOrder INTEGER, WifeOrder INTEGER);
+                    CREATE TABLE ChildTable (RecID INTEGER PRIMARY KEY, ChildID INTEGER, FamilyID INTEGER);
+                    CREATE TABLE SourceTemplateTable (TemplateID INTEGER PRIMARY KEY, Name TEXT, Footnote TEXT, FieldDefs TEXT);
+                    CREATE TABLE SourceTable (SourceID INTEGER PRIMARY KEY, Name TEXT, RefNumber TEXT, ActualText TEXT, Comments TEXT, TemplateID INTEGER, Fields BLOB);
+                    CREATE TABLE AddressTable (AddressID INTEGER PRIMARY KEY, AddressType INTEGER, Name TEXT, Street1 TEXT, Street2 TEXT, City TEXT, State TEXT, Zip TEXT, Country TEXT, Phone1 TEXT, Phone2 TEXT, Email TEXT, URL TEXT, Note TEXT);
+                    CREATE TABLE AddressLinkTable (LinkID INTEGER PRIMARY KEY, OwnerType INTEGER, AddressID INTEGER, OwnerID INTEGER);
+                    CREATE TABLE FamilySearchTable (ID INTEGER PRIMARY KEY, rmID INTEGER, fsID TEXT, LinkType INTEGER);
+                    INSERT INTO PersonTable VALUES (1, 'A1B2C3D4E5F60718293A4B5C6D7E8F90', 1, ''), (2, 'B1B2C3D4E5F60718293A4B5C6D7E8F90', 2, ''), (3, 'C1B2C3D4E5F60718293A4B5C6D7E8F90', 1, '');
+                    INSERT INTO NameTable (OwnerID, Surname, Given, NameType, IsPrimary) VALUES (1, 'Smith', 'John', 0, 1), (2, 'Jones', 'Mary', 0, 1), (3, 'Smith', 'William', 0, 1);
+                    INSERT INTO FactTypeTable VALUES (1, 'Birth'), (2, 'Death');
+                    INSERT INTO FamilyTable VALUES (1, 1, 2, 0, 0);
+                    INSERT INTO ChildTable (ChildID, FamilyID) VALUES (3, 1);");
+            }
+            Assert.Equal(persons, Names(OpenTransferManager(EFileInterfaceType.RootsMagic, rmFile, false).OtherGridItemsSet));
+            Assert.Empty(dialogProxy.Calls.Where(c => !c.Contains("save the Family Historian")));
+        }
+
+        /// <summary>
+        /// A file at revision 148 (without the URL column its revision 149 adds) has its version
+        /// checked as it opens (DbVersionCheck; its splash, wait cursor and question are WPF): after
+        /// the user agrees, the schema steps (UpdateDatabaseVersion) and then the content step
+        /// (UpdateDatabaseContent, which reads the master database beside the program) run in one
+        /// transaction and both end at the master version.
+        /// </summary>
+        [Fact]
+        public void OlderFileIsBroughtToTheMasterVersionIncludingItsContentStep()
+        {
+            var data = service.GetDataAccess();
+            data.GetSQLiteConnection().Execute("ALTER TABLE SUBJECT DROP COLUMN URL");
+            data.SetSystemValue("DB_VERSION", "148");
+            Assert.Equal(148, data.GetDBVersion(false));
+
+            data.BeginTransaction();
+            Assert.Equal(SQLiteDataService.MASTER_CLOOZDBVERSION, Call(service, "UpdateDatabaseVersion", 148));
+            Assert.Equal(SQLiteDataService.MASTER_CLOOZDBVERSION, Call(service, "UpdateDatabaseContent", 148));
+            data.CloseTransaction(true);
+
+            Assert.True(data.ColumnExists("SUBJECT", "URL"));
+            Assert.Empty(dialogProxy.Calls);
+        }
+    }
+}
