@@ -335,5 +335,51 @@ namespace Fenvalix.Tests
             Assert.True(data.ColumnExists("SUBJECT", "URL"));
             Assert.Empty(dialogProxy.Calls);
         }
+
+        /// <summary>
+        /// An import with "Create Research Planning items" checked: SetupImportFromExternal returns
+        /// the research parameters with the cited sources listed and selected
+        /// (UpdateResearchSourcesList), ShowResearchImportWizard fills the wizard's fields and then
+        /// opens its window, where the user names the project and the task and finishes;
+        /// DoImportFromExternal then makes the project and, for the source, the objective, its
+        /// target (John, with his citation's page) and the task.
+        /// </summary>
+        [Fact]
+        public void ResearchImportCreatesTheProjectObjectiveTargetAndTask()
+        {
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.GEDCOM, WriteGedcom("tree.ged", "TEST"), false);
+
+            Import(manager, (screen, external) =>
+            {
+                FenvalixTransferObjects sources = Transfers(external, "_sourceTransfers");
+                var research = new ResearchImportParameters
+                {
+                    DoResearchPlanning = true, SelectedCount = screen.SelectedOtherGridItems.Count,
+                    SourceCount = sources.GetCount(), SubjectCount = Transfers(external, "_subjectTransfers").GetCount(),
+                    SourceList = new ObservableCollection<IndexedNameListItem>(sources.XferDict.Where(x => x.Value.IsNew).Select(x => new IndexedNameListItem { ID = x.Key, Name = x.Value.SourceName })),
+                    SelectedSources = sources.XferDict.Keys.Cast<object>().ToList(), SourceTransfers = sources
+                };
+                Set(screen, "_ResearchImportParams", research);
+                // ShowResearchImportWizard's steps before its window opens (Mono cannot compile
+                // the method, which builds the WPF window; SetupPages makes its WPF pages): with no
+                // project yet, a new one.
+                research.ProjectList = service.ProjectNameList(false);
+                Assert.Empty(research.ProjectList);
+                screen.CreateNewProject = true;
+                Call(screen, "InitResearchFieldDefaults");
+                screen.ProjectTitle = "Smith family of Leeds";
+                screen.TaskTitle = "Search the parish register";
+            });
+
+            var db = service.GetDataAccess().GetSQLiteConnection();
+            Assert.Equal("Smith family of Leeds", db.QuerySingle<string>("SELECT TITLE FROM PROJECT"));
+            long objective = db.QuerySingle<long>("SELECT o.RESEARCHOBJECTIVEID FROM RESEARCHOBJECTIVE o JOIN PROJECT p ON o.PROJECTID = p.PROJECTID");
+            var target = db.QuerySingle("SELECT TARGETID, DETAILNOTES FROM RESEARCHTARGETLINK WHERE RESEARCHOBJECTIVEID = @objective", new { objective });
+            Assert.Equal("1850", service.GetDataAccess().GetRecord<Fenvalix.DataAccess.SUBJECT>((long)target.TARGETID).EVENT1SORTDATE.Substring(0, 4));
+            Assert.Contains("p. 12", (string)target.DETAILNOTES);
+            var task = db.QuerySingle("SELECT TITLE, SOURCEID FROM RESEARCHTASK WHERE RESEARCHOBJECTIVEID = @objective", new { objective });
+            Assert.Equal("Search the parish register", (string)task.TITLE);
+            Assert.Equal(db.QuerySingle<long>("SELECT SOURCEID FROM SOURCE WHERE SOURCEID > 0"), (long)task.SOURCEID);
+        }
     }
 }
