@@ -98,10 +98,9 @@ namespace Fenvalix.Tests
 
         /// <summary>
         /// The transfer manager as DataTransferMgrView's constructor sets it up for a file:
-        /// its properties, then InitExternalDataService's ExtDataService.Initialize for a given path
-        /// (the type, the file's link record through ResetTransferStructures when the file exists,
-        /// then the reader), then Initialize, which builds the rule lists and stops at the
-        /// RootRecordType setter's wait cursor; the setter's grid load (ResetGridData) follows.
+        /// its properties, then InitExternalDataService's ExtDataService.Initialize (OpenExternal),
+        /// then Initialize, which builds the rule lists and stops at the RootRecordType setter's
+        /// wait cursor; the setter's grid load (ResetGridData) follows.
         /// </summary>
         DataTransferMgrViewModel OpenTransferManager(EFileInterfaceType type, string path, bool exportOnly)
         {
@@ -110,15 +109,7 @@ namespace Fenvalix.Tests
             manager.OtherFilename = path;
             manager.OtherFileType = type;
             manager.FenvalixFilename = service.GetDbPath();
-
-            var external = new ExtDataService(dialogs, service, config, media);
-            Set(external, "_fileType", type);
-            Set(external, "_exportOnlyMode", exportOnly);
-            Set(external, "_externalFilePath", path);
-            if (File.Exists(path))
-                external.ResetTransferStructures(false, true, manager, false);
-            Assert.True(external.CreateExternalDBAccess(type, exportOnly, path));
-            Set(manager, "_ExtDataService", external);
+            Set(manager, "_ExtDataService", OpenExternal(type, path, exportOnly, manager));
 
             Assert.False(manager.Initialize());
             Assert.Contains("Cursors:get_Wait", dialogProxy.Calls.Last());
@@ -128,22 +119,64 @@ namespace Fenvalix.Tests
             return manager;
         }
 
+        /// <summary>
+        /// ExtDataService.Initialize for a given path, for a caller (the transfer manager) or none
+        /// (the synchronization): the type, the file's link record through ResetTransferStructures
+        /// when the file exists (other programs' files checked for the caller only), then the reader.
+        /// </summary>
+        ExtDataService OpenExternal(EFileInterfaceType type, string path, bool exportOnly, object sender)
+        {
+            var external = new ExtDataService(dialogs, service, config, media);
+            Set(external, "_fileType", type);
+            Set(external, "_exportOnlyMode", exportOnly);
+            Set(external, "_externalFilePath", path);
+            if (File.Exists(path))
+                external.ResetTransferStructures(false, true, sender, sender == null);
+            Assert.True(external.CreateExternalDBAccess(type, exportOnly, type == EFileInterfaceType.FHist ? "" : path));
+            if (type == EFileInterfaceType.FHist)
+                OpenFamilyHistorian((cFHDataAccess)external.GetExtOtherDataAccess(), path);
+            return external;
+        }
+
+        /// <summary>
+        /// Family Historian's reader first clears the WPF wait cursor and reminds the user to save
+        /// the project; beneath that it opens the file with the GEDCOM reader (called here past the
+        /// override) and keeps its path.
+        /// </summary>
+        void OpenFamilyHistorian(cFHDataAccess reader, string path)
+        {
+            var gedcomOpen = new System.Reflection.Emit.DynamicMethod("GedcomOpen", typeof(bool), new[] { typeof(cGEDCOMDataAccess), typeof(string) }, GetType().Module, true);
+            System.Reflection.Emit.ILGenerator il = gedcomOpen.GetILGenerator();
+            il.Emit(System.Reflection.Emit.OpCodes.Ldarg_0);
+            il.Emit(System.Reflection.Emit.OpCodes.Ldarg_1);
+            il.Emit(System.Reflection.Emit.OpCodes.Call, typeof(cGEDCOMDataAccess).GetMethod("Open"));
+            il.Emit(System.Reflection.Emit.OpCodes.Ret);
+            Assert.True((bool)gedcomOpen.Invoke(null, new object[] { reader, path }));
+            reader.FilePath = path;
+        }
+
         static ExtDataService External(DataTransferMgrViewModel manager) => (ExtDataService)Get(manager, "_ExtDataService");
 
         static FenvalixTransferObjects Transfers(ExtDataService external, string list) => (FenvalixTransferObjects)Get(external, list);
 
         /// <summary>
-        /// The import command with every person of the file selected: PerformDataImport's rules,
+        /// The import command with the persons selected (all of the file's if none): PerformDataImport's rules,
         /// then ExecuteActualImport's SetupImportFromExternal (SetupTransferOfSelectedExtItems: each
         /// person queued, with the sources its information cites), then DoImportFromExternal's
-        /// steps in one transaction (DoSubjectsImport, DoRepositoriesImport, DoSourcesImport, then,
-        /// when research planning is asked for, the project, objective, targets and task of each
-        /// selected source). The research parameters come from the wizard (ShowResearchImportWizard).
+        /// steps in one transaction (DoSubjectsImport, DoRepositoriesImport, DoSourcesImport: the
+        /// new records added, the linked ones to update written over theirs; then, when research
+        /// planning is asked for, the project, objective, targets and task of each selected source).
+        /// The research parameters come from the wizard (ShowResearchImportWizard).
+        /// A person already linked to the file is compared as it is queued (AddObject's
+        /// VerifyNeedToUpdate); the comparison goes to the transfer manager's conflict window (WPF,
+        /// between OnTransferConflict's cursor changes), where the user overwrites, so AddObject
+        /// leaves it to update. The comparisons are returned by the file's person IDs.
         /// </summary>
-        TransferRules Import(DataTransferMgrViewModel manager, Action<DataTransferMgrViewModel, ExtDataService> wizard = null)
+        Dictionary<long, ObservableCollection<Conflict>> Import(DataTransferMgrViewModel manager, Action<DataTransferMgrViewModel, ExtDataService> wizard = null)
         {
-            foreach (DTMGridModelVM person in manager.OtherGridItemsSet)
-                manager.SelectedOtherGridItems.Add(person);
+            if (manager.SelectedOtherGridItems.Count == 0)
+                foreach (DTMGridModelVM person in manager.OtherGridItemsSet)
+                    manager.SelectedOtherGridItems.Add(person);
             ObservableCollection<RecordRule> ruleSet = ((List<ObservableCollection<RecordRule>>)Get(manager, "RuleList"))[(int)ESyncType.Subject];
             var rules = new TransferRules
             {
@@ -154,9 +187,19 @@ namespace Fenvalix.Tests
             ExtDataService external = External(manager);
             Set(external, "IsDirty", true);
             Set(external, "_ImportResearchPlanningItems", ruleSet[0].SubRules[1].IsChecked);
+            FenvalixTransferObjects subjects = Transfers(external, "_subjectTransfers");
+            var compared = new Dictionary<long, ObservableCollection<Conflict>>();
             foreach (DTMGridModelVM person in manager.SelectedOtherGridItems)
             {
-                Transfers(external, "_subjectTransfers").AddObject(person.ID, true, "", 0);
+                if (subjects.XferDict.TryGetValue(person.ID, out TransferObj linked) && !linked.WasVerified)
+                {
+                    linked.WasVerified = true;
+                    SUBJECTVM subject = service.GetSubject(linked.CurrentID, 0);
+                    linked.SubjectFSFTID = subject.FSFTID;
+                    linked.SubjectUIDList = subject.UIDLIST;
+                    compared[person.ID] = (ObservableCollection<Conflict>)Call(external, "IdentifySubjectConflicts", person.ID, linked.CurrentID, false, true, null);
+                }
+                subjects.AddObject(person.ID, true, "", 0);
                 if (ruleSet[0].IsChecked)
                     Call(external, "ExpandExternalSubjectWithSources", rules, person.ID, true);
             }
@@ -164,12 +207,12 @@ namespace Fenvalix.Tests
             var research = (ResearchImportParameters)Get(manager, "_ResearchImportParams");
 
             service.GetDataAccess().BeginTransaction();
-            foreach (var person in Transfers(external, "_subjectTransfers").XferDict)
-                Assert.True((long?)Call(external, "XferInSubject", person.Key, null) > 0);
-            foreach (var repository in Transfers(external, "_repositoryTransfers").XferDict)
-                Assert.True((long?)Call(external, "XferInRepositories", repository.Key, null) > 0);
-            foreach (var source in Transfers(external, "_sourceTransfers").XferDict)
-                Assert.True((long?)Call(external, "XferInSources", source.Key, null, rules) > 0);
+            foreach (var person in subjects.XferDict.Where(x => x.Value.IsNew || x.Value.NeedsUpdate))
+                Assert.True((long?)Call(external, "XferInSubject", person.Key, person.Value.IsNew ? null : person.Value) > 0);
+            foreach (var repository in Transfers(external, "_repositoryTransfers").XferDict.Where(x => x.Value.IsNew || x.Value.NeedsUpdate))
+                Assert.True((long?)Call(external, "XferInRepositories", repository.Key, repository.Value.IsNew ? null : (long?)repository.Value.CurrentID) > 0);
+            foreach (var source in Transfers(external, "_sourceTransfers").XferDict.Where(x => x.Value.IsNew || x.Value.NeedsUpdate))
+                Assert.True((long?)Call(external, "XferInSources", source.Key, source.Value.IsNew ? null : (long?)source.Value.CurrentID, rules) > 0);
             if ((bool)Get(external, "_ImportResearchPlanningItems") && research != null)
             {
                 var projectID = (long?)Call(external, "SetupProjectForExternalImport", research);
@@ -186,7 +229,7 @@ namespace Fenvalix.Tests
             service.GetDataAccess().CloseTransaction(true);
             // Then the grids are reloaded.
             Call(manager, "ResetFenvalixGridData");
-            return rules;
+            return compared;
         }
 
         static List<string> Names(IEnumerable<DTMGridModelVM> grid) => grid.Select(p => p.NameCol2 + " " + p.NameCol1).OrderBy(n => n).ToList();
@@ -257,10 +300,8 @@ namespace Fenvalix.Tests
 
         /// <summary>
         /// Files of the other family-tree programs, each opened in the transfer manager: a Family
-        /// Tree Maker GEDCOM, a Family Historian GEDCOM and a small RootsMagic file (SQLite, made
-        /// here from SQL). Family Historian's reader first clears the WPF wait cursor and reminds
-        /// the user to save the project; beneath that it opens the file with the GEDCOM reader
-        /// (called here past the override) and keeps its path.
+        /// Tree Maker GEDCOM, a Family Historian GEDCOM (OpenFamilyHistorian) and a small
+        /// RootsMagic file (SQLite, made here from SQL).
         /// </summary>
         [Fact]
         public void OtherFamilyTreeFilesListTheirPersons()
@@ -275,14 +316,7 @@ namespace Fenvalix.Tests
             fh.ResetTransferStructures(false, true, null, false);
             Assert.True(fh.CreateExternalDBAccess(EFileInterfaceType.FHist, false, ""));
             var reader = (cFHDataAccess)fh.GetExtOtherDataAccess();
-            var gedcomOpen = new System.Reflection.Emit.DynamicMethod("GedcomOpen", typeof(bool), new[] { typeof(cGEDCOMDataAccess), typeof(string) }, GetType().Module, true);
-            System.Reflection.Emit.ILGenerator il = gedcomOpen.GetILGenerator();
-            il.Emit(System.Reflection.Emit.OpCodes.Ldarg_0);
-            il.Emit(System.Reflection.Emit.OpCodes.Ldarg_1);
-            il.Emit(System.Reflection.Emit.OpCodes.Call, typeof(cGEDCOMDataAccess).GetMethod("Open"));
-            il.Emit(System.Reflection.Emit.OpCodes.Ret);
-            Assert.True((bool)gedcomOpen.Invoke(null, new object[] { reader, fhFile }));
-            reader.FilePath = fhFile;
+            OpenFamilyHistorian(reader, fhFile);
             Assert.Equal(persons, Names(reader.GetDTMGridData(ESyncType.Subject, true, false)));
 
             string rmFile = Path.Combine(dir, "tree.rmtree");
@@ -380,6 +414,84 @@ namespace Fenvalix.Tests
             var task = db.QuerySingle("SELECT TITLE, SOURCEID FROM RESEARCHTASK WHERE RESEARCHOBJECTIVEID = @objective", new { objective });
             Assert.Equal("Search the parish register", (string)task.TITLE);
             Assert.Equal(db.QuerySingle<long>("SELECT SOURCEID FROM SOURCE WHERE SOURCEID > 0"), (long)task.SOURCEID);
+        }
+
+        /// <summary>
+        /// A file imported from a GEDCOM is synchronized with the tree as Family Historian now holds
+        /// it (William renamed Bill, a daughter Ann added). The external files screen's sync item
+        /// with the imported file selected (ExecuteTransferSync): SynchronizationView sets up its
+        /// view model, the file picker (WPF) gives the Family Historian file, the window's second
+        /// click checks the command; the choices stay as they come (people, sources and
+        /// repositories, by RIN). PerformSyncTransfer beneath its busy cursor (WPF): Initialize's
+        /// steps for a file of no type, then for people and sources each link of the imported file
+        /// whose record the new file holds is copied to the new file (there are no repositories).
+        /// Then the transfer manager opens on the new file: the linked persons are marked; the
+        /// user imports the changed one, compared and written over, and the new one.
+        /// </summary>
+        [Fact]
+        public void LinkedFileIsComparedAndItsChangesTransferred()
+        {
+            Import(OpenTransferManager(EFileInterfaceType.GEDCOM, WriteGedcom("tree.ged", "TEST"), false));
+            string fhFile = WriteGedcom("fh.ged", "FAMILY_HISTORIAN");
+            File.WriteAllText(fhFile, File.ReadAllText(fhFile).Replace("William", "Bill").Replace("1 CHIL @I3@", "1 CHIL @I3@\r\n1 CHIL @I4@")
+                .Replace("0 @F1@ FAM", "0 @I4@ INDI\r\n1 NAME Ann /Smith/\r\n1 SEX F\r\n1 FAMC @F1@\r\n0 @F1@ FAM"));
+            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
+            var data = service.GetDataAccess();
+
+            var files = new ExternalFilesViewModel(service, dialogs, config, media);
+            files.UpdatePrimaryValue(service.GetPrimaryExternalID(), false);
+            files.SelectedExtFileItem = files.ExtFilesSet.Single();
+            Assert.True(files.TransferSyncCommand.CanExecute(files.SelectedExtFileItem.SYNCFILEPATH));
+            var sync = new SynchronizationViewModel(service, dialogs, config)
+            {
+                RefPath = files.SelectedExtFileItem.SYNCFILEPATH, RefSyncFileID = files.SelectedExtFileItem.SYNCFILEID, TargetPath = "", TransferReady = false
+            };
+            sync.Reset();
+            sync.TargetPath = fhFile;
+            sync.TransferReady = true;
+            Assert.True(sync.SyncActionCommand.CanExecute(null));
+            Assert.True(sync.InclPeople && sync.InclSources && sync.InclRepositories && !sync.InclInfoRecs);
+            Assert.Equal(ESyncIDType.RIN, (ESyncIDType)sync.RefIDTypeSelection.IntValue);
+            // The list's refresh, asked for when the new file's link record is made, sets the
+            // columns of its WPF grid: a new messenger forgets the screen.
+            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
+
+            // A .ged path leaves the type unset; Initialize reads the file's GEDCOM header.
+            Assert.StartsWith("FAMILY", MGEDCommon.GetGedSource(fhFile));
+            ExtDataService external = OpenExternal(EFileInterfaceType.FHist, fhFile, false, null);
+            Set(files, "_ExtDataService", external);
+            Fenvalix.DataAccess.EXTERNALSYNCFILE target = data.GetSyncFileByName(external.GetExternalFilePath());
+            void CopyLink(Fenvalix.Models.EXTERNALSYNC link, ESyncType type, string uniqueID, CPerson person)
+            {
+                Assert.Null(data.GetSyncRecByLinkedID(type, link.SYNCID1, target.SYNCFILEID ?? 0, "SYNCID1"));
+                data.InsertRecord(new Fenvalix.DataAccess.EXTERNALSYNC
+                {
+                    SYNCFILEID = target.SYNCFILEID, SYNCUNIQUEID = uniqueID, SYNCID1 = person?.LinkedID ?? uniqueID, SYNCID2 = person?.RefNo ?? "", SYNCID3 = person?.AFN ?? "",
+                    SYNCID4 = person?.FSID ?? "", UIDLIST = person?.UID ?? "", CLOOZID = link.CLOOZID, CLOOZRECTYPE = (long)type, CREATEDBYID = link.CREATEDBYID,
+                    CREATEDDATE = link.CREATEDDATE, UPDATEDBYID = service.GetCurrentResearcher().RESEARCHERID, UPDATEDDATE = DateTime.Now.ToUniversalTime()
+                });
+            }
+            external.GetExtOtherDataAccess().GetDTMGridData(ESyncType.Person, true, false);
+            foreach (Fenvalix.Models.EXTERNALSYNC link in data.GetSyncsByTypeandFile(ESyncType.Person, sync.RefSyncFileID))
+            {
+                var person = (CPerson)Call(files, "GetPersonBySyncID", link.SYNCID1, (ESyncIDType)sync.TargetIDTypeSelection.IntValue);
+                CopyLink(link, ESyncType.Person, person.UniqueID, person);
+            }
+            external.GetExtOtherDataAccess().GetDTMGridData(ESyncType.Source, true, false);
+            foreach (Fenvalix.Models.EXTERNALSYNC link in data.GetSyncsByTypeandFile(ESyncType.Source, sync.RefSyncFileID))
+                CopyLink(link, ESyncType.Source, ((CSource)Call(files, "GetSourceBySrcID", link.SYNCID1)).SourceID.ToString(), null);
+            Assert.Empty(data.GetSyncsByTypeandFile(ESyncType.Repository, sync.RefSyncFileID));
+
+            DataTransferMgrViewModel manager = OpenTransferManager(external.GetExternalFileType(), fhFile, false);
+            Assert.Equal(new[] { "Bill Smith", "John Smith", "Mary Jones" }, Names(manager.OtherGridItemsSet.Where(p => p.IsLinked)));
+            foreach (DTMGridModelVM person in manager.OtherGridItemsSet.Where(p => p.NameCol2 == "Bill" || !p.IsLinked))
+                manager.SelectedOtherGridItems.Add(person);
+            ObservableCollection<Conflict> compared = Import(manager).Single().Value;
+
+            Assert.Equal("Bill Smith/William Smith", compared.Where(f => f.FieldName == "Name").Select(f => f.SourceValue + "/" + f.TargetValue).Single());
+            Assert.Equal(new[] { "Ann Smith", "Bill Smith", "John Smith", "Mary Jones" }, Names(manager.FenvalixGridItemsSet));
+            Assert.Equal("Bill", manager.FenvalixGridItemsSet.Single(p => p.SYNCID1 == "3").NameCol2);
+            Assert.Empty(dialogProxy.Calls.Where(c => !c.Contains("save the Family Historian")));
         }
     }
 }
