@@ -9,9 +9,10 @@ namespace Fenvalix.Common
         lastUpdated,
         overwriteExisting,
         skipImport,
-        OverwriteAll,
-        OverwriteNewerOnly,
-        OverwriteNone,
-        Unset
+        // Names other parts give the members above.
+        OverwriteAll = overwriteExisting,
+        OverwriteNewerOnly = lastUpdated,
+        OverwriteNone = skipImport,
+        Unset = askEach
     }
 }
