@@ -110,7 +110,7 @@ namespace Fenvalix.Tests
             ("ExternalFilesView", typeof(ExternalFilesViewModel), "CreateNewLinkCommand CreateNewGedcomCommand"),
             ("DataTransferMgrView", typeof(DataTransferMgrViewModel), ""),
             ("ReportPreviewView", typeof(ReportPreviewViewModel), ""),
-            ("MediaToolView", typeof(MediaToolViewModel), "RegenThumbnailCommand RemoveMediaCommand SearchForMissingCommand ReTestFileLocCommand StopSearchCommand"),
+            ("MediaToolView", typeof(MediaToolViewModel), "RegenThumbnailCommand RemoveMediaCommand SearchForMissingCommand ReTestFileLocCommand StopSearchCommand MediaItems SelectedMediaItems"),
             ("BulkEditorView", typeof(BulkEditorViewModel), ""),
             ("SubjectComparerView", typeof(SubjectComparerViewModel), ""),
             ("EarlyCensusWorksheet", typeof(EarlyCensusViewModel), ""),
@@ -125,7 +125,7 @@ namespace Fenvalix.Tests
             ("AdvancedFilterView", typeof(SubjectsViewModel), "FilterParametersList IsAllMatchF"),
             ("UserNameView", typeof(MainViewModel), "CurrentUserName UserNameCollection"),
             ("OptionsView", typeof(HomePageViewModel), "FenvalixOptionsSet"),
-            ("ListEditorToolView", typeof(ListEditorToolViewModel), "MergeValuesCommand DeleteValueCommand EditItemCommand AddNewItemCommand SelectedTextItems"),
+            ("ListEditorToolView", typeof(ListEditorToolViewModel), "MergeValuesCommand DeleteValueCommand EditItemCommand AddNewItemCommand SelectedTextItems DisplayRecordsCommand DisplayTemplatesCommand DisplayOrphanRecordsCommand DisplayDuplicateRecordsCommand"),
             ("ResearcherView", typeof(ResearcherViewModel), "ResearcherSet SetCurrentResearcherCommand"),
         };
 
