@@ -15,27 +15,9 @@ namespace Fenvalix.Tests
     /// the program joins, on a new database made by SQLiteDataService.CreateNewDatabase.
     /// </summary>
     [Collection("DataAccess")]
-    public class EnumAliasJobTests : IDisposable
+    public class EnumAliasJobTests : NewFileTests
     {
-        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-alias-" + Guid.NewGuid().ToString("N"));
-        readonly IFenvalixDialogService dialogs = (IFenvalixDialogService)new MasterDatabaseTests.Dialogs().GetTransparentProxy();
-        readonly ConfigService config;
-        readonly SQLiteDataService service;
-
-        public EnumAliasJobTests()
-        {
-            Directory.CreateDirectory(dir);
-            config = MasterDatabaseTests.Config(dir, dialogs);
-            service = new SQLiteDataService(dialogs, config, new MediaService(dialogs));
-            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
-        }
-
-        public void Dispose()
-        {
-            // CloseFenvalixDatabase pumps WPF messages (DBUtils.DoEvents), which cannot run here.
-            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
-            try { Directory.Delete(dir, true); } catch (IOException) { }
-        }
+        public EnumAliasJobTests() : base("fenvalix-alias-", "family.clz") { }
 
         /// <summary>
         /// The transfer screen opens the file under the type its caller passes (DataTransferMgrView's

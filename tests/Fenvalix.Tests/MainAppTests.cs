@@ -14,24 +14,14 @@ namespace Fenvalix.Tests
     /// In the DataAccess collection, as MasterDatabaseTests (LogUtil.SetupLog races).
     /// </summary>
     [Collection("DataAccess")]
-    public class MainAppTests : IDisposable
+    public class MainAppTests : NewFileTests
     {
-        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-mainapp-" + Guid.NewGuid().ToString("N"));
-        readonly IFenvalixDialogService dialogs = (IFenvalixDialogService)new MasterDatabaseTests.Dialogs().GetTransparentProxy();
-
-        public MainAppTests() { Directory.CreateDirectory(dir); }
-
-        public void Dispose()
-        {
-            // The panels stay registered with the messenger; a new one forgets them.
-            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
-            try { Directory.Delete(dir, true); } catch (IOException) { }
-        }
+        // The panels stay registered with the messenger; Dispose gives it a new one.
+        public MainAppTests() : base("fenvalix-mainapp-", freshMessenger: true) { }
 
         [Fact]
         public void LicencePanelShowsTheLicenceInvalidAndRefusesATypedSerial()
         {
-            ConfigService config = MasterDatabaseTests.Config(dir, dialogs);
             config.Options.SerialNumber = "STORED-SERIAL";
 
             var panel = new LicenseInfoViewModel(null, dialogs, config);
@@ -53,28 +43,19 @@ namespace Fenvalix.Tests
         [Fact]
         public void ResearcherPanelSetsTheSelectedResearcherAsCurrent()
         {
-            var service = new SQLiteDataService(dialogs, MasterDatabaseTests.Config(dir, dialogs), new MediaService(dialogs));
-            try
-            {
-                Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
-                service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.RESEARCHER { NAME = "Ann Smith" });
-                service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.RESEARCHER { NAME = "Bob Jones" });
+            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
+            service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.RESEARCHER { NAME = "Ann Smith" });
+            service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.RESEARCHER { NAME = "Bob Jones" });
 
-                var panel = new ResearcherViewModel(service, dialogs, null);
-                Assert.False(panel.SetCurrentResearcherCommand.CanExecute(null));
+            var panel = new ResearcherViewModel(service, dialogs, null);
+            Assert.False(panel.SetCurrentResearcherCommand.CanExecute(null));
 
-                panel.SelectedResearcherItem = new RESEARCHERVM(service.GetResearchersList().Single(r => r.NAME == "Bob Jones"));
-                Assert.True(panel.SetCurrentResearcherCommand.CanExecute(null));
-                panel.SetCurrentResearcherCommand.Execute(null);
+            panel.SelectedResearcherItem = new RESEARCHERVM(service.GetResearchersList().Single(r => r.NAME == "Bob Jones"));
+            Assert.True(panel.SetCurrentResearcherCommand.CanExecute(null));
+            panel.SetCurrentResearcherCommand.Execute(null);
 
-                Assert.Equal("Bob Jones", service.GetCurrentResearcher().NAME);
-                Assert.Equal(panel.SelectedResearcherItem.RESEARCHERID, service.GetCurrentResearcher().RESEARCHERID);
-            }
-            finally
-            {
-                // CloseFenvalixDatabase pumps WPF messages (DBUtils.DoEvents), which cannot run here.
-                service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
-            }
+            Assert.Equal("Bob Jones", service.GetCurrentResearcher().NAME);
+            Assert.Equal(panel.SelectedResearcherItem.RESEARCHERID, service.GetCurrentResearcher().RESEARCHERID);
         }
     }
 }

@@ -18,18 +18,10 @@ namespace Fenvalix.Tests
     /// temporary folder. In the DataAccess collection: LogUtil.SetupLog races when test classes log first at once.
     /// </summary>
     [Collection("DataAccess")]
-    public class MasterDatabaseTests : IDisposable
+    public class MasterDatabaseTests : NewFileTests
     {
-        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-master-" + Guid.NewGuid().ToString("N"));
-        readonly Dialogs dialogs = new Dialogs();
-        readonly SQLiteDataService service;
-
-        public MasterDatabaseTests()
-        {
-            Directory.CreateDirectory(dir);
-            var dialogService = (IFenvalixDialogService)dialogs.GetTransparentProxy();
-            service = new SQLiteDataService(dialogService, Config(dir, dialogService), new MediaService(dialogService));
-        }
+        // Each test makes or opens its file.
+        public MasterDatabaseTests() : base("fenvalix-master-") { }
 
         /// <summary>
         /// The ConfigService the program registers, over fresh default options saved in the temporary
@@ -46,13 +38,6 @@ namespace Fenvalix.Tests
             return config;
         }
 
-        public void Dispose()
-        {
-            // CloseFenvalixDatabase pumps WPF messages (DBUtils.DoEvents), which cannot run here.
-            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
-            try { Directory.Delete(dir, true); } catch (IOException) { }
-        }
-
         [Fact]
         public void NewDatabaseIsACopyOfTheMasterThatOpensAndIsNotOverwrittenUnasked()
         {
@@ -62,12 +47,12 @@ namespace Fenvalix.Tests
             Assert.True(service.FenvalixDBReady());
             Assert.Equal(path, service.GetDbPath());
             Assert.Equal(SQLiteDataService.MASTER_CLOOZDBVERSION, service.GetDataAccess().GetDBVersion());
-            Assert.DoesNotContain(dialogs.Calls, c => c.StartsWith("ShowYesNoMessage"));
+            Assert.DoesNotContain(dialogProxy.Calls, c => c.StartsWith("ShowYesNoMessage"));
 
             service.GetDataAccess().SetSystemValue("MARK", "kept");
-            dialogs.Yes = false;
+            dialogProxy.Yes = false;
             Assert.False(service.CreateNewDatabase(path, false));
-            Assert.Contains(dialogs.Calls, c => c.StartsWith("ShowYesNoMessage") && c.Contains(path));
+            Assert.Contains(dialogProxy.Calls, c => c.StartsWith("ShowYesNoMessage") && c.Contains(path));
             Assert.Equal("kept", service.GetDataAccess().GetSystemValue("MARK"));
         }
 

@@ -21,32 +21,16 @@ namespace Fenvalix.Tests
     /// file dialogs) cannot run under Mono: the calls beneath them are driven in the handler's order.
     /// </summary>
     [Collection("DataAccess")]
-    public class ReportJobTests : IDisposable
+    public class ReportJobTests : NewFileTests
     {
         // The repositories list report's template group (ReportService.GetDataSourceType).
         const long RepositoriesGroup = 223458927595998034L;
 
-        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-reportjob-" + Guid.NewGuid().ToString("N"));
-        readonly IFenvalixDialogService dialogs = (IFenvalixDialogService)new MasterDatabaseTests.Dialogs().GetTransparentProxy();
-        readonly ConfigService config;
-        readonly MediaService media;
-        readonly SQLiteDataService service;
         readonly ReportService.ReportService reports;
 
-        public ReportJobTests()
+        public ReportJobTests() : base("fenvalix-reportjob-", "reports.clz")
         {
-            Directory.CreateDirectory(dir);
-            config = MasterDatabaseTests.Config(dir, dialogs);
-            media = new MediaService(dialogs);
-            service = new SQLiteDataService(dialogs, config, media);
-            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "reports.clz"), false));
             reports = new ReportService.ReportService(dialogs, config, media, service, new SourceService(dialogs, config, media, service));
-        }
-
-        public void Dispose()
-        {
-            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
-            try { Directory.Delete(dir, true); } catch (IOException) { }
         }
 
         long AddRepository(string name, string address = null, string email = null) =>

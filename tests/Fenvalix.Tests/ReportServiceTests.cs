@@ -13,27 +13,12 @@ namespace Fenvalix.Tests
     /// from the master database the build puts beside the test output.
     /// </summary>
     [Collection("DataAccess")]
-    public class ReportServiceTests : IDisposable
+    public class ReportServiceTests : NewFileTests
     {
-        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-report-" + Guid.NewGuid().ToString("N"));
-        readonly SQLiteDataService service;
-
-        public ReportServiceTests()
+        public ReportServiceTests() : base("fenvalix-report-", "report.clz")
         {
-            Directory.CreateDirectory(dir);
-            var dialogs = (IFenvalixDialogService)new MasterDatabaseTests.Dialogs().GetTransparentProxy();
-            var media = new MediaService(dialogs);
-            var config = MasterDatabaseTests.Config(dir, dialogs);
-            service = new SQLiteDataService(dialogs, config, media);
-            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "report.clz"), false));
             // The data sources take their services from ReportService.Instance, as in the program.
             new ReportService.ReportService(dialogs, config, media, service, new SourceService(dialogs, config, media, service));
-        }
-
-        public void Dispose()
-        {
-            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
-            try { Directory.Delete(dir, true); } catch (IOException) { }
         }
 
         [Fact]

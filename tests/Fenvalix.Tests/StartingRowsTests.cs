@@ -17,36 +17,22 @@ namespace Fenvalix.Tests
     /// the editor views' Initialize), the tests make the calls beneath them in the same order.
     /// </summary>
     [Collection("DataAccess")]
-    public class StartingRowsTests : IDisposable
+    public class StartingRowsTests : NewFileTests
     {
-        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-rows-" + Guid.NewGuid().ToString("N"));
-        readonly MasterDatabaseTests.Dialogs dialogProxy = new MasterDatabaseTests.Dialogs();
-        readonly IFenvalixDialogService dialogs;
-        readonly ConfigService config;
-        readonly MediaService media;
-        readonly SQLiteDataService service;
         readonly List<EditRecordRequestMessage> requests = new List<EditRecordRequestMessage>();
         readonly List<object> screens = new List<object>();
 
-        public StartingRowsTests()
+        public StartingRowsTests() : base("fenvalix-rows-", "family.clz")
         {
-            Directory.CreateDirectory(dir);
-            dialogs = (IFenvalixDialogService)dialogProxy.GetTransparentProxy();
-            config = MasterDatabaseTests.Config(dir, dialogs);
-            media = new MediaService(dialogs);
-            service = new SQLiteDataService(dialogs, config, media);
-            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
             Messenger.Default.Register<EditRecordRequestMessage>(this, requests.Add);
         }
 
-        public void Dispose()
+        public override void Dispose()
         {
             Messenger.Default.Unregister(this);
             // The screens registered for the messenger's messages (a later test's shutdown question).
             foreach (object screen in screens) Messenger.Default.Unregister(screen);
-            // CloseFenvalixDatabase pumps WPF messages (DBUtils.DoEvents), which cannot run here.
-            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
-            try { Directory.Delete(dir, true); } catch (IOException) { }
+            base.Dispose();
         }
 
         /// <summary>

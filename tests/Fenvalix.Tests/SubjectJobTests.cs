@@ -17,32 +17,16 @@ namespace Fenvalix.Tests
     /// beneath it in the handler's order.
     /// </summary>
     [Collection("DataAccess")]
-    public class SubjectJobTests : IDisposable
+    public class SubjectJobTests : NewFileTests
     {
-        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-subj-" + Guid.NewGuid().ToString("N"));
-        readonly MasterDatabaseTests.Dialogs dialogProxy = new MasterDatabaseTests.Dialogs();
-        readonly IFenvalixDialogService dialogs;
-        readonly ConfigService config;
-        readonly MediaService media;
-        readonly SQLiteDataService service;
         readonly List<object> screens = new List<object>();
 
-        public SubjectJobTests()
-        {
-            Directory.CreateDirectory(dir);
-            dialogs = (IFenvalixDialogService)dialogProxy.GetTransparentProxy();
-            config = MasterDatabaseTests.Config(dir, dialogs);
-            media = new MediaService(dialogs);
-            service = new SQLiteDataService(dialogs, config, media);
-            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
-        }
+        public SubjectJobTests() : base("fenvalix-subj-", "family.clz") { }
 
-        public void Dispose()
+        public override void Dispose()
         {
             foreach (object screen in screens) Messenger.Default.Unregister(screen);
-            // CloseFenvalixDatabase pumps WPF messages (DBUtils.DoEvents), which cannot run here.
-            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
-            try { Directory.Delete(dir, true); } catch (IOException) { }
+            base.Dispose();
         }
 
         /// <summary>

@@ -26,24 +26,10 @@ namespace Fenvalix.Tests
     /// MasterDatabaseTests (LogUtil.SetupLog races).
     /// </summary>
     [Collection("DataAccess")]
-    public class ToolsJobTests : IDisposable
+    public class ToolsJobTests : NewFileTests
     {
-        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-tools-" + Guid.NewGuid().ToString("N"));
-        readonly IFenvalixDialogService dialogs = (IFenvalixDialogService)new MasterDatabaseTests.Dialogs().GetTransparentProxy();
-        readonly SQLiteDataService service;
-
-        public ToolsJobTests()
-        {
-            Directory.CreateDirectory(dir);
-            service = new SQLiteDataService(dialogs, MasterDatabaseTests.Config(dir, dialogs), new MediaService(dialogs));
-        }
-
-        public void Dispose()
-        {
-            // CloseFenvalixDatabase pumps WPF messages (DBUtils.DoEvents), which cannot run here.
-            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
-            try { Directory.Delete(dir, true); } catch (IOException) { }
-        }
+        // Each test makes its file (NewFileWithCountries).
+        public ToolsJobTests() : base("fenvalix-tools-") { }
 
         /// <summary>
         /// A new file with the given places in its Country place field.

@@ -23,33 +23,10 @@ namespace Fenvalix.Tests
     /// reached by reflection.
     /// </summary>
     [Collection("DataAccess")]
-    public class TransferJobTests : IDisposable
+    public class TransferJobTests : NewFileTests
     {
-        readonly string dir = Path.Combine(Path.GetTempPath(), "fenvalix-xfer-" + Guid.NewGuid().ToString("N"));
-        readonly MasterDatabaseTests.Dialogs dialogProxy = new MasterDatabaseTests.Dialogs();
-        readonly IFenvalixDialogService dialogs;
-        readonly ConfigService config;
-        readonly MediaService media;
-        readonly SQLiteDataService service;
-
-        public TransferJobTests()
-        {
-            Directory.CreateDirectory(dir);
-            dialogs = (IFenvalixDialogService)dialogProxy.GetTransparentProxy();
-            config = MasterDatabaseTests.Config(dir, dialogs);
-            media = new MediaService(dialogs);
-            service = new SQLiteDataService(dialogs, config, media);
-            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
-        }
-
-        public void Dispose()
-        {
-            // The view models and services stay registered with the messenger; a new one forgets them.
-            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
-            // CloseFenvalixDatabase pumps WPF messages (DBUtils.DoEvents), which cannot run here.
-            service.GetDataAccess()?.GetSQLiteConnection()?.Dispose();
-            try { Directory.Delete(dir, true); } catch (IOException) { }
-        }
+        // The view models and services stay registered with the messenger; Dispose gives it a new one.
+        public TransferJobTests() : base("fenvalix-xfer-", "family.clz", freshMessenger: true) { }
 
         /// <summary>
         /// A GEDCOM 5.5.1 file: John Smith born 12 MAR 1850 in Leeds citing the parish register at
