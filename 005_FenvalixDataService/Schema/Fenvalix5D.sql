@@ -1522,6 +1522,14 @@ INSERT INTO INFORMATIONTYPE (INFOTYPECODE, CLASSCODE, LABEL, VALUETYPE, CONTROLT
 INSERT INTO INFORMATIONTYPE (INFOTYPECODE, CLASSCODE, LABEL, VALUETYPE, CONTROLTYPE, ISPLACETYPE, ISSOURCEFIELD) VALUES (50922524713326748, 50922413180704052, 'County', 0, 1, 1, 0); -- PLACE_INFOTYPE_COUNTY
 INSERT INTO INFORMATIONTYPE (INFOTYPECODE, CLASSCODE, LABEL, VALUETYPE, CONTROLTYPE, ISPLACETYPE, ISSOURCEFIELD) VALUES (80964300511058584, 50922413180704052, 'Place Marriage', 0, 1, 0, 0); -- PLACE_MARRIAGE
 
+-- The pick-list and place types name the lookup table they fill (TABLENAMEID, a TABLENAMELOOKUP id)
+-- and fill from it as typed (AUTOFILL), so the list editor's field tree lists them
+-- (GetClassFieldTypes): the place parts fill PLACE_PART (2), the business, building, ship and
+-- artifact types, which subjects keep in ENTITYTYPEID, fill LIST_VALUE_LOOKUP (1).
+UPDATE INFORMATIONTYPE SET AUTOFILL = 1, TABLENAMEID = 2 WHERE ISPLACETYPE = 1;
+UPDATE INFORMATIONTYPE SET AUTOFILL = 1, TABLENAMEID = 1 WHERE INFOTYPECODE IN
+    (200729218838089937, 200729335670194580, 200729387923433806, 200729414757766841);
+
 -- TEMPLATEGROUP: the navigation tree (TemplateLib.GetNavTreeModel). Level-1 groups are read by
 -- position (SubGroups[(int)ENavigation_Class]), so their SORTORDER is that index, 0 to 13; the
 -- sources group has NAVIGATIONCLASS eNavSourceTemplate (19), whose columns every source type takes
@@ -1833,7 +1841,621 @@ INSERT INTO SOURCEFIELDDESCRIPTOR (FIELDDESCCODE, SOURCETEMPLATECODE, INFOTYPECO
 INSERT INTO SOURCEFIELDDESCRIPTOR (FIELDDESCCODE, SOURCETEMPLATECODE, INFOTYPECODE, CITATIONFORM, CONTROLWIDTH, LABELWIDTH, LANGUAGE, PRIVACYFLAG, OPTIONALFLAG, SEQUENCENO, COLUMNNO, EDITFORMLABEL, ISVISIBLE, ISREQUIRED, C3FIELDID) VALUES (352303341059848182, 77765906724393739, 77446341275453667, 0, 250, 100, 1, 0, 0, 2, 0, 'Title:', 1, 0, 0); -- SOURCE_TITLE_INFOTYPECODE
 INSERT INTO SOURCEFIELDDESCRIPTOR (FIELDDESCCODE, SOURCETEMPLATECODE, INFOTYPECODE, CITATIONFORM, CONTROLWIDTH, LABELWIDTH, LANGUAGE, PRIVACYFLAG, OPTIONALFLAG, SEQUENCENO, COLUMNNO, EDITFORMLABEL, ISVISIBLE, ISREQUIRED, C3FIELDID) VALUES (352303341061262392, 77765906724393739, 77446541792033949, 0, 250, 100, 1, 0, 0, 3, 0, 'Source Name:', 1, 0, 0); -- SOURCE_LABEL_INFOTYPECODE
 
+-- REPORT: the standard reports (STANDARD 1, shown), one for each record and list report group
+-- that ReportService.GetDataSourceType gives a data source: REPX is the layout that
+-- ReportService.CreateNewReport(group) makes, saved with SaveLayoutToXml, REPORTTYPE is
+-- GetReportType(group), the code is made as UniqueID.NewID makes codes; the rest as
+-- FenvalixReportStorage stores a new report for the global researcher (-1), landscape, letter.
+-- The rows were written once by a run of those calls.
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354416173388, '', 223457779808357841, 'Subject Record', '', 1, 0, 1, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="SelectedRecords" Description="Subjects:" Type="System.Int64" MultiValue="true" AllowNull="false" Visible="true" Enabled="true">
+      <DynamicList ValueMember="SUBJECTID" DisplayMember="DISPLAYNAME">
+        <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="SubjectLookupList" Type="Fenvalix.ReportService.SubjectDataSource, Fenvalix.ReportService" DataMember="GetLookupList">
+          <Constructor />
+          <Parameters />
+        </DataSource>
+      </DynamicList>
+    </Parameter>
+    <Parameter Name="UserField1Name" Description="Label for UserField1" Type="System.String" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="User Field 1" />
+    <Parameter Name="UserField2Name" Description="Label for UserField2" Type="System.String" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="User Field 2" />
+    <Parameter Name="InfoRecs" Description="Information Records" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="True" />
+    <Parameter Name="PrimaryPersonOnly" Description="Only events and information records where person was Primary" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Events" Description="Events" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Participants" Description="Event Participants" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Families" Description="Families" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Members" Description="Family Members" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Media" Description="Media Links" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Objectives" Description="Research Objectives" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="ExtLinks" Description="External File Links" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="UseCachedStorage" Description="Use cached storage" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="False" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="SubjectDS" Type="Fenvalix.ReportService.SubjectDataSource, Fenvalix.ReportService" DataMember="GetDetailRecords">
+    <Constructor>
+      <Parameter Name="primaryPersonOnly" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?PrimaryPersonOnly" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showInfoRecs" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?InfoRecs" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showEvents" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Events" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showParticipants" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Participants" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showFamilies" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Families" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showMembers" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Members" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showMedia" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Media" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showObjectives" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Objectives" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showExtFileLinks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?ExtLinks" ResultType="System.Boolean" />
+      </Parameter>
+    </Constructor>
+    <Parameters>
+      <Parameter Name="selectedRecords" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SelectedRecords" ResultType="System.Int64[]" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- SUBJECT_REC_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354420884108, '', 223457817010915066, 'Subject List', '', 1, 0, 2, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="FilterMode" Description="Records to include:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="0">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="Selected Records" />
+        <LookUpValue Value="1" Description="Records as Filtered" />
+        <LookUpValue Value="2" Description="All Records" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="SpecialTemplateCode" Description="Only use records from this template group" Type="System.Int64" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="1" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="SubjectsDS" Type="Fenvalix.ReportService.SubjectsListDataSource, Fenvalix.ReportService" DataMember="GetRecordsList">
+    <Constructor />
+    <Parameters>
+      <Parameter Name="filterMode" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?FilterMode" ResultType="System.Int32" />
+      </Parameter>
+      <Parameter Name="templateGroup" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SpecialTemplateCode" ResultType="System.Int64" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- SUBJECT_LIST_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354426372524, '', 223457996854470768, 'Information Record', '', 1, 0, 1, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="SelectedRecords" Description="Information Records:" Type="System.Int64" MultiValue="true" AllowNull="false" Visible="true" Enabled="true">
+      <DynamicList ValueMember="DOCUMENTID" DisplayMember="DISPLAYNAME">
+        <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="InformationRecordsLookupList" Type="Fenvalix.ReportService.InformationRecordDataSource, Fenvalix.ReportService" DataMember="GetLookupList">
+          <Constructor />
+          <Parameters />
+        </DataSource>
+      </DynamicList>
+    </Parameter>
+    <Parameter Name="ImageSize" Description="Thumbnail image size:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="300">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="None" />
+        <LookUpValue Value="100" Description="Tiny" />
+        <LookUpValue Value="200" Description="Small" />
+        <LookUpValue Value="300" Description="Medium" />
+        <LookUpValue Value="400" Description="Large" />
+        <LookUpValue Value="500" Description="Huge" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="SubjectDetailFormat" Description="Subject-Detail Format:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="0">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="Form Style" />
+        <LookUpValue Value="1" Description="Table Style" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="InfoRecSubjects" Description="Subject Details" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="True" />
+    <Parameter Name="Media" Description="Media Links" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Events" Description="Events" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Participants" Description="Event Participants" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Families" Description="Families" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Members" Description="Family Members" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="ExtLinks" Description="External File Links" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Tasks" Description="Research Tasks" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="IncludeBlankFields" Description="Include blank detail fields" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="True" />
+    <Parameter Name="CombinePlaceFields" Description="Combine place fields (details)" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="True" />
+    <Parameter Name="UseCachedStorage" Description="Use cached storage" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="False" />
+    <Parameter Name="UseCachedStorage" Description="Use cached storage" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="False" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="InformationRecordDS" Type="Fenvalix.ReportService.InformationRecordDataSource, Fenvalix.ReportService" DataMember="GetDetailRecords">
+    <Constructor>
+      <Parameter Name="showInfoRecSubjects" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?InfoRecSubjects" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showMedia" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Media" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showEvents" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Events" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showParticipants" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Participants" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showFamilies" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Families" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showFamilyMembers" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Members" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showExtFileLinks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?ExtLinks" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showTasks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Tasks" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="includeBlankFields" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?IncludeBlankFields" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="combinePlaceFields" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?CombinePlaceFields" ResultType="System.Boolean" />
+      </Parameter>
+    </Constructor>
+    <Parameters>
+      <Parameter Name="selectedRecords" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SelectedRecords" ResultType="System.Int64[]" />
+      </Parameter>
+      <Parameter Name="largestImageSide" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?ImageSize" ResultType="System.Int32" />
+      </Parameter>
+      <Parameter Name="subjDetailFormat" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SubjectDetailFormat" ResultType="System.Int32" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- INFOREC_REC_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354428084192, '', 223458184393465657, 'Information Record List', '', 1, 0, 2, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="FilterMode" Description="Records to include:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="0">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="Selected Records" />
+        <LookUpValue Value="1" Description="Records as Filtered" />
+        <LookUpValue Value="2" Description="All Records" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="SpecialTemplateCode" Description="Only use records from this template group" Type="System.Int64" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="1" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="InformationRecordsDS" Type="Fenvalix.ReportService.InfoRecListDataSource, Fenvalix.ReportService" DataMember="GetRecordsList">
+    <Constructor />
+    <Parameters>
+      <Parameter Name="filterMode" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?FilterMode" ResultType="System.Int32" />
+      </Parameter>
+      <Parameter Name="templateGroup" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SpecialTemplateCode" ResultType="System.Int64" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- INFOREC_LIST_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354529275491, '', 223458837172730157, 'Source Record', '', 1, 0, 1, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="SelectedRecords" Description="Source Records:" Type="System.Int64" MultiValue="true" AllowNull="false" Visible="true" Enabled="true">
+      <DynamicList ValueMember="SOURCEID" DisplayMember="DISPLAYNAME">
+        <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="SourcesLookupList" Type="Fenvalix.ReportService.SourceDataSource, Fenvalix.ReportService" DataMember="GetLookupList">
+          <Constructor />
+          <Parameters />
+        </DataSource>
+      </DynamicList>
+    </Parameter>
+    <Parameter Name="InfoRecs" Description="Information Records" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Media" Description="Media Links" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="ExtLinks" Description="External File Links" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Tasks" Description="Research Tasks" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="IncludeBlankFields" Description="Include blank detail fields" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="True" />
+    <Parameter Name="UseCachedStorage" Description="Use cached storage" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="False" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="SourceDS" Type="Fenvalix.ReportService.SourceDataSource, Fenvalix.ReportService" DataMember="GetDetailRecords">
+    <Constructor>
+      <Parameter Name="showInfoRecs" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?InfoRecs" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showMedia" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Media" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showTasks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Tasks" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showExtFileLinks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?ExtLinks" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="includeBlankFields" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?IncludeBlankFields" ResultType="System.Boolean" />
+      </Parameter>
+    </Constructor>
+    <Parameters>
+      <Parameter Name="selectedRecords" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SelectedRecords" ResultType="System.Int64[]" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- SOURCE_REC_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354531663697, '', 223458848489601616, 'Source List', '', 1, 0, 2, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="FilterMode" Description="Records to include:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="0">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="Selected Records" />
+        <LookUpValue Value="1" Description="Records as Filtered" />
+        <LookUpValue Value="2" Description="All Records" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="SpecialTemplateCode" Description="Only use records from this template group" Type="System.Int64" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="1" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="SourcesDS" Type="Fenvalix.ReportService.SourcesListDataSource, Fenvalix.ReportService" DataMember="GetRecordsList">
+    <Constructor />
+    <Parameters>
+      <Parameter Name="filterMode" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?FilterMode" ResultType="System.Int32" />
+      </Parameter>
+      <Parameter Name="templateGroup" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SpecialTemplateCode" ResultType="System.Int64" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- SOURCE_LIST_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354557304970, '', 223458912287023746, 'Repository Record', '', 1, 0, 1, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="SelectedRecords" Description="Repositories:" Type="System.Int64" MultiValue="true" AllowNull="false" Visible="true" Enabled="true">
+      <DynamicList ValueMember="REPOSITORYID" DisplayMember="REPOSITORYNAME">
+        <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="RepositoryLookupList" Type="Fenvalix.ReportService.RepositoryDataSource, Fenvalix.ReportService" DataMember="GetLookupList">
+          <Constructor />
+          <Parameters />
+        </DataSource>
+      </DynamicList>
+    </Parameter>
+    <Parameter Name="Media" Description="Media Links" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Sources" Description="Sources" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Tasks" Description="Research Tasks" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="ExtLinks" Description="External File Links" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="IncludeBlankFields" Description="Include blank detail fields" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="True" />
+    <Parameter Name="UseCachedStorage" Description="Use cached storage" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="False" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="RepositoryDS" Type="Fenvalix.ReportService.RepositoryDataSource, Fenvalix.ReportService" DataMember="GetDetailRecords">
+    <Constructor>
+      <Parameter Name="showMedia" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Media" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showSources" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Sources" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showTasks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Tasks" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showExtFileLinks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?ExtLinks" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="includeBlankFields" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?IncludeBlankFields" ResultType="System.Boolean" />
+      </Parameter>
+    </Constructor>
+    <Parameters>
+      <Parameter Name="selectedRecords" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SelectedRecords" ResultType="System.Int64[]" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- REPOS_REC_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354559477062, '', 223458927595998034, 'Repository List', '', 1, 0, 2, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="FilterMode" Description="Records to include:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="0">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="Selected Records" />
+        <LookUpValue Value="1" Description="Records as Filtered" />
+        <LookUpValue Value="2" Description="All Records" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="SpecialTemplateCode" Description="Only use records from this template group" Type="System.Int64" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="1" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="RepositoryRecordsDS" Type="Fenvalix.ReportService.RepositoriesListDataSource, Fenvalix.ReportService" DataMember="GetRecordsList">
+    <Constructor />
+    <Parameters>
+      <Parameter Name="filterMode" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?FilterMode" ResultType="System.Int32" />
+      </Parameter>
+      <Parameter Name="templateGroup" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SpecialTemplateCode" ResultType="System.Int64" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- REPOS_LIST_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354562713171, '', 223459036385755448, 'Project Record', '', 1, 0, 1, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="SelectedRecords" Description="Projects:" Type="System.Int64" MultiValue="true" AllowNull="false" Visible="true" Enabled="true">
+      <DynamicList ValueMember="PROJECTID" DisplayMember="ProjectTitle">
+        <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ProjectsLookupList" Type="Fenvalix.ReportService.ProjectDataSource, Fenvalix.ReportService" DataMember="GetLookupList">
+          <Constructor />
+          <Parameters />
+        </DataSource>
+      </DynamicList>
+    </Parameter>
+    <Parameter Name="Objectives" Description="Research Objectives" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Tasks" Description="Research Tasks" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="IncludeBlankFields" Description="Include blank detail fields" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="True" />
+    <Parameter Name="UseCachedStorage" Description="Use cached storage" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="False" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ProjectDS" Type="Fenvalix.ReportService.ProjectDataSource, Fenvalix.ReportService" DataMember="GetDetailRecords">
+    <Constructor>
+      <Parameter Name="showObjectives" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Objectives" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showTasks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Tasks" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="includeBlankFields" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?IncludeBlankFields" ResultType="System.Boolean" />
+      </Parameter>
+    </Constructor>
+    <Parameters>
+      <Parameter Name="selectedRecords" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SelectedRecords" ResultType="System.Int64[]" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- PROJECT_REC_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354564639844, '', 223459049951370593, 'Project List', '', 1, 0, 2, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="FilterMode" Description="Records to include:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="0">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="Selected Records" />
+        <LookUpValue Value="1" Description="Records as Filtered" />
+        <LookUpValue Value="2" Description="All Records" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="SpecialTemplateCode" Description="Only use records from this template group" Type="System.Int64" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="1" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ProjectsDS" Type="Fenvalix.ReportService.ProjectsListDataSource, Fenvalix.ReportService" DataMember="GetRecordsList">
+    <Constructor />
+    <Parameters>
+      <Parameter Name="filterMode" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?FilterMode" ResultType="System.Int32" />
+      </Parameter>
+      <Parameter Name="templateGroup" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SpecialTemplateCode" ResultType="System.Int64" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- PROJECT_LIST_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354567880364, '', 223459075632221701, 'Objective Record', '', 1, 0, 1, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="SelectedRecords" Description="Research Objectives:" Type="System.Int64" MultiValue="true" AllowNull="false" Visible="true" Enabled="true">
+      <DynamicList ValueMember="RESEARCHOBJECTIVEID" DisplayMember="ObjectiveTitle">
+        <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ResearchObjectivesLookupList" Type="Fenvalix.ReportService.ResearchObjectiveDataSource, Fenvalix.ReportService" DataMember="GetLookupList">
+          <Constructor />
+          <Parameters />
+        </DataSource>
+      </DynamicList>
+    </Parameter>
+    <Parameter Name="Tasks" Description="Research Tasks" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="Targets" Description="Targeted Subjects" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="IncludeBlankFields" Description="Include blank detail fields" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="True" />
+    <Parameter Name="UseCachedStorage" Description="Use cached storage" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="False" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ResearchObjectiveDS" Type="Fenvalix.ReportService.ResearchObjectiveDataSource, Fenvalix.ReportService" DataMember="GetDetailRecords">
+    <Constructor>
+      <Parameter Name="showTasks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Tasks" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showTargets" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Targets" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="includeBlankFields" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?IncludeBlankFields" ResultType="System.Boolean" />
+      </Parameter>
+    </Constructor>
+    <Parameters>
+      <Parameter Name="selectedRecords" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SelectedRecords" ResultType="System.Int64[]" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- OBJECTIVE_REC_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354569478852, '', 223459089547281081, 'Objective List', '', 1, 0, 2, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="FilterMode" Description="Records to include:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="0">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="Selected Records" />
+        <LookUpValue Value="1" Description="Records as Filtered" />
+        <LookUpValue Value="2" Description="All Records" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="SpecialTemplateCode" Description="Only use records from this template group" Type="System.Int64" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="1" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ObjectivesDS" Type="Fenvalix.ReportService.ResearchObjectivesListDataSource, Fenvalix.ReportService" DataMember="GetRecordsList">
+    <Constructor />
+    <Parameters>
+      <Parameter Name="filterMode" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?FilterMode" ResultType="System.Int32" />
+      </Parameter>
+      <Parameter Name="templateGroup" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SpecialTemplateCode" ResultType="System.Int64" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- OBJECTIVE_LIST_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354572366588, '', 223459222455182307, 'Task Record', '', 1, 0, 1, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="SelectedRecords" Description="Research Tasks:" Type="System.Int64" MultiValue="true" AllowNull="false" Visible="true" Enabled="true">
+      <DynamicList ValueMember="TASKID" DisplayMember="TaskTitle">
+        <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ResearchTasksLookupList" Type="Fenvalix.ReportService.ResearchTaskDataSource, Fenvalix.ReportService" DataMember="GetLookupList">
+          <Constructor />
+          <Parameters />
+        </DataSource>
+      </DynamicList>
+    </Parameter>
+    <Parameter Name="InfoRecs" Description="Information Records" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="IncludeBlankFields" Description="Include blank detail fields" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="True" />
+    <Parameter Name="UseCachedStorage" Description="Use cached storage" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="False" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ResearchTaskDS" Type="Fenvalix.ReportService.ResearchTaskDataSource, Fenvalix.ReportService" DataMember="GetDetailRecords">
+    <Constructor>
+      <Parameter Name="showInfoRecs" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?InfoRecs" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="includeBlankFields" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?IncludeBlankFields" ResultType="System.Boolean" />
+      </Parameter>
+    </Constructor>
+    <Parameters>
+      <Parameter Name="selectedRecords" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SelectedRecords" ResultType="System.Int64[]" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- TASK_REC_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354574669347, '', 223459303811382814, 'Task List', '', 1, 0, 2, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="FilterMode" Description="Records to include:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="0">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="Selected Records" />
+        <LookUpValue Value="1" Description="Records as Filtered" />
+        <LookUpValue Value="2" Description="All Records" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="SpecialTemplateCode" Description="Only use records from this template group" Type="System.Int64" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="1" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ResearchTasksDS" Type="Fenvalix.ReportService.ResearchTasksListDataSource, Fenvalix.ReportService" DataMember="GetRecordsList">
+    <Constructor />
+    <Parameters>
+      <Parameter Name="filterMode" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?FilterMode" ResultType="System.Int32" />
+      </Parameter>
+      <Parameter Name="templateGroup" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SpecialTemplateCode" ResultType="System.Int64" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- TASK_LIST_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354577973036, '', 223459778015198384, 'Media Record', '', 1, 0, 1, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="SelectedRecords" Description="Media Items:" Type="System.Int64" MultiValue="true" AllowNull="false" Visible="true" Enabled="true">
+      <DynamicList ValueMember="MEDIAID" DisplayMember="FILENAME">
+        <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="MediaItemsLookupList" Type="Fenvalix.ReportService.MediaItemDataSource, Fenvalix.ReportService" DataMember="GetLookupList">
+          <Constructor />
+          <Parameters />
+        </DataSource>
+      </DynamicList>
+    </Parameter>
+    <Parameter Name="Links" Description="Linked Records" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="InfoRecSubjects" Description="Subject Details" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+    <Parameter Name="UseCachedStorage" Description="Use cached storage" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="False" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="MediaItemDS" Type="Fenvalix.ReportService.MediaItemDataSource, Fenvalix.ReportService" DataMember="GetDetailRecords">
+    <Constructor>
+      <Parameter Name="showMediaLinks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Links" ResultType="System.Boolean" />
+      </Parameter>
+      <Parameter Name="showSubjects" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?InfoRecSubjects" ResultType="System.Boolean" />
+      </Parameter>
+    </Constructor>
+    <Parameters>
+      <Parameter Name="selectedRecords" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SelectedRecords" ResultType="System.Int64[]" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- MEDIA_REC_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354580335929, '', 223459804901736673, 'Media List', '', 1, 0, 2, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters />
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="MediaItemsDS" Type="Fenvalix.ReportService.MediaItemsListDataSource, Fenvalix.ReportService" DataMember="GetRecordsList">
+    <Constructor />
+    <Parameters />
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- MEDIA_LIST_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354582973867, '', 223459518108962065, 'External File Record', '', 1, 0, 3, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="SelectedRecords" Description="External Files:" Type="System.Int64" MultiValue="true" AllowNull="false" Visible="true" Enabled="true">
+      <DynamicList ValueMember="SYNCFILEID" DisplayMember="SYNCFILENAME">
+        <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ExternalFilesLookupList" Type="Fenvalix.ReportService.ExternalFileDataSource, Fenvalix.ReportService" DataMember="GetLookupList">
+          <Constructor />
+          <Parameters />
+        </DataSource>
+      </DynamicList>
+    </Parameter>
+    <Parameter Name="ExtLinks" Description="External File Links" Type="System.Boolean" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="False" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ExternalFileDS" Type="Fenvalix.ReportService.ExternalFileDataSource, Fenvalix.ReportService" DataMember="GetDetailRecords">
+    <Constructor>
+      <Parameter Name="showLinks" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?Links" ResultType="System.Boolean" />
+      </Parameter>
+    </Constructor>
+    <Parameters>
+      <Parameter Name="selectedRecords" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SelectedRecords" ResultType="System.Int64[]" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- EXTFILES_REC_REPORTS_GROUP
+INSERT INTO REPORT (REPORTCODE, REPORTID, TEMPLATEGROUPCODE, REPORTNAME, DESCRIPTION, STANDARD, [DEFAULT], REPORTTYPE, NAVIGATIONCLASS, SORTORDER, SHOW, LANDSCAPE, PAPERKIND, USECACHE, CREATEDBYID, UPDATEDBYID, REPX) VALUES (352307354585050468, '', 223459552308998883, 'External File List', '', 1, 0, 3, 0, 0, 1, 1, 1, 0, -1, -1, '<?xml version="1.0" encoding="utf-8"?>
+<XtraReportsLayoutSerializer>
+  <Parameters>
+    <Parameter Name="FilterMode" Description="Records to include:" Type="System.Int32" MultiValue="false" AllowNull="false" Visible="true" Enabled="true" Value="0">
+      <LookUpValues>
+        <LookUpValue Value="0" Description="Selected Records" />
+        <LookUpValue Value="1" Description="Records as Filtered" />
+        <LookUpValue Value="2" Description="All Records" />
+      </LookUpValues>
+    </Parameter>
+    <Parameter Name="SpecialTemplateCode" Description="Only use records from this template group" Type="System.Int64" MultiValue="false" AllowNull="false" Visible="false" Enabled="true" Value="1" />
+  </Parameters>
+  <DataSource ObjectType="DevExpress.DataAccess.ObjectBinding.ObjectDataSource, DevExpress.Reporting" Name="ExternalFilesDS" Type="Fenvalix.ReportService.ExternalFilesListDataSource, Fenvalix.ReportService" DataMember="GetRecordsList">
+    <Constructor />
+    <Parameters>
+      <Parameter Name="filterMode" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?FilterMode" ResultType="System.Int32" />
+      </Parameter>
+      <Parameter Name="templateGroup" Type="DevExpress.DataAccess.Expression, DevExpress.Reporting">
+        <Expression Text="?SpecialTemplateCode" ResultType="System.Int64" />
+      </Parameter>
+    </Parameters>
+  </DataSource>
+</XtraReportsLayoutSerializer>'); -- EXTFILES_LIST_REPORTS_GROUP
+
 -- The first REPOSITORY and SOURCE rows are the dummy records that the lists drop
 -- (RefreshRepositoryGridList, RefreshSourceList) and the counts and lookups leave out (ID 0).
 INSERT INTO REPOSITORY (REPOSITORYID, REPOSITORYNAME) VALUES (0, '');
 INSERT INTO SOURCE (SOURCEID, SOURCETITLE, SOURCELABEL, REPOSITORYID) VALUES (0, '', '', 0);
+
+-- UPDATEDDATE: the upgrade's content step (UpdateDatedTable) copies the master rows dated after
+-- the newest of the file's own, so every starting row of the tables it reads carries the master's
+-- date, DB_DATE (2026-12-14), as the ticks the connection stores dates in; so do the analyses'
+-- copies of their groups.
+UPDATE TEMPLATEGROUP SET UPDATEDDATE = 639328032000000000;
+UPDATE INFOCLASSLOOKUP SET UPDATEDDATE = 639328032000000000;
+UPDATE INFORMATIONTYPE SET UPDATEDDATE = 639328032000000000;
+UPDATE SOURCETEMPLATE SET UPDATEDDATE = 639328032000000000;
+UPDATE EVENTTYPELOOKUP SET UPDATEDDATE = 639328032000000000;
+UPDATE ROLELOOKUP SET UPDATEDDATE = 639328032000000000;
+UPDATE TEMPLATE SET UPDATEDDATE = 639328032000000000;
+UPDATE INFORMATIONDESCRIPTOR SET UPDATEDDATE = 639328032000000000;
+UPDATE SOURCEFIELDDESCRIPTOR SET UPDATEDDATE = 639328032000000000;
+UPDATE PIVOTLAYOUT SET UPDATEDDATE = 639328032000000000;
+UPDATE REPORT SET CREATEDDATE = 639328032000000000, UPDATEDDATE = 639328032000000000;

@@ -244,12 +244,9 @@ namespace Fenvalix.DataAccess
             {
                 lastDate = GetLatestRecord<T>();
             }
-            string strDate = "";
-            // The "u" format gives sortable text such as "2012-01-01 01:01:01Z", so the string
-            // compare against UPDATEDDATE follows date order. This holds only if the stored dates
-            // use the same layout.
-            strDate = lastDate.ToString("u");
-            IEnumerable<T> ieRolesRecs = _MasterConnection.GetList<T>("WHERE UPDATEDDATE > @UpdDate ORDER BY UPDATEDDATE DESC", new { UpdDate = strDate });
+            // The date goes in as a parameter, so the connection writes it as it stores dates
+            // (ticks) and the compare against UPDATEDDATE follows date order.
+            IEnumerable<T> ieRolesRecs = _MasterConnection.GetList<T>("WHERE UPDATEDDATE > @UpdDate ORDER BY UPDATEDDATE DESC", new { UpdDate = lastDate });
             int added = 0, updated = 0;
             #region Find Unique a and optional Unique B fields
             var t = typeof(T);

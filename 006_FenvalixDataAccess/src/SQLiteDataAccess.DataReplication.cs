@@ -285,6 +285,16 @@ namespace Fenvalix.DataAccess
                     {
                         return EContentListTable.FORMPART;
                     }
+                // The list values and place parts (TABLENAMELOOKUP ids 1 and 2, as the transfer
+                // reads them) are listed from their own tables.
+                case EValueLookupTable.LIST_VALUE_LOOKUP:
+                    {
+                        return EContentListTable.ListValue;
+                    }
+                case EValueLookupTable.PLACE_PART:
+                    {
+                        return EContentListTable.PLACEPART;
+                    }
                 default:
                     {
                         break;

@@ -135,7 +135,8 @@ namespace Fenvalix.Tests
             var selector = new ReportSelectorViewModel(service, dialogs, config, reports);
             selector.Initialize(RepositoriesGroup, 0, EReportTypes.Table);
 
-            var offered = Assert.Single(selector.ReportItemsSet);
+            // Beside the master's standard report of the type.
+            var offered = Assert.Single(selector.ReportItemsSet, r => !r.Standard);
             Assert.Equal(saved.ID, offered.ID);
             Assert.Equal("Repositories", offered.ReportName);
         }

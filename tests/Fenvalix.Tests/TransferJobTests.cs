@@ -324,17 +324,25 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// A file at revision 148 (without the URL column its revision 149 adds) has its version
-        /// checked as it opens (DbVersionCheck; its splash, wait cursor and question are WPF): after
-        /// the user agrees, the schema steps (UpdateDatabaseVersion) and then the content step
-        /// (UpdateDatabaseContent, which reads the master database beside the program) run in one
-        /// transaction and both end at the master version.
+        /// A file at revision 148 (without the URL column its revision 149 adds, two information
+        /// types and two event types fewer, its rows dated as an older master dated them) has its
+        /// version checked as it opens (DbVersionCheck; its splash, wait cursor and question are
+        /// WPF): after the user agrees, the schema steps (UpdateDatabaseVersion) and then the content
+        /// step (UpdateDatabaseContent, which reads the master database beside the program) run in
+        /// one transaction, both end at the master version, and the master's newer rows are copied.
         /// </summary>
         [Fact]
         public void OlderFileIsBroughtToTheMasterVersionIncludingItsContentStep()
         {
             var data = service.GetDataAccess();
-            data.GetSQLiteConnection().Execute("ALTER TABLE SUBJECT DROP COLUMN URL");
+            var db = data.GetSQLiteConnection();
+            var infoTypes = new[] { Constants.LOC_COUNTRY_INFOTYPECODE, Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE };
+            var eventTypes = new[] { (long)EFenvalixEventType.Birth, (long)EFenvalixEventType.Census };
+            db.Execute("ALTER TABLE SUBJECT DROP COLUMN URL");
+            db.Execute("DELETE FROM INFORMATIONTYPE WHERE INFOTYPECODE IN @infoTypes", new { infoTypes });
+            db.Execute("DELETE FROM EVENTTYPELOOKUP WHERE EVENTTYPECODE IN @eventTypes", new { eventTypes });
+            foreach (string table in new[] { "INFORMATIONTYPE", "EVENTTYPELOOKUP" })
+                db.Execute("UPDATE " + table + " SET UPDATEDDATE = @older", new { older = new DateTime(2025, 6, 1) });
             data.SetSystemValue("DB_VERSION", "148");
             Assert.Equal(148, data.GetDBVersion(false));
 
@@ -344,6 +352,8 @@ namespace Fenvalix.Tests
             data.CloseTransaction(true);
 
             Assert.True(data.ColumnExists("SUBJECT", "URL"));
+            Assert.Equal(new[] { "Businesstype", "Country" }, db.Query<string>("SELECT LABEL FROM INFORMATIONTYPE WHERE INFOTYPECODE IN @infoTypes ORDER BY LABEL", new { infoTypes }));
+            Assert.Equal(new[] { "Birth", "Census" }, db.Query<string>("SELECT EVENTTYPENAME FROM EVENTTYPELOOKUP WHERE EVENTTYPECODE IN @eventTypes ORDER BY EVENTTYPENAME", new { eventTypes }));
             Assert.Empty(dialogProxy.Calls);
         }
 
