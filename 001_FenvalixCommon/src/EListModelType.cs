@@ -23,9 +23,7 @@ namespace Fenvalix.Common
         CheckList,
         DOC_GRP,
         EventDocLink,
-        Event_IR,
-        Family_IR,
-        INT_ROOT,
+        INT_ROOT = 20,
         Information,
         MT_CORPORATION,
         MT_EVENT,
@@ -36,8 +34,7 @@ namespace Fenvalix.Common
         SourceTaskGridView,
         SubjTaskGridView,
         Subj_InfoRec,
-        RECANALYSISBUILD,
-        RECANALYSISEVENTSUBJECT,
+        RECANALYSISEVENTSUBJECT = 32,
         // Names other parts give the members above.
         PlanProject = project,
         PlanTask = task,
@@ -54,6 +51,9 @@ namespace Fenvalix.Common
         DocMediaLink = project,
         PersonMediaLink = researchobj,
         EventSubjectLink = task,
-        ACTIVITY = srchresult
+        ACTIVITY = srchresult,
+        Event_IR = analysisEvent,
+        Family_IR = analysisFamily,
+        RECANALYSISBUILD = repos
     }
 }

@@ -15,15 +15,11 @@ namespace Fenvalix.Common
         Ship,
         Artifact,
         All,
-        EventTrip,
-        OutcomeRole,
-        ServiceOutcome,
-        Account,
+        Account = 13,
         Address,
         ConceptsIdeas,
         DocumentSubject,
-        House,
-        Household,
+        Household = 18,
         INITIATIVE,
         Objective,
         PLACE,
@@ -47,6 +43,10 @@ namespace Fenvalix.Common
         // Names other parts give the members above.
         Organization = Business,
         Facility = Building,
-        Location = Building
+        Location = Building,
+        EventTrip = Building,
+        OutcomeRole = Artifact,
+        ServiceOutcome = Ship,
+        House = Building
     }
 }

@@ -37,8 +37,7 @@ namespace Fenvalix.DataService
                         {
                             case ESubjectType.Investigation:
                             case ESubjectType.Thing:
-                            case ESubjectType.Organization:
-                            // Investigation, Thing, Organization and any unlisted kind read no
+                            // Investigation, Thing and any unlisted kind read no
                             // field, so BuildFullName gets four empty strings for them.
                             default:
                                 break;
@@ -64,7 +63,7 @@ namespace Fenvalix.DataService
                                         break;
                                 }
                                 break;
-                            case ESubjectType.Address:
+                            case ESubjectType.Business:
                                 // Kinds other than Person keep their single identifying field in
                                 // FirstName, with the other parts left empty.
                                 if (fieldVM.INFOTYPECODE == 50922524721245718L)
@@ -78,13 +77,13 @@ namespace Fenvalix.DataService
                                     FirstName = subject[code].ToString();
                                 }
                                 break;
-                            case ESubjectType.Group:
+                            case ESubjectType.Ship:
                                 if (fieldVM.INFOTYPECODE == 256397323669853457L)
                                 {
                                     FirstName = subject[code].ToString();
                                 }
                                 break;
-                            case ESubjectType.Event:
+                            case ESubjectType.Artifact:
                                 if (fieldVM.INFOTYPECODE == 200583198874438432L)
                                 {
                                     FirstName = subject[code].ToString();

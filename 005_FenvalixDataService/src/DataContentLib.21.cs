@@ -210,7 +210,7 @@ namespace Fenvalix.DataService
                            break;
                      }
                      break;
-                  case (int)ESubjectType.Family:
+                  case (int)ESubjectType.Business:
                      switch (fld.INFOTYPECODE)
                      {
                         case 50922524721245718L:
@@ -218,7 +218,7 @@ namespace Fenvalix.DataService
                            nameIdx = 1;
                            break;
                         case 50922524713815216L:
-                        // For a family, two type codes share the second name slot.
+                        // For a business, two type codes share the second name slot.
                         case 50922524721797043L:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME2;
                            nameIdx = 2;
@@ -244,7 +244,7 @@ namespace Fenvalix.DataService
                            break;
                      }
                      break;
-                  case (int)ESubjectType.Organization:
+                  case (int)ESubjectType.Building:
                      switch (fld.INFOTYPECODE)
                      {
                         case 50922524721169605L:
@@ -267,7 +267,7 @@ namespace Fenvalix.DataService
                            break;
                      }
                      break;
-                  case (int)ESubjectType.Event:
+                  case (int)ESubjectType.Ship:
                      switch (fld.INFOTYPECODE)
                      {
                         case 79695149254341597L:
@@ -381,8 +381,8 @@ namespace Fenvalix.DataService
                   fieldVal = GetLookupFieldValue(tgtDetailItem);
                   tgtDetailItem.VALUESTRING = fieldVal;
                   // Only subject types numbered above Person write the resolved text back into
-                  // their name slot, so a Person link keeps the raw stored name, while a family,
-                  // organization or event name slot that held a lookup id ends up holding its
+                  // their name slot, so a Person link keeps the raw stored name, while a business,
+                  // building, ship or artifact name slot that held a lookup id ends up holding its
                   // display text.
                   if (tgtDetailItem.SUBJECTTYPE > (long)ESubjectType.Person && nameIdx > 0)
                   {

@@ -93,7 +93,7 @@ namespace Fenvalix.DataService
                     // Each subject type maps its own info type codes onto ACTUALNAME1 to
                     // ACTUALNAME4. A mapped item feeds the link, not the content, so ISCONTENT is
                     // set false.
-                    case (int)ESubjectType.Place:  
+                    case (int)ESubjectType.Person:  
                         switch (contentItem.INFOTYPECODE)  // Look for specific index: type
                         {
                             case 50922524713815216L:
@@ -151,7 +151,7 @@ namespace Fenvalix.DataService
                         }
                         break;
 
-                    case (int)ESubjectType.Event:  
+                    case (int)ESubjectType.Building:  
                         switch (contentItem.INFOTYPECODE)  // Look for specific index: type
                         {
                             case 50922524721169605L:
@@ -204,7 +204,7 @@ namespace Fenvalix.DataService
                         }
                         break;
 
-                    case (int)ESubjectType.Object:
+                    case (int)ESubjectType.Artifact:
                         switch (contentItem.INFOTYPECODE)  // Look for specific index: type
                         {
                             case 79695149254341597L:

@@ -22,7 +22,7 @@ namespace Fenvalix.DataService
                      string key = $"{field.INFODESCCODE}";
                          if (IsNameColumn(key))
                         {
-                            // The subject kind decides the rule: for Organisation each entered
+                            // The subject kind decides the rule: for a person each entered
                             // part may overwrite the stored part and the full name is always
                             // rebuilt; for the other kinds only the surname is copied and the full
                             // name is set only while it is still empty.
@@ -33,7 +33,7 @@ namespace Fenvalix.DataService
                                     // the next field rather than leaving the switch, so an
                                     // Undefined subject is left untouched.
                                     continue;
-                                case ESubjectType.Organization:
+                                case ESubjectType.Person:
                                     switch (field.INFOTYPECODE)
                                     {
                                         case 50922524713815216:
@@ -47,28 +47,28 @@ namespace Fenvalix.DataService
                                             // The full name is rebuilt after every part, even when
                                             // the part was kept, so it always matches the four
                                             // current parts.
-                                            subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Organization);
+                                            subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Person);
                                             break;
                                         case 50922524713932581:
                                             if (string.IsNullOrEmpty(subject.GivenName) || !isLocked)
                                             {
                                                 subject.GivenName = subject[key].ToString();
                                             }
-                                            subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Organization);
+                                            subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Person);
                                             break;
                                         case 50922524721962890:
                                             if (string.IsNullOrEmpty(subject.Title) || !isLocked)
                                             {
                                                 subject.Title = subject[key].ToString();
                                             }
-                                            subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Organization);
+                                            subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Person);
                                             break;
                                         case 50922524721816677:
                                             if (string.IsNullOrEmpty(subject.Suffix) || !isLocked)
                                             {
                                                 subject.Suffix = subject[key].ToString();
                                             }
-                                            subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Organization);
+                                            subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Person);
                                             break;
                                         default:
                                             // Fields of other type codes are skipped without
@@ -105,12 +105,12 @@ namespace Fenvalix.DataService
                                         }
                                     break;
                                     
-                                case ESubjectType.Person:
+                                case ESubjectType.Artifact:
                                     if (field.INFOTYPECODE == 200583198874438432)
                                         {
                                             subject.Surname = subject[key].ToString();
                                             if (string.IsNullOrEmpty(subject["ACTUALNAME"].ToString()))
-                                                subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, "", "", "", ESubjectType.Person);
+                                                subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, "", "", "", ESubjectType.Artifact);
                                         }
                                     break;
                                 default:

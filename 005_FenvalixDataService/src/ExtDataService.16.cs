@@ -63,7 +63,7 @@ namespace Fenvalix.DataService
                     case ESubjectType.Ship:
                         Conflicts.Add(new Conflict() { FieldName = "Date first voyage" , SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         break;
-                    case ESubjectType.Vehicle:
+                    case ESubjectType.Artifact:
                         Conflicts.Add(new Conflict() { FieldName = "Date made" , SourceValue = extSubject.EVENT1DATE, TargetValue = fenvalixSubject.EVENT1DATE }); //Row 2 data
                         Conflicts.Add(new Conflict() { FieldName = "Location"  , SourceValue = extSubject.EVENT1LOCATION, TargetValue = fenvalixSubject.EVENT1LOCATION });
                         break;
@@ -90,7 +90,7 @@ namespace Fenvalix.DataService
                     case ESubjectType.Ship:
                         Conflicts.Add(new Conflict() { FieldName = "Date last voyage",	    SourceValue = extSubject.EVENT2DATE,	    TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         break;
-                    case ESubjectType.Vehicle:
+                    case ESubjectType.Artifact:
                         Conflicts.Add(new Conflict() { FieldName = "Date lost/disposed",	SourceValue = extSubject.EVENT2DATE,	    TargetValue = fenvalixSubject.EVENT2DATE	}); //Row 3 data
                         Conflicts.Add(new Conflict() { FieldName = "Last Location",			SourceValue = extSubject.EVENT2LOCATION,    TargetValue = fenvalixSubject.EVENT2LOCATION	});
                         break;

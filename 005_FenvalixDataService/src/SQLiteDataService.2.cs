@@ -993,6 +993,18 @@ namespace Fenvalix.DataService
                 case (int)ESubjectType.UNIT:
                     targetType = EResearchTargetType.UNIT;
                     break;
+                case (int)ESubjectType.Business:
+                    targetType = EResearchTargetType.Business;
+                    break;
+                case (int)ESubjectType.Building:
+                    targetType = EResearchTargetType.Building;
+                    break;
+                case (int)ESubjectType.Ship:
+                    targetType = EResearchTargetType.Ship;
+                    break;
+                case (int)ESubjectType.Artifact:
+                    targetType = EResearchTargetType.Artifact;
+                    break;
             }
             List <TaskPanelRecord> list = DataContentLib.GetTaskPanelData(subjectVM.SUBJECT.SUBJECTID, EEditorContext.Subject,
                 targetType);

@@ -261,6 +261,15 @@ namespace Fenvalix.DataService
                 case ESubjectType.Event:
                     rTType = EResearchTargetType.Event;
                     break;
+                case ESubjectType.Business:
+                    rTType = EResearchTargetType.Business;
+                    break;
+                case ESubjectType.Ship:
+                    rTType = EResearchTargetType.Ship;
+                    break;
+                case ESubjectType.Artifact:
+                    rTType = EResearchTargetType.Artifact;
+                    break;
             }
 
             if (okSubjDocLink)

@@ -660,7 +660,7 @@ namespace Fenvalix.DataService
                     v4DataModelVM.DocSubjects[index].ROLE = docSubjLink["RelationID"];
                 }
             }
-            else if (subjType == ESubjectType.Event)
+            else if (subjType == ESubjectType.Building)
             {
                 // Event lines read Page without checking for it, so a line without a Page key
                 // throws.

@@ -46,7 +46,7 @@ namespace Fenvalix.DataService
                             }
                             break;
                         case ESubjectType.Organization:
-                        case ESubjectType.Vehicle:
+                        case ESubjectType.Artifact:
                         case ESubjectType.Ship:
                         case ESubjectType.Location:
                             subjectDetail["Name1"] = string.Copy(subjectDetail.Surname);

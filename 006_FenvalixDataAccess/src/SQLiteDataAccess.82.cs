@@ -83,7 +83,7 @@ namespace Fenvalix.DataAccess
                     resultModel.USERFIELD2 = t.UserID2 ?? string.Empty;
                     // SubjectType comes from a LEFT JOIN, so a link with no matching subject
                     // yields null here, and the cast to the enum fails at enumeration time.
-                    resultModel.SubjectType = ((Fenvalix.Common.ESubjectType)(t.SubjectType)).ToString();
+                    resultModel.SubjectType = ((Fenvalix.Common.ESubjectType)(t.SubjectType)).MemberName();
                     resultModel.SubjectTypeID = (int)(t.SubjectType);
                     resultModel.SubjectSurname = (t.SubjectSurname ?? string.Empty);
                     resultModel.SubjectGivenNames = (t.SubjectGivenNames ?? string.Empty);

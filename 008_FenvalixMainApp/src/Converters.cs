@@ -215,7 +215,7 @@ namespace Fenvalix.MainApp
                         return new System.Uri("pack://application:,,,/Fenvalix;component/Resources/factory@16px.png");
                     case ESubjectType.Location:
                         return new System.Uri("pack://application:,,,/Fenvalix;component/Resources/home@16px.png");
-                    case ESubjectType.Property:
+                    case ESubjectType.Ship:
                         return new System.Uri("pack://application:,,,/Fenvalix;component/Resources/vehicle_boat_cargo@16px.png");
                     case ESubjectType.Artifact:
                         return new System.Uri("pack://application:,,,/Fenvalix;component/Resources/artifact@16px.png");

@@ -123,16 +123,16 @@ namespace Fenvalix.MainApp
                                         _selectedSubject.Surname = _selectedSubject[key].ToString();
                                     break;
                                 }
-                            case ESubjectType.Object:
+                            case ESubjectType.Ship:
                                 {
-                                    if ((ESubjectType)_selectedSubject.SubjectType == ESubjectType.Object
+                                    if ((ESubjectType)_selectedSubject.SubjectType == ESubjectType.Ship
                                         && field.INFOTYPECODE == 256397323669853457)
                                         _selectedSubject.Surname = _selectedSubject[key].ToString();
                                     break;
                                 }
-                            case ESubjectType.Organization:
+                            case ESubjectType.Artifact:
                                 {
-                                    if ((ESubjectType)_selectedSubject.SubjectType == ESubjectType.Organization
+                                    if ((ESubjectType)_selectedSubject.SubjectType == ESubjectType.Artifact
                                         && field.INFOTYPECODE == 200583198874438432)
                                         _selectedSubject.Surname = _selectedSubject[key].ToString();
                                     break;

@@ -121,9 +121,9 @@ namespace Fenvalix.MainApp
 
                             switch (projSubjType)
                             {
-                                // Object subjects take no name parts, so the loop skips to the
-                                // next field without touching the name.
-                                case ESubjectType.Object:
+                                // Records with no subject type (ALL) take no name parts, so the loop
+                                // skips to the next field without touching the name.
+                                case ESubjectType.ALL:
                                     continue; // SubjectType field should be set from combo
 
                                 case ESubjectType.Person:
@@ -164,8 +164,8 @@ namespace Fenvalix.MainApp
                                         }
                                     }
                                     break;
-                                case ESubjectType.Family:
-                                    if (((ESubjectType)((dynamic)ContentDataRecord).SubjectType) == ESubjectType.Family)
+                                case ESubjectType.Building:
+                                    if (((ESubjectType)((dynamic)ContentDataRecord).SubjectType) == ESubjectType.Building)
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
@@ -175,8 +175,8 @@ namespace Fenvalix.MainApp
                                         }
                                     }
                                     break;
-                                case ESubjectType.Place:
-                                    if (((ESubjectType)((dynamic)ContentDataRecord).SubjectType) == ESubjectType.Place)
+                                case ESubjectType.Ship:
+                                    if (((ESubjectType)((dynamic)ContentDataRecord).SubjectType) == ESubjectType.Ship)
                                     {
                                         switch (field.INFOTYPECODE)
                                         {

@@ -32,8 +32,8 @@ namespace Fenvalix.MainApp
                     case ESubjectType.Web:
                         contentRecord["ACTUALNAME"] = _DataService.BuildFullName(name1, "", "", "", ESubjectType.Web);
                         break;
-                    // Generic subjects keep their existing ACTUALNAME.
-                    case ESubjectType.Subject:
+                    // Records with no subject type keep their existing ACTUALNAME.
+                    case ESubjectType.ALL:
                         break;
                 }
 

@@ -130,7 +130,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case (ESubjectType.Address):
+                    case (ESubjectType.Building):
                         switch(ffcMsg.InfoType)
                         {
                             case 50922524721169605:
@@ -179,7 +179,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
 
-                    case (ESubjectType.Person):
+                    case (ESubjectType.Ship):
                         switch(ffcMsg.InfoType)
                         {
                             // For Alias and Company, 79695149254341597 is the field edited first

@@ -67,17 +67,17 @@ namespace Fenvalix.MainApp
                         // [42]", or "Parish Church  [New]" for an unsaved record.
                         SelectedSubject["ROWHEADER"] = string.Format("{0}  [{1}]", SelectedSubject["NAME"], subjectId);
                         break;
-                    case ESubjectType.Place:
+                    case ESubjectType.Building:
                         SelectedSubject["Name1"] = string.Copy(SelectedSubject.Surname);
                         SelectedSubject["NAME"] = SelectedSubject["Name1"];
                         SelectedSubject["ROWHEADER"] = string.Format("{0}  [{1}]", SelectedSubject["NAME"], subjectId);
                         break;
-                    case ESubjectType.Document:
+                    case ESubjectType.Ship:
                         SelectedSubject["Name1"] = string.Copy(SelectedSubject.Surname);
                         SelectedSubject["NAME"] = SelectedSubject["Name1"];
                         SelectedSubject["ROWHEADER"] = string.Format("{0}  [{1}]", SelectedSubject["NAME"], subjectId);
                         break;
-                    case ESubjectType.Event:
+                    case ESubjectType.Artifact:
                         SelectedSubject["Name1"] = string.Copy(SelectedSubject.Surname);
                         SelectedSubject["NAME"] = SelectedSubject["Name1"];
                         SelectedSubject["ROWHEADER"] = string.Format("{0}  [{1}]", SelectedSubject["NAME"], subjectId);

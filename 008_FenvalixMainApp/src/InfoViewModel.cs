@@ -821,8 +821,8 @@ namespace Fenvalix.MainApp
                         // Building takes its label from GetLabel while the other types use the
                         // enum name.
                         this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Building.GetLabel(), (double)BuildingsCount));
-                        this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Ship.ToString(), (double)ShipsCount));
-                        this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Artifact.ToString(), (double)ArtifactsCount));
+                        this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Ship.MemberName(), (double)ShipsCount));
+                        this._subjectTypeCollection.Add(new SeriesPoint(ESubjectType.Artifact.MemberName(), (double)ArtifactsCount));
 
                         this.RaisePropertiesChanged(nameof (SubjectTypeCollection));
                         break;

@@ -18,7 +18,7 @@ namespace Fenvalix.MainApp
     }
 
     // The database codes of the groups below are not known to this program, except the subjects
-    // navigation groups (Constants.SUBJECTS_SCREEN, PEOPLE_GROUP, BUSINESSES_GROUP, BUILDINGS_GROUP):
+    // navigation groups (Constants.SUBJECTS_SCREEN, PEOPLE_GROUP .. ARTIFACTS_GROUP):
     // the other values are ones no record carries, so the tests against them never match and the
     // plain path is taken.
 
@@ -50,8 +50,8 @@ namespace Fenvalix.MainApp
         Individual = 50919782746606561L,
         Organization = 50919782746344993L,
         Location = 50919782746533625L,
-        Group = -4,
-        Incident = -5
+        Group = 200522600511637897L,
+        Incident = 200522633360880048L
     }
 
     /// <summary>

@@ -91,6 +91,9 @@ namespace Fenvalix.MainApp
                 // Communications and Research. The binding switch handles all three in one shared
                 // case, so adding or moving a tab in just one of these sets puts that case out of
                 // step.
+                // A business and an artifact take this set.
+                case ESubjectType.Business:
+                case ESubjectType.Artifact:
                 case ESubjectType.Family:
                     SupportedViews.Add(new SubjEditorViewVM { View = new EventDetailsPanel(), ViewDisplay = "EventDetailsPanel", ViewType = typeof(EventDetailsPanel), ViewModelType = typeof(SubjectEditorViewModel), 
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Events,});
@@ -152,6 +155,8 @@ namespace Fenvalix.MainApp
                 // Place matches the Family set position for position, except that position 10 is
                 // Historical instead of Business. That one difference is why Place needs its own
                 // binding case.
+                // A building (Real Estate) takes this set, whose Historical tab suits it.
+                case ESubjectType.Building:
                 case ESubjectType.Place:
                     SupportedViews.Add(new SubjEditorViewVM { View = new EventDetailsPanel(), ViewDisplay = "EventDetailsPanel", ViewType = typeof(EventDetailsPanel), ViewModelType = typeof(SubjectEditorViewModel),
                         ViewListType = EListControlTypes.SubjectPanel, ViewTabType = EChildListTabType.Events,});
@@ -346,6 +351,8 @@ namespace Fenvalix.MainApp
 
                 // These three types are the ones the first switch builds identically. Positions 0
                 // to 11 here match that list, and position 12, Research, is left unbound.
+                case ESubjectType.Business:
+                case ESubjectType.Artifact:
                 case ESubjectType.Family:
                 case ESubjectType.Group:
                 case ESubjectType.Generic:
@@ -449,6 +456,7 @@ namespace Fenvalix.MainApp
                     break;
 
                 // Same layout as the case above, except position 10.
+                case ESubjectType.Building:
                 case ESubjectType.Place:
                     // Event
                     SupportedViews[0].ItemsBinding = new Binding("EventListItems");

@@ -856,7 +856,7 @@ namespace Fenvalix.MainApp
                         targetType = EResearchTargetType.Organization;
                         break;
 
-                    case (long)ESubjectType.Event:
+                    case (long)ESubjectType.Building:
                         targetType = EResearchTargetType.EventTrip;
                         break;
 
@@ -1837,7 +1837,7 @@ namespace Fenvalix.MainApp
                         subjType = ESubjectType.Organization;
                         break;
                     case EResearchTargetType.EventTrip:
-                        subjType = ESubjectType.Event;
+                        subjType = ESubjectType.Building;
                         break;
                     case EResearchTargetType.OutcomeRole:
                         subjType = ESubjectType.Service;

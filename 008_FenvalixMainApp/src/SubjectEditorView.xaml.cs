@@ -134,7 +134,7 @@ namespace Fenvalix.MainApp
             switch (((SubjectEditorViewModel)this.DataContext).CurrentSubjectType)
             {
                 case ESubjectType.Person:
-                case ESubjectType.Group:
+                case ESubjectType.Ship:
                     InfoGridView eventsView = SetupInfoGridView("Events", EChildListTabType.Events, 0);
                     // The saved sorting is cleared so the event list always opens in ascending
                     // date order. If the date column is not found, the grid is left unsorted.
@@ -155,7 +155,7 @@ namespace Fenvalix.MainApp
                     SetupInfoGridView("External Links", EChildListTabType.Links, 12);
                     SetupPlanningView("Research Objectives", EChildListTabType.Planning, 13);
                     break;
-                case ESubjectType.Place:
+                case ESubjectType.Business:
                     InfoGridView placeEventsView = SetupInfoGridView("Events", EChildListTabType.Events, 0);
                     placeEventsView.childInfoGrid.SortInfo.Clear();
                     var placeEDateCol = placeEventsView.childInfoGrid.Columns["RowData.Row.TargetDATE"];
@@ -172,7 +172,7 @@ namespace Fenvalix.MainApp
                     SetupInfoGridView("Personal Comms.", EChildListTabType.PersonalList, 11);
                     SetupPlanningView("Research Objectives", EChildListTabType.Planning, 12);
                     break;
-                case ESubjectType.Event:
+                case ESubjectType.Building:
                     InfoGridView tEventsView = SetupInfoGridView("Events", EChildListTabType.Events, 0);
                     tEventsView.childInfoGrid.SortInfo.Clear();
                     var tEDateCol = tEventsView.childInfoGrid.Columns["RowData.Row.TargetDATE"];
@@ -189,7 +189,7 @@ namespace Fenvalix.MainApp
                     SetupInfoGridView("Personal Comms.", EChildListTabType.PersonalList, 11);
                     SetupPlanningView("Research Objectives", EChildListTabType.Planning, 12);
                     break;
-                case ESubjectType.Topic:
+                case ESubjectType.Artifact:
                     InfoGridView tTopicsView = SetupInfoGridView("Events", EChildListTabType.Events, 0);
                     tTopicsView.childInfoGrid.SortInfo.Clear();
                     var tTDateCol = tTopicsView.childInfoGrid.Columns["RowData.Row.TargetDATE"];

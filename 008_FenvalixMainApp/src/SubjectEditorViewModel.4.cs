@@ -583,6 +583,18 @@ namespace Fenvalix.MainApp
                                 case ESubjectType.Building:
                                     targetType = EResearchTargetType.Building;
                                     break;
+                                case ESubjectType.Person:
+                                    targetType = EResearchTargetType.Person;
+                                    break;
+                                case ESubjectType.Business:
+                                    targetType = EResearchTargetType.Business;
+                                    break;
+                                case ESubjectType.Ship:
+                                    targetType = EResearchTargetType.Ship;
+                                    break;
+                                case ESubjectType.Artifact:
+                                    targetType = EResearchTargetType.Artifact;
+                                    break;
                             }
 
                             UnlinkSubjTarget(subj.SUBJECTID, targetType, ResearchTargets);
@@ -860,6 +872,10 @@ namespace Fenvalix.MainApp
                 case ESubjectType.Family: targetType = EResearchTargetType.Family; break;
                 case ESubjectType.CENSUS: targetType = EResearchTargetType.Event; break;
                 case ESubjectType.Building: targetType = EResearchTargetType.Building; break;
+                case ESubjectType.Person: targetType = EResearchTargetType.Person; break;
+                case ESubjectType.Business: targetType = EResearchTargetType.Business; break;
+                case ESubjectType.Ship: targetType = EResearchTargetType.Ship; break;
+                case ESubjectType.Artifact: targetType = EResearchTargetType.Artifact; break;
                 default: targetType = EResearchTargetType.Unspecified; break;
             }
 

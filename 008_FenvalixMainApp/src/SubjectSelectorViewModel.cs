@@ -80,7 +80,7 @@ namespace Fenvalix.MainApp
                         case ESubjectType.Location:
                             _SelectedTreeItem = FindNavTreeModel((long)ENavCategory.Subjects, (long)ENavGroup.Location);
                             break;
-                        case ESubjectType.Group:
+                        case ESubjectType.Ship:
                             _SelectedTreeItem = FindNavTreeModel((long)ENavCategory.Subjects, (long)ENavGroup.Group);
                             break;
                         case ESubjectType.Incident:
@@ -628,8 +628,8 @@ namespace Fenvalix.MainApp
                                             _targetedListItems.Add(_DataService.GetSubjListItem(link.TARGETID.GetValueOrDefault()));
                                         }
                                         break;
-                                    case ESubjectType.Group:
-                                        if (link.TARGETTYPE == EResearchTargetType.Group)
+                                    case ESubjectType.Ship:
+                                        if (link.TARGETTYPE == EResearchTargetType.Ship)
                                         {
                                             _targetedListItems.Add(_DataService.GetSubjListItem(link.TARGETID.GetValueOrDefault()));
                                         }
@@ -641,7 +641,7 @@ namespace Fenvalix.MainApp
                                         }
                                         break;
                                     case ESubjectType.Incident:
-                                        if (link.TARGETTYPE == EResearchTargetType.Event)
+                                        if (link.TARGETTYPE == EResearchTargetType.Artifact)
                                         {
                                             _targetedListItems.Add(_DataService.GetSubjListItem(link.TARGETID.GetValueOrDefault()));
                                         }
@@ -683,8 +683,8 @@ namespace Fenvalix.MainApp
                                         _targetedListItems.Add(_DataService.GetSubjListItem((long)link.TARGETID));
                                     }
                                     break;
-                                case ESubjectType.Group:
-                                    if (link.TARGETTYPE == ((long)ESubjectType.Group))
+                                case ESubjectType.Ship:
+                                    if (link.TARGETTYPE == ((long)ESubjectType.Ship))
                                     {
                                         _targetedListItems.Add(_DataService.GetSubjListItem((long)link.TARGETID));
                                     }

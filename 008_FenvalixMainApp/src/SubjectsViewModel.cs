@@ -395,7 +395,7 @@ namespace Fenvalix.MainApp
 			else if (selectionID == 50919782746344993L)
 				this._SubjectType = ESubjectType.Business;
 			else if (selectionID == 50919782746533625L)
-				this._SubjectType = ESubjectType.Event;
+				this._SubjectType = ESubjectType.Building;
 			else if (selectionID == 200522600511637897L)
 				this._SubjectType = ESubjectType.CensusTask;
 			else if (selectionID == 200522633360880048L)
@@ -896,7 +896,7 @@ namespace Fenvalix.MainApp
 			if (selectionID == 50919782746344993L)
 				recordType = (int)ESubjectType.Business;
 			else if (selectionID == 50919782746533625L)
-				recordType = (int)ESubjectType.Event;
+				recordType = (int)ESubjectType.Building;
 			else if (selectionID == 200522600511637897L)
 				recordType = (int)ESubjectType.CensusTask;
 			else if (selectionID == 200522633360880048L)

@@ -69,7 +69,7 @@ namespace Fenvalix.DataService.Wrappers
                     case ESubjectType.Business:
                         yield return new ValidationResult("A business name is required.", new string[] { "Name1" });
                         break;
-                    case ESubjectType.Property:
+                    case ESubjectType.Building:
                         yield return new ValidationResult("A property or building name is required.", new string[] { "Name1" });
                         break;
                     case ESubjectType.Ship:
