@@ -38,9 +38,9 @@ namespace Fenvalix.MainApp
             InitializeComponent();
 
             _screenType = scrType;
-            // The export editor and the subject editor use different view models. Any other screen
-            // type gets no data context.
-            if (scrType == EClzScreenTypes.ExportDialog)
+            // The export editor and the information record editor share the side panel's view
+            // model; the subject editor uses its own. Any other screen type gets no data context.
+            if (scrType == EClzScreenTypes.ExportDialog || scrType == EClzScreenTypes.Information_Records)
                 DataContext = SimpleIoc.Default.GetInstance<SidePanelViewModel>();
             else 
                 if (scrType == EClzScreenTypes.Subjects)

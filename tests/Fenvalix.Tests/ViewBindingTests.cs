@@ -95,16 +95,16 @@ namespace Fenvalix.Tests
         /// </summary>
         static readonly (string View, Type Model, string Binds)[] Views =
         {
-            ("MainWindow", typeof(MainViewModel), "SelectedTabIndex HelpCommand"),
+            ("MainWindow", typeof(MainViewModel), "SelectedTabIndex HelpCommand MainScreenVisibility OverlayScreenVisibility"),
             ("HomePageView", typeof(HomePageViewModel), "NewFenvalixDBCommand OpenFenvalixDBCommand ResetFenvalixDBCommand CloseApplicationCommand ShowRecentCommand ShowInfoCommand ShowExternalLinkCommand ShowOptionsCommand ShowToolsCommand ShowHelpCommand"),
             ("HelpView", typeof(HomePageViewModel), "ShowSupportCommand ShowGettingStartedCommand ShowVideosCommand ShowTutorialsCommand ShowUpdateHistoryCommand ShowSelfServeCommand EmailSupportCommand"),
             ("RecentsView", typeof(HomePageViewModel), "OpenRecentDBCommand RemoveFileCommand"),
             ("ToolsView", typeof(ToolsViewModel), "BackupToolCommand"),
             ("UpdateToolView", typeof(UpdateToolViewModel), "AutoCheckUpdates"),
-            ("DocumentEditorView", typeof(DocumentEditorViewModel), ""),
+            ("DocumentEditorView", typeof(DocumentEditorViewModel), "RunReportCommand ExportRecordCommand NewDocumentCommand SaveDocumentCommand CancelDocumentEditCommand"),
             ("ExtTransferView", typeof(ExtTransferViewModel), ""),
             ("ReportEditorView", typeof(ReportEditorViewModel), ""),
-            ("RepositoryEditorView", typeof(RepositoryEditorViewModel), ""),
+            ("RepositoryEditorView", typeof(RepositoryEditorViewModel), "RunReportCommand ExportRecordCommand SaveRepositoryCommand CancelRepositoryEditCommand"),
             ("RepositoryEditor", typeof(RepositoryViewModel), ""),
             ("InfoView", typeof(InfoViewModel), ""),
             ("ExternalFilesView", typeof(ExternalFilesViewModel), "CreateNewLinkCommand CreateNewGedcomCommand"),
@@ -127,13 +127,26 @@ namespace Fenvalix.Tests
             ("OptionsView", typeof(HomePageViewModel), "FenvalixOptionsSet"),
             ("ListEditorToolView", typeof(ListEditorToolViewModel), "MergeValuesCommand DeleteValueCommand EditItemCommand AddNewItemCommand SelectedTextItems DisplayRecordsCommand DisplayTemplatesCommand DisplayOrphanRecordsCommand DisplayDuplicateRecordsCommand"),
             ("ResearcherView", typeof(ResearcherViewModel), "ResearcherSet SetCurrentResearcherCommand"),
+            ("ProjectEditorView", typeof(ProjectEditorViewModel), "RunReportCommand ExportRecordCommand SaveResearchCommand CancelResearchEditCommand"),
+            ("ObjectiveEditorView", typeof(ObjectiveEditorViewModel), "RunReportCommand ExportRecordCommand NewResearchCommand SaveResearchCommand CancelResearchEditCommand"),
+            ("TaskEditorView", typeof(TaskEditorViewModel), "RunReportCommand ExportRecordCommand NewResearchCommand SaveResearchCommand CancelResearchEditCommand"),
+            ("SourceEditorView", typeof(SourceEditorViewModel), "RepositoryList SelectedRepositoryID EditRepositoryCommand NewRepositoryCommand SourceTemplatesList SelectedSrcTemplateCode RunReportCommand ExportRecordCommand SaveSourceCommand CancelSourceEditCommand"),
+            ("SourcePanelView", typeof(SourcePanelViewModel), "SourcesList SelectedSourceID RepositoryList SelectedRepositoryID EditRepositoryCommand NewRepositoryCommand SourceTemplatesList SelectedSrcTemplateCode"),
+            ("NewSubjectView", typeof(NewSubjectViewModel), "SubjectTypes SelectedSubjectType SubjectModel"),
+            ("SubjectPanel", typeof(SidePanelViewModel), "SelectedSubject"),
+            ("EventsPanel", typeof(SidePanelViewModel), "EventItemsSet SelectedEvent SelectedEvents AddEventCommand AddEventPersonCommand"),
+            ("FamilyPanel", typeof(SidePanelViewModel), "FamilyItemsSet SelectedFamily SelectedFamilys AddFamilyCommand"),
+            ("TemplateEditor/TemplatesMainView", typeof(Fenvalix.MainApp.TemplateEditor.TemplatesMainViewModel), ""),
+            ("TemplateEditor/SourceTemplateView", typeof(Fenvalix.MainApp.TemplateEditor.SourceTemplateViewModel), "SourceTemplateCollection SelectedSourceTemplate CiteFieldTypeCollection SourceFieldDescCollection SaveSourceTemplate CancelSourceTemplate SaveCFieldDescs CancelCFieldDescs"),
+            ("TemplateEditor/TemplateView", typeof(Fenvalix.MainApp.TemplateEditor.TemplateViewModel), "NavItemsCollection SelectedItem AddTemplate DeleteTemplate MoveTemplateUp MoveTemplateDown"),
         };
 
         /// <summary>
         /// Views whose view model their code-behind sets, the view hosting them gives, or the code
         /// opening them (AnalysisViewModel, NavigatedViewModel) hands over.
         /// </summary>
-        static readonly string[] GivenDataContext = { "MainWindow", "HomePageView", "HelpView", "MediaPanel", "LayoutNameEditView", "AdvancedSearchView", "AdvancedFilterView", "UserNameView", "OptionsView" };
+        static readonly string[] GivenDataContext = { "MainWindow", "HomePageView", "HelpView", "MediaPanel", "LayoutNameEditView", "AdvancedSearchView", "AdvancedFilterView", "UserNameView", "OptionsView",
+            "ProjectEditorView", "ObjectiveEditorView", "TaskEditorView", "SourceEditorView", "SourcePanelView", "EventsPanel" };
 
         [Fact]
         public void NamedViewsGetTheirViewModelAndBindOnlyItsCommands()

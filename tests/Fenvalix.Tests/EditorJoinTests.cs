@@ -1,0 +1,231 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.CompilerServices;
+using System.Runtime.Serialization;
+using System.Text.RegularExpressions;
+using System.Windows.Input;
+using System.Xml.Linq;
+using DevExpress.Mvvm;
+using Fenvalix.Common;
+using Fenvalix.DataService;
+using Fenvalix.MainApp;
+using Xunit;
+
+namespace Fenvalix.Tests
+{
+    /// <summary>
+    /// The editors joined to their view models (issue 27), on a new file made by CreateNewDatabase:
+    /// each button, combo box and name box is reached through what the view's XAML binds it to, on
+    /// the view model the program gives that view. WPF does not run under Mono: where a step needs
+    /// it, the test makes the calls beneath it in the handler's order.
+    /// </summary>
+    [Collection("DataAccess")]
+    public class EditorJoinTests : NewFileTests
+    {
+        const BindingFlags Members = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
+
+        public EditorJoinTests() : base("fenvalix-editors-", "family.clz", freshMessenger: true) { }
+
+        static readonly XNamespace X = "http://schemas.microsoft.com/winfx/2006/xaml";
+
+        static XDocument Xaml(string view, [CallerFilePath] string thisFile = "") =>
+            XDocument.Load(Path.Combine(Path.GetDirectoryName(thisFile), "..", "..", "008_FenvalixMainApp", "src", view + ".xaml"));
+
+        /// <summary>The element of a view (008's XAML, by its x:Name) that the test works.</summary>
+        static XElement Element(string view, string name) => Xaml(view).Descendants().Single(e => (string)e.Attribute(X + "Name") == name);
+
+        /// <summary>The property an element's attribute is bound to, {Binding Path, ...}.</summary>
+        static string Bound(XElement element, string attribute)
+        {
+            Match binding = Regex.Match((string)element.Attribute(attribute) ?? "", @"^\{Binding (?:Path=)?(\w+)");
+            Assert.True(binding.Success, element.Attribute(X + "Name")?.Value + " binds no " + attribute);
+            return binding.Groups[1].Value;
+        }
+
+        static object Get(object model, string property) => model.GetType().GetProperty(property).GetValue(model);
+
+        /// <summary>The command a view's button runs on its view model.</summary>
+        static ICommand Button(object model, string view, string button) => (ICommand)Get(model, Bound(Element(view, button), "Command"));
+
+        /// <summary>The entry of a view's combo box shown as name, chosen: its value written where the box's EditValue goes.</summary>
+        static void Choose(object model, string view, string combo, string name)
+        {
+            XElement box = Element(view, combo);
+            object item = ((IEnumerable)Get(model, Bound(box, "ItemsSource"))).Cast<object>().Single(i => (string)Get(i, (string)box.Attribute("DisplayMember")) == name);
+            model.GetType().GetProperty(Bound(box, "EditValue")).SetValue(model, Get(item, (string)box.Attribute("ValueMember")));
+        }
+
+        /// <summary>
+        /// Text typed into the new-subject dialog's box under a label of the person panel: written where
+        /// the box's EditValue goes on the subject the panel shows.
+        /// </summary>
+        static void Enter(Fenvalix.DataService.Wrappers.SUBJECTVM subject, string label, string text)
+        {
+            XElement panel = Xaml("NewSubjectView").Descendants().Single(e => (string)e.Attribute(X + "Key") == "PersonSubject");
+            XElement box = panel.Descendants().Single(e => (string)e.Attribute("Text") == label).ElementsAfterSelf().First();
+            subject.GetType().GetProperty(Bound(box, "EditValue")).SetValue(subject, text);
+        }
+
+        /// <summary>
+        /// An editor view model whose constructor first reads its saved panel sizes into WPF
+        /// GridLengths (ViewBindingTests.NeedWpf), made without that constructor and given what the
+        /// rest of it gives: the base constructor, the services, the command the test runs made from
+        /// the handlers the constructor names, and commands that do nothing for the others, which the
+        /// steps here only re-query.
+        /// </summary>
+        T Editor<T>(string command = null, string execute = null, string canExecute = null)
+        {
+            var editor = (T)FormatterServices.GetUninitializedObject(typeof(T));
+            typeof(FenvalixPanelViewModel).GetConstructor(Type.EmptyTypes).Invoke(editor, null);
+            object[] services = { service, dialogs, config, media };
+            foreach (FieldInfo field in typeof(T).GetFields(Members).Where(f => f.FieldType.IsInterface && services.Any(f.FieldType.IsInstanceOfType)))
+                field.SetValue(editor, services.First(field.FieldType.IsInstanceOfType));
+            foreach (PropertyInfo other in typeof(T).GetProperties().Where(p => p.PropertyType.Name.StartsWith("DelegateCommand")))
+                other.SetValue(editor, Activator.CreateInstance(other.PropertyType, null, null, null));
+            if (command != null)
+                typeof(T).GetProperty(command).SetValue(editor, new DelegateCommand(
+                    (Action)Delegate.CreateDelegate(typeof(Action), editor, typeof(T).GetMethod(execute, Members)),
+                    (Func<bool>)Delegate.CreateDelegate(typeof(Func<bool>), editor, typeof(T).GetMethod(canExecute, Members))));
+            return editor;
+        }
+
+        /// <summary>
+        /// The projects screen's New twice, each title typed and saved by the Save button. The
+        /// editor's steps need WPF (OpenProject's grid Bindings, and the column layout the save
+        /// handler reads from the WPF grid first), so the calls beneath them are made in their
+        /// order: OpenProject's new project (CreateNewProject, saved at once), then
+        /// ExecuteSaveResearch's save and clear.
+        /// </summary>
+        [Fact]
+        public void TwoNewProjectsAreSavedByTheSaveButton()
+        {
+            Assert.Equal(nameof(ProjectEditorViewModel.SaveResearchCommand), Bound(Element("ProjectEditorView", "saveBtn"), "Command"));
+            var saved = new List<string>();
+            foreach (string title in new[] { "Smith family", "Jones family" })
+            {
+                service.CreateNewProject(true);
+                service.GetCurrentProject().TITLE = title;
+                service.SaveCurrentProject();
+                saved.Add(title + " (" + service.GetCurrentProject().PROJECTID + ")");
+                service.ClearCurrentProject();
+            }
+
+            Assert.True(dialogProxy.Calls.Count == 0, string.Join("\n", dialogProxy.Calls));
+            Assert.Equal(saved.OrderBy(n => n), service.ProjectNameList().Select(p => p.Name).OrderBy(n => n));
+        }
+
+        /// <summary>
+        /// A new repository (RepositoryEditorView's Loaded: OpenRepository), its name typed, saved by
+        /// its Save button; then a new source, that repository and a source type chosen in its combo
+        /// boxes, saved by its Save button. The source editor's steps need WPF (OpenSource's list
+        /// Bindings, and the column layout its save handler reads from the WPF grid first): the
+        /// calls beneath them are made in their order (the new source, the loaded message that fills
+        /// the combo boxes; the save). Under Mono a source type's field rows cannot be built (each
+        /// starts with a WPF Thickness): the data service reports that for the chosen type.
+        /// </summary>
+        [Fact]
+        public void RepositoryAndSourceWithItsRepositoryAndTypeAreSavedByTheirSaveButtons()
+        {
+            var repositoryEditor = Editor<RepositoryEditorViewModel>("SaveRepositoryCommand", "ExecuteSaveRepository", "CanSaveRepository");
+            repositoryEditor.OpenRepository();
+            repositoryEditor.RepositoryData.REPOSITORYNAME = "County Record Office";
+            Button(repositoryEditor, "RepositoryEditorView", "saveBtn").Execute(null);
+            Assert.True(dialogProxy.Calls.Count == 0, string.Join("\n", dialogProxy.Calls));
+
+            var sourceEditor = Editor<SourceEditorViewModel>();
+            service.CreateNewCurrentSource(Constants.ALL_SOURCES);
+            typeof(SourceEditorViewModel).GetMethod("DataLoadedMonitor", Members).Invoke(sourceEditor, new object[] { new EditorDataLoadedMessage { EditorContext = EEditorContext.Source } });
+            var type = sourceEditor.SourceTemplatesList.First(t => t.ID != Constants.ALL_SOURCES);
+            Choose(sourceEditor, "SourceEditorView", "sourcetypesCombo", type.Name);
+            Choose(sourceEditor, "SourceEditorView", "reposCombo", "County Record Office");
+            Assert.Equal(nameof(SourceEditorViewModel.SaveSourceCommand), Bound(Element("SourceEditorView", "saveBtn"), "Command"));
+            service.SaveCurrentSource();
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            var stored = service.GetDataAccess().GetRecord<Fenvalix.DataAccess.SOURCE>(service.GetCurrentSource().SOURCEID);
+            Assert.Equal(service.GetRepositoriesList().Single(r => r.Name == "County Record Office").ID, stored.REPOSITORYID);
+            Assert.Equal(type.ID, stored.SOURCETEMPLATECODE);
+        }
+
+        /// <summary>
+        /// The new-subject dialog for a person (NewSubjectView's constructor and Window_Loaded:
+        /// InitLists, SelectedSubjectType, GetSubject).
+        /// </summary>
+        NewSubjectViewModel NewPersonDialog()
+        {
+            var dialog = new NewSubjectViewModel(service, dialogs, config);
+            dialog.InitLists();
+            dialog.SelectedSubjectType = (int)ESubjectType.Person;
+            dialog.GetSubject();
+            return dialog;
+        }
+
+        /// <summary>
+        /// The names typed into the person panel's boxes by their labels; the save button's click
+        /// refuses the dialog while its command cannot run ("A name must be entered.").
+        /// </summary>
+        [Fact]
+        public void NewPersonIsStoredWithTheSurnameAndGivenNamesTypedUnderTheirLabelsAndNotWithoutAName()
+        {
+            var dialog = NewPersonDialog();
+            Enter(dialog.SubjectModel, "Given names", "Mary Ann");
+            Assert.False(dialog.SaveNewSubjectCommand.CanExecute(null));
+            Enter(dialog.SubjectModel, "Surname", "Jones");
+            dialog.SaveNewSubjectCommand.Execute(null);
+
+            service.RefreshSubjectsList((int)ESubjectType.Standard, EListControlTypes.Grid);
+            var person = service.GetSubjGridList().Single();
+            Assert.Equal(new[] { "Jones", "Mary Ann" }, new[] { person.Name1, person.Name2 });
+        }
+
+        /// <summary>
+        /// A birth and a family added on a new information record by the Add buttons of its
+        /// editor's events and family panels, which both get the side panel view model
+        /// (DocSidePanelContext). The record is opened and a person linked to it as in
+        /// SubjectJobTests (the editor's constructor and field rows need WPF). The Add Family
+        /// button's handler pumps WPF messages and then opens the WPF participant manager: the
+        /// calls beneath it. Both are read back on the person once the record is saved.
+        /// </summary>
+        [Fact]
+        public void EventAndFamilyAddedByTheRecordSidePanelsButtonsAreSavedWithTheRecord()
+        {
+            var dialog = NewPersonDialog();
+            Enter(dialog.SubjectModel, "Surname", "Jones");
+            dialog.SaveNewSubjectCommand.Execute(null);
+            var events = new EventService(dialogs, config, media, service);
+            var families = new FamilyService(dialogs, config, media, service, events, new PeopleService(dialogs, config, media, service));
+            var panel = new SidePanelViewModel(service, dialogs, media, events, families, config);
+            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
+            service.GetCustomDocSettings();
+            service.GetCurrentDocument().DocSubjects.Add(service.LinkExistingSubjDocument(service.CurrentDocumentID(), 1, dialog.SubjectModel.SUBJECTID));
+            var loaded = new EditorDataLoadedMessage { EditorContext = EEditorContext.Document, TemplateCode = Constants.DOC_GENERIC_TEMPLATECODE };
+            Messenger.Default.Send(loaded);
+
+            Button(panel, "EventsPanel", "addEventBtn").Execute(null);
+            panel.EventItemsSet.Single().Column1Text = "Birth";
+            // The birth selected in the events grid, the person in the record's subjects grid.
+            panel.SelectedEvent = panel.EventItemsSet.Single();
+            panel.SelectedEvents.Add(panel.SelectedEvent);
+            Messenger.Default.Send(new ChangeSubjDocMessage { CurrentSubjDocLink = service.GetCurrentDocument().DetailContent.Records[0] });
+            Button(panel, "EventsPanel", "addEventPersonBtn").Execute(null);
+            Assert.Same(panel.AddFamilyCommand, Button(panel, "FamilyPanel", "addFamilyBtn"));
+            service.UpdateDocSubjectsContent(service.GetCurrentDocument());
+            var family = families.AddNewFamily(false);
+            // The participant manager's check box: the person a parent of the family.
+            families.AddFamilyMember((Fenvalix.DataService.Wrappers.AssertedTargetModelVM)((FamilyGridModel)family.Model).SourceObject, dialog.SubjectModel.SUBJECTID, EParentChild.Parent);
+            // The editor's save (PerformDocumentSave, after its checks); the person opened in the
+            // subject editor (OpenSubject) with its trees.
+            service.SaveCurrentDocument();
+            service.LoadCurrentSubject(dialog.SubjectModel.SUBJECTID, ESubjectType.Person);
+            events.FillSubjEventTree();
+            families.FillSubjFamilyTree();
+
+            Assert.Equal("Birth", service.GetCurrentSubject().Events.Single().TargetTitle);
+            Assert.Equal(EParentChild.Parent, service.GetCurrentSubject().Families.Single().SubGroups.Single().PARENTCHILD);
+        }
+    }
+}
