@@ -95,7 +95,7 @@ namespace Fenvalix.Tests
         /// </summary>
         static readonly (string View, Type Model, string Binds)[] Views =
         {
-            ("MainWindow", typeof(MainViewModel), "SelectedTabIndex HelpCommand MainScreenVisibility OverlayScreenVisibility"),
+            ("MainWindow", typeof(MainViewModel), "SelectedTabIndex HelpCommand MainScreenVisibility OverlayScreenVisibility PlanningTabEnabled ReposTabEnabled SourcesTabEnabled InformationTabEnabled SubjectsTabEnabled ReportsTabEnabled AnalysisTabEnabled"),
             ("HomePageView", typeof(HomePageViewModel), "NewFenvalixDBCommand OpenFenvalixDBCommand ResetFenvalixDBCommand CloseApplicationCommand ShowRecentCommand ShowInfoCommand ShowExternalLinkCommand ShowOptionsCommand ShowToolsCommand ShowHelpCommand"),
             ("HelpView", typeof(HomePageViewModel), "ShowSupportCommand ShowGettingStartedCommand ShowVideosCommand ShowTutorialsCommand ShowUpdateHistoryCommand ShowSelfServeCommand EmailSupportCommand"),
             ("RecentsView", typeof(HomePageViewModel), "OpenRecentDBCommand RemoveFileCommand"),
