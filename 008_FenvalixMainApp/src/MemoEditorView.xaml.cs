@@ -28,7 +28,7 @@ namespace Fenvalix.MainApp
             inputNode.Source = hostContext;
             inputNode.Mode = BindingMode.TwoWay;
             inputNode.UpdateSourceTrigger = UpdateSourceTrigger.PropertyChanged;
-            BindingOperations.SetBinding(textBox1, TextBox.TextProperty, inputNode);
+            BindingOperations.SetBinding(textBox1, BaseEdit.EditValueProperty, inputNode);
             ContextType = contextType;
 
             double _zoomScale = ((MainApp.App)Application.Current).ZoomScale;

@@ -111,7 +111,11 @@ namespace DevExpress.Xpf.Editors
         public string DisplayMember { get; set; }
     }
     public class ListBoxEdit : BaseEdit { }
-    public class SearchControl : Control { }
+    public class SearchControl : Control
+    {
+        public static readonly DependencyProperty SearchTextProperty = P.Register<SearchControl, string>("SearchText");
+        public string SearchText { get => (string)GetValue(SearchTextProperty); set => SetValue(SearchTextProperty, value); }
+    }
     public class CheckEdit : CheckBox { }
 
     public enum RatingPrecision { Full, Half, Exact }
@@ -263,6 +267,8 @@ namespace DevExpress.Xpf.Bars
         public KeyGesture KeyGesture { get; set; }
         public static readonly DependencyProperty CommandProperty = DependencyProperty.Register("Command", typeof(ICommand), typeof(BarItem));
         public ICommand Command { get => (ICommand)GetValue(CommandProperty); set => SetValue(CommandProperty, value); }
+        public static readonly DependencyProperty CommandParameterProperty = DependencyProperty.Register("CommandParameter", typeof(object), typeof(BarItem));
+        public object CommandParameter { get => GetValue(CommandParameterProperty); set => SetValue(CommandParameterProperty, value); }
         public object Content { get; set; }
         public event EventHandler<ItemClickEventArgs> ItemClick;
     }
@@ -270,13 +276,16 @@ namespace DevExpress.Xpf.Bars
     public class BarButtonItem : BarItem { }
     public class BarCheckItem : BarItem
     {
-        public bool? IsChecked { get; set; }
+        public static readonly DependencyProperty IsCheckedProperty = DependencyProperty.Register("IsChecked", typeof(bool?), typeof(BarCheckItem));
+        public bool? IsChecked { get => (bool?)GetValue(IsCheckedProperty); set => SetValue(IsCheckedProperty, value); }
     }
     public class BarSplitButtonItem : BarItem { }
     public class BarItemSeparator : BarItem { }
 
     public class BarEditItem : BarItem
     {
+        public static readonly DependencyProperty EditValueProperty = DependencyProperty.Register("EditValue", typeof(object), typeof(BarEditItem));
+        public object EditValue { get => GetValue(EditValueProperty); set => SetValue(EditValueProperty, value); }
         public Editors.Settings.BaseEditSettings EditSettings { get; set; }
         public DataTemplate EditTemplate { get; set; }
     }
@@ -554,6 +563,8 @@ namespace DevExpress.Xpf.PivotGrid
 
     public class PivotGridControl : Control
     {
+        public static readonly DependencyProperty DataSourceProperty = DependencyProperty.Register("DataSource", typeof(object), typeof(PivotGridControl));
+        public object DataSource { get => GetValue(DataSourceProperty); set => SetValue(DataSourceProperty, value); }
         public System.Drawing.Point FocusedCell { get; set; }
         public bool DrawFocusedCellRect { get; set; }
         public int ColumnCount => 0;
