@@ -13,6 +13,7 @@ using Fenvalix.Common;
 using Fenvalix.Common.Ioc;
 using Fenvalix.DataService;
 using Fenvalix.MainApp;
+using TemplateEditor = Fenvalix.MainApp.TemplateEditor;
 using Xunit;
 
 namespace Fenvalix.Tests
@@ -57,7 +58,7 @@ namespace Fenvalix.Tests
 
         static IEnumerable<string> XamlFiles() => Directory.GetFiles(SourceFolder(), "*.xaml", SearchOption.AllDirectories);
 
-        static string Xaml(string view) => File.ReadAllText(Path.Combine(SourceFolder(), view + ".xaml"));
+        internal static string Xaml(string view) => File.ReadAllText(Path.Combine(SourceFolder(), view + ".xaml"));
 
         // A locator binding as an attribute, {Binding X, Source={StaticResource Locator}}, or as an element.
         static readonly Regex LocatorBinding = new Regex(@"\{Binding (?:Path=)?(\w+), Source=\{StaticResource Locator\}\}|<Binding Path=""(\w+)"" Source=""\{StaticResource Locator\}"" */>");
@@ -89,60 +90,242 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// The views issue 19 names, the view model each gets and what the issue has it bind. A view
-        /// gets its view model through the locator property its XAML sets as DataContext, except the
-        /// views in GivenDataContext.
+        /// Every view of 008 (its path under src without .xaml), the view model it gets and the
+        /// members of it that the view must bind (a dotted name is a path through the members). A
+        /// view gets its view model through the locator property its XAML sets as DataContext,
+        /// except the views in GivenDataContext; null: the view binds no view model member (its
+        /// code-behind runs its controls, or it has none).
         /// </summary>
         static readonly (string View, Type Model, string Binds)[] Views =
         {
             ("MainWindow", typeof(MainViewModel), "SelectedTabIndex HelpCommand"),
             ("HomePageView", typeof(HomePageViewModel), "NewFenvalixDBCommand OpenFenvalixDBCommand ResetFenvalixDBCommand CloseApplicationCommand ShowRecentCommand ShowInfoCommand ShowExternalLinkCommand ShowOptionsCommand ShowToolsCommand ShowHelpCommand"),
             ("HelpView", typeof(HomePageViewModel), "ShowSupportCommand ShowGettingStartedCommand ShowVideosCommand ShowTutorialsCommand ShowUpdateHistoryCommand ShowSelfServeCommand EmailSupportCommand"),
-            ("RecentsView", typeof(HomePageViewModel), "OpenRecentDBCommand RemoveFileCommand"),
-            ("ToolsView", typeof(ToolsViewModel), "BackupToolCommand"),
+            ("RecentsView", typeof(HomePageViewModel), "OpenRecentDBCommand RemoveFileCommand MRUList SelectedMRUFile"),
+            ("ToolsView", typeof(ToolsViewModel), "BackupToolCommand ListEditToolCommand EvtLocEditToolCommand MediaLocationToolCommand DataCleanupCommand UpdateCheckCommand LicenseInfoCommand"),
             ("UpdateToolView", typeof(UpdateToolViewModel), "AutoCheckUpdates"),
             ("DocumentEditorView", typeof(DocumentEditorViewModel), ""),
-            ("ExtTransferView", typeof(ExtTransferViewModel), ""),
+            ("ExtTransferView", typeof(ExtTransferViewModel), "SelectedPerson PeopleItemsSet SelectedEvent EventItemsSet ApplySourceDetailCommand IncSource SourceItemsSet IncRepository RepositoryItemsSet SelectedFamily FamilyItemsSet ExportSettingsCommand ExportCommand"),
             ("ReportEditorView", typeof(ReportEditorViewModel), ""),
             ("RepositoryEditorView", typeof(RepositoryEditorViewModel), ""),
-            ("RepositoryEditor", typeof(RepositoryViewModel), ""),
-            ("InfoView", typeof(InfoViewModel), ""),
-            ("ExternalFilesView", typeof(ExternalFilesViewModel), "CreateNewLinkCommand CreateNewGedcomCommand"),
-            ("DataTransferMgrView", typeof(DataTransferMgrViewModel), ""),
+            ("RepositoryEditor", typeof(RepositoryViewModel), "SaveReposCommand CancelReposCommand"),
+            ("InfoView", typeof(InfoViewModel), "SelectedActivityItems ActivityItems"),
+            ("ExternalFilesView", typeof(ExternalFilesViewModel), "CreateNewLinkCommand CreateNewGedcomCommand GedcomTargets GedcomTargetSelection ExtFilesSet SelectedExtFileItem"),
+            ("DataTransferMgrView", typeof(DataTransferMgrViewModel), "OtherFilename OtherRefreshCommand FenvalixFilename FenvalixFilterCommand OtherGridItemsSet SelectedOtherGridItem SelectedOtherGridItems AutoUIDMatchCommand AdvancedOptionsCommand MergeAllToFenvalixCommand SelectedMergeToFenvalixCommand RuleItems ImportCommand ExportCommand FenvalixGridItemsSet SelectedFenvalixGridItem SelectedFenvalixGridItems DeleteRightItemCommand UpdateMatchedIDsCommand UpdateVitalsCommand ChooseColumnsCommand GEDCOMAccumulateMode CloseCommand DoBackup"),
             ("ReportPreviewView", typeof(ReportPreviewViewModel), ""),
-            ("MediaToolView", typeof(MediaToolViewModel), "RegenThumbnailCommand RemoveMediaCommand SearchForMissingCommand ReTestFileLocCommand StopSearchCommand MediaItems SelectedMediaItems"),
-            ("BulkEditorView", typeof(BulkEditorViewModel), ""),
+            ("MediaToolView", typeof(MediaToolViewModel), "RegenThumbnailCommand RemoveMediaCommand SearchForMissingCommand ReTestFileLocCommand StopSearchCommand MediaItems SelectedMediaItems OpenExpanded SelectedMediaItem MediaInfoCommand"),
+            ("BulkEditorView", typeof(BulkEditorViewModel), "UserIDChecked FixedDocText UserFld1Checked UserField1Label FixedUFld1Text UserFld2Checked UserField2Label FixedUFld2Text SrcChgChecked SourcesList DocSrcTypeSelection RepositoryList SourceReposSelection"),
             ("SubjectComparerView", typeof(SubjectComparerViewModel), ""),
-            ("EarlyCensusWorksheet", typeof(EarlyCensusViewModel), ""),
+            ("EarlyCensusWorksheet", typeof(EarlyCensusViewModel), "SidePanelWidth SubjTreeHgt CensusListSource FamilyTreeViewSource InclAssociates InclExternal"),
             ("MediaGalleryViewer", typeof(MediaGalleryViewModel), ""),
-            ("BackupToolView", typeof(BackupViewModel), "PerformBackupCommand"),
+            ("BackupToolView", typeof(BackupViewModel), "PerformBackupCommand FilePath SelectFileCommand BUFolderPath SelectArchiveFolderCommand PerformCompactionCommand ArchiveFilePath SelectArchiveFileCommand ExtractionFolderPath SelectExtractionFolderCommand OpenRecoveredDB PerformRestoreCommand"),
             ("DataCleanupToolView", typeof(DataCleanupToolViewModel), ""),
-            ("EventLocationEditorView", typeof(EventLocationEditorViewModel), "ReplaceLocationCommand"),
-            ("MediaExplorerView", typeof(MediaExplorerViewModel), ""),
-            ("MediaPanel", typeof(MediaPanelViewModel), "UnlinkMediaCommand"),
+            ("EventLocationEditorView", typeof(EventLocationEditorViewModel), "ReplaceLocationCommand SelectedEventLocationItem EventLocationList EditInfoRecordCommand EventLocationText SelectedIRTreeItem ListIRTree"),
+            ("MediaExplorerView", typeof(MediaExplorerViewModel), "BackCommand ForwardCommand UpCommand SearchText SelectedFolderItem FileSystemSource.Source SelectedItems SelectedItem FolderContentSource DisplayFileCommand AddCheckedMediaCommand"),
+            ("MediaPanel", typeof(MediaPanelViewModel), "UnlinkMediaCommand IsPrimaryMedia MoveMediaUpCommand MoveMediaDownCommand SortMediaTitleCommand AddMediaCommand NewMediaCommand CopyMediaCommand MediaItems SelectedMedia"),
             ("LayoutNameEditView", typeof(AnalysisViewModel), "LayoutNameText LayoutHelpText"),
             ("AdvancedSearchView", typeof(SubjectsViewModel), "SearchParametersList IsAllMatchS"),
             ("AdvancedFilterView", typeof(SubjectsViewModel), "FilterParametersList IsAllMatchF"),
             ("UserNameView", typeof(MainViewModel), "CurrentUserName UserNameCollection"),
             ("OptionsView", typeof(HomePageViewModel), "FenvalixOptionsSet"),
-            ("ListEditorToolView", typeof(ListEditorToolViewModel), "MergeValuesCommand DeleteValueCommand EditItemCommand AddNewItemCommand SelectedTextItems DisplayRecordsCommand DisplayTemplatesCommand DisplayOrphanRecordsCommand DisplayDuplicateRecordsCommand"),
-            ("ResearcherView", typeof(ResearcherViewModel), "ResearcherSet SetCurrentResearcherCommand"),
+            ("ListEditorToolView", typeof(ListEditorToolViewModel), "MergeValuesCommand DeleteValueCommand EditItemCommand AddNewItemCommand SelectedTextItems DisplayRecordsCommand DisplayTemplatesCommand DisplayOrphanRecordsCommand DisplayDuplicateRecordsCommand RightColWidth TemplateList SelectedTemplateType ListTree SelectedListTreeItem FieldsTreeEnabled ContentTextList SelectedTextItem"),
+            ("ResearcherView", typeof(ResearcherViewModel), "ResearcherSet SetCurrentResearcherCommand SelectedResearcherItem"),
+            ("AdvancedOptions", typeof(AdvancedOptionsViewModel), "AdvancedAltIDImportActive AdvancedAltIDImportList AdvancedAltIDImportSelection AdvancedAltIDExportActive AdvancedAltIDExportList AdvancedAltIDExportSelection ExportUIDs"),
+            ("AnalysisView", typeof(AnalysisViewModel), "DrillDownActive ShowFieldsListCommand ResetDefaultLayoutCommand OpenEarlyCensusWorksheetCommand"),
+            ("BulkEditConflictsView", null, ""),
+            ("ClzRatingEdit", null, ""),
+            ("ColumnChooserView", typeof(NavigatedViewModel<>), "ColumnSettings"),
+            ("CompositeView", typeof(NavigatedViewModel<>), "SelectedCompItems SelectedCompItem GridItemsSet"),
+            ("DataTransferConflictView", typeof(DataTransferMgrViewModel), "Conflicts"),
+            ("dbupgradealert", null, ""),
+            ("DetailComparisonView", typeof(DataTransferMgrViewModel), "LDetailRecordsList LDetailLinksList RDetailRecordsList RDetailLinksList LinkButtonCommand"),
+            ("DetailedSummaryView", typeof(DataTransferMgrViewModel), "DetailRecordsList DetailLinksList"),
+            ("DocCommonView", null, ""),
+            ("DocDetailView", null, ""),
+            ("DocSubjectsPanel", null, ""),
+            ("documentselectorview", null, ""),
+            ("DocumentsView", null, ""),
+            ("DrillDownView", typeof(AnalysisViewModel), "SelectedCompItems SelectedCompItem DrillDownItemsSet"),
+            ("emptyview", null, ""),
+            ("EventDetailsPanel", typeof(SubjectEditorViewModel), "SelectedEvent EventItemsSet MoveEventUpCommand MoveEventDownCommand MoveEvtPersonUpCommand MoveEvtPersonDownCommand"),
+            ("EventsFamiliesMissingView", typeof(ExtTransferViewModel), "ContinueToExportCommand GoToEditorCommand CancelExportCommand"),
+            ("ExportSettings", typeof(ExtTransferViewModel), "IncludeCensusEvents IncludeResidenceEvents ApplyCensusSummaryToAll IncludeSourceDetails IncludeSourceDetailMedia IncludeEventMedia IncludeEventSubjectAKAs IncludeSubjectMedia OnlyIncludeSupportedVitals IncludeInfoRecURL UpdateProgramOptions"),
+            ("FamilyDetailsPanel", typeof(SubjectEditorViewModel), "SelectedFamily FamilyItemsSet MoveFamilyUpCommand MoveFamilyDownCommand MoveFamMemberUpCommand MoveFamMemberDownCommand"),
+            ("FamilyGroupView", null, ""),
+            ("FenvalixSplashScreen", null, ""),
+            ("fieldcopierview", null, ""),
+            ("FormInfoView", typeof(FormInfoViewModel), "ChangeViewCommand"),
+            ("FormStyleView", null, ""),
+            ("FormSubjectListView", typeof(FormInfoViewModel), "SubjectCollection SelectedSubject"),
+            ("gedcomdesignationview", null, ""),
+            ("GridInfoView", null, ""),
+            ("GridStylePageView", typeof(GridStylePageViewModel), "ContentDataSet SelectedSubject"),
+            ("GridStyleView", null, ""),
+            ("GroupDetailsPanel", null, ""),
+            ("InfoDocumentView", typeof(InfoViewModel), "InfoRecCount MediaDocLinks DocsWithMediaLinks MediaCount PhotosCount"),
+            ("InfoGridView", typeof(SubjectEditorViewModel), "BestFitColumnsCommand"),
+            ("InfoProjectView", typeof(InfoViewModel), "ProjectCount ResearchObjCount ResearchObjMetCount ResearchTaskCount ResearchTasksCompleted TasksCompletedPercent ResearchTasksHidden"),
+            ("InfoReposView", typeof(InfoViewModel), "RepositoryCount MediaReposLinks ReposWithMediaLinks"),
+            ("InfoSourceView", typeof(InfoViewModel), "SourceCount SrcUsedCount SrcUsedPercent SrcCitedPercent CitingDocs MediaSrcLinks SrcWithMediaLinks"),
+            ("InfoSubjectView", typeof(InfoViewModel), "SubjectCount PeopleCount BusinessCount BuildingsCount ShipsCount ArtifactsCount SurnameCount EventsCount FamilyCount"),
+            ("LicenseInfoView", typeof(LicenseInfoViewModel), "SerialNumber CopyToClipboardCommand UpdateStatus StatusVis ShowShopLink NewSerialText ApplyNewSerialNumberCommand"),
+            ("LinkDetailsPanel", null, ""),
+            ("LinkSubjectSelectorView", typeof(SubjectSelectorViewModel), "AddSubjectCommand ShowTargetedSubjects"),
+            ("ListEditorConfirmView", typeof(ListEditorToolViewModel), "SkipConfirmation ActionDescription"),
+            ("ListEditorEditView", typeof(ListEditorToolViewModel), "ContentEditTitle ContentEditHeading ContentEditText ContentEditUseHeading"),
+            ("ListEditorMergeView", typeof(ListEditorToolViewModel), "ActionDescription SelectedTextItems SelectedMergeItem"),
+            ("ListEditorUsingRecords", null, ""),
+            ("ListEditorUsingTemplates", typeof(ListEditorToolViewModel), "CurrentTemplateUseList"),
+            ("MainGridView", typeof(NavigatedViewModel<>), "SelectedGridItems SelectedGridItem GridItemsSet"),
+            ("MediaEditorView", null, ""),
+            ("MediaInfoView", typeof(MediaToolViewModel), "MediaInfoSource"),
+            ("MediaPathSelectorView", null, ""),
+            ("MediaViewerView", null, ""),
+            ("MemoEditorView", null, ""),
+            ("MergeWizardView", typeof(MergeWizardViewModel), "Pages"),
+            ("MRUToolView", null, ""),
+            ("NewsItemPage", null, ""),
+            ("objectiveselectorview", typeof(ObjectiveSelectorViewModel), "ShowHidden"),
+            ("OrphanSubjectsView", typeof(DocumentsViewModel), "OrphanSubjectsText OrphanSubjects"),
+            ("ParticipantManagerView", typeof(SidePanelViewModel), "Participants"),
+            ("pdfview", null, ""),
+            ("PivotGridView", typeof(AnalysisViewModel), "GridItemsSet"),
+            ("PlanningPanelView", typeof(PlanningPanelViewModel), "NewObjectiveCommand NewTaskCommand BestFitColumnsCommand SelectedPlanningItem TaskList"),
+            ("PlanningView", null, ""),
+            ("reportselectorview", typeof(ReportSelectorViewModel), "ReportItemsSet SelectedReportItem"),
+            ("ReportsView", null, ""),
+            ("RepositoriesView", null, ""),
+            ("RepositoryView", typeof(RepositoryViewModel), "RepositoryData.HOMEPAGEURL LaunchURLCommand"),
+            ("researchimportwizardview", typeof(DataTransferMgrViewModel), "Pages"),
+            ("ResearchTaskPanel", null, ""),
+            ("ResetFileLocationView", typeof(ResetFileLocationViewModel), "OpenFileSelectCommand FilePath"),
+            ("riwizpage1", typeof(DataTransferMgrViewModel), "CreateNewProject ProjectTitle ProjectList SelectedProject"),
+            ("riwizpage2", typeof(DataTransferMgrViewModel), "ObjectiveTitle OnlyCreateObjectivesUndocumentedSource UseExistingObjectives"),
+            ("riwizpage3", typeof(DataTransferMgrViewModel), "TaskTitle SourceList"),
+            ("riwizpage4", typeof(DataTransferMgrViewModel), "ProjectText ObjectiveCountText"),
+            ("riwizpage5", typeof(DataTransferMgrViewModel), "ProjectText ObjectiveCountText"),
+            ("riwizpage6", typeof(DataTransferMgrViewModel), "ProjectText ObjectiveCountText"),
+            ("SourcesView", null, ""),
+            ("splitter", null, ""),
+            ("spreadsheetview", null, ""),
+            ("SubjectEditorView", typeof(SubjectEditorViewModel), "SubjInfoViewHgt SubjectTabsHgt SubjTabCtrlWidth SubjectDataModel.SUBJECT.SEX SubjTabItems"),
+            ("SubjectsView", null, ""),
+            ("SynchronizationView", typeof(SynchronizationViewModel), "RefPath SyncIDTypes RefIDTypeSelection TargetPath TargetIDTypeSelection InclPeople InclSources InclRepositories InclInfoRecs GoBtnText"),
+            ("TargetSubjectsView", typeof(SubjectEditorViewModel), "AddTargetCommand EditTargetCommand RemoveTargetCommand SelectedTarget ResearchTargets DetailsText"),
+            ("TemplateEditor/BlankEditView", null, ""),
+            ("TemplateEditor/BlankEditView2", null, ""),
+            ("TemplateEditor/CitationCategoriesView", typeof(TemplateEditor.SourceTemplateViewModel), "SelectedSourceType SourceTypesModel.SourceTypes SaveSourceTypes CancelSourceTypes SelectedCategory CategoriesModel.Categories SaveCategories CancelCategories SelectedCategoryForm CategoryFormsModel.CategoryForms SaveCategoryForms CancelCategoryForms"),
+            ("TemplateEditor/EventsEditorView", typeof(TemplateEditor.EventsRolesViewModel), "DeleteEventType SaveEventTypes CancelEventTypes EventTypesCollection SelectedEventType DeleteRole SaveRoles CancelRoles RolesCollection SelectedRole"),
+            ("TemplateEditor/formdemoview", null, ""),
+            ("TemplateEditor/InfoClassEditorView", typeof(TemplateEditor.InfoClassViewModel), "InformationClass.CLASSNAME"),
+            ("TemplateEditor/InfoClassSideView", typeof(TemplateEditor.InfoClassSideViewModel), "NavItemsCollection SelectedInfoTypeItem C3Fields SelectedC3Field NewFieldWithInfoType NewFieldWithC3Field AssignInfoType AssignC3Field"),
+            ("TemplateEditor/InfoClassView", typeof(TemplateEditor.InfoClassViewModel), "SelectedItem InfoClassItemsCollection DeleteInfoItem MoveItemUp MoveItemDown"),
+            ("TemplateEditor/InfoTypeEditorView", typeof(TemplateEditor.InfoClassViewModel), "InformationType.LABEL InformationType.REPORTINGLABEL InformationType.INFOTYPECODE InformationType.HELPTEXT InformationType.SAMPLEINPUT InformationType.VALIDATION InformationType.VALUETYPE ValueTypes InformationType.MAXTEXTWIDTH InformationType.CONTROLTYPE ControlTypes InformationType.CONTROLWIDTH InformationType.BASELANGUAGE LanguageTypes InformationType.REPORTINGPRIORITY ReportPriorityTypes InformationType.TEXTALIGN TextAlignmentTypes InformationType.TABLENAMEID LookupTableList InformationType.SORTTYPE SortValueTypes InformationType.CONTENTTYPE ContentTypes InformationType.USAGECATEGORY UsageCategories SaveEdit CancelEdit"),
+            ("TemplateEditor/NewsView", typeof(TemplateEditor.NewsViewModel), "LoadDirectorCommand SaveDirectorCommand NewsItems NewsItem"),
+            ("TemplateEditor/PivotUpdater", null, ""),
+            ("TemplateEditor/PlaceFormatView", typeof(TemplateEditor.PlaceFormatViewModel), "SavePlaceFormats CancelPlaceFormats SelectedPlaceFormat PlaceFormatCollection SavePlaceTypeLinks CancelPlaceTypeLinks SelectedPlaceTypeLink PlaceTypeLinkCollection"),
+            ("TemplateEditor/TEInfoDescFormView", typeof(TemplateEditor.TEInfoDescFormViewModel), "SelectedFieldModel FieldsCollection AddNewField DeleteField"),
+            ("TemplateEditor/TEInfoDescGridPageView", typeof(TemplateEditor.TEInfoDescGridPageViewModel), "SaveHdrEdit AddChildHdrRowCommand SplitBandHeaderCommand JoinBandHeadersCommand DeleteHdrRowCommand SplitHeaderForColumnCommand VerticalText DeleteColumnCommand ExtendAllColHeightsCommand RetrackAllColHeightsCommand ColumnsCollection AddNewColumnCommand"),
+            ("TemplateEditor/TemplateCommonView", null, ""),
+            ("TemplateEditor/templatedetailsview", typeof(TemplateEditor.TemplateDetailsViewModel), "AddNewPageCommand Panels"),
+            ("TemplateEditor/templateeditview", typeof(TemplateEditor.TemplateViewModel), "Template.TITLE Template.TEMPLATECODE Template.HELPTEXT Template.ISMULTISUBJTYPE Template.SUBJECTTYPE SubjectTypes Template.EVENTTYPECODE EventTypes Template.PLACEFORMATCODE PlaceFormatTypes Template.FORMATTYPE DocDetailFormats Template.C3DOCTYPE C3DocTypes Template.SHORTLABEL Template.LANGUAGE LanguageTypes Template.DEFAULTCITETEMPLATE SourceTemplates BuildColSetCommand SaveEdit CancelEdit"),
+            ("TemplateEditor/TemplateFillList", typeof(TemplateEditor.TemplateFillListViewModel), "TemplatesList SelectedItem IncludeDocument IncludeDetails OKFill"),
+            ("TemplateEditor/TemplateGroupColumnBldr", typeof(TemplateEditor.TemplateGroupColumnBldrViewModel), "ColumnSettings"),
+            ("TemplateEditor/TemplateGroupEditView", typeof(TemplateEditor.TemplateViewModel), "TemplateGroup.GROUPTITLE TemplateGroup.SHORTLABEL TemplateGroup.HELPTEXT TemplateGroup.IMAGEINDEX FlagImages TemplateGroup.NAVIGATIONCLASS NavigationClasses TemplateGroup.GROUPCLASS GroupClasses BuildColSetCommand"),
+            ("TemplateSelectorView", typeof(TemplateSelectorViewModel), "ViewNavigation SelectedTargetTemplate IsOKEnabled"),
+            ("textview", null, ""),
+            ("TimelineView", typeof(SubjectComparerViewModel), "TimeLineSource"),
+            ("ToolPanelView", typeof(NavigatedViewModel<>), "ShowHidden OpenMediaViewCommand ShowGroupByCommand SelectedOptionID SearchOptionsList SelectedConditionID ConditionsList SearchText SimpleSearchCommand SimpleFilterCommand ClearSearchCommand ExpandAllCommand CollapseAllCommand ToggleCompositeCommand"),
+            ("UpdatePageView", null, ""),
+            ("V3to4UpgradeView", typeof(V3to4UpgradeViewModel), "FilepathText ProgressText DocMessage PBarDocLblVis PBarDocMax PBarDocValue PBarDocVis PBar1Max PBar1Value PBar2Max PBar2Value MessageList UpgradeFenvalix3DBCommand CancelUpgradeCommand"),
+            ("ViewerPopupWindow", null, ""),
+            ("WizPage1", typeof(MergeWizardViewModel), "ErrorMsg1 ErrorMsg2 ErrorMsg3 ConflictList"),
+            ("WizPage2", typeof(MergeWizardViewModel), "Page2Text Selections SelectedItem"),
+            ("WizPage3", typeof(MergeWizardViewModel), "DisplayInEditor ShowNoConflictsMsg FieldConflicts ShowConflictsList"),
+            ("WorkbookOutputView", typeof(WorkbookOutputViewModel), "RecordTitle"),
         };
 
         /// <summary>
         /// Views whose view model their code-behind sets, the view hosting them gives, or the code
         /// opening them (AnalysisViewModel, NavigatedViewModel) hands over.
         /// </summary>
-        static readonly string[] GivenDataContext = { "MainWindow", "HomePageView", "HelpView", "MediaPanel", "LayoutNameEditView", "AdvancedSearchView", "AdvancedFilterView", "UserNameView", "OptionsView" };
+        static readonly string[] GivenDataContext = { "MainWindow", "HomePageView", "HelpView", "MediaPanel", "LayoutNameEditView", "AdvancedSearchView", "AdvancedFilterView", "UserNameView", "OptionsView",
+            "AnalysisView", "ColumnChooserView", "CompositeView", "DrillDownView", "EventDetailsPanel", "ExportSettings", "FamilyDetailsPanel", "FormInfoView", "FormSubjectListView",
+            "GridStylePageView", "InfoDocumentView", "InfoGridView", "InfoProjectView", "InfoReposView", "InfoSourceView", "InfoSubjectView", "LinkSubjectSelectorView", "MainGridView",
+            "MergeWizardView", "objectiveselectorview", "ParticipantManagerView", "PivotGridView", "PlanningPanelView", "RepositoryView", "TargetSubjectsView", "TemplateSelectorView",
+            "TimelineView", "ToolPanelView", "V3to4UpgradeView", "TemplateEditor/CitationCategoriesView", "TemplateEditor/InfoClassEditorView", "TemplateEditor/InfoClassSideView",
+            "TemplateEditor/InfoClassView", "TemplateEditor/InfoTypeEditorView", "TemplateEditor/NewsView", "TemplateEditor/PlaceFormatView", "TemplateEditor/TEInfoDescFormView",
+            "TemplateEditor/TEInfoDescGridPageView", "TemplateEditor/templatedetailsview", "TemplateEditor/templateeditview", "TemplateEditor/TemplateFillList",
+            "TemplateEditor/TemplateGroupColumnBldr", "TemplateEditor/TemplateGroupEditView" };
+
+        /// <summary>
+        /// TEMPORARY, until issue 27's branch is merged: the views issue 27 binds at the same time.
+        /// Their rows are theirs to add; neither the row-for-every-view check nor the named-control
+        /// check looks at them. Remove this list after the merge.
+        /// </summary>
+        static readonly string[] BoundByIssue27 = { "MainWindow", "HomePageView", "ProjectEditorView", "ObjectiveEditorView", "TaskEditorView", "RepositoryEditorView",
+            "SourceEditorView", "SourcePanelView", "NewSubjectView", "SubjectPanel", "DocumentEditorView", "EventsPanel", "FamilyPanel", "TemplateEditor/TemplatesMainView",
+            "TemplateEditor/SourceTemplateView", "TemplateEditor/TemplateView" };
+
+        /// <summary>
+        /// Named controls that no member of the view model (or code-behind) can show or run, with why.
+        /// </summary>
+        static readonly Dictionary<string, string> NothingToBind = new Dictionary<string, string>
+        {
+            // The choice is one enum member (ConflictAction, FocusDataType); the program has no
+            // converter that turns it into a check per radio button.
+            { "DataTransferConflictView", "actionLatest actionOverwrite actionKeepExisting actionAskEach" },
+            { "InfoView", "SubjRB InfoRecRB SrcRB ReposRB PlanRB" },
+            // The other radio button of a pair whose first one binds the flag (UpdateProgramOptions,
+            // ShowTargetedSubjects, CreateNewProject); the group clears the flag when it is chosen.
+            { "ExportSettings", "templateBtn" },
+            { "LinkSubjectSelectorView", "allRB" },
+            { "riwizpage1", "existingProjRB" },
+            // One panel class for every document tab of the subject editor; no member names the list
+            // of a tab (the editor binds each tab's list to an InfoGridView).
+            { "DocSubjectsPanel", "docSubjectList" },
+            // The menu of the grid's context items; there is no command to run.
+            { "InfoGridView", "genContext" },
+            { "PlanningPanelView", "genContext" },
+            // Its command takes the ID of the card last clicked, which only the code-behind knows;
+            // the card's check box runs it.
+            { "MediaPanel", "displayMenuItem" },
+            // No list of display modes in the view or the view model (DisplayMode is an index).
+            { "MediaToolView", "displayModeListbox" },
+            // Two add commands (AddInfoClass, AddInfoType) for one Add button.
+            { "TemplateEditor/InfoClassView", "AddButton" },
+            // No member expands all, finds, or turns the selected columns into separate fields.
+            { "ExtTransferView", "expandfolders" },
+            { "TargetSubjectsView", "FindBtn" },
+            { "TemplateEditor/TEInfoDescGridPageView", "AllNewColBtn" },
+            // It lays out a pivot's fields, on no data.
+            { "TemplateEditor/PivotUpdater", "PivotControl" },
+        };
+
+        /// <summary>The member a dotted path names, through the members' types; null if one is missing.</summary>
+        static PropertyInfo Member(Type model, string path)
+        {
+            PropertyInfo member = null;
+            foreach (string name in path.Split('.'))
+            {
+                member = model?.GetProperty(name);
+                model = member?.PropertyType;
+            }
+            return member;
+        }
 
         [Fact]
-        public void NamedViewsGetTheirViewModelAndBindOnlyItsCommands()
+        public void EveryViewGetsItsViewModelAndBindsWhatItsRowNames()
         {
             var faults = new List<string>();
+            string src = SourceFolder();
+            var views = XamlFiles().Where(f => XDocument.Load(f).Root.Name.LocalName != "ResourceDictionary" && XDocument.Load(f).Root.Name.LocalName != "Application")
+                .Select(f => f.Substring(src.Length + 1, f.Length - src.Length - 6).Replace('\\', '/')).Where(v => !BoundByIssue27.Contains(v));
+            faults.AddRange(views.Except(Views.Select(v => v.View)).Select(v => v + " has no row"));
             foreach (var (view, model, binds) in Views)
             {
                 string xaml = Xaml(view);
-                if (!GivenDataContext.Contains(view))
+                if (model != null && !GivenDataContext.Contains(view))
                 {
                     XElement root = XDocument.Parse(xaml).Root;
                     XElement binding = root.Elements().FirstOrDefault(e => e.Name.LocalName.EndsWith(".DataContext"))?.Elements().SingleOrDefault();
@@ -152,11 +335,60 @@ namespace Fenvalix.Tests
                         faults.Add(view + " gets no " + model.Name + " from the locator");
                 }
                 foreach (string command in Regex.Matches(xaml, @"Command=""\{Binding (?:Path=)?(\w+)").Cast<Match>().Select(m => m.Groups[1].Value))
-                    if (!typeof(ICommand).IsAssignableFrom(model.GetProperty(command)?.PropertyType))
-                        faults.Add(view + " binds " + command + ", no command of " + model.Name);
+                    if (!typeof(ICommand).IsAssignableFrom(model?.GetProperty(command)?.PropertyType))
+                        faults.Add(view + " binds " + command + ", no command of " + (model?.Name ?? "its row's view model"));
                 foreach (string name in binds.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))
-                    if (model.GetProperty(name) == null || !Regex.IsMatch(xaml, @"\{Binding (Path=)?" + name + @"\b"))
+                    if (Member(model, name) == null || !Regex.IsMatch(xaml, @"\{Binding (Path=)?" + Regex.Escape(name) + @"\b(?!\.)"))
                         faults.Add(view + " does not bind " + name);
+            }
+            Assert.True(faults.Count == 0, string.Join(Environment.NewLine, faults));
+        }
+
+        static readonly string[] Lists = { "GridControl", "TreeListControl", "TreeViewControl", "ListBox", "ListView", "DataGrid", "ListBoxEdit", "PivotGridControl", "GanttControl" };
+        static readonly string[] Buttons = { "Button", "SimpleButton", "BarButtonItem", "BarSplitButtonItem", "BarCheckItem" };
+        static readonly string[] Inputs = { "TextBox", "TextEdit", "ClzTextEdit", "ClzFlexTextEdit", "ComboBox", "ComboBoxEdit", "ClzAutoCompleteEdit", "ClzFlexAutoCompleteEdit",
+            "AutoSuggestEdit", "ButtonEdit", "DateEdit", "SpinEdit", "MemoEdit", "PasswordBox", "CheckBox", "CheckEdit", "RadioButton", "SearchControl", "BarEditItem", "RatingEdit" };
+
+        /// <summary>
+        /// Each named grid, input and button of a view (outside templates, whose controls belong to a
+        /// row) is joined: a grid shows a bound collection, a button runs a bound command or a
+        /// handler, an input binds its value or has a handler; or the code (its code-behind, or the
+        /// code that binds it) does so. Otherwise it is in NothingToBind.
+        /// </summary>
+        [Fact]
+        public void EveryNamedGridInputAndButtonIsJoined()
+        {
+            string src = SourceFolder();
+            string[] code = Directory.GetFiles(src, "*.cs", SearchOption.AllDirectories).Select(File.ReadAllText).ToArray();
+            string allCode = string.Join("\n", code);
+            var faults = new List<string>();
+            foreach (var (view, _, _) in Views.Where(v => !BoundByIssue27.Contains(v.View)))
+            {
+                XElement root = XDocument.Parse(Xaml(view)).Root;
+                string className = ((string)root.Attribute(XName.Get("Class", "http://schemas.microsoft.com/winfx/2006/xaml")))?.Split('.').Last();
+                string behind = string.Join("\n", code.Where(c => className != null && Regex.IsMatch(c, @"partial class " + className + @"\b")));
+                NothingToBind.TryGetValue(view, out string unbound);
+                foreach (XElement e in root.Descendants())
+                {
+                    string name = (string)e.Attribute(XName.Get("Name", "http://schemas.microsoft.com/winfx/2006/xaml")), kind = e.Name.LocalName;
+                    if (name == null || e.Ancestors().Any(a => a.Name.LocalName.EndsWith("Template") || a.Name.LocalName == "Style")) continue;
+                    bool Bound(params string[] attributes) => attributes.Any(a => ((string)e.Attribute(a))?.StartsWith("{Binding") == true);
+                    bool Has(params string[] attributes) => attributes.Any(a => e.Attribute(a) != null);
+                    bool Code(string members, bool assigned = false) => Regex.IsMatch(behind, @"\b" + name + @"\)*\.(" + members + @")\b" + (assigned ? @"\s*\+?=(?!=)" : ""));
+                    bool SetInCode(string property) => Regex.IsMatch(allCode, @"\b" + name + @"\.SetBinding\([\w.]*" + property + @"Property|SetBinding\(" + name + @"\b");
+                    bool joined;
+                    if (Lists.Contains(kind))
+                        joined = Bound("ItemsSource", "DataSource") || Code("ItemsSource|DataSource", true) || SetInCode("ItemsSource");
+                    else if (Buttons.Contains(kind))
+                        joined = Bound("Command", "IsChecked") || Has("Click", "ItemClick") || (string)e.Attribute("IsCancel") == "True" || Code("Click|ItemClick|Command", true);
+                    else if (Inputs.Contains(kind))
+                        joined = Bound("Text", "EditValue", "IsChecked", "SelectedItem", "SelectedValue", "SelectedIndex", "SearchText") || Has("Checked", "EditValueChanged", "TextChanged", "SelectionChanged")
+                            || Code("Text|EditValue|IsChecked|SelectedItem|SelectedValue|SelectedIndex") || SetInCode("");
+                    else continue;
+                    bool listed = unbound != null && unbound.Split(' ').Contains(name);
+                    if (joined == listed)
+                        faults.Add(view + "." + name + (listed ? " is joined, yet listed in NothingToBind" : ": a " + kind + " left unbound"));
+                }
             }
             Assert.True(faults.Count == 0, string.Join(Environment.NewLine, faults));
         }
