@@ -1,12 +1,9 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.CompilerServices;
 using System.Runtime.Serialization;
-using System.Text.RegularExpressions;
 using System.Windows.Input;
 using System.Xml.Linq;
 using DevExpress.Mvvm;
@@ -30,33 +27,17 @@ namespace Fenvalix.Tests
 
         public EditorJoinTests() : base("fenvalix-editors-", "family.clz", freshMessenger: true) { }
 
-        static readonly XNamespace X = "http://schemas.microsoft.com/winfx/2006/xaml";
-
-        static XDocument Xaml(string view, [CallerFilePath] string thisFile = "") =>
-            XDocument.Load(Path.Combine(Path.GetDirectoryName(thisFile), "..", "..", "008_FenvalixMainApp", "src", view + ".xaml"));
-
-        /// <summary>The element of a view (008's XAML, by its x:Name) that the test works.</summary>
-        static XElement Element(string view, string name) => Xaml(view).Descendants().Single(e => (string)e.Attribute(X + "Name") == name);
-
-        /// <summary>The property an element's attribute is bound to, {Binding Path, ...}.</summary>
-        static string Bound(XElement element, string attribute)
-        {
-            Match binding = Regex.Match((string)element.Attribute(attribute) ?? "", @"^\{Binding (?:Path=)?(\w+)");
-            Assert.True(binding.Success, element.Attribute(X + "Name")?.Value + " binds no " + attribute);
-            return binding.Groups[1].Value;
-        }
-
         static object Get(object model, string property) => model.GetType().GetProperty(property).GetValue(model);
 
         /// <summary>The command a view's button runs on its view model.</summary>
-        static ICommand Button(object model, string view, string button) => (ICommand)Get(model, Bound(Element(view, button), "Command"));
+        static ICommand Button(object model, string view, string button) => (ICommand)Get(model, ViewBindingTests.Bound(ViewBindingTests.Element(view, button), "Command"));
 
         /// <summary>The entry of a view's combo box shown as name, chosen: its value written where the box's EditValue goes.</summary>
         static void Choose(object model, string view, string combo, string name)
         {
-            XElement box = Element(view, combo);
-            object item = ((IEnumerable)Get(model, Bound(box, "ItemsSource"))).Cast<object>().Single(i => (string)Get(i, (string)box.Attribute("DisplayMember")) == name);
-            model.GetType().GetProperty(Bound(box, "EditValue")).SetValue(model, Get(item, (string)box.Attribute("ValueMember")));
+            XElement box = ViewBindingTests.Element(view, combo);
+            object item = ((IEnumerable)Get(model, ViewBindingTests.Bound(box, "ItemsSource"))).Cast<object>().Single(i => (string)Get(i, (string)box.Attribute("DisplayMember")) == name);
+            model.GetType().GetProperty(ViewBindingTests.Bound(box, "EditValue")).SetValue(model, Get(item, (string)box.Attribute("ValueMember")));
         }
 
         /// <summary>
@@ -65,9 +46,9 @@ namespace Fenvalix.Tests
         /// </summary>
         static void Enter(Fenvalix.DataService.Wrappers.SUBJECTVM subject, string label, string text)
         {
-            XElement panel = Xaml("NewSubjectView").Descendants().Single(e => (string)e.Attribute(X + "Key") == "PersonSubject");
+            XElement panel = XDocument.Parse(ViewBindingTests.Xaml("NewSubjectView")).Descendants().Single(e => (string)e.Attribute(ViewBindingTests.X + "Key") == "PersonSubject");
             XElement box = panel.Descendants().Single(e => (string)e.Attribute("Text") == label).ElementsAfterSelf().First();
-            subject.GetType().GetProperty(Bound(box, "EditValue")).SetValue(subject, text);
+            subject.GetType().GetProperty(ViewBindingTests.Bound(box, "EditValue")).SetValue(subject, text);
         }
 
         /// <summary>
@@ -103,7 +84,7 @@ namespace Fenvalix.Tests
         [Fact]
         public void TwoNewProjectsAreSavedByTheSaveButton()
         {
-            Assert.Equal(nameof(ProjectEditorViewModel.SaveResearchCommand), Bound(Element("ProjectEditorView", "saveBtn"), "Command"));
+            Assert.Equal(nameof(ProjectEditorViewModel.SaveResearchCommand), ViewBindingTests.Bound(ViewBindingTests.Element("ProjectEditorView", "saveBtn"), "Command"));
             var saved = new List<string>();
             foreach (string title in new[] { "Smith family", "Jones family" })
             {
@@ -142,7 +123,7 @@ namespace Fenvalix.Tests
             var type = sourceEditor.SourceTemplatesList.First(t => t.ID != Constants.ALL_SOURCES);
             Choose(sourceEditor, "SourceEditorView", "sourcetypesCombo", type.Name);
             Choose(sourceEditor, "SourceEditorView", "reposCombo", "County Record Office");
-            Assert.Equal(nameof(SourceEditorViewModel.SaveSourceCommand), Bound(Element("SourceEditorView", "saveBtn"), "Command"));
+            Assert.Equal(nameof(SourceEditorViewModel.SaveSourceCommand), ViewBindingTests.Bound(ViewBindingTests.Element("SourceEditorView", "saveBtn"), "Command"));
             service.SaveCurrentSource();
 
             Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));

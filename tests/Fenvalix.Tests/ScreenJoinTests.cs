@@ -5,7 +5,6 @@ using System.Collections.ObjectModel;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Text.RegularExpressions;
 using System.Windows.Input;
 using System.Xml.Linq;
 using DevExpress.Mvvm;
@@ -34,11 +33,7 @@ namespace Fenvalix.Tests
         /// </summary>
         static (object Owner, PropertyInfo Member) Bound(object model, string view, string control, string attribute)
         {
-            XElement e = XDocument.Parse(ViewBindingTests.Xaml(view)).Descendants()
-                .Single(x => (string)x.Attribute(XName.Get("Name", "http://schemas.microsoft.com/winfx/2006/xaml")) == control);
-            Match path = Regex.Match((string)e.Attribute(attribute) ?? "", @"^\{Binding (?:Path=)?([\w.]+)");
-            Assert.True(path.Success, view + "." + control + " binds no " + attribute);
-            string[] names = path.Groups[1].Value.Split('.');
+            string[] names = ViewBindingTests.Bound(ViewBindingTests.Element(view, control), attribute).Split('.');
             foreach (string name in names.Take(names.Length - 1))
                 model = model.GetType().GetProperty(name).GetValue(model);
             return (model, model.GetType().GetProperty(names.Last()));

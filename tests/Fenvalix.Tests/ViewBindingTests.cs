@@ -60,6 +60,19 @@ namespace Fenvalix.Tests
 
         internal static string Xaml(string view) => File.ReadAllText(Path.Combine(SourceFolder(), view + ".xaml"));
 
+        internal static readonly XNamespace X = "http://schemas.microsoft.com/winfx/2006/xaml";
+
+        /// <summary>The element of a view (008's XAML, by its x:Name) that a job test works.</summary>
+        internal static XElement Element(string view, string name) => XDocument.Parse(Xaml(view)).Descendants().Single(e => (string)e.Attribute(X + "Name") == name);
+
+        /// <summary>The path an element's attribute is bound to, {Binding Path, ...}.</summary>
+        internal static string Bound(XElement element, string attribute)
+        {
+            Match binding = Regex.Match((string)element.Attribute(attribute) ?? "", @"^\{Binding (?:Path=)?([\w.]+)");
+            Assert.True(binding.Success, element.Attribute(X + "Name")?.Value + " binds no " + attribute);
+            return binding.Groups[1].Value;
+        }
+
         // A locator binding as an attribute, {Binding X, Source={StaticResource Locator}}, or as an element.
         static readonly Regex LocatorBinding = new Regex(@"\{Binding (?:Path=)?(\w+), Source=\{StaticResource Locator\}\}|<Binding Path=""(\w+)"" Source=""\{StaticResource Locator\}"" */>");
 
