@@ -1391,7 +1391,7 @@ namespace Fenvalix.DataService
                     break;
                 }
             }
-            FlSoFar = lTotInLast;
+            lSoFar = lTotInLast;
             return iCluster;
         }
 

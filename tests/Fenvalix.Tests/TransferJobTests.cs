@@ -4,6 +4,7 @@ using System.Collections.ObjectModel;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Text;
 using Dapper;
 using Fenvalix.Common;
 using Fenvalix.DataService;
@@ -321,6 +322,77 @@ namespace Fenvalix.Tests
             }
             Assert.Equal(persons, Names(OpenTransferManager(EFileInterfaceType.RootsMagic, rmFile, false).OtherGridItemsSet));
             Assert.Empty(dialogProxy.Calls.Where(c => !c.Contains("save the Family Historian")));
+        }
+
+        /// <summary>
+        /// An Ancestral Quest file as its reader (cAQDataAccess) reads it, written sparse: the head, the
+        /// Int16 block counts by cluster and record type, and two clusters (cluster c at 10240 + c x 64 MB),
+        /// each of a map block (type 11) and a block of twelve individuals (type 2) holding one person,
+        /// John Smith in the first and Mary Jones in the second; their names lie in a names block
+        /// (type 18) of the first cluster.
+        /// </summary>
+        string WriteAncestralQuest()
+        {
+            const int first = 10240, cluster = 64 << 20, block = 8192, names = first + 2 * block;
+            string path = Path.Combine(dir, "tree.aq");
+            using (var w = new BinaryWriter(File.Create(path)))
+            {
+                BinaryWriter At(long pos) { w.BaseStream.Position = pos; return w; }
+                void Text(long pos, string text) => At(pos).Write(Encoding.UTF8.GetBytes(text));
+                int Name(int k, string text)
+                {
+                    Text(names + 32 * k, "NAMZ");
+                    At(names + 32 * k + 17).Write((short)Encoding.UTF8.GetByteCount(text));
+                    Text(names + 32 * k + 19, text);
+                    return names + 32 * k;
+                }
+                w.BaseStream.SetLength(first + cluster + 2 * block);
+                Text(0, "AQ");
+                Text(4, "10");
+                Text(8, "3600");
+                At(20).Write(2);
+                At(320).Write(2);
+                w.Write(2);
+                At(2048 + 2 * (18 - 1)).Write((short)1);
+                At(first + 2).Write((byte)18);
+                string[][] persons = { new[] { "Smith", "John" }, new[] { "Jones", "Mary" } };
+                for (int c = 0; c < 2; c++)
+                {
+                    At(2048 + 2 * (40 * c + 2 - 1)).Write((short)1);
+                    At(first + c * cluster).Write(new byte[] { 11, 2 });
+                    int surname = Name(2 * c, persons[c][0]), given = Name(2 * c + 1, persons[c][1]);
+                    At(first + c * cluster + block).Write((byte)'M');
+                    At(first + c * cluster + block + 4).Write(surname);
+                    w.Write(given);
+                }
+            }
+            return path;
+        }
+
+        /// <summary>
+        /// An Ancestral Quest file of two clusters (issue 35) opened in the transfer manager: the person
+        /// of the second cluster is numbered on after the first cluster's block (13), and each listed
+        /// person is found again by its number, as the subject screen and the link check look it up
+        /// (GetExternalPersonByID). A file that is not an Ancestral Quest file is refused, through the
+        /// dialog service, as Initialize's CreateExternalDBAccess opens it.
+        /// </summary>
+        [Fact]
+        public void AncestralQuestFileFindsEachListedPersonByItsNumberInEitherCluster()
+        {
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.AncQuest, WriteAncestralQuest(), false);
+            Assert.Equal(new[] { "John Smith", "Mary Jones" }, Names(manager.OtherGridItemsSet));
+            Assert.Equal(new long[] { 1, 13 }, manager.OtherGridItemsSet.Select(p => p.ID).OrderBy(id => id));
+            foreach (DTMGridModelVM listed in manager.OtherGridItemsSet)
+            {
+                var person = new CPerson { LinkedID = listed.ID.ToString() };
+                Assert.True(External(manager).GetExtOtherDataAccess().GetExternalPersonByID(person), listed.NameCol2);
+                Assert.Equal(listed.NameCol2 + " " + listed.NameCol1, person.Given + " " + person.Surname);
+            }
+            Assert.Empty(dialogProxy.Calls);
+
+            var other = new ExtDataService(dialogs, service, config, media);
+            Assert.False(other.CreateExternalDBAccess(EFileInterfaceType.AncQuest, false, WriteGedcom("tree.ged.aq", "TEST")));
+            Assert.StartsWith("ShowErrorMessage: This is not a properly formatted Ancestral Quest file. | ", dialogProxy.Calls.Single());
         }
 
         /// <summary>
