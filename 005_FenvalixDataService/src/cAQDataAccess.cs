@@ -1379,7 +1379,7 @@ namespace Fenvalix.DataService
             while (lRin > lTotInLast + FDBMap[A16_MAX_BLOCK_TYPES * iCluster + iRecType - 1] * iRecsPerBlock)
             {
 
-                lTotInLast = FDBMap[A16_MAX_BLOCK_TYPES * iCluster + iRecType - 1] * iRecsPerBlock;
+                lTotInLast += FDBMap[A16_MAX_BLOCK_TYPES * iCluster + iRecType - 1] * iRecsPerBlock;
 
                 iCluster++;
                 if (iCluster >= FMaxClusters)

@@ -326,9 +326,9 @@ namespace Fenvalix.Tests
 
         /// <summary>
         /// An Ancestral Quest file as its reader (cAQDataAccess) reads it, written sparse: the head, the
-        /// Int16 block counts by cluster and record type, and two clusters (cluster c at 10240 + c x 64 MB),
+        /// Int16 block counts by cluster and record type, and three clusters (cluster c at 10240 + c x 64 MB),
         /// each of a map block (type 11) and a block of twelve individuals (type 2) holding one person,
-        /// John Smith in the first and Mary Jones in the second; their names lie in a names block
+        /// John Smith in the first, Mary Jones in the second and Ann Brown in the third; their names lie in a names block
         /// (type 18) of the first cluster.
         /// </summary>
         string WriteAncestralQuest()
@@ -346,17 +346,17 @@ namespace Fenvalix.Tests
                     Text(names + 32 * k + 19, text);
                     return names + 32 * k;
                 }
-                w.BaseStream.SetLength(first + cluster + 2 * block);
+                w.BaseStream.SetLength(first + 2 * cluster + 2 * block);
                 Text(0, "AQ");
                 Text(4, "10");
                 Text(8, "3600");
-                At(20).Write(2);
-                At(320).Write(2);
-                w.Write(2);
+                At(20).Write(3);
+                At(320).Write(3);
+                w.Write(3);
                 At(2048 + 2 * (18 - 1)).Write((short)1);
                 At(first + 2).Write((byte)18);
-                string[][] persons = { new[] { "Smith", "John" }, new[] { "Jones", "Mary" } };
-                for (int c = 0; c < 2; c++)
+                string[][] persons = { new[] { "Smith", "John" }, new[] { "Jones", "Mary" }, new[] { "Brown", "Ann" } };
+                for (int c = 0; c < 3; c++)
                 {
                     At(2048 + 2 * (40 * c + 2 - 1)).Write((short)1);
                     At(first + c * cluster).Write(new byte[] { 11, 2 });
@@ -370,18 +370,18 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// An Ancestral Quest file of two clusters (issue 35) opened in the transfer manager: the person
-        /// of the second cluster is numbered on after the first cluster's block (13), and each listed
+        /// An Ancestral Quest file of three clusters (issue 35) opened in the transfer manager: the persons
+        /// of the later clusters are numbered on after the blocks of the clusters before (13, 25), and each listed
         /// person is found again by its number, as the subject screen and the link check look it up
         /// (GetExternalPersonByID). A file that is not an Ancestral Quest file is refused, through the
         /// dialog service, as Initialize's CreateExternalDBAccess opens it.
         /// </summary>
         [Fact]
-        public void AncestralQuestFileFindsEachListedPersonByItsNumberInEitherCluster()
+        public void AncestralQuestFileFindsEachListedPersonByItsNumberInEveryCluster()
         {
             DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.AncQuest, WriteAncestralQuest(), false);
-            Assert.Equal(new[] { "John Smith", "Mary Jones" }, Names(manager.OtherGridItemsSet));
-            Assert.Equal(new long[] { 1, 13 }, manager.OtherGridItemsSet.Select(p => p.ID).OrderBy(id => id));
+            Assert.Equal(new[] { "Ann Brown", "John Smith", "Mary Jones" }, Names(manager.OtherGridItemsSet));
+            Assert.Equal(new long[] { 1, 13, 25 }, manager.OtherGridItemsSet.Select(p => p.ID).OrderBy(id => id));
             foreach (DTMGridModelVM listed in manager.OtherGridItemsSet)
             {
                 var person = new CPerson { LinkedID = listed.ID.ToString() };
