@@ -30,7 +30,7 @@ namespace Fenvalix.Tests
         static object Get(object model, string property) => model.GetType().GetProperty(property).GetValue(model);
 
         /// <summary>The command a view's button runs on its view model.</summary>
-        static ICommand Button(object model, string view, string button) => (ICommand)Get(model, ViewBindingTests.Bound(ViewBindingTests.Element(view, button), "Command"));
+        internal static ICommand Button(object model, string view, string button) => (ICommand)Get(model, ViewBindingTests.Bound(ViewBindingTests.Element(view, button), "Command"));
 
         /// <summary>The entry of a view's combo box shown as name, chosen: its value written where the box's EditValue goes.</summary>
         static void Choose(object model, string view, string combo, string name)

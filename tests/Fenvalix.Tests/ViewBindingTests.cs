@@ -271,17 +271,16 @@ namespace Fenvalix.Tests
         };
 
         /// <summary>
-        /// Views whose view model their code-behind sets, the view hosting them gives, or the code
-        /// opening them (AnalysisViewModel, NavigatedViewModel) hands over.
+        /// Views whose view model their code-behind sets, their XAML creates (TemplateGroupColumnBldr),
+        /// the view hosting them gives, or the code opening them (AnalysisViewModel, NavigatedViewModel)
+        /// hands over.
         /// </summary>
         static readonly string[] GivenDataContext = { "MainWindow", "HomePageView", "HelpView", "MediaPanel", "LayoutNameEditView", "AdvancedSearchView", "AdvancedFilterView", "UserNameView", "OptionsView",
             "AnalysisView", "ColumnChooserView", "CompositeView", "DrillDownView", "EventDetailsPanel", "ExportSettings", "FamilyDetailsPanel", "FormInfoView", "FormSubjectListView",
             "GridStylePageView", "InfoDocumentView", "InfoGridView", "InfoProjectView", "InfoReposView", "InfoSourceView", "InfoSubjectView", "LinkSubjectSelectorView", "MainGridView",
             "MergeWizardView", "objectiveselectorview", "ParticipantManagerView", "PivotGridView", "PlanningPanelView", "RepositoryView", "TargetSubjectsView", "TemplateSelectorView",
-            "TimelineView", "ToolPanelView", "V3to4UpgradeView", "TemplateEditor/CitationCategoriesView", "TemplateEditor/InfoClassEditorView", "TemplateEditor/InfoClassSideView",
-            "TemplateEditor/InfoClassView", "TemplateEditor/InfoTypeEditorView", "TemplateEditor/NewsView", "TemplateEditor/PlaceFormatView", "TemplateEditor/TEInfoDescFormView",
-            "TemplateEditor/TEInfoDescGridPageView", "TemplateEditor/templatedetailsview", "TemplateEditor/templateeditview", "TemplateEditor/TemplateFillList",
-            "TemplateEditor/TemplateGroupColumnBldr", "TemplateEditor/TemplateGroupEditView",
+            "TimelineView", "ToolPanelView", "V3to4UpgradeView", "TemplateEditor/InfoClassEditorView", "TemplateEditor/InfoTypeEditorView", "TemplateEditor/TEInfoDescFormView",
+            "TemplateEditor/TEInfoDescGridPageView", "TemplateEditor/templateeditview", "TemplateEditor/TemplateGroupColumnBldr", "TemplateEditor/TemplateGroupEditView",
             "ProjectEditorView", "ObjectiveEditorView", "TaskEditorView", "SourceEditorView", "SourcePanelView", "EventsPanel" };
 
         /// <summary>
