@@ -21,12 +21,16 @@ namespace Fenvalix.Tests
         static IList Rows(object model, string view, string grid) =>
             (IList)ViewBindingTests.Bound(ViewBindingTests.Element(view, grid), "ItemsSource").Split('.').Aggregate(model, (m, name) => m.GetType().GetProperty(name).GetValue(m));
 
+        /// <summary>Text typed into a view's grid column: written where the column's FieldName goes on the row.</summary>
+        static void TypeInto(object row, string view, string column, string text) =>
+            row.GetType().GetProperty((string)ViewBindingTests.Element(view, column).Attribute("FieldName")).SetValue(row, text);
+
         /// <summary>
         /// Two place formats and a citation category, each typed into a new grid row and saved by its
         /// tab's OK button, then read from the file by the tabs' view models made afresh. The new row
         /// is WPF's (the grid's AddingNewRow and its editor): the calls beneath it are made in their
         /// order (the view's handler asks the view model for the row, the grid adds it to the list it
-        /// shows, the name is typed into it).
+        /// shows, the name is typed into its column).
         /// </summary>
         [Fact]
         public void TwoPlaceFormatsAndACitationCategoryAreSavedByTheirOKButtons()
@@ -36,14 +40,14 @@ namespace Fenvalix.Tests
             {
                 PLACEFORMATLOOKUPVM row = places.NewPlaceFormat();
                 Rows(places, "TemplateEditor/PlaceFormatView", "PlaceFormatGrid").Add(row);
-                row.FORMATNAME = name;
+                TypeInto(row, "TemplateEditor/PlaceFormatView", "PlaceFormatColumn", name);
             }
             EditorJoinTests.Button(places, "TemplateEditor/PlaceFormatView", "PFormatOKBtn").Execute(null);
 
             var sources = new SourceTemplateViewModel(service, dialogs);
             SOURCECATEGORYLOOKUPVM category = sources.NewCategory();
             Rows(sources, "TemplateEditor/CitationCategoriesView", "CategoryGrid").Add(category);
-            category.CATEGORY = "Church records";
+            TypeInto(category, "TemplateEditor/CitationCategoriesView", "CategoryColumn", "Church records");
             EditorJoinTests.Button(sources, "TemplateEditor/CitationCategoriesView", "CatOKBtn").Execute(null);
 
             Assert.True(dialogProxy.Calls.Count == 0, string.Join("\n", dialogProxy.Calls));
