@@ -626,7 +626,7 @@ namespace Fenvalix.DataService
 
             Wrappers.TreeGridRecordVM eventRec = null;
             // A row below an event is mapped to its enclosing event before the move.
-            if (mvRec.RecType != ETreeRecordType.Event)
+            if (mvRec.RecType != ETreeRecordType.EventRec)
             {
                 mvRec = FindParentRecord(mvRec, out eventRec);
             }

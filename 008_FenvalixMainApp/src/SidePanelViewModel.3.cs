@@ -572,7 +572,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (_selectedFamily != null && (_selectedFamily.RecType == ETreeRecordType.FamilyMember ||_selectedFamily.RecType == ETreeRecordType.FamilyMember)) {
+			if (_selectedFamily != null && (_selectedFamily.RecType == ETreeRecordType.EventWrapper ||_selectedFamily.RecType == ETreeRecordType.EventWrapperWithData)) {
 				if (_selectedFamilys != null && _selectedFamilys.Count == 1) {
 					return true;
 				}

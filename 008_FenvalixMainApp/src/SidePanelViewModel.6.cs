@@ -274,7 +274,7 @@ namespace Fenvalix.MainApp
                 if (_selectedEvent == null)
                     return false;
 
-                if (!( _selectedEvent.RecType == ETreeRecordType.People || _selectedEvent.RecType == ETreeRecordType.People ))
+                if (!( _selectedEvent.RecType == ETreeRecordType.Key || _selectedEvent.RecType == ETreeRecordType.Key ))
                     return false;
 
                 if (_selectedEvents == null || _selectedEvents.Count == 0 || _selectedEvents.Count > 1)

@@ -6,6 +6,7 @@ using System.Reflection;
 using System.Runtime.Serialization;
 using System.Windows.Input;
 using System.Xml.Linq;
+using Dapper;
 using DevExpress.Mvvm;
 using Fenvalix.Common;
 using Fenvalix.DataService;
@@ -29,8 +30,11 @@ namespace Fenvalix.Tests
 
         static object Get(object model, string property) => model.GetType().GetProperty(property).GetValue(model);
 
-        /// <summary>The command a view's button runs on its view model.</summary>
-        static ICommand Button(object model, string view, string button) => (ICommand)Get(model, ViewBindingTests.Bound(ViewBindingTests.Element(view, button), "Command"));
+        /// <summary>
+        /// The command a view's button runs on its view model; a grid's row menu item reaches the view
+        /// model through the menu's View.DataContext.
+        /// </summary>
+        static ICommand Button(object model, string view, string button) => (ICommand)Get(model, ViewBindingTests.Bound(ViewBindingTests.Element(view, button), "Command").Replace("View.DataContext.", ""));
 
         /// <summary>The entry of a view's combo box shown as name, chosen: its value written where the box's EditValue goes.</summary>
         static void Choose(object model, string view, string combo, string name)
@@ -164,27 +168,44 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A new information record with persons (the new-subject dialog's, with these surnames)
+        /// linked to it, and the side panel view model that its editor's events and family panels
+        /// both get (DocSidePanelContext), filled by the editor's loaded message. The record is
+        /// opened and the persons linked as in SubjectJobTests (the editor's constructor and field
+        /// rows need WPF).
+        /// </summary>
+        SidePanelViewModel RecordSidePanel(out EventService events, out FamilyService families, out long[] persons, params string[] surnames)
+        {
+            persons = surnames.Select(surname =>
+            {
+                var dialog = NewPersonDialog();
+                Enter(dialog.SubjectModel, "Surname", surname);
+                dialog.SaveNewSubjectCommand.Execute(null);
+                return dialog.SubjectModel.SUBJECTID;
+            }).ToArray();
+            events = new EventService(dialogs, config, media, service);
+            families = new FamilyService(dialogs, config, media, service, events, new PeopleService(dialogs, config, media, service));
+            var panel = new SidePanelViewModel(service, dialogs, media, events, families, config);
+            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
+            service.GetCustomDocSettings();
+            for (int line = 1; line <= persons.Length; line++)
+                service.GetCurrentDocument().DocSubjects.Add(service.LinkExistingSubjDocument(service.CurrentDocumentID(), line, persons[line - 1]));
+            Messenger.Default.Send(Loaded);
+            return panel;
+        }
+
+        static EditorDataLoadedMessage Loaded => new EditorDataLoadedMessage { EditorContext = EEditorContext.Document, TemplateCode = Constants.DOC_GENERIC_TEMPLATECODE };
+
+        /// <summary>
         /// A birth and a family added on a new information record by the Add buttons of its
-        /// editor's events and family panels, which both get the side panel view model
-        /// (DocSidePanelContext). The record is opened and a person linked to it as in
-        /// SubjectJobTests (the editor's constructor and field rows need WPF). The Add Family
-        /// button's handler pumps WPF messages and then opens the WPF participant manager: the
-        /// calls beneath it. Both are read back on the person once the record is saved.
+        /// editor's events and family panels. The Add Family button's handler pumps WPF messages
+        /// and then opens the WPF participant manager: the calls beneath it. Both are read back on
+        /// the person once the record is saved.
         /// </summary>
         [Fact]
         public void EventAndFamilyAddedByTheRecordSidePanelsButtonsAreSavedWithTheRecord()
         {
-            var dialog = NewPersonDialog();
-            Enter(dialog.SubjectModel, "Surname", "Jones");
-            dialog.SaveNewSubjectCommand.Execute(null);
-            var events = new EventService(dialogs, config, media, service);
-            var families = new FamilyService(dialogs, config, media, service, events, new PeopleService(dialogs, config, media, service));
-            var panel = new SidePanelViewModel(service, dialogs, media, events, families, config);
-            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
-            service.GetCustomDocSettings();
-            service.GetCurrentDocument().DocSubjects.Add(service.LinkExistingSubjDocument(service.CurrentDocumentID(), 1, dialog.SubjectModel.SUBJECTID));
-            var loaded = new EditorDataLoadedMessage { EditorContext = EEditorContext.Document, TemplateCode = Constants.DOC_GENERIC_TEMPLATECODE };
-            Messenger.Default.Send(loaded);
+            var panel = RecordSidePanel(out EventService events, out FamilyService families, out long[] persons, "Jones");
 
             Button(panel, "EventsPanel", "addEventBtn").Execute(null);
             panel.EventItemsSet.Single().Column1Text = "Birth";
@@ -197,16 +218,80 @@ namespace Fenvalix.Tests
             service.UpdateDocSubjectsContent(service.GetCurrentDocument());
             var family = families.AddNewFamily(false);
             // The participant manager's check box: the person a parent of the family.
-            families.AddFamilyMember((Fenvalix.DataService.Wrappers.AssertedTargetModelVM)((FamilyGridModel)family.Model).SourceObject, dialog.SubjectModel.SUBJECTID, EParentChild.Parent);
+            families.AddFamilyMember((Fenvalix.DataService.Wrappers.AssertedTargetModelVM)((FamilyGridModel)family.Model).SourceObject, persons[0], EParentChild.Parent);
             // The editor's save (PerformDocumentSave, after its checks); the person opened in the
             // subject editor (OpenSubject) with its trees.
             service.SaveCurrentDocument();
-            service.LoadCurrentSubject(dialog.SubjectModel.SUBJECTID, ESubjectType.Person);
+            service.LoadCurrentSubject(persons[0], ESubjectType.Person);
             events.FillSubjEventTree();
             families.FillSubjFamilyTree();
 
             Assert.Equal("Birth", service.GetCurrentSubject().Events.Single().TargetTitle);
             Assert.Equal(EParentChild.Parent, service.GetCurrentSubject().Families.Single().SubGroups.Single().PARENTCHILD);
+        }
+
+        /// <summary>
+        /// The right-click menus of a record's events and family panels (issue 34): on a saved
+        /// record with two events, each with both of its two persons, and a family of the two, the
+        /// events panel's Move Up on the second event and its Remove Person on a person of it, and
+        /// the family panel's Remove Person on a member, each the command its menu item binds; with
+        /// nothing selected, each refuses. The record is made with the panels' Add buttons as above,
+        /// saved, and opened again: OpenDocument's LoadCurrentDocument first shows a status through
+        /// WPF's dispatcher, so the calls after it are made here, then the editor's loaded message,
+        /// which gives the grids new trees with nothing selected. A row right-clicked is the grid's
+        /// selected item and only selected item. The editor's save writes the changes, read back
+        /// from the file.
+        /// </summary>
+        [Fact]
+        public void EventMovedUpAndPersonsRemovedByTheRecordSidePanelsRowMenusAreSavedWithTheRecord()
+        {
+            var panel = RecordSidePanel(out _, out FamilyService families, out long[] persons, "Jones", "Smith");
+            void ChooseEvent(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedEvent = row; panel.SelectedEvents.Clear(); panel.SelectedEvents.Add(row); }
+            void ChooseFamilyRow(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedFamily = row; panel.SelectedFamilys.Clear(); panel.SelectedFamilys.Add(row); }
+            foreach (string title in new[] { "Birth", "Baptism" })
+            {
+                Button(panel, "EventsPanel", "addEventBtn").Execute(null);
+                panel.EventItemsSet.Last().Column1Text = title;
+                ChooseEvent(panel.EventItemsSet.Last());
+                foreach (var person in service.GetCurrentDocument().DetailContent.Records)
+                {
+                    Messenger.Default.Send(new ChangeSubjDocMessage { CurrentSubjDocLink = person });
+                    Button(panel, "EventsPanel", "addEventPersonBtn").Execute(null);
+                }
+            }
+            service.UpdateDocSubjectsContent(service.GetCurrentDocument());
+            var family = (Fenvalix.DataService.Wrappers.AssertedTargetModelVM)((FamilyGridModel)families.AddNewFamily(false).Model).SourceObject;
+            foreach (long person in persons)
+                families.AddFamilyMember(family, person, EParentChild.Parent);
+            service.SaveCurrentDocument();
+            long record = service.CurrentDocumentID().Value;
+            var library = (DataContentLib)typeof(SQLiteDataService).GetField("DataContentLib", Members).GetValue(service);
+            library.ClearCurrentDocument();
+            typeof(DataContentLib).GetField("CurrentDocumentVM", Members).SetValue(library, typeof(DataContentLib).GetMethod("GetDocumentModel", Members).Invoke(library, new object[] { null, record }));
+            service.GetCustomDocSettings();
+            Messenger.Default.Send(Loaded);
+            panel.SelectedEvents.Clear();
+            panel.SelectedFamilys.Clear();
+
+            ICommand moveUp = Button(panel, "EventsPanel", "EvtUpMenuItem"), removeEventPerson = Button(panel, "EventsPanel", "RemovePerMenuItem"), removeMember = Button(panel, "FamilyPanel", "RemovePerMenuItem");
+            Assert.False(moveUp.CanExecute(null) || removeEventPerson.CanExecute(null) || removeMember.CanExecute(null));
+            // A person's row under the participants or members heading (line type 10) of an event or family.
+            Fenvalix.DataService.Wrappers.TreeGridRecordVM Person(Fenvalix.DataService.Wrappers.TreeGridRecordVM row, long id) => row.Children.Single(c => c.ExportTypeCode == 10).Children.Single(p => p.SubjectID == id);
+            var baptism = panel.EventItemsSet[1];
+            ChooseEvent(baptism);
+            moveUp.Execute(null);
+            ChooseEvent(Person(baptism, persons[1]));
+            removeEventPerson.Execute(null);
+            ChooseFamilyRow(Person(panel.FamilyItemsSet.Single(), persons[1]));
+            removeMember.Execute(null);
+            service.SaveCurrentDocument();
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            var db = service.GetDataAccess().GetSQLiteConnection();
+            Assert.Equal(new[] { "Baptism", "Birth" }, db.Query<string>("SELECT TITLE FROM EVENT WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
+            Assert.Equal(new[] { "Baptism " + persons[0], "Birth " + persons[0], "Birth " + persons[1] },
+                db.Query<string>("SELECT e.TITLE || ' ' || a.SUBJECTID FROM EVENTASSERTION a JOIN EVENT e ON e.EVENTID = a.EVENTID WHERE a.DOCUMENTID = @record ORDER BY 1", new { record }));
+            Assert.Equal(new[] { persons[0] }, db.Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record", new { record }));
         }
     }
 }

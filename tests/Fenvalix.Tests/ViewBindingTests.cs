@@ -351,11 +351,17 @@ namespace Fenvalix.Tests
                     if (locatorName == null || typeof(ViewModelLocator).GetProperty(locatorName)?.PropertyType != model)
                         faults.Add(view + " gets no " + model.Name + " from the locator");
                 }
-                foreach (string command in Regex.Matches(xaml, @"Command=""\{Binding (?:Path=)?(\w+)").Cast<Match>().Select(m => m.Groups[1].Value))
+                // A grid's row menu items get the menu's GridCellMenuInfo as DataContext, not the view
+                // model: they reach it through its View (View.DataContext.X), and only they do.
+                var menuBindings = XDocument.Parse(xaml).Descendants().Where(e => e.Name.LocalName.EndsWith(".RowCellMenuCustomizations")).Descendants().Attributes().Where(a => a.Value.StartsWith("{Binding")).ToList();
+                faults.AddRange(menuBindings.Where(a => !Regex.IsMatch(a.Value, @"^\{Binding (Path=)?View\.DataContext\.")).Select(a => view + "." + a.Parent.Attribute(X + "Name")?.Value + " binds " + a.Value + ", not through its View"));
+                if (Regex.Matches(xaml, @"\{Binding (Path=)?View\.DataContext\.").Count != menuBindings.Count(a => a.Value.Contains("View.DataContext.")))
+                    faults.Add(view + " binds View.DataContext outside a row menu");
+                foreach (string command in Regex.Matches(xaml, @"Command=""\{Binding (?:Path=)?(?:View\.DataContext\.)?(\w+)").Cast<Match>().Select(m => m.Groups[1].Value))
                     if (!typeof(ICommand).IsAssignableFrom(model?.GetProperty(command)?.PropertyType))
                         faults.Add(view + " binds " + command + ", no command of " + (model?.Name ?? "its row's view model"));
                 foreach (string name in binds.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))
-                    if (Member(model, name) == null || !Regex.IsMatch(xaml, @"\{Binding (Path=)?" + Regex.Escape(name) + @"\b(?!\.)"))
+                    if (Member(model, name) == null || !Regex.IsMatch(xaml, @"\{Binding (Path=)?(View\.DataContext\.)?" + Regex.Escape(name) + @"\b(?!\.)"))
                         faults.Add(view + " does not bind " + name);
             }
             Assert.True(faults.Count == 0, string.Join(Environment.NewLine, faults));
