@@ -233,7 +233,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (SelectedFamily != null && (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyMember)) {
+			if (SelectedFamily != null && (SelectedFamily.RecType == ETreeRecordType.EventWrapper || SelectedFamily.RecType == ETreeRecordType.EventWrapperWithData)) {
 				if (_selectedFamilys != null && _selectedFamilys.Count == 1) {
 					return SelectedFamily.SequenceNo > 1;
 				}
@@ -261,7 +261,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (SelectedFamily != null && (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyMember)) {
+			if (SelectedFamily != null && (SelectedFamily.RecType == ETreeRecordType.EventWrapper || SelectedFamily.RecType == ETreeRecordType.EventWrapperWithData)) {
 				if (_selectedFamilys != null && _selectedFamilys.Count == 1) {
 					return (SelectedFamily.SequenceNo < SelectedFamily.NumSiblings);
 				}
@@ -358,7 +358,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (SelectedEvent != null && (SelectedEvent.RecType == ETreeRecordType.EventPersons || SelectedEvent.RecType == ETreeRecordType.EventPersons)) {
+			if (SelectedEvent != null && (SelectedEvent.RecType == ETreeRecordType.Key || SelectedEvent.RecType == ETreeRecordType.Key)) {
 				if (_selectedEvents != null && _selectedEvents.Count == 1) {
 					return SelectedEvent.SequenceNo > 1;
 				}
@@ -401,7 +401,7 @@ namespace Fenvalix.MainApp {
 			if (_CommandInProgress) {
 				return false;
 			}
-			if (SelectedEvent != null && (SelectedEvent.RecType == ETreeRecordType.EventPersons || SelectedEvent.RecType == ETreeRecordType.EventPersons)) {
+			if (SelectedEvent != null && (SelectedEvent.RecType == ETreeRecordType.Key || SelectedEvent.RecType == ETreeRecordType.Key)) {
 				if (_selectedEvents != null && _selectedEvents.Count == 1) {
 					return (SelectedEvent.SequenceNo < SelectedEvent.NumSiblings);
 				}

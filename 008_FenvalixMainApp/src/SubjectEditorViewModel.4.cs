@@ -61,7 +61,7 @@ namespace Fenvalix.MainApp
             {
                 if (SelectedFamily != null)
                 {
-                    if (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyMember)
+                    if (SelectedFamily.RecType == ETreeRecordType.EventWrapper || SelectedFamily.RecType == ETreeRecordType.EventWrapperWithData)
                     {
                         return SelectedFamily.SequenceNo > 1;
                     }
@@ -109,7 +109,7 @@ namespace Fenvalix.MainApp
             {
                 if (SelectedFamily != null)
                 {
-                    if (SelectedFamily.RecType == ETreeRecordType.FamilyMember || SelectedFamily.RecType == ETreeRecordType.FamilyMember)
+                    if (SelectedFamily.RecType == ETreeRecordType.EventWrapper || SelectedFamily.RecType == ETreeRecordType.EventWrapperWithData)
                     {
                         return SelectedFamily.SequenceNo < SelectedFamily.NumSiblings;
                     }
@@ -221,7 +221,7 @@ namespace Fenvalix.MainApp
             {
                 if (SelectedEvent != null)
                 {
-                    if (SelectedEvent.RecType == ETreeRecordType.EventPersons || SelectedEvent.RecType == ETreeRecordType.EventPersons)
+                    if (SelectedEvent.RecType == ETreeRecordType.Key || SelectedEvent.RecType == ETreeRecordType.Key)
                     {
                         return SelectedEvent.SequenceNo > 1;
                     }
@@ -263,7 +263,7 @@ namespace Fenvalix.MainApp
             {
                 if (SelectedEvent != null)
                 {
-                    if (SelectedEvent.RecType == ETreeRecordType.EventPersons || SelectedEvent.RecType == ETreeRecordType.EventPersons)
+                    if (SelectedEvent.RecType == ETreeRecordType.Key || SelectedEvent.RecType == ETreeRecordType.Key)
                     {
                         return SelectedEvent.SequenceNo < SelectedEvent.NumSiblings;
                     }

@@ -232,20 +232,22 @@ namespace Fenvalix.Tests
 
         /// <summary>
         /// The right-click menus of a record's events and family panels (issue 34): on a saved
-        /// record with two events, each with both of its two persons, and a family of the two, the
-        /// events panel's Move Up on the second event and its Remove Person on a person of it, and
-        /// the family panel's Remove Person on a member, each the command its menu item binds; with
-        /// nothing selected, each refuses. The record is made with the panels' Add buttons as above,
-        /// saved, and opened again: OpenDocument's LoadCurrentDocument first shows a status through
-        /// WPF's dispatcher, so the calls after it are made here, then the editor's loaded message,
-        /// which gives the grids new trees with nothing selected. A row right-clicked is the grid's
-        /// selected item and only selected item. The editor's save writes the changes, read back
-        /// from the file.
+        /// record with two events, each with all of its three persons, and a family of the three,
+        /// the events panel's Move Person Up on the second event's second person, its Remove Person
+        /// on the third and its Move Up on that event (which renumbers the events, not their
+        /// persons), and the family panel's Move Member Up on the second member and Remove Person on
+        /// the third, each the command its menu item binds; with nothing selected, each refuses.
+        /// The record is made with the panels' Add buttons as above, saved, and opened again:
+        /// OpenDocument's LoadCurrentDocument first shows a status through WPF's dispatcher, so the
+        /// calls after it are made here, then the editor's loaded message, which gives the grids new
+        /// trees with nothing selected. A row right-clicked is the grid's selected item and only
+        /// selected item. The editor's save writes the changes and the new orders, read back from
+        /// the file.
         /// </summary>
         [Fact]
-        public void EventMovedUpAndPersonsRemovedByTheRecordSidePanelsRowMenusAreSavedWithTheRecord()
+        public void EventAndPersonsMovedUpAndPersonsRemovedByTheRecordSidePanelsRowMenusAreSavedWithTheRecord()
         {
-            var panel = RecordSidePanel(out _, out FamilyService families, out long[] persons, "Jones", "Smith");
+            var panel = RecordSidePanel(out _, out FamilyService families, out long[] persons, "Jones", "Smith", "Brown");
             void ChooseEvent(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedEvent = row; panel.SelectedEvents.Clear(); panel.SelectedEvents.Add(row); }
             void ChooseFamilyRow(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedFamily = row; panel.SelectedFamilys.Clear(); panel.SelectedFamilys.Add(row); }
             foreach (string title in new[] { "Birth", "Baptism" })
@@ -273,25 +275,32 @@ namespace Fenvalix.Tests
             panel.SelectedEvents.Clear();
             panel.SelectedFamilys.Clear();
 
-            ICommand moveUp = Button(panel, "EventsPanel", "EvtUpMenuItem"), removeEventPerson = Button(panel, "EventsPanel", "RemovePerMenuItem"), removeMember = Button(panel, "FamilyPanel", "RemovePerMenuItem");
-            Assert.False(moveUp.CanExecute(null) || removeEventPerson.CanExecute(null) || removeMember.CanExecute(null));
+            ICommand moveUp = Button(panel, "EventsPanel", "EvtUpMenuItem"), movePersonUp = Button(panel, "EventsPanel", "EvtPerUpMenuItem"), removeEventPerson = Button(panel, "EventsPanel", "RemovePerMenuItem");
+            ICommand moveMemberUp = Button(panel, "FamilyPanel", "FamPerUpMenuItem"), removeMember = Button(panel, "FamilyPanel", "RemovePerMenuItem");
+            Assert.False(moveUp.CanExecute(null) || movePersonUp.CanExecute(null) || removeEventPerson.CanExecute(null) || moveMemberUp.CanExecute(null) || removeMember.CanExecute(null));
             // A person's row under the participants or members heading (line type 10) of an event or family.
             Fenvalix.DataService.Wrappers.TreeGridRecordVM Person(Fenvalix.DataService.Wrappers.TreeGridRecordVM row, long id) => row.Children.Single(c => c.ExportTypeCode == 10).Children.Single(p => p.SubjectID == id);
             var baptism = panel.EventItemsSet[1];
+            ChooseEvent(Person(baptism, persons[1]));
+            movePersonUp.Execute(null);
+            ChooseEvent(Person(baptism, persons[2]));
+            removeEventPerson.Execute(null);
             ChooseEvent(baptism);
             moveUp.Execute(null);
-            ChooseEvent(Person(baptism, persons[1]));
-            removeEventPerson.Execute(null);
-            ChooseFamilyRow(Person(panel.FamilyItemsSet.Single(), persons[1]));
+            // The members in the reopened family's order (the first added, numbered 0, comes last).
+            var members = panel.FamilyItemsSet.Single().Children.Single(c => c.ExportTypeCode == 10).Children.ToArray();
+            ChooseFamilyRow(members[1]);
+            moveMemberUp.Execute(null);
+            ChooseFamilyRow(members[2]);
             removeMember.Execute(null);
             service.SaveCurrentDocument();
 
             Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
             var db = service.GetDataAccess().GetSQLiteConnection();
             Assert.Equal(new[] { "Baptism", "Birth" }, db.Query<string>("SELECT TITLE FROM EVENT WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
-            Assert.Equal(new[] { "Baptism " + persons[0], "Birth " + persons[0], "Birth " + persons[1] },
-                db.Query<string>("SELECT e.TITLE || ' ' || a.SUBJECTID FROM EVENTASSERTION a JOIN EVENT e ON e.EVENTID = a.EVENTID WHERE a.DOCUMENTID = @record ORDER BY 1", new { record }));
-            Assert.Equal(new[] { persons[0] }, db.Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record", new { record }));
+            Assert.Equal(new[] { $"Baptism {persons[1]} 1", $"Baptism {persons[0]} 2", $"Birth {persons[0]} 1", $"Birth {persons[1]} 2", $"Birth {persons[2]} 3" },
+                db.Query<string>("SELECT e.TITLE || ' ' || a.SUBJECTID || ' ' || a.SEQUENCENO FROM EVENTASSERTION a JOIN EVENT e ON e.EVENTID = a.EVENTID WHERE a.DOCUMENTID = @record ORDER BY e.SEQUENCENO, a.SEQUENCENO", new { record }));
+            Assert.Equal(new[] { members[1].SubjectID, members[0].SubjectID }, db.Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
         }
     }
 }
