@@ -545,7 +545,7 @@ namespace Fenvalix.DataService
 
         /// <summary>
         /// Stamps the sequence number and sibling count onto a row and down its subtree. It stops
-        /// at the first child whose kind (participant Key row or other) differs from isPersonType,
+        /// at the first child whose kind (person or participant versus other) differs from isPersonType,
         /// so participant and event numbering stay apart.
         /// </summary>
         private void SetSequenceNo(Wrappers.TreeGridRecordVM treeGridRec, long seqNo, int numItems, bool isPersonType)
@@ -556,7 +556,7 @@ namespace Fenvalix.DataService
             {
                 foreach (Wrappers.TreeGridRecordVM child in treeGridRec.Children)
                 {                    
-                    if (child.RecType == ETreeRecordType.Key)
+                    if (child.RecType == ETreeRecordType.Person || child.RecType == ETreeRecordType.Key)
                     {
                         if ( !isPersonType) // exit when not equal
                             return;

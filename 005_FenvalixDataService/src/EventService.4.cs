@@ -465,7 +465,7 @@ namespace Fenvalix.DataService
                     IsChecked = isChecked,
                     Selectable = true,
                     NumPrincipals = parentEGM.NumPrincipals,
-                    RecType = ETreeRecordType.Key,
+                    RecType = ETreeRecordType.Person,
                     ExportTypeCode = 210,
                     Level = parentEGM.Level + 1,
                     SourceType = parentEGM.SourceType

@@ -283,6 +283,9 @@ namespace Fenvalix.Tests
             var baptism = panel.EventItemsSet[1];
             ChooseEvent(Person(baptism, persons[1]));
             movePersonUp.Execute(null);
+            // The alternate name row under a person is no person of the event: the person items refuse it.
+            ChooseEvent(Person(baptism, persons[0]).Children.Single(c => c.ExportTypeCode == 210));
+            Assert.False(movePersonUp.CanExecute(null) || removeEventPerson.CanExecute(null));
             ChooseEvent(Person(baptism, persons[2]));
             removeEventPerson.Execute(null);
             ChooseEvent(baptism);
