@@ -242,5 +242,50 @@ namespace Fenvalix.Tests
             Assert.Equal(new long?[] { repository, repository, null }, sources.Select(s => service.GetDataAccess().GetRecord<Fenvalix.DataAccess.SOURCE>(s).REPOSITORYID));
             Assert.Empty(dialogProxy.Calls);
         }
+
+        /// <summary>
+        /// Bulk repository change of three sources as the sources grid lists them, two already on
+        /// another repository (SourcesViewModel.BulkEditItem, made here beneath its two WPF dialogs in
+        /// its order): the conflicts view, on the editor's view model as the editor's view, lists the
+        /// two; the second is ticked in its check-box selector column (the grid's selected items),
+        /// and after OK it and the source without a repository change. Then, on three more, OK with
+        /// nothing ticked changes only the source without one.
+        /// </summary>
+        [Fact]
+        public void BulkRepositoryChangeOverwritesOnlyTheTickedConflict()
+        {
+            long[] repositories = Insert(new[] { "County Record Office", "Diocesan Archive" }.Select(n => new Fenvalix.DataAccess.REPOSITORY { REPOSITORYNAME = n }).ToArray());
+            var editor = new BulkEditorViewModel(service, dialogs, config);
+            const string view = "BulkEditConflictsView";
+            foreach (bool tick in new[] { true, false })
+            {
+                long[] sources = Insert(new long?[] { null, repositories[1], repositories[1] }.Select(r => new Fenvalix.DataAccess.SOURCE { SOURCETITLE = "Register", REPOSITORYID = r }).ToArray());
+                service.RefreshSourceList(null, EListControlTypes.Grid, service.GetCurrentExtFileID());
+                var items = service.GetSourceGridList().Where(s => sources.Contains(s.SOURCEID)).OrderBy(s => s.SOURCEID).ToList();
+                editor.SetupEditType(ENavigation_Class.ncSource);
+                editor.RecordCount = items.Count;
+                var choices = ((IEnumerable)Get(editor, "BulkEditorView", "reposCombo", "ItemsSource")).Cast<IndexedNameListItem>();
+                Set(editor, "BulkEditorView", "reposCombo", "EditValue", choices.Single(r => r.Name == "County Record Office"));
+                Assert.True(editor.CanExit());
+
+                var chosen = (IndexedNameListItem)editor.SourceReposSelection;
+                var accepted = items.Where(s => s.REPOSITORYID <= 0 || s.REPOSITORYID == chosen.ID).ToList();
+                var conflicts = items.Except(accepted).ToList();
+                editor.ConflictsList = new ObservableCollection<BulkEditConflictModel>(conflicts.Select((s, i) => new BulkEditConflictModel
+                    { ID = s.ID, NavClass = ENavigation_Class.ncSource, OrigValue = s.REPOSITORYNAME, NewValue = chosen.Name, ItemPsn = i }));
+                editor.SelectedConflicts = null;
+                var rows = ((IEnumerable)Get(editor, view, "conflictsGrid", "ItemsSource")).Cast<BulkEditConflictModel>().ToList();
+                var columns = ViewBindingTests.Element(view, "conflictsGrid").Descendants().Where(e => e.Name.LocalName == "GridColumn").Select(c => (string)c.Attribute("FieldName"));
+                Assert.Equal(new object[] { sources[2], "Diocesan Archive", "County Record Office" }, columns.Select(f => typeof(BulkEditConflictModel).GetProperty(f).GetValue(rows[1])));
+                if (tick)
+                    ((IList)Get(editor, view, "conflictsGrid", "SelectedItems")).Add(rows[1]);
+                accepted.AddRange(editor.SelectedConflicts.Cast<BulkEditConflictModel>().Select(c => conflicts[c.ItemPsn]));
+                foreach (SourceListItemModel source in accepted)
+                    service.UpdateSourceReposID(source.SOURCEID, chosen.ID);
+
+                Assert.Equal(new long?[] { repositories[0], repositories[1], repositories[tick ? 0 : 1] }, sources.Select(s => service.GetDataAccess().GetRecord<Fenvalix.DataAccess.SOURCE>(s).REPOSITORYID));
+            }
+            Assert.Empty(dialogProxy.Calls);
+        }
     }
 }
