@@ -128,7 +128,7 @@ namespace Fenvalix.Tests
             ("ReportPreviewView", typeof(ReportPreviewViewModel), ""),
             ("MediaToolView", typeof(MediaToolViewModel), "RegenThumbnailCommand RemoveMediaCommand SearchForMissingCommand ReTestFileLocCommand StopSearchCommand MediaItems SelectedMediaItems OpenExpanded SelectedMediaItem MediaInfoCommand"),
             ("BulkEditorView", typeof(BulkEditorViewModel), "UserIDChecked FixedDocText UserFld1Checked UserField1Label FixedUFld1Text UserFld2Checked UserField2Label FixedUFld2Text SrcChgChecked SourcesList DocSrcTypeSelection RepositoryList SourceReposSelection"),
-            ("SubjectComparerView", typeof(SubjectComparerViewModel), "MergeSubjectsCommand"),
+            ("SubjectComparerView", typeof(SubjectComparerViewModel), "MergeSubjectsCommand SubjectItems SelectedSubjects"),
             ("EarlyCensusWorksheet", typeof(EarlyCensusViewModel), "SidePanelWidth SubjTreeHgt CensusListSource FamilyTreeViewSource InclAssociates InclExternal"),
             ("MediaGalleryViewer", typeof(MediaGalleryViewModel), ""),
             ("BackupToolView", typeof(BackupViewModel), "PerformBackupCommand FilePath SelectFileCommand BUFolderPath SelectArchiveFolderCommand PerformCompactionCommand ArchiveFilePath SelectArchiveFileCommand ExtractionFolderPath SelectExtractionFolderCommand OpenRecoveredDB PerformRestoreCommand"),
