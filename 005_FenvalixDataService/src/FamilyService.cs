@@ -1553,9 +1553,9 @@ namespace Fenvalix.DataService
 
         /// <summary>
         /// Writes the sequence number and sibling count to the record and its descendants. Person
-        /// mode recurses only through consecutive member rows (EventWrapper or
-        /// EventWrapperWithData). Family mode stops at the first such row. In both modes the first
-        /// child of the other kind ends the loop, so children after it are not updated.
+        /// mode (a member row) updates all of the member's detail rows. Family mode stops at the
+        /// first member row (EventWrapper or EventWrapperWithData), so children after it are not
+        /// updated.
         /// </summary>
         private void SetSequenceNo(TreeGridRecordVM treeGridRec, long seqNo, int numItems, bool isPersonType)
         {
@@ -1571,8 +1571,6 @@ namespace Fenvalix.DataService
                         if (!isPersonType)      //want to update children of the right type, rely on short circut evaluation
                             break;
                     }
-                    else if (isPersonType)
-                        break;
 
                     SetSequenceNo(childItem, seqNo, numItems, isPersonType);
                 }

@@ -19,8 +19,8 @@ namespace Fenvalix.MainApp
         public ResearchTaskPanel()
         {
             InitializeComponent();
-            // The DataContext is read during construction, so the subjects view gets whatever
-            // context exists at that point, not one set later.
+            // The DataContext is still null here: the subjects view then sets none of its own and
+            // inherits the one the subject editor gives this panel.
             subjectsView = new TargetSubjectsView(this.DataContext);
             sidePanelSubjectsFrame.Content = subjectsView;
         }

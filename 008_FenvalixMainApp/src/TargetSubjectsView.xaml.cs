@@ -19,7 +19,7 @@ namespace Fenvalix.MainApp
         public TargetSubjectsView(object dataContext)
         {
             InitializeComponent();
-            this.DataContext = dataContext;
+            if (dataContext != null) this.DataContext = dataContext;
 
             // Both ID columns use SortMode="Custom" in the XAML, so without these entries they
             // fall back to the grid's default ordering in OnCustomColumnSort.

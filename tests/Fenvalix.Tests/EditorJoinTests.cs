@@ -58,23 +58,26 @@ namespace Fenvalix.Tests
         /// <summary>
         /// An editor view model whose constructor first reads its saved panel sizes into WPF
         /// GridLengths (ViewBindingTests.NeedWpf), made without that constructor and given what the
-        /// rest of it gives: the base constructor, the services, the command the test runs made from
-        /// the handlers the constructor names, and commands that do nothing for the others, which the
-        /// steps here only re-query.
+        /// rest of it gives: the base constructor, the services (and the partner services given), the
+        /// commands the test runs made from the handlers the constructor names, and commands that do
+        /// nothing for the others, which the steps here only re-query.
         /// </summary>
-        T Editor<T>(string command = null, string execute = null, string canExecute = null)
+        T Editor<T>(object[] partners = null, params (string Command, string Execute, string CanExecute)[] commands)
         {
             var editor = (T)FormatterServices.GetUninitializedObject(typeof(T));
             typeof(FenvalixPanelViewModel).GetConstructor(Type.EmptyTypes).Invoke(editor, null);
-            object[] services = { service, dialogs, config, media };
+            object[] services = new object[] { service, dialogs, config, media }.Concat(partners ?? new object[0]).ToArray();
             foreach (FieldInfo field in typeof(T).GetFields(Members).Where(f => f.FieldType.IsInterface && services.Any(f.FieldType.IsInstanceOfType)))
                 field.SetValue(editor, services.First(field.FieldType.IsInstanceOfType));
             foreach (PropertyInfo other in typeof(T).GetProperties().Where(p => p.PropertyType.Name.StartsWith("DelegateCommand")))
                 other.SetValue(editor, Activator.CreateInstance(other.PropertyType, null, null, null));
-            if (command != null)
-                typeof(T).GetProperty(command).SetValue(editor, new DelegateCommand(
-                    (Action)Delegate.CreateDelegate(typeof(Action), editor, typeof(T).GetMethod(execute, Members)),
-                    (Func<bool>)Delegate.CreateDelegate(typeof(Func<bool>), editor, typeof(T).GetMethod(canExecute, Members))));
+            foreach (var (command, execute, canExecute) in commands)
+            {
+                PropertyInfo property = typeof(T).GetProperty(command);
+                ParameterInfo[] handlers = property.PropertyType.GetConstructors().Single().GetParameters();
+                property.SetValue(editor, Activator.CreateInstance(property.PropertyType, Delegate.CreateDelegate(handlers[0].ParameterType, editor, typeof(T).GetMethod(execute, Members)),
+                    Delegate.CreateDelegate(handlers[1].ParameterType, editor, typeof(T).GetMethod(canExecute, Members)), null));
+            }
             return editor;
         }
 
@@ -115,7 +118,7 @@ namespace Fenvalix.Tests
         [Fact]
         public void RepositoryAndSourceWithItsRepositoryAndTypeAreSavedByTheirSaveButtons()
         {
-            var repositoryEditor = Editor<RepositoryEditorViewModel>("SaveRepositoryCommand", "ExecuteSaveRepository", "CanSaveRepository");
+            var repositoryEditor = Editor<RepositoryEditorViewModel>(null, ("SaveRepositoryCommand", "ExecuteSaveRepository", "CanSaveRepository"));
             repositoryEditor.OpenRepository();
             repositoryEditor.RepositoryData.REPOSITORYNAME = "County Record Office";
             Button(repositoryEditor, "RepositoryEditorView", "saveBtn").Execute(null);
@@ -231,6 +234,37 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A saved record (RecordSidePanel) naming three persons, with a birth and a baptism, each of
+        /// all three, added by the events panel's Add buttons, and a family of the three made as the
+        /// Add Family button makes it: the calls beneath it as above, then the tree rebuilt when the
+        /// participant manager closes (ExecutesManageFamilyMemberCommand), which numbers the members.
+        /// </summary>
+        SidePanelViewModel SavedRecord(out EventService events, out FamilyService families, out long[] persons)
+        {
+            var panel = RecordSidePanel(out events, out families, out persons, "Jones", "Smith", "Brown");
+            foreach (string title in new[] { "Birth", "Baptism" })
+            {
+                Button(panel, "EventsPanel", "addEventBtn").Execute(null);
+                panel.EventItemsSet.Last().Column1Text = title;
+                ChooseEvent(panel, panel.EventItemsSet.Last());
+                foreach (var person in service.GetCurrentDocument().DetailContent.Records)
+                {
+                    Messenger.Default.Send(new ChangeSubjDocMessage { CurrentSubjDocLink = person });
+                    Button(panel, "EventsPanel", "addEventPersonBtn").Execute(null);
+                }
+            }
+            service.UpdateDocSubjectsContent(service.GetCurrentDocument());
+            var family = (Fenvalix.DataService.Wrappers.AssertedTargetModelVM)((FamilyGridModel)families.AddNewFamily(false).Model).SourceObject;
+            foreach (long person in persons)
+                families.AddFamilyMember(family, person, EParentChild.Parent);
+            panel.FamilyItemsSet = families.GetFamilyTree(false, null, null);
+            service.SaveCurrentDocument();
+            return panel;
+        }
+
+        static void ChooseEvent(SidePanelViewModel panel, Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedEvent = row; panel.SelectedEvents.Clear(); panel.SelectedEvents.Add(row); }
+
+        /// <summary>
         /// The right-click menus of a record's events and family panels (issue 34): on a saved
         /// record with two events, each with all of its three persons, and a family of the three,
         /// the events panel's Move Person Up on the second event's second person, its Remove Person
@@ -247,25 +281,8 @@ namespace Fenvalix.Tests
         [Fact]
         public void EventAndPersonsMovedUpAndPersonsRemovedByTheRecordSidePanelsRowMenusAreSavedWithTheRecord()
         {
-            var panel = RecordSidePanel(out _, out FamilyService families, out long[] persons, "Jones", "Smith", "Brown");
-            void ChooseEvent(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedEvent = row; panel.SelectedEvents.Clear(); panel.SelectedEvents.Add(row); }
+            var panel = SavedRecord(out _, out FamilyService families, out long[] persons);
             void ChooseFamilyRow(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedFamily = row; panel.SelectedFamilys.Clear(); panel.SelectedFamilys.Add(row); }
-            foreach (string title in new[] { "Birth", "Baptism" })
-            {
-                Button(panel, "EventsPanel", "addEventBtn").Execute(null);
-                panel.EventItemsSet.Last().Column1Text = title;
-                ChooseEvent(panel.EventItemsSet.Last());
-                foreach (var person in service.GetCurrentDocument().DetailContent.Records)
-                {
-                    Messenger.Default.Send(new ChangeSubjDocMessage { CurrentSubjDocLink = person });
-                    Button(panel, "EventsPanel", "addEventPersonBtn").Execute(null);
-                }
-            }
-            service.UpdateDocSubjectsContent(service.GetCurrentDocument());
-            var family = (Fenvalix.DataService.Wrappers.AssertedTargetModelVM)((FamilyGridModel)families.AddNewFamily(false).Model).SourceObject;
-            foreach (long person in persons)
-                families.AddFamilyMember(family, person, EParentChild.Parent);
-            service.SaveCurrentDocument();
             long record = service.CurrentDocumentID().Value;
             var library = (DataContentLib)typeof(SQLiteDataService).GetField("DataContentLib", Members).GetValue(service);
             library.ClearCurrentDocument();
@@ -281,16 +298,16 @@ namespace Fenvalix.Tests
             // A person's row under the participants or members heading (line type 10) of an event or family.
             Fenvalix.DataService.Wrappers.TreeGridRecordVM Person(Fenvalix.DataService.Wrappers.TreeGridRecordVM row, long id) => row.Children.Single(c => c.ExportTypeCode == 10).Children.Single(p => p.SubjectID == id);
             var baptism = panel.EventItemsSet[1];
-            ChooseEvent(Person(baptism, persons[1]));
+            ChooseEvent(panel, Person(baptism, persons[1]));
             movePersonUp.Execute(null);
             // The alternate name row under a person is no person of the event: the person items refuse it.
-            ChooseEvent(Person(baptism, persons[0]).Children.Single(c => c.ExportTypeCode == 210));
+            ChooseEvent(panel, Person(baptism, persons[0]).Children.Single(c => c.ExportTypeCode == 210));
             Assert.False(movePersonUp.CanExecute(null) || removeEventPerson.CanExecute(null));
-            ChooseEvent(Person(baptism, persons[2]));
+            ChooseEvent(panel, Person(baptism, persons[2]));
             removeEventPerson.Execute(null);
-            ChooseEvent(baptism);
+            ChooseEvent(panel, baptism);
             moveUp.Execute(null);
-            // The members in the reopened family's order (the first added, numbered 0, comes last).
+            // The members in the reopened family, in the order they were added.
             var members = panel.FamilyItemsSet.Single().Children.Single(c => c.ExportTypeCode == 10).Children.ToArray();
             ChooseFamilyRow(members[1]);
             moveMemberUp.Execute(null);
@@ -303,7 +320,86 @@ namespace Fenvalix.Tests
             Assert.Equal(new[] { "Baptism", "Birth" }, db.Query<string>("SELECT TITLE FROM EVENT WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
             Assert.Equal(new[] { $"Baptism {persons[1]} 1", $"Baptism {persons[0]} 2", $"Birth {persons[0]} 1", $"Birth {persons[1]} 2", $"Birth {persons[2]} 3" },
                 db.Query<string>("SELECT e.TITLE || ' ' || a.SUBJECTID || ' ' || a.SEQUENCENO FROM EVENTASSERTION a JOIN EVENT e ON e.EVENTID = a.EVENTID WHERE a.DOCUMENTID = @record ORDER BY e.SEQUENCENO, a.SEQUENCENO", new { record }));
-            Assert.Equal(new[] { members[1].SubjectID, members[0].SubjectID }, db.Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
+            Assert.Equal(new[] { persons[1], persons[0] }, db.Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
+        }
+
+        /// <summary>
+        /// The subject editor (issue 42) on a person of the saved record above, who is also named
+        /// with another on a second record and is the target of a research objective. OpenSubject's
+        /// SetupSupportedViews builds the WPF tab panels, so the calls before it are made here. The
+        /// event and family panels show each row's texts in their columns and the rows under it; the
+        /// second record chosen in its tab's grid lists its two persons in the names panel. Choosing
+        /// the objective in the planning panel sends PlanningObjectiveChangeMessage, and the targets
+        /// view's Add Person opens the WPF subject selector, whose Link sends AddLinkSubjectMessage:
+        /// their handlers get them here. Then Move Member Down on the first member's row, and Move
+        /// Member Up on the Remarks rows (line type 212) of the two members now first and third.
+        /// Closing the editor saves the person (CanCloseEditor first writes the WPF panel sizes, then
+        /// asks, then saves), and the family's order is read back from the file.
+        /// </summary>
+        [Fact]
+        public void SubjectEditorShowsTheRowsNamesAndTargetsOfAPersonAndMovesAMemberByItsDetailRow()
+        {
+            SavedRecord(out EventService events, out FamilyService families, out long[] persons);
+            long record = service.CurrentDocumentID().Value;
+            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
+            service.GetCustomDocSettings();
+            for (int line = 1; line <= 2; line++)
+                service.GetCurrentDocument().DocSubjects.Add(service.LinkExistingSubjDocument(service.CurrentDocumentID(), line, persons[line - 1]));
+            service.SaveCurrentDocument();
+            long document = service.CurrentDocumentID().Value;
+            service.AddNewResearchTargetLink(service.CreateNewResearchObjective(service.CreateNewProject(true).PROJECTID, true).RESEARCHOBJECTIVEID, persons[0], EResearchTargetType.Person);
+            var editor = Editor<SubjectEditorViewModel>(new object[] { events, families }, ("MoveFamMemberUpCommand", "ExecutesFamMemberUpCommand", "CanExecFamMemUpCmd"),
+                ("MoveFamMemberDownCommand", "ExecutesFamMemberDownCommand", "CanExecFamMemDownCmd"), ("RemoveTargetCommand", "ExecuteRemoveTargetCmd", "CanRemoveTargetCommand"));
+            service.LoadCurrentSubject(persons[0], ESubjectType.Person);
+            events.FillSubjEventTree();
+            families.FillSubjFamilyTree();
+            service.GetCurrentSubject().AcceptChanges();
+
+            // A row's text in a panel's column (its FieldName); the persons under a row's participants
+            // or members heading (line type 10), reached through the tree's ChildNodesPath.
+            string Text(string view, string column, object row) => (string)Get(row, (string)ViewBindingTests.Element(view, column).Attribute("FieldName"));
+            IEnumerable<Fenvalix.DataService.Wrappers.TreeGridRecordVM> Under(string view, string tree, object row) =>
+                ((IEnumerable)Get(row, (string)ViewBindingTests.Element(view, tree).Attribute("ChildNodesPath"))).Cast<Fenvalix.DataService.Wrappers.TreeGridRecordVM>();
+            Fenvalix.DataService.Wrappers.TreeGridRecordVM[] Persons(string view, string tree, object row) => Under(view, tree, Under(view, tree, row).Single(r => r.ExportTypeCode == 10)).ToArray();
+            string[] names = { "Jones", "Smith", "Brown" };
+            var titles = new List<string>();
+            foreach (var item in editor.EventListItems)
+            {
+                editor.SelectedEventItem = item;
+                titles.Add(Text("EventDetailsPanel", "eColumn1", editor.EventItemsSet.Single()));
+                Assert.Equal(names, Persons("EventDetailsPanel", "EventsTreeList", editor.EventItemsSet.Single()).Select(p => Text("EventDetailsPanel", "eColumn1", p)));
+            }
+            Assert.Equal(new[] { "Birth", "Baptism" }, titles);
+            editor.SelectedFamilyItem = editor.FamilyListItems.Single();
+            Assert.Equal("Jones / Smith", Text("FamilyDetailsPanel", "column2", editor.FamilyItemsSet.Single()));
+            var members = Persons("FamilyDetailsPanel", "FamilyTreeList", editor.FamilyItemsSet.Single());
+            Assert.Equal(names, members.Select(m => Text("FamilyDetailsPanel", "column1", m)));
+            editor.SelectedGenericItem = editor.GenericListItems.Single(d => d.DOCUMENTID == document);
+            var listed = (IEnumerable<Fenvalix.DataService.Wrappers.SubjectDataLinkModelVM>)Get(editor, ViewBindingTests.Bound(ViewBindingTests.Element("DocSubjectsPanel", "docSubjectList"), "ItemsSource"));
+            Assert.Equal(new[] { "Jones", "Smith" }, listed.Select(n => n.SubjectName));
+
+            typeof(SubjectEditorViewModel).GetMethod("PlanningObjectiveSelectionChange", Members).Invoke(editor, new object[] { new PlanningObjectiveChangeMessage { ObjectiveItem = editor.TaskListItems.Single() } });
+            Assert.Same(editor.AddTargetCommand, Button(editor, "TargetSubjectsView", "addPerson"));
+            typeof(SubjectEditorViewModel).GetMethod("AddLinkSubject", Members).Invoke(editor, new object[] { new AddLinkSubjectMessage { LinkMode = ELinkMode.ObjectiveSubject,
+                SelectedGridItems = new List<SubjListItemModel> { new SubjListItemModel { SUBJECTID = persons[2], SUBJECTTYPE = (long)ESubjectType.Person } } } });
+            Assert.Equal(new long?[] { persons[0], persons[2] }, editor.ResearchTargets.Select(t => t.TARGETID));
+            editor.SelectedTarget = editor.ResearchTargets.Last();
+            Button(editor, "TargetSubjectsView", "delSubject").Execute(null);
+            Assert.Equal(persons[0], editor.ResearchTargets.Single().TARGETID);
+
+            ICommand up = Button(editor, "FamilyDetailsPanel", "FamPerUpMenuItem"), down = Button(editor, "FamilyDetailsPanel", "FamPerDownMenuItem");
+            editor.SelectedFamily = members[0];
+            down.Execute(null);
+            editor.SelectedFamily = members[1].Children.Single(c => c.ExportTypeCode == 212);
+            Assert.False(up.CanExecute(null));
+            editor.SelectedFamily = members[2].Children.Single(c => c.ExportTypeCode == 212);
+            up.Execute(null);
+            Assert.True(service.CurrentSubjectIsChanged());
+            service.SaveCurrentSubject(null);
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            Assert.Equal(new[] { persons[1], persons[2], persons[0] },
+                service.GetDataAccess().GetSQLiteConnection().Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
         }
     }
 }

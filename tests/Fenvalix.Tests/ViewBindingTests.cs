@@ -150,7 +150,7 @@ namespace Fenvalix.Tests
             ("SourcePanelView", typeof(SourcePanelViewModel), "SourcesList SelectedSourceID RepositoryList SelectedRepositoryID EditRepositoryCommand NewRepositoryCommand SourceTemplatesList SelectedSrcTemplateCode SourceMediaLinks SelectedSourceMedia DetailOverride"),
             ("NewSubjectView", typeof(NewSubjectViewModel), "SubjectTypes SelectedSubjectType SubjectModel"),
             ("SubjectPanel", typeof(SidePanelViewModel), "SelectedSubject"),
-            ("EventsPanel", typeof(SidePanelViewModel), "EventItemsSet SelectedEvent SelectedEvents AddEventCommand AddEventPersonCommand RemoveEventPersonCommand MoveEventUpCommand MoveEventDownCommand MoveEvtPersonUpCommand MoveEvtPersonDownCommand ApplySourceDetailCommand"),
+            ("EventsPanel", typeof(SidePanelViewModel), "EventItemsSet SelectedEvent SelectedEvents AddEventCommand AddEventPersonCommand RemoveEventPersonCommand MoveEventUpCommand MoveEventDownCommand DuplicateEventCommand MoveEvtPersonUpCommand MoveEvtPersonDownCommand ApplySourceDetailCommand"),
             ("FamilyPanel", typeof(SidePanelViewModel), "FamilyItemsSet SelectedFamily SelectedFamilys AddFamilyCommand RemoveFamilyMemberCommand MoveFamilyUpCommand MoveFamilyDownCommand MoveFamMemberUpCommand MoveFamMemberDownCommand"),
             ("TemplateEditor/TemplatesMainView", typeof(Fenvalix.MainApp.TemplateEditor.TemplatesMainViewModel), ""),
             ("TemplateEditor/SourceTemplateView", typeof(Fenvalix.MainApp.TemplateEditor.SourceTemplateViewModel), "SourceTemplateCollection SelectedSourceTemplate CiteFieldTypeCollection SourceTypesModel.SourceTypes CurrentSourceTemplate.SOURCETYPECODE CategoriesModel.Categories CurrentSourceTemplate.CATEGORYCODE CategoryFormsModel.CategoryForms CurrentSourceTemplate.CATEGORYFORMCODE SourceFieldDescCollection SaveSourceTemplate CancelSourceTemplate SaveCFieldDescs CancelCFieldDescs"),
@@ -167,7 +167,7 @@ namespace Fenvalix.Tests
             ("DetailedSummaryView", typeof(DataTransferMgrViewModel), "DetailRecordsList DetailLinksList"),
             ("DocCommonView", null, ""),
             ("DocDetailView", null, ""),
-            ("DocSubjectsPanel", null, ""),
+            ("DocSubjectsPanel", typeof(SubjectEditorViewModel), "DocNamesList"),
             ("documentselectorview", null, ""),
             ("DocumentsView", null, ""),
             ("DrillDownView", typeof(AnalysisViewModel), "SelectedCompItems SelectedCompItem DrillDownItemsSet"),
@@ -276,7 +276,7 @@ namespace Fenvalix.Tests
         /// hands over.
         /// </summary>
         static readonly string[] GivenDataContext = { "MainWindow", "HomePageView", "HelpView", "MediaPanel", "LayoutNameEditView", "AdvancedSearchView", "AdvancedFilterView", "UserNameView", "OptionsView",
-            "AnalysisView", "ColumnChooserView", "CompositeView", "DrillDownView", "EventDetailsPanel", "ExportSettings", "FamilyDetailsPanel", "FormInfoView", "FormSubjectListView",
+            "AnalysisView", "ColumnChooserView", "CompositeView", "DocSubjectsPanel", "DrillDownView", "EventDetailsPanel", "ExportSettings", "FamilyDetailsPanel", "FormInfoView", "FormSubjectListView",
             "GridStylePageView", "InfoDocumentView", "InfoGridView", "InfoProjectView", "InfoReposView", "InfoSourceView", "InfoSubjectView", "LinkSubjectSelectorView", "MainGridView",
             "MergeWizardView", "objectiveselectorview", "ParticipantManagerView", "PivotGridView", "PlanningPanelView", "RepositoryView", "TargetSubjectsView", "TemplateSelectorView",
             "TimelineView", "ToolPanelView", "V3to4UpgradeView", "TemplateEditor/InfoClassEditorView", "TemplateEditor/InfoTypeEditorView", "TemplateEditor/TEInfoDescFormView",
@@ -297,9 +297,6 @@ namespace Fenvalix.Tests
             { "ExportSettings", "templateBtn" },
             { "LinkSubjectSelectorView", "allRB" },
             { "riwizpage1", "existingProjRB" },
-            // One panel class for every document tab of the subject editor; no member names the list
-            // of a tab (the editor binds each tab's list to an InfoGridView).
-            { "DocSubjectsPanel", "docSubjectList" },
             // The menu of the grid's context items; there is no command to run.
             { "InfoGridView", "genContext" },
             { "PlanningPanelView", "genContext" },
