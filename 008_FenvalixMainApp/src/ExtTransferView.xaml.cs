@@ -386,7 +386,7 @@ namespace Fenvalix.MainApp
             {
                 // A family member row follows its family only when that person is also active, but
                 // it stays checked whenever the family already exists.
-                if (rec.RecType == ETreeRecordType.FamilyMember)
+                if (rec.RecType == ETreeRecordType.EventWrapper)
                     rec.IsChecked = (rec.ParentRec.IsChecked && rec.ActivePerson) || rec.ParentRec.IsExisting;
                 else
                     rec.IsChecked = rec.ParentRec.IsChecked;

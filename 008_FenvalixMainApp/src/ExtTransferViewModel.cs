@@ -1055,7 +1055,7 @@ namespace Fenvalix.MainApp
             // A change of the parent/spouse flag ("1" in Column2Text) on a member rebuilds the
             // family header. The header lists the flagged members joined by " / ", for example
             // "John Smith / Mary Jones".
-            if (e.PropertyName == "Column2Text" && treeRec.RecType == ETreeRecordType.FamilyMember)
+            if (e.PropertyName == "Column2Text" && treeRec.RecType == ETreeRecordType.EventWrapper)
             {
                 //if the Spouse/Parent flag has changed, 
                 StringBuilder sb = new StringBuilder();
@@ -1074,7 +1074,7 @@ namespace Fenvalix.MainApp
                 RaisePropertyChanged("SelectedFamily");
                 RaisePropertyChanged("FamilyItemsSet");
             }
-            else if (e.PropertyName == "Column6Text" && treeRec.RecType == ETreeRecordType.FamilyMember && _PeopleItemsSet != null)
+            else if (e.PropertyName == "Column6Text" && treeRec.RecType == ETreeRecordType.EventWrapper && _PeopleItemsSet != null)
             {
                 //update the same person object in the people tree
                 foreach (TreeGridRecordVM parentRec in _PeopleItemsSet)
@@ -1107,7 +1107,7 @@ namespace Fenvalix.MainApp
         private void PersonPropChanged(object sender, System.ComponentModel.PropertyChangedEventArgs e)
         {
             TreeGridRecordVM treeRec = sender as TreeGridRecordVM;
-            if (e.PropertyName == "Column4Text" && treeRec.RecType == ETreeRecordType.People)
+            if (e.PropertyName == "Column4Text" && treeRec.RecType == ETreeRecordType.Entity)
             {
                 UpdatePersonExternalReference(treeRec);
             }
@@ -2458,7 +2458,7 @@ namespace Fenvalix.MainApp
             {
                 TreeGridRecordVM treeRec = recContent as TreeGridRecordVM;
                 //name alternate type ranges  from 901-904
-                if (treeRec.RecType == ETreeRecordType.People && treeRec.ExportTypeCode >= 901 && treeRec.ExportTypeCode <= 904)
+                if (treeRec.RecType == ETreeRecordType.DetailChild && treeRec.ExportTypeCode >= 901 && treeRec.ExportTypeCode <= 904)
                 {
                     TreeGridRecordVM pRec = treeRec.ParentRec;
                     if (pRec.Children.Count > 4)

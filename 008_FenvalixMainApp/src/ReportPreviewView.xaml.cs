@@ -176,11 +176,11 @@ namespace Fenvalix.MainApp
 
       // set the principals and activeperson to bold
       if (cellvm.ActivePerson)
-        if ((cellvm.RecType == Common.ETreeRecordType.People) ||
-          (cellvm.RecType == Common.ETreeRecordType.People))
+        if ((cellvm.RecType == Common.ETreeRecordType.Entity) ||
+          (cellvm.RecType == Common.ETreeRecordType.EventWrapper))
           return FontWeights.Bold;
       // This cast assumes every subject record wraps a PeopleGridModel.
-      if ((cellvm.RecType == Common.ETreeRecordType.People) && ((Fenvalix.DataService.PeopleGridModel)(object)((Fenvalix.DataService.Wrappers.ModelWrapper<Models.TreeGridRecord>)cellvm).Model).IsPrincipal)
+      if ((cellvm.RecType == Common.ETreeRecordType.Entity) && ((Fenvalix.DataService.PeopleGridModel)(object)((Fenvalix.DataService.Wrappers.ModelWrapper<Models.TreeGridRecord>)cellvm).Model).IsPrincipal)
         return FontWeights.Bold;
 
       return DependencyProperty.UnsetValue;

@@ -305,5 +305,68 @@ namespace Fenvalix.Tests
                 db.Query<string>("SELECT e.TITLE || ' ' || a.SUBJECTID || ' ' || a.SEQUENCENO FROM EVENTASSERTION a JOIN EVENT e ON e.EVENTID = a.EVENTID WHERE a.DOCUMENTID = @record ORDER BY e.SEQUENCENO, a.SEQUENCENO", new { record }));
             Assert.Equal(new[] { members[1].SubjectID, members[0].SubjectID }, db.Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
         }
+
+        /// <summary>
+        /// The rows' own rules (issue 38), on a record with a Birth of Jones, a Baptism of no one, a
+        /// family of Jones and his son Smith, one of Smith alone and one of Smith, Brown and Green as
+        /// parents, made as above: in its trees as the side panel shows them (rebuilt by the editor's
+        /// loaded message), and as the export editor builds them for it. The export editor's load
+        /// (LoadDataPart1, with no primary file: a new GEDCOM) needs WPF (the GEDCOM target dialog,
+        /// ExtDataService.Initialize, the wait cursor): the calls beneath it are made in its order,
+        /// on the record current in the editor. Smith's parent flag (Column2Text) changed on his row,
+        /// the families grid's selected item, rebuilds the family's title.
+        /// </summary>
+        [Fact]
+        public void EventAndFamilyRowsReportTheirRulesOnTheRecordAndInTheExportEditor()
+        {
+            var panel = RecordSidePanel(out EventService events, out FamilyService families, out long[] persons, "Jones", "Smith", "Brown", "Green");
+            foreach (string title in new[] { "Birth", "Baptism" })
+            {
+                Button(panel, "EventsPanel", "addEventBtn").Execute(null);
+                panel.EventItemsSet.Last().Column1Text = title;
+            }
+            panel.SelectedEvent = panel.EventItemsSet[0];
+            panel.SelectedEvents.Add(panel.SelectedEvent);
+            Messenger.Default.Send(new ChangeSubjDocMessage { CurrentSubjDocLink = service.GetCurrentDocument().DetailContent.Records[0] });
+            Button(panel, "EventsPanel", "addEventPersonBtn").Execute(null);
+            service.UpdateDocSubjectsContent(service.GetCurrentDocument());
+            // Each family's part for Jones, Smith, Brown and Green (none: not a member). No two share a
+            // parent, so the export editor merges none of them.
+            EParentChild parent = EParentChild.Parent, child = EParentChild.Child, none = EParentChild.Other;
+            foreach (var family in new[] { new[] { parent, child, none, none }, new[] { none, child, none, none }, new[] { none, parent, parent, parent } })
+            {
+                var target = (Fenvalix.DataService.Wrappers.AssertedTargetModelVM)((FamilyGridModel)families.AddNewFamily(false).Model).SourceObject;
+                for (int p = 0; p < 4; p++)
+                    if (family[p] != none)
+                        families.AddFamilyMember(target, persons[p], family[p]);
+            }
+            Messenger.Default.Send(Loaded);
+            // A row's messages, and those of its rows below; the participants or members heading (line type 10).
+            IEnumerable<string> Own(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) => row.Errors.Values.SelectMany(m => m);
+            IEnumerable<string> Messages(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) => Own(row).Concat(row.Children.SelectMany(Messages));
+            Fenvalix.DataService.Wrappers.TreeGridRecordVM Heading(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) => row.Children.Single(c => c.ExportTypeCode == 10);
+            Assert.Empty(Messages(panel.EventItemsSet[0]).Concat(Messages(panel.FamilyItemsSet[0])));
+            Assert.Contains("Events must have at least one participant.", Own(Heading(panel.EventItemsSet[1])));
+            Assert.Equal(new[] { "Families must have at least two members." }, Own(Heading(panel.FamilyItemsSet[1])));
+            Assert.Equal(new[] { "Too many parents." }, Own(Heading(panel.FamilyItemsSet[2])));
+
+            var people = (PeopleService)typeof(FamilyService).GetField("_peopleService", Members).GetValue(families);
+            var editor = new ExtTransferViewModel(service, dialogs, config, media, events, families, people, new SourceService(dialogs, config, media, service));
+            var external = new ExtDataService(dialogs, service, config, media);
+            Assert.True(external.CreateExternalDBAccess(EFileInterfaceType.GEDCOM, true));
+            people.ResetPeople();
+            editor.PeopleItemsSet = people.GetPeopleTree(service.GetCurrentDocument().DocSubjects, external.GetExtOtherDataAccess(), external);
+            editor.EventItemsSet = events.GetDocEventTree(true, external.GetExtOtherDataAccess());
+            families.SetExtFilePath(editor.ExportFilePath);
+            editor.FamilyItemsSet = families.GetFamilyTree(true, external.GetExtOtherDataAccess(), external);
+            Assert.Empty(Messages(editor.EventItemsSet[0]).Concat(Messages(editor.FamilyItemsSet[0])));
+            Assert.Contains("Events must have at least one participant.", Own(Heading(editor.EventItemsSet[1])));
+            // In the export editor a family's members stand directly under it.
+            Assert.Equal(new[] { "Families must have at least two members." }, Own(editor.FamilyItemsSet[1]));
+            Assert.Equal(nameof(editor.SelectedFamily), ViewBindingTests.Bound(ViewBindingTests.Element("ExtTransferView", "vtFamilies"), "SelectedItem"));
+            editor.SelectedFamily = editor.FamilyItemsSet[0].Children[1];
+            editor.SelectedFamily.Column2Text = "1";
+            Assert.Equal("Jones / Smith", editor.FamilyItemsSet[0].Column2Text);
+        }
     }
 }

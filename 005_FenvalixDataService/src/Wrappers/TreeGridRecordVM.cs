@@ -41,7 +41,7 @@ namespace Fenvalix.DataService.Wrappers
         {
             string msg;
 
-            if (RecType == ETreeRecordType.EventType)
+            if (RecType == ETreeRecordType.EventRec)
                 if (string.IsNullOrWhiteSpace(Column1Text))
                     yield return (new ValidationResult("An event type designation is required", new string[] { "Column1Text" }));
 
@@ -78,14 +78,14 @@ namespace Fenvalix.DataService.Wrappers
 
             if (ExportTypeCode == 10)
             {
-                if (RecType == ETreeRecordType.Event)
+                if (RecType == ETreeRecordType.Detail)
                 {
-                    // An event row needs at least one child row, and a family collection needs at
-                    // least two.
+                    // An event's participants row needs at least one child row, and a family's
+                    // members row (DetailItem) needs at least two.
                     if (Children.Count == 0)
                         yield return (new ValidationResult("Events must have at least one participant.", new string[] { "Column2Text" }));
                 }
-                else if (RecType == ETreeRecordType.FamilyCollection)
+                else if (RecType == ETreeRecordType.DetailItem)
                 {
                     if (Children.Count < 2)
                         yield return (new ValidationResult("Families must have at least two members.", new string[] { "Column2Text" }));
@@ -95,9 +95,9 @@ namespace Fenvalix.DataService.Wrappers
             if (ExportTypeCode == 500)
             {
                 int memberCount = 0;
-                // Only DocType rows count their checked children. For any other RecType the count
-                // stays 0, so a checked row always gets this message.
-                if (RecType == ETreeRecordType.DocType)
+                // Only family rows (EventTypeDetail) count their checked children. For any other
+                // RecType the count stays 0, so a checked row always gets this message.
+                if (RecType == ETreeRecordType.EventTypeDetail)
                 {
                     foreach (TreeGridRecordVM vm in Children)
                         if (vm.IsChecked)
@@ -109,7 +109,7 @@ namespace Fenvalix.DataService.Wrappers
 
             if (ExportTypeCode == 10)
             {
-                if (RecType == ETreeRecordType.Event)
+                if (RecType == ETreeRecordType.Detail)
                 {
                     // Principals are counted two levels down: grandchildren with code 211 whose
                     // Column2Text starts with "T".
@@ -131,7 +131,7 @@ namespace Fenvalix.DataService.Wrappers
                     else if (n > 0)
                         yield return (new ValidationResult("Invalid primary participant designation.", new string[] { "Column2Text" }));
                 }
-                else if (RecType == ETreeRecordType.FamilyCollection)
+                else if (RecType == ETreeRecordType.DetailItem)
                 {
                     // Direct children with code 11 and Column2Text "1" are counted. A family may
                     // have at most two of them.
@@ -145,7 +145,7 @@ namespace Fenvalix.DataService.Wrappers
                 }
             }
 
-            if (ExportTypeCode == 11 && RecType == ETreeRecordType.DocSubject)
+            if (ExportTypeCode == 11 && RecType == ETreeRecordType.EventWrapper)
             {
                 // Only the exact strings "1" and "2" are accepted. An empty value also fails.
                 if (Column2Text != "1" && Column2Text != "2")
@@ -212,7 +212,7 @@ namespace Fenvalix.DataService.Wrappers
                     // Code 20 is checked even when Column3Text has not changed.
                     if (Column3TextIsChanged || ExportTypeCode == 20)
                     {
-                        if (ExternalDataAccess != null && RecType == ETreeRecordType.Subject)
+                        if (ExternalDataAccess != null && RecType == ETreeRecordType.Entry)
                         {
                             SUBJECTVM subj = ((PeopleGridModel)Model).SourceObject as SUBJECTVM;
                             string tempStr;
@@ -328,7 +328,7 @@ namespace Fenvalix.DataService.Wrappers
                     }
                 }
 
-                if (Editable4 && Column4TextIsChanged && ExternalDataAccess != null && RecType == ETreeRecordType.Person)
+                if (Editable4 && Column4TextIsChanged && ExternalDataAccess != null && RecType == ETreeRecordType.Entity)
                 {
                     if (!string.IsNullOrEmpty(Column4Text))
                     {
@@ -359,7 +359,7 @@ namespace Fenvalix.DataService.Wrappers
                 }
 
                 // Check fact participants.
-                else if (Editable6 && Column6TextIsChanged && ExternalDataAccess != null && RecType == ETreeRecordType.DocSubject)
+                else if (Editable6 && Column6TextIsChanged && ExternalDataAccess != null && RecType == ETreeRecordType.EventWrapper)
                 {
                     // When the target has no SUBJECT1ID, -1 is used.
                     long subjectID = ((AssertedTargetModelVM)((FamilyGridModel)Model).SourceObject).SUBJECT1ID ?? -1;
