@@ -100,6 +100,8 @@ namespace Fenvalix.Tests
             BackupSvcResultMessage result = null;
             AutoResetEvent done = new AutoResetEvent(false);
             object recipient = new object();
+            // View models of earlier tests stay registered for this message; a new messenger forgets them.
+            Messenger.Default = new Messenger();
             Messenger.Default.Register<BackupSvcResultMessage>(recipient, m => { result = m; done.Set(); });
             try
             {
