@@ -279,7 +279,10 @@ namespace DevExpress.Xpf.Bars
         public static readonly DependencyProperty IsCheckedProperty = DependencyProperty.Register("IsChecked", typeof(bool?), typeof(BarCheckItem));
         public bool? IsChecked { get => (bool?)GetValue(IsCheckedProperty); set => SetValue(IsCheckedProperty, value); }
     }
-    public class BarSplitButtonItem : BarItem { }
+    public class BarSplitButtonItem : BarItem
+    {
+        public PopupMenu PopupControl { get; set; }
+    }
     public class BarItemSeparator : BarItem { }
 
     public class BarEditItem : BarItem
@@ -377,7 +380,10 @@ namespace DevExpress.Xpf.Accordion
 
     public class AccordionControl : ItemsControl
     {
-        public object SelectedItem { get; set; }
+        public static readonly DependencyProperty SelectedItemProperty = DependencyProperty.Register("SelectedItem", typeof(object), typeof(AccordionControl));
+        public object SelectedItem { get => GetValue(SelectedItemProperty); set => SetValue(SelectedItemProperty, value); }
+        public static readonly DependencyProperty ChildrenPathProperty = DependencyProperty.Register("ChildrenPath", typeof(string), typeof(AccordionControl));
+        public string ChildrenPath { get => (string)GetValue(ChildrenPathProperty); set => SetValue(ChildrenPathProperty, value); }
         public static readonly DependencyProperty IsExpandedProperty = DependencyProperty.Register("IsExpanded", typeof(bool), typeof(AccordionControl), new PropertyMetadata(true));
         public bool IsExpanded { get => (bool)GetValue(IsExpandedProperty); set => SetValue(IsExpandedProperty, value); }
         public void BringItemIntoView(object item) { }

@@ -242,5 +242,127 @@ namespace Fenvalix.Tests
             Assert.Equal(new long?[] { repository, repository, null }, sources.Select(s => service.GetDataAccess().GetRecord<Fenvalix.DataAccess.SOURCE>(s).REPOSITORYID));
             Assert.Empty(dialogProxy.Calls);
         }
+
+        /// <summary>
+        /// The main screens' navigation trees (issue 39), on a file with a marriage and a burial
+        /// record and a layout saved under the subject analysis. Each node the Information screen's
+        /// tree lists (its ItemsSource, children by its ChildrenPath) is selected as its two-way
+        /// SelectedItem binding does (StartingRowsTests.Select: the setter's ProcessViewNavigation
+        /// builds WPF views) and RefreshDataList's refresh shows the node's records. The tree's menu
+        /// items, with the selected node as parameter, add a template to the favourites and remove it
+        /// and refuse its group; the analysis tree's items copy, rename, move up and remove a layout
+        /// and refuse to remove a built-in analysis; FindBtn's drop-down reaches the advanced search,
+        /// which finds by two criteria. Where a handler needs WPF the calls beneath it are made in its
+        /// order; the results are read back from the file.
+        /// </summary>
+        [Fact]
+        public void NavigationTreesListTheirNodesRecordsKeepFavouritesAndLayoutsAndTheFindDropDownSearchesByTwoCriteria()
+        {
+            var records = new[] { (Description: "Smith banns", Template: Constants.DOC_MARRIAGE_TEMPLATECODE), (Description: "Smith grave", Template: Constants.DOC_BURIAL_TEMPLATECODE) };
+            foreach (var record in records)
+                Insert(new Fenvalix.DataAccess.DOCUMENT { DESCRIPTION = record.Description, TEMPLATECODE = record.Template });
+            NavTreeModel subjects = service.FillLayoutTreeModel().SubGroups[0].SubGroups.Single(n => n.GroupClass == ETemplateGroupClass.SubjAnlys);
+            Insert(new Fenvalix.DataAccess.PIVOTLAYOUT { TEMPLATEGROUPCODE = UniqueID.NewID(), GROUPTITLE = "Census years", USERDEFINED = 1, SHOW = 1, NAVIGATIONCLASS = (int)subjects.NavClass,
+                LEVEL = 3, SORTORDER = 0, PARENTGROUPCODE = subjects.ItemID, GROUPCLASS = (int)subjects.GroupClass });
+
+            const string view = "DocumentsView";
+            var documents = new DocumentsViewModel(service, dialogs, config, media, null);
+            documents.GetNavData(false); // DbPathChange, when the file opens
+            Assert.Equal(nameof(DocumentsViewModel.SelectedTreeItem), ViewBindingTests.Bound(ViewBindingTests.Element(view, "DocNavTree"), "SelectedItem"));
+            string children = (string)ViewBindingTests.Element(view, "DocNavTree").Attribute("ChildrenPath");
+            IEnumerable<NavTreeModel> Tree(IEnumerable nodes) => nodes.Cast<NavTreeModel>().SelectMany(n => new[] { n }.Concat(Tree((IEnumerable)n.GetType().GetProperty(children).GetValue(n))));
+            List<string> Show(NavTreeModel node)
+            {
+                StartingRowsTests.Select(documents, node);
+                // RefreshDisplay's RefreshDataList, then the list's handler OnListDataUpdated (which
+                // then shows the WPF grid view).
+                service.RefreshDocumentsList(EListControlTypes.Grid, node.IsGroupItem ? node.ItemID : node.ParentItemID, node.IsGroupItem ? 0 : node.ItemID);
+                documents.GridItemsSet = (ObservableCollection<DocListItemModel>)Call(documents, "GetGridList");
+                return documents.GridItemsSet.Select(d => d.DESCRIPTION).ToList();
+            }
+            // The overview group's RefreshDisplay shows no list (DisplayOverviewGroup).
+            foreach (NavTreeModel node in Tree((IEnumerable)Get(documents, view, "DocNavTree", "ItemsSource")).Where(n => n.ItemID != Constants.DOCUMENT_OVERVIEW_GROUP))
+                Assert.Equal(records.Where(r => node.ItemID == Constants.ALL_DOCUMENTS || Tree(new[] { node }).Any(n => n.ItemID == r.Template)).Select(r => r.Description), Show(node));
+
+            NavTreeModel marriage = Tree(documents.ViewNavigation).Single(n => n.ItemID == Constants.DOC_MARRIAGE_TEMPLATECODE);
+            foreach (var (item, favourites) in new[] { ("addFavoriteMenuItem", new[] { "Marriage Record" }), ("removeFavoriteMenuItem", new string[0]) })
+            {
+                var command = (ICommand)Get(documents, view, item, "Command");
+                StartingRowsTests.Select(documents, documents.ViewNavigation.Single(n => n.ItemID == marriage.ParentItemID));
+                Assert.False(command.CanExecute(Get(documents, view, item, "CommandParameter")));
+                StartingRowsTests.Select(documents, marriage);
+                command.Execute(Get(documents, view, item, "CommandParameter"));
+                var reopened = new DocumentsViewModel(service, dialogs, config, media, null);
+                reopened.GetNavData(false);
+                Assert.Equal(favourites, reopened.ViewNavigation.Single(n => n.ItemID == Constants.FAVORITE_RECS_GROUP).SubGroups.Select(n => n.Caption));
+            }
+
+            // The tool panel has the screen's view model; FindBtn's drop-down item runs
+            // ExecuteAdvSearchCommand. Beneath its wait cursor and dialog (WPF): on the list of all
+            // records, RefreshDisplay's search options from the node's visible columns (Newtonsoft
+            // cannot read the layout's WPF enums under Mono: the fields the search reads are taken from
+            // its JSON), BuildSearchParameterList, two criteria entered in the dialog's grid, then
+            // BuildMatchedRows' test of each row (it marks them on the WPF grid).
+            Assert.Contains(ViewBindingTests.Element("ToolPanelView", "FindBtn").Descendants(), e => (string)e.Attribute(ViewBindingTests.X + "Name") == "AdvancedSearchBtn");
+            NavTreeModel all = documents.ViewNavigation.Single(n => n.ItemID == Constants.ALL_DOCUMENTS);
+            Show(all);
+            documents.SupportedViews.Add(new ViewVM { ViewDisplay = "MainGridView" }); // the grid view, made when the screen first shows
+            Assert.True(((ICommand)Get(documents, "ToolPanelView", "AdvancedSearchBtn", "Command")).CanExecute(null));
+            documents.GridColumnSettings = new ObservableCollection<MainGridColumnSettings>(Newtonsoft.Json.Linq.JObject.Parse(all.DefaultGridColumns)["Columns"].Select(c => new MainGridColumnSettings
+                { FieldName = (string)c["FieldName"], HeaderText = (string)c["HeaderText"], Visible = (bool?)c["Visible"] == true, ToolPanelConditionType = (int?)c["ToolPanelConditionType"] ?? 0 }));
+            documents.RebuildSearchOptionsList();
+            Call(documents, "BuildSearchParameterList");
+            documents.IsAllMatchS = true;
+            foreach (var (field, text) in new[] { ("DESCRIPTION", "Smith"), ("TEMPLATETITLE", "Marriage") })
+            {
+                SearchParameterItem criterion = documents.SearchParametersList.Single(p => p.MappingName == field);
+                criterion.SearchText = text;
+                criterion.Include = true;
+            }
+            Assert.Equal(new[] { "Smith banns" }, documents.GridItemsSet.Where(d => (bool)Call(documents, "MatchTestSearch", d)).Select(d => d.DESCRIPTION));
+
+            // The analysis screen: its constructor makes the commands, then reads saved WPF sizes
+            // (ViewBindingTests.NeedWpf), so it is run on an unmade instance. Each layout handler but
+            // Remove first reads the live layout from the WPF pivot (ExtractGridColumnDetails): the
+            // calls after it are made here.
+            const string layouts = "AnalysisView";
+            var analysis = (AnalysisViewModel)System.Runtime.Serialization.FormatterServices.GetUninitializedObject(typeof(AnalysisViewModel));
+            Assert.Throws<TargetInvocationException>(() => typeof(AnalysisViewModel).GetConstructors().Single().Invoke(analysis, new object[] { service, dialogs, config, media, null, null }));
+            analysis.GetNavData(false);
+            NavTreeModel branch = analysis.ViewNavigation.Single(n => n.ItemID == subjects.ItemID), saved = branch.SubGroups.Single();
+            ICommand Menu(string item, NavTreeModel node, bool allowed = true)
+            {
+                StartingRowsTests.Select(analysis, node);
+                var command = (ICommand)Get(analysis, layouts, item, "Command");
+                Assert.Equal(allowed, command.CanExecute(Get(analysis, layouts, item, "CommandParameter")));
+                return command;
+            }
+            List<string> Layouts() => service.FillLayoutTreeModel().SubGroups[0].SubGroups.Single(n => n.ItemID == subjects.ItemID).SubGroups.Select(n => n.Caption).ToList();
+            Menu("copyLayoutMenuItem", saved); // ExecuteAddCopyLayoutCommand
+            NavTreeModel copy = saved.CloneFavorite();
+            copy.UserDefined = true;
+            copy.Level = 3;
+            copy.SortOrder = branch.SubGroups.Count;
+            service.GetDataAccess().SaveUserLayout(copy);
+            branch.SubGroups.Add(copy);
+            Menu("renameLayoutMenuItem", copy); // ExecuteEditLayoutCommand, its dialog's name typed over, OK
+            analysis.LayoutNameText = copy.Caption;
+            Set(analysis, "LayoutNameEditView", "layoutNameBox", "Text", "Census years from 1851");
+            copy.Caption = analysis.LayoutNameText;
+            service.GetDataAccess().SaveUserLayout(copy);
+            Menu("moveLayoutUpMenuItem", copy); // ExecuteMoveLayoutUpCommand: the two layouts swap places
+            saved.SortOrder = 1;
+            service.GetDataAccess().SaveUserLayout(saved);
+            copy.SortOrder = 0;
+            service.GetDataAccess().SaveUserLayout(copy);
+            branch.SubGroups.Move(1, 0);
+            Assert.Equal(new[] { "Census years from 1851", "Census years" }, Layouts());
+            Menu("removeLayoutMenuItem", branch, false); // a built-in analysis
+            // Its last step selects the first analysis again: the setter saves the WPF pivot's layout
+            // (whose failure it reports) and shows the analysis in the WPF views.
+            Assert.Throws<TypeLoadException>(() => Menu("removeLayoutMenuItem", copy).Execute(copy));
+            Assert.Equal(new[] { "Census years" }, Layouts());
+            Assert.Contains("saving the grid column configuration", dialogProxy.Calls.Single());
+        }
     }
 }

@@ -39,7 +39,7 @@ namespace Fenvalix.Tests
         /// What the SelectedTreeItem setter keeps before its ProcessViewNavigation, which builds the
         /// WPF grid views (MainGridView) and cannot run here.
         /// </summary>
-        static void Select<T>(NavigatedViewModel<T> screen, NavTreeModel node)
+        internal static void Select<T>(NavigatedViewModel<T> screen, NavTreeModel node)
         {
             typeof(NavigatedViewModel<T>).GetField("_SelectedTreeItem", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).SetValue(screen, node);
         }
