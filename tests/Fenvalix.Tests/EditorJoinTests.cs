@@ -36,12 +36,12 @@ namespace Fenvalix.Tests
         /// </summary>
         internal static ICommand Button(object model, string view, string button) => (ICommand)Get(model, ViewBindingTests.Bound(ViewBindingTests.Element(view, button), "Command").Replace("View.DataContext.", ""));
 
-        /// <summary>The entry of a view's combo box shown as name, chosen: its value written where the box's EditValue goes.</summary>
+        /// <summary>The entry of a view's combo box shown as name, chosen: its value (or itself) written where the box's EditValue goes.</summary>
         static void Choose(object model, string view, string combo, string name)
         {
             XElement box = ViewBindingTests.Element(view, combo);
             object item = ((IEnumerable)Get(model, ViewBindingTests.Bound(box, "ItemsSource"))).Cast<object>().Single(i => (string)Get(i, (string)box.Attribute("DisplayMember")) == name);
-            model.GetType().GetProperty(ViewBindingTests.Bound(box, "EditValue")).SetValue(model, Get(item, (string)box.Attribute("ValueMember")));
+            model.GetType().GetProperty(ViewBindingTests.Bound(box, "EditValue")).SetValue(model, box.Attribute("ValueMember") == null ? item : Get(item, (string)box.Attribute("ValueMember")));
         }
 
         /// <summary>
@@ -65,7 +65,7 @@ namespace Fenvalix.Tests
         T Editor<T>(string command = null, string execute = null, string canExecute = null)
         {
             var editor = (T)FormatterServices.GetUninitializedObject(typeof(T));
-            typeof(FenvalixPanelViewModel).GetConstructor(Type.EmptyTypes).Invoke(editor, null);
+            typeof(T).BaseType.GetConstructor(Members, null, Type.EmptyTypes, null).Invoke(editor, null);
             object[] services = { service, dialogs, config, media };
             foreach (FieldInfo field in typeof(T).GetFields(Members).Where(f => f.FieldType.IsInterface && services.Any(f.FieldType.IsInstanceOfType)))
                 field.SetValue(editor, services.First(field.FieldType.IsInstanceOfType));
@@ -304,6 +304,95 @@ namespace Fenvalix.Tests
             Assert.Equal(new[] { $"Baptism {persons[1]} 1", $"Baptism {persons[0]} 2", $"Birth {persons[0]} 1", $"Birth {persons[1]} 2", $"Birth {persons[2]} 3" },
                 db.Query<string>("SELECT e.TITLE || ' ' || a.SUBJECTID || ' ' || a.SEQUENCENO FROM EVENTASSERTION a JOIN EVENT e ON e.EVENTID = a.EVENTID WHERE a.DOCUMENTID = @record ORDER BY e.SEQUENCENO, a.SEQUENCENO", new { record }));
             Assert.Equal(new[] { members[1].SubjectID, members[0].SubjectID }, db.Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
+        }
+
+        /// <summary>
+        /// A research form's field whose wrapper runs no data annotation check: that check reads the
+        /// attributes of the WPF types among its properties, which Mono cannot (the field model has no
+        /// annotations to check).
+        /// </summary>
+        class ResearchField : Fenvalix.DataService.Wrappers.FieldModelVM
+        {
+            ResearchField() : base(null) { }
+            public override void Validate() { }
+        }
+
+        /// <summary>
+        /// A research editor's form (FormStyleView) at its level: the view's constructor and the editor
+        /// view's FillContentFrames (LoadData). Under Mono the data service cannot build the form's
+        /// fields (a field model's constructor makes a WPF Thickness; the service reports that and its
+        /// layout stays empty): they are made here from the layout template's rows and their info types
+        /// without their constructors, each wrapper given its model and the change stores its base
+        /// constructor makes, and put in that layout.
+        /// </summary>
+        FormStyleViewModel ResearchForm(ETemplateLevelType level, EEditorContext context)
+        {
+            var layout = service.GetCurrentResearchLayout(level);
+            foreach (var row in service.GetDataAccess().GetPageInfoDesc(layout.TemplateCode, 0, 0))
+            {
+                var type = service.GetDataAccess().GetInformationTypeByCode(row.INFOTYPECODE.Value);
+                var model = (Fenvalix.Models.FieldModel)FormatterServices.GetUninitializedObject(typeof(Fenvalix.Models.FieldModel));
+                model.INFODESCCODE = row.INFODESCCODE; model.INFOTYPECODE = type.INFOTYPECODE; model.HEADERLABEL = row.HEADERLABEL; model.ISVISIBLE = row.ISVISIBLE == 1;
+                model.LABELWIDTH = row.LABELWIDTH; model.CONTROLWIDTH = row.CONTROLWIDTH; model.CONTROLTYPE = (EInfoControlType)type.CONTROLTYPE; model.VALUETYPE = (EInfoValueType)type.VALUETYPE;
+                var field = (ResearchField)FormatterServices.GetUninitializedObject(typeof(ResearchField));
+                typeof(Fenvalix.DataService.Wrappers.NotifyDataErrorInfoBase).GetConstructor(Members, null, Type.EmptyTypes, null).Invoke(field, null);
+                foreach (FieldInfo store in typeof(Fenvalix.DataService.Wrappers.ModelWrapper<Fenvalix.Models.FieldModel>).GetFields(Members))
+                    store.SetValue(field, store.FieldType == model.GetType() ? model : Activator.CreateInstance(store.FieldType));
+                layout.Fields.Add(field);
+            }
+            var form = new FormStyleViewModel(service, config, dialogs, media) { ViewModelLevel = level, ViewModelEditorContext = context };
+            form.LoadData(level, context);
+            return form;
+        }
+
+        /// <summary>Text typed into the form's field under a label: written where the text field's editor binds its EditValue.</summary>
+        static void TypeInto(FormStyleViewModel form, string label, string text)
+        {
+            XElement editor = XDocument.Parse(ViewBindingTests.Xaml("FormStyleView")).Descendants().Single(e => (string)e.Attribute(ViewBindingTests.X + "Key") == "TextFieldTemplate").Descendants().Single(e => e.Attribute("EditValue") != null);
+            typeof(FormFieldModel).GetProperty(ViewBindingTests.Bound(editor, "EditValue")).SetValue(form.FormFields.Single(f => f.FieldModel.HEADERLABEL == label), text);
+        }
+
+        /// <summary>
+        /// A new project's and a new task's title and one more field typed into their editors' forms
+        /// (issue 40) and saved by the Save buttons; the task's Save refuses it until its objective is
+        /// chosen. The editors' steps need WPF (OpenProject's and OpenResearchTask's grid Bindings, and
+        /// the column layout the save handlers read from the WPF grid first): the calls beneath them
+        /// are made in their order (the new record, and OpenResearchTask's choice of the task's project;
+        /// the save and clear). The task's objective (made by the data service) is not chosen at first.
+        /// </summary>
+        [Fact]
+        public void ProjectAndTaskFieldsTypedIntoTheirFormsAreSavedByTheSaveButtonsAndATaskWithoutItsObjectiveIsNot()
+        {
+            var projectEditor = Editor<ProjectEditorViewModel>("SaveResearchCommand", "ExecuteSaveResearch", "CanSaveResearch");
+            long project = service.CreateNewProject(true).PROJECTID;
+            var form = ResearchForm(ETemplateLevelType.Project, EEditorContext.Project);
+            TypeInto(form, "Title:", "Smith family");
+            TypeInto(form, "Purpose:", "Find John's parents");
+            Assert.True(Button(projectEditor, "ProjectEditorView", "saveBtn").CanExecute(null));
+            service.SaveCurrentProject();
+            service.ClearCurrentProject();
+
+            var objective = service.CreateNewResearchObjective(project, true);
+            objective.TITLE = "John's baptism";
+            service.SaveCurrentResearchObjective();
+            var taskEditor = Editor<TaskEditorViewModel>("SaveResearchCommand", "ExecuteSaveResearch", "CanSaveResearch");
+            service.CreateNewTask(project, 0, null);
+            taskEditor.SelectedProject = taskEditor.ProjectList.Single(p => p.ID == project);
+            form = ResearchForm(ETemplateLevelType.Task, EEditorContext.Task);
+            TypeInto(form, "Title:", "Search the parish registers");
+            TypeInto(form, "Results:", "Baptised 1850 at Leeds");
+            ICommand save = Button(taskEditor, "TaskEditorView", "saveBtn");
+            Assert.False(save.CanExecute(null));
+            // The list names the service's current objective with its ID.
+            Choose(taskEditor, "TaskEditorView", "objectiveCombo", $"John's baptism ({objective.RESEARCHOBJECTIVEID})");
+            Assert.True(save.CanExecute(null));
+            service.SaveCurrentResearchTask();
+            service.ClearCurrentTask();
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            var db = service.GetDataAccess().GetSQLiteConnection();
+            Assert.Equal("Smith family|Find John's parents", db.QuerySingle<string>("SELECT TITLE || '|' || PURPOSE FROM PROJECT"));
+            Assert.Equal("Search the parish registers|Baptised 1850 at Leeds|John's baptism", db.QuerySingle<string>("SELECT t.TITLE || '|' || t.RESULTS || '|' || o.TITLE FROM RESEARCHTASK t JOIN RESEARCHOBJECTIVE o ON o.RESEARCHOBJECTIVEID = t.RESEARCHOBJECTIVEID"));
         }
     }
 }

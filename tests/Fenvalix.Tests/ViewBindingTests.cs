@@ -147,7 +147,7 @@ namespace Fenvalix.Tests
             ("ObjectiveEditorView", typeof(ObjectiveEditorViewModel), "ProjectList SelectedProject ObjectiveData.TITLE ShowHidden RunReportCommand ExportRecordCommand NewResearchCommand SaveResearchCommand CancelResearchEditCommand"),
             ("TaskEditorView", typeof(TaskEditorViewModel), "ProjectList SelectedProject ObjectiveList SelectedObjective TaskData.TITLE RunReportCommand ExportRecordCommand NewResearchCommand SaveResearchCommand CancelResearchEditCommand"),
             ("SourceEditorView", typeof(SourceEditorViewModel), "RepositoryList SelectedRepositoryID EditRepositoryCommand NewRepositoryCommand SourceTemplatesList SelectedSrcTemplateCode DetailOverride RunReportCommand ExportRecordCommand SaveSourceCommand CancelSourceEditCommand"),
-            ("SourcePanelView", typeof(SourcePanelViewModel), "SourcesList SelectedSourceID RepositoryList SelectedRepositoryID EditRepositoryCommand NewRepositoryCommand SourceTemplatesList SelectedSrcTemplateCode SourceMediaLinks SelectedSourceMedia DetailOverride"),
+            ("SourcePanelView", typeof(SourcePanelViewModel), "SourcesList SelectedSourceID RepositoryList SelectedRepositoryID EditRepositoryCommand NewRepositoryCommand SourceTemplatesList SelectedSrcTemplateCode SourceMediaLinks SelectedSourceMedia EditMediaCommand DetailOverride ApplySourceDetailsCommand"),
             ("NewSubjectView", typeof(NewSubjectViewModel), "SubjectTypes SelectedSubjectType SubjectModel"),
             ("SubjectPanel", typeof(SidePanelViewModel), "SelectedSubject"),
             ("EventsPanel", typeof(SidePanelViewModel), "EventItemsSet SelectedEvent SelectedEvents AddEventCommand AddEventPersonCommand RemoveEventPersonCommand MoveEventUpCommand MoveEventDownCommand MoveEvtPersonUpCommand MoveEvtPersonDownCommand ApplySourceDetailCommand"),
@@ -180,7 +180,7 @@ namespace Fenvalix.Tests
             ("FenvalixSplashScreen", null, ""),
             ("fieldcopierview", null, ""),
             ("FormInfoView", typeof(FormInfoViewModel), "ChangeViewCommand"),
-            ("FormStyleView", null, ""),
+            ("FormStyleView", typeof(FormStyleViewModel), "FormFields OpenMediaPanelCommand"),
             ("FormSubjectListView", typeof(FormInfoViewModel), "SubjectCollection SelectedSubject"),
             ("gedcomdesignationview", null, ""),
             ("GridInfoView", null, ""),
@@ -202,7 +202,7 @@ namespace Fenvalix.Tests
             ("ListEditorUsingRecords", null, ""),
             ("ListEditorUsingTemplates", typeof(ListEditorToolViewModel), "CurrentTemplateUseList"),
             ("MainGridView", typeof(NavigatedViewModel<>), "SelectedGridItems SelectedGridItem GridItemsSet"),
-            ("MediaEditorView", null, ""),
+            ("MediaEditorView", typeof(SourcePanelViewModel), "SrcMediaLink.Media.TITLE SrcMediaLink.Media.FILEPATH SrcMediaLink.Media.TAGS SrcMediaLink.MediaLink.DESCRIPTION SrcMediaLink.MediaLink.USESYSTEMVIEWER SrcMediaLink.IsPrimary SrcMediaLink.DisplayOnEdit"),
             ("MediaInfoView", typeof(MediaToolViewModel), "MediaInfoSource"),
             ("MediaPathSelectorView", null, ""),
             ("MediaViewerView", null, ""),
@@ -241,7 +241,7 @@ namespace Fenvalix.Tests
             ("TemplateEditor/BlankEditView2", null, ""),
             ("TemplateEditor/CitationCategoriesView", typeof(TemplateEditor.SourceTemplateViewModel), "SelectedSourceType SourceTypesModel.SourceTypes SaveSourceTypes CancelSourceTypes SelectedCategory CategoriesModel.Categories SaveCategories CancelCategories SelectedCategoryForm CategoryFormsModel.CategoryForms SaveCategoryForms CancelCategoryForms"),
             ("TemplateEditor/EventsEditorView", typeof(TemplateEditor.EventsRolesViewModel), "DeleteEventType SaveEventTypes CancelEventTypes EventTypesCollection SelectedEventType DeleteRole SaveRoles CancelRoles RolesCollection SelectedRole"),
-            ("TemplateEditor/formdemoview", null, ""),
+            ("TemplateEditor/formdemoview", typeof(TemplateEditor.TEInfoDescFormViewModel), "FormFields"),
             ("TemplateEditor/InfoClassEditorView", typeof(TemplateEditor.InfoClassViewModel), "InformationClass.CLASSNAME"),
             ("TemplateEditor/InfoClassSideView", typeof(TemplateEditor.InfoClassSideViewModel), "NavItemsCollection SelectedInfoTypeItem C3Fields SelectedC3Field NewFieldWithInfoType NewFieldWithC3Field AssignInfoType AssignC3Field"),
             ("TemplateEditor/InfoClassView", typeof(TemplateEditor.InfoClassViewModel), "SelectedItem InfoClassItemsCollection DeleteInfoItem MoveItemUp MoveItemDown"),
@@ -281,6 +281,7 @@ namespace Fenvalix.Tests
             "MergeWizardView", "objectiveselectorview", "ParticipantManagerView", "PivotGridView", "PlanningPanelView", "RepositoryView", "TargetSubjectsView", "TemplateSelectorView",
             "TimelineView", "ToolPanelView", "V3to4UpgradeView", "TemplateEditor/InfoClassEditorView", "TemplateEditor/InfoTypeEditorView", "TemplateEditor/TEInfoDescFormView",
             "TemplateEditor/TEInfoDescGridPageView", "TemplateEditor/templateeditview", "TemplateEditor/TemplateGroupColumnBldr", "TemplateEditor/TemplateGroupEditView",
+            "FormStyleView", "TemplateEditor/formdemoview", "MediaEditorView",
             "ProjectEditorView", "ObjectiveEditorView", "TaskEditorView", "SourceEditorView", "SourcePanelView", "EventsPanel" };
 
         /// <summary>
