@@ -183,7 +183,7 @@ namespace Fenvalix.MainApp
             // allows free entry with autofill or history is named as a text box ("T").
             switch (formField.FieldModel.CONTROLTYPE)
             {
-                case EInfoControlType.TEXTBOX:
+                case EInfoControlType.Editbox:
                     formField.ControlName = "T" + field.INFODESCCODE.ToString();
                     if (formField.FieldModel.AUTOFILL || formField.FieldModel.HISTORY)
                         formField.FillAutoCompletionSource(_DataService);
