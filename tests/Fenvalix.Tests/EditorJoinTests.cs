@@ -264,6 +264,8 @@ namespace Fenvalix.Tests
 
         static void ChooseEvent(SidePanelViewModel panel, Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedEvent = row; panel.SelectedEvents.Clear(); panel.SelectedEvents.Add(row); }
 
+        static void ChooseFamilyRow(SidePanelViewModel panel, Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedFamily = row; panel.SelectedFamilys.Clear(); panel.SelectedFamilys.Add(row); }
+
         /// <summary>
         /// The right-click menus of a record's events and family panels (issue 34): on a saved
         /// record with two events, each with all of its three persons, and a family of the three,
@@ -282,7 +284,6 @@ namespace Fenvalix.Tests
         public void EventAndPersonsMovedUpAndPersonsRemovedByTheRecordSidePanelsRowMenusAreSavedWithTheRecord()
         {
             var panel = SavedRecord(out _, out FamilyService families, out long[] persons);
-            void ChooseFamilyRow(Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedFamily = row; panel.SelectedFamilys.Clear(); panel.SelectedFamilys.Add(row); }
             long record = service.CurrentDocumentID().Value;
             var library = (DataContentLib)typeof(SQLiteDataService).GetField("DataContentLib", Members).GetValue(service);
             library.ClearCurrentDocument();
@@ -309,9 +310,9 @@ namespace Fenvalix.Tests
             moveUp.Execute(null);
             // The members in the reopened family, in the order they were added.
             var members = panel.FamilyItemsSet.Single().Children.Single(c => c.ExportTypeCode == 10).Children.ToArray();
-            ChooseFamilyRow(members[1]);
+            ChooseFamilyRow(panel, members[1]);
             moveMemberUp.Execute(null);
-            ChooseFamilyRow(members[2]);
+            ChooseFamilyRow(panel, members[2]);
             removeMember.Execute(null);
             service.SaveCurrentDocument();
 
@@ -321,6 +322,78 @@ namespace Fenvalix.Tests
             Assert.Equal(new[] { $"Baptism {persons[1]} 1", $"Baptism {persons[0]} 2", $"Birth {persons[0]} 1", $"Birth {persons[1]} 2", $"Birth {persons[2]} 3" },
                 db.Query<string>("SELECT e.TITLE || ' ' || a.SUBJECTID || ' ' || a.SEQUENCENO FROM EVENTASSERTION a JOIN EVENT e ON e.EVENTID = a.EVENTID WHERE a.DOCUMENTID = @record ORDER BY e.SEQUENCENO, a.SEQUENCENO", new { record }));
             Assert.Equal(new[] { persons[1], persons[0] }, db.Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
+        }
+
+        /// <summary>
+        /// The events panel's buttons on the saved record above: the birth's date and place typed
+        /// into its rows and its first person marked principal (as event generation marks a record's
+        /// principals; it reads the template's field rows, which need WPF), Update Vitals gives that
+        /// person the birth's date and place; Remove Event on a person's row of the baptism removes
+        /// the baptism. The editor's save writes both, read back from the file.
+        /// </summary>
+        [Fact]
+        public void VitalsTakenFromTheBirthAndAnEventRemovedByTheRecordEventsPanelsButtonsAreSavedWithTheRecord()
+        {
+            var panel = SavedRecord(out _, out _, out long[] persons);
+            long record = service.CurrentDocumentID().Value;
+            var birth = panel.EventItemsSet[0];
+            birth.Children.Single(c => c.ExportTypeCode == 101).Column2Text = "1850";
+            birth.Children.Single(c => c.ExportTypeCode == 102).Column2Text = "Ohio";
+            ((Fenvalix.DataService.Wrappers.AssertedTargetModelVM)((EventGridModel)birth.Model).SourceObject).SubGroups[0].ISPRINCIPAL = true;
+            Button(panel, "EventsPanel", "updateVitalsBtn").Execute(null);
+            ChooseEvent(panel, panel.EventItemsSet[1].Children.Single(c => c.ExportTypeCode == 10).Children[2]);
+            Button(panel, "EventsPanel", "removeEventBtn").Execute(null);
+            service.SaveCurrentDocument();
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            var db = service.GetDataAccess().GetSQLiteConnection();
+            Assert.Equal(new[] { "Birth" }, db.Query<string>("SELECT TITLE FROM EVENT WHERE DOCUMENTID = @record", new { record }));
+            Assert.Equal(new[] { "1850 Ohio", " ", " " }, db.Query<string>("SELECT IFNULL(EVENT1DATE, '') || ' ' || IFNULL(EVENT1LOCATION, '') FROM SUBJECT ORDER BY SUBJECTID"));
+        }
+
+        /// <summary>
+        /// The family panel's buttons on the saved record above. Manage Members opens the WPF
+        /// participant manager, so the calls beneath it are made in the handler's order: the record's
+        /// subjects grid has sent its rows' order once loaded; the chosen family is the target, each
+        /// person's relation in it is read and the persons are put in the grid's order; the manager's
+        /// OK applies each person, Brown unticked and Smith ticked as a child; the family tree is
+        /// rebuilt. Then Add Member with Brown chosen in the subjects grid adds him as a child, and
+        /// the record is saved; Remove Family on a member's row removes the family, saved again.
+        /// </summary>
+        [Fact]
+        public void MembersManagedAndAddedAndTheFamilyRemovedByTheRecordFamilyPanelsButtonsAreSavedWithTheRecord()
+        {
+            var panel = SavedRecord(out _, out FamilyService families, out long[] persons);
+            long record = service.CurrentDocumentID().Value;
+            var records = service.GetCurrentDocument().DetailContent.Records;
+            Messenger.Default.Send(new SubjectGridRowMapping { RowMapping = Enumerable.Range(0, 3).ToDictionary(row => row, row => persons[row]) });
+            ChooseFamilyRow(panel, panel.FamilyItemsSet.Single());
+            Assert.True(Button(panel, "FamilyPanel", "manageFamilyMembersBtn").CanExecute(null));
+            typeof(SidePanelViewModel).GetField("_TargetATM", Members).SetValue(panel, ((FamilyGridModel)panel.SelectedFamily.Model).SourceObject);
+            foreach (object person in records)
+                panel.UpdateParentChildStatus(person);
+            typeof(SidePanelViewModel).GetMethod("ReorderParticipants", Members).Invoke(panel, null);
+            foreach (ExpandoVM person in panel.Participants)
+            {
+                if (person.SubjectID == persons[1]) person.ParentChild = (int)EParentChild.Child;
+                panel.ApplyManagementChanges(person, person.SubjectID != persons[2], EAssertedTargetClass.Families);
+            }
+            panel.FamilyItemsSet = families.GetFamilyTree(false, null, null);
+            Messenger.Default.Send(new ChangeSubjDocMessage { CurrentSubjDocLink = records[2] });
+            ChooseFamilyRow(panel, panel.FamilyItemsSet.Single());
+            Button(panel, "FamilyPanel", "addFamilyMemberBtn").Execute(null);
+            service.SaveCurrentDocument();
+            var db = service.GetDataAccess().GetSQLiteConnection();
+            Assert.Equal(new[] { $"{persons[0]} {(int)EParentChild.Parent}", $"{persons[1]} {(int)EParentChild.Child}", $"{persons[2]} {(int)EParentChild.Child}" },
+                db.Query<string>("SELECT SUBJECTID || ' ' || PARENTCHILD FROM FAMILYASSERTION WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
+
+            ChooseFamilyRow(panel, panel.FamilyItemsSet.Single().Children.Single(c => c.ExportTypeCode == 10).Children[0]);
+            Button(panel, "FamilyPanel", "removeFamilyBtn").Execute(null);
+            service.SaveCurrentDocument();
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            Assert.Equal(0, db.ExecuteScalar<long>("SELECT COUNT(*) FROM FAMILYASSERTION WHERE DOCUMENTID = @record", new { record }));
+            Assert.Equal(0, db.ExecuteScalar<long>("SELECT COUNT(*) FROM FAMILYGROUP WHERE DOCUMENTID = @record", new { record }));
         }
 
         /// <summary>
