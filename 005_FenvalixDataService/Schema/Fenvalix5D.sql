@@ -1530,6 +1530,11 @@ UPDATE INFORMATIONTYPE SET AUTOFILL = 1, TABLENAMEID = 2 WHERE ISPLACETYPE = 1;
 UPDATE INFORMATIONTYPE SET AUTOFILL = 1, TABLENAMEID = 1 WHERE INFOTYPECODE IN
     (200729218838089937, 200729335670194580, 200729387923433806, 200729414757766841);
 
+-- The types of a class are numbered 0, 1, 2, ... in the order above (SORTORDER), as the template
+-- editor's information class tree lists them and its Move Up and Move Down number them.
+UPDATE INFORMATIONTYPE SET SORTORDER = (SELECT COUNT(*) FROM INFORMATIONTYPE t
+    WHERE t.CLASSCODE = INFORMATIONTYPE.CLASSCODE AND t.ID < INFORMATIONTYPE.ID);
+
 -- TEMPLATEGROUP: the navigation tree (TemplateLib.GetNavTreeModel). Level-1 groups are read by
 -- position (SubGroups[(int)ENavigation_Class]), so their SORTORDER is that index, 0 to 13; the
 -- sources group has NAVIGATIONCLASS eNavSourceTemplate (19), whose columns every source type takes

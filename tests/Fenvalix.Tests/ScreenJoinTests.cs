@@ -45,13 +45,13 @@ namespace Fenvalix.Tests
             return member.GetValue(owner);
         }
 
-        static void Set(object model, string view, string control, string attribute, object value)
+        internal static void Set(object model, string view, string control, string attribute, object value)
         {
             var (owner, member) = Bound(model, view, control, attribute);
             member.SetValue(owner, value);
         }
 
-        static object Call(object o, string name, params object[] args)
+        internal static object Call(object o, string name, params object[] args)
         {
             try { return o.GetType().GetMethod(name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance).Invoke(o, args); }
             catch (TargetInvocationException e) { throw e.InnerException; }

@@ -12,8 +12,8 @@ namespace Fenvalix.MainApp.TemplateEditor {
     }
 
     /// <summary>
-    /// This handler also serves the fields grid and the citation link grid, so every one of them
-    /// receives a new source template.
+    /// This handler also serves the fields grid, which then receives a new source template; the
+    /// citation link grid gets its descriptors from the Add Field button.
     /// </summary>
     private void srcTypeView_AddingNewRow(object sender, AddingNewEventArgs e) {
       if (DataContext != null) {
