@@ -337,7 +337,7 @@ namespace Fenvalix.MainApp
         {
             // The link message is also sent by other editors, and only the main editor's request
             // is handled here.
-            if (obj.EditorContext != EEditorContext.Document) return;
+            if (obj.EditorContext != EEditorContext.Subject) return;
 
             SUBJECT subj = SubjectDataModel.SUBJECT.Model;
             foreach (object item in obj.SelectedGridItems)

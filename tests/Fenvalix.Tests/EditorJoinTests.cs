@@ -170,6 +170,15 @@ namespace Fenvalix.Tests
             Assert.Equal(new[] { "Jones", "Mary Ann" }, new[] { person.Name1, person.Name2 });
         }
 
+        /// <summary>A person with this surname, typed into the new-subject dialog and saved.</summary>
+        long NewPerson(string surname)
+        {
+            var dialog = NewPersonDialog();
+            Enter(dialog.SubjectModel, "Surname", surname);
+            dialog.SaveNewSubjectCommand.Execute(null);
+            return dialog.SubjectModel.SUBJECTID;
+        }
+
         /// <summary>
         /// A new information record with persons (the new-subject dialog's, with these surnames)
         /// linked to it, and the side panel view model that its editor's events and family panels
@@ -179,13 +188,7 @@ namespace Fenvalix.Tests
         /// </summary>
         SidePanelViewModel RecordSidePanel(out EventService events, out FamilyService families, out long[] persons, params string[] surnames)
         {
-            persons = surnames.Select(surname =>
-            {
-                var dialog = NewPersonDialog();
-                Enter(dialog.SubjectModel, "Surname", surname);
-                dialog.SaveNewSubjectCommand.Execute(null);
-                return dialog.SubjectModel.SUBJECTID;
-            }).ToArray();
+            persons = surnames.Select(NewPerson).ToArray();
             events = new EventService(dialogs, config, media, service);
             families = new FamilyService(dialogs, config, media, service, events, new PeopleService(dialogs, config, media, service));
             var panel = new SidePanelViewModel(service, dialogs, media, events, families, config);
@@ -400,6 +403,125 @@ namespace Fenvalix.Tests
             Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
             Assert.Equal(new[] { persons[1], persons[2], persons[0] },
                 service.GetDataAccess().GetSQLiteConnection().Query<long>("SELECT SUBJECTID FROM FAMILYASSERTION WHERE DOCUMENTID = @record ORDER BY SEQUENCENO", new { record }));
+        }
+
+        /// <summary>
+        /// A person opened in the subject editor as OpenSubject opens it, up to SetupSupportedViews,
+        /// which builds the WPF tab panels.
+        /// </summary>
+        SubjectEditorViewModel SubjectEditor(long person, params (string Command, string Execute, string CanExecute)[] commands)
+        {
+            var events = new EventService(dialogs, config, media, service);
+            var families = new FamilyService(dialogs, config, media, service, events, new PeopleService(dialogs, config, media, service));
+            var editor = Editor<SubjectEditorViewModel>(new object[] { events, families }, commands);
+            service.LoadCurrentSubject(person, ESubjectType.Person);
+            events.FillSubjEventTree();
+            families.FillSubjFamilyTree();
+            service.GetCurrentSubject().AcceptChanges();
+            return editor;
+        }
+
+        /// <summary>
+        /// The subject editor's Save button on a person whose sex is typed into the Sex box (SexBox
+        /// binds SubjectDataModel.SUBJECT.SEX), and its Delete button on another, a research target.
+        /// Both handlers (ExecuteSaveSubject, ExecuteDeleteSubject) first keep the tab panels' column
+        /// layouts (SaveColumnDetails), whose views (SubjEditorViewVM) hold WPF controls that Mono
+        /// cannot load: their other calls are made here in their order. The change is saved, the
+        /// other person and the target are deleted; read back from the file.
+        /// </summary>
+        [Fact]
+        public void SubjectEditorsSaveAndDeleteButtonsSaveAPersonsChangeAndDeleteAnotherWithItsResearchTarget()
+        {
+            long person = NewPerson("Jones"), deleted = NewPerson("Smith");
+            service.AddNewResearchTargetLink(service.CreateNewResearchObjective(service.CreateNewProject(true).PROJECTID, true).RESEARCHOBJECTIVEID, deleted, EResearchTargetType.Person);
+            var editor = SubjectEditor(person, ("SaveSubjectCommand", "ExecuteSaveSubject", "CanSaveSubject"));
+            editor.SubjectDataModel.SUBJECT.SEX = "F";
+            Assert.True(Button(editor, "SubjectEditorView", "saveBtn").CanExecute(null));
+            service.GetCurrentSubject().SUBJECT.ReapplyValidation();
+            Assert.False(service.GetCurrentSubject().SUBJECT.HasErrors);
+            Assert.True(service.CurrentSubjectIsChanged());
+            service.SaveCurrentSubject(null);
+            editor = SubjectEditor(deleted, ("DeleteSubjectCommand", "ExecuteDeleteSubject", "CanExecuteDeleteSubject"));
+            Assert.True(Button(editor, "SubjectEditorView", "deleteBtn").CanExecute(null) && editor.CurrentSubjectId > 0);
+            service.DeleteCurrentSubject();
+
+            Assert.Empty(dialogProxy.Calls);
+            Assert.Equal("F", service.GetDataAccess().GetRecord<Fenvalix.DataAccess.SUBJECT>(person).SEX);
+            Assert.Null(service.GetDataAccess().GetRecord<Fenvalix.DataAccess.SUBJECT>(deleted));
+            Assert.Empty(service.GetDataAccess().GetSQLiteConnection().Query<long>("SELECT TARGETID FROM RESEARCHTARGETLINK"));
+        }
+
+        /// <summary>
+        /// On the subject editor's Generic Records tab (ChangeActiveView sets CurrentTabType after
+        /// showing the tab's WPF panel), the Link button opens the WPF document selector for the
+        /// tab's records, whose Link sends AddLinkDocumentMessage with the editor's context: its
+        /// handler gets it here, for a saved record. The Unlink button, refused with no record
+        /// chosen in the tab's grid, unlinks the one chosen. Both handlers end in RefreshTabWeights,
+        /// which sets the WPF tab headers' font weights: that throws here (Unlink's handler reports
+        /// it), after the link is made or removed. Read back from the file.
+        /// </summary>
+        [Fact]
+        public void SubjectEditorsLinkAndUnlinkButtonsLinkARecordToThePersonAndUnlinkIt()
+        {
+            long person = NewPerson("Jones");
+            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
+            service.GetCustomDocSettings();
+            service.SaveCurrentDocument();
+            long record = service.CurrentDocumentID().Value;
+            var editor = SubjectEditor(person, ("UnlinkDocSubjCommand", "ExecuteUnlinkDocSubj", "CanExecuteUnlinkDocSubj"));
+            editor.CurrentTabType = EChildListTabType.Generic;
+            ICommand unlink = Button(editor, "SubjectEditorView", "unlinkBtn");
+            Assert.False(unlink.CanExecute(null));
+            long Links() => service.GetDataAccess().GetSQLiteConnection().ExecuteScalar<long>("SELECT COUNT(*) FROM SUBJECTDOCUMENTLINK WHERE SUBJECTID = @person AND DOCUMENTID = @record", new { person, record });
+
+            Assert.Same(editor.LinkDocSubjCommand, Button(editor, "SubjectEditorView", "linkBtn"));
+            var link = new AddLinkDocumentMessage { EditorContext = EEditorContext.Subject, SelectedGridItems = new System.Collections.ObjectModel.ObservableCollection<object> { new DocListItemModel { DOCUMENTID = record } } };
+            Assert.IsType<TypeLoadException>(Assert.Throws<TargetInvocationException>(() => typeof(SubjectEditorViewModel).GetMethod("AddLinkDocument", Members).Invoke(editor, new object[] { link })).InnerException);
+            Assert.Equal(1, Links());
+            Assert.Same(editor.GenericListItems.Single(), editor.SelectedGenericItem);
+            Assert.True(unlink.CanExecute(null));
+            unlink.Execute(null);
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.", c));
+            Assert.Contains("TypeLoadException", dialogProxy.Calls.Last());
+            Assert.Equal(0, Links());
+            Assert.Empty(editor.GenericListItems);
+        }
+
+        /// <summary>
+        /// The record editor's New Subject and Link Subject buttons (DocumentEditorView's constructor
+        /// first calls Initialize), refused before a record is open, then on a new record (OpenDocument
+        /// as above). New Subject adds a person's row to the record's subjects grid, whose name cells
+        /// take the name. Link Subject opens the WPF subject selector, whose Link sends
+        /// AddLinkSubjectMessage: its handler gets it here. The editor's save (PerformDocumentSave:
+        /// the grid page (WPF) hands its rows to the subjects first, UpdateDocSubjectsContent) stores
+        /// both with the record, read back from the file.
+        /// </summary>
+        [Fact]
+        public void RecordEditorsNewSubjectAndLinkSubjectButtonsAddANewAndAnExistingPersonToTheRecord()
+        {
+            long existing = NewPerson("Smith");
+            var editor = Editor<DocumentEditorViewModel>(null, ("NewSubjectDocumentCommand", "ExecuteNewSubjectDocument", "CanNewSubjectDocument"),
+                ("LinkSubjectDocumentCommand", "ExecuteLinkSubjectDocument", "CanLinkSubjectDocument"));
+            editor.Initialize();
+            ICommand newSubject = Button(editor, "DocumentEditorView", "newSubjectBtn"), linkSubject = Button(editor, "DocumentEditorView", "linkSubjectBtn");
+            Assert.False(newSubject.CanExecute(null) || linkSubject.CanExecute(null));
+            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
+            service.GetCustomDocSettings();
+
+            newSubject.Execute(null);
+            dynamic row = service.GetCurrentDocument().DetailContent.Records.Single();
+            row["Name1"] = "Jones";
+            row["Name2"] = "Mary";
+            Assert.True(linkSubject.CanExecute(null));
+            typeof(DocumentEditorViewModel).GetMethod("AddLinkSubject", Members).Invoke(editor, new object[] { new AddLinkSubjectMessage { LinkMode = ELinkMode.DocumentSubject,
+                SelectedGridItems = new List<SubjListItemModel> { new SubjListItemModel { SUBJECTID = existing, SUBJECTTYPE = (long)ESubjectType.Person } } } });
+            service.UpdateDocSubjectsContent(service.GetCurrentDocument());
+            service.SaveCurrentDocument();
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            var linked = service.GetDataAccess().GetSQLiteConnection().Query<long>("SELECT SUBJECTID FROM SUBJECTDOCUMENTLINK WHERE DOCUMENTID = @record", new { record = service.CurrentDocumentID() });
+            Assert.Equal(new[] { "Jones Mary", "Smith " }, linked.Select(id => service.GetSubject(id)).Select(p => p.Name1 + " " + p.Name2).OrderBy(n => n));
         }
     }
 }
