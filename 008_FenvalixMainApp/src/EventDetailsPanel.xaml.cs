@@ -24,6 +24,7 @@ namespace Fenvalix.MainApp
         {
             InitializeComponent();
             Messenger.Default.Register<RefreshAssertedTreesMessage>(this, RefreshNodeAction);
+            Messenger.Default.Register<EditMemoActionMessage>(this, msg => MemoEditorView.OpenOver(this, EventsTreeList, msg));
         }
 
         void IDetailsPanel.ReleaseSelections()
@@ -34,6 +35,7 @@ namespace Fenvalix.MainApp
         public void Cleanup()
         {
             Messenger.Default.Unregister<RefreshAssertedTreesMessage>(this, RefreshNodeAction);
+            Messenger.Default.Unregister<EditMemoActionMessage>(this);
             vtEvents = null;
         }
 

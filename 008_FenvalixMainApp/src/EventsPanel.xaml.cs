@@ -49,6 +49,7 @@ namespace Fenvalix.MainApp
                 DataContext = null;
             Messenger.Default.Register<RefreshAssertedTreesMessage>(this, RefreshNodeAction);
             Messenger.Default.Register<NewEventAddedMessage>(this, NewEventAdded);
+            Messenger.Default.Register<EditMemoActionMessage>(this, msg => MemoEditorView.OpenOver(this, EventsTreeList, msg));
 
             // The initial state is editable only on the subject editor.
             SidePanelEditStatusMessage sidePanelStatusMessage = new()

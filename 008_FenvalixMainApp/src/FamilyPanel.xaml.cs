@@ -18,6 +18,7 @@ namespace Fenvalix.MainApp
 
             // The panel stays registered for refresh messages; nothing shown here unregisters it.
             Messenger.Default.Register<RefreshAssertedTreesMessage>(this, RefreshNodeAction);
+            Messenger.Default.Register<EditMemoActionMessage>(this, msg => MemoEditorView.OpenOver(this, FamilyTreeList, msg));
             // Starts by reporting the family panel of the edit screen as not being edited.
             Messenger.Default.Send<SidePanelEditStatusMessage>(new SidePanelEditStatusMessage()
             { AssertedTargetClass=EAssertedTargetClass.Families, ScreenType=EClzScreenTypes.Information_Records, InEditableState=false });

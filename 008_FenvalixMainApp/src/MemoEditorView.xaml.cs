@@ -44,6 +44,19 @@ namespace Fenvalix.MainApp
             this.Width = target.Width;
         }
 
+        /// <summary>
+        /// The receiver of EditMemoActionMessage for a panel showing a tree of rows: when tree holds
+        /// the message's row (the other panels' and the other editor's rows are not in it), opens
+        /// the editor over view on that row's property the message names.
+        /// </summary>
+        public static void OpenOver(FrameworkElement view, DevExpress.Xpf.Grid.TreeListView tree, EditMemoActionMessage msg)
+        {
+            if (tree.GetNodeByContent(msg.ReturnElement) == null)
+                return;
+            Point at = view.PointToScreen(new Point());
+            new MemoEditorView(msg.ReturnElement, msg.PathName, msg.ReturnElement.GetType(), new Rect(at.X, at.Y, view.ActualWidth, view.ActualHeight)) { Owner = Window.GetWindow(view) }.ShowDialog();
+        }
+
         private void BtnClose_Click(object sender, RoutedEventArgs e)
         {
             // DialogResult is set only once; setting it closes a modal window, and Hide covers
