@@ -170,6 +170,25 @@ namespace Fenvalix.Tests
             Assert.Equal(new[] { "Jones", "Mary Ann" }, new[] { person.Name1, person.Name2 });
         }
 
+        /// <summary>Persons stored by the new-subject dialog, each with its surname typed.</summary>
+        long[] NewPersons(params string[] surnames) => surnames.Select(surname =>
+        {
+            var dialog = NewPersonDialog();
+            Enter(dialog.SubjectModel, "Surname", surname);
+            dialog.SaveNewSubjectCommand.Execute(null);
+            return dialog.SubjectModel.SUBJECTID;
+        }).ToArray();
+
+        /// <summary>
+        /// A new information record opened in its editor: OpenDocument's new record and its settings
+        /// (the editor's constructor and field rows need WPF).
+        /// </summary>
+        void NewRecord()
+        {
+            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
+            service.GetCustomDocSettings();
+        }
+
         /// <summary>
         /// A new information record with persons (the new-subject dialog's, with these surnames)
         /// linked to it, and the side panel view model that its editor's events and family panels
@@ -179,18 +198,11 @@ namespace Fenvalix.Tests
         /// </summary>
         SidePanelViewModel RecordSidePanel(out EventService events, out FamilyService families, out long[] persons, params string[] surnames)
         {
-            persons = surnames.Select(surname =>
-            {
-                var dialog = NewPersonDialog();
-                Enter(dialog.SubjectModel, "Surname", surname);
-                dialog.SaveNewSubjectCommand.Execute(null);
-                return dialog.SubjectModel.SUBJECTID;
-            }).ToArray();
+            persons = NewPersons(surnames);
             events = new EventService(dialogs, config, media, service);
             families = new FamilyService(dialogs, config, media, service, events, new PeopleService(dialogs, config, media, service));
             var panel = new SidePanelViewModel(service, dialogs, media, events, families, config);
-            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
-            service.GetCustomDocSettings();
+            NewRecord();
             for (int line = 1; line <= persons.Length; line++)
                 service.GetCurrentDocument().DocSubjects.Add(service.LinkExistingSubjDocument(service.CurrentDocumentID(), line, persons[line - 1]));
             Messenger.Default.Send(Loaded);
@@ -625,6 +637,127 @@ namespace Fenvalix.Tests
             var db = service.GetDataAccess().GetSQLiteConnection();
             Assert.Equal("Smith family|Find John's parents", db.QuerySingle<string>("SELECT TITLE || '|' || PURPOSE FROM PROJECT"));
             Assert.Equal("Search the parish registers|Baptised 1850 at Leeds|John's baptism", db.QuerySingle<string>("SELECT t.TITLE || '|' || t.RESULTS || '|' || o.TITLE FROM RESEARCHTASK t JOIN RESEARCHOBJECTIVE o ON o.RESEARCHOBJECTIVEID = t.RESEARCHOBJECTIVEID"));
+        }
+
+        /// <summary>
+        /// On a new project's objective, two persons added as research targets by the Add Person
+        /// button of the targets view that the objective editor hosts with its own view model
+        /// (ObjectiveEditorView's constructor), and one removed by its Delete button; the objective's
+        /// task deleted by the task editor's Delete button. Add Person opens the WPF subject
+        /// selector, whose Link sends AddLinkSubjectMessage: its handler gets it here. The objective
+        /// editor's Save, OpenResearchTask and the Delete button's handler need WPF (each first reads
+        /// or sets up the WPF grid's columns): the calls beneath them are made in their order (the
+        /// objective's save; the task loaded; the task deleted). Delete's only check is that none of
+        /// the editor's commands is running.
+        /// </summary>
+        [Fact]
+        public void ObjectiveTargetsAddedAndRemovedAndItsTaskDeletedByTheirEditorsButtons()
+        {
+            long[] persons = NewPersons("Jones", "Smith");
+            long project = service.CreateNewProject(true).PROJECTID;
+            var objective = service.CreateNewResearchObjective(project, true);
+            objective.TITLE = "John's baptism";
+            var objectiveEditor = Editor<ObjectiveEditorViewModel>(null, ("AddTargetCommand", "ExecuteAddTargetCmd", "CanAddTarget"), ("RemoveTargetCommand", "ExecuteRemoveTargetCmd", "CanRemoveTargetCommand"));
+            Assert.True(Button(objectiveEditor, "TargetSubjectsView", "addPerson").CanExecute(EResearchTargetType.Person));
+            typeof(ObjectiveEditorViewModel).GetMethod("AddLinkSubject", Members).Invoke(objectiveEditor, new object[] { new AddLinkSubjectMessage { LinkMode = ELinkMode.DocumentSubject,
+                SelectedGridItems = persons.Select(p => new SubjListItemModel { SUBJECTID = p, SUBJECTTYPE = (long)ESubjectType.Person }).ToList() } });
+            service.SaveCurrentResearchObjective();
+            var db = service.GetDataAccess().GetSQLiteConnection();
+            Assert.Equal(persons, db.Query<long>("SELECT TARGETID FROM RESEARCHTARGETLINK ORDER BY TARGETID"));
+            objectiveEditor.SelectedTarget = objectiveEditor.ResearchTargets.Single(t => t.TARGETID == persons[1]);
+            Button(objectiveEditor, "TargetSubjectsView", "delSubject").Execute(null);
+            service.SaveCurrentResearchObjective();
+            Assert.Equal(new[] { persons[0] }, db.Query<long>("SELECT TARGETID FROM RESEARCHTARGETLINK"));
+
+            service.CreateNewTask(project, objective.RESEARCHOBJECTIVEID, null).TITLE = "Search the parish registers";
+            service.SaveCurrentResearchTask();
+            long task = service.GetCurrentResearchTask().TASKID;
+            service.ClearCurrentTask();
+            var taskEditor = Editor<TaskEditorViewModel>(null, ("DeleteTaskCommand", "ExecuteDeleteTask", "CanExecuteDeleteTask"));
+            service.LoadCurrentResearchTask(project, objective.RESEARCHOBJECTIVEID, task);
+            Assert.True(Button(taskEditor, "TaskEditorView", "deleteBtn").CanExecute(null));
+            service.DeleteTask(taskEditor.TaskData.TASKID);
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            Assert.Equal(0, db.ExecuteScalar<long>("SELECT COUNT(*) FROM RESEARCHTASK"));
+        }
+
+        /// <summary>
+        /// The source panel of the information record editor (SourcePanelView, in the record's
+        /// context) on a new record; the editor's loaded message, which fills the panel's lists and
+        /// then posts to WPF's dispatcher, is not needed by the steps here.
+        /// </summary>
+        SourcePanelViewModel RecordSourcePanel()
+        {
+            var panel = new SourcePanelViewModel(service, dialogs, media, config, null, null) { EditorContext = EEditorContext.Document };
+            NewRecord();
+            return panel;
+        }
+
+        /// <summary>
+        /// The source panel's Previous and Copy buttons: a first record's new source, given a web
+        /// address and a detail in the panel's boxes, is saved with it (and so becomes the last source
+        /// used for that kind of record; before, Previous refuses); on a second record Previous applies
+        /// that source, saved with the record, then Copy makes it a new source with the same address
+        /// and detail, saved with the record in its place. Both buttons' handlers end by replacing the
+        /// panel's source (ReplaceSource), whose last step posts to WPF's dispatcher.
+        /// </summary>
+        [Fact]
+        public void PreviousSourceAppliedToARecordAndCopiedAsANewSourceByTheSourcePanelsButtons()
+        {
+            var panel = RecordSourcePanel();
+            ICommand previous = Button(panel, "SourcePanelView", "prevSourceBtn"), copy = Button(panel, "SourcePanelView", "copySourceBtn");
+            Assert.False(previous.CanExecute(null));
+            ScreenJoinTests.Set(panel, "SourcePanelView", "quickURLCombo", "EditValue", "https://example.org/leeds");
+            ScreenJoinTests.Set(panel, "SourcePanelView", "overrideTextEditor", "EditValue", "p. 12");
+            service.SaveCurrentDocument();
+            long first = service.GetCurrentDocument().SOURCEID.Value;
+            service.ClearCurrentDocument();
+            NewRecord();
+            Assert.True(previous.CanExecute(null));
+            Assert.Throws<InvalidProgramException>(() => previous.Execute(null));
+            Assert.True(Button(panel, "SourcePanelView", "quickURLBtn").CanExecute(null));
+            service.SaveCurrentDocument();
+            var db = service.GetDataAccess().GetSQLiteConnection();
+            string Sources() => string.Join(" ", db.Query<string>("SELECT d.SOURCEID || ':' || s.QUICKURL || ':' || s.DETAILOVERRIDE FROM DOCUMENT d JOIN SOURCE s ON s.SOURCEID = d.SOURCEID ORDER BY d.DOCUMENTID"));
+            Assert.Equal($"{first}:https://example.org/leeds:p. 12 {first}:https://example.org/leeds:p. 12", Sources());
+            Assert.Throws<InvalidProgramException>(() => copy.Execute(null));
+            service.SaveCurrentDocument();
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            Assert.Equal($"{first}:https://example.org/leeds:p. 12 {first + 1}:https://example.org/leeds:p. 12", Sources());
+        }
+
+        /// <summary>
+        /// The source panel's media buttons on a new record's source: Add opens the WPF file dialog
+        /// and then adds the file chosen (AddMedia, made here); the record is saved. With the file's
+        /// link chosen in the list, Copy to Record sends it to the record's media panel (its links
+        /// given as MediaLinksLoadedMessage gives them; that handler builds a WPF view), and Unlink
+        /// removes it from the source; with none chosen both refuse. The record's save writes both.
+        /// </summary>
+        [Fact]
+        public void MediaFileAddedToARecordsSourceCopiedToTheRecordAndUnlinkedByTheSourcePanelsButtons()
+        {
+            var panel = RecordSourcePanel();
+            string file = System.IO.Path.Combine(dir, "leeds-register-p12.txt");
+            System.IO.File.WriteAllText(file, "Baptisms 1850");
+            Assert.True(Button(panel, "SourcePanelView", "addMediaBtn").CanExecute(null));
+            typeof(SourcePanelViewModel).GetMethod("AddMedia", Members).Invoke(panel, new object[] { file, null });
+            service.SaveCurrentDocument();
+            var db = service.GetDataAccess().GetSQLiteConnection();
+            IEnumerable<string> Links() => db.Query<string>("SELECT l.ATTACHTYPE || ':' || m.FILEPATH FROM OWNERMEDIALINK l JOIN MEDIA m ON m.MEDIAID = l.MEDIAID");
+            Assert.Equal(new[] { $"{(long)EMediaOwnerType.SOURCE}:{file}" }, Links());
+            new MediaPanelViewModel(service, dialogs, media, config) { PanelOwnerType = EMediaOwnerType.DOCUMENT, MediaLinks = service.GetCurrentDocument().MediaLinks };
+            ICommand copy = Button(panel, "SourcePanelView", "copyMediaBtn"), unlink = Button(panel, "SourcePanelView", "unlinkMediaBtn");
+            Assert.False(copy.CanExecute(null) || unlink.CanExecute(null));
+            ScreenJoinTests.Set(panel, "SourcePanelView", "mediaList", "SelectedItem", panel.SourceMediaLinks.Single());
+            copy.Execute(null);
+            unlink.Execute(null);
+            service.SaveCurrentDocument();
+
+            // The thumbnail of each file added is drawn with WPF's imaging (the adds report it and go on).
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.", c));
+            Assert.Equal(new[] { $"{(long)EMediaOwnerType.DOCUMENT}:{file}" }, Links());
         }
     }
 }

@@ -45,7 +45,7 @@ namespace Fenvalix.Tests
             return member.GetValue(owner);
         }
 
-        static void Set(object model, string view, string control, string attribute, object value)
+        internal static void Set(object model, string view, string control, string attribute, object value)
         {
             var (owner, member) = Bound(model, view, control, attribute);
             member.SetValue(owner, value);
