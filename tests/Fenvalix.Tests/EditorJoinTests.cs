@@ -22,7 +22,7 @@ namespace Fenvalix.Tests
     /// it, the test makes the calls beneath it in the handler's order.
     /// </summary>
     [Collection("DataAccess")]
-    public class EditorJoinTests : NewFileTests
+    public partial class EditorJoinTests : NewFileTests
     {
         const BindingFlags Members = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
 
@@ -44,15 +44,22 @@ namespace Fenvalix.Tests
             model.GetType().GetProperty(ViewBindingTests.Bound(box, "EditValue")).SetValue(model, box.Attribute("ValueMember") == null ? item : Get(item, (string)box.Attribute("ValueMember")));
         }
 
-        /// <summary>
-        /// Text typed into the new-subject dialog's box under a label of the person panel: written where
-        /// the box's EditValue goes on the subject the panel shows.
-        /// </summary>
-        static void Enter(Fenvalix.DataService.Wrappers.SUBJECTVM subject, string label, string text)
+        /// <summary>The box under a label of a view's person panel.</summary>
+        static XElement PersonBox(string view, string label)
         {
-            XElement panel = XDocument.Parse(ViewBindingTests.Xaml("NewSubjectView")).Descendants().Single(e => (string)e.Attribute(ViewBindingTests.X + "Key") == "PersonSubject");
-            XElement box = panel.Descendants().Single(e => (string)e.Attribute("Text") == label).ElementsAfterSelf().First();
-            subject.GetType().GetProperty(ViewBindingTests.Bound(box, "EditValue")).SetValue(subject, text);
+            XElement panel = XDocument.Parse(ViewBindingTests.Xaml(view)).Descendants().Single(e => (string)e.Attribute(ViewBindingTests.X + "Key") == "PersonSubject");
+            return panel.Descendants().Single(e => (string)e.Attribute("Text") == label).ElementsAfterSelf().First();
+        }
+
+        /// <summary>
+        /// Text typed into the box under a label of a view's person panel (the new-subject dialog's
+        /// unless named): written where the box's EditValue goes on what the panel shows.
+        /// </summary>
+        static void Enter(object shown, string label, string text, string view = "NewSubjectView")
+        {
+            string[] path = ViewBindingTests.Bound(PersonBox(view, label), "EditValue").Split('.');
+            object owner = path.Take(path.Length - 1).Aggregate(shown, Get);
+            owner.GetType().GetProperty(path.Last()).SetValue(owner, text);
         }
 
         /// <summary>
