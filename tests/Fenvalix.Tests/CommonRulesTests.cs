@@ -100,9 +100,11 @@ namespace Fenvalix.Tests
             BackupSvcResultMessage result = null;
             AutoResetEvent done = new AutoResetEvent(false);
             object recipient = new object();
-            // View models of earlier tests stay registered for this message; a new messenger forgets them.
+            // View models of earlier tests stay registered for this message; a new messenger forgets
+            // them. A backup that an earlier test's import started may still report: only this
+            // folder's results count.
             Messenger.Default = new Messenger();
-            Messenger.Default.Register<BackupSvcResultMessage>(recipient, m => { result = m; done.Set(); });
+            Messenger.Default.Register<BackupSvcResultMessage>(recipient, m => { if (m.ResultingFilePath?.StartsWith(dir) == true) { result = m; done.Set(); } });
             try
             {
                 BackupService backup = new BackupService(null);
