@@ -116,7 +116,7 @@ namespace Fenvalix.Tests
         /// <summary>
         /// A new repository (RepositoryEditorView's Loaded: OpenRepository), its name typed, saved by
         /// its Save button; then a new source, that repository and a source type chosen in its combo
-        /// boxes, saved by its Save button. The source editor's steps need WPF (OpenSource's list
+        /// boxes, its capture text and remarks typed into their tabs, saved by its Save button. The source editor's steps need WPF (OpenSource's list
         /// Bindings, and the column layout its save handler reads from the WPF grid first): the
         /// calls beneath them are made in their order (the new source, the loaded message that fills
         /// the combo boxes; the save). Under Mono a source type's field rows cannot be built (each
@@ -137,6 +137,8 @@ namespace Fenvalix.Tests
             var type = sourceEditor.SourceTemplatesList.First(t => t.ID != Constants.ALL_SOURCES);
             Choose(sourceEditor, "SourceEditorView", "sourcetypesCombo", type.Name);
             Choose(sourceEditor, "SourceEditorView", "reposCombo", "County Record Office");
+            ScreenJoinTests.Set(sourceEditor, "SourceEditorView", "captureTextEditor", "EditValue", "Vol. 2, p. 14");
+            ScreenJoinTests.Set(sourceEditor, "SourceEditorView", "remarksTextEditor", "EditValue", "Water-damaged");
             Assert.Equal(nameof(SourceEditorViewModel.SaveSourceCommand), ViewBindingTests.Bound(ViewBindingTests.Element("SourceEditorView", "saveBtn"), "Command"));
             service.SaveCurrentSource();
 
@@ -144,6 +146,7 @@ namespace Fenvalix.Tests
             var stored = service.GetDataAccess().GetRecord<Fenvalix.DataAccess.SOURCE>(service.GetCurrentSource().SOURCEID);
             Assert.Equal(service.GetRepositoriesList().Single(r => r.Name == "County Record Office").ID, stored.REPOSITORYID);
             Assert.Equal(type.ID, stored.SOURCETEMPLATECODE);
+            Assert.Equal(new[] { "Vol. 2, p. 14", "Water-damaged" }, new[] { stored.BULKCAPTURE, stored.REMARKS });
         }
 
         /// <summary>
