@@ -25,7 +25,13 @@ namespace Fenvalix.Common
                        "Shift + Click: zoom in (right button: zoom out)\n" +
                        "Shift + Drag: zoom to the rectangle dragged out\n" +
                        "Double click: centre the image on that point\n" +
-                       "With the magnifier: move the mouse to move it, Wheel to change the magnification, double click to close it"
+                       "With the magnifier: move the mouse to move it, Wheel to change the magnification, double click to close it\n" +
+                       "+ / -: zoom in / out\n" +
+                       "Alt + arrow keys: move the image\n" +
+                       "[ / ]: shrink / enlarge the magnifier\n" +
+                       "Ctrl + [ / ]: decrease / increase the magnification\n" +
+                       "R: show / hide the row guide\n" +
+                       "Alt + Page Up / Page Down: move the row guide up / down"
             };
         }
     }

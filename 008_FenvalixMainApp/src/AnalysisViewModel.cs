@@ -1544,8 +1544,8 @@ namespace Fenvalix.MainApp
 		}
 
 		/// <summary>
-		/// Exports the shown analysis to an Excel workbook the user names, as the view's Export to
-		/// Excel button does.
+		/// Exports the shown analysis to an Excel workbook the user names and opens it: the view's
+		/// Export to Excel button.
 		/// </summary>
 		private void ExecuteExportAnalysis()
 		{
@@ -1560,7 +1560,10 @@ namespace Fenvalix.MainApp
 			saveDialog.ValidateNames = true;
 			saveDialog.Filter = "Microsoft Excel Worksheet (*.xlsx)|*.xlsx";
 			if (saveDialog.ShowDialog() == true)
+			{
 				dataView.PivotControl.ExportToXlsx(saveDialog.FileName);
+				System.Diagnostics.Process.Start(saveDialog.FileName);
+			}
 		}
 
 		private bool CanResetDefaultLayout()

@@ -2408,6 +2408,9 @@ namespace Fenvalix.MainApp
         private void ExecutesAddFamilyCommand()
         {
             TreeGridRecordVM famTreeRec = _FamilyService.AddNewFamily(forExport: true);
+            // An empty family tree is kept as null, so the first family is shown in a tree built anew.
+            if (_FamilyItemsSet == null)
+                famTreeRec = (FamilyItemsSet = _FamilyService.GetFamilyTree(true, _ExtDBAccess, _ExtDBService)).Last();
             RaisePropertyChanged("FamilyItemsSet");
             // The field is set directly to skip the setter's handler hookup and command refresh.
             // The manage command only needs the row.

@@ -1532,6 +1532,7 @@ namespace Fenvalix.MainApp
                     MainGridView gridView = (MainGridView)SupportedViews[0].View;
                     gridView.DataContext = this;
                     gridView.GridActionRequested += OnActionRequest;
+                    gridView.SetupFilter(CustomRowFilterCommand);
                 }
             }
             if (SupportedViews.Count > 1)
@@ -1541,12 +1542,14 @@ namespace Fenvalix.MainApp
                     CompositeView cmpsview = (CompositeView)SupportedViews[1].View;
                     cmpsview.DataContext = this;
                     cmpsview.ItemActionRequested += OnActionRequest;
+                    cmpsview.SetupFilter(CustomNodeFilterCommand);
                 }
                 else if (SupportedViews[1].ViewType == typeof(DrillDownView))
                 {
                     DrillDownView cmpsview = (DrillDownView)SupportedViews[1].View;
                     cmpsview.DataContext = this;
                     cmpsview.ItemActionRequested += OnActionRequest;
+                    cmpsview.SetupFilter(CustomNodeFilterCommand);
                 }
             }
         }

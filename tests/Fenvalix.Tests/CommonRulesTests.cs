@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Runtime.CompilerServices;
+using System.Text.RegularExpressions;
 using System.Threading;
 using CommonServiceLocator;
 using DevExpress.Mvvm;
@@ -201,6 +203,21 @@ namespace Fenvalix.Tests
             export.People[0].IncMedia = false;
             export.SourceMedia[0].Include = true;
             Assert.True(export.HasMedia());
+        }
+
+        /// <summary>
+        /// Each command of the image viewer's view model is run by a button or a key of the viewer.
+        /// Both are read from the source tree: the view model's class does not load here once a test
+        /// has tried its viewer (a WPF UserControl), the type of its CurrentViewer.
+        /// </summary>
+        [Fact]
+        public void EachImageViewerCommandIsBoundInTheViewer()
+        {
+            string Source(string file, [CallerFilePath] string test = "") => File.ReadAllText(Path.Combine(Path.GetDirectoryName(test), "..", "..", "001_FenvalixCommon", "src", file));
+            string xaml = Source("FenvalixImageViewer.xaml");
+            var commands = Regex.Matches(Source("FenvalixImageViewerViewModel.cs"), @"public DevExpress\.Mvvm\.DelegateCommand (\w+) ").Cast<Match>().Select(m => m.Groups[1].Value).ToList();
+            Assert.Equal(28, commands.Count);
+            Assert.Empty(commands.Where(c => !xaml.Contains("Command=\"{Binding " + c + "}\"")));
         }
 
         [Fact]

@@ -519,15 +519,7 @@ namespace Fenvalix.Tests
             Assert.Equal(new[] { "Families must have at least two members." }, Own(Heading(panel.FamilyItemsSet[1])));
             Assert.Equal(new[] { "Too many parents." }, Own(Heading(panel.FamilyItemsSet[2])));
 
-            var people = (PeopleService)typeof(FamilyService).GetField("_peopleService", Members).GetValue(families);
-            var editor = new ExtTransferViewModel(service, dialogs, config, media, events, families, people, new SourceService(dialogs, config, media, service));
-            var external = new ExtDataService(dialogs, service, config, media);
-            Assert.True(external.CreateExternalDBAccess(EFileInterfaceType.GEDCOM, true));
-            people.ResetPeople();
-            editor.PeopleItemsSet = people.GetPeopleTree(service.GetCurrentDocument().DocSubjects, external.GetExtOtherDataAccess(), external);
-            editor.EventItemsSet = events.GetDocEventTree(true, external.GetExtOtherDataAccess());
-            families.SetExtFilePath(editor.ExportFilePath);
-            editor.FamilyItemsSet = families.GetFamilyTree(true, external.GetExtOtherDataAccess(), external);
+            var editor = ExportEditor(events, families);
             Assert.Empty(Messages(editor.EventItemsSet[0]).Concat(Messages(editor.FamilyItemsSet[0])));
             Assert.Contains("Events must have at least one participant.", Own(Heading(editor.EventItemsSet[1])));
             // In the export editor a family's members stand directly under it.
@@ -536,6 +528,71 @@ namespace Fenvalix.Tests
             editor.SelectedFamily = editor.FamilyItemsSet[0].Children[1];
             editor.SelectedFamily.Column2Text = "1";
             Assert.Equal("Jones / Smith", editor.FamilyItemsSet[0].Column2Text);
+        }
+
+        /// <summary>
+        /// The export editor on the record current in the editor, as its load (LoadDataPart1, with no
+        /// primary file: a new GEDCOM) builds it beneath its WPF steps (the GEDCOM target dialog,
+        /// ExtDataService.Initialize, the wait cursor): the file type, the external data service and
+        /// the record it keeps, its trees and the record's persons for the participant manager.
+        /// </summary>
+        ExtTransferViewModel ExportEditor(EventService events, FamilyService families)
+        {
+            var people = (PeopleService)typeof(FamilyService).GetField("_peopleService", Members).GetValue(families);
+            var editor = new ExtTransferViewModel(service, dialogs, config, media, events, families, people, new SourceService(dialogs, config, media, service)) { ExportFileType = EFileInterfaceType.GEDCOM };
+            var external = new ExtDataService(dialogs, service, config, media);
+            Assert.True(external.CreateExternalDBAccess(EFileInterfaceType.GEDCOM, true));
+            typeof(ExtDataService).GetField("_fileType", Members).SetValue(external, EFileInterfaceType.GEDCOM);
+            typeof(ExtTransferViewModel).GetField("_ExtDBService", Members).SetValue(editor, external);
+            typeof(ExtTransferViewModel).GetField("_ExtDBAccess", Members).SetValue(editor, external.GetExtOtherDataAccess());
+            typeof(ExtTransferViewModel).GetField("_CurrentDocument", Members).SetValue(editor, service.GetCurrentDocument());
+            people.ResetPeople();
+            editor.PeopleItemsSet = people.GetPeopleTree(service.GetCurrentDocument().DocSubjects, external.GetExtOtherDataAccess(), external);
+            editor.EventItemsSet = events.GetDocEventTree(true, external.GetExtOtherDataAccess());
+            families.SetExtFilePath(editor.ExportFilePath);
+            editor.FamilyItemsSet = families.GetFamilyTree(true, external.GetExtOtherDataAccess(), external);
+            editor.Participants = service.GetCurrentDocument().DetailContent.Records;
+            return editor;
+        }
+
+        /// <summary>
+        /// The export editor's Add family and Advanced options buttons, on a record naming Jones and
+        /// Smith, with no family yet. Add family's handler adds the family and selects it, then pumps
+        /// WPF messages and opens the WPF participant manager: beneath that, the manager set on the
+        /// family (ExecutesManageFamilyMemberCommand), Jones ticked as a parent and Smith as a child;
+        /// the family is then loaded as the Export button loads each ticked family. Advanced options'
+        /// handler opens the WPF dialog, which initialises the locator's AdvancedOptionsViewModel for
+        /// the file's type: Export alternate IDs ticked, the AFN chosen, OK; the choice is read back
+        /// from the file and shown in the editor.
+        /// </summary>
+        [Fact]
+        public void FamilyAddedAndAlternateIDsChosenInTheExportEditor()
+        {
+            RecordSidePanel(out EventService events, out FamilyService families, out long[] persons, "Jones", "Smith");
+            var editor = ExportEditor(events, families);
+            ICommand add = Button(editor, "ExtTransferView", "AddFamilyButton");
+            Assert.True(add.CanExecute(null));
+            Assert.Null(editor.FamilyItemsSet);
+            Assert.Throws<InvalidProgramException>(() => add.Execute(null)); // at DBUtils.DoEvents: WPF's Application.Current
+            typeof(ExtTransferViewModel).GetField("_TargetATM", Members).SetValue(editor, ((FamilyGridModel)editor.SelectedFamily.Model).SourceObject);
+            foreach (ExpandoVM person in editor.Participants)
+            {
+                editor.UpdateParentChildStatus(person);
+                person.ParentChild = (int)(person.SubjectID == persons[0] ? EParentChild.Parent : EParentChild.Child);
+                editor.ApplyManagementChanges(person, true, EAssertedTargetClass.Families);
+            }
+            var exported = families.LoadExportFamily(editor.FamilyItemsSet.Single()).Cast<FamilyMember>();
+            Assert.Equal(new[] { "Jones Parent", "Smith Child" }, exported.Select(m => m.Name + " " + m.FamilyPsn));
+
+            Assert.True(Button(editor, "ExtTransferView", "AdvancedOptionsButton").CanExecute(null));
+            var options = new AdvancedOptionsViewModel(service, dialogs, config);
+            typeof(AdvancedOptionsViewModel).GetMethod("Initialize", Members).Invoke(options, new object[] { EFileInterfaceType.GEDCOM, service.GetCurrentExtFileID().GetValueOrDefault() });
+            options.AdvancedAltIDExportActive = true;
+            options.AdvancedAltIDExportSelection = options.AdvancedAltIDExportList.Single(o => o.IntValue == (int)EAltIDHandling.AFN);
+            options.SetAdvancedAltIDCommand.Execute(null);
+
+            Assert.Equal(EAltIDHandling.AFN, service.GetDataAccess().GetExportAltID());
+            Assert.Equal("Option set: Export Alternate ID as GEDCOM AFN value.", editor.AdvancedExportText);
         }
 
         /// <summary>

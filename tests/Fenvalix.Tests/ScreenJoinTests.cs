@@ -297,8 +297,9 @@ namespace Fenvalix.Tests
         /// items, with the selected node as parameter, add a template to the favourites and remove it
         /// and refuse its group; the analysis tree's items copy, rename, move up and remove a layout
         /// and refuse to remove a built-in analysis; FindBtn's drop-down reaches the advanced search,
-        /// which finds by two criteria. Where a handler needs WPF the calls beneath it are made in its
-        /// order; the results are read back from the file.
+        /// which finds by two criteria, and FilterBtn leaves the grid one record. Where a handler
+        /// needs WPF the calls beneath it are made in its order; the results are read back from the
+        /// file.
         /// </summary>
         [Fact]
         public void NavigationTreesListTheirNodesRecordsKeepFavouritesAndLayoutsAndTheFindDropDownSearchesByTwoCriteria()
@@ -365,6 +366,22 @@ namespace Fenvalix.Tests
                 criterion.Include = true;
             }
             Assert.Equal(new[] { "Smith banns" }, documents.GridItemsSet.Where(d => (bool)Call(documents, "MatchTestSearch", d)).Select(d => d.DESCRIPTION));
+
+            // FilterBtn with "Smith b" typed under the description: beneath its DoFilter (wait cursor,
+            // WPF grid updates), ProcessFilterParameters, BuildMatchedRows' test of each row (the
+            // grid's row handle taken as its index) and PerformFilterAction; the grid then shows the
+            // rows let through by the CustomRowFilterCommand that RegisterEvents gave it
+            // (MainGridView.SetupFilter).
+            Set(documents, "ToolPanelView", "CboxSearchOptions", "EditValue", ((IList<OptionListItem>)Field(documents, "_OptionItemList")).ToList().FindIndex(o => o.MappingName == "DESCRIPTION"));
+            Set(documents, "ToolPanelView", "TboxFieldValue", "EditValue", "Smith b");
+            Assert.True(((ICommand)Get(documents, "ToolPanelView", "FilterBtn", "Command")).CanExecute(null));
+            typeof(NavigatedViewModel<DocListItemModel>).GetMethod("ProcessFilterParameters", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(documents, null);
+            for (int row = 0; row < documents.GridItemsSet.Count; row++)
+                if (documents.GridItemsSet[row].IsFilterMatch = (bool)Call(documents, "MatchTestFilter", documents.GridItemsSet[row]))
+                    documents.MatchedRows.Add(row, row);
+            Call(documents, "PerformFilterAction", true);
+            bool Shown(DocListItemModel d) { var row = new DevExpress.Mvvm.Xpf.RowFilterArgs { Item = d }; documents.CustomRowFilterCommand.Execute(row); return row.Visible != false; }
+            Assert.Equal(new[] { "Smith banns" }, documents.GridItemsSet.Where(Shown).Select(d => d.DESCRIPTION));
 
             // The analysis screen: its constructor makes the commands, then reads saved WPF sizes
             // (ViewBindingTests.NeedWpf), so it is run on an unmade instance. Each layout handler but
