@@ -145,6 +145,28 @@ namespace Fenvalix.MainApp
         }
 
         #endregion
+        #region ExportExcelButton_Click //
+        private void ExportExcelButton_Click(object sender, RoutedEventArgs e)
+        {
+            // set path
+            DevExpress.Xpf.Dialogs.DXSaveFileDialog saveDialog = new DevExpress.Xpf.Dialogs.DXSaveFileDialog();
+            saveDialog.AddExtension = true;
+            saveDialog.Title = "Select file to export to Excel:";
+            saveDialog.DefaultExt = "xlsx";
+            saveDialog.OverwritePrompt = true;
+            saveDialog.ValidateNames = true;
+            saveDialog.Filter = "Microsoft Excel Worksheet (*.xlsx)|*.xlsx";
+            Nullable<bool> bResult = saveDialog.ShowDialog();
+            if (bResult == true)
+            {
+                // path
+                string fileName = saveDialog.FileName;
+                ((PivotGridView)this.AnalysisDataFrame.Content).PivotControl.ExportToXlsx(fileName);
+                // open
+                System.Diagnostics.Process.Start(fileName);
+            }
+        }
+        #endregion
         #endregion
     }
 }
