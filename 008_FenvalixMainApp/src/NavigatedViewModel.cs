@@ -3749,10 +3749,12 @@ namespace Fenvalix.MainApp
             return true;
         }
 
+        // The shown state of the last top-level node, which its child nodes, filtered after it, take.
+        bool visval = false;
+
         public virtual void FilterNodes(NodeFilterArgs args)
         {
             int pathLevel = args.Path.Count();
-            bool visval = false;
             if (_FilterActive)
             {
                 if (pathLevel == 1)

@@ -382,6 +382,11 @@ namespace Fenvalix.Tests
             Call(documents, "PerformFilterAction", true);
             bool Shown(DocListItemModel d) { var row = new DevExpress.Mvvm.Xpf.RowFilterArgs { Item = d }; documents.CustomRowFilterCommand.Execute(row); return row.Visible != false; }
             Assert.Equal(new[] { "Smith banns" }, documents.GridItemsSet.Where(Shown).Select(d => d.DESCRIPTION));
+            // The composite tree (CompositeView.SetupFilter's CustomNodeFilterCommand) filters each
+            // record's node, then the nodes under it: those of the shown record are shown too.
+            var nodes = documents.GridItemsSet.SelectMany(d => new[] { new DevExpress.Mvvm.Xpf.NodeFilterArgs { Item = d, Path = new object[1] }, new DevExpress.Mvvm.Xpf.NodeFilterArgs { Item = d, Path = new object[2] } }).ToList();
+            nodes.ForEach(documents.CustomNodeFilterCommand.Execute);
+            Assert.Equal(new[] { "Smith banns", "Smith banns" }, nodes.Where(n => n.Visible != false).Select(n => ((DocListItemModel)n.Item).DESCRIPTION));
 
             // The analysis screen: its constructor makes the commands, then reads saved WPF sizes
             // (ViewBindingTests.NeedWpf), so it is run on an unmade instance. Each layout handler but
