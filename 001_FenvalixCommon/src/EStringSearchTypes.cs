@@ -3,13 +3,14 @@ namespace Fenvalix.Common
     public enum EStringSearchTypes
     {
         /// <summary>
-        /// StartsWith is 0, so it is the default.
+        /// The values are the positions of the search bar's condition list (Contains, EQUALS,
+        /// Starts With), which a search parameter's SearchCondition holds; Contains is the default.
         /// </summary>
         [EnumLabel("Starts With")]
-        StartsWith,
-        Contains,
+        StartsWith = 2,
+        Contains = 0,
         [EnumLabel("Ends With")]
-        EndsWith,
-        EQUALS
+        EndsWith = 3,
+        EQUALS = 1
     }
 }

@@ -29,6 +29,8 @@ namespace Fenvalix.Common {
                     return target.Contains(search);
                 case EStringSearchTypes.EndsWith:
                     return target.EndsWith(search);
+                case EStringSearchTypes.EQUALS:
+                    return target == search;
                 default:
                     return false;
             }
@@ -176,6 +178,7 @@ namespace Fenvalix.Common {
                 if (int.TryParse(numStr, out intVal1)) {
                     switch (currentNumSearchType) {
                         case ENumericSearchTypes.Equals:
+                        case ENumericSearchTypes.BETWEEN:
                             if (intVal1 >= inVal1 && intVal1 <= inVal2) {
                                 return true;
                             }

@@ -359,21 +359,27 @@ namespace Fenvalix.Tests
             documents.RebuildSearchOptionsList();
             Call(documents, "BuildSearchParameterList");
             documents.IsAllMatchS = true;
-            foreach (var (field, text) in new[] { ("DESCRIPTION", "Smith"), ("TEMPLATETITLE", "Marriage") })
+            foreach (var (field, text) in new[] { ("DESCRIPTION", "banns"), ("TEMPLATETITLE", "Marriage") })
             {
                 SearchParameterItem criterion = documents.SearchParametersList.Single(p => p.MappingName == field);
                 criterion.SearchText = text;
                 criterion.Include = true;
             }
             Assert.Equal(new[] { "Smith banns" }, documents.GridItemsSet.Where(d => (bool)Call(documents, "MatchTestSearch", d)).Select(d => d.DESCRIPTION));
+            // A condition's position in the list is the match type that TestParamItem casts it to.
+            foreach (var (type, match) in new (EToolPanelConditionTypes, Type)[] { (EToolPanelConditionTypes.String, typeof(EStringSearchTypes)), (EToolPanelConditionTypes.Numeric, typeof(ENumericSearchTypes)), (EToolPanelConditionTypes.Boolean, typeof(EBooleanSearchTypes)) })
+            {
+                var labels = (List<string>)typeof(NavigatedViewModel<DocListItemModel>).GetMethod("GetConditionsList", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(documents, new object[] { type });
+                Assert.Equal(labels.Select((label, position) => EnumLabelExt.GetLabel((Enum)Enum.ToObject(match, position))), labels);
+            }
 
-            // FilterBtn with "Smith b" typed under the description: beneath its DoFilter (wait cursor,
+            // FilterBtn with "banns" typed under the description (the first condition, Contains): beneath its DoFilter (wait cursor,
             // WPF grid updates), ProcessFilterParameters, BuildMatchedRows' test of each row (the
             // grid's row handle taken as its index) and PerformFilterAction; the grid then shows the
             // rows let through by the CustomRowFilterCommand that RegisterEvents gave it
             // (MainGridView.SetupFilter).
             Set(documents, "ToolPanelView", "CboxSearchOptions", "EditValue", ((IList<OptionListItem>)Field(documents, "_OptionItemList")).ToList().FindIndex(o => o.MappingName == "DESCRIPTION"));
-            Set(documents, "ToolPanelView", "TboxFieldValue", "EditValue", "Smith b");
+            Set(documents, "ToolPanelView", "TboxFieldValue", "EditValue", "banns");
             Assert.True(((ICommand)Get(documents, "ToolPanelView", "FilterBtn", "Command")).CanExecute(null));
             typeof(NavigatedViewModel<DocListItemModel>).GetMethod("ProcessFilterParameters", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(documents, null);
             for (int row = 0; row < documents.GridItemsSet.Count; row++)
