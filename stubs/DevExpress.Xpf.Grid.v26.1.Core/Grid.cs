@@ -177,7 +177,11 @@ namespace DevExpress.Xpf.Grid
         public event EventHandler<CompleteRecordDragDropEventArgs> CompleteRecordDragDrop;
     }
 
-    public class GridViewBase : DataViewBase { }
+    public class GridViewBase : DataViewBase
+    {
+        public static readonly DependencyProperty ValidateCellCommandProperty = P.Register<GridViewBase, System.Windows.Input.ICommand>("ValidateCellCommand");
+        public System.Windows.Input.ICommand ValidateCellCommand { get => (System.Windows.Input.ICommand)GetValue(ValidateCellCommandProperty); set => SetValue(ValidateCellCommandProperty, value); }
+    }
 
     public class TableView : GridViewBase
     {

@@ -250,7 +250,7 @@ namespace Fenvalix.Tests
             ("TemplateEditor/NewsView", typeof(TemplateEditor.NewsViewModel), "LoadDirectorCommand SaveDirectorCommand DeleteNewsItemCommand NewsItems NewsItem"),
             ("TemplateEditor/PivotUpdater", null, ""),
             ("TemplateEditor/PlaceFormatView", typeof(TemplateEditor.PlaceFormatViewModel), "SavePlaceFormats CancelPlaceFormats SelectedPlaceFormat PlaceFormatCollection SavePlaceTypeLinks CancelPlaceTypeLinks SelectedPlaceTypeLink PlaceTypeLinkCollection PlaceInfoTypeCollection SelectedInfoType AddLink RemoveLink DeletePlaceFormats DeletePlaceTypeLinks"),
-            ("TemplateEditor/TEInfoDescFormView", typeof(TemplateEditor.TEInfoDescFormViewModel), "SelectedFieldModel FieldsCollection AddNewField DeleteField"),
+            ("TemplateEditor/TEInfoDescFormView", typeof(TemplateEditor.TEInfoDescFormViewModel), "ValidateCellCommand SelectedFieldModel FieldsCollection AddNewField DeleteField"),
             ("TemplateEditor/TEInfoDescGridPageView", typeof(TemplateEditor.TEInfoDescGridPageViewModel), "SaveHdrEdit AddChildHdrRowCommand SplitBandHeaderCommand JoinBandHeadersCommand DeleteHdrRowCommand SplitHeaderForColumnCommand VerticalText DeleteColumnCommand ExtendAllColHeightsCommand RetrackAllColHeightsCommand ColumnsCollection AddNewColumnCommand"),
             ("TemplateEditor/TemplateCommonView", null, ""),
             ("TemplateEditor/templatedetailsview", typeof(TemplateEditor.TemplateDetailsViewModel), "AddNewPageCommand Panels"),

@@ -81,13 +81,10 @@ namespace Fenvalix.MainApp.TemplateEditor
       }
 
       /// <summary>
-      /// Any committed cell edit rebuilds the form preview fields, after the view model's cell
-      /// check has applied a new label width, control width or header label to the form.
+      /// Any committed cell edit rebuilds the form preview fields.
       /// </summary>
       private void tRView_CellValueChanged(object sender, CellValueChangedEventArgs e)
       {
-         ((TEInfoDescFormViewModel)DataContext).ValidateCellCommand.Execute(new DevExpress.Mvvm.Xpf.RowCellValidationArgs
-            { Item = ((RowEventArgs)e).Row, FieldName = ((CellValueEventArgs)e).Column.FieldName, NewValue = ((CellValueEventArgs)e).Value });
          ((TEInfoDescFormViewModel)DataContext).ReloadFormFields();
       }
 
