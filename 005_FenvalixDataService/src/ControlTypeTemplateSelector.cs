@@ -51,8 +51,8 @@ namespace Fenvalix.DataService
             {
                 FormFieldModel fm = item as FormFieldModel;
                 // A ControlName that starts with "L" forces a label whatever the control type, and
-                // it is checked before anything else. A field with no ControlName (the form names
-                // no edit box) goes by its control type.
+                // it is checked before anything else. A field the form gives no ControlName (a memo,
+                // a button, rating stars or an image) goes by its control type.
                 if (fm.ControlName != null && fm.ControlName.StartsWith("L")) return LabelTemplate;
 
                 // Autofill edit boxes: inner level 2 uses the flex variants, and a header
