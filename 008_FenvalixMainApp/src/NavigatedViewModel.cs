@@ -4006,8 +4006,8 @@ namespace Fenvalix.MainApp
                     break;
                 case EToolPanelConditionTypes.Year:
                     condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel());
-                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel());
-                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel());
+                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.Before)).GetLabel());
+                    condItems.Add(((EYearSearchTypes)(int)(EYearSearchTypes.After)).GetLabel());
                     break;
 
                 case EToolPanelConditionTypes.Numeric:
@@ -4041,8 +4041,8 @@ namespace Fenvalix.MainApp
                     break;
                 case EToolPanelConditionTypes.Year:
                     _ConditionsList.Add(new IndexedStringItem() { ID = 0, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel() });
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 1, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel() });
-                    _ConditionsList.Add(new IndexedStringItem() { ID = 2, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.During)).GetLabel() });
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 1, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.Before)).GetLabel() });
+                    _ConditionsList.Add(new IndexedStringItem() { ID = 2, Value = ((EYearSearchTypes)(int)(EYearSearchTypes.After)).GetLabel() });
 
                     break;
                 case EToolPanelConditionTypes.Numeric:

@@ -115,7 +115,8 @@ namespace Fenvalix.Tests
                 Assert.True(result.IsSuccessful, result.Exception?.ToString());
                 Assert.Equal(zip, result.ResultingFilePath);
                 Assert.Equal(new[] { "Family.fdb" }, backup.GetArchiveFileName(zip));
-                Assert.Equal(EBackupSvcOperation.None, backup.GetCurrentBackupOperation());
+                // ZipCompleted sends the result before it ends; the operation is None once it has ended.
+                Assert.True(SpinWait.SpinUntil(() => backup.GetCurrentBackupOperation() == EBackupSvcOperation.None, 20000));
 
                 backup.StartUnZipAction(zip, restoreDir, true);
                 Assert.True(done.WaitOne(20000));

@@ -367,7 +367,7 @@ namespace Fenvalix.Tests
             }
             Assert.Equal(new[] { "Smith banns" }, documents.GridItemsSet.Where(d => (bool)Call(documents, "MatchTestSearch", d)).Select(d => d.DESCRIPTION));
             // A condition's position in the list is the match type that TestParamItem casts it to.
-            foreach (var (type, match) in new (EToolPanelConditionTypes, Type)[] { (EToolPanelConditionTypes.String, typeof(EStringSearchTypes)), (EToolPanelConditionTypes.Numeric, typeof(ENumericSearchTypes)), (EToolPanelConditionTypes.Boolean, typeof(EBooleanSearchTypes)) })
+            foreach (var (type, match) in new (EToolPanelConditionTypes, Type)[] { (EToolPanelConditionTypes.String, typeof(EStringSearchTypes)), (EToolPanelConditionTypes.Year, typeof(EYearSearchTypes)), (EToolPanelConditionTypes.Numeric, typeof(ENumericSearchTypes)), (EToolPanelConditionTypes.Boolean, typeof(EBooleanSearchTypes)) })
             {
                 var labels = (List<string>)typeof(NavigatedViewModel<DocListItemModel>).GetMethod("GetConditionsList", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(documents, new object[] { type });
                 Assert.Equal(labels.Select((label, position) => EnumLabelExt.GetLabel((Enum)Enum.ToObject(match, position))), labels);
