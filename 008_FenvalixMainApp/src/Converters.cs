@@ -271,4 +271,21 @@ namespace Fenvalix.MainApp
             throw new NotImplementedException();
         }
     }
+
+    /// <summary>
+    /// Checks the radio button whose parameter names the bound enum value; checking it sets that
+    /// value, and the button the group clears sets nothing.
+    /// </summary>
+    public class EnumToBoolConverter : IValueConverter
+    {
+        public object Convert(object value, Type targetType, object parameter, CultureInfo culture)
+        {
+            return value.Equals(Enum.Parse(value.GetType(), (string)parameter));
+        }
+
+        public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
+        {
+            return (bool)value ? Enum.Parse(targetType, (string)parameter) : Binding.DoNothing;
+        }
+    }
 }

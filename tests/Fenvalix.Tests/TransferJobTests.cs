@@ -552,5 +552,76 @@ namespace Fenvalix.Tests
             Assert.Equal("Bill", manager.FenvalixGridItemsSet.Single(p => p.SYNCID1 == "3").NameCol2);
             Assert.Empty(dialogProxy.Calls.Where(c => !c.Contains("save the Family Historian")));
         }
+
+        /// <summary>
+        /// A GEDCOM file imported, then changed (John renamed Jack, William Bill) and imported again
+        /// with both chosen. The import command (ExecuteActualImport) sets the transfer to ask for
+        /// each conflict (InitConflictProperties) and queues the persons (SetupTransferOfSelectedExtItems).
+        /// AddObject compares Jack with John and sends the conflict through OnTransferConflict to the
+        /// conflict dialog; the cursor and the dialog are WPF, so their steps are made here: the
+        /// dialog opens with "Ask for each" checked, the user checks "Keep existing" (its IsChecked
+        /// binding, through its converter) and overwrites John; the reply sets the transfer's action.
+        /// Bill, queued next, is not compared (asking would clear the WPF cursor, which throws here)
+        /// and stays William.
+        /// </summary>
+        [Fact]
+        public void KeepExistingForFurtherConflictsLeavesTheNextConflictingPersonUnchanged()
+        {
+            string tree = WriteGedcom("tree.ged", "TEST");
+            Import(OpenTransferManager(EFileInterfaceType.GEDCOM, tree, false));
+            File.WriteAllText(tree, File.ReadAllText(tree).Replace("John", "Jack").Replace("William", "Bill"));
+            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.GEDCOM, tree, false);
+            ExtDataService external = External(manager);
+            FenvalixTransferObjects subjects = Transfers(external, "_subjectTransfers");
+            Call(manager, "InitConflictProperties", false);
+
+            long ID(string name) => manager.OtherGridItemsSet.Single(p => p.NameCol2 == name).ID;
+            // AddObject for Jack, then VerifyNeedToUpdate up to OnTransferConflict.
+            TransferObj jack = subjects.XferDict[ID("Jack")];
+            jack.IsSelected = jack.NeedsUpdate = jack.WasVerified = true;
+            SUBJECTVM john = service.GetSubject(jack.CurrentID, 0);
+            jack.SubjectFSFTID = john.FSFTID;
+            jack.SubjectUIDList = john.UIDLIST;
+            var conflicts = (ObservableCollection<Conflict>)Call(external, "IdentifySubjectConflicts", ID("Jack"), jack.CurrentID, false, true, null);
+            Assert.Contains(conflicts, c => c.FieldName == "Name");
+            // TransferConflictHandler, then the dialog's "For further conflicts" buttons.
+            Set(manager, "_abortTransfer", false);
+            manager.Conflicts = conflicts;
+            Set(manager, "_overwriteConflicts", false);
+            (PropertyInfo Bound, System.Windows.Data.IValueConverter Converter, string Parameter) Choice(string button)
+            {
+                System.Xml.Linq.XElement radio = ViewBindingTests.Element("DataTransferConflictView", button);
+                var binding = System.Text.RegularExpressions.Regex.Match((string)radio.Attribute("IsChecked"), @"Converter=\{StaticResource (\w+)\}, ConverterParameter=(\w+)\}");
+                string converter = System.Xml.Linq.XDocument.Parse(ViewBindingTests.Xaml("Resources/XamlResources/Converters")).Root.Elements()
+                    .Single(e => (string)e.Attribute(ViewBindingTests.X + "Key") == binding.Groups[1].Value).Name.LocalName;
+                return (typeof(DataTransferMgrViewModel).GetProperty(ViewBindingTests.Bound(radio, "IsChecked")),
+                    (System.Windows.Data.IValueConverter)Activator.CreateInstance(typeof(DataTransferMgrViewModel).Assembly.GetType("Fenvalix.MainApp." + converter)), binding.Groups[2].Value);
+            }
+            var askEach = Choice("actionAskEach");
+            Assert.True((bool)askEach.Converter.Convert(askEach.Bound.GetValue(manager), typeof(bool?), askEach.Parameter, null));
+            var keepExisting = Choice("actionKeepExisting");
+            // Its converter's ConvertBack names WPF's Binding.DoNothing (for the button the group
+            // clears), whose static constructor throws here: the value it gives a check is made here.
+            Assert.Throws<TypeInitializationException>(() => keepExisting.Converter.ConvertBack(true, keepExisting.Bound.PropertyType, keepExisting.Parameter, null));
+            keepExisting.Bound.SetValue(manager, Enum.Parse(keepExisting.Bound.PropertyType, keepExisting.Parameter));
+            manager.OverwriteExistingCommand.Execute(null); // overwriteButton_Click
+            var reply = new ConflictResponse { Overwrite = (bool)Get(manager, "_overwriteConflicts"), DesiredAction = manager.ConflictAction, AbortTransfer = (bool)Get(manager, "_abortTransfer") };
+            // OnTransferConflict keeps the reply's action and gives its Overwrite as Jack's update.
+            Set(external, "_ConflictAction", reply.DesiredAction);
+            Set(external, "_AbortTransfer", reply.AbortTransfer);
+            jack.NeedsUpdate = reply.Overwrite;
+
+            // Bill: AddObject as it runs (asking again would clear the WPF cursor, which throws here).
+            Assert.False(subjects.AddObject(ID("Bill"), true, "", 0).NeedsUpdate);
+
+            // DoSubjectsImport, then the grids are reloaded.
+            service.GetDataAccess().BeginTransaction();
+            foreach (var person in subjects.XferDict.Where(x => x.Value.IsNew || x.Value.NeedsUpdate))
+                Assert.True((long?)Call(external, "XferInSubject", person.Key, person.Value.IsNew ? null : person.Value) > 0);
+            service.GetDataAccess().CloseTransaction(true);
+            Call(manager, "ResetFenvalixGridData");
+            Assert.Equal(new[] { "Jack Smith", "Mary Jones", "William Smith" }, Names(manager.FenvalixGridItemsSet));
+        }
     }
 }

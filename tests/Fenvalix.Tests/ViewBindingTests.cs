@@ -162,7 +162,7 @@ namespace Fenvalix.Tests
             ("ClzRatingEdit", null, ""),
             ("ColumnChooserView", typeof(NavigatedViewModel<>), "ColumnSettings"),
             ("CompositeView", typeof(NavigatedViewModel<>), "SelectedCompItems SelectedCompItem GridItemsSet"),
-            ("DataTransferConflictView", typeof(DataTransferMgrViewModel), "Conflicts"),
+            ("DataTransferConflictView", typeof(DataTransferMgrViewModel), "Conflicts ConflictAction"),
             ("dbupgradealert", null, ""),
             ("DetailComparisonView", typeof(DataTransferMgrViewModel), "LDetailRecordsList LDetailLinksList RDetailRecordsList RDetailLinksList LinkButtonCommand"),
             ("DetailedSummaryView", typeof(DataTransferMgrViewModel), "DetailRecordsList DetailLinksList"),
@@ -292,9 +292,8 @@ namespace Fenvalix.Tests
         /// </summary>
         static readonly Dictionary<string, string> NothingToBind = new Dictionary<string, string>
         {
-            // The choice is one enum member (ConflictAction, FocusDataType); the program has no
-            // converter that turns it into a check per radio button.
-            { "DataTransferConflictView", "actionLatest actionOverwrite actionKeepExisting actionAskEach" },
+            // The choice is one enum member (FocusDataType); no binding turns it into a check per
+            // radio button.
             { "InfoView", "SubjRB InfoRecRB SrcRB ReposRB PlanRB" },
             // The other radio button of a pair whose first one binds the flag (UpdateProgramOptions,
             // ShowTargetedSubjects, CreateNewProject); the group clears the flag when it is chosen.
