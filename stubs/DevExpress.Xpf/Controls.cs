@@ -415,10 +415,23 @@ namespace DevExpress.Xpf.Controls
 
     public class Wizard : ItemsControl
     {
-        public object SelectedItem { get; set; }
+        public static readonly DependencyProperty SelectedItemProperty = DependencyProperty.Register("SelectedItem", typeof(object), typeof(Wizard));
+        public object SelectedItem { get => GetValue(SelectedItemProperty); set => SetValue(SelectedItemProperty, value); }
         public event CancelEventHandler Cancel;
         public event CancelEventHandler Finish;
         public event CancelEventHandler Next;
+        protected override DependencyObject GetContainerForItemOverride() => new WizardPage();
+        protected override bool IsItemItsOwnContainerOverride(object item) => item is WizardPage;
+    }
+
+    public class WizardPage : ContentControl
+    {
+        public static readonly DependencyProperty AllowBackProperty = DependencyProperty.Register("AllowBack", typeof(bool), typeof(WizardPage));
+        public bool AllowBack { get => (bool)GetValue(AllowBackProperty); set => SetValue(AllowBackProperty, value); }
+        public static readonly DependencyProperty AllowNextProperty = DependencyProperty.Register("AllowNext", typeof(bool), typeof(WizardPage));
+        public bool AllowNext { get => (bool)GetValue(AllowNextProperty); set => SetValue(AllowNextProperty, value); }
+        public static readonly DependencyProperty AllowFinishProperty = DependencyProperty.Register("AllowFinish", typeof(bool), typeof(WizardPage));
+        public bool AllowFinish { get => (bool)GetValue(AllowFinishProperty); set => SetValue(AllowFinishProperty, value); }
     }
 
     public class BreadcrumbControl : Control

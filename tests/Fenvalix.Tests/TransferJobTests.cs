@@ -476,6 +476,54 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// The research import wizard (issue 48) on an import of two persons who each cite a source of
+        /// their own: the research parameters list both sources and select them, as
+        /// SetupImportFromExternal does, and ShowResearchImportWizard's steps before its window opens
+        /// are made as in the test above. The user names the project and presses Next up to the finish
+        /// page, which the wizard's SelectedItem binding sets on the view model. Its pages
+        /// (ResearchImportPageModel) hold a UserControl, whose WPF bases Mono cannot load, and once a
+        /// test has tried to make one no page can be made: so the Next handler's step on leaving page 2
+        /// (UpdateSourceResearchList) and then the setter's step for the finish page
+        /// (ResetFinalCountText) are made here. The finish page's texts are read through its bindings.
+        /// </summary>
+        [Fact]
+        public void ResearchWizardFinishPageReachedWithTwoSourcesShowsTheProjectAndTwoObjectives()
+        {
+            string path = WriteGedcom("tree.ged", "TEST");
+            File.WriteAllText(path, File.ReadAllText(path).Replace("1 NAME Mary /Jones/", "1 NAME Mary /Jones/\r\n1 BIRT\r\n2 DATE 1852\r\n2 SOUR @S2@")
+                .Replace("0 TRLR", "0 @S2@ SOUR\r\n1 TITL Leeds Census 1861\r\n0 TRLR"));
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.GEDCOM, path, false);
+
+            Import(manager, (screen, external) =>
+            {
+                FenvalixTransferObjects sources = Transfers(external, "_sourceTransfers");
+                var research = new ResearchImportParameters
+                {
+                    DoResearchPlanning = true, SelectedCount = screen.SelectedOtherGridItems.Count,
+                    SourceCount = sources.GetCount(), SubjectCount = Transfers(external, "_subjectTransfers").GetCount(),
+                    SourceList = new ObservableCollection<IndexedNameListItem>(sources.XferDict.Where(x => x.Value.IsNew).Select(x => new IndexedNameListItem { ID = x.Key, Name = x.Value.SourceName })),
+                    SourceTransfers = sources
+                };
+                research.SelectedSources = research.SourceList.Select(s => (object)s.ID).ToList();
+                Assert.Equal(2, research.SelectedSources.Count);
+                Set(screen, "_ResearchImportParams", research);
+                research.ProjectList = service.ProjectNameList(false);
+                screen.CreateNewProject = true;
+                Call(screen, "InitResearchFieldDefaults");
+                screen.ProjectTitle = "Smith family of Leeds";
+
+                Assert.Equal(nameof(screen.SelectedWizardPage), ViewBindingTests.Bound(ViewBindingTests.Element("researchimportwizardview", "researchImportWizardCtrl"), "SelectedItem"));
+                screen.UpdateSourceResearchList();
+                Call(screen, "ResetFinalCountText");
+
+                Assert.Equal(new[] { "Research objectives and tasks will be in project: Smith family of Leeds", "2 research objectives will be created, each with a search task." },
+                    System.Xml.Linq.XDocument.Parse(ViewBindingTests.Xaml("riwizpage4")).Descendants().Where(e => e.Name.LocalName == "TextBlock").Select(t => Get(screen, ViewBindingTests.Bound(t, "Text"))));
+            });
+
+            Assert.Equal(2, service.GetDataAccess().GetSQLiteConnection().QuerySingle<long>("SELECT COUNT(*) FROM RESEARCHOBJECTIVE"));
+        }
+
+        /// <summary>
         /// A file imported from a GEDCOM is synchronized with the tree as Family Historian now holds
         /// it (William renamed Bill, a daughter Ann added). The external files screen's sync item
         /// with the imported file selected (ExecuteTransferSync): SynchronizationView sets up its

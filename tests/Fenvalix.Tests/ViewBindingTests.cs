@@ -222,7 +222,7 @@ namespace Fenvalix.Tests
             ("ReportsView", typeof(ReportsViewModel), "ViewNavigation SelectedTreeItem"),
             ("RepositoriesView", typeof(RepositoriesViewModel), "ViewNavigation SelectedTreeItem"),
             ("RepositoryView", typeof(RepositoryViewModel), "RepositoryData.HOMEPAGEURL LaunchURLCommand"),
-            ("researchimportwizardview", typeof(DataTransferMgrViewModel), "Pages"),
+            ("researchimportwizardview", typeof(DataTransferMgrViewModel), "Pages SelectedWizardPage EnableBack EnableNext EnableFinish"),
             ("ResearchTaskPanel", null, ""),
             ("ResetFileLocationView", typeof(ResetFileLocationViewModel), "OpenFileSelectCommand FilePath"),
             ("riwizpage1", typeof(DataTransferMgrViewModel), "CreateNewProject ProjectTitle ProjectList SelectedProject"),
@@ -359,7 +359,7 @@ namespace Fenvalix.Tests
                     if (!typeof(ICommand).IsAssignableFrom(model?.GetProperty(command)?.PropertyType))
                         faults.Add(view + " binds " + command + ", no command of " + (model?.Name ?? "its row's view model"));
                 foreach (string name in binds.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))
-                    if (Member(model, name) == null || !Regex.IsMatch(xaml, @"\{Binding (Path=)?(View\.DataContext\.)?" + Regex.Escape(name) + @"\b(?!\.)"))
+                    if (Member(model, name) == null || !Regex.IsMatch(xaml, @"\{Binding (Path=)?((View\.)?DataContext\.)?" + Regex.Escape(name) + @"\b(?!\.)"))
                         faults.Add(view + " does not bind " + name);
             }
             Assert.True(faults.Count == 0, string.Join(Environment.NewLine, faults));
