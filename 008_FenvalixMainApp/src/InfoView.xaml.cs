@@ -64,6 +64,18 @@ namespace Fenvalix.MainApp
         private void UserControl_Loaded(object sender, RoutedEventArgs e)
         {
             ((InfoViewModel)DataContext).LoadData();
+            // The button of the focus type LoadData set is shown checked; its Checked handler sets
+            // that type again.
+            foreach (RadioButton focusRB in new[] { SubjRB, InfoRecRB, SrcRB, ReposRB, PlanRB })
+                focusRB.IsChecked = focusRB.Tag.Equals(((InfoViewModel)DataContext).FocusDataType);
+        }
+
+        /// <summary>
+        /// Each focus button's Tag is its EFocusDataType.
+        /// </summary>
+        private void FocusRB_Checked(object sender, RoutedEventArgs e)
+        {
+            ((InfoViewModel)DataContext).FocusDataType = (EFocusDataType)((RadioButton)sender).Tag;
         }
 
         private void clearItems_ItemClick(object sender, ItemClickEventArgs e)

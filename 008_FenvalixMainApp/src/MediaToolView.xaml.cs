@@ -19,6 +19,8 @@ namespace Fenvalix.MainApp
         public MediaToolView()
         {
             this.InitializeComponent();
+            // The display modes in their order, so the selected position is DisplayMode.
+            this.displayModeListbox.ItemsSource = Enum.GetValues(typeof(MediaToolViewModel.EDisplaySelection));
 
             // Outline requests from the view model arrive through the messenger and act on the
             // tree here.

@@ -110,7 +110,13 @@ namespace DevExpress.Xpf.Editors
         public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
         public string DisplayMember { get; set; }
     }
-    public class ListBoxEdit : BaseEdit { }
+    public class ListBoxEdit : BaseEdit
+    {
+        public static readonly DependencyProperty ItemsSourceProperty = P.Register<ListBoxEdit, object>("ItemsSource");
+        public static readonly DependencyProperty SelectedIndexProperty = P.Register<ListBoxEdit, int>("SelectedIndex");
+        public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
+        public int SelectedIndex { get => (int)GetValue(SelectedIndexProperty); set => SetValue(SelectedIndexProperty, value); }
+    }
     public class SearchControl : Control
     {
         public static readonly DependencyProperty SearchTextProperty = P.Register<SearchControl, string>("SearchText");

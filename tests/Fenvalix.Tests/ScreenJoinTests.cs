@@ -193,6 +193,72 @@ namespace Fenvalix.Tests
         long[] Insert<T>(params T[] records) => records.Select(r => service.GetDataAccess().InsertRecord(r)).ToArray();
 
         /// <summary>
+        /// The overview opened, then Sources picked: the Sources button's Checked handler sets
+        /// FocusDataType to the button's Tag. InfoViewModel's constructor reads saved WPF sizes
+        /// (ViewBindingTests.NeedWpf), so it runs on an unmade instance. InfoView's constructor sets
+        /// up the supported views, whose types are WPF views: their entries are given here in
+        /// SetupSupportedViews' order, by name, before anything loads WPF's controls. Its Loaded
+        /// handler loads the data, then checks the focus type's button (WPF). Showing the focus
+        /// type's view (ViewVM.NavigateExecute names UserControl, whose WPF bases Mono cannot load)
+        /// throws, all before it done: the entry it shows is read as the setter reads it.
+        /// </summary>
+        [Fact]
+        public void SourcesPickedOnTheOverviewOpensTheSourcesView()
+        {
+            var views = new ObservableCollection<ViewVM>(new[] { "InfoSubjectView", "InfoDocumentView", "InfoSourceView", "InfoReposView", "InfoProjectView" }.Select(name => new ViewVM { ViewDisplay = name }));
+            var overview = (InfoViewModel)System.Runtime.Serialization.FormatterServices.GetUninitializedObject(typeof(InfoViewModel));
+            Assert.Throws<TargetInvocationException>(() => typeof(InfoViewModel).GetConstructors().Single().Invoke(overview, new object[] { service, dialogs, config }));
+            overview.SupportedViews = views;
+            Assert.IsType<TypeLoadException>(Record.Exception(() => overview.LoadData())); // the Loaded handler
+            Assert.Equal("InfoSubjectView", overview.SupportedViews[(int)overview.FocusDataType].ViewDisplay);
+
+            XElement sources = ViewBindingTests.Element("InfoView", "SrcRB");
+            Assert.Equal("FocusRB_Checked", (string)sources.Attribute("Checked"));
+            string tag = System.Text.RegularExpressions.Regex.Match((string)sources.Attribute("Tag"), @"^\{x:Static common:EFocusDataType\.(\w+)\}$").Groups[1].Value;
+            Assert.IsType<TypeLoadException>(Record.Exception(() => overview.FocusDataType = (EFocusDataType)Enum.Parse(typeof(EFocusDataType), tag)));
+
+            Assert.Equal("InfoSourceView", overview.SupportedViews[(int)overview.FocusDataType].ViewDisplay);
+            Assert.Equal("% of Sources", overview.SourceInfoSeries.Single().Category);
+            Assert.Empty(dialogProxy.Calls);
+        }
+
+        /// <summary>
+        /// Two media files in the media tool: one in the test's folder, one on a network share that
+        /// is not there. MediaToolView's constructor gives the display mode list the modes of
+        /// EDisplaySelection in their order; Show missing files only is picked there. The tree's
+        /// rebuild (RebuildMediaTree) names a Dispatcher.Invoke that Mono's WindowsBase lacks, so it
+        /// throws, all before it done: its steps without a display to restore are made here, in its
+        /// order. The tree places a file under its folders as Windows paths (MONO_IOMAP reads the
+        /// share's backslashes): above a Linux folder it finds no root, so the tree of all the
+        /// media (BuildTree's, when the view opens), which places the file in the test's folder, is
+        /// not made here.
+        /// </summary>
+        [Fact]
+        public void ShowMissingFilesOnlyListsOnlyTheRecordsWhoseFileIsGone()
+        {
+            string kept = Path.Combine(dir, "baptism.txt"), gone = @"\\nas\photos\burial.txt";
+            File.WriteAllText(kept, "baptism");
+            foreach (string path in new[] { kept, gone })
+                Insert(new Fenvalix.DataAccess.MEDIA { FILEPATH = path, MEDIATYPE = (int)EMediaType.Text, TITLE = Path.GetFileName(path), THUMBNAIL = new byte[0] });
+            var tool = new MediaToolViewModel(service, dialogs, config, media);
+            const string view = "MediaToolView";
+
+            Array modes = Enum.GetValues(typeof(MediaToolViewModel.EDisplaySelection));
+            var e = Assert.Throws<TargetInvocationException>(() => Set(tool, view, "displayModeListbox", "SelectedIndex", Array.IndexOf(modes, MediaToolViewModel.EDisplaySelection.ShowMissingFilesOnly)));
+            Assert.IsType<MissingMethodException>(e.InnerException);
+            Assert.Equal((int)MediaToolViewModel.EDisplaySelection.ShowMissingFilesOnly, tool.DisplayMode);
+            var tree = new MediaCollection(service);
+            foreach (var record in service.GetDataAccess().GetAllRecords<Fenvalix.DataAccess.MEDIA>().OrderBy(m => m.FILEPATH))
+                if (record.MEDIATYPE != 1 && !(record.FILEPATH ?? "").ToLower().StartsWith("http"))
+                    tree.AddMedia(record, tool.DisplayMode == (int)MediaToolViewModel.EDisplaySelection.ShowMissingFilesOnly);
+            SetField(tool, "_mediaItems", tree);
+
+            var files = ((IEnumerable<MediaTreeRecord>)Get(tool, view, "gridControl", "ItemsSource")).Where(r => r.LocType == EMediaTreeRecType.File);
+            Assert.Equal(new[] { gone }, files.Select(r => r.FilePath));
+            Assert.Empty(dialogProxy.Calls);
+        }
+
+        /// <summary>
         /// Bulk edit of two of three information records (DocumentsViewModel.BulkEditItem): the
         /// editor's view (WPF) sets the editor up for records, the personal file ID box is checked and
         /// the ID typed; after OK, BulkEditItem writes it on each selected record that has none.

@@ -126,7 +126,7 @@ namespace Fenvalix.Tests
             ("ExternalFilesView", typeof(ExternalFilesViewModel), "CreateNewLinkCommand CreateNewGedcomCommand GedcomTargets GedcomTargetSelection ExtFilesSet SelectedExtFileItem"),
             ("DataTransferMgrView", typeof(DataTransferMgrViewModel), "OtherFilename OtherRefreshCommand FenvalixFilename FenvalixFilterCommand OtherGridItemsSet SelectedOtherGridItem SelectedOtherGridItems AutoUIDMatchCommand AdvancedOptionsCommand ShowLeftDetailsCommand ShowDetailsComparisonCommand MergeAllToFenvalixCommand SelectedMergeToFenvalixCommand RuleItems ImportCommand ExportCommand FenvalixGridItemsSet SelectedFenvalixGridItem SelectedFenvalixGridItems DeleteRightItemCommand ShowRightDetailsCommand UpdateMatchedIDsCommand UpdateVitalsCommand ChooseColumnsCommand GEDCOMAccumulateMode CloseCommand DoBackup"),
             ("ReportPreviewView", typeof(ReportPreviewViewModel), ""),
-            ("MediaToolView", typeof(MediaToolViewModel), "RegenThumbnailCommand RemoveMediaCommand SearchForMissingCommand ReTestFileLocCommand StopSearchCommand MediaItems SelectedMediaItems OpenExpanded SelectedMediaItem MediaInfoCommand"),
+            ("MediaToolView", typeof(MediaToolViewModel), "RegenThumbnailCommand RemoveMediaCommand SearchForMissingCommand ReTestFileLocCommand StopSearchCommand MediaItems SelectedMediaItems OpenExpanded SelectedMediaItem MediaInfoCommand DisplayMode"),
             ("BulkEditorView", typeof(BulkEditorViewModel), "UserIDChecked FixedDocText UserFld1Checked UserField1Label FixedUFld1Text UserFld2Checked UserField2Label FixedUFld2Text SrcChgChecked SourcesList DocSrcTypeSelection RepositoryList SourceReposSelection"),
             ("SubjectComparerView", typeof(SubjectComparerViewModel), "MergeSubjectsCommand SubjectItems SelectedSubjects"),
             ("EarlyCensusWorksheet", typeof(EarlyCensusViewModel), "SidePanelWidth SubjTreeHgt CensusListSource FamilyTreeViewSource InclAssociates InclExternal"),
@@ -134,7 +134,7 @@ namespace Fenvalix.Tests
             ("BackupToolView", typeof(BackupViewModel), "PerformBackupCommand FilePath SelectFileCommand BUFolderPath SelectArchiveFolderCommand PerformCompactionCommand ArchiveFilePath SelectArchiveFileCommand ExtractionFolderPath SelectExtractionFolderCommand OpenRecoveredDB PerformRestoreCommand"),
             ("DataCleanupToolView", typeof(DataCleanupToolViewModel), "SurnamesMax SurnamesVal SurnamesVis FamilyNamesMax FamilyNamesVal FamilyNamesVis VitalsMax VitalsVal VitalsVis EventsMax EventsVal EventsVis SurnameCapsMax SurnameCapsVal SurnameCapsVis InvalidRecMax InvalidRecVal InvalidRecVis"),
             ("EventLocationEditorView", typeof(EventLocationEditorViewModel), "ReplaceLocationCommand SelectedEventLocationItem EventLocationList EditInfoRecordCommand EventLocationText SelectedIRTreeItem ListIRTree"),
-            ("MediaExplorerView", typeof(MediaExplorerViewModel), "BackCommand ForwardCommand UpCommand SearchText SelectedFolderItem FileSystemSource.Source SelectedItems SelectedItem FolderContentSource DisplayFileCommand AddCheckedMediaCommand"),
+            ("MediaExplorerView", typeof(MediaExplorerViewModel), "BackCommand ForwardCommand UpCommand SearchText SelectedFolderItem FileSystemSource.Source SelectedItems SelectedItem FolderContentSource DisplayFileCommand AddCheckedMediaCommand ShowSize ShowType ShowModified ShowCreated ShowAccessed"),
             ("MediaPanel", typeof(MediaPanelViewModel), "UnlinkMediaCommand IsPrimaryMedia MoveMediaUpCommand MoveMediaDownCommand SortMediaTitleCommand AddMediaCommand NewMediaCommand OpenFileSelectCommand CopyMediaCommand MediaItems SelectedMedia"),
             ("LayoutNameEditView", typeof(AnalysisViewModel), "LayoutNameText LayoutHelpText"),
             ("AdvancedSearchView", typeof(SubjectsViewModel), "SearchParametersList IsAllMatchS"),
@@ -292,10 +292,9 @@ namespace Fenvalix.Tests
         /// </summary>
         static readonly Dictionary<string, string> NothingToBind = new Dictionary<string, string>
         {
-            // The choice is one enum member (ConflictAction, FocusDataType); the program has no
+            // The choice is one enum member (ConflictAction); the program has no
             // converter that turns it into a check per radio button.
             { "DataTransferConflictView", "actionLatest actionOverwrite actionKeepExisting actionAskEach" },
-            { "InfoView", "SubjRB InfoRecRB SrcRB ReposRB PlanRB" },
             // The other radio button of a pair whose first one binds the flag (UpdateProgramOptions,
             // ShowTargetedSubjects, CreateNewProject); the group clears the flag when it is chosen.
             { "ExportSettings", "templateBtn" },
@@ -307,8 +306,6 @@ namespace Fenvalix.Tests
             // Its command takes the ID of the card last clicked, which only the code-behind knows;
             // the card's check box runs it.
             { "MediaPanel", "displayMenuItem" },
-            // No list of display modes in the view or the view model (DisplayMode is an index).
-            { "MediaToolView", "displayModeListbox" },
             // No member expands all, finds, or turns the selected columns into separate fields.
             { "ExtTransferView", "expandfolders" },
             { "TargetSubjectsView", "FindBtn" },
