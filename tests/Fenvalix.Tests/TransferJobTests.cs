@@ -430,6 +430,24 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// The research parameters that SetupImportFromExternal returns and keeps: the cited new
+        /// sources listed and selected (UpdateResearchSourcesList).
+        /// </summary>
+        ResearchImportParameters ResearchParameters(DataTransferMgrViewModel screen, ExtDataService external)
+        {
+            FenvalixTransferObjects sources = Transfers(external, "_sourceTransfers");
+            var research = new ResearchImportParameters
+            {
+                DoResearchPlanning = true, SelectedCount = screen.SelectedOtherGridItems.Count,
+                SourceCount = sources.GetCount(), SubjectCount = Transfers(external, "_subjectTransfers").GetCount(),
+                SourceList = new ObservableCollection<IndexedNameListItem>(sources.XferDict.Where(x => x.Value.IsNew).Select(x => new IndexedNameListItem { ID = x.Key, Name = x.Value.SourceName })),
+                SelectedSources = sources.XferDict.Keys.Cast<object>().ToList(), SourceTransfers = sources
+            };
+            Set(screen, "_ResearchImportParams", research);
+            return research;
+        }
+
+        /// <summary>
         /// An import with "Create Research Planning items" checked: SetupImportFromExternal returns
         /// the research parameters with the cited sources listed and selected
         /// (UpdateResearchSourcesList), ShowResearchImportWizard fills the wizard's fields and then
@@ -444,15 +462,7 @@ namespace Fenvalix.Tests
 
             Import(manager, (screen, external) =>
             {
-                FenvalixTransferObjects sources = Transfers(external, "_sourceTransfers");
-                var research = new ResearchImportParameters
-                {
-                    DoResearchPlanning = true, SelectedCount = screen.SelectedOtherGridItems.Count,
-                    SourceCount = sources.GetCount(), SubjectCount = Transfers(external, "_subjectTransfers").GetCount(),
-                    SourceList = new ObservableCollection<IndexedNameListItem>(sources.XferDict.Where(x => x.Value.IsNew).Select(x => new IndexedNameListItem { ID = x.Key, Name = x.Value.SourceName })),
-                    SelectedSources = sources.XferDict.Keys.Cast<object>().ToList(), SourceTransfers = sources
-                };
-                Set(screen, "_ResearchImportParams", research);
+                ResearchImportParameters research = ResearchParameters(screen, external);
                 // ShowResearchImportWizard's steps before its window opens (Mono cannot compile
                 // the method, which builds the WPF window; SetupPages makes its WPF pages): with no
                 // project yet, a new one.
@@ -496,17 +506,8 @@ namespace Fenvalix.Tests
 
             Import(manager, (screen, external) =>
             {
-                FenvalixTransferObjects sources = Transfers(external, "_sourceTransfers");
-                var research = new ResearchImportParameters
-                {
-                    DoResearchPlanning = true, SelectedCount = screen.SelectedOtherGridItems.Count,
-                    SourceCount = sources.GetCount(), SubjectCount = Transfers(external, "_subjectTransfers").GetCount(),
-                    SourceList = new ObservableCollection<IndexedNameListItem>(sources.XferDict.Where(x => x.Value.IsNew).Select(x => new IndexedNameListItem { ID = x.Key, Name = x.Value.SourceName })),
-                    SourceTransfers = sources
-                };
-                research.SelectedSources = research.SourceList.Select(s => (object)s.ID).ToList();
+                ResearchImportParameters research = ResearchParameters(screen, external);
                 Assert.Equal(2, research.SelectedSources.Count);
-                Set(screen, "_ResearchImportParams", research);
                 research.ProjectList = service.ProjectNameList(false);
                 screen.CreateNewProject = true;
                 Call(screen, "InitResearchFieldDefaults");
@@ -637,18 +638,9 @@ namespace Fenvalix.Tests
             Set(manager, "_abortTransfer", false);
             manager.Conflicts = conflicts;
             Set(manager, "_overwriteConflicts", false);
-            (PropertyInfo Bound, System.Windows.Data.IValueConverter Converter, string Parameter) Choice(string button)
-            {
-                System.Xml.Linq.XElement radio = ViewBindingTests.Element("DataTransferConflictView", button);
-                var binding = System.Text.RegularExpressions.Regex.Match((string)radio.Attribute("IsChecked"), @"Converter=\{StaticResource (\w+)\}, ConverterParameter=(\w+)\}");
-                string converter = System.Xml.Linq.XDocument.Parse(ViewBindingTests.Xaml("Resources/XamlResources/Converters")).Root.Elements()
-                    .Single(e => (string)e.Attribute(ViewBindingTests.X + "Key") == binding.Groups[1].Value).Name.LocalName;
-                return (typeof(DataTransferMgrViewModel).GetProperty(ViewBindingTests.Bound(radio, "IsChecked")),
-                    (System.Windows.Data.IValueConverter)Activator.CreateInstance(typeof(DataTransferMgrViewModel).Assembly.GetType("Fenvalix.MainApp." + converter)), binding.Groups[2].Value);
-            }
-            var askEach = Choice("actionAskEach");
+            var askEach = ViewBindingTests.Choice("DataTransferConflictView", "actionAskEach", typeof(DataTransferMgrViewModel));
             Assert.True((bool)askEach.Converter.Convert(askEach.Bound.GetValue(manager), typeof(bool?), askEach.Parameter, null));
-            var keepExisting = Choice("actionKeepExisting");
+            var keepExisting = ViewBindingTests.Choice("DataTransferConflictView", "actionKeepExisting", typeof(DataTransferMgrViewModel));
             // Its converter's ConvertBack names WPF's Binding.DoNothing (for the button the group
             // clears), whose static constructor throws here: the value it gives a check is made here.
             Assert.Throws<TypeInitializationException>(() => keepExisting.Converter.ConvertBack(true, keepExisting.Bound.PropertyType, keepExisting.Parameter, null));

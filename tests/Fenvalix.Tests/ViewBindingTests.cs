@@ -73,6 +73,18 @@ namespace Fenvalix.Tests
             return binding.Groups[1].Value;
         }
 
+        /// <summary>
+        /// A radio button's IsChecked binding through a converter of the shared dictionary
+        /// (Converters.xaml): the member of the view model it binds, the converter and its parameter.
+        /// </summary>
+        internal static (PropertyInfo Bound, System.Windows.Data.IValueConverter Converter, string Parameter) Choice(string view, string button, Type model)
+        {
+            XElement radio = Element(view, button);
+            Match binding = Regex.Match((string)radio.Attribute("IsChecked"), @"Converter=\{StaticResource (\w+)\}, ConverterParameter=(\w+)\}");
+            string converter = XDocument.Parse(Xaml("Resources/XamlResources/Converters")).Root.Elements().Single(e => (string)e.Attribute(X + "Key") == binding.Groups[1].Value).Name.LocalName;
+            return (model.GetProperty(Bound(radio, "IsChecked")), (System.Windows.Data.IValueConverter)Activator.CreateInstance(model.Assembly.GetType("Fenvalix.MainApp." + converter)), binding.Groups[2].Value);
+        }
+
         // A locator binding as an attribute, {Binding X, Source={StaticResource Locator}}, or as an element.
         static readonly Regex LocatorBinding = new Regex(@"\{Binding (?:Path=)?(\w+), Source=\{StaticResource Locator\}\}|<Binding Path=""(\w+)"" Source=""\{StaticResource Locator\}"" */>");
 
@@ -122,11 +134,11 @@ namespace Fenvalix.Tests
             ("ReportEditorView", typeof(ReportEditorViewModel), ""),
             ("RepositoryEditorView", typeof(RepositoryEditorViewModel), "LaunchURLCommand RunReportCommand ExportRecordCommand SaveRepositoryCommand CancelRepositoryEditCommand"),
             ("RepositoryEditor", typeof(RepositoryViewModel), "SaveReposCommand CancelReposCommand"),
-            ("InfoView", typeof(InfoViewModel), "SelectedActivityItems ActivityItems"),
+            ("InfoView", typeof(InfoViewModel), "SelectedActivityItems ActivityItems FocusDataType"),
             ("ExternalFilesView", typeof(ExternalFilesViewModel), "CreateNewLinkCommand CreateNewGedcomCommand GedcomTargets GedcomTargetSelection ExtFilesSet SelectedExtFileItem"),
             ("DataTransferMgrView", typeof(DataTransferMgrViewModel), "OtherFilename OtherRefreshCommand FenvalixFilename FenvalixFilterCommand OtherGridItemsSet SelectedOtherGridItem SelectedOtherGridItems AutoUIDMatchCommand AdvancedOptionsCommand ShowLeftDetailsCommand ShowDetailsComparisonCommand MergeAllToFenvalixCommand SelectedMergeToFenvalixCommand RuleItems ImportCommand ExportCommand FenvalixGridItemsSet SelectedFenvalixGridItem SelectedFenvalixGridItems DeleteRightItemCommand ShowRightDetailsCommand UpdateMatchedIDsCommand UpdateVitalsCommand ChooseColumnsCommand GEDCOMAccumulateMode CloseCommand DoBackup"),
             ("ReportPreviewView", typeof(ReportPreviewViewModel), ""),
-            ("MediaToolView", typeof(MediaToolViewModel), "RegenThumbnailCommand RemoveMediaCommand SearchForMissingCommand ReTestFileLocCommand StopSearchCommand MediaItems SelectedMediaItems OpenExpanded SelectedMediaItem MediaInfoCommand"),
+            ("MediaToolView", typeof(MediaToolViewModel), "RegenThumbnailCommand RemoveMediaCommand SearchForMissingCommand ReTestFileLocCommand StopSearchCommand MediaItems SelectedMediaItems OpenExpanded SelectedMediaItem MediaInfoCommand DisplayMode"),
             ("BulkEditorView", typeof(BulkEditorViewModel), "UserIDChecked FixedDocText UserFld1Checked UserField1Label FixedUFld1Text UserFld2Checked UserField2Label FixedUFld2Text SrcChgChecked SourcesList DocSrcTypeSelection RepositoryList SourceReposSelection"),
             ("SubjectComparerView", typeof(SubjectComparerViewModel), "MergeSubjectsCommand SubjectItems SelectedSubjects"),
             ("EarlyCensusWorksheet", typeof(EarlyCensusViewModel), "SidePanelWidth SubjTreeHgt CensusListSource FamilyTreeViewSource InclAssociates InclExternal"),
@@ -134,7 +146,7 @@ namespace Fenvalix.Tests
             ("BackupToolView", typeof(BackupViewModel), "PerformBackupCommand FilePath SelectFileCommand BUFolderPath SelectArchiveFolderCommand PerformCompactionCommand ArchiveFilePath SelectArchiveFileCommand ExtractionFolderPath SelectExtractionFolderCommand OpenRecoveredDB PerformRestoreCommand"),
             ("DataCleanupToolView", typeof(DataCleanupToolViewModel), "SurnamesMax SurnamesVal SurnamesVis FamilyNamesMax FamilyNamesVal FamilyNamesVis VitalsMax VitalsVal VitalsVis EventsMax EventsVal EventsVis SurnameCapsMax SurnameCapsVal SurnameCapsVis InvalidRecMax InvalidRecVal InvalidRecVis"),
             ("EventLocationEditorView", typeof(EventLocationEditorViewModel), "ReplaceLocationCommand SelectedEventLocationItem EventLocationList EditInfoRecordCommand EventLocationText SelectedIRTreeItem ListIRTree"),
-            ("MediaExplorerView", typeof(MediaExplorerViewModel), "BackCommand ForwardCommand UpCommand SearchText SelectedFolderItem FileSystemSource.Source SelectedItems SelectedItem FolderContentSource DisplayFileCommand AddCheckedMediaCommand"),
+            ("MediaExplorerView", typeof(MediaExplorerViewModel), "BackCommand ForwardCommand UpCommand SearchText SelectedFolderItem FileSystemSource.Source SelectedItems SelectedItem FolderContentSource DisplayFileCommand AddCheckedMediaCommand ShowSize ShowType ShowModified ShowCreated ShowAccessed"),
             ("MediaPanel", typeof(MediaPanelViewModel), "UnlinkMediaCommand IsPrimaryMedia MoveMediaUpCommand MoveMediaDownCommand SortMediaTitleCommand AddMediaCommand NewMediaCommand OpenFileSelectCommand CopyMediaCommand MediaItems SelectedMedia"),
             ("LayoutNameEditView", typeof(AnalysisViewModel), "LayoutNameText LayoutHelpText"),
             ("AdvancedSearchView", typeof(SubjectsViewModel), "SearchParametersList IsAllMatchS"),
@@ -292,9 +304,6 @@ namespace Fenvalix.Tests
         /// </summary>
         static readonly Dictionary<string, string> NothingToBind = new Dictionary<string, string>
         {
-            // The choice is one enum member (FocusDataType); no binding turns it into a check per
-            // radio button.
-            { "InfoView", "SubjRB InfoRecRB SrcRB ReposRB PlanRB" },
             // The other radio button of a pair whose first one binds the flag (UpdateProgramOptions,
             // ShowTargetedSubjects, CreateNewProject); the group clears the flag when it is chosen.
             { "ExportSettings", "templateBtn" },
@@ -306,8 +315,6 @@ namespace Fenvalix.Tests
             // Its command takes the ID of the card last clicked, which only the code-behind knows;
             // the card's check box runs it.
             { "MediaPanel", "displayMenuItem" },
-            // No list of display modes in the view or the view model (DisplayMode is an index).
-            { "MediaToolView", "displayModeListbox" },
             // No member expands all, finds, or turns the selected columns into separate fields.
             { "ExtTransferView", "expandfolders" },
             { "TargetSubjectsView", "FindBtn" },
