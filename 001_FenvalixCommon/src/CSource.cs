@@ -91,7 +91,7 @@ namespace Fenvalix.Common
 
         /// <summary>
         /// Resets the record so it can be loaded again. SourceID -1 means no source has been loaded
-        /// yet. Some fields are not reset, among them tAuthor, tRepository, tPublisher, Publisher,
+        /// yet. Some fields are not reset, among them tRepository, Publisher,
         /// CDPublisher, WebsiteOwner, Jurisdiction, SrcType and UseStandard. Values from a previous
         /// load can carry over in those.
         /// </summary>
@@ -123,6 +123,8 @@ namespace Fenvalix.Common
             this.Location = "";
             this.ArticleTitle = "";
             this.AuthorID = 0;
+            this.tAuthor = "";
+            this.tPublisher = "";
             this.PublMonth = 0;
             this.PublDay = "";
             this.ItemNumber = "";
