@@ -181,8 +181,7 @@ namespace Fenvalix.Common
             if (idirWife < 0) idirWife = 0;
             if (MRIN < 0) MRIN = 0;
 
-            // These flags are not reset for each family, so after a match in one family, later
-            // unassigned families can receive the MRIN once either spouse turns up.
+            // These flags are reset for each family, so both spouses must be found in the same family.
             bool bFoundHusb = false;
             bool bFoundWife = false;
 
@@ -190,6 +189,8 @@ namespace Fenvalix.Common
             {
                 if (family.MRIN <= 0)
                 {
+                    bFoundHusb = false;
+                    bFoundWife = false;
                     foreach (FamilyMember person in family)
                     {
                         // Case-sensitive match on "Parent".
