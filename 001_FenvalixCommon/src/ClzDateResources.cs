@@ -493,7 +493,7 @@ namespace Fenvalix.Common
             { EDateModifier.dpSeeNotes, new string[]{"see notes", "see notes"} },
             { EDateModifier.dpPre1970, new string[]{"pre-1970", "pre-1970"} },
             { EDateModifier.dpDone, new string[]{"done", "done"} },
-            { EDateModifier.dpPrivate, new string[]{"public", "public"} },
+            { EDateModifier.dpPrivate, new string[]{"private", "private"} },
             { EDateModifier.dpBanns, new string[]{"banns", "banns"} },
             { EDateModifier.dpLic, new string[]{"lic", "lic"} },
             { EDateModifier.dpNotMarried, new string[]{"not married", "not married"} },
@@ -521,10 +521,10 @@ namespace Fenvalix.Common
             { EDateModifier.dpSeeNotes, "see notes~EN|se notater~--|zie notities~--|voir notes~--|siehe Notizen~--|se notater~--|sjå notat~--|vea las notas~--|se noter~--" },
             { EDateModifier.dpPre1970, "pre-1970~EN|av-1970~--|vor 1970~--|før 1970~--|innan 1970~--" },
             { EDateModifier.dpDone, "done~EN|færdig~--|gereed~--|fait~--|xxx~--|erledigt~--|ferdig~--|hecho~--|färdig~--" },
-            { EDateModifier.dpPrivate, "public~EN" },
+            { EDateModifier.dpPrivate, "private~EN" },
             { EDateModifier.dpNotMarried, "not married~EN" },
             { EDateModifier.dpNeverMarried, "never married~EN" },
-            { EDateModifier.dpUnknown, "?~EN|??~EN|???~EN|????~EN|unknown\"~EN | unk~EN" }
+            { EDateModifier.dpUnknown, "?~EN|??~EN|???~EN|????~EN|unknown~EN|unk~EN" }
         };
 
 
@@ -947,7 +947,7 @@ namespace Fenvalix.Common
             // after the date give the language code. That offset is taken in aSearchString from
             // mPos plus the length of aDate, so aSearchString is expected to hold aDate at mPos
             // followed by "~" and the code.
-            int mPos = (aDate + "~").ToUpper().IndexOf(aSearchString.ToUpper());
+            int mPos = aSearchString.ToUpper().IndexOf((aDate + "~").ToUpper());
             if (mPos >= 0)
             {
                 string mDateLanguageCode = aSearchString.Substring((mPos + aDate.Length + 1), 2);
@@ -1396,7 +1396,7 @@ namespace Fenvalix.Common
                                         //found the position in the string that we will decide to 
                                         //use for the "final month of the date.
                                         //-------------------------------------
-                                        nmnthgot = (-1)*((lsplit.Length -1));
+                                        nmnthgot = (-1)*lsplit.Length;
                                         nmnth = tm;
                                         break;
                                     }
@@ -1416,7 +1416,7 @@ namespace Fenvalix.Common
                                 reformat += nmnth.ToString("00");
 
                                 int indexnextrec=-1;
-                                if(nmnthgot > 0)
+                                if(nmnthgot >= 0)
                                 {
                                     if(nmnthgot >= nyrfoundItem)
                                     {
