@@ -258,7 +258,7 @@ namespace Fenvalix.Common
             }
             // Start only moves later and End only moves earlier, narrowing the range to the
             // overlap of both dates.
-            if ((EndDate == 0) || (newSortDate.EndDate < EndDate))
+            if ((EndDate == 0) || ((newSortDate.EndDate != 0) && (newSortDate.EndDate < EndDate)))
             {
                 EndDate = newSortDate.EndDate;
             }
