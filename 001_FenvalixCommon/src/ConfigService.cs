@@ -54,6 +54,7 @@ namespace Fenvalix.Common
         }
 
         private string _configFilePath = "";
+        private string _lastWriteError = "";
 
         /// <summary>
         /// ReadConfiguration must run first, because GetOptions returns null until _options has
@@ -129,6 +130,11 @@ namespace Fenvalix.Common
                     }
                 }
             }
+            if (!succeeded)
+            {
+                _dialogService.ShowExceptionMessage("An error occurred writing out the user options file.", "Contact Fenvalix support.", _lastWriteError);
+                return false;
+            }
             return true;
         }
 
@@ -192,7 +198,7 @@ namespace Fenvalix.Common
             {
                 LogUtil.Log("Error writing out option file.", ELogPriority.Error);
                 LogUtil.LogException(ex);
-                _dialogService.ShowExceptionMessage("An error occurred writing out the user options file.", "Contact Fenvalix support.", ex.Message);
+                _lastWriteError = ex.Message;
             }
             finally
             {
