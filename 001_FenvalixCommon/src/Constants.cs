@@ -90,7 +90,7 @@ namespace Fenvalix.Common {
                 case ELangType.German:
                     return Fenvalix.Common.ClzDateResources.GetMonthString(abbrev, allCaps, EDateLanguage.dlGerman);
                 case ELangType.Italian:
-                    return MonthLookupIT;
+                    return ItalianMonths(abbrev, allCaps);
                 case ELangType.Norwegian:
                     return Fenvalix.Common.ClzDateResources.GetMonthString(abbrev, allCaps, EDateLanguage.dlNorwegian);
                 case ELangType.Swedish:
@@ -105,6 +105,17 @@ namespace Fenvalix.Common {
             // Reached only for ELangType values that have no case above, so a new language added
             // to the enum will get English until it gets its own case.
             return Fenvalix.Common.ClzDateResources.GetMonthString(abbrev, allCaps, EDateLanguage.dlEnglish);
+        }
+
+        private static string[] ItalianMonths(Boolean abbrev, Boolean allCaps) {
+            string[] result = new string[13];
+            result[0] = "";
+            for (int i = 1; i < 13; i++) {
+                string name = MonthLookupIT[i];
+                if (abbrev) name = name.Substring(0, 3);
+                result[i] = allCaps ? name.ToUpperInvariant() : name;
+            }
+            return result;
         }
 
         /// <summary>
