@@ -106,8 +106,11 @@ namespace Fenvalix.Common
             int yr = idt / 10000; // Integer divide
             int mo = (idt - (yr * 10000)) / 100; // Integer divide
             int day = (idt - (yr * 10000)) - (mo * 100);
-            // No range check is done, so a zero month or day, or a day beyond the month, makes the
-            // DateTime constructor throw.
+            // A zero month or day, or a day beyond the month, yields null.
+            if (yr < 1 || yr > 9999 || mo < 1 || mo > 12 || day < 1 || day > DateTime.DaysInMonth(yr, mo))
+            {
+                return null;
+            }
             return new DateTime(yr, mo, day);
         }
 
@@ -200,7 +203,8 @@ namespace Fenvalix.Common
                         if (yr > 0)
                         {
                             // Days from 29 to 31 that the month lacks (for example 20230230) are
-                            // not clamped and make the constructor throw.
+                            // clamped to the last day of the month.
+                            da = Math.Min(da, DateTime.DaysInMonth(yr, mo));
                             return new DateTime(yr, mo, da);
                         }
                     }
