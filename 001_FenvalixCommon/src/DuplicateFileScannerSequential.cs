@@ -50,7 +50,10 @@ public static class DuplicateFileScannerSequential
     BackgroundWorker worker, ref DoWorkEventArgs e, ref int totalFiles, ref int processed)
     {
         if (worker.CancellationPending)
+        {
+            e.Cancel = true;
             return;
+        }
 
         IEnumerable<string> files = Enumerable.Empty<string>();
         // An unreadable folder yields no files instead of stopping the whole scan.
@@ -59,7 +62,10 @@ public static class DuplicateFileScannerSequential
         foreach (var file in files)
         {
             if (worker.CancellationPending)
+            {
+                e.Cancel = true;
                 return;
+            }
 
             string name = Path.GetFileName(file);
             string dir = Path.GetDirectoryName(file);
