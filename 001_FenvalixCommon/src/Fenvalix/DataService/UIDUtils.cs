@@ -39,7 +39,7 @@ namespace Fenvalix.DataService
             StringBuilder Sb = new StringBuilder();
             for (int i = 0; i < arrayOfGUIDs.Length; i++)
             {
-                arrayOfGUIDs[i] = arrayOfGUIDs[i].Trim();
+                arrayOfGUIDs[i] = inclHyphens ? arrayOfGUIDs[i].Replace("-", "").Trim() : arrayOfGUIDs[i].Trim();
                 // Pieces shorter than 32 characters are dropped; longer ones keep any extra
                 // characters in the unhyphenated form but only the first 32 in the hyphenated
                 // form.
@@ -110,7 +110,7 @@ namespace Fenvalix.DataService
             StringBuilder Sb = new StringBuilder(uidList1);
             for (int i = 0; i < arrayOfGUIDs.Length; i++)
             {
-                arrayOfGUIDs[i] = arrayOfGUIDs[i].Replace("-", "");
+                arrayOfGUIDs[i] = arrayOfGUIDs[i].Replace("-", "").Trim();
                 if (arrayOfGUIDs[i].Length > 32) { arrayOfGUIDs[i] = arrayOfGUIDs[i].Substring(0, 32).ToUpper().Trim(); }
                 else { arrayOfGUIDs[i] = arrayOfGUIDs[i].ToUpper().Trim(); }
                 // This is a substring search, so an ID already present inside a longer entry of
