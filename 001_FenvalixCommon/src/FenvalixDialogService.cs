@@ -768,10 +768,10 @@ namespace Fenvalix.Common
         {
             string DBFilePath = "";
 
-            // The configured starting folder replaces the caller's folder only when the caller
-            // passed a non-empty one. When that configured folder is missing, the caller's folder
+            // The configured starting folder is used only when the caller passed no folder.
+            // When that configured folder is missing, the caller's empty folder
             // is kept and an error is shown before the picker opens.
-            if(!string.IsNullOrEmpty(lastFolder))
+            if(string.IsNullOrEmpty(lastFolder))
             {
                 string startingDataFolderPath = _configService.GetOptions().StartingDataFolderPath;
                 if (Directory.Exists(startingDataFolderPath))
