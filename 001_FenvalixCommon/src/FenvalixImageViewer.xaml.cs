@@ -1141,6 +1141,7 @@ namespace Fenvalix.Common {
 					if (isMultiplanar == true) {
 						Log("FenvalixImageViewer: Alt Processing of bitmap was required.", filePath, ELogPriority.Information);
 						BitmapSource bmpSrc;
+						if (maxreductionFactor < 1) { maxreductionFactor = 1; }
 						bmpSrc = MediaService.GetBitmapSourceFromFile(filePath, new System.Drawing.Size((int)(dims.Width / maxreductionFactor),
 																															(int)(dims.Height / maxreductionFactor)));
 						// for alternate rendering
