@@ -549,12 +549,13 @@ namespace Fenvalix.Common
             // exact text, so changing it on one side requires changing it on the other.
             get => _UserFieldHdr1;
             set {  // Message to SubjectVM to establish columns has been added to ViewModels.Lists.SubjectVM at runtime -- on this key message.
-                // The message is sent only when the text changes, and it is sent before the field
+                // The message is sent only when the text changes, and it is sent after the field
                 // is assigned. A recipient that reads this property while handling the message
-                // sees the previous header.
-                if (_UserFieldHdr1 != value)
-                    Messenger.Default.Send("UPDATE THE USER FIELD COLUMNS");
+                // sees the new header.
+                bool changed = _UserFieldHdr1 != value;
                 _UserFieldHdr1 = value;
+                if (changed)
+                    Messenger.Default.Send("UPDATE THE USER FIELD COLUMNS");
             }
         }
 
@@ -565,9 +566,10 @@ namespace Fenvalix.Common
         public string UserField2Header {
             get => _UserFieldHdr2;
             set {  // Message to SubjectVM to establish columns has been added to ViewModels.Lists.SubjectVM at runtime -- on this key message.
-                if (_UserFieldHdr2 != value)
-                    Messenger.Default.Send("UPDATE THE USER FIELD COLUMNS");
+                bool changed = _UserFieldHdr2 != value;
                 _UserFieldHdr2 = value;
+                if (changed)
+                    Messenger.Default.Send("UPDATE THE USER FIELD COLUMNS");
             }
         }
 
@@ -578,9 +580,10 @@ namespace Fenvalix.Common
         public string IRUserField1Header {
             get => _IRUserFieldHdr1;
             set {  // Message to InfoRecVM to establish columns has been added to ViewModels.Lists.InfoRecVM at runtime -- on this key message.
-                if (_IRUserFieldHdr1 != value)
-                    Messenger.Default.Send("UPDATE THE USER FIELD COLUMNS");
+                bool changed = _IRUserFieldHdr1 != value;
                 _IRUserFieldHdr1 = value;
+                if (changed)
+                    Messenger.Default.Send("UPDATE THE USER FIELD COLUMNS");
             }
         }
 
@@ -591,9 +594,10 @@ namespace Fenvalix.Common
         public string IRUserField2Header {
             get => _IRUserFieldHdr2;
             set {  // Message to InfoRecVM to establish columns has been added to ViewModels.Lists.InfoRecVM at runtime -- on this key message.
-                if (_IRUserFieldHdr2 != value)
-                    Messenger.Default.Send("UPDATE THE USER FIELD COLUMNS");
+                bool changed = _IRUserFieldHdr2 != value;
                 _IRUserFieldHdr2 = value;
+                if (changed)
+                    Messenger.Default.Send("UPDATE THE USER FIELD COLUMNS");
             }
         }
 
