@@ -37,10 +37,9 @@ namespace Fenvalix.Common {
                     _SQLStartStr = new StringBuilder("UPDATE ");
                     break;
                 case ESqlOperationType.Insert:
-                    // For Insert the table text carries " SET " and is added twice: once through
-                    // the format and again by the Append below.
-                    _Table = string.Format(" {0} SET ", tableName);
-                    _SQLStartStr = new StringBuilder(string.Format("INSERT INTO {0} ", _Table));
+                    // For Insert the table text is added once, by the Append below.
+                    _Table = string.Format(" {0} ", tableName);
+                    _SQLStartStr = new StringBuilder("INSERT INTO ");
                     _SQLMidStr1 = new StringBuilder("(");
                     _SQLMidStr2 = new StringBuilder(") VALUES (");
                     _SQLStartStr.Append(_Table);
@@ -55,9 +54,9 @@ namespace Fenvalix.Common {
             _SQLMidStr1.Append(string.Format("{0}={1}, ", fieldname, val));
         }
         public void AddInsertItem(string fieldname, string val) {
-            // Only the field name is written to both lists; val is not used by the format.
+            // The field name goes to the field list and val to the values list.
             _SQLMidStr1.Append(string.Format("{0}, ", fieldname, val));
-            _SQLMidStr2.Append(string.Format("{0}, ", fieldname, val));
+            _SQLMidStr2.Append(string.Format("{0}, ", val));
         }
         public void AddCondition(string whereExp) {
             // Each call replaces the previous condition rather than adding to it.
@@ -65,18 +64,18 @@ namespace Fenvalix.Common {
         }
         public string GetOutput() {
             _OutputString = _SQLStartStr.ToString();
-            // Trim removes only commas at the ends, but each item ends with ", ", so the last
-            // comma is followed by a space and stays.
-            string mid1 = _SQLMidStr1.ToString().Trim(new char[] { ',' });
-            string mid2 = _SQLMidStr2.ToString().Trim(new char[] { ',' });
+            // Trim removes the trailing ", " left by the last item.
+            string mid1 = _SQLMidStr1.ToString().Trim(new char[] { ',', ' ' });
+            string mid2 = _SQLMidStr2.ToString().Trim(new char[] { ',', ' ' });
             switch (_opType) {
                 case ESqlOperationType.Update:
-                    _OutputString += mid1.ToString();
+                    _OutputString += _Table + "SET " + mid1.ToString();
                     break;
                 case ESqlOperationType.Insert:
                     _OutputString += string.Format("{0} {1})", mid1.ToString(), (mid2.ToString()));
                     break;
                 case ESqlOperationType.Select:
+                    _OutputString += "*" + _Table;
                     break;
                 case ESqlOperationType.Delete:
                     break;
