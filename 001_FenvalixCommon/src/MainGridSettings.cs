@@ -141,8 +141,8 @@ namespace Fenvalix.Common
                         headText = newcol.HeaderText.Substring(0, pind);
                         // This branch only applies when this column's width is 0, the preference
                         // gives a positive width, and the header text names latitude or longitude,
-                        // matched without regard to case. In that case the width is not assigned
-                        // in this method, whatever the answer.
+                        // matched without regard to case. In that case the stored width is
+                        // assigned only when the user answers No.
                         if (oldcol.Width == 0 && newcol.Width > oldcol.Width
                             && (headText.ToUpper().Contains("LATITUDE") || headText.ToUpper().Contains("LONGITUDE")))
                         {
@@ -155,7 +155,10 @@ namespace Fenvalix.Common
                             // is.
                             if (dialogService != null)
                             {
-                                dialogService.ShowYesNoMessage(msgText, "Width change", MessageBoxButtonDefault.No);
+                                if (!dialogService.ShowYesNoMessage(msgText, "Width change", MessageBoxButtonDefault.No))
+                                {
+                                    oldcol.Width = newcol.Width;
+                                }
                             }
                         }
                         else if (oldcol.Width > 0 && newcol.Width == 0 && oldcol.FieldName.ToUpper().Contains("USERFIELD"))
