@@ -112,7 +112,10 @@ namespace Fenvalix.Common
                         }
                         else
                         {
-                            SetupAbsoluteMediaFolder();
+                            if (!SetupAbsoluteMediaFolder())
+                            {
+                                return false;
+                            }
                         }
                         return true;
                     }
@@ -1356,7 +1359,7 @@ namespace Fenvalix.Common
                                     // thumbnail.
                                     if (richEditDocumentServer.Document.Length > 100000)
                                     {
-                                        DevExpress.XtraRichEdit.API.Native.DocumentRange deleteRange = richEditDocumentServer.Document.CreateRange(10000, richEditDocumentServer.Document.Length);
+                                        DevExpress.XtraRichEdit.API.Native.DocumentRange deleteRange = richEditDocumentServer.Document.CreateRange(10000, richEditDocumentServer.Document.Length - 10000);
                                         richEditDocumentServer.Document.Delete(deleteRange);
                                     }
                                     // The flag is checked after loading and again after
