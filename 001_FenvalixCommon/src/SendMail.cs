@@ -65,7 +65,7 @@ namespace Fenvalix.Common
                     {
                         // The field name "upfile" and the attached file's name are what the server
                         // sees; the file stream is released when the content object is disposed.
-                        content.Add(new StreamContent(File.Open(attachmentPath, FileMode.Open)), "upfile", Path.GetFileName(attachmentPath));
+                        content.Add(new StreamContent(File.Open(attachmentPath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)), "upfile", Path.GetFileName(attachmentPath));
                     }
 
                     // Post email to host:
