@@ -639,7 +639,8 @@ namespace BRIRENEX.Cloud.Base
         /// </summary>
         public virtual void Close()
         {
-            Authenticator.Logout();
+            if (Authenticator != null)
+                Authenticator.Logout();
             _active = false;
         }
 
