@@ -250,9 +250,9 @@ namespace BRIRENEX.Cloud.Base
 
 
 
-                    // The member key is the DataMember Name; when that name is not set, the key is
-                    // null and the indexer throws.
-                    membersNames[((DataMemberAttribute[])item.Attributes)[0].Name] = GetDataContractMembersLists(types[0], level, ref currentLevel);
+                    // The member key is the DataMember Name; when that name is not set, the
+                    // property name is used.
+                    membersNames[((DataMemberAttribute[])item.Attributes)[0].Name ?? item.Name] = GetDataContractMembersLists(types[0], level, ref currentLevel);
 
                 }
 
@@ -265,11 +265,11 @@ namespace BRIRENEX.Cloud.Base
                     // Primitive and string members store their type name; other members recurse.
                     if (!item.PropertyType.IsPrimitive && item.PropertyType != typeof(string))
 
-                        membersNames[((DataMemberAttribute[])item.Attributes)[0].Name] = GetDataContractMembersLists(item.PropertyType, level, ref currentLevel);
+                        membersNames[((DataMemberAttribute[])item.Attributes)[0].Name ?? item.Name] = GetDataContractMembersLists(item.PropertyType, level, ref currentLevel);
 
                     else
 
-                        membersNames[((DataMemberAttribute[])item.Attributes)[0].Name] = item.PropertyType.Name;
+                        membersNames[((DataMemberAttribute[])item.Attributes)[0].Name ?? item.Name] = item.PropertyType.Name;
 
 
 
