@@ -17,8 +17,8 @@ namespace BRIRENEX.Cloud.Box
                 StringBuilder sb = new StringBuilder();
 
                 // Each error becomes "name,reason,message" with no separator between errors; this
-                // is empty without context info, and a null Errors list throws.
-                if (ContextInfo != null)
+                // is empty without context info or an Errors list.
+                if (ContextInfo != null && ContextInfo.Errors != null)
                 {
                     foreach (var context in ContextInfo.Errors)
                     {
