@@ -80,7 +80,7 @@ namespace BRIRENEX.Cloud.Dav
         /// </summary>
         string ProvideListRequest(bool synchronizing)
         {
-            if (!synchronizing)
+            if (!SupportSync)
             {
                return "<?xml version=\"1.0\" encoding=\"utf-8\"?><D:propfind xmlns:D=\"DAV:\"><D:prop><D:getetag /><D:getcontenttype /></D:prop></D:propfind>";
             }
@@ -88,7 +88,7 @@ namespace BRIRENEX.Cloud.Dav
 
             StringBuilder request = new StringBuilder();
             request.Append("<?xml version=\"1.0\" encoding=\"utf-8\"?><D:sync-collection xmlns:D=\"DAV:\">");
-            if (!string.IsNullOrEmpty(SyncToken))
+            if (synchronizing && !string.IsNullOrEmpty(SyncToken))
             {
                 request.Append("<D:sync-token>" + SyncToken + "</D:sync-token>");
             }
