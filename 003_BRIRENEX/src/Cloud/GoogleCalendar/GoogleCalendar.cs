@@ -433,18 +433,18 @@ namespace BRIRENEX.Cloud.GoogleCalendar
                     break;
             }
             // A timeZone is sent only with a recurrence and only on timed events, because Google
-            // needs it to expand repeated dateTimes.
+            // needs it to expand repeated dateTimes. Each line of Recurrence is sent as one rule.
             if (!string.IsNullOrEmpty(anEvent.Recurrence))
             {
-                recurrence = "    , \"recurrence\": [\"" + JsonEscape(anEvent.Recurrence) + "\"]";
+                recurrence = "    , \"recurrence\": [\"" + string.Join("\", \"", Array.ConvertAll(anEvent.Recurrence.Split(new[] { "\r\n" }, StringSplitOptions.None), JsonEscape)) + "\"]";
                 timeZone = ", \"timeZone\": \"" + JsonEscape(anEvent.TimeZone) + "\"";
             }
             // All-day events use a plain date; for example, 2024-05-03 is sent as "yyyy-MM-dd".
             if (anEvent.IsAllDayEvent)
             {
                 startTimeData = "\"date\": \"" + start.ToString("yyyy-MM-dd") + "\"";
-                // The end date also uses start, so the sent event begins and ends on the same day.
-                endTimeData = "\"date\": \"" + start.ToString("yyyy-MM-dd") + "\"";
+                // The end date is exclusive, so an end not after start is sent as the next day.
+                endTimeData = "\"date\": \"" + (end.Date > start.Date ? end : start.AddDays(1)).ToString("yyyy-MM-dd") + "\"";
             }
             else
             {
