@@ -94,7 +94,19 @@ namespace BRIRENEX.Cloud.GoogleCalendar
         /// Recurrence string
         /// </summary>
         [DataMember(Name="recurrence")]
-        public string Recurrence { get; set; }
+        private List<string> RecurrenceList { get; set; }
+        /// <summary>
+        /// Recurrence rules, one per line
+        /// </summary>
+        public string Recurrence
+        {
+            get { return RecurrenceList == null ? null : string.Join("\r\n", RecurrenceList); }
+            set
+            {
+                RecurrenceList = value == null ? null
+                    : new List<string>(value.Split(new[] { "\r\n", "\n" }, StringSplitOptions.RemoveEmptyEntries));
+            }
+        }
         /// <summary>
         /// Recurrence id
         /// </summary>
