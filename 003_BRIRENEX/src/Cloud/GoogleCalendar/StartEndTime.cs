@@ -21,7 +21,7 @@ namespace BRIRENEX.Cloud.GoogleCalendar
         {
             get
             {
-                // IsAllDay is worked out from whether _date is filled, not from the stored flag.
+                // IsAllDay is worked out from whichever field is filled, else from the stored flag.
                 if (IsAllDay)
                 {
                     return BRIRENEXBase.WLToDate(_date);
@@ -30,8 +30,8 @@ namespace BRIRENEX.Cloud.GoogleCalendar
             }
             set
             {
-                // Setting IsAllDay before the first DateTime assignment has no effect, because the
-                // getter reads _date.
+                // Setting IsAllDay before the first DateTime assignment decides which field is
+                // written, because the getter falls back to the stored flag.
                 if (IsAllDay)
                 {
                     _date = BRIRENEXBase.DateToWL(value);
@@ -50,13 +50,13 @@ namespace BRIRENEX.Cloud.GoogleCalendar
         { 
             get
             {
-                if (string.IsNullOrEmpty(_date))
-                {
-                    _isAllDay = false;
-                }
-                else 
+                if (!string.IsNullOrEmpty(_date))
                 {
                     _isAllDay = true;
+                }
+                else if (!string.IsNullOrEmpty(_dateTime))
+                {
+                    _isAllDay = false;
                 }
                 return _isAllDay;
             }
