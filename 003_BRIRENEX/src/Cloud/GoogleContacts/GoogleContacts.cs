@@ -399,7 +399,7 @@ namespace BRIRENEX.Cloud.GoogleContacts
         /// <summary>
         /// Neighborhood
         /// </summary>
-        [DataMember(Name = "gd$neigborhood")]
+        [DataMember(Name = "gd$neighborhood")]
         public PropertyValue Neighborhood
         {
             get
@@ -415,7 +415,7 @@ namespace BRIRENEX.Cloud.GoogleContacts
         /// <summary>
         /// PO Box
         /// </summary>
-        [DataMember(Name = "gd$pbox")]
+        [DataMember(Name = "gd$pobox")]
         public PropertyValue POBox
         {
             get
