@@ -476,7 +476,7 @@ namespace BRIRENEX.Cloud.GoogleCalendar
                    "}";
         }
 
-        private static string JsonEscape(string value)
+        internal static string JsonEscape(string value)
         {
             if (value == null) return "";
             var sb = new StringBuilder(value.Length);

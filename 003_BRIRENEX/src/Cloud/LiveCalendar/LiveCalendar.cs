@@ -221,16 +221,16 @@ namespace BRIRENEX.Cloud.LiveCalendar {
 		}
 
 		/// <summary>
-		/// Builds the request body by plain string concatenation. Values are not JSON-escaped, and
+		/// Builds the request body by plain string concatenation. Text values are JSON-escaped, and
 		/// a trailing space is added after the name. Booleans and enum names are lower-cased, so
 		/// true becomes "true" and Busy becomes "busy".
 		/// </summary>
 		protected string GetCalendarData(Event Event) {
 			DateTime dat1 = Event.StartTime;
 			DateTime dat2 = Event.EndTime;
-			string nam1 = Event.Name;
-			string desc = Event.Description;
-			string loc1 = Event.Location;
+			string nam1 = GoogleCalendar.GoogleCalendar.JsonEscape(Event.Name);
+			string desc = GoogleCalendar.GoogleCalendar.JsonEscape(Event.Description);
+			string loc1 = GoogleCalendar.GoogleCalendar.JsonEscape(Event.Location);
 			string alDa = Event.IsAllDay.ToString().ToLower();
 			string avai = Event.Availability.ToString().ToLower();
 			string vis = Event.Visibility.ToString().ToLower();
