@@ -245,9 +245,9 @@ namespace BRIRENEX.Cloud.LiveContacts
               "    \"first_name\": \"" + item.FirstName + "\"," +
               "    \"last_name\": \"" + item.LastName + "\",";
           // Gender is written lower-cased, e.g. Female as "female".
-          data += "    \"gender\": \"" + item.Gender.ToString().ToLower() + "\",";
-          data += "    \"birth_day\": " + item.BirthDay.ToString() + "," +
-              "    \"birth_month\": " + item.BirthMonth.ToString() + "," +
+          data += "    \"gender\": \"" + ((String.IsNullOrEmpty(item.GenderString) || item.Gender == Gender.NotSpecified) ? "" : item.Gender.ToString().ToLower()) + "\",";
+          data += "    \"birth_day\": " + (item.BirthDay.HasValue ? item.BirthDay.ToString() : "null") + "," +
+              "    \"birth_month\": " + (item.BirthMonth.HasValue ? item.BirthMonth.ToString() : "null") + "," +
               "    \"is_friend\": " + isFriend + "," +
               "    \"is_favorite\": " + isFavorite + "}";
           return data;
