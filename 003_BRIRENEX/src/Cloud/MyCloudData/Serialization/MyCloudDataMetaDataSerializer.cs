@@ -127,9 +127,12 @@ namespace BRIRENEX.Cloud.MyCloudData.Serialization
 
 
                         case "fieldtypedfield":
-                            // Unlike the other properties, a null or unparsable value throws here,
-                            // because Value is read on an empty int?.
-                            fieldMetaData.TypedFieldType = (TypedFieldTypes)(GetInteger(fieldProperty.Value).Value);
+                            // A null or unparsable value leaves the typed field type unset.
+                            var typedFieldValue = GetInteger(fieldProperty.Value);
+                            if (typedFieldValue.HasValue)
+                            {
+                                fieldMetaData.TypedFieldType = (TypedFieldTypes)typedFieldValue.Value;
+                            }
                             break;
 
                         case "fieldtypedvalues":
@@ -241,11 +244,16 @@ namespace BRIRENEX.Cloud.MyCloudData.Serialization
         }
 
         /// <summary>
-        /// Unlike the other helpers, this calls ToString on the value, so a null input throws.
+        /// Unlike the other helpers, this calls ToString on non-null values; a null input returns null.
         /// Parsing uses the current culture.
         /// </summary>
         private static float? GetFloat(object fieldObjectValue)
         {
+            if (fieldObjectValue == null)
+            {
+                return null;
+            }
+
             var fieldValueFloat = fieldObjectValue as float?;
             if (fieldValueFloat.HasValue)
             {
