@@ -285,7 +285,7 @@ namespace BRIRENEX.Cloud.MyCloudData.Tables
 				source.TableName,
 				source.OwnerId.GetValueOrDefault(),
 				source.IsOwner.GetValueOrDefault(true),
-				MyCloudDataTablePermissions.FromString(source.Permissions)
+				source.Permissions == null ? MyCloudDataTablePermissions.None : MyCloudDataTablePermissions.FromString(source.Permissions)
 			);
 		}
 
