@@ -63,8 +63,8 @@ namespace BRIRENEX.Cloud.OneDrive
                 // loaded yet.
                 if (base.Items == null)
                 {
-                    base.Items = new OneDriveItemCollection();
                     var items = ((OneDrive)CloudBase).GetList(this.MetaData.Id);
+                    base.Items = new OneDriveItemCollection();
                     base.Items.AddRange(items);
                     base.Items.Parent = this;
                 }
@@ -109,9 +109,10 @@ namespace BRIRENEX.Cloud.OneDrive
         {
             if (metaData != null)
             {
+                var displayText = string.IsNullOrEmpty(metaData.Description) ? DisplayText : metaData.Description;
                 MetaData = metaData;
                 this.Referer = metaData.Name;
-                this.DisplayText = string.IsNullOrEmpty(metaData.Description) ? DisplayText : metaData.Description;
+                this.DisplayText = displayText;
                 CreationDateTime = string.IsNullOrEmpty(metaData.CreatedTimeString) ? CreationDateTime : metaData.CreatedTime;
                 LastModifiedDateTime = string.IsNullOrEmpty(metaData.UpdatedTimeString) ? LastModifiedDateTime : metaData.UpdatedTime;
                 // Both "folder" and "album" count as folders, so albums can be browsed; any other
