@@ -123,6 +123,11 @@ namespace BRIRENEX.Common
                         {
                             str.Append(QuoteChar);
                             isLast = true;
+                            i++;
+                            if (i == item.Length - 1)
+                            {
+                                tempList.Add(str.ToString());
+                            }
                             continue;
                         }
 
