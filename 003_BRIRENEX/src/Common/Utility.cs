@@ -29,7 +29,7 @@ namespace BRIRENEX.Common
                 return value;
             // "=3D" is undone last so a literal "=0D" in the source text, sent as "=3D0D", comes
             // back as text and not as a line break.
-            return value.Replace("=0D", "\n").Replace("=0A", "\r").Replace("=3D", "=");
+            return value.Replace("=0D", "\r").Replace("=0A", "\n").Replace("=3D", "=");
         }
 
         internal static string ConvertToCrLf(string value)
@@ -38,7 +38,7 @@ namespace BRIRENEX.Common
                 return value;
             // "=" is escaped first so the "=" brought in by the line-break codes is not escaped
             // again.
-            return value.Replace("=", "=3D").Replace("\n", "=0D").Replace("\r", "=0A");
+            return value.Replace("=", "=3D").Replace("\r", "=0D").Replace("\n", "=0A");
         }
 
         /// <summary>
@@ -238,7 +238,7 @@ namespace BRIRENEX.Common
                         var hms = timeParts[0].Split(':');
                         hour = Convert.ToInt16(hms[0]);
                         minute = Convert.ToInt16(hms[1]);
-                        seconds = hms.Length >= 3 ? Convert.ToDouble(hms[2]) : 0;
+                        seconds = hms.Length >= 3 ? Convert.ToDouble(hms[2], CultureInfo.InvariantCulture) : 0;
                     }
                     else
                     {
@@ -268,10 +268,10 @@ namespace BRIRENEX.Common
             }
 
             // An offset is applied by its negation, so 10:00+02:00 gives 08:00 and 10:00-05:00
-            // gives 15:00; only a Z result is marked Utc. Adding the parts to tick zero lets an
+            // gives 15:00; a result with Z or an offset is marked Utc. Adding the parts to tick zero lets an
             // hour pushed out of range by the offset roll into the day before or after.
             var result = new DateTime(0, offsetMarker == "" ? DateTimeKind.Unspecified :
-                offsetMarker == "Z" ? DateTimeKind.Utc : DateTimeKind.Local)
+                DateTimeKind.Utc)
                 .AddYears(year - 1)
                 .AddMonths(month - 1)
                 .AddDays(day - 1)
@@ -396,14 +396,14 @@ namespace BRIRENEX.Common
                 result.Append("P");
 
             // there is an additional part for day/week
-            if (value.Value.Days > 0)
+            if (value.Value.Days != 0)
             {
-                if (value.Value.Days < 7) result.Append(separator + Math.Abs(value.Value.Days % 7) + "D");
+                if (value.Value.Days % 7 != 0) result.Append(separator + Math.Abs(value.Value.Days) + "D");
             }
 
-            // For 7 days or more only whole weeks are written and the leftover days are dropped,
-            // so 10 days becomes "P1W".
-            if (value.Value.Days >= 7) result.Append(separator + Math.Abs((value.Value.Days / 7)) + "W");
+            // A whole number of weeks is written in weeks and any other day count in days,
+            // so 10 days becomes "P10D".
+            if (value.Value.Days != 0 && value.Value.Days % 7 == 0) result.Append(separator + Math.Abs((value.Value.Days / 7)) + "W");
 
             var timePart = new StringBuilder();
 
