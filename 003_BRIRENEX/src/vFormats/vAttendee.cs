@@ -40,7 +40,8 @@ namespace BRIRENEX.vFormats
         {
             base.Decode(version);
             DirectoryEntry = Params["DIR"].Value;
-            DirectoryEntry = Params["SENT-BY"].Value;
+            if (string.IsNullOrEmpty(DirectoryEntry))
+                DirectoryEntry = Params["SENT-BY"].Value;
         }
 
         private StringList _members = new StringList();
