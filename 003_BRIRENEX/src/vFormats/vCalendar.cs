@@ -462,9 +462,8 @@ namespace BRIRENEX.vFormats
             // read from an empty property.
             Version = Version;
 
-            // Seeded from the current millisecond, so two saves started in the same millisecond
-            // stamp the same id sequence.
-            Random rnd = new Random(DateTime.Now.Millisecond);
+            // Seeded from a new Guid, so separate saves draw different id sequences.
+            Random rnd = new Random(Guid.NewGuid().GetHashCode());
             foreach (vEvent vEvent in VEvents)
             {
                 // Only components without a UID get one; existing ids are kept. Generated ids look
