@@ -96,6 +96,7 @@ namespace Fenvalix.DataService
                 if (Validations.ContainsKey(binder.Name))
                 {
                     Validate(binder.Name, Validations[binder.Name]);
+                    RaisePropertyChanged("IsValid");
                     // The update message goes out only for keys with a validation entry, and it is
                     // sent after re-validation, so listeners see the new error state.
                     if (!Initializing)
@@ -202,13 +203,16 @@ namespace Fenvalix.DataService
                 if (!hasReqVal)
                 {
                     // When the whole group is empty, every group key gets its own message,
-                    // replacing nothing. If a key also failed its regex above, Add throws on the
-                    // duplicate key.
+                    // replacing nothing. If a key also failed its regex above, the message is
+                    // added to its existing list.
                     foreach (KeyValuePair<string, string> reqPair in GroupRequireds)
                     {
                         List<string> _Errors = new List<string>();
                         _Errors.Add(GroupRequireds[reqPair.Key]);
-                        Errors.Add(reqPair.Key, _Errors);
+                        if (Errors.ContainsKey(reqPair.Key))
+                            Errors[reqPair.Key].AddRange(_Errors);
+                        else
+                            Errors.Add(reqPair.Key, _Errors);
                         OnErrorsChanged(reqPair.Key);
                     }
                 }
