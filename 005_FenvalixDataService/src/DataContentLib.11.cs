@@ -60,7 +60,7 @@ namespace Fenvalix.DataService
 
 					// Repeating fields are copied only on page 0. On later pages they are left
 					// alone.
-					if (CopyModeOn && field.COPYNEXT && !(field.IsRepeatingField && fieldset.Page > 0) && !IsSpecial && string.IsNullOrEmpty(newRec[infodesccode].ToString()))
+					if (CopyModeOn && field.COPYNEXT && !(field.IsRepeatingField && fieldset.Page > 0) && !IsSpecial && string.IsNullOrEmpty(Convert.ToString((object)newRec[infodesccode])))
 					{                        
 						newRec[infodesccode] = prevRec[infodesccode];
 						// The Surname set here serves as the record's display name. It follows the
@@ -76,7 +76,7 @@ namespace Fenvalix.DataService
 							
 							case ESubjectType.Person:
 							{
-								if (field.INFOTYPECODE == (long)EDetailInfoTypes.ConnectionName)
+								if (field.INFOTYPECODE == (long)EDetailInfoTypes.Person)
 									newRec.Surname = prevRec[infodesccode];
 							}
 							break;
