@@ -53,10 +53,11 @@ namespace Fenvalix.DataService
           // instead of inserting a second one.
           subjDocLink.SUBJECTDOCUMENTID = DataSvc.GetDataAccess().InsertRecord<DA.SUBJECTDOCUMENTLINK>(newSubjDocLink);
 
-          // Only the date stamps are back-filled on the model. These are fresh UTC readings taken
-          // after the insert.
-          subjDocLink.CREATEDDATE = subjDocLink.CREATEDDATE ?? DateTime.Now.ToUniversalTime();
-          subjDocLink.UPDATEDDATE = subjDocLink.UPDATEDDATE ?? DateTime.Now.ToUniversalTime();
+          // The stamps are back-filled on the model. These are the values written by the insert.
+          subjDocLink.CREATEDBYID = newSubjDocLink.CREATEDBYID;
+          subjDocLink.CREATEDDATE = newSubjDocLink.CREATEDDATE;
+          subjDocLink.UPDATEDBYID = newSubjDocLink.UPDATEDBYID;
+          subjDocLink.UPDATEDDATE = newSubjDocLink.UPDATEDDATE;
         }
         catch (Exception x)
         {
