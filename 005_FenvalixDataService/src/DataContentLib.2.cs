@@ -512,9 +512,13 @@ namespace Fenvalix.DataService
                             dictAssertedTargets[(long)atm.ParentItemID].SubGroups.Add(atm);
                         }
                     } else { // this assertion target exists already
-                        // Dictionary.Add throws if this ID is already a key, for example when an
-                        // assertion for this target was met earlier in the list.
-                        dictAssertedTargets.Add(atm.ItemID, atm);
+                        // If a lower target already brought this ID in as a loaded parent, that
+                        // entry's nested targets are moved over and this row takes its place.
+                        AssertedTargetModel placeholder;
+                        if (dictAssertedTargets.TryGetValue(atm.ItemID, out placeholder)) {
+                            atm.SubGroups.AddRange(placeholder.SubGroups);
+                        }
+                        dictAssertedTargets[atm.ItemID] = atm;
                     }
                 } else {
                     // SUBJECT2ID is the grouping key and DOCUMENTID is passed to the target load,
