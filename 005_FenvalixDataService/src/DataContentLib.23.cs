@@ -93,6 +93,7 @@ namespace Fenvalix.DataService
                     {
                         // Remove it
                         DeleteDetailContent(item.CONTENTID);
+                        item.Model.CONTENTID = -1;
                     }
                     else if (item.VALUEIsChanged)  // Update Existing records.
                     {
