@@ -359,8 +359,7 @@ namespace Fenvalix.DataService {
                     sb.Append(" / ");
                     sb.Append(wife);
                     string coupleTitle = sb.ToString();
-                    //force update for bulk load
-                    if (string.Compare(fg.TITLE, coupleTitle, false) != 0)
+                    if (fg.TITLELOCKED == 0 && string.Compare(fg.TITLE, coupleTitle, false) != 0)
                     {
                         fg.TITLE = coupleTitle;
                         GetDataAccess().UpdateRecord(fg);
