@@ -502,6 +502,7 @@ namespace Fenvalix.DataService
         catch (Exception e)
             {
             LogUtil.LogException(e);
+            CancelRepositorySave();
             Messenger.Default.Send<UserMessage>(new UserMessage { Message = "" });
             DataSvc.DialogService().ShowExceptionMessage("Unable to save research objective to the database.",
                         "Contact Fenvalix support.", e.Message, true);
