@@ -806,6 +806,11 @@ namespace Fenvalix.DataService
 			catch (Exception exception)
 			{
 				LogUtil.LogException(exception);
+				if (SaveFenvalixDBTransaction != null)
+				{
+					SaveFenvalixDBTransaction = null;
+					DataSvc.GetDataAccess().CloseTransaction(false);
+				}
 				Messenger.Default.Send(new UserMessage() { Message = "" });
 				DataSvc.DialogService().ShowExceptionMessage("Unable to save research task to the database.",
 					"Contact Fenvalix support.",
