@@ -220,6 +220,7 @@ namespace Fenvalix.DataService
         public bool SaveCurrentSource(long? MergeSrcSourceID = null)
         {
             bool bRetVal = false;
+            bool bTransactionOpen = false;
             try
             {
                 if (CurrentSourceVM != null)
@@ -228,6 +229,7 @@ namespace Fenvalix.DataService
                     // The transaction is opened before the change check, so a save with no edits
                     // still runs through the commit path.
                     DataSvc.GetDataAccess().BeginTransaction();
+                    bTransactionOpen = true;
                     if (CurrentSourceIsChanged())
                     {
                         CurrentSourceVM.UPDATEDBYID = DataSvc.GetCurrentResearcher().RESEARCHERID;
@@ -269,6 +271,7 @@ namespace Fenvalix.DataService
                         // Commit happens only when the flag is still true after both the relink
                         // and the model save.
                         DataSvc.GetDataAccess().CloseTransaction(true);
+                        bTransactionOpen = false;
                         LogUtil.Log("DataService: Source Save Committed", ELogPriority.Information);
                         bRetVal = true;
                     }
@@ -276,6 +279,7 @@ namespace Fenvalix.DataService
                     {
                         Messenger.Default.Send(new UserMessage() { Message = "" });
                         DataSvc.GetDataAccess().CloseTransaction(false);
+                        bTransactionOpen = false;
                         DataSvc.DialogService().ShowInfoMessage("The source was not saved, and any items changed in the database were restored.", "Source Save Failure");
                         LogUtil.Log("DataService: Source Save Rolled back.", ELogPriority.Information);
                     }
@@ -291,6 +295,11 @@ namespace Fenvalix.DataService
             catch (Exception ex)
             {
                 LogUtil.LogException(ex);
+                if (bTransactionOpen)
+                {
+                    DataSvc.GetDataAccess().CloseTransaction(false);
+                }
+                SaveFenvalixDBTransaction = null;
                 Messenger.Default.Send(new UserMessage() { Message = "" });
                 DataSvc.DialogService().ShowExceptionMessage("Unable to save source to the database.", "Contact Fenvalix support.", ex.Message, true, null);
             }
