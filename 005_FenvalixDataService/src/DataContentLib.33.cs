@@ -37,7 +37,7 @@ namespace Fenvalix.DataService
                 // A negative MEDIAID marks media not yet in the database. After SaveMedia assigns
                 // the real id, it is copied onto the link so the link row points at the stored
                 // media.
-                if (mediaLink.Media.MEDIAID < 0)
+                if (!(mediaLink.Media is null) && mediaLink.Media.MEDIAID < 0)
                 {
                     SaveMedia(mediaLink.Media, true);
                     mediaLink.MediaLink.MEDIAID = mediaLink.Media.MEDIAID;
