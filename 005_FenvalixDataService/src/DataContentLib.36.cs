@@ -516,6 +516,8 @@ namespace Fenvalix.DataService
       }
       catch (Exception exc)
       {
+        CancelSubjectSave();
+        SaveFenvalixDBTransaction = null;
         LogUtil.LogException(exc);
         DevExpress.Mvvm.Messenger.Default.Send<UserMessage>(new UserMessage() { Message = string.Empty });
         DataSvc.DialogService().ShowExceptionMessage("Unable to save subject to the database.", "Contact Fenvalix support.", exc.Message, true);
