@@ -18,6 +18,7 @@ namespace Fenvalix.DataService
         /// </summary>
         public void SaveCurrentResearchProject(bool forcedSave = false)
         {
+            bool needToReopenTransaction = false;
             try
             {
                 if (_currentProject != null)
@@ -25,7 +26,7 @@ namespace Fenvalix.DataService
                     SaveFenvalixDBTransaction = true;
                     // Only a transaction opened here is committed here. If the caller already
                     // holds one, this method leaves the commit to that caller.
-                    bool needToReopenTransaction = !DataSvc.GetDataAccess().HasTransaction();
+                    needToReopenTransaction = !DataSvc.GetDataAccess().HasTransaction();
                     if (needToReopenTransaction)
                         DataSvc.GetDataAccess().BeginTransaction();
 
@@ -99,8 +100,10 @@ namespace Fenvalix.DataService
             }
             catch (Exception ex)
             {
-                // This catch covers exceptions thrown outside the steps that set the flag. An open
-                // transaction is not closed here.
+                // This catch covers exceptions thrown outside the steps that set the flag. A
+                // transaction opened by this method is rolled back here.
+                if (needToReopenTransaction && DataSvc.GetDataAccess().HasTransaction())
+                    DataSvc.GetDataAccess().CloseTransaction(false); // Roll Back
                 LogUtil.LogException(ex);
                 Messenger.Default.Send<UserMessage>(new UserMessage() { Message = "" });
                 DataSvc.DialogService().ShowExceptionMessage("Unable to save research project to the database.", "Contact Fenvalix support.", ex.Message);
