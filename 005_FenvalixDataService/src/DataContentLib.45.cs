@@ -62,6 +62,7 @@ namespace Fenvalix.DataService
                         objResearcher.EMAIL = researcher.EMAIL;
                         objResearcher.HOMEPAGEURL = researcher.HOMEPAGEURL;
                         objResearcher.ADDRNOTES = researcher.ADDRNOTES;
+                        objResearcher.COMMENTS = researcher.COMMENTS;
                         objResearcher.CREATEDDATE = researcher.CREATEDDATE;
                         objResearcher.UPDATEDDATE = researcher.UPDATEDDATE;
                     }
@@ -165,6 +166,7 @@ namespace Fenvalix.DataService
                         EMAIL = researcher.EMAIL,
                         HOMEPAGEURL = researcher.HOMEPAGEURL,
                         ADDRNOTES = researcher.ADDRNOTES,
+                        COMMENTS = researcher.COMMENTS,
                         CREATEDDATE = researcher.CREATEDDATE,
                         UPDATEDDATE = DateTime.Now.ToUniversalTime()
                     };
