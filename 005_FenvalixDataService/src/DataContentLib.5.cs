@@ -111,9 +111,9 @@ namespace Fenvalix.DataService
       }
       catch (Exception ex)
       {
-        // An exception leaves any open transaction and the flag as they were. The caller has to
-        // call CancelDocumentSave to roll them back.
+        // An exception rolls back the open transaction and resets the flag.
         LogUtil.LogException(ex);
+        CancelDocumentSave();
         Messenger.Default.Send(new UserMessage() { Message = "" });   // Clear the activity message
         DataSvc.DialogService().ShowExceptionMessage(@"Unable to save document to the database.",
           @"This could be temporary due to conflicts with other system backup software. Contact Fenvalix support if this continues to happen.", ex.Message);
@@ -139,9 +139,9 @@ namespace Fenvalix.DataService
 
     public void DeleteCurrentDocument()
     {
-      // DocumentID is read before the null check, so a null CurrentDocumentVM throws here rather
-      // than skipping the delete.
-      long docID = CurrentDocumentVM.DocumentID;
+      // DocumentID is read before the null check, so a null CurrentDocumentVM gives 0 here and
+      // the delete is skipped.
+      long docID = CurrentDocumentVM?.DocumentID ?? 0;
       if (CurrentDocumentVM != null)
       {
         DeleteDocument(docID);
@@ -600,9 +600,9 @@ namespace Fenvalix.DataService
           obj = str != null && (str.Equals("0") || str.Equals("") || str.Equals("F")) ? false : true;
           break;
         case EInfoValueType.Date:
-          // A null or unparseable date string throws here. RoundtripKind keeps the DateTimeKind
-          // shown in the text, such as a trailing Z for UTC.
-          obj = DateTime.Parse(str, null, System.Globalization.DateTimeStyles.RoundtripKind);
+          // A null or empty date string gives no value; an unparseable one throws here. RoundtripKind
+          // keeps the DateTimeKind shown in the text, such as a trailing Z for UTC.
+          obj = string.IsNullOrEmpty(str) ? null : (object)DateTime.Parse(str, null, System.Globalization.DateTimeStyles.RoundtripKind);
           break;
         default:
           obj = null;
