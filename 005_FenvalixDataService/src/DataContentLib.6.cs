@@ -252,11 +252,10 @@ namespace Fenvalix.DataService
             if (!foundPrimary)
               primaryMediaId = new long?();
           }
-          if (!primaryMediaId.HasValue && doc.MediaLinks.Count > 0)
+          if (!primaryMediaId.HasValue && doc.MediaLinks.Count > 0 && doc.MediaLinks[0] != null && doc.MediaLinks[0].Media != null)
           {
-            // Falls back to the first media link when no stored primary matches. This reads Media
-            // without the null check used in the loops above, so it relies on the first link
-            // having its Media loaded.
+            // Falls back to the first media link when no stored primary matches, provided that
+            // link has its Media loaded.
             primaryMediaId = new long?(doc.MediaLinks[0].Media.MEDIAID);
             doc.MediaLinks[0].IsPrimary = true;
           }
