@@ -168,7 +168,7 @@ namespace Fenvalix.DataService
             }
 
             // if no media is marked as primary, default primary is the first thumb in list, if any remain
-            if ((document.MediaLinks.Count > 0) && (primaryMedia == null))
+            if ((document.MediaLinks.Count > 0) && (primaryMedia == null) && (document.MediaLinks[0].Media != null))
             {
                 primaryMedia = document.MediaLinks[0].Media.MEDIAID;
                 document.MediaLinks[0].IsPrimary = true;
@@ -626,8 +626,8 @@ namespace Fenvalix.DataService
         // ExportDataService calls this method when provided with an export request
         public bool IsNameColumn(string mappingName)
         {
-            // If the layout has no pages the list stays null, and the Contains check below is then
-            // made on a null list.
+            // If the layout has no pages the list stays null, and no column is then reported as a
+            // name column.
             if ((_nameInfoDescs == null) && (_TemplateLib.GetDetailsLayout().Pages.Count > 0))
             {
                 _nameInfoDescs = new List<string>();
@@ -655,7 +655,7 @@ namespace Fenvalix.DataService
                 }
             }
 
-            if (this._nameInfoDescs.Contains(mappingName))
+            if ((this._nameInfoDescs != null) && this._nameInfoDescs.Contains(mappingName))
             {
                 return true;
             }
