@@ -359,7 +359,7 @@ namespace Fenvalix.DataService
             // Letter/digit boundaries get a space, so "5TH" becomes "5 TH" and the ordinal suffix
             // can be recognised as its own token.
             theDate = this.SplitCharsAndNums(theDate);
-            this.dateParts = theDate.Split(' ').ToList();
+            this.dateParts = theDate.Trim().Split(' ').ToList();
             this.PartTypes.Clear();
             this.PartValues.Clear();
             for (int i = 0; i < this.dateParts.Count; i++)
@@ -1214,7 +1214,7 @@ namespace Fenvalix.DataService
                         iDay = this.PartValues[i];
                         this.PartTypes[i] = DatePartType.Day;
                     }
-                    else if (index == 1 && iMonth == 0 && (this.PartValues[i] < this.NumMonths) && (int) DateFormatStatus == 0 && i < endIndex)
+                    else if (index == 1 && iMonth == 0 && (this.PartValues[i] <= this.NumMonths) && (int) DateFormatStatus == 0 && i < endIndex)
                     {
                         iMonth = this.PartValues[i];
                         this.PartTypes[i] = DatePartType.Month;
@@ -1448,7 +1448,7 @@ namespace Fenvalix.DataService
             {
                 string cd1 = CodeDate(iYear, iMonth, iDay, monthByName, dateIndex);
                 iYear++;
-                string cd2 = CodeDate(iYear, iMonth, iDay, monthByName, dateIndex);
+                string cd2 = CodeDate(iYear, iMonth, iDay, monthByName, dateIndex, false);
                 return cd1 + "," + cd2;
             }
             else
