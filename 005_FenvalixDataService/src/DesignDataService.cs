@@ -2344,7 +2344,7 @@ namespace Fenvalix.DataService
         public List<EnumLabelBinder> LAltIDExports { get; set; }
         /// <summary>
         /// This one value is shared by GetAltIDImports and GetAltIDExports. A call to either one
-        /// updates it, which changes whether the other rebuilds its list on its next call.
+        /// updates it; GetAltIDImports rebuilds its list when it differs from the type asked for.
         /// </summary>
         public EFileInterfaceType LastAltIDActionFileType { get; set; }
 
@@ -2359,6 +2359,10 @@ namespace Fenvalix.DataService
             if (LAltIDImports == null || LastAltIDActionFileType != fileType)
             {
                 LAltIDImports = EnumBindingExt.GetEnumListByDesc<EAltIDHandling>();
+            }
+            else
+            {
+                return LAltIDImports;
             }
 
             LastAltIDActionFileType = fileType;
@@ -2395,14 +2399,12 @@ namespace Fenvalix.DataService
         }
         /// <summary>
         /// The same scheme as GetAltIDImports, except that Gdm keeps entry 3 on export; only its
-        /// entry 1 is relabelled.
+        /// entry 1 is relabelled. The list is rebuilt on each call, since GetAltIDImports, called
+        /// just before it for the same type, has already recorded that type.
         /// </summary>
         public List<EnumLabelBinder> GetAltIDExports(EFileInterfaceType fileType)
         {
-            if (LAltIDExports == null || LastAltIDActionFileType != fileType)
-            {
-                LAltIDExports = EnumBindingExt.GetEnumListByDesc<EAltIDHandling>();
-            }
+            LAltIDExports = EnumBindingExt.GetEnumListByDesc<EAltIDHandling>();
 
             LastAltIDActionFileType = fileType;
             switch (fileType)
