@@ -255,16 +255,16 @@ namespace Fenvalix.DataService
 
                 // Event location records and any record flagged as a place type both go into
                 // EventLocDict, keyed by info type. A second place record with the same info type
-                // makes Dictionary.Add throw ArgumentException. After this, the record still falls
+                // replaces the earlier position. After this, the record still falls
                 // through to the switch, so a place type can also set a scalar field such as
                 // BirthPlace.
                 if(detconRec.INFOTYPECODE == InfoType.EventLocation)
                 {
-                    EventLocDict.Add(detconRec.INFOTYPECODE, ctr);
+                    EventLocDict[detconRec.INFOTYPECODE] = ctr;
                 }
                 else if(detconRec.ISPLACETYPE)
                 {
-                    EventLocDict.Add(detconRec.INFOTYPECODE, ctr);
+                    EventLocDict[detconRec.INFOTYPECODE] = ctr;
                 }
 
                 switch (detconRec.INFOTYPECODE)
