@@ -138,9 +138,9 @@ namespace Fenvalix.DataService
 
             // TravelMethod is always empty here, so whether an event is built depends only on
             // DeathDate.
-            if (!String.IsNullOrEmpty(DeathDate) || !String.IsNullOrEmpty(TravelMethod)) //new travel event
+            if (!String.IsNullOrEmpty(DeathDate) || !String.IsNullOrEmpty(TravelMethod)) //new death event
             {
-                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)EEventType.Travel));
+                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)Data.ETypesOfStandardEvent.Death));
 
                 int TargetSORTDATE;
                 string TargetDATE;
