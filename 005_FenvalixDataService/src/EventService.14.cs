@@ -511,13 +511,15 @@ namespace Fenvalix.DataService
             BirthMonth = "";
             BirthYear = "";
             BirthDay = "";
-            // ResidenceDate2, ResidenceLocList2, ResidenceLocTypes2 and ResidenceStreet2 are not
-            // reset here; ResidenceDate2 keeps its old value, and after construction the two lists
-            // are null and the street is null.
+            // The second residence fields are reset along with the first.
             ResidenceDate = new DateTime();
             ResidenceLocList = new List<string>();
             ResidenceLocTypes = new List<string>();
             ResidenceStreet = "";
+            ResidenceDate2 = new DateTime();
+            ResidenceLocList2 = new List<string>();
+            ResidenceLocTypes2 = new List<string>();
+            ResidenceStreet2 = "";
             ImmigrationYear = "";
             Naturalization = "";
             RealEstate = "";
