@@ -337,9 +337,9 @@ namespace Fenvalix.DataService
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
-                    // The label and the limits 0 and 10 are separate arguments. The printed label
+                    // The label and the limits 0 and 5 are separate arguments. The printed label
                     // comes only from the string, and the limits are only passed on to the call.
-                    UpdateCensusSummary(ref counts, GetDetailStringForInfoType(docSubj, 74567342400833838), "5 years of age and under", dataYear, 0, 10);
+                    UpdateCensusSummary(ref counts, GetDetailStringForInfoType(docSubj, 74567342400833838), "5 years of age and under", dataYear, 0, 5);
                     UpdateCensusSummary(ref counts, GetDetailStringForInfoType(docSubj, 74567466927919244), "5 thru 13", dataYear, 5, 13);
                     // This band reuses the same two info-type codes as the 14 thru 17 band in the
                     // case above. Changing those codes would affect both layouts.
@@ -354,7 +354,7 @@ namespace Fenvalix.DataService
                         evtPerson.EventSummary.Append("Males:   None" + Environment.NewLine + Environment.NewLine);
 
                     counts = new StringBuilder();
-                    UpdateCensusSummary(ref counts, GetDetailStringForInfoType(docSubj, 74567433009291882), "5 years of age and under", dataYear, 0, 10);
+                    UpdateCensusSummary(ref counts, GetDetailStringForInfoType(docSubj, 74567433009291882), "5 years of age and under", dataYear, 0, 5);
                     UpdateCensusSummary(ref counts, GetDetailStringForInfoType(docSubj, 74567489991371070), "5 thru 13", dataYear, 5, 13);
                     UpdateCensusSummary3(ref counts, GetDetailStringForInfoType(docSubj, 74567814291820836), GetDetailStringForInfoType(docSubj, 74567856534090812), "", "", "14 thru 44", dataYear, 14, 44);
                     UpdateCensusSummary3(ref counts, GetDetailStringForInfoType(docSubj, 74567877877628123), GetDetailStringForInfoType(docSubj, 74567901007396396), "", "", "45 and upwards", dataYear, 45, 999);
