@@ -227,6 +227,8 @@ namespace Fenvalix.DataService
         {
             string bdDate = "N/A";
             string token = BirthDateToken(eventPerson.SUBJECT1ID);
+            if (String.IsNullOrEmpty(token))
+                return;
             // Only events of this type code supply a birth date, and only when the person is a
             // principal in that event. If several such events match, the first replacement removes
             // the token, so later matches change nothing.
