@@ -112,6 +112,11 @@ namespace Fenvalix.DataService
                     // token with no text after the slash makes split[1] fail.
                     if (int.TryParse(split[0], out NA) && int.TryParse(split[1], out DE))
                     {
+                        if (DE == 0)
+                        {
+                            ErrorString = "Age contained unrecognized data." + Environment.NewLine + "(" + age.ToString() + ")";
+                            return null;
+                        }
                         iMos = NA * 12 / DE;
                     }
 
@@ -352,7 +357,7 @@ namespace Fenvalix.DataService
                     // When months are given, the start month steps back one more, wrapping from 0
                     // to December of the prior year.
                     calcMon -= 1;
-                    if (calcMon == 0)
+                    if (calcMon <= 0)
                     {
                         calcMon = 12;
                         calcYear -= 1;
