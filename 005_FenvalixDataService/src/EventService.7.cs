@@ -570,7 +570,7 @@ namespace Fenvalix.DataService
                             case 50921392431777052L:
                                 AssertedTargetModelVM ssdiEvent;
                                 if (BuildSSDIEvent(docSubj, mainEvent, true, out ssdiEvent))
-                                    WorkingEvents.Add(mainEvent);
+                                    WorkingEvents.Add(ssdiEvent);
                                 break;
                             case 50921392431450691L:
                                 ProcessSubjectEvent(docSubj, mainEvent, currTGClass, placeDetail);
@@ -598,8 +598,12 @@ namespace Fenvalix.DataService
 								break;
 						}
 
-                        // Parent and secondary events for the main events only
-                        FillSecondaryEvents(docSubj, mainEvent);
+                        // Parent and secondary events for the main events only; ProcessSubjectEvent
+                        // has already filled them for a named person under the census type above.
+                        if (!(_DocDataVM.EVENTTYPECODE == 50921392431450691L
+                            && docSubj.Subject.SUBJECTTYPE == (int)ESubjectType.Person
+                            && !string.IsNullOrWhiteSpace(docSubj.NAME)))
+                            FillSecondaryEvents(docSubj, mainEvent);
                         ContentDir.NeedsReset = true;
                     }
                 }
