@@ -154,14 +154,13 @@ namespace Fenvalix.DataService
                             case 91977182521265146:
                             case 117626109396214176:
                                 // This type is replaced only when the mother suppression switch is
-                                // set. The title is still looked up by the document's event type
-                                // code, not by the new type code.
+                                // set. The title is then looked up by the new type code.
                                 if (mainAtmEVT.TargetTypeCode != null && mainAtmEVT.TargetTypeCode == 81658910404653512)
                                 {
                                     if (GetBoolCommonString((long)FREEDMANCOMMON_XREF.MOTHERSUPPRESSIONSWITCH))
                                     {
                                         mainAtmEVT.TargetTypeCode = 115729097255000166;
-                                        EVENTTYPELOOKUP et = _dataService.GetEventType((long)_DocDataVM.EVENTTYPECODE);
+                                        EVENTTYPELOOKUP et = _dataService.GetEventType((long)mainAtmEVT.TargetTypeCode);
                                         if (et != null)
                                             mainAtmEVT.TargetTitle = et.EVENTTYPENAME;
                                         mainAtmEVT.TargetTypeName = mainAtmEVT.TargetTitle;
@@ -174,7 +173,7 @@ namespace Fenvalix.DataService
                                     if (docSubj.Subject.SEX.ToUpper().StartsWith("F") || docSubj.Subject.SEX.ToUpper().StartsWith("K") || docSubj.Subject.SEX.ToUpper().StartsWith("W"))
                                     {
                                         mainAtmEVT.TargetTypeCode = 117626109396214176;
-                                        EVENTTYPELOOKUP et = _dataService.GetEventType((long)_DocDataVM.EVENTTYPECODE);
+                                        EVENTTYPELOOKUP et = _dataService.GetEventType((long)mainAtmEVT.TargetTypeCode);
                                         if (et != null)
                                             mainAtmEVT.TargetTitle = et.EVENTTYPENAME;
                                         mainAtmEVT.TargetTypeName = mainAtmEVT.TargetTitle;
