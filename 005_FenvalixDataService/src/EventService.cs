@@ -102,9 +102,11 @@ namespace Fenvalix.DataService
             // 2022.08.22
             if (!string.IsNullOrEmpty(itemCount) || !string.IsNullOrEmpty(deadCount))
             {
-                // Only a count that trims to exactly "0" is dropped; a null count with a dead
-                // count still passes, so a band with only deaths is still listed.
-                if (!string.IsNullOrEmpty(itemLabel) && (string.Compare((itemCount ?? string.Empty).Trim(), "0") != 0))
+                // A count that trims to exactly "0" is dropped unless a non-zero dead count is
+                // given; a null count with a dead count still passes, so a band with only deaths
+                // is still listed.
+                if (!string.IsNullOrEmpty(itemLabel) && (string.Compare((itemCount ?? string.Empty).Trim(), "0") != 0
+                    || !string.IsNullOrEmpty(deadCount) && string.Compare(deadCount.Trim(), "0") != 0))
                 {
                     // include <male count> males [b. <year>-<year>] <dead count> died
                     int start = year - (MaxAge + 1);
@@ -159,7 +161,9 @@ namespace Fenvalix.DataService
             if (!string.IsNullOrEmpty(marrCount) || !string.IsNullOrEmpty(singCount) || !string.IsNullOrEmpty(widCount) || !string.IsNullOrEmpty(deadCount))
             {
                 // (<count> husbands/wives) (<count> single) (<count> widow/ers) [b. <year>-<year>] <dead count> died
-                if (!string.IsNullOrEmpty(itemLabel) && (string.Compare((marrCount ?? string.Empty).Trim(), "0") != 0))
+                // A married count of "0" drops the band only when no other count is non-zero.
+                if (!string.IsNullOrEmpty(itemLabel) && (string.Compare((marrCount ?? string.Empty).Trim(), "0") != 0
+                    || new[] { singCount, widCount, deadCount }.Any(c => !string.IsNullOrEmpty(c) && string.Compare(c.Trim(), "0") != 0)))
                 {
                     // The range is computed before the year check but only used when the year is
                     // non-zero.
