@@ -124,7 +124,7 @@ namespace Fenvalix.DataService
                 }
                 else if (xferObj.NeedsUpdate)
                 {
-                    currentTaskID = XferInSubject(key, xferObj);
+                    currentTaskID = XferInResearchTasks(key, xferObj.CurrentID);
                 }
                 // Search results are transferred only when the task save returned a positive id.
                 if (currentTaskID != null && currentTaskID > 0 && (xferObj.IsNew || xferObj.NeedsUpdate))
