@@ -55,7 +55,12 @@ namespace Fenvalix.DataService
                     // Each foreign key in the row still holds an external ID and is remapped to
                     // the local ID before saving. Zero or null keys are left as they are.
                     if (row.REPOSITORYID != null && row.REPOSITORYID > 0)
-                        row.REPOSITORYID = _repositoryTransfers.GetCurrentID((long)row.REPOSITORYID);
+                    {
+                        long extRepositoryID = (long)row.REPOSITORYID;
+                        row.REPOSITORYID = _repositoryTransfers.GetCurrentID(extRepositoryID);
+                        if (row.REPOSITORYID == -1)
+                            row.REPOSITORYID = XferInRepositories(extRepositoryID, null);
+                    }
                     if (row.DISPLAYONEDIT != null && (row.DISPLAYONEDIT > 0))
                         row.DISPLAYONEDIT = XferInMedia((long) row.DISPLAYONEDIT, null);
                     if (row.PUBLISHERID != null && (row.PUBLISHERID > 0))
