@@ -315,7 +315,7 @@ namespace Fenvalix.DataService
                 {
                     // When every related subject is already documented by this source, no
                     // objective is needed, so the source is skipped.
-                    if (researchImportParameters.OnlyCreateObjectivesUndocumentedSource && _dataService.IsFullyDocumented(srcTObj.CurrentID, srcTObj.Links))
+                    if (researchImportParameters.OnlyCreateObjectivesUndocumentedSource && _dataService.IsFullyDocumented(srcTObj.CurrentID, srcTObj.Links.Select(s => new TLinkModel { LinkID = _subjectTransfers.XferDict[s.LinkID].CurrentID }).ToList()))
                     {
                         LogUtil.XLog(string.Format("Import: Source and ALL related subjects are document; Skipped source {0}", srcTObj.CurrentID.ToString()), ELogPriority.Warning);
                         return null;
@@ -331,10 +331,10 @@ namespace Fenvalix.DataService
                             {
                                 // look for existing subject 
                                 List<RESEARCHTARGETLINK> subjectList = _dataService.GetTargetLinksForObjective(existingObjectiveID).Where(t => t.TARGETTYPE == 1).ToList();
-                                // This query is lazy and runs again at each enumeration. It keeps
+                                // This list is built once, before any links are added. It keeps
                                 // only the subjects of this source that are not yet targets of the
-                                // objective. Links are matched on LinkID against TARGETID.
-                                IEnumerable<TLinkModel> tLinkModels = srcTObj.Links.Where(s => !subjectList.Any(t => s.LinkID == t.TARGETID));
+                                // objective. Links are matched on the subject's local ID against TARGETID.
+                                IEnumerable<TLinkModel> tLinkModels = srcTObj.Links.Where(s => !subjectList.Any(t => _subjectTransfers.XferDict[s.LinkID].CurrentID == t.TARGETID)).ToList();
                                 foreach (TLinkModel tLinkModel in tLinkModels)
                                 {
                                     TransferObj tObj = _subjectTransfers.XferDict[tLinkModel.LinkID];
