@@ -71,13 +71,14 @@ namespace Fenvalix.DataService
                                     s.Name1, s.Name2, s.Name3, s.Name4, (ESubjectType)s.SUBJECTTYPE);
                                 if (!string.IsNullOrEmpty(s.OTHERSURNAMES)) { nStr = nStr + "  [" + s.OTHERSURNAMES + "]"; }
 
-                                // A target whose DETAILNOTES is null would throw here, since
-                                // Dictionary rejects a null key. Targets sharing the same detail
+                                // A target whose DETAILNOTES is null is grouped under an empty
+                                // note, since Dictionary rejects a null key. Targets sharing the same detail
                                 // notes are grouped under one heading, so the string lists each
                                 // distinct note once with all of its subjects.
-                                if (summaryDict.ContainsKey(target.DETAILNOTES))
+                                string noteKey = target.DETAILNOTES ?? "";
+                                if (summaryDict.ContainsKey(noteKey))
                                 {
-                                    summaryDict[target.DETAILNOTES].Add(nStr);
+                                    summaryDict[noteKey].Add(nStr);
                                     // The break stops the inner scan at the first target matching
                                     // this link's subject, so a subject linked to several targets
                                     // is listed only under the first matching target's notes.
@@ -85,8 +86,8 @@ namespace Fenvalix.DataService
                                 }
                                 else
                                 {
-                                    summaryDict.Add(target.DETAILNOTES, new List<string>());
-                                    summaryDict[target.DETAILNOTES].Add(nStr);
+                                    summaryDict.Add(noteKey, new List<string>());
+                                    summaryDict[noteKey].Add(nStr);
                                     break;
                                 }
                             }
@@ -105,14 +106,15 @@ namespace Fenvalix.DataService
                         s.Name1, s.Name2, s.Name3, s.Name4, (ESubjectType)s.SUBJECTTYPE);
                     if (!string.IsNullOrEmpty(s.OTHERSURNAMES)) { nStr = nStr + "  [" + s.OTHERSURNAMES + "]"; }
 
-                    if (summaryDict.ContainsKey(target.DETAILNOTES))
+                    string noteKey = target.DETAILNOTES ?? "";
+                    if (summaryDict.ContainsKey(noteKey))
                     {
-                        summaryDict[target.DETAILNOTES].Add(nStr);
+                        summaryDict[noteKey].Add(nStr);
                     }
                     else
                     {
-                        summaryDict.Add(target.DETAILNOTES, new List<string>());
-                        summaryDict[target.DETAILNOTES].Add(nStr);
+                        summaryDict.Add(noteKey, new List<string>());
+                        summaryDict[noteKey].Add(nStr);
                     }
                 }
             }
