@@ -357,10 +357,10 @@ namespace Fenvalix.DataService
                 Conflicts.Add(new Conflict() { FieldName = "Name",	SourceValue = extRepo.REPOSITORYNAME,	TargetValue = fenvalixRepo.REPOSITORYNAME	}); //Row 1 headers
                 Conflicts.Add(new Conflict() { FieldName = "Last Updated",  SourceValue = extRepo.UPDATEDDATE.ToString(), TargetValue = fenvalixRepo.UPDATEDDATE.ToString()}); //Row 1 headers
                 Conflicts.Add(new Conflict() { FieldName = "Address",	SourceValue = extRepo.ADDRESS1,			TargetValue = fenvalixRepo.ADDRESS1		}); //Row 2 data
-                Conflicts.Add(new Conflict() { FieldName = "City",		SourceValue = _dataService.GetPlacePartName(extRepo.CITYID),			TargetValue = _dataService.GetPlacePartName(fenvalixRepo.CITYID)		}); //Row 3 data
-                Conflicts.Add(new Conflict() { FieldName = "State",		SourceValue = _dataService.GetPlacePartName(extRepo.STATEID),		TargetValue = _dataService.GetPlacePartName(fenvalixRepo.STATEID)		}); //Row 4 data
+                Conflicts.Add(new Conflict() { FieldName = "City",		SourceValue = _fenvalix2DataService.GetPlacePartName(extRepo.CITYID),			TargetValue = _dataService.GetPlacePartName(fenvalixRepo.CITYID)		}); //Row 3 data
+                Conflicts.Add(new Conflict() { FieldName = "State",		SourceValue = _fenvalix2DataService.GetPlacePartName(extRepo.STATEID),		TargetValue = _dataService.GetPlacePartName(fenvalixRepo.STATEID)		}); //Row 4 data
                 // The row labelled County shows the country place part.
-                Conflicts.Add(new Conflict() { FieldName = "County",	SourceValue = _dataService.GetPlacePartName(extRepo.COUNTRYID),		TargetValue = _dataService.GetPlacePartName(fenvalixRepo.COUNTRYID) }); //Row 5 data
+                Conflicts.Add(new Conflict() { FieldName = "County",	SourceValue = _fenvalix2DataService.GetPlacePartName(extRepo.COUNTRYID),		TargetValue = _dataService.GetPlacePartName(fenvalixRepo.COUNTRYID) }); //Row 5 data
             }
 
             else
@@ -455,15 +455,15 @@ namespace Fenvalix.DataService
                 // Every compared value is trimmed first, so a difference in leading or trailing
                 // spaces or in letter case alone never counts. Email, notes and phone count toward
                 // sum but have no display row.
-                int sum = Math.Abs(string.Compare(fenvalixName.Trim(), extName.Trim(), true)) +
-                            Math.Abs(string.Compare(fenvalixAddr.Trim(), extAddr.Trim(), true)) +
-                            Math.Abs(string.Compare(fenvalixCity.Trim(), extCity.Trim(), true)) +
-                            Math.Abs(string.Compare(fenvalixState.Trim(), extState.Trim(), true)) +
-                            Math.Abs(string.Compare(fenvalixCnty.Trim(), extCnty.Trim(), true)) +
-                            Math.Abs(string.Compare(fenvalixHomePageURL.Trim(), extHomePageURL.Trim(), true)) +
-                            Math.Abs(string.Compare(extRepo.Email.Trim(), fenvalixRepo.EMAIL.Trim(), true)) +
-                            Math.Abs(string.Compare(extRepo.AddrNotes.Trim(), fenvalixRepo.ADDRNOTES.Trim(), true)) +
-                            Math.Abs(string.Compare(extRepo.Phone1.Trim(), fenvalixRepo.PHONE1.Trim(), true));
+                int sum = Math.Abs(string.Compare((fenvalixName ?? string.Empty).Trim(), (extName ?? string.Empty).Trim(), true)) +
+                            Math.Abs(string.Compare((fenvalixAddr ?? string.Empty).Trim(), (extAddr ?? string.Empty).Trim(), true)) +
+                            Math.Abs(string.Compare((fenvalixCity ?? string.Empty).Trim(), (extCity ?? string.Empty).Trim(), true)) +
+                            Math.Abs(string.Compare((fenvalixState ?? string.Empty).Trim(), (extState ?? string.Empty).Trim(), true)) +
+                            Math.Abs(string.Compare((fenvalixCnty ?? string.Empty).Trim(), (extCnty ?? string.Empty).Trim(), true)) +
+                            Math.Abs(string.Compare((fenvalixHomePageURL ?? string.Empty).Trim(), (extHomePageURL ?? string.Empty).Trim(), true)) +
+                            Math.Abs(string.Compare((extRepo.Email ?? string.Empty).Trim(), (fenvalixRepo.EMAIL ?? string.Empty).Trim(), true)) +
+                            Math.Abs(string.Compare((extRepo.AddrNotes ?? string.Empty).Trim(), (fenvalixRepo.ADDRNOTES ?? string.Empty).Trim(), true)) +
+                            Math.Abs(string.Compare((extRepo.Phone1 ?? string.Empty).Trim(), (fenvalixRepo.PHONE1 ?? string.Empty).Trim(), true));
 
                 if ((sum > 0) | isSelected)
                 {
