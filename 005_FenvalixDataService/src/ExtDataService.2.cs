@@ -447,7 +447,7 @@ namespace Fenvalix.DataService
 
                         //Media Update
                         if (null != rp.DISPLAYONEDIT && rp.DISPLAYONEDIT > 0)
-                            rp.DISPLAYONEDIT = MediaDict[(long)rp.DISPLAYONEDIT];
+                            rp.DISPLAYONEDIT = MediaDict.TryGetValue((long)rp.DISPLAYONEDIT, out var mediaId) ? (long?)mediaId : null;
 
 
                         //Update CreatedBy
