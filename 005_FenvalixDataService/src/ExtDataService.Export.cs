@@ -701,9 +701,9 @@ namespace Fenvalix.DataService
                     }
                     writeRec.IncFSID = !string.IsNullOrEmpty(writeRec.FSID);
 
-                    // Throws if UIDLIST is null, and then the catch below reports the whole
-                    // subject as failed. An empty string passes and takes the new-GUID branch.
-                    writeRec.SubjectUIDList = subjectVM.UIDLIST.ToUpper();
+                    // A null UIDLIST leaves the list null here. A null or empty string passes
+                    // and takes the new-GUID branch.
+                    writeRec.SubjectUIDList = subjectVM.UIDLIST?.ToUpper();
                     if (string.IsNullOrEmpty(xrefUIDs))
                     {
                         if (string.IsNullOrEmpty(subjectVM.UIDLIST))
