@@ -1627,10 +1627,13 @@ namespace Fenvalix.DataService
             _SubjDataVM = _dataService.GetCurrentSubject();
 
             TreeGridRecordVM familyRec = null;
-            // Any row below a family is replaced by its direct parent record. The selected family
+            // Any row below a family is replaced by the family that holds it. The selected family
             // is then moved within Families.
             if (mvRec.RecType != ETreeRecordType.EventTypeDetail)
-                mvRec = FindParentRecord(mvRec, out familyRec);
+            {
+                FindParentRecord(mvRec, out familyRec);
+                mvRec = familyRec;
+            }
 
             selectedItem = mvRec;
 
@@ -1641,6 +1644,12 @@ namespace Fenvalix.DataService
             int newloc = loc + 1;
             if (dirUp)
                 newloc = loc - 1;
+            if (loc < 0 || newloc < 0 || newloc >= Families.Count)
+            {
+                _DocDataVM = null;
+                _SubjDataVM = null;
+                return;
+            }
             Families.Move(loc, newloc);            
             for (int idx = 0; idx < Families.Count; idx++)
             {
@@ -1662,7 +1671,7 @@ namespace Fenvalix.DataService
              _DocDataVM = _dataService.GetCurrentDocument();
 
             TreeGridRecordVM tmpTreeParent;
-            if (delRec.RecType == ETreeRecordType.EventWrapperWithData) //person item
+            if (delRec.RecType == ETreeRecordType.EventWrapperWithData || delRec.Level == 4) //person item
                 delRec = FindParentRecord(delRec, out tmpTreeParent);
 
             AssertedTargetModelVM atmVM = ((FamilyGridModel)delRec.Model).SourceObject as AssertedTargetModelVM;
@@ -2690,8 +2699,8 @@ namespace Fenvalix.DataService
         #region override logic
         /// <summary>
         /// Finds a document family with the same parents, or with the same members for a
-        /// single-parent family. In the multi-parent branch the result comes from the first family
-        /// only, since it returns inside the loop. In the other branch a match covers every member
+        /// single-parent family. In the multi-parent branch each family is checked until one has
+        /// the same parents. In the other branch a match covers every member
         /// of either family. For example, members {1P, 2C} against {1P, 2C, 3C} give 2 matches,
         /// equal to the smaller count, so the family is in use.
         /// </summary>
@@ -2746,8 +2755,10 @@ namespace Fenvalix.DataService
 
                         }
                         if (currentHeadID == subjectPCCount)
+                        {
                             currentFamilyIndex = idx;
-                        return currentHeadID == subjectPCCount;
+                            return true;
+                        }
                     }
                     else   //parent/child tests  number of assertions for family may differ.
                     {
