@@ -404,6 +404,7 @@ namespace Fenvalix
 				inStr = inStr.Replace("and", " and ");
 				inStr = inStr.Replace("to", " to ");
 				inStr = inStr.Replace("or", " or ");
+				inStr = inStr.Replace("bef or e", "before");
 				inStr = inStr.Replace(",", " ");
 				while (inStr.Contains("  "))
 				{
@@ -418,6 +419,7 @@ namespace Fenvalix
 				if (separatorIndex > -1)
 				{
 					this._separator = words[separatorIndex];
+					this._intervalseparator = $" {this._separator} ";
 				}
 
 				this._modifier1 = this.TestForModifier(words[0]);
@@ -466,7 +468,7 @@ namespace Fenvalix
 				this._datetype = "D";
 				// A second date is read only after a separator. The words after it form the second
 				// date.
-				if (separatorIndex > -1 && separatorIndex < words.Length)
+				if (separatorIndex > -1 && separatorIndex < words.Length - 1)
 				{
 					FirstIntElement = separatorIndex + 1;
 					iend = words.Length - 1;
@@ -641,6 +643,10 @@ namespace Fenvalix
 						}
 						break;
 				}
+				if (string.Compare(this._datetype, "T", false) == 0)
+				{
+					return this._freetext;
+				}
 				result.Append(modifierText);
 				result.Append(firstDate.ToString());
 				result.Append(this._intervalseparator);
@@ -672,7 +678,7 @@ namespace Fenvalix
 			int Num2 = 0;
 			int Num3 = 0;
 			// Anything longer than three words is rejected outright.
-			if (iend <= unchecked(FirstIntElement + 2))
+			if (iend >= FirstIntElement && iend <= unchecked(FirstIntElement + 2))
 			{
 				if (this.TestForNumber(words[FirstIntElement], ref Num1))
 				{
