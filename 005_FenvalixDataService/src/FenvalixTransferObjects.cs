@@ -175,7 +175,7 @@ namespace Fenvalix.DataService
                 {
                     // A unique ID longer than 31 characters is logged and then skipped, which
                     // leaves CurrentID unchanged. NeedsUpdate has already been set above.
-                    if (extSyncVM.SYNCUNIQUEID.Length > 31)
+                    if (extSyncVM.SYNCUNIQUEID != null && extSyncVM.SYNCUNIQUEID.Length > 31)
                     {
                         LogUtil.Log("DIAGL TrasnferobjectModel Update syncUniqueid=" + extSyncVM.SYNCUNIQUEID + "  currentid " + transferObj.CurrentID.ToString(), ELogPriority.Information, null);
                         return;
