@@ -177,6 +177,7 @@ namespace Fenvalix.DataService
             // The description is folded into the tag, e.g. tag "MARR" and description "civil" give
             // "MARR civil".
             EventTag = (pEventTag + " " + pEventDesc).Trim();
+            EventDesc = "";
 
             EventDetail = new cGedcomEventDetail(_level + 1, pEventType, pEventDate, pEventPlace, pEventAddr);
         }
@@ -184,7 +185,7 @@ namespace Fenvalix.DataService
         {
             StringBuilder sb = new StringBuilder();
 
-            // Throws if EventDesc was never assigned, because the constructor does not set it.
+            // Throws if EventDesc is later set to null; the constructor starts it empty.
             // Print also rewrites the property each time, so a second Print adds no extra space,
             // since the value is trimmed first.
             if (EventDesc.Trim().Length <= 0)
