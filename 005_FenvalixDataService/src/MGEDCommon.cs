@@ -12,6 +12,12 @@ namespace Fenvalix.DataService
         {
         }
 
+        private static string CloseAndReturn(GedcomReader pReader, string pValue)
+        {
+            pReader.Close();
+            return pValue;
+        }
+
         /// <summary>
         /// Builds a GEDCOM name, for example ("John", "Smith", "Dr", "Jr") gives "Dr John /Smith/
         /// Jr". If only the surname is given, the result is " /Smith/". Null parts are treated as
@@ -90,15 +96,15 @@ namespace Fenvalix.DataService
                             continue;
                         }   
                         else if (lbIndiBlock == true)
-                            return lsSource;
+                            return CloseAndReturn(moGedReader, lsSource);
                         else if (lbFamBlock == true)
-                            return lsSource;
+                            return CloseAndReturn(moGedReader, lsSource);
                         else if (lbSourBlock == true)
-                            return lsSource;
+                            return CloseAndReturn(moGedReader, lsSource);
                         else if (lbRepoBlock == true)
-                            return lsSource;
+                            return CloseAndReturn(moGedReader, lsSource);
                         else if (lbMedia)
-                            return lsSource;
+                            return CloseAndReturn(moGedReader, lsSource);
                         else
                             continue;
                     }
