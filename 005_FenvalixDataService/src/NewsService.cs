@@ -67,6 +67,11 @@ namespace Fenvalix.DataService
                 {
                     JsonSerializer serializer = new JsonSerializer();
                     NewsItemList nl = (NewsItemList)serializer.Deserialize(file, typeof(NewsItemList));
+                    if (nl == null)
+                    {
+                        nl = new NewsItemList();
+                        nl.Items = new List<NewsItemModel>();
+                    }
                     // The local file is shown newest first because of the descending ID order. The
                     // online list is sorted ascending further down.
                     nl.Items = nl.Items.OrderByDescending(x => x.ID).ToList();
