@@ -252,7 +252,8 @@ namespace Fenvalix.DataService
                         }
 
                         //try to update some things (ie UIDs)
-
+                        if (confirmed != false)
+                        {
                         record.Subject.LinkedID = record.Subject.ExternalPerson.LinkedID;
                         record.Subject.IDIR = record.Subject.ExternalPerson.IDIR;
                         record.Subject.FSFTID = record.Subject.ExternalPerson.FSID;
@@ -264,6 +265,7 @@ namespace Fenvalix.DataService
                         record.Subject.AFN = record.Subject.ExternalPerson.AFN;
                         record.Subject.RefNo = record.Subject.ExternalPerson.RefNo;
                         record.Subject.ISLIVING = record.Subject.ExternalPerson.IsLiving;
+                        }
                     }
 
                     else
@@ -897,7 +899,7 @@ namespace Fenvalix.DataService
                 LinkedID = ((SUBJECTVM)((PeopleGridModel)treePerson.Model).SourceObject).ExternalPerson.LinkedID,
                 IDIR = ((SUBJECTVM)((PeopleGridModel)treePerson.Model).SourceObject).ExternalPerson.IDIR,
                 UID = ((SUBJECTVM)((PeopleGridModel)treePerson.Model).SourceObject).ExternalPerson.UID,
-                SubjectUIDList = ((SUBJECTVM)((PeopleGridModel)treePerson.Model).SourceObject).UIDLIST.Replace("-", ""),
+                SubjectUIDList = ((SUBJECTVM)((PeopleGridModel)treePerson.Model).SourceObject).UIDLIST?.Replace("-", ""),
                 Include = treePerson.IsChecked
             };
 
