@@ -241,7 +241,7 @@ namespace Fenvalix.DataService
 
             // A null PROJECTID is read as 0 by GetValueOrDefault.
             PROJECT dbProject = GetDataAccess().GetRecord<PROJECT>(dbObj.PROJECTID.GetValueOrDefault());
-            details.Add(new DetailSummaryModel() { FieldName = "Project", Content = dbProject.TITLE });
+            details.Add(new DetailSummaryModel() { FieldName = "Project", Content = dbProject?.TITLE });
             details.Add(new DetailSummaryModel() { FieldName = "Hypothesis", Content = dbObj.HYPOTHESIS });
             details.Add(new DetailSummaryModel() { FieldName = "Objective", Content = dbObj.OBJECTIVE });
             details.Add(new DetailSummaryModel() { FieldName = "Conclusion", Content = dbObj.CONCLUSION });
@@ -293,9 +293,9 @@ namespace Fenvalix.DataService
                 headerText = "Task untitled.";
             // Null parent ids are read as 0, the same as in the objective summary.
             RESEARCHOBJECTIVE dbObj = GetDataAccess().GetRecord<RESEARCHOBJECTIVE>(dbTask.RESEARCHOBJECTIVEID.GetValueOrDefault());
-            PROJECT dbProject = GetDataAccess().GetRecord<PROJECT>(dbObj.PROJECTID.GetValueOrDefault());
-            details.Add(new DetailSummaryModel() { FieldName = "Project", Content = dbProject.TITLE });
-            details.Add(new DetailSummaryModel() { FieldName = "Objective", Content = dbObj.TITLE });
+            PROJECT dbProject = dbObj == null ? null : GetDataAccess().GetRecord<PROJECT>(dbObj.PROJECTID.GetValueOrDefault());
+            details.Add(new DetailSummaryModel() { FieldName = "Project", Content = dbProject?.TITLE });
+            details.Add(new DetailSummaryModel() { FieldName = "Objective", Content = dbObj?.TITLE });
             details.Add(new DetailSummaryModel() { FieldName = "Start Date", Content = dbTask.StartDateStr });
             details.Add(new DetailSummaryModel() { FieldName = "Completion Date", Content = dbTask.CompletionDateStr });
             details.Add(new DetailSummaryModel() { FieldName = "Results", Content = dbTask.RESULTS });
