@@ -52,13 +52,13 @@ namespace Fenvalix.DataService
                 {
                     EContentListTable key = keyValuePair.Key;
                     long targetLookupID = keyValuePair.Value;
-                    // The first item in the whole selection, of any table, whose text equals
+                    // The first item of this table in the selection whose text equals
                     // keyText becomes the target for this table. The comparison is case-sensitive,
                     // so "smith" does not match "Smith". With no match, the default from the first
                     // pass stays.
                     foreach (ListItemContentModel mergeItem in (IEnumerable<ListItemContentModel>)mergeItems)
                     {
-                        if (string.Compare(mergeItem.Text, keyText, false) == 0)
+                        if (mergeItem.TableType == key && string.Compare(mergeItem.Text, keyText, false) == 0)
                         {
                             targetLookupID = mergeItem.LookupID;
                             break;
