@@ -299,6 +299,7 @@ namespace Fenvalix.DataService
             {
                 var tlist = _SQLiteDataAccess.GetSourceQUICKURLList();
 
+                if (tlist != null)
                 foreach (var item in tlist)
                 {
                     list.Add(item.Name);
