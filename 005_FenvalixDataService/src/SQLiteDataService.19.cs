@@ -254,7 +254,7 @@ namespace Fenvalix.DataService
                         }
                         else
                         {
-                            SubjListItems = new ObservableCollection<SubjListItemModel>(_SQLiteDataAccess.GetSubjectListModels(primaryLinkfileID));
+                            SubjListItems = new ObservableCollection<SubjListItemModel>(_SQLiteDataAccess.GetSubjectListModels((long)primaryLinkfileID));
                         }
                     }
                 }
