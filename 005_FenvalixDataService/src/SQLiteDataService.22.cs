@@ -163,8 +163,12 @@ namespace Fenvalix.DataService
                     string infoTypeName = aProp.Key; // "LABEL" for template or "#55555555555" for doc 
                     string DataTypeValue = "";
                     DOCUMENTCOMMONCONTENTVM datarec = docModelVM.GetCommonContentRec(infoTypeName);
-                    // No null check on datarec here, unlike UpdatePlaceSummary, so every key in
-                    // the records is expected to have a matching common content record.
+                    // As in UpdatePlaceSummary, keys with no matching common content record are
+                    // skipped.
+                    if (datarec == null)
+                    {
+                        continue;
+                    }
                     EValueLookupTable tableName = (EValueLookupTable)datarec.TABLENAMEID;
                     if (datarec.ISPLACETYPE && tableName == EValueLookupTable.LIST_VALUE_LOOKUP)
                     {
