@@ -248,7 +248,7 @@ namespace Fenvalix.DataService
                     if (!TestFileAccessibility(_DbPath))
                     {
                         LogUtil.Log("Dataservice: User did not have read/write access to file.  None opened.");
-                        _DbPath = _PrevDbPath;
+                        _DbPath = prevDbPath;
                         return false;
                     }
 
@@ -592,6 +592,10 @@ namespace Fenvalix.DataService
                                 {
                                     _PrevDbPath = "";
                                 }
+                                else
+                                {
+                                    _DbPath = Vers4DbPath;
+                                }
 
                                 // upgrade should have been done
                                 if (!this.StartupFenvalixDb(true))
@@ -681,7 +685,7 @@ namespace Fenvalix.DataService
                                             }
                                             else
                                             {
-                                                MediaRootPath = _DbPath;
+                                                MediaRootPath = p;
                                             }
 
                                             _configService.GetOptions().DefaultRootMediaFolder = MediaRootPath;
@@ -877,7 +881,10 @@ namespace Fenvalix.DataService
             {
                 if (_SQLiteDataAccess != null && _DbPath != _SQLiteDataAccess.GetDbPath())
                 {
+                    string newDbPath = _DbPath;
+                    _DbPath = _SQLiteDataAccess.GetDbPath();
                     this.CloseFenvalixDatabase();
+                    _DbPath = newDbPath;
                     _SQLiteDataAccess = null;
                 }
                 else if (_SQLiteDataAccess != null && !_SQLiteDataAccess.IsDbOpen())
@@ -934,11 +941,11 @@ namespace Fenvalix.DataService
 
         public void CloseFenvalixDatabase()
         {
-            if (!this._DatabaseModificationStatus.ContainsKey(this._DbPath))
+            if (this._SQLiteDataAccess != null && !this._DatabaseModificationStatus.ContainsKey(this._DbPath))
             {
                 this._DatabaseModificationStatus.Add(this._DbPath, this._SQLiteDataAccess.DbModified);
             }
-            else
+            else if (this._SQLiteDataAccess != null)
             {
                 // reset
                 this._DatabaseModificationStatus[this._DbPath] = this._SQLiteDataAccess.DbModified;
@@ -951,7 +958,7 @@ namespace Fenvalix.DataService
             }
 
             // if this is the doctemplates db just opened, we don't want to retain these entries in the CUSTOMCOLUMN table on close
-            if (_DbPath.Contains("DocTemplatesDX"))
+            if (this._SQLiteDataAccess != null && _DbPath.Contains("DocTemplatesDX"))
             {
                 this._SQLiteDataAccess.DeleteAll<CUSTOMCOLUMNSET>();
                 this._SQLiteDataAccess.SetMediaPath(string.Empty);
