@@ -239,24 +239,19 @@ namespace Fenvalix.DataService
                         ConversionLogMessage(string.Format("Filename to be used for Fenvalix 5 file: {0}", v4FilePath), ELogPriority.Warning, true);
                         EndConversionTask();
 
-                        // A cancelled upgrade returns before any data is copied, leaving the new,
-                        // empty database file in place; the old file is not closed on this path.
-                        if (_V3Service.CancelDBUpgrade)
-                        {
-                            return false;
-                        }
-
+                        // A cancelled upgrade copies no data, leaving the new, empty database
+                        // file in place; the old file is still closed below.
                         V3Migration v3Data = new V3Migration();
 
-                        if (!string.IsNullOrEmpty(v4FilePath)
+                        if (!_V3Service.CancelDBUpgrade
+                            && !string.IsNullOrEmpty(v4FilePath)
                             && FenvalixDBReady())
                         {
                             try
                             {
                                 this._SQLiteDataAccess.BeginTransaction();
                                 // Set as soon as the first transaction opens; an exception
-                                // afterwards resets nothing, so any failure after this point still
-                                // returns true.
+                                // afterwards resets it to false in the handler below.
                                 successfulMigration = true;
 
                                 // Do all people/Businesses/Buildings related stuff
@@ -386,6 +381,7 @@ namespace Fenvalix.DataService
                             }
                             catch (Exception ex)
                             {
+                                successfulMigration = false;
                                 // Rolls back only the transaction that was open when the error
                                 // happened; committed earlier steps stay.
                                 _SQLiteDataAccess.CloseTransaction(false);
@@ -419,8 +415,8 @@ namespace Fenvalix.DataService
                 _dialogService.ShowExceptionMessage("The operation to upgrade your Fenvalix database has failed.", "Contact Fenvalix support.", ex.Message, true);
             }
 
-            // Runs on every path except the early cancel return, so the conversion display is
-            // closed after success or failure.
+            // Runs on every path, so the conversion display is closed after success, failure or
+            // cancel.
             EndConversionMessage();
 
             // All lookups are emptied and released so their memory can be reclaimed after the
@@ -664,9 +660,12 @@ namespace Fenvalix.DataService
                 FillNameIDs(subj);
 
                 DataContentLib.InsertSubject(subj);
-                // The lookup is keyed by the old person id; a second placeholder with id 0 would
-                // throw on a duplicate key.
-                XRefPeople.Add(v3Rec.PersonID, subj.SUBJECTID);
+                // The lookup is keyed by the old person id; a second placeholder with id 0 keeps
+                // the first mapping.
+                if (!XRefPeople.ContainsKey(v3Rec.PersonID))
+                {
+                    XRefPeople.Add(v3Rec.PersonID, subj.SUBJECTID);
+                }
                 EndRowConversion(XRefPeople.Count);
 
                 if (XRefPeople.Count > sendMessageAt)
