@@ -110,9 +110,9 @@ namespace Fenvalix.DataService
                                     ConversionLogMessage($"Empty set of descriptors for templatecode {doc.TEMPLATECODE}.", ELogPriority.Warning, true);
                                     // This continue skips the rest of the row, including
                                     // EndRowConversion, so the document is not saved and no
-                                    // progress tick is recorded. The empty list stays cached, so
-                                    // later documents with the same template code go on without
-                                    // hitting this check.
+                                    // progress tick is recorded. The cache is cleared, so later
+                                    // documents with the same template code are skipped too.
+                                    tCode = null;
                                     continue;
                                 }
                             }
@@ -215,11 +215,11 @@ namespace Fenvalix.DataService
                         // The building link and its details are added before the save, so one save
                         // stores the document with all of its subject links.
                         DataContentLib.SaveDocumentModel(doc, false);
-                        // Building documents are keyed by building ID here, while research
-                        // documents use the document ID. If a key repeats, Add throws after the
+                        // Building documents are keyed by their version 3 document ID, as research
+                        // documents are. If a key repeats, Add throws after the
                         // document has already been saved, so the document is kept but reported as
                         // an error.
-                        XRefDocuments.Add(v3BuildingId, doc.DocumentID);
+                        XRefDocuments.Add(v3DocIdForNullCheck, doc.DocumentID);
                     }
                     else
                     {
@@ -418,6 +418,7 @@ namespace Fenvalix.DataService
                                 if (templateFields.Count == 0)
                                 {
                                     ConversionLogMessage($"Empty set of descriptors for templatecode {doc.TEMPLATECODE}.", ELogPriority.Warning, true);
+                                    tCode = null;
                                     continue;
                                 }
                             }
@@ -474,7 +475,7 @@ namespace Fenvalix.DataService
                         }
 
                         DataContentLib.SaveDocumentModel(doc, false);
-                        // Unlike building documents, research documents are keyed by their own
+                        // Like building documents, research documents are keyed by their own
                         // version 3 document ID.
                         XRefDocuments.Add(v3DocIdForNullCheck, doc.DocumentID);
 
