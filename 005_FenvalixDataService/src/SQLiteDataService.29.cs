@@ -368,6 +368,10 @@ namespace Fenvalix.DataService
                     {
                         mediaID = XRefMedia[mediaDoc.Value];
                     }
+                    else
+                    {
+                        continue;
+                    }
 
                     // The XRefPhotoIDMedia indexer throws for a media document whose PhotoFileID
                     // is missing. The exception is caught below, which stops all remaining link
@@ -394,8 +398,8 @@ namespace Fenvalix.DataService
                             break;
                     }
 
-                    // ATTACHTYPE 1 ties the media to the media document itself. MEDIAID can stay
-                    // -1 here, because this loop has no check on mediaID.
+                    // ATTACHTYPE 1 ties the media to the media document itself. Media documents
+                    // with no mapped media were skipped above, so MEDIAID is always set here.
                     OWNERMEDIALINK ownermedialink = new OWNERMEDIALINK
                     {
                         ATTACHID = mediaDoc.Key,
