@@ -40,6 +40,7 @@ namespace Fenvalix.DataService
                     // XRefDocuments.
                     if (!v3Doc.ContainsKey("DocumentTypeID"))
                     {
+                        _SQLiteDataAccess.CloseTransaction(true);
                         continue;
                     }
                     string v3DocTypeID = v3Doc["DocumentTypeID"];
@@ -69,7 +70,7 @@ namespace Fenvalix.DataService
                     DateTime? updateDate_v3 = null;
                     if (v3Doc.ContainsKey("UpdateDate"))
                     {
-                        updateDate_v3 = (DateTime)DataContentLib.TextToObject(v3Doc["UpdateDate"], EInfoValueType.Date);
+                        updateDate_v3 = (DateTime?)DataContentLib.TextToObject(v3Doc["UpdateDate"], EInfoValueType.Date);
                     }
 
                     if (template_v4 > 0)
@@ -129,6 +130,8 @@ namespace Fenvalix.DataService
                                     this.ConversionLogMessage(($"Empty set of descriptors for templatecode {v4DataModelVM.TEMPLATECODE}."), ELogPriority.Error, true);
                                     // A template with no descriptors skips this document. It gets
                                     // no XRefDocuments entry and is not counted in progress.
+                                    template_v3 = null;
+                                    _SQLiteDataAccess.CloseTransaction(true);
                                     continue;
                                 }
                             }
@@ -137,6 +140,7 @@ namespace Fenvalix.DataService
                                 this.ConversionLogMessage(($"Version 3 has unidentified templatecode {v4DataModelVM.TEMPLATECODE}."), ELogPriority.Error, true);
                                 // A null descriptor result means the template is unknown, so this
                                 // document is skipped and gets no XRefDocuments entry.
+                                _SQLiteDataAccess.CloseTransaction(true);
                                 continue;
                             }
                         }
@@ -517,6 +521,7 @@ namespace Fenvalix.DataService
                                                 case "Read":
                                                 case "Write":
                                                 case "ReadWrite":
+                                                    v3Value = string.Empty;
                                                     break;
                                                 default:
                                                     // Any other yes/no field is turned into "0" or "1"
