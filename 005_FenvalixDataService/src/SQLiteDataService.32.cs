@@ -152,8 +152,8 @@ namespace Fenvalix.DataService
                             {
                                 // The province is written only when the header column is currently
                                 // empty, so an existing province is kept. A null entry in that
-                                // column makes the ToString call fail.
-                                if ((lDesCode > 0) && blPlaceProv && string.IsNullOrEmpty(tCommData[lDesCode.ToString()].ToString()))
+                                // column counts as empty.
+                                if ((lDesCode > 0) && blPlaceProv && string.IsNullOrEmpty(tCommData[lDesCode.ToString()]?.ToString()))
                                 {
                                     // Every place value, including the street address and
                                     // neighbourhood unit, is stored as a reference-typed value.
