@@ -436,8 +436,8 @@ namespace Fenvalix.DataService
 
                 // Splitting an empty string still yields one empty element, so at least one
                 // Marriage row is always added, even when its content is empty.
-                string[] marriageTypeValue = marriageType.Split(new char[] { '|', ';' });
-                string[] marriageLocationValue = marriageLocation.Split(new char[] { '|', ';' });
+                string[] marriageTypeValue = (marriageType ?? "").Split(new char[] { '|', ';' });
+                string[] marriageLocationValue = (marriageLocation ?? "").Split(new char[] { '|', ';' });
                 string[] marriageSpouseValue = marriageSpouse.Split(new char[] { '|', ';' });
                 // The number of Marriage rows follows the number of date segments. Extra location
                 // segments are ignored, and missing ones become "". For example, "1850|1862" with
