@@ -388,7 +388,7 @@ namespace Fenvalix.DataService
                     return true;
                 }
             }
-            if ((infotype2 == 50922524713302401L)  &&  //Place-GeoPlitical
+            if ((infotype1 == 50922524713302401L)  &&  //Place-GeoPlitical
                 (infotype2 == 50922524713672901L))   //Place-GeoPolitical
             {
                 return true;
@@ -423,8 +423,8 @@ namespace Fenvalix.DataService
                 {
 
                     // Every target field is tried against the source field. One source field can
-                    // therefore match more than one target, and on the Add paths a second match
-                    // throws because the key is already present.
+                    // therefore match more than one target; the detail tables keep the first
+                    // target found, as the common table does.
                     for (int i = 0; i < _TargetFieldsCollection.Count; i++)
                     {
 						bool infoCodeMatch = false;
@@ -465,7 +465,7 @@ namespace Fenvalix.DataService
                                         // subject.
                                         case ESubjectType.Unknown:
                                             {
-                                                if (_TargetFieldsCollection[i].SUBJECTTYPE == sField.SUBJECTTYPE)
+                                                if (_TargetFieldsCollection[i].SUBJECTTYPE == sField.SUBJECTTYPE && !_PersonDescCodeMapping.ContainsKey(sField.INFODESCCODE))
                                                 {
                                                     _PersonDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
                                                     _BusinessDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
@@ -480,13 +480,14 @@ namespace Fenvalix.DataService
                                                 // A typed source also accepts an Unknown-subject
                                                 // target. A non-detail target sends the pair to the
                                                 // common table, which is guarded against duplicates.
-                                                // The per-subject Add is not guarded.
+                                                // The per-subject Add keeps the first target found.
                                                 if ((_TargetFieldsCollection[i].SUBJECTTYPE == sField.SUBJECTTYPE) ||
                                                     (_TargetFieldsCollection[i].SUBJECTTYPE == (long)ESubjectType.Unknown))
                                                 {
                                                     if (_TargetFieldsCollection[i].ISDETAIL)
                                                     {
-                                                        _PersonDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
+                                                        if (!_PersonDescCodeMapping.ContainsKey(sField.INFODESCCODE))
+                                                            _PersonDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
                                                     }
                                                     else
                                                     {
@@ -514,7 +515,8 @@ namespace Fenvalix.DataService
                                                 {
                                                     if (_TargetFieldsCollection[i].ISDETAIL)
                                                     {
-                                                        _BusinessDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
+                                                        if (!_BusinessDescCodeMapping.ContainsKey(sField.INFODESCCODE))
+                                                            _BusinessDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
                                                     }
                                                     else
                                                     {
@@ -538,7 +540,8 @@ namespace Fenvalix.DataService
                                                 {
                                                     if (_TargetFieldsCollection[i].ISDETAIL)
                                                     {
-                                                        _BuildingDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
+                                                        if (!_BuildingDescCodeMapping.ContainsKey(sField.INFODESCCODE))
+                                                            _BuildingDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
                                                     }
                                                     else
                                                     {
@@ -561,7 +564,8 @@ namespace Fenvalix.DataService
                                                 {
                                                     if (_TargetFieldsCollection[i].ISDETAIL)
                                                     {
-                                                        _ShipDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
+                                                        if (!_ShipDescCodeMapping.ContainsKey(sField.INFODESCCODE))
+                                                            _ShipDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
                                                     }
                                                     else
                                                     {
@@ -585,7 +589,8 @@ namespace Fenvalix.DataService
                                                 {
                                                     if (_TargetFieldsCollection[i].ISDETAIL)
                                                     {
-                                                        _ArtifactDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
+                                                        if (!_ArtifactDescCodeMapping.ContainsKey(sField.INFODESCCODE))
+                                                            _ArtifactDescCodeMapping.Add(sField.INFODESCCODE, _TargetFieldsCollection[i].INFODESCCODE);
                                                     }
                                                     else
                                                     {
