@@ -144,6 +144,7 @@ namespace Fenvalix.DataService
 			}
 			if (ParentBand != null)
 			{
+				field.Parent = ParentBand;
 				field.Height = (long)this._pagedBandsCollection[pageno].BaseHeaderHeight;
 				field.FieldID = Guid.NewGuid();
 				if (!ParentBand.ChildItems.Contains(field)) ParentBand.ChildItems.Add(field);
@@ -223,7 +224,12 @@ namespace Fenvalix.DataService
 				// The column is detached from the band that belongs to the field's Parent, so
 				// Parent must be set.
 				this._BandsIndexDicts[pageno][this._BandedColXRefDicts[pageno][field.Parent.FieldID]].ChildColumns.Remove(column);
+				field.Parent.ChildItems.Remove(field);
 				this._pagedColumnsCollection[pageno].Fields.Remove(field);
+				this._ColumnsIndexDicts[pageno].Remove(column.ColID);
+				this._BandedColXRefDicts[pageno].Remove(column.ColID);
+				this._BandedColXRefDicts[pageno].Remove(field.FieldID);
+				this._FieldsIndexDicts[pageno].Remove(field.FieldID);
 			}
 			ReIndexBandedPage(pageno);
 			ReIndexFieldModels(pageno);
@@ -705,8 +711,8 @@ namespace Fenvalix.DataService
 						if (this.GetHeaderParents(pageno, headers[i], out parentsJoin))
 						{
 							// Bands can be joined only at the same depth and under the same
-							// outermost parent.
-							if ((parentsJoin.Count != parents.Count) || (parentsJoin[0] != parents[0]))
+							// immediate parent.
+							if ((parentsJoin.Count != parents.Count) || (parentsJoin[parentsJoin.Count - 1] != parents[parents.Count - 1]))
 							{
 								// Headers not under same parent.
 								this.DataSvc.DialogService().ShowErrorMessage(
@@ -822,7 +828,7 @@ namespace Fenvalix.DataService
 					childBand.BandID = Guid.NewGuid();
 					this._BandsIndexDicts[pageno].Add(childBand.BandID, childBand);
 					childBand.ChildColumns.Add(header.ChildColumns[i]);
-					headerList.Insert(header.BandPosition + i, childBand);
+					headerList.Insert(header.BandPosition + header.ChildBands.Count + i, childBand);
 				}
 				// We now have double the number of bands we want - have to update all the band positions too.
 				for (int pos = header.BandPosition; pos < headerList.Count; pos++) headerList[pos].BandPosition = pos;
