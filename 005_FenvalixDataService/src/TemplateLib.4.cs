@@ -869,10 +869,13 @@ namespace Fenvalix.DataService
                         if (SaveTemplateTransaction == false)
                             break;//End if save transaction fails.
                     }
-                    // Changes are accepted even when the loop stopped early. After a rollback, the
-                    // in-memory pages no longer report themselves as changed.
-                    DetailsFieldPagesSetVM.AcceptChanges();
+                    // Changes are accepted only when every page save succeeded. After a rollback, the
+                    // in-memory pages keep reporting themselves as changed.
+                    if (SaveTemplateTransaction == true)
+                        DetailsFieldPagesSetVM.AcceptChanges();
                 }
+                if (SaveTemplateTransaction == true && _CommonFieldSetVM != null && _CommonFieldSetVM.TemplateCode == _TemplateVM.TEMPLATECODE)
+                    _CommonFieldSetVM.AcceptChanges();
                 // Null here means the transaction was closed elsewhere while saving, for example
                 // by CancelTemplateSave, so there is nothing left to commit or roll back.
                 if (SaveTemplateTransaction == null)
