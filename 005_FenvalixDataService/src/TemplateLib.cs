@@ -165,16 +165,20 @@ namespace Fenvalix.DataService
         }
         /// <summary>
         /// Sets XPOSITION to 0, 1, 2... in FieldGuids order, e.g. three columns give positions 0, 1
-        /// and 2. Each FieldGuids entry must already be in the cross-reference and its field in
-        /// _FieldsIndexDicts, otherwise the lookup throws KeyNotFoundException. That means it must
-        /// run after BuildBandedColumnsCollection for the same page.
+        /// and 2. A FieldGuids entry missing from the cross-reference (a column with no matching
+        /// field) is skipped; a cross-referenced field must be in _FieldsIndexDicts, otherwise the
+        /// lookup throws KeyNotFoundException. That means it must run after
+        /// BuildBandedColumnsCollection for the same page.
         /// </summary>
         public void ReorderFieldModels(int pageno)
         {
             int pos = 0;
             foreach (var xref in FieldGuids)
             {
-                Guid fieldID = _BandedColXRefDicts[pageno][xref];
+                if (!_BandedColXRefDicts[pageno].TryGetValue(xref, out Guid fieldID))
+                {
+                    continue;
+                }
                 _FieldsIndexDicts[pageno][fieldID].XPOSITION = pos;
                 pos++;
             }
@@ -599,6 +603,14 @@ namespace Fenvalix.DataService
         }
         public object FindFieldModel(int pageno, FieldModelVM fmHdr)
         {
+            if (fmHdr.IsHeaderBand && _BandedColXRefDicts.Count > pageno)
+            {
+                object hdr = GetHdrByBandedColumnFieldID(pageno, fmHdr.FieldID);
+                if (hdr != null)
+                {
+                    return hdr;
+                }
+            }
             foreach (FenvalixTemplateHeaderBandVM header in _TemplateVM.BANDHEADERS.BandedPages[pageno].PageBands)
             {
                 object rs = FindFMMatch(fmHdr, header);
@@ -661,10 +673,9 @@ namespace Fenvalix.DataService
             return anyExtended;
         }
         /// <summary>
-        /// Descends to targetDepth and inserts a new row of bands there. Only the top-level call
-        /// passes selectedBand; recursive calls leave it null. So below the top level, the
-        /// "selected" branch runs only if parentBand itself is null, and every other band at the
-        /// target depth takes the wrapping branch.
+        /// Descends to targetDepth and inserts a new row of bands there. selectedBand is passed
+        /// down the recursion, so the selected band at the target depth takes the "selected"
+        /// branch, and every other band at the target depth takes the wrapping branch.
         /// </summary>
         private void AddNewRowatDepth(int pageno, int startingDepth, int targetDepth, FenvalixTemplateHeaderBandVM parentBand, FenvalixTemplateHeaderBandVM selectedBand=null)
         {
@@ -774,7 +785,7 @@ namespace Fenvalix.DataService
                 startingDepth++;
                 foreach(var band in parentBand.ChildBands)
                 {
-                    AddNewRowatDepth(pageno, startingDepth, targetDepth, band);
+                    AddNewRowatDepth(pageno, startingDepth, targetDepth, band, selectedBand);
                 }
                 if(parentBand.ChildColumns.Count > 0)
                 {
