@@ -681,6 +681,7 @@ namespace Fenvalix.DataService.Wrappers
 			SOURCEDETAIL = srcATM.SOURCEDETAIL;
 			SOURCEDETAILCOMMENTS = srcATM.SOURCEDETAILCOMMENTS;
 			AKANOTE = srcATM.AKANOTE;
+			TITLE2 = srcATM.TITLE2;
 			SubjectName = srcATM.SubjectName;
 			ActualName = srcATM.ActualName;
 			Role1 = srcATM.Role1;
