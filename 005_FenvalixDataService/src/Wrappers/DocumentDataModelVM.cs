@@ -159,7 +159,7 @@ namespace Fenvalix.DataService.Wrappers
             string yearLabel = String.Empty;
             if (!String.IsNullOrEmpty(this.YEAR)) yearLabel = this.YEAR.ToString();
 
-            string templateTitle = dataSvc.GetCurrentTemplate().TITLE;
+            string templateTitle = dataSvc.GetCurrentTemplate().TITLE ?? String.Empty;
             // An empty year label is contained in every string, so an empty YEAR never adds a
             // year. A year is added only when the template title does not already include it, e.g.
             // YEAR "1880" with title "Census" gives "1880 Census".
