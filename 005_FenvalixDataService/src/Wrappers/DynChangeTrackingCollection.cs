@@ -103,10 +103,10 @@ namespace Fenvalix.DataService.Wrappers
             // Added and removed rows never also appear as modified.
             var modified = this.Except(added).Except(removed).Where(item => (item as ExpandoVM).IsChanged).ToList();
 
-            // Detaching before attaching leaves a row that stays added across several changes with
-            // only one subscription.
-            DetachItemPropertyChangedHandler(added);
-            AttachItemPropertyChangedHandler(added);
+            // Detaching before attaching leaves a row that stays in the collection across several
+            // changes with only one subscription, and resubscribes rows that were removed and re-added.
+            DetachItemPropertyChangedHandler(this);
+            AttachItemPropertyChangedHandler(this);
             // Removed rows stop reporting edits.
             DetachItemPropertyChangedHandler(removed);
 
