@@ -91,7 +91,7 @@ namespace Fenvalix.DataService.Wrappers
             int? intY = null;
 
             // ToString is called on x and y, so null arguments throw.
-            if (string.IsNullOrEmpty(x.ToString()))
+            if (string.IsNullOrWhiteSpace(x.ToString()))
             {
                 specialCompare = true;
                 xStr = "";
@@ -103,7 +103,7 @@ namespace Fenvalix.DataService.Wrappers
                 specialCompare = specialCompare || !BeginsWithNumber(xStr);
             }
 
-            if (string.IsNullOrEmpty(y.ToString()))
+            if (string.IsNullOrWhiteSpace(y.ToString()))
             {
                 specialCompare = true;
                 yStr = "";
