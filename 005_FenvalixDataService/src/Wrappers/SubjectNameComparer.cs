@@ -47,9 +47,8 @@ namespace Fenvalix.DataService.Wrappers
 
                 if (comparisonResult == 0 )
                 {
-                    // The subject type of the first item alone decides whether ties are broken
-                    // further.
-                    switch ((ESubjectType)item1PSN.SUBJECTTYPE)
+                    // Ties are broken further when either item is a Primary subject.
+                    switch ((ESubjectType)item1PSN.SUBJECTTYPE == ESubjectType.Primary ? ESubjectType.Primary : (ESubjectType)item2PSN.SUBJECTTYPE)
                     {
                         case ESubjectType.Primary:
                             fName = (item1PSN.Name2 == null) ? "" : item1PSN.Name2;
