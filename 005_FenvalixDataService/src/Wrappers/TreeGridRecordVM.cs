@@ -50,18 +50,18 @@ namespace Fenvalix.DataService.Wrappers
                 string columnName, tempStr;
 
                 // The folder comes from Column2Text when it holds text, otherwise from
-                // Column3Text. Column2Text is null-guarded here, but Column3Text is not.
+                // Column3Text. Both columns are null-guarded here.
                 if (string.IsNullOrWhiteSpace(Column2Text))
                 {
                     columnName = "Column3Text";
-                    tempStr = Column3Text;
+                    tempStr = Column3Text ?? string.Empty;
                 }
                 else
                 {
                     columnName = "Column2Text";
                     tempStr = Column2Text ?? string.Empty;
                 }
-                string pathStr = Path.Combine(tempStr, Column1Text);
+                string pathStr = Path.Combine(tempStr, Column1Text ?? string.Empty);
 
                 // Web addresses are not checked on disk, and only checked rows are tested.
                 if (IsChecked && !pathStr.ToLower().StartsWith("http"))
@@ -72,7 +72,7 @@ namespace Fenvalix.DataService.Wrappers
 
                 // The two parts are added without the separator. For example, 200 + 61 = 261
                 // raises the warning, while a combined length of exactly 260 does not.
-                if (IsChecked && (Column1Text.Length + tempStr.Length > 260))
+                if (IsChecked && ((Column1Text ?? string.Empty).Length + tempStr.Length > 260))
                     yield return (new ValidationResult(string.Format("Warning: File path exceeds 260 characters, which many programs do not support."), new string[] { columnName }));
             }
 
@@ -176,7 +176,7 @@ namespace Fenvalix.DataService.Wrappers
                 {
                     // Test for keywords
                     if (string.Compare(testStr, "CHILD", true) != 0 &&
-                        string.Compare(testStr, "STILLBORN", true) != 0 &&
+                        string.Compare((Column2Text ?? "").Trim(), "STILLBORN", true) != 0 &&
                         string.Compare(testStr, "INFANT", true) != 0 )
                         yield return new ValidationResult("The age value must be in the format of ##y ##m ##d | CHILD | INFANT | STILLBORN", new string[] { "Column2Text" });
                 }
@@ -280,21 +280,21 @@ namespace Fenvalix.DataService.Wrappers
                                             break;
 
                                         case EAltIDHandling.export_primary_person_id:
-                                            if (!string.IsNullOrEmpty(subj.ExternalPerson.RefNo) &&
+                                            if (!string.IsNullOrEmpty(subj.ExternalPerson?.RefNo) &&
                                                 string.Compare(subj.ExternalPerson.RefNo, subj.ALTERNATEID, true) != 0)
                                                 yield return (new ValidationResult("The Alternate ID will overwrite the existing User ID/Reference No in the external file." + Environment.NewLine +
                                                     "Check Advanced Options for this export (right click menu).", new string[] { "Column3Text" }));
                                             break;
 
                                         case EAltIDHandling.export_primary_person_afn:
-                                            if (!string.IsNullOrEmpty(subj.ExternalPerson.AFN) &&
+                                            if (!string.IsNullOrEmpty(subj.ExternalPerson?.AFN) &&
                                                 string.Compare(subj.ExternalPerson.AFN, subj.ALTERNATEID, true) != 0)
                                                 yield return (new ValidationResult("The Alternate ID will overwrite the existing AFN in the external file." + Environment.NewLine +
                                                     "Check Advanced Options for this export (right click menu).", new string[] { "Column3Text" }));
                                             break;
 
                                         case EAltIDHandling.export_primary_fstreeid:
-                                            if (!string.IsNullOrEmpty(subj.ExternalPerson.FSID) &&
+                                            if (!string.IsNullOrEmpty(subj.ExternalPerson?.FSID) &&
                                                 string.Compare(subj.ExternalPerson.FSID, subj.ALTERNATEID, true) != 0)
                                                 yield return (new ValidationResult("The Alternate ID will overwrite the existing FS Family Tree ID in the external file." + Environment.NewLine +
                                                     "Check Advanced Options for this export (right click menu).", new string[] { "Column3Text" }));
@@ -311,6 +311,8 @@ namespace Fenvalix.DataService.Wrappers
                                     break;
 
                                 case 19:
+                                    if (string.IsNullOrEmpty(Column3Text))
+                                        break;
                                     if (Column3Text.Length < 7 || Column3Text.Length > 8)
                                         yield return (new ValidationResult("Appears to be an invalid Family Search Family Tree ID format.", new string[] { "Column3Text" }));
                                     break;
