@@ -166,7 +166,7 @@ namespace Fenvalix.DataService
                         string recType = SubSetIdx.Trim().Substring(0, 1); //get first character of xref, which tells us what the record is
 
                         int key = 0; // This is the number portion of the list from the header
-                        if (int.TryParse(SubSetIdx.Substring(1), out key)) // The number after the "I" or "F", etc.
+                        if (int.TryParse(SubSetIdx.Trim().Substring(1), out key)) // The number after the "I" or "F", etc.
                         {
                             switch (recType)
                             {
