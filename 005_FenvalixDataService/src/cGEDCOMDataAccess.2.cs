@@ -237,6 +237,8 @@ namespace Fenvalix.DataService
                     // not already picked as the other spouse. Within each pass the last match
                     // wins.
                     long fID = 0, sPersonID = 0;
+                    fatherPerson = null;
+                    motherPerson = null;
 
                     //find husband and wife
                     foreach (EventPersonModel pm in p.EventPersons)
@@ -355,10 +357,11 @@ namespace Fenvalix.DataService
                     }
 
                     // Alternate names are keyed by FenvalixPersonID as text and read back by
-                    // p.PersonID.ToString(), so both IDs must format the same. Dictionary.Add
-                    // throws if the same person already has an entry, as from a second included
-                    // marriage with IncAltName.
-                    if (fatherPerson != null && fatherPerson.IncAltName)
+                    // p.PersonID.ToString(), so both IDs must format the same. A person who
+                    // already has an entry, as from a second included marriage with IncAltName,
+                    // keeps the first one.
+                    if (fatherPerson != null && fatherPerson.IncAltName
+                        && !dictAltName.ContainsKey(TextUtils.ObjectToString(fatherPerson.FenvalixPersonID)))
                     {
                         dictAltName.Add(TextUtils.ObjectToString(fatherPerson.FenvalixPersonID), true);
                         dictAltGiven.Add(TextUtils.ObjectToString(fatherPerson.FenvalixPersonID), fatherPerson.ActualGiven);
@@ -371,7 +374,8 @@ namespace Fenvalix.DataService
                         }
                     }
 
-                    if (motherPerson != null && motherPerson.IncAltName)
+                    if (motherPerson != null && motherPerson.IncAltName
+                        && !dictAltName.ContainsKey(TextUtils.ObjectToString(motherPerson.FenvalixPersonID)))
                     {
                         dictAltName.Add(TextUtils.ObjectToString(motherPerson.FenvalixPersonID), true);
                         dictAltGiven.Add(TextUtils.ObjectToString(motherPerson.FenvalixPersonID), motherPerson.ActualGiven);
