@@ -174,7 +174,7 @@ namespace Fenvalix.DataService
                             if (iLevel < iEmbeddedSourLevel) { iEmbeddedSourLevel = -1; }
                             
                             if (iLevel < iObjeLevel) { iObjeLevel = -1; }
-                            if (iLevel <= iNoteLevel) { iNoteLevel = -1; }
+                            if (iLevel < iNoteLevel) { iNoteLevel = -1; }
                             if (iLevel < iEmbeddedObjeLevel) { iEmbeddedObjeLevel = -1; }
                             #endregion
 
