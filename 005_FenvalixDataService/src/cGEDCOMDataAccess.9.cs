@@ -614,6 +614,7 @@ namespace Fenvalix.DataService
                                 if (ReadIn == listRepoTags[i])
                                 {
                                     NewCompareBuilder.AppendLine(ReadIn);
+                                    NonTransferBuilder.AppendLine(ReadIn);
                                     isRepoRecord = true;
                                     repoID = listDBRepoLinks[i];
                                     listDBRepoLinks.Remove(listDBRepoLinks[i]);
@@ -631,6 +632,7 @@ namespace Fenvalix.DataService
                                 if (ReadIn == listSourTags[i])
                                 {
                                     NewCompareBuilder.AppendLine(ReadIn);
+                                    NonTransferBuilder.AppendLine(ReadIn);
                                     isSourRecord = true;
                                     sourID = listDBSourLinks[i];
                                     listDBSourLinks.Remove(listDBSourLinks[i]);
@@ -1189,6 +1191,8 @@ namespace Fenvalix.DataService
                         outFileWriter.Flush();
                         foreach (cGedcomIndividualEventStructure happening in familyRecord.Events)
                         {
+                            if (WriteOut.Contains(happening.Print().ToString()))
+                                continue;
                             outFileWriter.Write(happening.Print().ToString());
                             outFileWriter.Flush();
                         }
@@ -1201,9 +1205,9 @@ namespace Fenvalix.DataService
             foreach (cGedcomRepositoryRecord repoRecord in GEDFile.RepoRecords)
             {
                 int i_XREF;
-                // The first character is dropped before parsing. Only repositories created after
+                // Any "R" is removed before parsing. Only repositories created after
                 // load are appended; existing ones are not rewritten in this step.
-                if (int.TryParse(repoRecord.XREF.Substring(1), out i_XREF))
+                if (int.TryParse(repoRecord.XREF.Replace("R", string.Empty), out i_XREF))
                 {
                     if (i_XREF > MaxRepoXREF)
                     {
@@ -1216,7 +1220,7 @@ namespace Fenvalix.DataService
             foreach (cGedcomSourceRecord sourRecord in GEDFile.SourRecords)
             {
                 int i_XREF;
-                if (int.TryParse(sourRecord.XREF.Substring(1), out i_XREF))
+                if (int.TryParse(sourRecord.XREF.Replace("S", string.Empty), out i_XREF))
                 {
                     if (i_XREF > MaxSourXREF)
                     {
