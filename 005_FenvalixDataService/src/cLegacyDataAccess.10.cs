@@ -351,12 +351,12 @@ namespace Fenvalix.DataService
 
             // Slot i is filled from part locDex[i], where locDex maps output positions to input
             // parts; with no options set the map is identity and the parts keep their order.
-            for (int i = 0; i <= parts.Length - 1; i++)
+            for (int i = 0; i <= parts.Length - 1 && i < 9; i++)
             {
                 // Only as many slots as there are parts are filled, and a mapped index past the
-                // end leaves the "^" marker. More than nine parts would index past the nine-slot
-                // arrays.
-                if (locDex[i] < parts.Length)
+                // end leaves the "^" marker. At most nine slots are filled, whatever the number
+                // of parts.
+                if (locDex[i] >= 0 && locDex[i] < parts.Length)
                 {
                     sortLoc[i] = (parts[locDex[i]]).Trim();
                 }
