@@ -513,10 +513,10 @@ namespace Fenvalix.DataService
                             str.Append(", " + marLoc);
                         }
                         AddToList(str.ToString(), spouseList, reader["WifeOrder"].ObjectToInt());
-                        if (!string.IsNullOrEmpty(marDate) || !string.IsNullOrEmpty(marLoc))
+                        if (!string.IsNullOrEmpty(dr["MarriageYear"].ToString()) || !string.IsNullOrEmpty(dr["MarriageLoc"].ToString()))
                         {
-                            dr["MarriageYear"] = marDate + " | " + reader["MarD"].ObjectToString();
-                            dr["MarriageLoc"] = marLoc + " | " + reader["MarriageLoc"].ObjectToString();
+                            dr["MarriageYear"] = dr["MarriageYear"].ToString() + " | " + reader["MarD"].ObjectToString();
+                            dr["MarriageLoc"] = dr["MarriageLoc"].ToString() + " | " + reader["MarriageLoc"].ObjectToString();
                         }
                         else
                         {
