@@ -550,7 +550,7 @@ namespace Fenvalix.DataService
                 // Each branch below must append values in the same order as the column list chosen
                 // above, and push its ? parameters into SQLParams in the order the placeholders
                 // appear, because OleDb binds parameters by position, not by name.
-                if (PicType == 4 && mDBMajorVersion > 7) {
+                if (PicType == 4 && mDBMajorVersion >= 7) {
                     // For a web link the full URL built above goes in PicSoundNameURL and the
                     // stored path record goes in IDBPPic.
                     SQLString.Append(",\"lw.jpg\"");
@@ -564,7 +564,7 @@ namespace Fenvalix.DataService
                     SQLParams.Add(media.FileRef ?? "");
                     SQLString.Append(", 1, 1)");
                 }
-                else if (PicType == 3 && mDBMajorVersion > 7) {
+                else if (PicType == 3 && mDBMajorVersion >= 7) {
                     // Documents, video and sound store the display name in PicSoundName, set
                     // IDBPPic to 1 and put the stored path record in IDBPSound instead of IDBPPic.
                     SQLString.Append(",\"lf.jpg\"");
@@ -578,7 +578,7 @@ namespace Fenvalix.DataService
                     SQLParams.Add(media.FileRef ?? "");
                     SQLString.Append(", 1, " + PicPath.ToString() + ")");
                 }
-                else if (PicType == 2 && mDBMajorVersion > 7) {
+                else if (PicType == 2 && mDBMajorVersion >= 7) {
                     SQLString.Append(",\"lv.jpg\"");
                     SQLString.Append(", ?");
                     SQLParams.Add(media.FileName ?? "");
@@ -590,7 +590,7 @@ namespace Fenvalix.DataService
                     SQLParams.Add(media.FileRef ?? "");
                     SQLString.Append(", 1, " + PicPath.ToString() + ")");
                 }
-                else if (PicType == 1 && mDBMajorVersion > 7) {
+                else if (PicType == 1 && mDBMajorVersion >= 7) {
                     SQLString.Append(",\"ls.jpg\"");
                     SQLString.Append(", ?");
                     SQLParams.Add(media.FileName ?? "");
@@ -602,7 +602,7 @@ namespace Fenvalix.DataService
                     SQLParams.Add(media.FileRef ?? "");
                     SQLString.Append(", 1, " + PicPath.ToString() + ")");
                 }
-                else if (PicType == 0 && mDBMajorVersion > 7) {
+                else if (PicType == 0 && mDBMajorVersion >= 7) {
                     // For images the shortened original file name goes in PicName and the
                     // sound-name column is left as an empty string; the stored path record goes in
                     // IDBPPic and IDBPSound is 0.
