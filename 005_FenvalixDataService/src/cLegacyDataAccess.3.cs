@@ -177,6 +177,9 @@ namespace Fenvalix.DataService
                                                             TransferMode = mbDocumentExportInProgress ? EDataTransferType.WordExport : EDataTransferType.FileExport
                                                         });
 
+                    if (docevent == null)
+                        return idmr;
+
                     // Type 20 marks the marriage as owner for the media and source details
                     // attached below.
                     docevent.EventTypeID = 20;
@@ -341,7 +344,7 @@ namespace Fenvalix.DataService
                             // than to tblMR.
                             AddSourceDetail(idsr, idime, 31, ep);
                         }
-                        if (mDBMajorVersion >= 8 && ep.Include && !ep.Primary && mtransPersIDtoIDIR[ep.FenvalixPersonID] != 0)
+                        if (mDBMajorVersion >= 8 && ep.Include && !ep.Primary && mtransPersIDtoIDIR.ContainsKey(ep.FenvalixPersonID) && mtransPersIDtoIDIR[ep.FenvalixPersonID] != 0)
                         {
                             long idir = mtransPersIDtoIDIR[ep.FenvalixPersonID];
                             AddEventLinkRecord(docevent, 20, ep, idime, idir, IDTYPE_INDIV);
@@ -607,7 +610,7 @@ namespace Fenvalix.DataService
         {
             long retID;
             // Only called from AddSourceToLegacy and AddReposToLegacy
-            if (!string.IsNullOrEmpty(repos.AddrName.Trim()))
+            if (!string.IsNullOrWhiteSpace(repos.AddrName))
             {
                 // IDAR is cleared before the SQL is built, so the generated statement is for a new
                 // row.
