@@ -30,6 +30,7 @@ namespace Fenvalix.DataService
                     SyncExport.Events[eIndex].EventSortDate = sortDate;
                     SyncExport.Events[eIndex].EventFormatedDate = formattedDate;
 
+                    bool marriageExported = false;
                     // for each person (primary and witnesses) fixup and save each record
                     foreach (EventPersonModel oPerson in SyncExport.Events[eIndex].EventPersons)
                     {
@@ -158,10 +159,9 @@ namespace Fenvalix.DataService
                                         {
                                             //get the Individ id for this person 
                                             long individ = GetIndivID(linkID);
-                                            // The map indexer throws KeyNotFoundException for a
-                                            // person who was never exported. The catch below then
-                                            // ends the whole event.
-                                            if (individ > 0 && mtransPersIDtoIDIR[oPerson2.FenvalixPersonID] != 0)
+                                            // A person who was never exported has no entry in
+                                            // the map and is skipped.
+                                            if (individ > 0 && mtransPersIDtoIDIR.ContainsKey(oPerson2.FenvalixPersonID) && mtransPersIDtoIDIR[oPerson2.FenvalixPersonID] != 0)
                                             {
                                                 //get the Individ id
                                                 long linkID2 = mtransPersIDtoIDIR[oPerson2.FenvalixPersonID];
@@ -187,9 +187,13 @@ namespace Fenvalix.DataService
                             // marriages, religious conversion and others
                             else if (iderType == 20)
                             {
-                                // Called once for every included person on a marriage-type event,
-                                // so the marriage export is repeated per person.
-                                ExportMarriage(SyncExport, evt, IDET, iderType, idsr);
+                                // Called only for the first included person on a marriage-type
+                                // event, since the marriage export covers every person.
+                                if (!marriageExported)
+                                {
+                                    ExportMarriage(SyncExport, evt, IDET, iderType, idsr);
+                                    marriageExported = true;
+                                }
 
                                 if (evt.IncMedia)
                                     SaveMediaLinks(evt.Media, iderType, linkEvtID, linkID);
@@ -269,14 +273,12 @@ namespace Fenvalix.DataService
                                         }
                                         );
 
-                                        // A non-primary person missing from the map makes the
-                                        // indexer throw, which ends the event in the catch block.
-                                        // This is a different check from the ContainsKey test used
-                                        // for the outer person.
+                                        // A non-primary person missing from the map is skipped,
+                                        // as the outer person is.
                                         foreach (EventPersonModel oPerson2 in SyncExport.Events[eIndex].EventPersons)
                                         {
                                             //add a link
-                                            if (oPerson2.Include && !oPerson2.Primary && mtransPersIDtoIDIR[oPerson2.FenvalixPersonID] != 0)
+                                            if (oPerson2.Include && !oPerson2.Primary && mtransPersIDtoIDIR.ContainsKey(oPerson2.FenvalixPersonID) && mtransPersIDtoIDIR[oPerson2.FenvalixPersonID] != 0)
                                             {
                                                 //get the Individ id
                                                 long linkID2 = mtransPersIDtoIDIR[oPerson2.FenvalixPersonID];
