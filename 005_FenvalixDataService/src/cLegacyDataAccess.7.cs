@@ -609,6 +609,7 @@ namespace Fenvalix.DataService
                         {
                             SYNCFILEID = SyncFileID,
                             CLOOZRECTYPE = 4,
+                            CLOOZID = evtTypeID,
                         };
                     }
                 }
