@@ -422,7 +422,7 @@ namespace Fenvalix.DataService
 						// slot; from then on every later row is shifted up by one. Example: orders
 						// 1,2,3 with sort dates 1900,1910,1920 and a new child of 1905 gives
 						// intOrder 2, and the rows become 1,3,4.
-						if (childorder != null && BSD != null && birthSD <= BSD) {
+						if (!needsUpdate && childorder != null && BSD != null && birthSD <= BSD) {
 							intOrder = (int)childorder;
 							needsUpdate = true;
 						}
