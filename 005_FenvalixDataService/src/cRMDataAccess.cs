@@ -988,6 +988,9 @@ namespace Fenvalix.DataService
                 fulldate = convdate.FormatedDate;
 
                 long evType = TextUtils.ObjectToLong(readEvtH["EventType"]);
+                husbLast = "";
+                husbFullName = "";
+                wifeFullName = "";
                 long ownervalue = TextUtils.ObjectToLong(readEvtH["FatherID"]);  //Get the father's ID
                 DataRow[] drH = dtPeople.Select("LinkedID = " + ownervalue.ToString());                //Get the row(s) related to this Husband record from Marriage Event
                 string stbuilder;
