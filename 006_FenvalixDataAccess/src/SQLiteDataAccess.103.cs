@@ -294,12 +294,13 @@ namespace Fenvalix.DataAccess
         }
 
         /// <summary>
-        /// Clears the path as well, so GetDbPath returns an empty string after closing.
+        /// Clears the path once the connection is closed, so GetDbPath returns an empty string after closing.
         /// </summary>
         public void CloseDatebaseAccess()
         {
             CloseDirectConnection();
-            this._DbPath = "";
+            if (_ClzConnection == null)
+                this._DbPath = "";
         }
         private void CloseDirectAsyncConnection()
         {
@@ -392,6 +393,8 @@ namespace Fenvalix.DataAccess
                 }
                 DBUtils.DoEvents();
             }
+            if (nTry != 99)
+                _DialogService.ShowErrorMessage("Unable to close the direct connection to the database.", "Fenvalix Database Closing Error", null);
         }
 
         /// <summary>
