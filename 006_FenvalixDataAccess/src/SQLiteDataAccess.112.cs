@@ -71,6 +71,14 @@ namespace Fenvalix.DataAccess
 				+ "S.EVENT3DATE as EVENT3DATE, "
 				+ "S.EVENT3LOCATION as EVENT3LOCATION, "
 				+ "S.EVENT3SORTDATE as EVENT3SORTDATE, "
+				+ "S.ADM0PLACEPARTID as ADM0PLACEPARTID, "
+				+ "S.ADM1PLACEPARTID as ADM1PLACEPARTID, "
+				+ "S.ADM2PLACEPARTID as ADM2PLACEPARTID, "
+				+ "S.ADM3PLACEPARTID as ADM3PLACEPARTID, "
+				+ "S.ADM4PLACEPARTID as ADM4PLACEPARTID, "
+				+ "S.ADM5PLACEPARTID as ADM5PLACEPARTID, "
+				+ "S.PLACELATITUDE as PLACELATITUDE, "
+				+ "S.PLACELONGITUDE as PLACELONGITUDE, "
 				+ "SY.UPDATEDDATE as ExpDate, "
 				+ "S.OTHERSURNAMES as OTHERSURNAMES, "
 				+ "S.MARRIEDNAMES as MARRIEDNAMES, "
@@ -196,10 +204,10 @@ namespace Fenvalix.DataAccess
 					UpdatedDateStr = DateTimeUtils.DateTimeString(subj.SUPDATEDDATE),
 					CREATEDDATE = subj.SCREATEDDATE,
 					UPDATEDDATE = subj.SUPDATEDDATE,
-					ACTUALNAME1 = (subj.SUBJECTTYPE == 1 ? subj.ACTUALNAME1 ?? "" : NameByStrID(subj.ACTUALNAME1 ?? "", 1, (long)subj.SUBJECTTYPE)),
-					ACTUALNAME2 = (subj.SUBJECTTYPE == 1 ? subj.ACTUALNAME2 ?? "" : NameByStrID(subj.ACTUALNAME2 ?? "", 2, (long)subj.SUBJECTTYPE)),
-					ACTUALNAME3 = (subj.SUBJECTTYPE == 1 ? subj.ACTUALNAME3 ?? "" : NameByStrID(subj.ACTUALNAME3 ?? "", 3, (long)subj.SUBJECTTYPE)),
-					ACTUALNAME4 = (subj.SUBJECTTYPE == 1 ? subj.ACTUALNAME4 ?? "" : NameByStrID(subj.ACTUALNAME4 ?? "", 4, (long)subj.SUBJECTTYPE)),
+					ACTUALNAME1 = (subj.SUBJECTTYPE == 1 ? subj.ACTUALNAME1 ?? "" : NameByStrID(subj.ACTUALNAME1 ?? "", 1, (long)(subj.SUBJECTTYPE ?? 0))),
+					ACTUALNAME2 = (subj.SUBJECTTYPE == 1 ? subj.ACTUALNAME2 ?? "" : NameByStrID(subj.ACTUALNAME2 ?? "", 2, (long)(subj.SUBJECTTYPE ?? 0))),
+					ACTUALNAME3 = (subj.SUBJECTTYPE == 1 ? subj.ACTUALNAME3 ?? "" : NameByStrID(subj.ACTUALNAME3 ?? "", 3, (long)(subj.SUBJECTTYPE ?? 0))),
+					ACTUALNAME4 = (subj.SUBJECTTYPE == 1 ? subj.ACTUALNAME4 ?? "" : NameByStrID(subj.ACTUALNAME4 ?? "", 4, (long)(subj.SUBJECTTYPE ?? 0))),
 					ROLEDESC = subj.ROLEDESC ?? "",
 					PAGE = subj.PAGE ?? "",
 					LINE = subj.LINE ?? "",
@@ -209,10 +217,10 @@ namespace Fenvalix.DataAccess
 					CHILDCOUNT = subj.SDCount ?? 0,
 
 					COLUMN0 = subj.SUBJECTID.ToString("F0", System.Globalization.CultureInfo.InvariantCulture),
-					COLUMN1 = StringBuilderHelpers.BuildNameStr(subj.Name1, subj.Name2, subj.Name3, subj.Name4, subj.SUBJECTTYPE),
-					COLUMN2 = StringBuilderHelpers.BuildOtherSubjectNames(subj.Name2, subj.OTHERSURNAMES, subj.SUBJECTTYPE),
-					COLUMN3 = StringBuilderHelpers.BuildVitalDatesString(subj.EVENT1DATE, subj.EVENT2DATE, subj.EVENT3DATE, (ESubjectType)subj.SUBJECTTYPE),
-					VitalDatesSort = StringBuilderHelpers.BuildVitalsSortDate(subj.EVENT1SORTDATE, subj.EVENT2SORTDATE, subj.EVENT3SORTDATE, (ESubjectType)subj.SUBJECTTYPE)
+					COLUMN1 = StringBuilderHelpers.BuildNameStr(subj.Name1, subj.Name2, subj.Name3, subj.Name4, subj.SUBJECTTYPE ?? 0),
+					COLUMN2 = StringBuilderHelpers.BuildOtherSubjectNames(subj.Name2, subj.OTHERSURNAMES, subj.SUBJECTTYPE ?? 0),
+					COLUMN3 = StringBuilderHelpers.BuildVitalDatesString(subj.EVENT1DATE, subj.EVENT2DATE, subj.EVENT3DATE, (ESubjectType)(subj.SUBJECTTYPE ?? 0)),
+					VitalDatesSort = StringBuilderHelpers.BuildVitalsSortDate(subj.EVENT1SORTDATE, subj.EVENT2SORTDATE, subj.EVENT3SORTDATE, (ESubjectType)(subj.SUBJECTTYPE ?? 0))
 				};
 
 				return subjListItemModel;
