@@ -204,7 +204,7 @@ namespace Fenvalix.DataAccess
                             // than returned by Insert.
                             dataItem.VALUE = role.ROLECODE.ToString();
                         }
-                        else
+                        else if (role is not null)
                         {
                             dataItem.VALUE = role.ROLECODE.ToString();
                         }
