@@ -150,7 +150,7 @@ namespace Fenvalix.DataAccess
                     case ChangeCases.AddtoRoleLookup:
                         var roleVal = GetRoleByDescCodes(dd.VALUE, newinfoTypeCode);
                         // An empty plain value gets no new role; if no role is found either,
-                        // roleVal stays null and the else branch reads ROLECODE from null.
+                        // roleVal stays null and the value is left as it is.
                         if (roleVal == null && !String.IsNullOrEmpty(dd.VALUE))
                         {
                             roleVal = new ROLELOOKUP()
@@ -164,7 +164,7 @@ namespace Fenvalix.DataAccess
                             // The stored value becomes the generated role code, as text.
                             dd.VALUE = _ClzConnection.Insert(roleVal, _ClzTransaction).GetValueOrDefault().ToString();
                         }
-                        else
+                        else if (roleVal != null)
                         {
                             dd.VALUE = roleVal.ROLECODE.ToString();
                         }
