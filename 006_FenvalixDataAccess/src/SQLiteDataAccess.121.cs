@@ -25,6 +25,10 @@ namespace Fenvalix.DataAccess
             {
                 foreach (var _NotPrincipal in _NotPrincipals)
                 {
+                    if (_NotPrincipal.TemplateCode == null)
+                    {
+                        continue;
+                    }
                     long TemplateCode = (long)_NotPrincipal.TemplateCode;
                     if (!_DetailLines.ContainsKey(TemplateCode))
                     {
