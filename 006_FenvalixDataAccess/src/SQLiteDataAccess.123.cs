@@ -90,7 +90,7 @@ namespace Fenvalix.DataAccess
                     };
                     //now we update that record with the all the above data.
                     _ClzConnection.Update(x);
-                    if (idsToRemove.Contains(outname)){ idsToRemove.Add(outname);}
+                    if (outname != 0 && !idsToRemove.Contains(outname)){ idsToRemove.Add(outname);}
 
                 }
                 // Deletes run only after every link has been updated.
