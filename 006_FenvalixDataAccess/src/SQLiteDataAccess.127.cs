@@ -76,7 +76,10 @@ namespace Fenvalix.DataAccess
                     if (nameCount < 3)
                     {
                         if (nameCount > 1)
+                        {
                             subjTitle.Append(" & ");
+                            reverseTitle.Append(" & ");
+                        }
                         subjTitle.Append(assertion.SubjectName);
                         reverseTitle.Append(lastFirstName);
                     }
@@ -137,13 +140,16 @@ namespace Fenvalix.DataAccess
                         // subject-document link before the old row is moved to that code.
                         if (SimpleCRUD.GetList<DOCUMENTDETAILSCONTENT>(_ClzConnection, whereClauseD, param3).FirstOrDefault() != null)
                         {
-                            SimpleCRUD.Delete<DOCUMENTDETAILSCONTENT>(_ClzConnection, (object)"where CONTENTID = altValList.CONTENTID");
+                            SimpleCRUD.Delete<DOCUMENTDETAILSCONTENT>(_ClzConnection, (object)contentID);
                         }
-                        // The existing content row is kept and re-pointed to the new descriptor
-                        // code, so its CONTENTID and VALUE stay the same.
-                        var tnContent = SimpleCRUD.Get<DOCUMENTDETAILSCONTENT>(_ClzConnection, (object)contentID);
-                        tnContent.INFODESCCODE = grantorvalue;
-                        SimpleCRUD.Update<DOCUMENTDETAILSCONTENT>(_ClzConnection, tnContent);
+                        else
+                        {
+                            // The existing content row is kept and re-pointed to the new descriptor
+                            // code, so its CONTENTID and VALUE stay the same.
+                            var tnContent = SimpleCRUD.Get<DOCUMENTDETAILSCONTENT>(_ClzConnection, (object)contentID);
+                            tnContent.INFODESCCODE = grantorvalue;
+                            SimpleCRUD.Update<DOCUMENTDETAILSCONTENT>(_ClzConnection, tnContent);
+                        }
                     }
 
 
