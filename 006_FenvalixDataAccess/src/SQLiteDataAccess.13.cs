@@ -108,16 +108,16 @@ namespace Fenvalix.DataAccess
 				CHILDCOUNT = 0,
 				CHILDNODES = new ObservableCollection<BaseListItemModel>(),
 				//COLUMN0 is the Description, key (name) used in DrillDown Left side Tree View
-				COLUMN0 = StringBuilderHelpers.BuildExtdNameStr(subj.Name1, subj.Name2, subj.Name3, subj.Name4, "", "", "", subj.SUBJECTID ?? 0, subj.SUBJECTTYPE),
+				COLUMN0 = StringBuilderHelpers.BuildExtdNameStr(subj.Name1, subj.Name2, subj.Name3, subj.Name4, "", "", "", subj.SUBJECTID ?? 0, subj.SUBJECTTYPE ?? 0),
 				//COLUMN1 is the vital dates (used in Subject Block, bottom middle column)			
-				COLUMN1 = StringBuilderHelpers.BuildVitalDatesString(subj.EVENT1DATE, subj.EVENT2DATE, subj.EVENT3DATE, (ESubjectType)subj.SUBJECTTYPE),
+				COLUMN1 = StringBuilderHelpers.BuildVitalDatesString(subj.EVENT1DATE, subj.EVENT2DATE, subj.EVENT3DATE, (ESubjectType)(long)(subj.SUBJECTTYPE ?? 0)),
 				//COLUMN2 is ActualName plus Role Name (used in Subject Block, top middle column)
 				COLUMN2 = StringBuilderHelpers.BuildActualNameStr(subj.ACTUALNAME1, subj.ACTUALNAME2, 
 					subj.ACTUALNAME3, subj.ACTUALNAME4, subj.ROLEDESC, ""),
 				//COLUMN3 is the Subject ID name list for the subjects Name Change list
-				COLUMN3 = StringBuilderHelpers.BuildOtherSubjectNames(subj.Name2, subj.OTHERSURNAMES, subj.SUBJECTTYPE),
+				COLUMN3 = StringBuilderHelpers.BuildOtherSubjectNames(subj.Name2, subj.OTHERSURNAMES, subj.SUBJECTTYPE ?? 0),
 				//Sort Date for Vital Dates
-				VitalDatesSort = StringBuilderHelpers.BuildVitalsSortDate(subj.EVENT1SORTDATE, subj.EVENT2SORTDATE, subj.EVENT3SORTDATE, (ESubjectType)subj.SUBJECTTYPE),
+				VitalDatesSort = StringBuilderHelpers.BuildVitalsSortDate(subj.EVENT1SORTDATE, subj.EVENT2SORTDATE, subj.EVENT3SORTDATE, (ESubjectType)(long)(subj.SUBJECTTYPE ?? 0)),
 				};
 				#endregion
 
