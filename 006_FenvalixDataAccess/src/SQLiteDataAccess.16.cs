@@ -42,7 +42,7 @@ namespace Fenvalix.DataAccess
 
             // Dapper returns dynamic rows, so each column is read by name and may be null; the ??
             // fallbacks turn a missing SUBJECT, DOCUMENT or link row from the LEFT JOINs into 0 or
-            // an empty string. IsPrincipal is matched case-insensitively to ISPRINCIPAL, and any
+            // an empty string. ISPRINCIPAL is read by its exact column name, and any
             // nonzero value counts as principal. The DOCUMENT join requires the assertion's
             // document to be the event's own, so assertions from other documents get empty
             // USERFILEID fields. Rows keep SEQUENCENO order, and Select is deferred, so the query
@@ -52,7 +52,7 @@ namespace Fenvalix.DataAccess
                                 {
                                     ID = subj.SUBJECTID ?? 0,
                                     Parent = evt,
-                                    IsPrincipalSubj = (subj.IsPrincipal == 0 ? false : true),
+                                    IsPrincipalSubj = (subj.ISPRINCIPAL == 0 ? false : true),
                                     ALTERNATEID = subj.ALTERNATEID ?? string.Empty,
                                     ALTFIELD1 = subj.ALTFIELD1 ?? string.Empty,
                                     ALTFIELD2 = subj.ALTFIELD2 ?? string.Empty,
