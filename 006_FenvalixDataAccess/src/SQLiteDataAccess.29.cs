@@ -116,7 +116,9 @@ namespace Fenvalix.DataAccess
         {
             var lookupSQL = "SELECT ddc.INFOTYPECODE as code, ddc.VALUE as value, ddc.SUBJECTDOCUMENTID " +
                 "FROM " +
-                "  EVENTASSERTION ea" +
+                "  EVENTASSERTION ea " +
+                "INNER JOIN SUBJECTDOCUMENTLINK sdl ON ea.DOCUMENTID = sdl.DOCUMENTID AND ea.SUBJECTID = sdl.SUBJECTID " +
+                "INNER JOIN DOCUMENTDETAILSCONTENT ddc ON ddc.SUBJECTDOCUMENTID = sdl.SUBJECTDOCUMENTID " +
                 "INNER JOIN " +
                 "  INFORMATIONTYPE info ON info.INFOTYPECODE = ddc.INFOTYPECODE " +
                 "WHERE ea.EVENTID = @evtID ORDER BY ea.SEQUENCENO;";
