@@ -67,7 +67,7 @@ namespace Fenvalix.DataAccess
                 DocumentDate =  TextUtils.BuildDateStr(t.YEAR, t.MONTH, t.DAY),
                 SORTDATE = t.SORTDATE,
                 EventType = t.EVENTTYPENAME ?? string.Empty,
-                SubEventType = t.SUBEVENTTYPENAME ?? string.Empty,
+                SubEventType = t.SubEventName ?? string.Empty,
                 Country = t.PName0 ?? string.Empty,
                 AdminDiv1 = t.PName1 ?? string.Empty,
                 AdminDiv2 = t.PName2 ?? string.Empty,
@@ -93,7 +93,7 @@ namespace Fenvalix.DataAccess
                 ORIGINALITY = t.ORIGINALITY,
                 DISPLAYNAME =
                     GetDocumentTitle(t.DOCUMENTID.ToString(), (t.USERFILEID ?? "").ToString(),
-                        (t.YEAR ?? "").ToString(), (t.TEMPLATETITLE ?? "").ToString().Trim(), (t.EVENTTYPENAME ?? "").ToString(),
+                        (t.YEAR ?? "").ToString(), (t.TITLE ?? "").ToString().Trim(), (t.EVENTTYPENAME ?? "").ToString(),
                         (t.SubEventName ?? "").ToString(), (t.PLACESUMMARY ?? "").ToString()),
                 AccessDateStr = DateTimeUtils.DateStringFromLong(t.ACCESSDATE),
                 ExportDate = t.ExpDate,
