@@ -83,7 +83,7 @@ namespace Fenvalix.DataAccess
                     DocumentDate = TextUtils.BuildDateStr(t.YEAR, t.MONTH, t.DAY),
                     SORTDATE = t.SORTDATE,
                     REMARKS = t.REMARKS,
-                    ALTERNATEID = t.USERFILEID.ToString(),
+                    ALTERNATEID = (t.USERFILEID ?? "").ToString(),
                     EventType = t.EVENTTYPENAME ?? string.Empty,
                     SubEventType = t.SubEventName ?? string.Empty,
                     
@@ -115,7 +115,7 @@ namespace Fenvalix.DataAccess
                                 t.DOCUMENTID.ToString(),
                                 (t.USERFILEID ?? "").ToString(),
                                 (t.YEAR ?? "").ToString(),
-                                (t.TEMPLATETITLE ?? "").ToString().Trim(),
+                                (t.TITLE ?? "").ToString().Trim(),
                                 (t.EVENTTYPENAME ?? "").ToString(),
                                 (t.SubEventName ?? "").ToString(),
                                 (t.PLACESUMMARY ?? "").ToString()),
