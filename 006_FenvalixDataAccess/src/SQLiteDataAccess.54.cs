@@ -22,7 +22,7 @@ namespace Fenvalix.DataAccess
                 "LEFT JOIN SUBJECTDOCUMENTLINK sdl ON sdl.SUBJECTDOCUMENTID = ddc.SUBJECTDOCUMENTID " +
             "WHERE  ddc.INFODESCCODE = 50923311172932259 AND ddc.INFOTYPECODE = 50922524720220668; ";
             // The LEFT JOIN keeps answers with no subject link, where DOCUMENTID comes back null;
-            // the cast to long below would then throw.
+            // such rows are skipped below.
             var dt = _ClzConnection.Query(sql);
 
             var docList = new List<long>();
@@ -31,7 +31,7 @@ namespace Fenvalix.DataAccess
             {
                 // The answer is stored as text; only "1" and "-1" count as a hit, so "0", blanks
                 // and any other value are skipped.
-                if (row.VALUE.ToString() == "-1" || row.VALUE.ToString() == "1")
+                if (row.DOCUMENTID != null && (row.VALUE.ToString() == "-1" || row.VALUE.ToString() == "1"))
                 {
                     docList.Add((long)row.DOCUMENTID);
                 }
