@@ -76,7 +76,7 @@ namespace Fenvalix.DataAccess
                     EVENTID = t.EVENTID ?? 0,
                     EventDate = t.DATE ?? string.Empty,
                     EventLocation = t.EvtLocation ?? string.Empty,
-                    EventYear = t.EVSortDate / 10000,
+                    EventYear = (t.EVSortDate ?? 0) / 10000,
                     EventTitle = string.Concat(t.TITLE2 ?? string.Empty, " - ", t.TITLE ?? string.Empty),
                     EventDescription = t.EVENTDESC ?? string.Empty,
                     EvtSubjectTitle = t.SubjectTitle ?? string.Empty,
