@@ -48,6 +48,10 @@ namespace Fenvalix.DataAccess
             long currentGroupCode = templateGroupCode;
 
             TEMPLATEGROUP templateGroup = _ClzConnection.GetList<TEMPLATEGROUP>("where TEMPLATEGROUPCODE = @TCode", new { TCode = currentGroupCode }).FirstOrDefault();
+            if (templateGroup == null)
+            {
+                return result;
+            }
 
             result = templateGroup.GROUPTITLE;
             // A null parent code becomes 0, which ends the walk.
@@ -59,6 +63,10 @@ namespace Fenvalix.DataAccess
             while (parentCode > 0 && parentLevel > 2)
             {
                 TEMPLATEGROUP pTemplateGroup = _ClzConnection.GetList<TEMPLATEGROUP>("where TEMPLATEGROUPCODE = @PCode", new { PCode = parentCode }).FirstOrDefault();
+                if (pTemplateGroup == null)
+                {
+                    break;
+                }
 
                 parentCode = pTemplateGroup.PARENTGROUPCODE.GetValueOrDefault();
                 parentLevel = pTemplateGroup.LEVEL;
