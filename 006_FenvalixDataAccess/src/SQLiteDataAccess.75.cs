@@ -21,7 +21,8 @@ namespace Fenvalix.DataAccess
             // without attachments yields an empty list. Only links with ATTACHTYPE 2 count. GROUP
             // BY MEDIAID keeps one row per media file even when it is linked more than once.
             string query = @"SELECT s.SOURCEID, s.SOURCELABEL as TITLE, st.SOURCETYPENAME as SourceTypeTitle, 
-m.THUMBNAIL, m.THUMBWIDTH, m.THUMBHEIGHT, m.TITLE AS MediaTitle, m.FILEPATH, oml.DESCRIPTION, m.MEDIAID, s.ALTERNATEID, s.SOURCETITLE, s.ARTICLETITLE, m.TITLE as MediaTitle FROM SOURCE s 
+m.THUMBNAIL, m.THUMBWIDTH, m.THUMBHEIGHT, m.TITLE AS MediaTitle, m.FILEPATH, oml.DESCRIPTION, m.MEDIAID, s.ALTERNATEID, s.SOURCETITLE, s.ARTICLETITLE, m.TITLE as MediaTitle, 
+s.SOURCELABEL, repos.REPOSITORYID, repos.REPOSITORYNAME FROM SOURCE s 
 LEFT JOIN SOURCETEMPLATE stemp ON s.SOURCETEMPLATECODE = stemp.SOURCETEMPLATECODE 
 LEFT JOIN SOURCETYPELOOKUP st ON stemp.SOURCETYPECODE = st.SOURCETYPECODE 
 LEFT JOIN OWNERMEDIALINK oml on s.SOURCEID = oml.ATTACHID and oml.ATTACHTYPE = 2
