@@ -56,7 +56,7 @@ namespace Fenvalix.DataAccess
 
             // Each row becomes a top-level project node (Level 1, no Parent) with no objective or
             // task ID; ModelType 5 tags it as a project. Dynamic rows mean a missing column or a
-            // null in TITLE-free casts such as COMPLETED, HIDDEN or DESCRIPTION fails at run time,
+            // null in TITLE-free casts such as COMPLETED or HIDDEN fails at run time,
             // not at compile time.
             return new ObservableCollection<PlanningListItemModel>(_ClzConnection.Query<dynamic>(projSQL)
                 .Select(t => new PlanningListItemModel()
@@ -93,7 +93,7 @@ namespace Fenvalix.DataAccess
                     HIDDEN = (short)t.HIDDEN > 0,
                     COLUMN0 = t.PROJECTID.ToString("F0", System.Globalization.CultureInfo.InvariantCulture),
                     COLUMN1 = t.TITLE ?? string.Empty,
-                    COLUMN2 = t.DESCRIPTION.ToString(),
+                    COLUMN2 = (t.DESCRIPTION ?? string.Empty).ToString(),
                     COLUMN3 = ""    // N/A
                 }).ToList());
         }
