@@ -74,7 +74,7 @@ namespace Fenvalix.DataAccess
                 HIDDEN = (short)t.HIDDEN > 0,
                 COLUMN0 = string.Format("{0} [Proj: {1}]", t.RESEARCHOBJECTIVEID.ToString("F0", System.Globalization.CultureInfo.InvariantCulture), (t.PROJECTID ?? 0).ToString("F0", System.Globalization.CultureInfo.InvariantCulture)),
                 COLUMN1 = t.TITLE ?? string.Empty,
-                COLUMN2 = t.OBJECTIVE.ToString(),
+                COLUMN2 = (t.OBJECTIVE ?? "").ToString(),
                 COLUMN3 = "",
             }).ToList());
             return retVal;
