@@ -22,7 +22,7 @@ namespace Fenvalix.DataAccess {
 
             List<String> sList = new List<String>();
             // Only when both the ID and the path are missing does this return an empty list with
-            // no thumbnail; with an ID but a null path, the StartsWith call below would throw.
+            // no thumbnail; with an ID but a null path, the path is treated as empty.
             if (medID.HasValue == false && String.IsNullOrEmpty(filePath)) {
                 thumbnail = null;
                 return sList;
@@ -31,11 +31,11 @@ namespace Fenvalix.DataAccess {
 
             // If this is a Windows file path, it will be preceded by a garbage character
             // that we wish to remove...
-            String fileName = filePath;
+            String fileName = filePath ?? String.Empty;
             // The prefix is eight characters long, so a path beginning with that prefix keeps only
             // the text after it.
-            if (filePath.StartsWith(@"\\?\UNC\")) {
-                fileName = filePath.Substring(startIndex: 8);
+            if (fileName.StartsWith(@"\\?\UNC\")) {
+                fileName = fileName.Substring(startIndex: 8);
             }
 
             sList.Add(item: fileName);
