@@ -96,14 +96,17 @@ namespace Fenvalix.ReportService {
                     // parameter and event setup.
                     return rpt;
                 } else {
-                    // The layout is encoded as ASCII, so any non-ASCII characters in the stored
-                    // text become '?' before parsing.
-                    MemoryStream stream = new MemoryStream(Encoding.ASCII.GetBytes(reportInfo.REPX));
+                    // The layout is encoded as UTF-8, so non-ASCII characters in the stored text
+                    // are kept before parsing.
+                    MemoryStream stream = new MemoryStream(Encoding.UTF8.GetBytes(reportInfo.REPX));
                     rpt.LoadLayoutFromXml(stream, false);
                     rpt.Tag = reportInfo;
                 }
             }
-            // This runs even when no record was found, so a null reportInfo fails here.
+            // When no record was found, the blank report is returned.
+            if (reportInfo == null) {
+                return rpt;
+            }
             EReportDataSourceTypes dslbl = ReportService.Instance.GetDataSourceType(reportInfo.TEMPLATEGROUPCODE);
 
             ReportService.Instance.SetupParameters(dslbl);
@@ -155,6 +158,11 @@ namespace Fenvalix.ReportService {
                     // false.
                     saveAs = reportModelVM.ID <= 0;
                     reportIDLong = reportModelVM.ID;
+                }
+            } else if (!saveAs) {
+                long tmpResult = 0;
+                if (long.TryParse(reportIDstr, out tmpResult)) {
+                    reportIDLong = tmpResult;
                 }
             }
 
