@@ -35,6 +35,10 @@ namespace Fenvalix.ReportService {
 				this.HeightF += field.YAnchor - field.TextBoxHeight;
 				field.Y = field.YAnchor - field.TextBoxHeight;
 			}
+			else
+			{
+				field.Y = 0;
+			}
 			
 			
 
@@ -232,7 +236,7 @@ namespace Fenvalix.ReportService {
 		{
 			// Only the text "true", in any letter case, counts as checked. Any other text,
 			// including an empty string, gives an unchecked box.
-			formField.Checked = formField.Text.ToLower() == "true";
+			formField.Checked = formField.Text?.ToLower() == "true";
 
             XRCheckBox checkbox = new XRCheckBox {
                 Checked = formField.Checked ?? false,
