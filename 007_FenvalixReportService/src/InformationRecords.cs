@@ -110,10 +110,8 @@ namespace Fenvalix.ReportService
 
         IEnumerator IEnumerable.GetEnumerator()
         {
-            // The non-generic enumerator yields at most one item, the data source's last built
-            // record. It does not walk the selection, so it differs from the generic enumerator.
-            if (SelectedRecords != null && FenvalixDataSource.LastBuiltRecord != null)
-                yield return FenvalixDataSource.LastBuiltRecord;
+            // The non-generic enumerator walks the selection the same way as the generic enumerator.
+            return GetEnumerator();
         }
 
         public int IndexOf(RptRootInformationRecord item)
