@@ -972,14 +972,14 @@ Public Module MCommon
                     Next
                 End If
                 ' A month in the last token of the earlier part of a range replaces the one found
-                ' here. MonthPos drops to zero or below, so no day is taken. Example: "jan - mar
+                ' here. MonthPos drops below zero, so no day is taken. Example: "jan - mar
                 ' 1850" gives "18500100".
                 If othdatestr.Length > 0 Then
                     Dim OthMonthInt As Integer = 1
                     For Each a As String In monthnames
                         If otharr.Length > 0 AndAlso otharr(otharr.Length - 1).StartsWith(a) Then
                             'if exists, it should be in the last field
-                            MonthPos = -1 * (otharr.Length - 1)
+                            MonthPos = -1 * otharr.Length
                             MonthInt = OthMonthInt
                             Exit For
                         End If
@@ -1000,9 +1000,8 @@ Public Module MCommon
                 ' Day position depends on the month. If the month is right before the year, the
                 ' day is the token before the month ("12 mar 1850" gives "18500312"). If the month
                 ' is two before, the day is the token between month and year. If the month is
-                ' after the year, the day is the token after it ("1850 mar 12"). A month at
-                ' position 0 gives no day.
-                If MonthPos > 0 Then
+                ' after the year, the day is the token after it ("1850 mar 12").
+                If MonthPos >= 0 Then
                     If MonthPos < Jint Then
                         If MonthPos = Jint - 1 Then
                             Iint = MonthPos - 1
