@@ -140,8 +140,9 @@ namespace BRIRENEX.Cloud.Dropbox
                     throw new NotSupportedException("Cannot browse items in a file, Item must be a folder");
                 if (base.Items == null)
                 {
+                    var items = ((Dropbox)CloudBase).GetList(Path);
                     base.Items = new DropboxItemCollection();
-                    base.Items.AddRange(((Dropbox)CloudBase).GetList(Path));
+                    base.Items.AddRange(items);
                     base.Items.Parent = this;
                 }
                 return (DropboxItemCollection)base.Items;
@@ -209,8 +210,9 @@ namespace BRIRENEX.Cloud.Dropbox
             {
                 if (_items == null)
                 {
+                    var items = ((Dropbox)CloudBase).GetList("/");
                     _items = new DropboxItemCollection();
-                    _items.AddRange(((Dropbox)CloudBase).GetList("/"));
+                    _items.AddRange(items);
                     _items.Parent = this;
                 }
                 return _items;
