@@ -99,8 +99,9 @@ namespace BRIRENEX.Cloud.Box
             {
                 if (_items == null)
                 {
+                    var items = ((BoxDrive)CloudBase).GetList(Referer);
                     _items = new BoxItemCollection();
-                    _items.AddRange(((BoxDrive)CloudBase).GetList(Referer));
+                    _items.AddRange(items);
                     _items.Parent = this;
                 }
                 return _items;
