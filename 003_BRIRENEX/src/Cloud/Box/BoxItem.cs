@@ -47,10 +47,10 @@ namespace BRIRENEX.Cloud.Box
                 // without asking the service again.
                 if (base.Items == default)
                 {
-                    base.Items = new BoxItemCollection();
                     // CloudBase must be a BoxDrive, otherwise this cast throws; the listing is
                     // keyed by MetaData.Id.
                     var items = ((BoxDrive)CloudBase).GetList(MetaData.Id);
+                    base.Items = new BoxItemCollection();
                     base.Items.AddRange(items);
                     base.Items.Parent = this;
                 }
