@@ -59,9 +59,8 @@ namespace BRIRENEX.vFormats
 
         public override void SaveToStream(Stream stream)
         {
-            // Seeded from the current millisecond, so saves in the same millisecond generate the
-            // same id sequence.
-            var rnd = new Random(DateTime.Now.Millisecond);
+            // Seeded from a new Guid, so separate saves draw different id sequences.
+            var rnd = new Random(Guid.NewGuid().GetHashCode());
 
             foreach (vContact vContact in Contacts)
             {
