@@ -544,16 +544,14 @@ namespace Fenvalix.DataService
 				if (field.IsChanged)
 				{
 					SaveField(field);
-					// Each field is accepted right after its own save. If SaveTemplateTransaction
-					// is false, the method returns before the set itself is accepted, but fields
-					// already saved stay accepted. A null flag counts as true and the loop
-					// continues.
-					field.AcceptChanges();              
+					// Fields and the set are accepted by SaveTemplate only once every save has
+					// succeeded, so a rolled-back save leaves them changed. If
+					// SaveTemplateTransaction is false, the method returns at once. A null flag
+					// counts as true and the loop continues.
 					if (!SaveTemplateTransaction.GetValueOrDefault(true))
 						return;
 				}
 			}
-			fieldSet.AcceptChanges();
 		}
 
 		private void DeleteFieldSet(FieldSetModelVM fieldSet)
