@@ -88,8 +88,9 @@ namespace Fenvalix.DataService.Wrappers
             var removed = _originalCollection.Where(orig => this.All(current => current != orig)).ToList();
             var modified = this.Except(added).Except(removed).Where(item => item.IsChanged).ToList();
 
-            DetachItemPropertyChangedHandler(added);
-            AttachItemPropertyChangedHandler(added);
+            // All current items are resubscribed, so an item removed and re-added is tracked again.
+            DetachItemPropertyChangedHandler(this);
+            AttachItemPropertyChangedHandler(this);
             DetachItemPropertyChangedHandler(removed);
 
             UpdateObservableCollection(_addedItems, added);
