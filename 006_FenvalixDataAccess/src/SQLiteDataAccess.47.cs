@@ -115,7 +115,7 @@ namespace Fenvalix.DataAccess
                 USERRATING = t.USERRATING ?? 0,
                 AUTHORED = t.AUTHORED,
                 ORIGINALITY = t.ORIGINALITY,
-                DISPLAYNAME = GetDocumentTitle(t.DOCUMENTID.ToString(), (t.USERFILEID ?? "").ToString(), (t.YEAR ?? "").ToString(), (t.TEMPLATETITLE ?? "").ToString().Trim(), (t.EVENTTYPENAME ?? "").ToString(), (t.SubEventName ?? "").ToString(), (t.PLACESUMMARY ?? "").ToString()),
+                DISPLAYNAME = GetDocumentTitle(t.DOCUMENTID.ToString(), (t.USERFILEID ?? "").ToString(), (t.YEAR ?? "").ToString(), (t.TITLE ?? "").ToString().Trim(), (t.EVENTTYPENAME ?? "").ToString(), (t.SubEventName ?? "").ToString(), (t.PLACESUMMARY ?? "").ToString()),
                 ExportDate = t.ExpDate,
                 ExportDateStr = DateTimeUtils.DateTimeString(t.ExpDate),
                 AccessDateStr = DateTimeUtils.DateStringFromLong(t.ACCESSDATE),
