@@ -114,7 +114,7 @@ namespace Fenvalix.DataAccess
                     USERFILEID = t.USERFILEID,
                     AUTHORED = t.AUTHORED,
                     ORIGINALITY = t.ORIGINALITY,
-                    DISPLAYNAME = GetDocumentTitle(t.DOCUMENTID.ToString(), (t.USERFILEID ?? "").ToString(), (t.YEAR ?? "").ToString(), (t.TEMPLATETITLE ?? "").ToString().Trim(), (t.EVENTTYPENAME ?? "").ToString(), (t.SubEventName ?? "").ToString(), (t.PLACESUMMARY ?? "").ToString()),
+                    DISPLAYNAME = GetDocumentTitle(t.DOCUMENTID.ToString(), (t.USERFILEID ?? "").ToString(), (t.YEAR ?? "").ToString(), (t.TITLE ?? "").ToString().Trim(), (t.EVENTTYPENAME ?? "").ToString(), (t.SubEventName ?? "").ToString(), (t.PLACESUMMARY ?? "").ToString()),
                     ExportDate = t.ExpDate,
                     ExportDateStr = DateTimeUtils.DateTimeString(t.ExpDate),
                     ACCESSDATE = t.ACCESSDATE,
