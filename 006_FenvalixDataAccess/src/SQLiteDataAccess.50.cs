@@ -79,7 +79,7 @@ namespace Fenvalix.DataAccess
                     USERRATING = t.USERRATING ?? 0,
                     AUTHORED = t.AUTHORED,
                     ORIGINALITY = t.ORIGINALITY,
-                    DISPLAYNAME = GetDocumentTitle(t.DOCUMENTID.ToString(), (t.USERFILEID ?? "").ToString(), (t.YEAR ?? "").ToString(), (t.TEMPLATETITLE ?? "").ToString().Trim(),
+                    DISPLAYNAME = GetDocumentTitle(t.DOCUMENTID.ToString(), (t.USERFILEID ?? "").ToString(), (t.YEAR ?? "").ToString(), (t.TITLE ?? "").ToString().Trim(),
                     (t.EVENTTYPENAME ?? "").ToString(), (t.SubEventName ?? "").ToString(), (t.PLACESUMMARY ?? "").ToString()),
                     AccessDateStr = Fenvalix.Common.DateTimeUtils.DateStringFromLong(t.ACCESSDATE),
                     ACCESSDATE = t.ACCESSDATE,
