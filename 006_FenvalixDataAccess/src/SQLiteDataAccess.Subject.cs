@@ -84,7 +84,7 @@ namespace Fenvalix.DataAccess
                 subject.DocID = subj.DOCUMENTID ?? 0;
                 // SOURCEID is always set to -1 for rows built here.
                 subject.SOURCEID = -1;
-                subject.SUBJECTTYPE = subj.SUBJECTTYPE;
+                subject.SUBJECTTYPE = subj.SUBJECTTYPE ?? 0;
                 subject.ModelType = (Int32)EListModelType.subject;
                 subject.TEMPLATECODE = subj.TEMPLATECODE ?? 0;
                 subject.ALTERNATEID = subj.ALTERNATEID ?? "";
@@ -106,13 +106,13 @@ namespace Fenvalix.DataAccess
                 // The column is formatted as the built name followed by the record number in
                 // brackets, such as "Smith, John [1234]"; InvariantCulture keeps the number free
                 // of culture-specific grouping or separators.
-                subject.COLUMN0 = string.Concat(StringBuilderHelpers.BuildNameStr(subj.Name1, subj.Name2, subj.Name3, subj.Name4, subj.SUBJECTTYPE), " [", subj.SUBJECTID.ToString("F0", System.Globalization.CultureInfo.InvariantCulture), "]");
+                subject.COLUMN0 = string.Concat(StringBuilderHelpers.BuildNameStr(subj.Name1, subj.Name2, subj.Name3, subj.Name4, subj.SUBJECTTYPE ?? 0), " [", subj.SUBJECTID.ToString("F0", System.Globalization.CultureInfo.InvariantCulture), "]");
                 // The event-date display and sort key are both built per subject type, so the cast
                 // requires SUBJECTTYPE to map to an ESubjectType value.
-                subject.COLUMN1 = StringBuilderHelpers.BuildVitalDatesString(subj.EVENT1DATE, subj.EVENT2DATE, subj.EVENT3DATE, (ESubjectType)subj.SUBJECTTYPE);
+                subject.COLUMN1 = StringBuilderHelpers.BuildVitalDatesString(subj.EVENT1DATE, subj.EVENT2DATE, subj.EVENT3DATE, (ESubjectType)(subj.SUBJECTTYPE ?? 0));
                 subject.COLUMN2 = StringBuilderHelpers.BuildActualNameStr(subj.ACTUALNAME1, subj.ACTUALNAME2, subj.ACTUALNAME3, subj.ACTUALNAME4, subj.ROLEDESC, "");
-                subject.COLUMN3 = StringBuilderHelpers.BuildOtherSubjectNames(subj.Name2, subj.OTHERSURNAMES, subj.SUBJECTTYPE);                
-                subject.VitalDatesSort = StringBuilderHelpers.BuildVitalsSortDate(subj.EVENT1SORTDATE, subj.EVENT2SORTDATE, subj.EVENT3SORTDATE, (ESubjectType)subj.SUBJECTTYPE);
+                subject.COLUMN3 = StringBuilderHelpers.BuildOtherSubjectNames(subj.Name2, subj.OTHERSURNAMES, subj.SUBJECTTYPE ?? 0);                
+                subject.VitalDatesSort = StringBuilderHelpers.BuildVitalsSortDate(subj.EVENT1SORTDATE, subj.EVENT2SORTDATE, subj.EVENT3SORTDATE, (ESubjectType)(subj.SUBJECTTYPE ?? 0));
 
                 return subject;
             }).ToList();
