@@ -243,5 +243,32 @@ namespace Fenvalix.Tests
                 Messenger.Default.Unregister(backupScreen);
             }
         }
+
+        [Fact]
+        public void AMarriageGivesItsNumberOnlyToTheFamilyWhereBothSpousesAreParents()
+        {
+            Family hisEarlierFamily = new Family("Smith", "Brown", 0), herEarlierFamily = new Family("Green", "Jones", 0), couple = new Family("Smith", "Jones", 0);
+            hisEarlierFamily.Add(new FamilyMember("1", "John", "Smith", "", "", 10, "", "", "Parent", "M"));
+            herEarlierFamily.Add(new FamilyMember("2", "Mary", "Jones", "", "", 20, "", "", "Parent", "F"));
+            couple.Add(new FamilyMember("1", "John", "Smith", "", "", 10, "", "", "Parent", "M"));
+            couple.Add(new FamilyMember("2", "Mary", "Jones", "", "", 20, "", "", "Parent", "F"));
+            CSyncExport export = new CSyncExport { FamilyList = new FamilyLists { hisEarlierFamily, herEarlierFamily, couple } };
+
+            export.UpdateMRIN(10, 20, 5);
+
+            Assert.Equal(new long[] { 0, 0, 5 }, new[] { hisEarlierFamily.MRIN, herEarlierFamily.MRIN, couple.MRIN });
+        }
+
+        [Fact]
+        public void DatePhrasesPrivateAndUnknownAreReadAndShownAsThemselves()
+        {
+            EDateModifier modifier = EDateModifier.dmNone;
+            string name = "";
+            Assert.True(ClzDateResources.IsPrefixPhrase("Private", ref modifier, ref name));
+            Assert.Equal(EDateModifier.dpPrivate, modifier);
+            Assert.Equal("private", ClzDateResources.GetModifierString(modifier, EDateNameFormat.Full));
+            Assert.True(ClzDateResources.IsPrefixPhrase("unknown", ref modifier, ref name));
+            Assert.Equal(EDateModifier.dpUnknown, modifier);
+        }
     }
 }
