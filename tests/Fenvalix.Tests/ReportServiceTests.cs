@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.IO;
 using System.Linq;
 using Fenvalix.Common;
@@ -32,6 +33,21 @@ namespace Fenvalix.Tests
             Assert.Equal(id, records[0].REPOSITORYID);
             Assert.Equal("County Archive", records[0].REPOSITORYNAME);
             Assert.Null(service.GetCurrentRepository());
+        }
+
+        [Fact]
+        public void InformationRecordsOfAnEmptySelectionListNoRecordThroughTheNonGenericEnumerator()
+        {
+            // The source built a record for an earlier report.
+            var source = new InformationRecordDataSource { LastBuiltRecord = new RptRootInformationRecord { InformationRecordID = 7 } };
+
+            // List binding, as a report's rows are filled, walks the list through IEnumerable.
+            IEnumerable records = source.GetCachedDetailRecords(new long[0], 0, 0);
+
+            int rows = 0;
+            foreach (object record in records)
+                rows++;
+            Assert.Equal(0, rows);
         }
     }
 }
