@@ -403,5 +403,30 @@ namespace Fenvalix.Tests
             Assert.Equal("GET /drive/files?maxResults=1000&q='root' in parents and trashed=false Bearer tok", requests[0]);
             Assert.Equal("GET /drive/files?maxResults=1000&q='root' in parents and trashed=false&pageToken=p2 Bearer tok", requests[1]);
         }
+
+        [Fact]
+        public void VCard_NameWithQuotesReadsBackUnchanged()
+        {
+            var card = new vCard();
+            vContact contact = card.Contacts.Add();
+            contact.Id = "q1";
+            contact.FirstName = "Robert \"Bob\"";
+            contact.LastName = "Lee";
+
+            Assert.Equal("Robert \"Bob\"", Load<vCard>(Save(card)).Contacts.Single().FirstName);
+        }
+
+        private class GoogleCalendarBody : GoogleCalendar { public string Body(Event e) { return GetCalendarData(e); } }
+
+        [Fact]
+        public void GoogleCalendar_AllDayEventIsSentWithDatesAndExclusiveEnd()
+        {
+            var ev = new Event { Summary = "Birthday", IsAllDayEvent = true, StartTime = new DateTime(2024, 5, 3), EndTime = new DateTime(2024, 5, 3) };
+
+            string body = new GoogleCalendarBody().Body(ev);
+
+            Assert.Contains("\"start\": { \"date\": \"2024-05-03\" }", body);
+            Assert.Contains("\"end\": { \"date\": \"2024-05-04\" }", body);
+        }
     }
 }
