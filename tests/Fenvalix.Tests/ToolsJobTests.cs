@@ -190,5 +190,23 @@ namespace Fenvalix.Tests
                 listener.Stop();
             }
         }
+
+        /// <summary>
+        /// The data cleanup tool's family names update (DataCleanupToolViewModel's command calls
+        /// UpdateFamilyNames) on a family whose title the user locked: it asks before replacing the
+        /// title, and an answer of No keeps it.
+        /// </summary>
+        [Fact]
+        public void FamilyNamesUpdateKeepsALockedTitleWhenTheUserAnswersNo()
+        {
+            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
+            long family = service.GetDataAccess().InsertRecord(new FAMILYGROUP { TITLE = "The Smiths of Leeds", TITLELOCKED = 1 });
+            dialogProxy.Yes = false;
+
+            service.UpdateFamilyNames();
+
+            Assert.Contains(dialogProxy.Calls, c => c.StartsWith("ShowYesNoMessage"));
+            Assert.Equal("The Smiths of Leeds", service.GetDataAccess().GetRecord<FAMILYGROUP>(family).TITLE);
+        }
     }
 }
