@@ -150,5 +150,25 @@ namespace Fenvalix.Tests
             Assert.Equal(couple, analysis.GetDrillDownSubjects(eventRow, null).Select(s => s.SUBJECTID).OrderBy(s => s));
             Assert.Equal(couple, analysis.GetDrillDownSubjects(familyRow, null).Select(s => s.SUBJECTID).OrderBy(s => s));
         }
+
+        /// <summary>
+        /// A person's row of the event analysis shows the age worked out from the event's date and
+        /// the person's birth date, here both typed year-month-day; a December month is a month.
+        /// </summary>
+        [Fact]
+        public void EventAnalysisRowShowsTheAgeFromYearMonthDayDates()
+        {
+            var data = service.GetDataAccess();
+            long record = data.InsertRecord(new Fenvalix.DataAccess.DOCUMENT { DESCRIPTION = "Census", TEMPLATECODE = Constants.DOC_GENERIC_TEMPLATECODE });
+            long census = data.InsertRecord(new Fenvalix.DataAccess.EVENT { DOCUMENTID = record, TITLE = "Census", DATE = "1880-06-01" });
+            long person = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 1, EVENT1DATE = "1850-12-20" });
+            data.InsertRecord(new Fenvalix.DataAccess.SUBJECTDOCUMENTLINK { SUBJECTID = person, DOCUMENTID = record });
+            data.InsertRecord(new Fenvalix.DataAccess.EVENTASSERTION { DOCUMENTID = record, EVENTID = census, SUBJECTID = person, SUBJECTTYPE = 1, ISPRINCIPAL = 1 });
+            var analysis = new AnalysisService(dialogs, config, media, service, new SourceService(dialogs, config, media, service));
+            var eventRow = analysis.GetAnalysisData(EAnalysisDataSourceTypes.EventsPivot).Single();
+            eventRow.ModelType = (int)EListModelType.Event_IR;
+
+            Assert.EndsWith("(Age: calc. 29)", analysis.GetDrillDownSubjects(eventRow, null).Single().COLUMN2);
+        }
     }
 }
