@@ -208,5 +208,30 @@ namespace Fenvalix.Tests
             Assert.Contains(dialogProxy.Calls, c => c.StartsWith("ShowYesNoMessage"));
             Assert.Equal("The Smiths of Leeds", service.GetDataAccess().GetRecord<FAMILYGROUP>(family).TITLE);
         }
+
+        /// <summary>
+        /// Two country places "Paris" merged in the list editor with a list value of the same text
+        /// selected first: the places stay among themselves, so the second place's subject moves
+        /// to the first place, which is kept.
+        /// </summary>
+        [Fact]
+        public void MergedPlacesKeepAPlaceAsTargetWhenAListValueOfTheSameTextIsSelectedFirst()
+        {
+            long[] ids = NewFileWithCountries("Paris", "Paris");
+            SQLiteDataAccess data = service.GetDataAccess();
+            // The third list value: its id is no place's id.
+            long value = new[] { "Lyon", "Nice", "Paris" }.Select(v => data.InsertRecord(new LISTVALUELOOKUP { VALUE = v })).ToArray()[2];
+            long subject = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 3, ADM0PLACEPARTID = ids[1] });
+            var items = new System.Collections.ObjectModel.ObservableCollection<Fenvalix.DataService.Wrappers.ListItemContentModelVM>(
+                new[] { (EContentListTable.LISTVALUELOOKUP, value, 0L), (EContentListTable.PLACEPART, ids[0], Constants.PLACE_INFOTYPE_COUNTRY), (EContentListTable.PLACEPART, ids[1], Constants.PLACE_INFOTYPE_COUNTRY) }
+                .Select(i => new Fenvalix.DataService.Wrappers.ListItemContentModelVM(new Fenvalix.Models.ListItemContentModel { TableType = i.Item1, LookupID = i.Item2, InfoTypeCode = i.Item3, Text = "Paris", IsLookupTableType = true })));
+
+            service.MergeTextItems(items, items[1]);
+
+            Assert.Equal("Paris", data.GetRecord<PLACEPART>(ids[0])?.PLACENAME);
+            Assert.Null(data.GetRecord<PLACEPART>(ids[1]));
+            Assert.Equal(ids[0], data.GetRecord<Fenvalix.DataAccess.SUBJECT>(subject).ADM0PLACEPARTID);
+            Assert.Equal("Paris", data.GetRecord<LISTVALUELOOKUP>(value)?.VALUE);
+        }
     }
 }
