@@ -663,5 +663,15 @@ namespace Fenvalix.Tests
             Call(manager, "ResetFenvalixGridData");
             Assert.Equal(new[] { "Jack Smith", "Mary Jones", "William Smith" }, Names(manager.FenvalixGridItemsSet));
         }
+
+        /// <summary>
+        /// A RootsMagic event date kept as free text (its code starts with T), as the RootsMagic
+        /// reader turns each stored date code into the date it lists.
+        /// </summary>
+        [Fact]
+        public void RootsMagicFreeTextDateIsListedAsItsText()
+        {
+            Assert.Equal("about Easter 1850", new RMDate("Tabout Easter 1850", true).FormatedDate);
+        }
     }
 }
