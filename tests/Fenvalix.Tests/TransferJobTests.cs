@@ -673,5 +673,25 @@ namespace Fenvalix.Tests
         {
             Assert.Equal("about Easter 1850", new RMDate("Tabout Easter 1850", true).FormatedDate);
         }
+
+        /// <summary>
+        /// A GEDCOM note record of three lines (a first line and two CONT lines) linked to a person:
+        /// the reader gives the whole note as the person's remarks.
+        /// </summary>
+        [Fact]
+        public void GedcomNoteRecordKeepsEveryContinuationLine()
+        {
+            string path = Path.Combine(dir, "notes.ged");
+            File.WriteAllText(path, string.Join("\r\n", new[] {
+                "0 HEAD", "1 SOUR TEST", "1 GEDC", "2 VERS 5.5.1", "2 FORM LINEAGE-LINKED", "1 CHAR UTF-8",
+                "0 @I1@ INDI", "1 NAME John /Smith/", "1 SEX M", "1 NOTE @N1@",
+                "0 @N1@ NOTE Farmer at Leeds.", "1 CONT Moved to York in 1880.", "1 CONT Died there in 1901.",
+                "0 TRLR", "" }));
+            var reader = (cBaseDataAccess)OpenExternal(EFileInterfaceType.GEDCOM, path, false, null).GetExtOtherDataAccess();
+            var john = reader.GetDTMGridData(ESyncType.Subject, true, false).Single();
+
+            string remarks = reader.GetPersonByLinkedID(john.ID.ToString()).Remarks;
+            Assert.Equal(new[] { "Farmer at Leeds.", "Moved to York in 1880.", "Died there in 1901." }, remarks.Split(new[] { Environment.NewLine }, StringSplitOptions.None));
+        }
     }
 }
