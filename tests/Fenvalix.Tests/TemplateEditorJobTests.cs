@@ -162,5 +162,26 @@ namespace Fenvalix.Tests
             Select(classes, Class(classes, "Place fields").SubGroups[1]);
             Assert.True(EditorJoinTests.Button(classes, classView, "MoveUpButton").CanExecute(null));
         }
+
+        /// <summary>
+        /// A role deleted on the roles list and the deletion cancelled (its Delete and Cancel
+        /// buttons), then the role renamed: the Save button is enabled and writes the new name.
+        /// </summary>
+        [Fact]
+        public void RoleRestoredByCancelThenRenamedIsSavedByTheRolesSaveButton()
+        {
+            var editor = new EventsRolesViewModel(service, dialogs);
+            ROLELOOKUPVM role = editor.RolesCollection.First();
+            long code = role.ROLECODE;
+            editor.SelectedRole = role;
+            editor.DeleteRole.Execute(null);
+            editor.CancelRoles.Execute(null);
+            Assert.Contains(role, editor.RolesCollection);
+
+            role.ROLEDESCRIPTOR = "Godparent";
+            Assert.True(editor.SaveRoles.CanExecute(null));
+            editor.SaveRoles.Execute(null);
+            Assert.Equal("Godparent", new EventsRolesViewModel(service, dialogs).RolesCollection.Single(r => r.ROLECODE == code).ROLEDESCRIPTOR);
+        }
     }
 }
