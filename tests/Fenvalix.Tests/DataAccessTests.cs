@@ -256,5 +256,39 @@ namespace Fenvalix.Tests
             Assert.Equal(new[] { "Age", "Occupation" }, da.GetClassFieldTypes(7).Select(t => t.Text).ToArray());
             Assert.Equal("Occupation", da.GetInformationTypeByCode(501).LABEL);
         }
+
+        [Fact]
+        public void SubjectListOfADocumentKeepsALinkWhoseSubjectIsMissing()
+        {
+            da.ExecuteSQL("INSERT INTO SUBJECT (SUBJECTID, SUBJECTTYPE, ADM0PLACEPARTID) VALUES (5, 1, 2);" +
+                          "INSERT INTO SUBJECTDOCUMENTLINK (SUBJECTDOCUMENTID, DOCUMENTID, SUBJECTID, DETAILLINEID) VALUES (1, 10, 5, 1), (2, 10, 99, 2);");
+
+            var subjects = da.GetSubjectListByDocument(new BaseListItemModel { ID = 10 }, null).ToList();
+
+            Assert.Equal(new long[] { 5, 99 }, subjects.Select(s => s.SUBJECTID).ToArray());
+            Assert.Equal(2, subjects[0].ADM0PLACEPARTID);
+            Assert.Equal(0, subjects[1].SUBJECTTYPE);
+        }
+
+        [Fact]
+        public void ProjectListTakesAProjectSavedWithoutADescription()
+        {
+            da.InsertRecord(new PROJECT { TITLE = "Smith family" });
+
+            Assert.Equal("", da.GetProjectListModels().Single(p => p.ProjectTitle == "Smith family").COLUMN2);
+        }
+
+        [Fact]
+        public void TownshipUpgradeDropsTheOldRowWhereTheNewCodeAlreadyHoldsContent()
+        {
+            da.ExecuteSQL("INSERT INTO SUBJECT (SUBJECTID, SUBJECTTYPE) VALUES (5, 2);" +
+                          "INSERT INTO DOCUMENT (DOCUMENTID, TEMPLATECODE) VALUES (20, 50922030588797220);" +
+                          "INSERT INTO SUBJECTDOCUMENTLINK (SUBJECTDOCUMENTID, DOCUMENTID, SUBJECTID) VALUES (1, 20, 5);" +
+                          "INSERT INTO DOCUMENTDETAILSCONTENT (CONTENTID, INFODESCCODE, SUBJECTDOCUMENTID, VALUE) VALUES (1, 50923311275717266, 1, 'old'), (2, 205735319889079464, 1, 'new');");
+
+            da.UpdateDeedTownshipIDs();
+
+            Assert.Equal(new[] { "new" }, da.GetSQLiteConnection().Query<string>("SELECT VALUE FROM DOCUMENTDETAILSCONTENT WHERE SUBJECTDOCUMENTID = 1").ToArray());
+        }
     }
 }
