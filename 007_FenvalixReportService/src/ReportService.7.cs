@@ -102,7 +102,7 @@ namespace Fenvalix.ReportService
                         case EInfoValueType.Decimal:
                         case EInfoValueType.Date:
                         case EInfoValueType.LookupIndex:
-                            worksheet.Cells[dataRowCount, fieldIndex].Value = item[fieldName].ToString();
+                            worksheet.Cells[dataRowCount, fieldIndex].Value = item[fieldName]?.ToString();
                             break;
                         case EInfoValueType.Boolean:
                             dynamic valueObject = item[fieldName];
