@@ -364,7 +364,6 @@ namespace Fenvalix.DataService
         public bool SaveCurrentRepository(long? MergeSrcReposID = default)
         {
             bool saved = false;
-            bool transactionOpen = false;
             try
             {
                 if (CurrentRepositoryVM != null)
@@ -373,7 +372,6 @@ namespace Fenvalix.DataService
                     // SaveRepository runs and the commit branch is taken.
                     SaveFenvalixDBTransaction = true;
                     DataSvc.GetDataAccess().BeginTransaction();
-                    transactionOpen = true;
                     if (CurrentRepositoryIsChanged())
                     {
                         CurrentRepositoryVM.UPDATEDBYID = DataSvc.GetCurrentResearcher().RESEARCHERID;
@@ -400,7 +398,6 @@ namespace Fenvalix.DataService
                     // The outcome depends on the flag's value after the relink and SaveRepository
                     // steps, not on the value set before BeginTransaction. The flag is reset to
                     // null at the end so the next save starts clean.
-                    transactionOpen = false;
                     if (SaveFenvalixDBTransaction == null)
                     {
                         Messenger.Default.Send(new UserMessage() { Message = "" });
@@ -436,8 +433,7 @@ namespace Fenvalix.DataService
                 LogUtil.LogException(ex);
                 // The status message is cleared here. A transaction still open from above is
                 // rolled back in this path.
-                if (transactionOpen)
-                { DataSvc.GetDataAccess().CloseTransaction(false); }
+                CancelRepositorySave();
                 SaveFenvalixDBTransaction = null;
                 Messenger.Default.Send(new UserMessage() { Message = "" });
                 DataSvc.DialogService().ShowExceptionMessage("Unable to save repository to the database.",
