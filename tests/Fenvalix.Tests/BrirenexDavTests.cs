@@ -169,6 +169,29 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void CalDav_EventDeletedOnTheServerIsGoneAfterRefresh()
+        {
+            _server.Collection("dee", "events", "VCALENDAR");
+            CalDav calDav = Open(new CalDav { UrlAddress = _server.Url }, "dee");
+            CalDavCalendar calendar = calDav.Calendars.Single();
+            CalDavItem item = calendar.Items.InsertItem();
+            vEvent ev = item.VCalendar.VEvents.Add();
+            ev.Id = "ev-10";
+            ev.DtStart = new DateTime(2024, 3, 4, 9, 0, 0, DateTimeKind.Utc);
+            calendar.Items.Post();
+            calDav.Refresh();
+            Assert.Single(calendar.Items);
+
+            calendar.Items.DeleteItem(calendar.Items.Single());
+            calendar.Items.Post();
+            Assert.Empty(_server.Files("dee", "events"));
+            calDav.Refresh();
+
+            Assert.Empty(calendar.Items);
+            Assert.Empty(calDav.Items);
+        }
+
+        [Fact]
         public void CardDav_CardDeletedElsewhereIsGoneAfterSync()
         {
             _server.Collection("cy", "family", "VADDRESSBOOK");

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Net;
 using System.Xml;
 using BRIRENEX.Cloud.Base;
 using BRIRENEX.vFormats;
@@ -9,7 +10,7 @@ namespace BRIRENEX.Cloud.Dav
 {
     /// <summary>
     /// Reads a DAV multistatus answer: for each response its href and the properties of its
-    /// propstat elements, by local name.
+    /// propstat elements, by local name, with the response's own status under "status".
     /// </summary>
     internal static class DavXml
     {
@@ -27,6 +28,7 @@ namespace BRIRENEX.Cloud.Dav
                 foreach (XmlNode node in response.ChildNodes)
                 {
                     if (node.LocalName == "href") href = node.InnerText;
+                    if (node.LocalName == "status") props[node.LocalName] = node;
                     if (node.LocalName != "propstat") continue;
                     foreach (XmlNode prop in node.ChildNodes)
                         if (prop.LocalName == "prop")
@@ -208,6 +210,14 @@ namespace BRIRENEX.Cloud.Dav
                 if (string.IsNullOrEmpty(CloudBase.GetFileName(response.Key))) continue;
                 int index = synchronizing ? FindIndex(i => string.Equals(i.Referer, response.Key, StringComparison.OrdinalIgnoreCase)) : -1;
                 CalDavItem item = index < 0 ? null : this[index];
+                // A member the server removed (404 Not Found) marks its item deleted, which
+                // CleanUp drops, and makes none.
+                CloudStatus status = CloudBase.SeparateStatus(DavXml.Text(response.Value, "status"));
+                if (status != null && status.StatusCode == HttpStatusCode.NotFound)
+                {
+                    if (item != null) item.ItemState = ItemState.DeletedInServer;
+                    continue;
+                }
                 if (item != null)
                     item.ItemState = ItemState.UpdatedInServer;
                 else
