@@ -168,11 +168,6 @@ namespace Fenvalix.ReportService
                     formField.XAnchor = 0;
                 }
 
-                // These maxima include every field placed in the current draw row. When a wrap
-                // happens, they also include the field that caused it.
-                rowHeight = Math.Max(rowHeight, formField.TextBoxHeight);
-                labelAnchor = Math.Max(labelAnchor, formField.LabelHeight);
-
                 curLineWidth += fieldWidth + horizSpacing;
 
                 // When the running width passes the line width, this field starts a new draw row
@@ -196,12 +191,16 @@ namespace Fenvalix.ReportService
                         }
                     }
 
-                    // The running width, not counting the moved field, restarts at 0.
-                    curLineWidth = 0;
+                    // The running width restarts with the moved field.
+                    curLineWidth = fieldWidth + horizSpacing;
 
                     rowHeight = 0;
                     labelAnchor = 0;
                 }
+
+                // These maxima include every field placed in the current draw row.
+                rowHeight = Math.Max(rowHeight, formField.TextBoxHeight);
+                labelAnchor = Math.Max(labelAnchor, formField.LabelHeight);
             }
 
             // The last draw row never triggers a wrap, so its anchors are shifted here in the same
