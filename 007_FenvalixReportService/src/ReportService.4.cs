@@ -215,8 +215,8 @@ namespace Fenvalix.ReportService
             report.DataSource = objDS;
             additionalDataSource.Fill();
             report.RequestParameters = true;
-            // The panel below uses indexes 1 to 9 in its second group. These assume the two user
-            // field parameters plus whatever this call adds, all appended after SelectedRecords.
+            // The panel below uses indexes 3 to 11 in its second group. These skip the two hidden
+            // user field parameters and assume whatever this call adds is appended after them.
             AddAdditionalParameters(report);
             // Setup parameter panel layout & appearance.
             ParameterPanelFluentBuilder
@@ -229,8 +229,6 @@ namespace Fenvalix.ReportService
                         )
                     .AddGroupItem(g1 => g1
                         .WithTitle("Select Additional Details")
-                        .AddParameterItem(report.Parameters[1], null)
-                        .AddParameterItem(report.Parameters[2], null)
                         .AddParameterItem(report.Parameters[3], null)
                         .AddParameterItem(report.Parameters[4], null)
                         .AddParameterItem(report.Parameters[5], null)
@@ -238,6 +236,8 @@ namespace Fenvalix.ReportService
                         .AddParameterItem(report.Parameters[7], null)
                         .AddParameterItem(report.Parameters[8], null)
                         .AddParameterItem(report.Parameters[9], null)
+                        .AddParameterItem(report.Parameters[10], null)
+                        .AddParameterItem(report.Parameters[11], null)
                     )
                 .End();
         }
@@ -529,7 +529,7 @@ namespace Fenvalix.ReportService
                     // A null or zero template code counts as unset, and only then is the code from
                     // the spec applied. The stored value must be a boxed long for this cast to
                     // work.
-                    if ((long)(CurrentReport.Parameters[specialTemplateCodeParamIndex].Value ?? 0) == 0)
+                    if ((long)(CurrentReport.Parameters[specialTemplateCodeParamIndex].Value ?? 0L) == 0)
                     {
                         CurrentReport.Parameters[specialTemplateCodeParamIndex].Value = reportDataSpec.SpecialTamplateGroup;
                     }
