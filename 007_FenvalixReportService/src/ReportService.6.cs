@@ -256,10 +256,9 @@ namespace Fenvalix.ReportService
         {
             Worksheet detailsSheet;
 
-            // When the workbook already has a sheet, this reuses sheet 0, the same sheet
-            // BuildCommonWorksheet fills. If both methods run on one workbook, the second
-            // overwrites the first one's title and rows.
-            if (workbook.Worksheets.Count == 0)
+            // When the workbook already has a sheet, this reuses sheet 0 unless it is the
+            // General Information sheet that BuildCommonWorksheet fills; then a new sheet is added.
+            if (workbook.Worksheets.Count == 0 || workbook.Worksheets[0].Name == "General Information")
             {
                 // Если книга пуста, добавляем первый лист
                 detailsSheet = workbook.Worksheets.Add();
