@@ -61,10 +61,11 @@ namespace Fenvalix.ReportService
             if (colcnt < 0) colcnt = 0;
 
             
+            int hdrRow = 0;
             for (int i = 0; i < pageHeights.Count; i ++)
             {
-
-                ((CellRange)worksheet.Rows[i]).RowHeight = pageHeights[i] / 96f;
+                if (pageHeights[i] == 0) continue;
+                ((CellRange)worksheet.Rows[hdrRow++]).RowHeight = pageHeights[i] / 96f;
             }
 
             // colcnt is both the number of visible band rows and the index of the main header row.
@@ -77,9 +78,12 @@ namespace Fenvalix.ReportService
             // nextLeaf is passed by ref across every band, so leaf columns keep counting up from
             // one band to the next and never restart at 0.
             int nextLeaf = 0;
-            foreach (FenvalixTemplateHeaderBandVM ctb in pageBands.PageBands)
+            if (pageBands.PageBands != null)
             {
-                pageLeaves.AddRange(BuildHeaders(worksheet, ctb, colcnt, 0,0, fieldNameDict, ref nextLeaf));
+                foreach (FenvalixTemplateHeaderBandVM ctb in pageBands.PageBands)
+                {
+                    pageLeaves.AddRange(BuildHeaders(worksheet, ctb, colcnt, 0,0, fieldNameDict, ref nextLeaf));
+                }
             }
 #endregion
 
