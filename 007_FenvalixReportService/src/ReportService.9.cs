@@ -413,7 +413,7 @@ namespace Fenvalix.ReportService
 			_LabelBrush = (SolidBrush)System.Drawing.Brushes.Black;
 
 			_PdfDocumentProcessor = new PdfDocumentProcessor();
-			_PdfDocumentProcessor.CreateEmptyDocument(@"..\..\Result.pdf");
+			_PdfDocumentProcessor.CreateEmptyDocument(Path.Combine(_configService.GetOptions().StartingExcelExportFolderPath, "Result.pdf"));
 			using (PdfGraphics graph = _PdfDocumentProcessor.CreateGraphics())
 			{
 				string docTitle = String.Format("{0}  -  {1}", template.TITLE, infoRec.PLACESUMMARY);
