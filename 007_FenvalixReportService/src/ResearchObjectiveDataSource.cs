@@ -153,7 +153,18 @@ namespace Fenvalix.ReportService
         _DataService.SetupObjectiveContent (template.FieldSetModelVM.Fields, viewmodel);
       }
 
-      // Runs whether or not the load above succeeded, so viewmodel must be non-null here.
+      // A record that could not be loaded yields no report model.
+      if (viewmodel == null)
+      {
+        if (wasSet == true)
+        {
+          _DataService.ClearCurrentObjective ();
+          _DataService.ClearCurrentTemplate ();
+        }
+
+        return null;
+      }
+
       RptResearchProject projectModel = new RptResearchProject (viewmodel.Project, _DataService);
 
       RptRootResearchObjective objective = new RptRootResearchObjective (
