@@ -139,8 +139,8 @@ namespace Fenvalix.ReportService
           // instead.
           TaskList = _DataService.GetPlanningListItems ();
         }
-        // If the temporary ObservableCollection is still empty...
-        if (TaskList == null || TaskList.Count == 0)
+        // If the full list is forced or the temporary ObservableCollection is still empty...
+        if (_UseFullList || TaskList == null || TaskList.Count == 0)
         {
           // ... load the report list items before we return it:
           TaskList = _DataService.GetReportPlanningListItems (EListModelType.task);
