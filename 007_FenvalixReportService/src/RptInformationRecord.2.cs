@@ -292,9 +292,8 @@ namespace Fenvalix.ReportService
                 fnField.Column = 0;
                 subjectDetailsList.Add(fnField);
 
-                // Measured with the "Normal" style looked up directly, so a null styleSheet throws
-                // here even though the fallbacks above tolerate one.
-                SizeF testSize = TemplatedContentSet.GetTextSize(fnField.Text, styleSheet["Normal"], DPI, fnField.MaxWidth, out float minWidth);
+                // Measured with the resolved "Normal" style, including the fallback above.
+                SizeF testSize = TemplatedContentSet.GetTextSize(fnField.Text, normalStyle, DPI, fnField.MaxWidth, out float minWidth);
                 subjectDetailsList[0].TextBoxHeight = testSize.Height;
                 subjectDetailsList[0].MinWidth = minWidth;
 
@@ -353,7 +352,7 @@ namespace Fenvalix.ReportService
                         // with the Subject Name field at index 0. Each list then grows by one
                         // entry per field.
                         int sIndex = subjectDetailsList.Count - 1;
-                        testSize = TemplatedContentSet.GetTextSize(field.Text, styleSheet["Normal"], DPI, field.MaxWidth, out minWidth);
+                        testSize = TemplatedContentSet.GetTextSize(field.Text, normalStyle, DPI, field.MaxWidth, out minWidth);
                         subjectDetailsList[sIndex].TextBoxHeight = testSize.Height;
                         subjectDetailsList[sIndex].MinWidth = minWidth;
                         // A column is marked as having values once any subject fills it, since
@@ -394,7 +393,7 @@ namespace Fenvalix.ReportService
                     {
                         // Column widths are fitted against the header style and the available
                         // width before SetupTableColumns lays out the rows.
-                        TableColumnLayouts.GetContentSet(i).ResizeColumnField(field, styleSheet["Header"], DPI, availableWidth);
+                        TableColumnLayouts.GetContentSet(i).ResizeColumnField(field, headerStyle, DPI, availableWidth);
                     }
                     TableColumnLayouts.GetContentSet(i).SetupTableColumns(availableWidth);
                 }
