@@ -215,9 +215,9 @@ namespace Fenvalix.ReportService
             placeList.Add(ADM4PLACE);   // Admin4
             placeList.Add(ADM5PLACE);   // Admin5
             StringBuilder buildPlaceRev = new StringBuilder("");
-            // Builds the reversed summary from smallest division to country, skipping empty
-            // levels; e.g. country "A", Admin1 "B", Admin2 "C" gives "C, B, A".
-            for (int i = placeList.Count - 1; i >= 0; i--)
+            // Builds the reversed summary from country to smallest division, skipping empty
+            // levels; e.g. country "A", Admin1 "B", Admin2 "C" gives "A, B, C".
+            for (int i = 0; i < placeList.Count; i++)
             {
                 if (!string.IsNullOrEmpty(placeList[i]))
                 {
