@@ -95,9 +95,9 @@ namespace Fenvalix.ReportService
             ProjectID = taskVM.ProjectID ?? 0;
             ProjectTitle = taskVM.ProjectTitle ?? string.Empty;
             ResearchObjectiveID = taskVM.RESEARCHOBJECTIVEID ?? 0;
-            // ResearchObjective is dereferenced without a check, so a task with no objective
-            // loaded throws here.
-            ObjectiveTitle = taskVM.ResearchObjective.TITLE;
+            // ResearchObjective may be missing for a task with no objective loaded; the title is
+            // then left empty.
+            ObjectiveTitle = taskVM.ResearchObjective?.TITLE ?? string.Empty;
             TaskType = taskVM.TaskTypeStr;
 
             // These lines write formatted date strings back onto the passed view model as a side
