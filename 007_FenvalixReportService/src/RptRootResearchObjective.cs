@@ -20,8 +20,8 @@ namespace Fenvalix.ReportService
         public bool IncludeBlankFields { get; set; }
 
         /// <summary>
-        /// This member is never set by either constructor, so the content set built below receives
-        /// null unless a caller assigns it first.
+        /// This member is set by the full constructor, so the content set built below receives
+        /// the same data service as the rest of the report row.
         /// </summary>
         [DisplayName(null)]
         public IDataService _DataService { get; set; }
@@ -54,6 +54,7 @@ namespace Fenvalix.ReportService
             Tasks = new List<RptResearchTask>();
             Targets = new List<RptResearchTarget>();
             IncludeBlankFields = includeBlankFields;
+            _DataService = dataService;
 
             if (showTargets)
             {
