@@ -34,6 +34,7 @@ namespace Fenvalix.ReportService
             Objectives = new List<RptRootResearchObjective>();
 
             IncludeBlankFields = includeBlankFields;
+            _DataService = dataService;
 
             if (showObjectives)
             {
