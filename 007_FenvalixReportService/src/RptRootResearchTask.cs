@@ -33,6 +33,7 @@ namespace Fenvalix.ReportService
         {
             InfoRecs = new List<RptInformationRecord>();
             IncludeBlankFields = includeBlankFields;
+            _DataService = dataService;
 
             if (showInfoRecs)
             {
