@@ -292,7 +292,7 @@ namespace Fenvalix.ReportService
             string tmpStr = string.Empty;
             if (!string.IsNullOrEmpty(infoRec.YEAR)) { tmpStr = infoRec.YEAR.ToString(); }
 
-            string title = infoRec.TEMPLATETITLE;
+            string title = infoRec.TEMPLATETITLE ?? string.Empty;
             // A title that already contains the year does not repeat it. With an empty YEAR,
             // tmpStr is empty, Contains returns true, and nothing is prepended.
             if (!title.Contains(tmpStr))
