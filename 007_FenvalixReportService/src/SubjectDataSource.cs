@@ -156,9 +156,11 @@ namespace Fenvalix.ReportService
 
         public RptRootSubject BuildSubjectModel(long subjID)
         {
-            // The current grid subject takes precedence, so subjID is used only when no subject is
-            // current.
+            // The current grid subject is used when it matches subjID; another subject is loaded
+            // by subjID without replacing the current one.
             SubjectDataModelVM subject = _DataService.GetCurrentSubject(); // attempt to use the current grid selection
+            if (subject != null && subject.SUBJECT.SUBJECTID != subjID)
+                subject = _DataService.GetSubjectModel(subjID, (int)ESubjectType.Person);
             bool didOpenSubject = false;
             if (subject == null)
             {
