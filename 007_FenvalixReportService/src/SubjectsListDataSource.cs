@@ -217,7 +217,7 @@ namespace Fenvalix.ReportService
                     // Duplicate subject ids in the grid list would make Add throw; the dictionary
                     // is filled before the type check, so it reflects the grid even if that list
                     // is then replaced.
-                    foreach (SubjListItemModel match in SubjectList)
+                    foreach (SubjListItemModel match in SubjectList ?? Enumerable.Empty<SubjListItemModel>())
                     {
                         matchDict.Add(match.SUBJECTID, match.IsFilterMatch);
                     }
