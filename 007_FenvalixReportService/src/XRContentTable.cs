@@ -59,12 +59,12 @@ namespace Fenvalix.ReportService
         /// </summary>
         private float CalcAvailableRowWidth()
         {
-            if (this.Report.GetType() == typeof(XtraReport))
+            if (this.Report is XtraReport)
             {
                 var xtraReport = (XtraReport)this.Report;
                 return xtraReport.PageWidth - xtraReport.Margins.Right - xtraReport.Margins.Left;
             }
-            if (this.Report.GetType() == typeof(DetailReportBand))
+            if (this.Report is DetailReportBand)
             {
                 var presentationReport = (XtraReport)((DetailReportBand)this.Report).Report;
                 return presentationReport.PageWidth - presentationReport.Margins.Right - presentationReport.Margins.Left;
@@ -85,11 +85,11 @@ namespace Fenvalix.ReportService
             // First check the datasources which containt all info records of the current report. 
             // This is the direct source and the detail report datasource.
             IEnumerable<object> dataSources = null;
-            if (this.Report.GetType() == typeof(XtraReport))
+            if (this.Report is XtraReport)
             {
                 dataSources = DevExpress.XtraReports.DataSourceManager.GetDataSources((XtraReport)this.Report, false);
             }
-            else if (this.Report.GetType() == typeof(DetailReportBand))
+            else if (this.Report is DetailReportBand)
             {
                 dataSources = DevExpress.XtraReports.DataSourceManager.GetDataSources((XtraReport)((DetailReportBand)this.Report).Report, false);
             }
@@ -97,9 +97,9 @@ namespace Fenvalix.ReportService
             if (dataSources != null)
                 foreach (var ds in dataSources)
                 {
-                    // Only the data source named InformationRecordDS is used; a data source of
-                    // another type under that name makes this cast throw.
-                    if (((ObjectDataSource)ds).Name == "InformationRecordDS")
+                    // Only the object data source named InformationRecordDS is used; data
+                    // sources of other types are skipped.
+                    if (ds is ObjectDataSource && ((ObjectDataSource)ds).Name == "InformationRecordDS")
                     {
                         RptInfoRecSubject currentSubject = (RptInfoRecSubject)this.Report.GetCurrentRow();
                         // A table bound to another subject type prints nothing for this row, so
@@ -126,10 +126,10 @@ namespace Fenvalix.ReportService
                                         {
                                             // The column layout is loaded lazily, only while its
                                             // row field list is empty, so it is loaded once per
-                                            // record. This cast assumes the table sits in a
-                                            // DetailReportBand and throws when it is placed
-                                            // directly in an XtraReport.
-                                            r.LoadTableColumnLayout(availableWidth, ((XtraReport)((DetailReportBand)this.Report).Report).StyleSheet);
+                                            // record. The style sheet comes from the parent
+                                            // report inside a DetailReportBand, otherwise from
+                                            // the report itself.
+                                            r.LoadTableColumnLayout(availableWidth, (this.Report is DetailReportBand ? (XtraReport)((DetailReportBand)this.Report).Report : (XtraReport)this.Report).StyleSheet);
                                         }
 
                                         this.FillTableHeader();
@@ -398,13 +398,11 @@ namespace Fenvalix.ReportService
                                         if (string.Compare(field.Text, "true", true) == 0)
                                         {
                                             cell.Text += string.Format(";   {0}", field.ReportingLabel);
-                                            Rows[field.Row].Cells.Add(cell);
                                         }
                                     }
                                     else if (!string.IsNullOrEmpty(field.Text))
                                     {
                                         cell.Text += string.Format(";   <i>{0}</i>: {1}", field.ReportingLabel, field.Text);
-                                        Rows[field.Row].Cells.Add(cell);
                                     }
                                 }
 
