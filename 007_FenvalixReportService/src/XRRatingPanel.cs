@@ -81,12 +81,12 @@ namespace Fenvalix.ReportService
             Controls.Clear();
             if (_ReportService != null)
             {
-                // The sign is saved before the value is made absolute. RatingValue is overwritten
-                // with its absolute value, so the negative state lasts only for this print pass.
+                // The sign is saved before the value is made absolute. The absolute value is kept
+                // in a local count, so RatingValue keeps its sign for later print passes.
                 bool isNegative = RatingValue < 0;
-                RatingValue = Math.Abs(RatingValue);
+                int iconCount = Math.Abs(RatingValue);
                 float pbWidth = 5, pbY = 0;
-                for (int i = 0; i < RatingValue; i++)
+                for (int i = 0; i < iconCount; i++)
                 {
                     // Each icon is 16 wide with an 18 step, starting at x 5. Example: a rating of
                     // 3 puts icons at 5, 23 and 41.
