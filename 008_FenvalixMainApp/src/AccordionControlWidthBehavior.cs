@@ -25,6 +25,7 @@ namespace Fenvalix.MainApp
         }
         protected override void OnDetaching()
         {
+            DependencyPropertyDescriptor.FromProperty(AccordionControl.IsExpandedProperty, typeof(AccordionControl)).RemoveValueChanged(AssociatedObject, OnIsExpandedChanged);
             base.OnDetaching();
         }
         void OnIsExpandedChanged(object sender, EventArgs e)
