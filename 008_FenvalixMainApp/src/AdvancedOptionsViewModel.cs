@@ -172,10 +172,9 @@ namespace Fenvalix.MainApp
                 case EFileInterfaceType.V60:
                 case EFileInterfaceType.GrampsXml:
                 case EFileInterfaceType.FTM:
-                    // Advanced handling is offered only when the stored option is above None, so a
-                    // stored None hides the option for these types as well.
-                    _AdvancedAltIDImportActive = _importAltID > EAltIDHandling.None;
-                    _AdvancedAltIDExportActive = _exportAltID > EAltIDHandling.None;
+                    // Advanced handling is always offered for these types, whatever option is stored.
+                    _AdvancedAltIDImportActive = true;
+                    _AdvancedAltIDExportActive = true;
                     break;
                 default:
                     _AdvancedAltIDImportActive = false;
