@@ -161,9 +161,13 @@ namespace Fenvalix.MainApp
             {
                 // path
                 string fileName = saveDialog.FileName;
-                ((PivotGridView)this.AnalysisDataFrame.Content).PivotControl.ExportToXlsx(fileName);
-                // open
-                System.Diagnostics.Process.Start(fileName);
+                PivotGridView pivotView = this.AnalysisDataFrame.Content as PivotGridView;
+                if (pivotView != null)
+                {
+                    pivotView.PivotControl.ExportToXlsx(fileName);
+                    // open
+                    System.Diagnostics.Process.Start(fileName);
+                }
             }
         }
         #endregion
