@@ -32,9 +32,10 @@ namespace Fenvalix.MainApp {
 
             // Check if the window is completely out of bounds
             bool isVisible = true;
-            // The window counts as out of view only when Left is past the virtual screen width, or
-            // Top is above 0 or below the virtual screen height.
+            // The window counts as out of view when Left is past the virtual screen width, its right
+            // edge is left of the virtual screen, or Top is above 0 or below the virtual screen height.
             if (window.Left > SystemParameters.VirtualScreenWidth ||
+                window.Left + window.Width < SystemParameters.VirtualScreenLeft ||
                 window.Top < 0 ||
                 window.Top > SystemParameters.VirtualScreenHeight)
             {
@@ -78,9 +79,18 @@ namespace Fenvalix.MainApp {
                     EasingFunction = new System.Windows.Media.Animation.QuadraticEase { EasingMode = System.Windows.Media.Animation.EasingMode.EaseOut }
                 };
 
-                // With the default hold-at-end behavior, the animations keep Left and Top at 50
-                // afterwards, so later direct assignments to them have no visible effect while the
-                // animations stay applied.
+                // When each animation completes it is removed and the final value is stored as the
+                // base value, so later direct assignments to Left and Top take effect.
+                animationLeft.Completed += (s, e) =>
+                {
+                    window.BeginAnimation(System.Windows.Window.LeftProperty, null);
+                    window.Left = targetLeft;
+                };
+                animationTop.Completed += (s, e) =>
+                {
+                    window.BeginAnimation(System.Windows.Window.TopProperty, null);
+                    window.Top = targetTop;
+                };
                 window.BeginAnimation(System.Windows.Window.LeftProperty, animationLeft);
                 window.BeginAnimation(System.Windows.Window.TopProperty, animationTop);
             }
