@@ -465,11 +465,15 @@ namespace Fenvalix.MainApp
 				//performing the zip operation
 				string errmsg;
 				// Repeats until the file can be accessed or the user cancels; when the database
-				// was closed above, cancelling leaves it closed.
+				// was closed above, cancelling reopens it.
 				while (!DBUtils.CanAccessFile(_FilePath, out errmsg))
 				{
 					if (!_DialogService.ShowOKCancelMessage("The data file appears to be in use by another instance of Fenvalix or another program.  To continue with backup, close the other program and select OK. Otherwise, select Cancel to skip the backup.", "Backup File in Use", null))
 					{
+						if (doOpenDB && _DataService.SetupOpenExistingDatabase(_FilePath, false))
+						{
+							_DataService.OpenExistingDatabase();
+						}
 						return false;
 					}
 				}
@@ -748,7 +752,13 @@ namespace Fenvalix.MainApp
 			}
 			//perform the backup
 			if (PerformBackup(false) == false)
+			{
+				if (wasOpen && _DataService.SetupOpenExistingDatabase(currentOpenDbPath, false))
+				{
+					_DataService.OpenExistingDatabase();
+				}
 				return;
+			}
 
 			LogUtil.Log("Performing d/b Compaction and Analysis");
 
