@@ -243,6 +243,7 @@ namespace Fenvalix.MainApp
 
             double dWidthToSubtract = 0.0;
             double dBonus = 0.0;
+            bool bNoBonus = false;
             double dCurrentValue = (double)value;
             // A zero width passes through unchanged.
             if (dCurrentValue == 0)
@@ -255,11 +256,13 @@ namespace Fenvalix.MainApp
                 dWidthToSubtract = double.Parse(parts[0]);
                 if (parts.Count() > 1)
                     dBonus = double.Parse(parts[1]);
+                else
+                    bNoBonus = true;
             }
 
             // For example, with the parameter "20|100", a width of 110 gives 90 because 110 is
             // below 120, while a width of 150 gives 100.
-            if (dCurrentValue < (dWidthToSubtract + dBonus))
+            if (bNoBonus || dCurrentValue < (dWidthToSubtract + dBonus))
                 return dCurrentValue - dWidthToSubtract;
             else
                 return dBonus;
