@@ -1597,7 +1597,7 @@ namespace Fenvalix.MainApp
                 {
                     ClzBusyIndicatorMgr.Show(this, WindowStartupLocation.CenterOwner, true, InputBlockMode.Window);
                 }
-                else if (ClzBusyIndicatorMgr.State != DevExpress.Mvvm.SplashScreenState.Closing && ClzBusyIndicatorMgr.State != DevExpress.Mvvm.SplashScreenState.Closed)
+                else if (!obj.IsBusy && ClzBusyIndicatorMgr.State != DevExpress.Mvvm.SplashScreenState.Closing && ClzBusyIndicatorMgr.State != DevExpress.Mvvm.SplashScreenState.Closed)
                 {
                     ClzBusyIndicatorMgr.Close();
                 }
