@@ -112,6 +112,7 @@ namespace Fenvalix.MainApp
                 // RuleList is indexed by the numeric value of _rootRecordType, so the enum order
                 // must match the order of the rule sets in RuleList.
                 ObservableCollection<RecordRule> rulesRef = RuleList[(int)_rootRecordType];
+                bool personReposChecked = false;
 
                 // When not in export-only mode, the first rule of each tree is forced off before
                 // the rules are read, so the flag mapping below reads different indexes in each
@@ -121,6 +122,7 @@ namespace Fenvalix.MainApp
                     switch (_rootRecordType)
                     {
                         case ESyncType.Person:
+                            personReposChecked = rulesRef[0].SubRules[0].IsChecked;
                             rulesRef[0].IsChecked = false;
                             rulesRef[0].SubRules[0].IsChecked = false;
                             rulesRef[0].SubRules[1].IsChecked = false;
@@ -158,9 +160,9 @@ namespace Fenvalix.MainApp
                         else
                         {
                             // In the non-export-only Person tree, the repository rule sits under
-                            // RuleSet[0].SubRules[0] and media is RuleSet[1]; changing the rule
-                            // tree layout means changing these indexes.
-                            _rules.AlwaysIncludeReposForSources = _rules.RuleSet[0].SubRules[0].IsChecked;
+                            // RuleSet[0].SubRules[0] (captured before it is forced off) and media
+                            // is RuleSet[1]; changing the rule tree layout means changing these indexes.
+                            _rules.AlwaysIncludeReposForSources = personReposChecked;
                             _rules.AlwaysIncludeSourcesForInfoRecs = false;
                             _rules.AlwaysIncludeMedia = _rules.RuleSet[1].IsChecked;
                         }
