@@ -170,9 +170,9 @@ namespace Fenvalix.MainApp
                         fenvalixItem.SUBJECTUIDLIST = uidList;
                     }
 
-                    // The subject is written only if the IDs actually changed. Unlike the vitals
-                    // update above, these event fields are overwritten, even with empty values
-                    // from the external person.
+                    // The subject is written only if the IDs actually changed. Like the vitals
+                    // update above, these event fields are filled only when empty and the
+                    // external person has a value.
                     if (fenvalixItem.SUBJECTFSFTIDIsChanged || fenvalixItem.SUBJECTUIDLISTIsChanged)
                     {
                         SUBJECT record = _DataService.GetDataAccess().GetRecord<SUBJECT>(fenvalixItem.ID);
@@ -184,10 +184,10 @@ namespace Fenvalix.MainApp
                             // external data from the other file
                             // this is because we were unable to save any source events during the initial 
                             // Get External file read
-                            record.EVENT1DATE = surce.BirthYear;
-                            record.EVENT1LOCATION = surce.BirthLoc;
-                            record.EVENT3DATE = surce.DeathYear;
-                            record.EVENT3LOCATION = surce.DeathLoc;
+                            if (String.IsNullOrEmpty(record.EVENT1DATE) && !String.IsNullOrEmpty(surce.BirthYear)) record.EVENT1DATE = surce.BirthYear;
+                            if (String.IsNullOrEmpty(record.EVENT1LOCATION) && !String.IsNullOrEmpty(surce.BirthLoc)) record.EVENT1LOCATION = surce.BirthLoc;
+                            if (String.IsNullOrEmpty(record.EVENT3DATE) && !String.IsNullOrEmpty(surce.DeathYear)) record.EVENT3DATE = surce.DeathYear;
+                            if (String.IsNullOrEmpty(record.EVENT3LOCATION) && !String.IsNullOrEmpty(surce.DeathLoc)) record.EVENT3LOCATION = surce.DeathLoc;
                             _DataService.GetDataAccess().UpdateRecord<SUBJECT>(record);
                         }
                     }
@@ -755,6 +755,8 @@ namespace Fenvalix.MainApp
             // Runs on success and on both caught exceptions, so the cursor and progress bar are
             // always reset.
             Mouse.OverrideCursor = null;
+            Messenger.Default.Send<BusyIndicatorStatusMessage>(new BusyIndicatorStatusMessage { IsBusy = false, Header = @"", ForMainWindow = false });
+            IsBusy = false;
             UpdateTransferStatus(new TransferStatusMessage { ActionText = @"", BarValue = 0.0d, IsVisible = false, WarningCount = 0, ErrorCount = 0 });
             DBUtils.DoEvents();
         }
