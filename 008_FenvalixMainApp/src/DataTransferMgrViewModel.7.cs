@@ -224,7 +224,7 @@ namespace Fenvalix.MainApp
 		/// Handles the backup service result. On success it reopens the database closed for
 		/// archiving and then runs the matching import. If the database cannot be made ready, it
 		/// returns the UI to the landing screen and closes the transfer screen. A failed result
-		/// only restores the "from tools" flag.
+		/// restores the "from tools" flag, reopens the database and ends the transfer.
 		/// </summary>
 		private void BackupOperationCompleted(BackupSvcResultMessage obj)
 		{
@@ -272,6 +272,15 @@ namespace Fenvalix.MainApp
 
 				Messenger.Default.Send("CLOSE DTM SCREEN");	//this tells MainWindow to close - perhaps unnecessary.
 			}
+			else
+			{
+				TransferInProgress = false;
+				//attempt to open the current database
+				if (_DataService.SetupOpenExistingDatabase(_FilePath, false))
+				{
+					_DataService.OpenExistingDatabase();
+				}
+			}
 		}
 		
 		private void SwitchPanels()
@@ -287,12 +296,13 @@ namespace Fenvalix.MainApp
 		
         /// <summary>
         /// Runs the transfer against the open database, protected by a temporary file copy.
-        /// forceError marks a failed transfer: the temporary copy then replaces the database file.
-        /// Otherwise the copy is deleted. TransferInProgress is always cleared at the end, even
-        /// after an exception.
+        /// forceError, or an exception after the copy was made, marks a failed transfer: the temporary
+        /// copy then replaces the database file. Otherwise the copy is deleted. TransferInProgress is
+        /// always cleared at the end, even after an exception.
         /// </summary>
         private void ExecuteActualImport(EDataTransferType dtType)
 		{
+			bool tempCopyMade = false;
 			try
 			{
 				InitConflictProperties(false);
@@ -306,7 +316,8 @@ namespace Fenvalix.MainApp
 
 				// If the copy cannot be made, no transfer runs. The method still continues to the
 				// cleanup and activity-log steps below.
-				if (MakeTemporaryCopy(_FilePath))
+				tempCopyMade = MakeTemporaryCopy(_FilePath);
+				if (tempCopyMade)
 				{
 					LogUtil.SetupXferLog(_DataService.GetDbPath(), OtherFilename, dtType);
 					//do transfer here
@@ -464,6 +475,7 @@ namespace Fenvalix.MainApp
 
 				LogUtil.EndXLog("");
 
+				tempCopyMade = false;
 				if (forceError)
 				{
 					// The "restored" notice appears only when RestoreDB reports success. RestoreDB
@@ -498,6 +510,11 @@ namespace Fenvalix.MainApp
 				LogUtil.LogException(ex);
 
 				_DialogService.ShowExceptionMessage("An error occurred while executing the data import operation.", "Contact Fenvalix Support", ex, true);
+
+				if (tempCopyMade && RestoreDB())
+				{
+					_DialogService.ShowInfoMessage("The original database has been restored.", "Data Transfer Failed");
+				}
 			}
 
 			TransferInProgress = false;
