@@ -277,7 +277,7 @@ namespace Fenvalix.MainApp
                         SortComparers.Add(new SortComparer { Comparer = new UpdatedDateComparer(), PropertyName = FieldName });
                         sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     }
-                    else if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.ExpDate"))
+                    else if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.EXPDATE"))
                     {
                         SortComparers.Add(new SortComparer { Comparer = new UpdatedDateComparer(), PropertyName = FieldName });
                         sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
