@@ -336,7 +336,7 @@ namespace Fenvalix.MainApp
 
     private bool CanExecuteClearSelectionsCommand(object arg)
     {
-      return true;
+      return _CensusListSource != null;
     }
 
     /// <summary>
