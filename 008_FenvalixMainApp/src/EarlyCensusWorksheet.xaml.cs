@@ -18,6 +18,7 @@ namespace Fenvalix.MainApp
     {
         private string DragItem;
         private int _NotesColumn;
+        private readonly Dictionary<string, int> _notesColumns = new Dictionary<string, int>();
         private double _zoomScale = 1d;
         public bool HasData { get; set; } = true;
         public EarlyCensusWorksheet(System.Collections.ObjectModel.ObservableCollection<object> selectedRecords)
@@ -148,6 +149,7 @@ namespace Fenvalix.MainApp
             }
 
             CensusSpreadsheetControl.CreateNewDocument();
+            _notesColumns.Clear();
             // If any selected census has non-empty "other free" or slave columns, each type goes
             // on its own sheet. Otherwise a single sheet is built from the free-white layout.
             if(hasMulitLayouts)
@@ -404,9 +406,10 @@ namespace Fenvalix.MainApp
                     worksheetCol++;
                 }
             }
-            // _NotesColumn marks where drops are allowed. The drag-over handler refuses any cell
-            // to the left of it.
+            // _notesColumns marks, per sheet, where drops are allowed. The drag-over handler
+            // refuses any cell to the left of it.
             _NotesColumn = worksheetCol;
+            _notesColumns[worksheet.Name] = worksheetCol;
             // Now adbd a column for notes.
             worksheet.Columns[worksheetCol].ColumnWidth = 900;
             var cellNotes = worksheet.Cells[0, worksheetCol];
@@ -488,7 +491,8 @@ namespace Fenvalix.MainApp
             var cell = CensusSpreadsheetControl.GetCellFromPoint(new System.Drawing.Point((int)cellpos.X, (int)cellpos.Y));
             // Drops are accepted only over a real cell at or to the right of the notes column.
             // This keeps names out of the census data and legend.
-            if ((cell == null) || (cell.ColumnIndex < _NotesColumn))
+            int notesCol;
+            if ((cell == null) || (cell.ColumnIndex < (_notesColumns.TryGetValue(cell.Worksheet.Name, out notesCol) ? notesCol : _NotesColumn)))
             {
                 e.Effects = System.Windows.DragDropEffects.None;
             }

@@ -233,6 +233,7 @@ namespace DevExpress.Spreadsheet
         public CellValue Value { get => CellValue.FromXL(XL.FirstCell().Value); set => XL.Value = value.ToXL(); }
         public Color FillColor { get => Fill.BackgroundColor; set => Fill.BackgroundColor = value; }
         public Fill Fill { get; }
+        public Worksheet Worksheet => Sheet;
         public int ColumnIndex => FirstColumn - 1;
         public void SetValue(object value) => Value = CellValue.FromObject(value);
         // A name given to a range is a defined name of its sheet.
