@@ -214,7 +214,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void EventsTreeList_ShowGridMenu(object sender, GridMenuEventArgs e)
         {
-            if (this.DataContext.GetType() == typeof(SidePanelViewModel) && ((SidePanelViewModel)this.DataContext).SelectedEvent.Level < 3)
+            if (this.DataContext.GetType() == typeof(SidePanelViewModel) && ((SidePanelViewModel)this.DataContext).SelectedEvent != null && ((SidePanelViewModel)this.DataContext).SelectedEvent.Level < 3)
             {
                 EvtUpMenuItem.IsVisible = true;
                 EvtDownMenuItem.IsVisible = true;
