@@ -260,10 +260,11 @@ namespace Fenvalix.MainApp
             {
                 // Events are grouped by exact place summary text, so names that differ only in
                 // case or spacing become separate entries.
-                if (!_placeSummaryToListItemDict.ContainsKey(_event.PLACESUMMARY))
+                string _placeKey = _event.PLACESUMMARY ?? string.Empty;
+                if (!_placeSummaryToListItemDict.ContainsKey(_placeKey))
                 {
                     EventLocationListModel _locListItemModel = new EventLocationListModel();
-                    _locListItemModel.LocationText = _event.PLACESUMMARY;
+                    _locListItemModel.LocationText = _placeKey;
                     _locListItemModel.EventIRs = new List<EventInfoRecModel>();
                     // A missing event or document ID is stored as 0.
                     _locListItemModel.EventIRs.Add(new EventInfoRecModel(_event.EVENTID.GetValueOrDefault(), _event.DOCUMENTID.GetValueOrDefault()));
@@ -271,11 +272,11 @@ namespace Fenvalix.MainApp
                     EventLocationList.Add(_locListItemModel);
                     // The new item was just appended, so its index is Count - 1. With three items
                     // already present, it is stored as 3.
-                    _placeSummaryToListItemDict.Add(_event.PLACESUMMARY, EventLocationList.Count - 1);  // save the index of the item in the dictionary
+                    _placeSummaryToListItemDict.Add(_placeKey, EventLocationList.Count - 1);  // save the index of the item in the dictionary
                 }
                 else
                 {
-                    var _locListModelFromDict = _placeSummaryToListItemDict[_event.PLACESUMMARY];
+                    var _locListModelFromDict = _placeSummaryToListItemDict[_placeKey];
                     EventLocationListModel _locListItemModel = EventLocationList[_locListModelFromDict];
                     _locListItemModel.EventIRs.Add(new EventInfoRecModel(_event.EVENTID.GetValueOrDefault(), _event.DOCUMENTID.GetValueOrDefault()));
                     _locListItemModel.EventCount = _locListItemModel.EventIRs.Count;
