@@ -1032,7 +1032,7 @@ namespace Fenvalix.MainApp
                 AdvancedOptions advancedOptions = new AdvancedOptions(obj.FileInterfaceType, obj.ExternalFileID);
                 // An owner window that is not loaded cannot own the dialog, so the main window is
                 // used in that case.
-                if (obj.Sender == this && OwnerWindow.IsLoaded)
+                if (obj.Sender == this && OwnerWindow != null && OwnerWindow.IsLoaded)
                 {
                     advancedOptions.Owner = OwnerWindow;
                 }
@@ -2133,9 +2133,8 @@ namespace Fenvalix.MainApp
 
             //reconcile families
             _FamilyService.SetExtFilePath(_ExportFilePath);
-            // This throws if the family tree is null, which is how an empty tree is stored
-            // elsewhere.
-            if (_FamilyItemsSet.Count == 0)
+            // A null family tree is how an empty tree is stored elsewhere, so it is left as is.
+            if (_FamilyItemsSet != null && _FamilyItemsSet.Count == 0)
                 FamilyItemsSet = null;      //refresh it
             _TargetATM = null;
             Messenger.Default.Send(new RefreshAssertedTreesMessage
@@ -2327,7 +2326,7 @@ namespace Fenvalix.MainApp
             return true;
         }
         /// <summary>
-        /// Makes sure DialogResult is set only once per instance. Setting it again after the dialog
+        /// Makes sure DialogResult is set only once per dialog shown. Setting it again after the dialog
         /// has closed would throw.
         /// </summary>
         bool _closed = false;
@@ -3220,6 +3219,7 @@ namespace Fenvalix.MainApp
                         }
                         _GoToEditor = false;
                         _AbortExport = false;
+                        _closed = false;
                         var result = _EVMView.ShowDialog();
                         // Generation runs only when the user continues. It runs before the abort
                         // flag is worked out from the dialog result.
