@@ -337,8 +337,8 @@ namespace Fenvalix.MainApp
 
 		private void xferSync_ItemClick(object sender, DevExpress.Xpf.Bars.ItemClickEventArgs e)
 		{
-			// SelectedItem is cast and dereferenced directly, so this assumes a row is selected.
-			if (((ExternalFilesViewModel)DataContext).TransferSyncCommand.CanExecute(((ExtFileListItemModel)((DataControlBase)(ExtFilesGrid)).SelectedItem).SYNCFILEPATH))
+			// Does nothing when no row is selected; otherwise SelectedItem is cast directly.
+			if ((object)ExtFilesGrid.SelectedItem != null && ((ExternalFilesViewModel)DataContext).TransferSyncCommand.CanExecute(((ExtFileListItemModel)((DataControlBase)(ExtFilesGrid)).SelectedItem).SYNCFILEPATH))
 			{
                 ((ExternalFilesViewModel)DataContext).TransferSyncCommand.Execute(((ExtFileListItemModel)((DataControlBase)(ExtFilesGrid)).SelectedItem).SYNCFILEPATH);
             }
