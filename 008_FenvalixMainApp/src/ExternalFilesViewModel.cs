@@ -987,7 +987,6 @@ namespace Fenvalix.MainApp
                 if (IsFenvalixFileType(extFileList, oldExtFileID))
                 {
                     oldExtFileID = null;
-                    _DataService.SetCurrentResearcherID(oldExtFileID ?? 0);
                 }
 
                 // If the ExtFile type of newExtFileID is Fenvalix, this becomes a toggle... we are going to toggle to a value of 0
