@@ -202,7 +202,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void FamilyTreeList_ShowGridMenu(object sender, GridMenuEventArgs e)
         {
-            if (this.DataContext.GetType() == typeof(SidePanelViewModel) && ((SidePanelViewModel)this.DataContext).SelectedFamily.Level < 3)
+            if (this.DataContext.GetType() == typeof(SidePanelViewModel) && ((SidePanelViewModel)this.DataContext).SelectedFamily != null && ((SidePanelViewModel)this.DataContext).SelectedFamily.Level < 3)
             {
                 FamUpMenuItem.IsVisible = true;
                 FamDownMenuItem.IsVisible = true;
