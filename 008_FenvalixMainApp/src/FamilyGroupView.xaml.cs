@@ -186,7 +186,8 @@ namespace Fenvalix.MainApp
           cell.Value = ic.Content;
           // White text is chosen for the accent fills below. A group number outside 1–6 leaves the
           // default fill.
-          cell.Font.Color = Color.White;
+          if (ic.FamilyGroupNumber >= 1 && ic.FamilyGroupNumber <= 6)
+            cell.Font.Color = Color.White;
           if (ic.IsSelectedSubject)
             cell.Font.FontStyle = SpreadsheetFontStyle.Italic;
 
