@@ -41,7 +41,7 @@ namespace Fenvalix.MainApp
                 // HASDETAILS still change.
                 if (!contentRecord.NameLocked)
                 {
-                    string name = contentRecord["SUBJECTID"].ToString();
+                    string name = contentRecord["SUBJECTID"]?.ToString();
                     // A missing, zero or negative SubjectID shows as "New", e.g. "Smith John
                     // [New]" rather than "[0]".
                     if ((contentRecord.SubjectID ?? 0) <= 0) name = "New";
