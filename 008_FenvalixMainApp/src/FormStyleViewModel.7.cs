@@ -106,7 +106,7 @@ namespace Fenvalix.MainApp
       {
         if (ViewModelLevel == msg.Level)
         {
-          if (ViewModelEditorContext == msg.EditorContext)
+          if (ViewModelEditorContext == msg.EditorContext && this.FormFields != null)
           {
             long infoTypeCode = msg.FieldInfoType;
             string newValue = msg.NewFieldValue;
