@@ -25,7 +25,7 @@ namespace Fenvalix.MainApp
             InitializeComponent();
             _IsActive = false;
 
-            Messenger.Default.Register<RefreshSubjDocLinkMessage>(this, (action) => this.RefreshContent(action));
+            Messenger.Default.Register<RefreshSubjDocLinkMessage>(this, this.RefreshContent);
             Messenger.Default.Register<string>(this, this.MsgMonitor);
             Messenger.Default.Register<CopyModeChangeMessage>(this, this.CopyModeChange);
             SubjectListGrid.MouseDoubleClick += SubjectListGrid_MouseDoubleClick;
@@ -144,8 +144,7 @@ namespace Fenvalix.MainApp
             var customSetting = ((FormInfoViewModel)DataContext).GetCustomPageSettings();
             if (customSetting == null)
             {
-                // With no saved settings, the grid is left without columns.
-                SubjectListGrid.Columns.Clear();
+                // With no saved settings, the grid keeps the columns it was set up with.
                 return;
             }
 
@@ -250,7 +249,7 @@ namespace Fenvalix.MainApp
         public void Cleanup()
         {
             // These unregistrations pair with the registrations in the constructor.
-            Messenger.Default.Unregister<RefreshSubjDocLinkMessage>(this, (action) => RefreshContent(action));
+            Messenger.Default.Unregister<RefreshSubjDocLinkMessage>(this, this.RefreshContent);
             Messenger.Default.Unregister<string>(this, this.MsgMonitor);
             Messenger.Default.Unregister<CopyModeChangeMessage>(this, this.CopyModeChange);
             // This removes the double-click handler attached in code in the constructor. Handlers
@@ -361,13 +360,11 @@ namespace Fenvalix.MainApp
         private void SetCopySrc_ItemClick(object sender, ItemClickEventArgs e)
         {
             object theRowItem = null;
-            // Takes the last visible row, in current sort order, as the copy source. It is null
+            // Takes the selected row as the copy source. It is null
             // when the grid is empty.
             if (SubjectListGrid.VisibleRowCount > 0)
             {
-                int rowHandle = SubjectListGrid.GetRowHandleByVisibleIndex(SubjectListGrid.VisibleRowCount - 1);
-
-                theRowItem = SubjectListGrid.GetRow(rowHandle);
+                theRowItem = SubjectListGrid.SelectedItem;
             }
 
             // The command's CanExecute decides whether a null or an ineligible row may be used.
