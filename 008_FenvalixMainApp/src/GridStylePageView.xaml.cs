@@ -264,7 +264,7 @@ namespace Fenvalix.MainApp
                 // Saved settings are applied only when the column count matches. Columns are
                 // looked up by MappingName, not by position, so a renamed column throws and ends
                 // up in the catch block below.
-                if (DetailGrid.Columns.Count() == pageSettings.Columns.Count())
+                if (pageSettings.Columns != null && DetailGrid.Columns.Count() == pageSettings.Columns.Count())
                 {
                     for (int i = 0; i < DetailGrid.Columns.Count(); i++)
                     {
@@ -577,9 +577,11 @@ namespace Fenvalix.MainApp
         { 
             ClzAutoCompleteEditBase combo = sender as ClzAutoCompleteEditBase;
             // The editor is remembered here so that the mouse-up which follows the focus change
-            // runs SelectAll only once. The Add runs even when the sender is not an auto-complete
-            // editor, which adds null.
-            EditorsToFocus.Add(combo);
+            // runs SelectAll only once. Only auto-complete editors are added, and each only once.
+            if (combo != null && !EditorsToFocus.Contains(combo))
+            {
+                EditorsToFocus.Add(combo);
+            }
         }
 
         private void PART_Editor_PreviewMouseUp(object sender, MouseButtonEventArgs e)
