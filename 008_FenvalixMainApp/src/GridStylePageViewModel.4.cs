@@ -39,9 +39,10 @@ namespace Fenvalix.MainApp
                         else if (string.IsNullOrEmpty(SelectedSubject.Sex))
                             SelectedSubject.Sex = sse;
                     }
-                    // Runs even when sse is empty. It also runs when nothing was assigned, so a
-                    // null Sex still reaches string.Copy.
-                    SelectedSubject["SEX"] = string.Copy(SelectedSubject.Sex);
+                    // Runs even when sse is empty. It also runs when nothing was assigned, as
+                    // long as Sex is not null.
+                    if (SelectedSubject.Sex != null)
+                        SelectedSubject["SEX"] = string.Copy(SelectedSubject.Sex);
                 }
             }
         }
