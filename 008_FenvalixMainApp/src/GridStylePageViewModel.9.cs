@@ -438,6 +438,7 @@ namespace Fenvalix.MainApp
                     if (col.ExtendedHeight > col.BaseHeight)
                     {
                         col.HeaderMargin = new Thickness(0, col.BaseHeight - col.ExtendedHeight, 0, 0);
+                        col.IsExtendedHeader = true;
                     }
                     else
                     { col.IsExtendedHeader = true; }
