@@ -112,7 +112,7 @@ namespace Fenvalix.MainApp
             Dictionary<string, object> templatePages = (this.DataContext as GridStyleViewModel).GetTemplatePages();
 
             // With one page, the page goes straight into GridViewContent with no tab strip. An
-            // empty dictionary reaches ElementAt(0) and throws.
+            // empty dictionary leaves GridViewContent empty.
             if (templatePages.Count() > 1)
             {
 
@@ -133,7 +133,7 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                GridViewContent.Content = templatePages.ElementAt(0).Value;
+                GridViewContent.Content = templatePages.Count > 0 ? templatePages.ElementAt(0).Value : null;
                 GridViewContent.Visibility = System.Windows.Visibility.Visible;
                 PageTabs.Visibility = System.Windows.Visibility.Collapsed;
                 PageTabs.Items.Clear();
