@@ -371,7 +371,7 @@ namespace Fenvalix.MainApp
 
             // This runs after the catch too, so the hidden-row filter is still applied when column
             // setup failed part way. Hidden rows always start out hidden.
-            if (childInfoGrid.Columns["HIDDEN"] != null)
+            if (childInfoGrid.Columns["RowData.Row.HIDDEN"] != null)
             {
                 var msg = new SetShowHiddenMessage() { ChildListType = this.MyScreenType, EditorContext = this._editorContext, ShowHidden = false };
                 SetHiddenRows(msg);
