@@ -776,6 +776,22 @@ namespace Fenvalix.MainApp
                     {
                         stype = ESubjectType.Scene;
                     }
+                    else if (infotype == INFO_EVENTCATEGORY)
+                    {
+                        stype = ESubjectType.EventCategory;
+                    }
+                    else if (infotype == INFO_ORGANIZATIONEVENT)
+                    {
+                        stype = ESubjectType.Organization;
+                    }
+                    else if (infotype == INFO_CONCEPTEVENT)
+                    {
+                        stype = ESubjectType.Concept;
+                    }
+                    else if (infotype == INFO_SUBSTANCEEVENT)
+                    {
+                        stype = ESubjectType.Substance;
+                    }
                     else
                     {
                         stype = ESubjectType.Undefined;
@@ -1566,6 +1582,8 @@ namespace Fenvalix.MainApp
                 contentModel.Text = ContentEditText;
                 if (AddNew)
                 {
+                    if (ContentTextList == null)
+                        ContentTextList = new ChangeTrackingCollection<ListItemContentModelVM>(new List<ListItemContentModelVM>());
                     ContentTextList.Add(contentModel);                    
                 }
                 SaveContentEdits();
