@@ -1275,9 +1275,9 @@ namespace Fenvalix.MainApp
 
             // # ------------  EDIT PROJECT   -------#  #--------------------------- PLAN -------------------------
                     case EOverlayScreenType.Project:
-                        // The planning mode is read from RecordType with an explicit cast. When
-                        // RecordType is null this cast throws before the duplicate check below.
-                        EEditorPlanningModes planningModeNew = (EEditorPlanningModes)msg.RecordType;
+                        // The planning mode is read from RecordType with an explicit cast. A null
+                        // RecordType is read as 0.
+                        EEditorPlanningModes planningModeNew = (EEditorPlanningModes)msg.RecordType.GetValueOrDefault();
                         if (_OverlayScreenStack.Contains(this.ProjectEditorOverlay))
                         {
                             _DialogService.ShowWarningMessage("Project Editor is already in use.", "Editor In Use");
@@ -1588,6 +1588,7 @@ namespace Fenvalix.MainApp
                         {
                             MessengerExtensions.Send(Messenger.Default, new BusyIndicatorStatusMessage { ForMainWindow = true, Header = "", IsBusy = false });
                             Mouse.OverrideCursor = null;
+                            RemoveOverlay();
                         }
                     }
                     else  // Not New ... Not Copy
@@ -1746,6 +1747,8 @@ namespace Fenvalix.MainApp
                     LogUtil.LogException(ex);
                     MessengerExtensions.Send(Messenger.Default, new BusyIndicatorStatusMessage { ForMainWindow = true, Header = "", IsBusy = false });
                     _DialogService.ShowExceptionMessage(string.Format("An error occurred in the {0} editor.", recDescr), string.Format("Contact Fenvalix support to report the issue."), ex);
+                    if (recView != null && _OverlayScreenStack.Count > 0 && _OverlayScreenStack.Peek().OverlayScreenView == recView)
+                        RemoveOverlay();
                     switch (msg.RecordClass)
                     {
                         case EOverlayScreenType.Repository:
