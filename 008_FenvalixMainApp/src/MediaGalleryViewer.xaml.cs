@@ -28,6 +28,13 @@ namespace Fenvalix.MainApp
         public MediaViewerView _FenvalixMediaViewer;
         private double _zoomScale = 1;
         private EMediaViewTypes _CurrentViewerType = EMediaViewTypes.None;
+        private static bool _toolTipHandlerRegistered;
+
+        private static void SuperTip_ToolTipOpeningShared(object sender, ToolTipEventArgs e)
+        {
+            if (sender is DependencyObject d && Window.GetWindow(d) is MediaGalleryViewer viewer)
+                viewer.SuperTip_ToolTipOpening(sender, e);
+        }
 
         /// <summary>
         /// Initialize an instance of MediaViewer with a specific media owner.
@@ -37,8 +44,12 @@ namespace Fenvalix.MainApp
             InitializeComponent();
 
             // add a common event handler for the gallery item ToolTipOpening once only
-            EventManager.RegisterClassHandler(typeof(GalleryItemControl), FrameworkElement.ToolTipOpeningEvent,
-                new ToolTipEventHandler(this.SuperTip_ToolTipOpening));
+            if (!_toolTipHandlerRegistered)
+            {
+                EventManager.RegisterClassHandler(typeof(GalleryItemControl), FrameworkElement.ToolTipOpeningEvent,
+                    new ToolTipEventHandler(SuperTip_ToolTipOpeningShared));
+                _toolTipHandlerRegistered = true;
+            }
 
             // Window size is stored unscaled: it is multiplied by the app zoom here and divided by
             // it on closing, so a change to the zoom between sessions does not grow or shrink the
@@ -158,10 +169,9 @@ namespace Fenvalix.MainApp
                         ShowItemInSpreadsheetViewer(item);
                         break;
                     default:
-                        // Unknown types open externally, but execution then falls through to show
-                        // the popup after CloseImageViewPopup has hidden it.
+                        // Unknown types open externally and the popup stays hidden.
                         OpenExternalSystemViewer(item, mediaType);
-                        break;
+                        return;
                 }
 
                 // show the viewer
@@ -226,10 +236,11 @@ namespace Fenvalix.MainApp
                 _textViewer = new textView();
             MediaViewerFrame.Content = _textViewer;
 
-            // This subscribes again on every text item shown while the same textView is reused, so
-            // the handler can run more than once per failure.
+            // The handler is removed before adding so a reused textView holds a single subscription.
+            _textViewer.textViewBox.InvalidFormatException -= TextViewBox_InvalidFormatException;
             _textViewer.textViewBox.InvalidFormatException += TextViewBox_InvalidFormatException;
             _textViewer.Tag = item;
+            _textViewer.textViewBox.LoadDocument(((GalleryItemModel)item.Caption).FilePath);
 
             _CurrentViewerType = EMediaViewTypes.TextViewer;
         }
