@@ -25,8 +25,7 @@ namespace Fenvalix.MainApp
     {
         /// <summary>
         /// Holds the link id of the last row clicked; it is set on mouse down and read by the
-        /// checkbox handlers, so those act on whichever card was clicked last, not on the card the
-        /// checkbox sits in.
+        /// checkbox handlers only when the card the checkbox sits in cannot be found.
         /// </summary>
         long lastMediaIDClicked;
 
@@ -188,18 +187,37 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void primaryCB_Checked(object sender, RoutedEventArgs e)
         {
-            if (((MediaPanelViewModel)this.DataContext).PrimaryMediaCommand.CanExecute(lastMediaIDClicked))
+            long mediaID = MediaIDForElement(sender);
+            if (((MediaPanelViewModel)this.DataContext).PrimaryMediaCommand.CanExecute(mediaID))
             {
-                ((MediaPanelViewModel)this.DataContext).PrimaryMediaCommand.Execute(lastMediaIDClicked);
+                ((MediaPanelViewModel)this.DataContext).PrimaryMediaCommand.Execute(mediaID);
             }
         }
 
         private void displayCB_Checked(object sender, RoutedEventArgs e)
         {
-            if (((MediaPanelViewModel)this.DataContext).InitialDisplayMediaCommand.CanExecute(lastMediaIDClicked))
+            long mediaID = MediaIDForElement(sender);
+            if (((MediaPanelViewModel)this.DataContext).InitialDisplayMediaCommand.CanExecute(mediaID))
             {
-                ((MediaPanelViewModel)this.DataContext).InitialDisplayMediaCommand.Execute(lastMediaIDClicked);
+                ((MediaPanelViewModel)this.DataContext).InitialDisplayMediaCommand.Execute(mediaID);
             }
+        }
+
+        private long MediaIDForElement(object element)
+        {
+            DevExpress.Xpf.Grid.CardViewHitInfo chi = mediaView.CalcHitInfo((DependencyObject)element);
+
+            if (chi != null && chi.InRow)
+            {
+                Fenvalix.DataService.Wrappers.MediaLinkModelVM mlm = ((DevExpress.Xpf.Grid.DataControlBase)mediaGrid).GetRow(chi.RowHandle) as Fenvalix.DataService.Wrappers.MediaLinkModelVM;
+
+                if (mlm != null)
+                {
+                    return mlm.MediaLink.LINKID;
+                }
+            }
+
+            return lastMediaIDClicked;
         }
 
         /// <summary>

@@ -221,6 +221,7 @@ namespace DevExpress.Xpf.Grid
         public void CollapseAllCards() { }
         public void ExpandAllCards() => collapsed.Clear();
         public DataTemplate CardTemplate { get; set; }
+        public CardViewHitInfo CalcHitInfo(DependencyObject d) => new CardViewHitInfo();
         public CardViewHitInfo CalcHitInfo(Point point) => new CardViewHitInfo();
     }
 
