@@ -125,6 +125,8 @@ namespace Fenvalix.MainApp
             // Assigning through the property, rather than the field, recomputes the overlay and
             // glyph compression and raises MediaLinks.
             MediaLinks = new ChangeTrackingCollection<MediaLinkModelVM>(released);
+            _mediaItems = null;
+            RaisePropertiesChanged("MediaItems");
         }
 
         private bool CanExecMoveMediaDownCmd()
@@ -354,7 +356,7 @@ namespace Fenvalix.MainApp
 
         private bool CanExecUnlinkMediaCmd()
         {
-            return SelectedMedia != null;
+            return SelectedMedia != null && ReadOnlyMode == false;
         }
         private void ExecuteUnlinkMediaCommand()
         {
@@ -1150,7 +1152,7 @@ namespace Fenvalix.MainApp
             if (obj.IsValid)
             {
                 mvm.MEDIATYPE = (int)_MediaService.DetermineMediaType(mvm.FILEPATH);
-                if (useShellViewer)
+                if (useShellViewer && _selectedMedia != null && _selectedMedia.Media == mvm)
                 {
                     // This writes to the selected link, so a path change is expected to come from
                     // the selected item's details.
