@@ -85,7 +85,11 @@ namespace Fenvalix.MainApp
                     }
                 case EOutlineAction.SaveScrollLocation:
                     {
-                        ((MediaToolViewModel)this.DataContext).LastVisibleItem = this.fileListView.GetNodeByVisibleIndex(this.fileListView.TopRowIndex).Content;
+                        TreeListNode topNode = this.fileListView.GetNodeByVisibleIndex(this.fileListView.TopRowIndex);
+                        if (topNode != null)
+                        {
+                            ((MediaToolViewModel)this.DataContext).LastVisibleItem = topNode.Content;
+                        }
                         break;
                     }
                 case EOutlineAction.RestoreScrollLocation:
@@ -137,20 +141,16 @@ namespace Fenvalix.MainApp
             // A root node has no parent to open, so the walk ends there.
             bool exp = node.ParentNode == null;
 
-            // Only a collapsed parent is expanded. An already open parent ends the walk, because
-            // the ancestors above it are taken to be open as well.
+            // Only a collapsed parent is expanded. An already open parent does not end the walk,
+            // because ancestors above it may still be collapsed.
             if (node != null && node.ParentNode != null && !node.ParentNode.IsExpanded)
             {
                 this.fileListView.ExpandNode(node.ParentNode.RowHandle);
             }
-            else
-            {
-                exp |= true;
-            }
 
             if (!exp)
             {
-                // After opening a parent, the walk moves up one level and continues.
+                // The walk then moves up one level and continues.
                 exp |= this.ExpandParents(node.ParentNode);
             }
             return exp;
