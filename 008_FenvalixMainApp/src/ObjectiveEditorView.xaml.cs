@@ -234,6 +234,7 @@ namespace Fenvalix.MainApp
                 else
                 {
                     nMsg.Invoke(true);
+                    return;
                 }
             }
 
