@@ -1589,7 +1589,7 @@ namespace Fenvalix.MainApp
         {   // make sure we get all the data columns, but we keep the position settings we already had in this editor
 
             // If DefaultColumns is empty or fails to deserialize, defSettings is null and the loop
-            // below throws. RefreshDisplay only calls this when at least one of the two strings is
+            // below is skipped. RefreshDisplay only calls this when at least one of the two strings is
             // non-empty.
             MainGridSettings defSettings = Serializer.Deserialize<MainGridSettings>(DefaultColumns) as MainGridSettings;
 
@@ -1604,6 +1604,7 @@ namespace Fenvalix.MainApp
                 custSettings = Serializer.Deserialize<MainGridSettings>(CustomColumns) as MainGridSettings;
             }
 
+            if (defSettings != null)
             foreach (MainGridColumnSettings col in defSettings.Columns)
             {
                 // A default column with Width > 0 is one that should exist. Any other width marks
