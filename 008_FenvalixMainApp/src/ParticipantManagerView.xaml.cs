@@ -57,7 +57,7 @@ namespace Fenvalix.MainApp {
                             column.Visible = true;
                         }
                     }
-                    this.Width = 650;
+                    this.Width = 650 * zoomScale;
                     break;
 
                 case EAssertedTargetClass.Events:
@@ -81,8 +81,6 @@ namespace Fenvalix.MainApp {
         private void Window_Loaded(object sender, RoutedEventArgs e) {
             double zoomScale = ((App)App.Current).ZoomScale;
             (this.Content as FrameworkElement).LayoutTransform = new ScaleTransform(zoomScale, zoomScale);
-            this.Height *= zoomScale;
-            this.Width *= zoomScale;
 
             // Clear the selected items. The list box is created each time this window opens, and that operation
             // automatically selects item zero -> that throws off the checkbox for first row
