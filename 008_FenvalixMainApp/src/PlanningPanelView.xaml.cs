@@ -315,7 +315,7 @@ namespace Fenvalix.MainApp
                         SortComparers.Add(new SortComparer() { Comparer = new Event3DateComparer(), PropertyName = FieldName });
                         sortmode = ColumnSortMode.Custom;
                     }
-                    else if (FieldName == "ROWDATA.ROW.TargetDATE")
+                    else if (FieldName.ToUpper() == "ROWDATA.ROW.TARGETDATE")
                     {
                         SortComparers.Add(new SortComparer() { Comparer = new TargetDateComparer(), PropertyName = FieldName });
                         sortmode = ColumnSortMode.Custom;
@@ -434,9 +434,9 @@ namespace Fenvalix.MainApp
             {
                 // Rows are filtered right after column setup with both flags false, so hidden and
                 // completed rows start out hidden until a SetShowHiddenMessage asks to show them.
-                // Note the lookup here uses the bare names while SetHiddenRows uses the
-                // "RowData.Row." prefixed names.
-                if((childInfoGrid.Columns["HIDDEN"] != null) || (childInfoGrid.Columns["COMPLETED"] != null))
+                // The lookup here uses the same "RowData.Row." prefixed names as
+                // SetHiddenRows.
+                if((childInfoGrid.Columns["RowData.Row.HIDDEN"] != null) || (childInfoGrid.Columns["RowData.Row.COMPLETED"] != null))
                 {
                     var msg = new SetShowHiddenMessage()
                     {
