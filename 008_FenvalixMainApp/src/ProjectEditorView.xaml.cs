@@ -195,11 +195,12 @@ namespace Fenvalix.MainApp
                 {
                     // yes, message returned True, NOT false
                     nMsg(true);
+                    return;
                 }
             }
 
-            // This runs on every path, so the callback is called a second time with false even
-            // after it was called above, including after the true answer.
+            // This runs unless closing was refused, so after the false answer above the callback
+            // is called a second time with false.
             nMsg(false);
 
             Messenger.Default.Unregister<string>(this, MsgMonitor);
