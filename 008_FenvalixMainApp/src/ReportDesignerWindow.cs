@@ -22,6 +22,7 @@ namespace Fenvalix.MainApp
     public partial class ReportEditorView : UserControl
     {
         private  Guid ReportEditViewGUID;
+        private bool _closingDocuments;
 
         public ReportEditorView()
         {
@@ -65,10 +66,12 @@ namespace Fenvalix.MainApp
 
                 // Close from the last index down so that a close which removes the document from
                 // Documents never shifts an index not yet visited.
+                _closingDocuments = true;
                 for (int indx = this.reportDesigner1.Documents.Count; indx > 0; indx--)
                 {
                     reportDesigner1.Documents[indx - 1].Close(false);
                 }
+                _closingDocuments = false;
 
                 // RemoveTopOverlayMessage goes out only when every document actually closed;
                 // WasSaved is true only for the "CLOSE SAVED REPORT DESIGNER WINDOW" message.
@@ -108,9 +111,11 @@ namespace Fenvalix.MainApp
                 }
             }
 
-            // Runs after either branch above, so the callback is invoked a second time with false
-            // even when closing was refused.
-            nMsg(false);
+            // Runs only when there is no view model, so the shutdown is allowed to proceed.
+            else
+            {
+                nMsg(false);
+            }
 
         }
 
@@ -170,7 +175,7 @@ namespace Fenvalix.MainApp
         {
             // Closing the last document closes the whole window through the same message path as
             // an explicit close request.
-            if (reportDesigner1.Documents.Count == 0)
+            if (reportDesigner1.Documents.Count == 0 && !_closingDocuments)
             {
                 Messenger.Default.Send<string>("CLOSE REPORT DESIGNER WINDOW");
             }
