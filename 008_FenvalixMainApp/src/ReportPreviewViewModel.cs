@@ -64,7 +64,7 @@ namespace Fenvalix.MainApp
                     _reportSource = null;
                     _report = null;
                 }
-                else if (value.GetType() == typeof(XtraReport))
+                else if (value is XtraReport)
                 {
                     _report = value as XtraReport;
                     LogUtil.Log("ReportPreviewViewModel - Report property set.  XtraReport   " + _report.Name, ELogPriority.Information);
@@ -249,10 +249,12 @@ namespace Fenvalix.MainApp
                                                      ForMainWindow = true });
                                            });
                             }
-                            UpdatePageView confirmDialog = new UpdatePageView();
-                            confirmDialog.Owner = System.Windows.Application.Current.MainWindow;
-
-                            var result = confirmDialog.ShowDialog();
+                            var result = System.Windows.Application.Current.Dispatcher.Invoke<bool?>(() =>
+                            {
+                                UpdatePageView confirmDialog = new UpdatePageView();
+                                confirmDialog.Owner = System.Windows.Application.Current.MainWindow;
+                                return confirmDialog.ShowDialog();
+                            });
 
                             // The result is cast to bool, which holds because OK sets DialogResult
                             // true and Cancel leaves it false.
