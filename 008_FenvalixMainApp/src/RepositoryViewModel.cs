@@ -186,6 +186,7 @@ namespace Fenvalix.MainApp
                 {
                     ExecuteCancelReposCommand();
                 }
+                IsClosing = false;
             }
             CleanupData();
         }
