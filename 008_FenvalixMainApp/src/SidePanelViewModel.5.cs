@@ -82,9 +82,9 @@ namespace Fenvalix.MainApp
 				pview.Owner = null;
 				FamilyItemsSet = _FamilyService.GetFamilyTree(false, null, null);
 				_familyItemsFresh = true;
-				// Tests the backing field, not the FamilyItemsSet property, so the count read here
-				// may differ from the tree just assigned; an empty result is replaced by null.
-				if (_FamilyItemsSet.Count == 0)
+				// Tests the tree just assigned through the FamilyItemsSet property; an empty result
+				// is replaced by null.
+				if (FamilyItemsSet.Count == 0)
 				{
 					FamilyItemsSet = null;
 					_familyItemsFresh = false;
@@ -160,9 +160,6 @@ namespace Fenvalix.MainApp
 
 			try
 			{
-				// Throws before any service call if FamilyItemsSet is null; the catch then reports
-				// the error.
-				int initialCount = FamilyItemsSet.Count;
 				int newFamilies = _FamilyService.UpdateDocDataModelFamilies();
 
 				SelectedFamily = null;
