@@ -118,9 +118,9 @@ namespace Fenvalix.MainApp
 					row = row.ParentRec;
 				}
 				// A row with no level-1 ancestor aborts the whole removal before anything is
-				// deleted; _CommandInProgress is left set and UpdateCommands is not called on this
+				// deleted; _CommandInProgress is cleared and UpdateCommands is called on this
 				// path.
-				if (row == null) return; // if somehow the user selected a person and event row
+				if (row == null) { _CommandInProgress = false; UpdateCommands(); return; } // if somehow the user selected a person and event row
 
 				if (!recs.Contains(row))
 				{
