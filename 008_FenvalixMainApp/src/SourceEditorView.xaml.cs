@@ -399,9 +399,13 @@ namespace Fenvalix.MainApp
           SimpleIoc.Default.Unregister<SourceEditorViewModel>();
           SimpleIoc.Default.Register<SourceEditorViewModel>();
           nMsg(false);
+          return;
         }
         else
+        {
           nMsg(true);
+          return;
+        }
       }
       nMsg(false);
       // Each unregister names the handler type and, where used, the "CONFIRMING SHUTDOWN" token
