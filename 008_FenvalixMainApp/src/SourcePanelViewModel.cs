@@ -10,6 +10,7 @@ using Fenvalix.DataService;
 using Fenvalix.DataService.Wrappers;
 using Fenvalix.Models;
 using System.Collections;
+using System.Linq;
 using System.Windows.Threading;
 
 namespace Fenvalix.MainApp {
@@ -361,9 +362,9 @@ namespace Fenvalix.MainApp {
 					return;
 				} else if (SourceData != null && AllowRepositorySelectionChange()) {
 					LogUtil.Log("SourcePanel Repos changing, orig selectedReposID was: ", origValue.GetValueOrDefault().ToString());
-					// Only outside initialization, and only when the source held 0, is the null
-					// selection written back to the source.
-					if (!isInitializing && _selectedRepositoryID == null && SourceData.REPOSITORYID == 0) {
+					// Only outside initialization is the selection written back to the source; a
+					// null selection is written only when the source held 0.
+					if (!isInitializing && (_selectedRepositoryID != null || SourceData.REPOSITORYID == 0)) {
 						SourceData.REPOSITORYID = _selectedRepositoryID;
 					}
 
@@ -669,9 +670,14 @@ namespace Fenvalix.MainApp {
 			reposEditor.ShowDialog();
 			reposEditor.Close();
 			//Make sure lists are updated...
-			RepositoryList.Add(new IndexedNameListItem() { ID = SourceData.REPOSITORYID.GetValueOrDefault(), Name = SourceData.Repository.REPOSITORYNAME });			
+			IndexedNameListItem newItem = _DataService.GetRepositoriesList().FirstOrDefault(item => !RepositoryList.Any(old => old.ID == item.ID));
+			if (newItem != null) {
+				RepositoryList.Add(newItem);
+			}
 			RaisePropertyChanged("RepositoryList");
-			SelectedRepositoryID = RepositoryList[RepositoryList.Count - 1].ID;
+			if (newItem != null) {
+				SelectedRepositoryID = newItem.ID;
+			}
 		}
 
 		private bool CanLaunchReposURL() {
@@ -1043,7 +1049,7 @@ namespace Fenvalix.MainApp {
 			SourceID = newSourceVM.SOURCEID;
 			if (EditorContext == EEditorContext.Task && _DataService.GetCurrentResearchTask() != null) {
 				//Need to update the displayed values in the research task pane
-				_DataService.GetCurrentResearchTask().RepositoryName = SourceData.Repository.REPOSITORYNAME;
+				_DataService.GetCurrentResearchTask().RepositoryName = SourceData.Repository?.REPOSITORYNAME;
 				_DataService.GetCurrentResearchTask().SourceName = SourceData.SOURCELABEL;
 				_DataService.GetCurrentResearchTask().SourceTitle = SourceData.SOURCETITLE;
 			}
