@@ -677,11 +677,19 @@ namespace Fenvalix.MainApp
 							{
 								if (isParentChildRole == true)
 								{
-									infoRecModel.PSubjList.Add(familySubjects);
+									if (!infoRecModel.PSubjList.Any(g => g.Any(m => m.FamilyGroupID == family.ItemID)))
+										infoRecModel.PSubjList.Add(familySubjects);
+									else // the group is listed once; this subject's own cell in it is still marked as selected
+										foreach (SubjStringModel cell in infoRecModel.PSubjList.SelectMany(g => g).Where(m => m.FamilyGroupID == family.ItemID && m.SubjID == subject.SUBJECTID))
+											cell.SelectedSubjectID = subject.SUBJECTID;
 								}
 								else
 								{
-									infoRecModel.CSubjList.Add(familySubjects);
+									if (!infoRecModel.CSubjList.Any(g => g.Any(m => m.FamilyGroupID == family.ItemID)))
+										infoRecModel.CSubjList.Add(familySubjects);
+									else // the group is listed once; this subject's own cell in it is still marked as selected
+										foreach (SubjStringModel cell in infoRecModel.CSubjList.SelectMany(g => g).Where(m => m.FamilyGroupID == family.ItemID && m.SubjID == subject.SUBJECTID))
+											cell.SelectedSubjectID = subject.SUBJECTID;
 								}
 							}
 						}
