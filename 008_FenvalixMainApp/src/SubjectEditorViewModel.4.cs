@@ -677,7 +677,7 @@ namespace Fenvalix.MainApp
                     {
                         _DataService.SaveCurrentSubject(EAssertedTargetClass.Events);
                     }
-                    if (eventObject.SubGroups.Count > 0) 
+                    if (eventObject.SubGroups.Count == 0) 
                     { 
                         EventListItems.Remove(eventObject);
                         EventListItems.AcceptChanges();
@@ -708,7 +708,7 @@ namespace Fenvalix.MainApp
                     {
                         _DataService.SaveCurrentSubject(EAssertedTargetClass.Families);
                     }
-                    if (eventObject.SubGroups.Count > 0)
+                    if (eventObject.SubGroups.Count == 0)
                     {
                         FamilyListItems.Remove(eventObject);
                         FamilyListItems.AcceptChanges();
@@ -822,6 +822,7 @@ namespace Fenvalix.MainApp
                     // When validation fails, nothing is saved, no window closes, and the
                     // new-subject request below is never sent.
                     _CommandInProgress = false;
+                    UpdateCommands();
                     return;
                 }
 
@@ -840,6 +841,8 @@ namespace Fenvalix.MainApp
                 _CommandInProgress = false;
                 LogUtil.LogException(ex);
                 _DialogService.ShowExceptionMessage("An error occured while saving the current subject. ", "Contact Fenvalix support for assistance.", ex);
+                UpdateCommands();
+                return;
             }
 
             // Now take care of creating a new subject object.
