@@ -161,10 +161,6 @@ namespace Fenvalix.MainApp
                 // only in letter case count as different files.
                 if (String.Compare(_refPath, _targetPath) == 0)
                 {
-                    // This dialog is shown from CanExecute, so every CanExecute query made while
-                    // the paths match shows the error again.
-                    _DialogService.ShowErrorMessage("Reference and target files cannot be the same file.", "Invalid Sync Request");
-
                     return false;
                 }
             }
@@ -199,6 +195,10 @@ namespace Fenvalix.MainApp
                     // moves the dialog to phase two.
                     TransferReady = !string.IsNullOrEmpty(TargetPath);
                     GoBtnText = _text2;
+                    if (TransferReady && String.Compare(_refPath, _targetPath) == 0)
+                    {
+                        _DialogService.ShowErrorMessage("Reference and target files cannot be the same file.", "Invalid Sync Request");
+                    }
                 }
                 else
                 {
