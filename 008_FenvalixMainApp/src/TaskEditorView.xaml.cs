@@ -175,10 +175,11 @@ namespace Fenvalix.MainApp
                 else
                 {
                     nMsg(true);
+                    return;
                 }
             }
 
-            // Runs on every path, after any nMsg call made above.
+            // Runs whenever closing is not blocked, after any nMsg call made above.
             nMsg(false);
             Messenger.Default.Unregister<string>(this, MsgMonitor);
 
