@@ -113,6 +113,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                    // Drops back onto the tree are always refused, so the tree itself is never
                    // reordered by a drag.
                    e.Effects = System.Windows.DragDropEffects.None;
+                   e.Handled = true;
                }
            }
    }
