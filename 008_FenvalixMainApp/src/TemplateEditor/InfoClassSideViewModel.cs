@@ -338,9 +338,9 @@ namespace Fenvalix.MainApp.TemplateEditor
 
                    foreach (var item in odsInfoClassNavTree)
                    {
-                       // Every group item goes straight under the root, whatever its ParentItemID,
-                       // so the branch below that tests IsGroupItem is never reached.
-                       if(item.IsGroupItem)
+                       // A group item goes straight under the root unless its parent is already
+                       // in the tree; nested groups reach the branch below that tests IsGroupItem.
+                       if(item.IsGroupItem && FindItemByID(item.ParentItemID).ItemID <= 0)
                        {
                            //the root info item should be less than the max group level
                            item.Level = item.Level - 1;
@@ -388,13 +388,14 @@ namespace Fenvalix.MainApp.TemplateEditor
                    // only its children become the grid's top-level rows.
                    _RootViewModel = new NavTreeViewModel(_RootInfoClassNavTree);
 
-                    // A new collection replaces the old one without raising a change notification,
-                    // so a grid already bound to the previous instance keeps showing it.
+                    // A new collection replaces the old one and a change notification is raised
+                    // once it is filled, so a bound grid picks up the new instance.
                     NavItemsCollection = new ObservableCollection<NavTreeViewModel>();
                     foreach (var item in _RootViewModel.SubGroups)
                     {
                         NavItemsCollection.Add(item);
                     }
+                    RaisePropertyChanged("NavItemsCollection");
                 }
                }
 
