@@ -118,6 +118,11 @@ namespace Fenvalix.MainApp.TemplateEditor
 			if (e.Data.GetDataPresent(typeof(RecordDragDropData)))
 			{
 				NavTreeViewModel targetRecord = e.TargetRecord as NavTreeViewModel;
+				if (targetRecord == null)
+				{
+					e.Handled = true;
+					return;
+				}
 
 				RecordDragDropData data = (RecordDragDropData)e.Data.GetData(typeof(RecordDragDropData));
 
@@ -324,7 +329,12 @@ namespace Fenvalix.MainApp.TemplateEditor
 			{
 				// Allowed: an item into a group below level 1, an item beside an item, or a group
 				// beside a group; anything else shows no drop effect.
-				if ((e.DropPosition == DropPosition.Inside) && (((NavTreeViewModel)e.TargetRecord).IsGroupItem) && (((NavTreeViewModel)e.TargetRecord).Level > 1) && (!DragItem.IsGroupItem))
+				if (!(e.TargetRecord is NavTreeViewModel))
+				{
+					e.Effects = DragDropEffects.None;
+					e.Handled = true;
+				}
+				else if ((e.DropPosition == DropPosition.Inside) && (((NavTreeViewModel)e.TargetRecord).IsGroupItem) && (((NavTreeViewModel)e.TargetRecord).Level > 1) && (!DragItem.IsGroupItem))
 				{
 					e.Effects = DragDropEffects.Move;
 					e.Handled = true;
