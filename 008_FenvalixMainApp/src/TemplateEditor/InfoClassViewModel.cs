@@ -485,6 +485,8 @@ namespace Fenvalix.MainApp.TemplateEditor
                 UpdateGroupOrder(_selectedItem, ParentItem, false, false, -1);
                 // The selection is cleared so commands cannot act on the node that was removed.
                 _selectedItem = null;
+                CurrentEditorType = InfoEditors.Blank;
+                InfoEditorViews[0].NavigateExecute();
                 InvalidateCommands();
                 InvalidateTreeCommands();
 
@@ -619,8 +621,8 @@ namespace Fenvalix.MainApp.TemplateEditor
         /// <summary>
         /// For a pending new node, its tree sort order is copied into the record before saving so
         /// the stored order matches the tree. After the save, the generated code is copied back
-        /// into the node, and ReentryFlag is set so the next selection change is let through
-        /// without another prompt.
+        /// into the node, and ReentryFlag is cleared so the next selection change is handled
+        /// normally.
         /// </summary>
         private void ExecuteSaveEdits()
         {
@@ -637,7 +639,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                     _pendingItem.NavTreeItem.ImageFilename = "";
                     _pendingItem.NavTreeItem.ParentItemID = 0;
                     _pendingItem.IsChanged = false;
-                    ReentryFlag = true;
+                    ReentryFlag = false;
                     _pendingItem = null;
                 }
                 else
@@ -666,7 +668,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                     _pendingItem.NavTreeItem.ParentItemID = this.InformationType.Model.CLASSCODE.GetValueOrDefault();
                     _pendingItem.NavTreeItem.SortOrder = this.InformationType.Model.SORTORDER;
                     _pendingItem.IsChanged = false;
-                    ReentryFlag = true;
+                    ReentryFlag = false;
                     _pendingItem = null;
                 }
                 else
@@ -952,8 +954,8 @@ namespace Fenvalix.MainApp.TemplateEditor
         }
         /// <summary>
         /// A class at level 1 goes straight into the top collection. Any other node is added only
-        /// when its parent already has a database code, so nothing is added under an unsaved
-        /// parent. In both cases the new node becomes _pendingItem.
+        /// when its parent already has a database code or, for a class, is the display root, so
+        /// nothing is added under an unsaved parent. In both cases the new node becomes _pendingItem.
         /// </summary>
         protected void AddNewModelToTree(NavTreeModel newNavTreeItem, NavTreeViewModel parentModel = null)
         {
@@ -976,9 +978,9 @@ namespace Fenvalix.MainApp.TemplateEditor
             {
                 
                 NavTreeViewModel newNavTreeViewModel = new NavTreeViewModel(newNavTreeItem, parentModel);
-                // When the parent's code is 0, the node is created but never attached and
-                // _pendingItem is not set.
-                if (parentModel.NavTreeItem.ItemID > 0)
+                // When the parent's code is 0 and it is not the display root receiving a class,
+                // the node is created but never attached and _pendingItem is not set.
+                if (parentModel.NavTreeItem.ItemID > 0 || (newNavTreeItem.IsGroupItem && parentModel == _RootViewModel))
                 {
                     newNavTreeViewModel.IsChanged = true;
                     newNavTreeViewModel.SortOrder = parentModel.SubGroups.Count;
