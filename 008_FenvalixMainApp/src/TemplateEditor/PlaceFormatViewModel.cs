@@ -207,10 +207,11 @@ namespace Fenvalix.MainApp.TemplateEditor {
     // place formats handling
     private void ExecuteSavePlaceFormats() {
       // After saving, the links of the selected format are reloaded so they match the stored
-      // formats.
+      // formats, unless the links have unsaved changes.
       _DataService.SavePlaceFormats(_PlaceFormatsModel);
-      if (_selectedPlaceFormat != null) {
+      if (_selectedPlaceFormat != null && AllowPlaceFormatChange) {
         _PlaceTypeLinksModel = _DataService.GetPlaceTypeLinks(_selectedPlaceFormat.PLACEFORMATCODE, _selectedPlaceFormat.FORMATNAME);
+        RaisePropertyChanged("PlaceTypeLinkCollection");
         RaisePropertyChanged("AllowPlaceFormatChange");
       }
     }
@@ -219,10 +220,11 @@ namespace Fenvalix.MainApp.TemplateEditor {
     }
     private void ExecuteCancelPlaceFormats() {
       // Rejecting format edits can remove or change the selected format, so its links are reloaded
-      // as well.
+      // as well, unless the links have unsaved changes.
       PlaceFormatsModel.RejectChanges();
-      if (_selectedPlaceFormat != null) {
+      if (_selectedPlaceFormat != null && AllowPlaceFormatChange) {
         _PlaceTypeLinksModel = _DataService.GetPlaceTypeLinks(_selectedPlaceFormat.PLACEFORMATCODE, _selectedPlaceFormat.FORMATNAME);
+        RaisePropertyChanged("PlaceTypeLinkCollection");
         RaisePropertyChanged("AllowPlaceFormatChange");
       }
     }
@@ -315,8 +317,8 @@ namespace Fenvalix.MainApp.TemplateEditor {
       if (ShutdownService.UnstableShutdownInProgress) {
         return ret;
       }
-      // Formats are handled first because saving or rejecting them reloads the links model, which
-      // the second check then inspects.
+      // Formats are handled first because saving or rejecting them reloads the links model when it
+      // has no unsaved changes; the second check then inspects the links.
       if (_PlaceFormatsModel != null && _PlaceFormatsModel.PlaceFormats.IsChanged) {
         if (_DialogService.ShowYesNoMessage("Do you want to save your changes to the Place Formats?", "Unsaved changes in Place Format Editor",
             MessageBoxButtonDefault.No, null)) {
