@@ -186,7 +186,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                 if (value != null)
                 {
                     // Equality here is by reference, so reselecting the same instance exits early.
-                    if (_selectedInfoType != null && _selectedInfoType == (IndexedNameListItem)value)
+                    if (_selectedInfoType != null && _selectedInfoType == value as IndexedNameListItem)
                         return;
                     // No change notification is raised, so the view is not told when this value
                     // changes.
@@ -215,7 +215,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                 {
                     if (_selectedSourceTemplate != null)
                     {
-                        if (_selectedSourceTemplate == (SOURCETEMPLATEVM)value)
+                        if (_selectedSourceTemplate == value as SOURCETEMPLATEVM)
                             return;
                     }
                     else
@@ -472,35 +472,37 @@ namespace Fenvalix.MainApp.TemplateEditor
             if(_selectedSourceTemplate != null)
             { 
                 _SourceTemplateFormatModel = _DataService.GetSourceTemplateFormat(_selectedSourceTemplate.SOURCETEMPLATECODE, _selectedSourceTemplate.SOURCETEMPLATENAME);
+                RaisePropertyChanged("SourceFieldDescCollection");
                 RaisePropertyChanged("AllowSourceTemplateChange");
             }
         }
 
         /// <summary>
-        /// Requires a loaded format model as well as changed templates, so template edits cannot be
-        /// saved while no template is selected.
+        /// Requires changed templates; a loaded format model is not needed, so template edits can
+        /// be saved while no template is selected.
         /// </summary>
         private bool CanSaveSourceTemplates()
         {
-            return (_SourceTemplatesModel != null) && (_SourceTemplateFormatModel != null) && SourceTemplateCollection.IsChanged;
+            return (_SourceTemplatesModel != null) && SourceTemplateCollection.IsChanged;
         }
         /// <summary>
-        /// Rejects descriptor changes on the format model and then reloads it for the selected
-        /// template.
+        /// Rejects template list changes and then reloads the format model for the selected
+        /// template, unless the descriptors have unsaved changes.
         /// </summary>
         private void ExecuteCancelSourceTemplates()
         {
-            SourceTemplateFormatModel.RejectChanges();
-            if (_selectedSourceTemplate != null)
+            SourceTemplatesModel.RejectChanges();
+            if (_selectedSourceTemplate != null && AllowSourceTemplateChange)
             {
                 _SourceTemplateFormatModel = _DataService.GetSourceTemplateFormat(_selectedSourceTemplate.SOURCETEMPLATECODE, _selectedSourceTemplate.SOURCETEMPLATENAME);
+                RaisePropertyChanged("SourceFieldDescCollection");
                 RaisePropertyChanged("AllowSourceTemplateChange");
             }
         }
 
         private bool CanCancelSourceTemplates()
         {
-            return (_SourceTemplatesModel != null) && (_SourceTemplateFormatModel != null) && SourceTemplateCollection.IsChanged;
+            return (_SourceTemplatesModel != null) && SourceTemplateCollection.IsChanged;
         }
 
         /// <summary>
@@ -736,15 +738,13 @@ namespace Fenvalix.MainApp.TemplateEditor
             { 
                 if (_DialogService.ShowYesNoMessage("Do you want to save your changes to the Source Template?", "Unsaved changes in Source Template Editor", MessageBoxButtonDefault.Button3))
                 {
-                    // Answering Yes saves only when the Can check passes. With no format model
-                    // loaded, the template changes are neither saved nor rejected.
+                    // Answering Yes saves only when the Can check passes.
                     if (this.CanSaveSourceTemplates())
                         this.ExecuteSaveSourceTemplates();
                 }
                 else
                 {
-                    // This path calls RejectChanges on the format model, so it depends on
-                    // _SourceTemplateFormatModel being non-null.
+                    // This path calls RejectChanges on the template list model.
                     this.ExecuteCancelSourceTemplates();
                 }
             }
