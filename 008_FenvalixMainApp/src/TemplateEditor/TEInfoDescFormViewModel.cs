@@ -630,8 +630,8 @@ namespace Fenvalix.MainApp.TemplateEditor
       // clear the preview would keep the first layout's sample row.
       _DynDataSet.Records.Clear();
 
-      // FillTestContentData runs before the null check below and enumerates FieldsCollection, so
-      // it needs a non-null FieldsCollection whenever the record set is empty.
+      // FillTestContentData runs before the null check below and builds no sample row while
+      // FieldsCollection is null.
       FillTestContentData();
 
       // A new collection is assigned through the property so the view gets a change notification
@@ -753,7 +753,7 @@ namespace Fenvalix.MainApp.TemplateEditor
     {
       // A sample row is built only when the set is empty, and the set holds at most that one
       // record.
-      if (_DynDataSet.Records.Count == 0)
+      if (_DynDataSet.Records.Count == 0 && FieldsCollection != null)
       {
         Dictionary<string, object> rowvalues = new Dictionary<string, object>();
         foreach (FieldModelVM fm in FieldsCollection)
