@@ -383,7 +383,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                         var rowHandle = hitElement.RowHandle;
 
                         //  Looking for IL1/2/3/4 change to GENERAL INFO TITLE
-                        if (column.FieldName == "INFOTYPECODE" && hitElement.InRowCell)
+                        if (column != null && column.FieldName == "INFOTYPECODE" && hitElement.InRowCell)
                         {
                             // column can be null if the hit point is outside any column.
                             var gridInfoTo = colSettingView.GetNodeByRowHandle(rowHandle).Content as FieldModelVM;
