@@ -495,7 +495,7 @@ namespace Fenvalix.MainApp.TemplateEditor {
                         }
                         else if (msg.C3FieldInfo != null)
                         {
-                            long c3Field = msg.InfoTypeInfo.NavTreeItem.ItemID;
+                            long c3Field = msg.C3FieldInfo.ID;
                             newCol = GetNewColumnRecordWithC3Fie3ld(c3Field);
                         }
 
@@ -513,7 +513,7 @@ namespace Fenvalix.MainApp.TemplateEditor {
                         }
                         else if (msg.C3FieldInfo != null)
                         {
-                            long c3Field = msg.InfoTypeInfo.NavTreeItem.ItemID;
+                            long c3Field = msg.C3FieldInfo.ID;
                             SelectedFieldModel.C3FIELDID = c3Field;
                         }
                     }
@@ -1075,6 +1075,7 @@ namespace Fenvalix.MainApp.TemplateEditor {
             try
             {
                 _DataService.DeleteHeaderBand(CurrentPage, SelectedBandHeader);
+                LoadHeaderBands(CurrentPage);
                 Messenger.Default.Send(new TemplateUpdatingMessage() { PageNo = CurrentPage, InUpdateMode = false });
                 Messenger.Default.Send(new ShowItemSettingsMessage() { FieldModel = null, PageNo = CurrentPage });
             }
@@ -1082,6 +1083,7 @@ namespace Fenvalix.MainApp.TemplateEditor {
             {
                 LogUtil.LogException(e);
                 _DialogService.ShowExceptionMessage("An error occurred while deleting a header band.", "Report this to Fenvalix support.", e.Message);
+                Messenger.Default.Send(new TemplateUpdatingMessage() { PageNo = CurrentPage, InUpdateMode = false });
             }
         }
 
