@@ -451,6 +451,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                                 // offering to apply it to sub-items.
                                 return;
                             }
+                            return;
                         }
                         else
                         {
@@ -864,9 +865,9 @@ namespace Fenvalix.MainApp.TemplateEditor
         }
         /// <summary>
         /// This returns true when the editor may be left. If the user saved, it returns the result
-        /// of the post-save check, which is true only when the group or template is still changed
-        /// or an item is still pending. A save that succeeded and cleared _pendingItem therefore
-        /// returns false.
+        /// of the post-save check, which is true only when the group or template is no longer
+        /// changed and no item is still pending. A save that succeeded and cleared _pendingItem
+        /// therefore returns true.
         /// </summary>
         private bool CloseActiveEdit()
         {
@@ -888,7 +889,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                             if (CanExecuteSaveEdits())
                             {
                                 ExecuteSaveEdits();
-                                return (TemplateGroup.IsChanged || (this._pendingItem != null));
+                                return !(TemplateGroup.IsChanged || (this._pendingItem != null));
                             }
                             else
                             {
@@ -917,7 +918,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                             if (CanExecuteSaveEdits())
                             {
                                 ExecuteSaveEdits();
-                                return (_DataService.CurrentTemplateIsChanged() || (this._pendingItem != null));
+                                return !(_DataService.CurrentTemplateIsChanged() || (this._pendingItem != null));
                             }
                             else
                             {
