@@ -14,7 +14,7 @@ namespace Fenvalix.MainApp.TemplateEditor;
 
 /// <summary>
 /// Keeps PageItems and Panels in step, one panel per grid page in the same order, and documentCount
-/// equal to the number of pages created.
+/// equal to the current number of pages.
 /// </summary>
 public class TemplateDetailsViewModel : FenvalixPanelViewModel
 {
@@ -108,6 +108,7 @@ public class TemplateDetailsViewModel : FenvalixPanelViewModel
             for( int i = 0; i < PageItems.Count; i++ )
                 PageItems[i].PageNumber = i;
             Panels.Remove(viewModel);
+            documentCount--;
             // Runs after renumbering, so the number passed is the removed page's renumbered value,
             // not its original one.
             _DataService.DeletePage(vm.PageNumber);
