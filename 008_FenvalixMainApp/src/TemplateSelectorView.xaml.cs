@@ -106,7 +106,7 @@ namespace Fenvalix.MainApp
                     this.DialogResult = true;
                 }
             }
-            else
+            else if (templateGroups.CurrentNode != null)
             {
                 if (templateGroups.CurrentNode.IsExpanded == true)
                     templateGroups.CurrentNode.CollapseAll();
