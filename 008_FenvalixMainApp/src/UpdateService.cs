@@ -26,8 +26,8 @@ namespace Fenvalix.MainApp
         public UpdateInformation CurrentInfo { get; set; }   
 
         /// <summary>
-        /// This constructor never subscribes to the controller events, so no status messages,
-        /// progress or completion state come from an instance built this way.
+        /// This constructor subscribes to the controller events, so status messages,
+        /// progress and completion state come from an instance built this way.
         /// </summary>
         public UpdateService()
         {
@@ -40,6 +40,12 @@ namespace Fenvalix.MainApp
                 mController.UpdateLocation = "http://updates.example/updates5";
 
                 mController.ApplicationId = MainWindow.AppUpdID;
+
+                mController.UpdateFound += MController_UpdateFound;
+                mController.CheckForUpdateCompleted += mController_CheckForUpdateCompleted;
+                mController.DownloadUpdateProgressChanged += MController_DownloadUpdateProgressChanged;
+                mController.DownloadUpdateCompleted += mController_DownloadCompleted;
+                mController.UpdateStarting += mController_UpdateStarting;
 
             }
 
