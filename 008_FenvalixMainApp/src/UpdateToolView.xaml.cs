@@ -165,7 +165,8 @@ namespace Fenvalix.MainApp
                     this.SetTextUpdate(_UpdateService.CurrentInfo);
                     this.btnCheck.Visibility = Visibility.Hidden;
                     this.btnDownload.Visibility = Visibility.Visible;
-                    this.btnCheck.IsEnabled = true;
+                    this.btnCheck.IsEnabled = false;
+                    this.btnDownload.IsEnabled = true;
                     break;
 
                 case UpdateStatusTypes.Downloading:
