@@ -416,9 +416,9 @@ namespace Fenvalix.MainApp {
                 ProgressText = "Database conversion successfully completed!";
             else
                 ProgressText = "The database conversion has been terminated.";
-            // This line overwrites the result text chosen just above, so the dialog shows the task
-            // and begin counts instead.
-            ProgressText = string.Format("Task Count: {0}  begins: {1}", _TaskCount, _TaskCountB);
+            // This line writes the task and begin counts to the log, leaving the result text
+            // chosen just above on the dialog.
+            LogUtil.Log(string.Format("Task Count: {0}  begins: {1}", _TaskCount, _TaskCountB), ELogPriority.Information);
             PBar1Value = 0; PBar2Value = 100;
             // Once this is set, Start stays disabled until Reset.
             pEndConvertingFlag = true;  // Abandon further processing
