@@ -1445,7 +1445,8 @@ namespace Fenvalix.MainApp
                 path = Path.GetFullPath(path);
 
                 // Check and ensure each part of the path exists
-                string[] parts = path.Split(new[] { Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar });
+                string root = Path.GetPathRoot(path);
+                string[] parts = new[] { root }.Concat(path.Substring(root.Length).Split(new[] { Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar })).ToArray();
                 string currentPath = parts[0];
 
                 // The separator is appended because Path.Combine("C:", "x") gives the
@@ -1558,6 +1559,11 @@ namespace Fenvalix.MainApp
             if (e.Cancelled)
             {
                 MessageBox.Show("Scan canceled.");
+            }
+            else if (e.Error != null)
+            {
+                LogUtil.LogException(e.Error);
+                _DialogService.ShowNonCriticalExceptionMessage("An error occurred while scanning the search folder.", "Make sure you have permission to access the disk location and it is not in use.", e.Error.Message);
             }
             else
             {
