@@ -142,7 +142,8 @@ namespace Fenvalix.MainApp
             switch (this._UseMode)
             {
                 case EMediaViewerUseModes.FloatWithDock:
-                    // Only in the floating mode is the document closed here before the viewer is
+                case EMediaViewerUseModes.FloatWithoutDock:
+                    // Only in the floating modes is the document closed here before the viewer is
                     // asked to close; the docked case sends the message alone.
                     pdfviewer1.CloseDocumentCommand.Execute(null);
                     Messenger.Default.Send(new ViewerActionMessage() { EditorType = this.OwnerType, ViewerAction = EViewerActions.HideViewer });
