@@ -36,6 +36,20 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void SubjectDetailsOfAnotherSubjectAreBuiltForItsIdAndLeaveTheCurrentSubjectOpen()
+        {
+            var data = service.GetDataAccess();
+            long open = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = (int)ESubjectType.Person });
+            long other = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = (int)ESubjectType.Person });
+            service.LoadCurrentSubject(open, ESubjectType.Person);
+
+            var records = new SubjectDataSource(false, false, false, false, false, false, false, false, false).GetDetailRecords(new[] { open, other }).ToList();
+
+            Assert.Equal(new[] { open, other }, records.Select(r => r.SubjectID));
+            Assert.Equal(open, service.GetCurrentSubject().SUBJECT.SUBJECTID);
+        }
+
+        [Fact]
         public void InformationRecordsOfAnEmptySelectionListNoRecordThroughTheNonGenericEnumerator()
         {
             // The source built a record for an earlier report.
