@@ -270,11 +270,11 @@ namespace Fenvalix.ReportService
       adminStrList.Add(Admn4Div);
       adminStrList.Add(Admn5Div);
       var sb = new StringBuilder("");
-      // Walks the list from index 5 down to 0, so the deepest sub-division comes first and
-      // Country, at index 0, comes last. Null or empty parts are skipped, so no doubled separators
+      // Walks the list from index 0 up to 5, so Country, at index 0, comes first and the deepest
+      // sub-division comes last. Null or empty parts are skipped, so no doubled separators
       // appear. For Country "England", Admn1 "Kent", Admn2 "Dover" and the rest empty, the text is
-      // "Dover, Kent, England".
-      for (int i = 5; i >= 0; i--)
+      // "England, Kent, Dover".
+      for (int i = 0; i <= 5; i++)
       {
         if (!String.IsNullOrEmpty(adminStrList[i]))
         {
@@ -356,7 +356,7 @@ namespace Fenvalix.ReportService
       Admn5Div = docDataModelVM.AdmnPlaceList[5].InfoTypeName;
       PlaceSummary = docDataModelVM.PLACESUMMARY;
       var sb = new StringBuilder("");
-      for (int i = 5; i >= 0; i--)
+      for (int i = 0; i <= 5; i++)
       {
         // Same ordering rule as the other constructors, read straight from AdmnPlaceList. Index 0
         // holds the country and index 5 the deepest division.
@@ -616,7 +616,7 @@ namespace Fenvalix.ReportService
       adminStrList.Add(Admn4Div);
       adminStrList.Add(Admn5Div);
       var sb = new StringBuilder("");
-      for (int i = 5; i >= 0; i--)
+      for (int i = 0; i <= 5; i++)
       {
         if (!String.IsNullOrEmpty(adminStrList[i]))
         {
