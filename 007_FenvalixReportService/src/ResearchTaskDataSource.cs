@@ -89,7 +89,7 @@ namespace Fenvalix.ReportService
           {
             TASKID = vm.TASKID,
             ProjectTitle = vm.ProjectTitle,
-            ObjectiveTitle = vm.ResearchObjective.TITLE,
+            ObjectiveTitle = vm.ResearchObjective?.TITLE,
             TaskTitle = vm.TITLE,
             COMPLETIONDATE = vm.COMPLETIONDATE,
             STARTDATE = vm.STARTDATE,
