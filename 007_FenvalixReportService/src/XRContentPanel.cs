@@ -272,11 +272,11 @@ namespace Fenvalix.ReportService
         /// </summary>
         private float CalcAvailableRowWidth()
         {
-            if (Report.GetType() == typeof(XtraReport) && Report is XtraReport rptCur)
+            if (Report is XtraReport rptCur)
             {
                 return (rptCur.PageWidth - rptCur.Margins.Right - rptCur.Margins.Left);
             }
-            if (Report.GetType() == typeof(DetailReportBand) && Report is DetailReportBand detCur)
+            if (Report is DetailReportBand detCur)
             {
                 XtraReport rptDet = (XtraReport)detCur.Report;
                 return (rptDet.PageWidth - rptDet.Margins.Right - rptDet.Margins.Left);
@@ -303,16 +303,16 @@ namespace Fenvalix.ReportService
 
             // Data sources come from the root report even when this panel sits inside a detail
             // band. If the parent is neither kind, nothing is drawn.
-            var dataSources = Report.GetType() == typeof(XtraReport) ? DataSourceManager.GetDataSources(Report as XtraReport) :
-                (Report.GetType() == typeof(DetailReportBand)) ? DataSourceManager.GetDataSources((XtraReport)(Report as DetailReportBand).Report) : null;
+            var dataSources = Report is XtraReport ? DataSourceManager.GetDataSources(Report as XtraReport) :
+                (Report is DetailReportBand) ? DataSourceManager.GetDataSources((XtraReport)(Report as DetailReportBand).Report) : null;
             if (dataSources != null)
             {
                 foreach (var item in dataSources)
                 {
-                    if (item is null)
+                    if (!(item is ObjectDataSource))
                         continue;
-                    // Every non-null entry is cast to ObjectDataSource. Its name decides which
-                    // record type the current row is cast to.
+                    // Only object data sources are read. Its name decides which record type the
+                    // current row is cast to.
                     switch ((item as ObjectDataSource).Name)
                     {
                         case "InformationRecordDS":
