@@ -101,7 +101,7 @@ namespace Fenvalix.ReportService {
                     InfoRecordList = _DataService.GetGridListItems();
                 }
 
-                if (InfoRecordList == null || InfoRecordList.Count == 0) {
+                if (_UseFullList || InfoRecordList == null || InfoRecordList.Count == 0) {
                     // Group 0 is replaced by the subject-occurrence code before the documents list
                     // is built.
                     if (templateGroup == 0)

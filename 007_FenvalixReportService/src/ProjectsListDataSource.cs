@@ -136,8 +136,8 @@ namespace Fenvalix.ReportService
           // loaded.
           ProjectList = _DataService.GetPlanningListItems ();
         }
-        // If the temporary ObservableCollection is still empty...
-        if (ProjectList == null || ProjectList.Count == 0)
+        // If the full list is forced or the temporary ObservableCollection is still empty...
+        if (_UseFullList || ProjectList == null || ProjectList.Count == 0)
         {
           // ... load the report list items before we return it:
           ProjectList = _DataService.GetReportPlanningListItems (EListModelType.project);

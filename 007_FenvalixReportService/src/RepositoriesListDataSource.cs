@@ -133,8 +133,8 @@ namespace Fenvalix.ReportService
           // refresh below.
           RepositoryList = _DataService.GetRepositoryGridList ();
         }
-        // If the temporary ObservableCollection is still empty...
-        if (RepositoryList == null || RepositoryList.Count == 0)
+        // If the full list is forced or the temporary ObservableCollection is still empty...
+        if (_UseFullList || RepositoryList == null || RepositoryList.Count == 0)
         {
           // ... refresh the grid list before we return it:
           _DataService.RefreshRepositoryGridList (EListControlTypes.Report);

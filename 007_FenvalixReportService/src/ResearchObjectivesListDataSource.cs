@@ -138,8 +138,8 @@ namespace Fenvalix.ReportService
           // below instead.
           ObjectiveList = _DataService.GetPlanningListItems ();
         }
-        // If the temporary ObservableCollection is still empty...
-        if (ObjectiveList == null || ObjectiveList.Count == 0)
+        // If the full list is forced or the temporary ObservableCollection is still empty...
+        if (_UseFullList || ObjectiveList == null || ObjectiveList.Count == 0)
         {
           // ... load the report list items before we return it:
           ObjectiveList = _DataService.GetReportPlanningListItems (EListModelType.researchobj);

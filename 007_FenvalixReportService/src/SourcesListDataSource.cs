@@ -105,15 +105,16 @@ namespace Fenvalix.ReportService
             if (_DataService != null)
             {
                 // The grid list is used only for selection or filter output and only for the
-                // default group; otherwise SourceList keeps its previous contents.
+                // default group; a full list is loaded below, otherwise SourceList keeps its
+                // previous contents.
                 if (!_UseFullList && !useSources )
                 {
                     SourceList = _DataService.GetSourceGridList();   // Use the Sources in the current grid vm
                 }
 
-                // An empty or missing grid list falls through to a database query; a zero group is
-                // mapped to the default group before querying.
-                if ((SourceList == null || SourceList.Count == 0))
+                // A full list or an empty or missing grid list falls through to a database query; a
+                // zero group is mapped to the default group before querying.
+                if ((_UseFullList || SourceList == null || SourceList.Count == 0))
                 {
                     if (templateGroup == 0)
                     {

@@ -100,7 +100,7 @@ namespace Fenvalix.ReportService
                 }
 
                 // The grid list is fetched for selection and filter output; full list skips it and
-                // uses any list left from before.
+                // loads the list below.
                 if (!_UseFullList)       // Use the Subjects in the current grid vm
                 {
                     SubjectList = this._DataService.GetSubjGridList();
@@ -112,7 +112,7 @@ namespace Fenvalix.ReportService
                     SubjectList = null;
                 }
 
-                if (SubjectList == null || SubjectList.Count == 0)
+                if (_UseFullList || SubjectList == null || SubjectList.Count == 0)
                 {
                     // Reached also after the type mismatch above, so the list then comes from the
                     // database by template group.
