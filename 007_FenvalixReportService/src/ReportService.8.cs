@@ -108,7 +108,7 @@ namespace Fenvalix.ReportService
                         case EInfoValueType.IntType64:
                         case EInfoValueType.FloatType:
                         case EInfoValueType.DoubleType:
-                            ((CellRange)worksheet.Cells)[rowCnt, i].Value = rec[dswhichfield].ToString();
+                            ((CellRange)worksheet.Cells)[rowCnt, i].Value = rec[dswhichfield]?.ToString();
                             break;
                         case EInfoValueType.Boolean:
                             ((CellRange)worksheet.Cells)[rowCnt, i].Value = (((bool?)rec[dswhichfield]) == true) ? "X" : "";
