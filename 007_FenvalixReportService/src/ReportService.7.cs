@@ -208,7 +208,8 @@ namespace Fenvalix.ReportService
         /// <summary>
         /// Builds the headers recursively. colIndex is shared by reference, so sibling bands are
         /// laid out left to right, each starting where the previous one ended. Each nesting level
-        /// moves rowIndex down one row. Column captions always go on baseRowIndex.
+        /// with a nonzero height moves rowIndex down one row. Column captions always go on
+        /// baseRowIndex.
         /// </summary>
         private List<FenvalixTemplateColumnVM> BuildHeaders(Worksheet worksheet, FenvalixTemplateHeaderBandVM headerband, int baseRowIndex, int rowIndex, int TopOverwriteRow, Dictionary<string, int> fieldNameDict, ref int colIndex)
         {
@@ -226,7 +227,7 @@ namespace Fenvalix.ReportService
                 int beginningIndex = colIndex;
                 foreach (FenvalixTemplateHeaderBandVM childHeaderband in headerband.ChildBands)
                 {
-                    returnedColumns.AddRange(BuildHeaders(worksheet, childHeaderband, baseRowIndex, rowIndex + 1, TopOverwriteRow, fieldNameDict, ref colIndex));
+                    returnedColumns.AddRange(BuildHeaders(worksheet, childHeaderband, baseRowIndex, rowIndex + (headerband.HeaderHeight > 0 ? 1 : 0), TopOverwriteRow, fieldNameDict, ref colIndex));
                 }
                 // The band label is merged only when its children span more than one column, since
                 // merging a single cell is not needed.
