@@ -286,13 +286,13 @@ namespace Fenvalix.MainApp
             {
                 // is it busy or not
                 ((ClzBusyIndicatorViewModel)busyIndicatorVM).Status = obj.Header;
-                // The indicator is shown only from the Closed state and closed only when it is
-                // neither closing nor closed, so repeated messages cannot show it twice or close
-                // it twice.
+                // The indicator is shown only from the Closed state and closed only by a not-busy
+                // message when it is neither closing nor closed, so repeated messages cannot show
+                // it twice or close it twice.
                 if (obj.IsBusy == true && ClzBusyIndicatorMgr.State == SplashScreenState.Closed)
                     ClzBusyIndicatorMgr.Show(this, WindowStartupLocation.CenterOwner, true, InputBlockMode.WindowContent, 0);
                 else
-                    if (ClzBusyIndicatorMgr.State != SplashScreenState.Closing && ClzBusyIndicatorMgr.State != SplashScreenState.Closed)
+                    if (!obj.IsBusy && ClzBusyIndicatorMgr.State != SplashScreenState.Closing && ClzBusyIndicatorMgr.State != SplashScreenState.Closed)
                         ClzBusyIndicatorMgr.Close();
             }
         }

@@ -437,7 +437,7 @@ namespace Fenvalix.MainApp
             }
             else
             {
-                // The indicator opens only from Closed, with progress reset to 0. Any other
+                // The indicator opens only from Closed, with progress reset to 0. A not-busy
                 // message closes it unless it is already closing or closed, so repeated messages
                 // do not show or close it twice.
                 if (obj.IsBusy && ClzBusyIndicatorMgr.State == SplashScreenState.Closed)
@@ -445,7 +445,7 @@ namespace Fenvalix.MainApp
                     ClzBusyIndicatorMgr.ViewModel.Progress = 0;
                     ClzBusyIndicatorMgr.Show(this);
                 }
-                else
+                else if (!obj.IsBusy)
                 {
                     if (!(ClzBusyIndicatorMgr.State == SplashScreenState.Closing) && !(ClzBusyIndicatorMgr.State == SplashScreenState.Closed))
                     {

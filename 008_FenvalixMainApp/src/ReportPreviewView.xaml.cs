@@ -82,7 +82,7 @@ namespace Fenvalix.MainApp
     #region BusyIndication
     /// <summary>
     /// Messages for the main window are ignored here. The indicator opens only from the Closed
-    /// state. Any other message closes it, unless it is already closing or closed.
+    /// state. A not-busy message closes it, unless it is already closing or closed.
     /// </summary>
     private void UpdateBusyIndicatorStatus(BusyIndicatorStatusMessage obj)
     {
@@ -97,7 +97,7 @@ namespace Fenvalix.MainApp
           // have to pass in an object that is visual
           this.ClzBusyIndicatorMgr.Show(this, System.Windows.WindowStartupLocation.CenterOwner, true, InputBlockMode.Owner);
         }
-        else if ((this.ClzBusyIndicatorMgr.State != SplashScreenState.Closing) && (this.ClzBusyIndicatorMgr.State != SplashScreenState.Closed))
+        else if (!obj.IsBusy && (this.ClzBusyIndicatorMgr.State != SplashScreenState.Closing) && (this.ClzBusyIndicatorMgr.State != SplashScreenState.Closed))
         {
           this.ClzBusyIndicatorMgr.Close();
         }
