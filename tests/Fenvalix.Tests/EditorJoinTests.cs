@@ -618,6 +618,22 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// The advanced options dialog for a type that offers alternate IDs (V60), on a
+        /// file whose stored choice is None: the AFN chosen in its export box and OK saved.
+        /// </summary>
+        [Fact]
+        public void AlternateIDChosenForATypeThatOffersItIsSavedOverAStoredNone()
+        {
+            Assert.Equal(EAltIDHandling.None, service.GetDataAccess().GetExportAltID());
+            var options = new AdvancedOptionsViewModel(service, dialogs, config);
+            typeof(AdvancedOptionsViewModel).GetMethod("Initialize", Members).Invoke(options, new object[] { EFileInterfaceType.V60, 0L });
+            options.AdvancedAltIDExportSelection = options.AdvancedAltIDExportList.Single(o => o.IntValue == (int)EAltIDHandling.AFN);
+            options.SetAdvancedAltIDCommand.Execute(null);
+
+            Assert.Equal(EAltIDHandling.AFN, service.GetDataAccess().GetExportAltID());
+        }
+
+        /// <summary>
         /// A research form's field whose wrapper runs no data annotation check: that check reads the
         /// attributes of the WPF types among its properties, which Mono cannot (the field model has no
         /// annotations to check).

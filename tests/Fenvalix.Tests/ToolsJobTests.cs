@@ -233,5 +233,29 @@ namespace Fenvalix.Tests
             Assert.Equal(ids[0], data.GetRecord<Fenvalix.DataAccess.SUBJECT>(subject).ADM0PLACEPARTID);
             Assert.Equal("Paris", data.GetRecord<LISTVALUELOOKUP>(value)?.VALUE);
         }
+
+        /// <summary>
+        /// The event location editor's list (BuildEventLocationList, which its constructor calls)
+        /// over events with and without a place summary: the events with none make one entry. Its
+        /// constructor sizes a column from WPF's Application.Current, so the editor is made without
+        /// it and given the data service and the list dictionary the constructor keeps.
+        /// </summary>
+        [Fact]
+        public void EventLocationListHoldsTheEventsWithoutAPlace()
+        {
+            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
+            SQLiteDataAccess data = service.GetDataAccess();
+            foreach (string place in new[] { "Leeds", null, "Leeds", null })
+                data.InsertRecord(new EVENT { TITLE = "Birth", PLACESUMMARY = place });
+            var editor = (Fenvalix.MainApp.EventLocationEditorViewModel)System.Runtime.Serialization.FormatterServices.GetUninitializedObject(typeof(Fenvalix.MainApp.EventLocationEditorViewModel));
+            var flags = BindingFlags.NonPublic | BindingFlags.Instance;
+            typeof(Fenvalix.MainApp.EventLocationEditorViewModel).GetField("_DataService", flags).SetValue(editor, service);
+            typeof(Fenvalix.MainApp.EventLocationEditorViewModel).GetField("_placeSummaryToListItemDict", flags).SetValue(editor, new System.Collections.Generic.Dictionary<string, int>());
+
+            editor.BuildEventLocationList();
+
+            Assert.Equal(2, editor.EventLocationList.Single(l => l.LocationText == "Leeds").EventCount);
+            Assert.Equal(2, editor.EventLocationList.Single(l => string.IsNullOrEmpty(l.LocationText)).EventCount);
+        }
     }
 }
