@@ -693,5 +693,30 @@ namespace Fenvalix.Tests
             string remarks = reader.GetPersonByLinkedID(john.ID.ToString()).Remarks;
             Assert.Equal(new[] { "Farmer at Leeds.", "Moved to York in 1880.", "Died there in 1901." }, remarks.Split(new[] { Environment.NewLine }, StringSplitOptions.None));
         }
+
+        /// <summary>
+        /// A GEDCOM file imported, Mary's birth then entered in the new file and a _UID given to her
+        /// in the GEDCOM file; her link is made again in the transfer manager (its ID cell edited:
+        /// Link). Her new UID is written to her record, and her birth stays, as the file has none.
+        /// </summary>
+        [Fact]
+        public void LinkingAgainKeepsTheBirthThatTheFileDoesNotHave()
+        {
+            string tree = WriteGedcom("tree.ged", "TEST");
+            Import(OpenTransferManager(EFileInterfaceType.GEDCOM, tree, false));
+            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
+            var data = service.GetDataAccess();
+            Fenvalix.DataAccess.SUBJECT mary = data.GetAllRecords<Fenvalix.DataAccess.SUBJECT>().Single(p => p.SEX == "F");
+            mary.EVENT1DATE = "1852";
+            data.UpdateRecord(mary);
+            File.WriteAllText(tree, File.ReadAllText(tree).Replace("1 NAME Mary /Jones/", "1 NAME Mary /Jones/\r\n1 _UID 0123456789ABCDEF0123456789ABCDEF0000"));
+
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.GEDCOM, tree, false);
+            Call(manager, "Link", manager.FenvalixGridItemsSet.Single(p => p.NameCol2 == "Mary"));
+
+            mary = data.GetRecord<Fenvalix.DataAccess.SUBJECT>(mary.SUBJECTID.Value);
+            Assert.Contains("0123456789ABCDEF0123456789ABCDEF", mary.UIDLIST);
+            Assert.Equal("1852", mary.EVENT1DATE);
+        }
     }
 }
