@@ -156,6 +156,27 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A file whose stored primary link is another Fenvalix file, listed by the external files
+        /// screen's refresh (UpdatePrimaryValue, made here as above): the researcher at work stays
+        /// the current one, whose ID the records written next carry.
+        /// </summary>
+        [Fact]
+        public void ExternalFilesRefreshWithAFenvalixFilePrimaryKeepsTheCurrentResearcher()
+        {
+            long researcher = service.GetCurrentResearcher().RESEARCHERID;
+            service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.EXTERNALSYNCFILE
+            {
+                SYNCFILEPATH = Path.Combine(dir, "other.clz"), SYNCFILETYPE = (long)EFileInterfaceType.Fenvalix, CREATEDBYID = researcher, UPDATEDBYID = researcher,
+                CREATEDDATE = DateTime.Now.ToUniversalTime(), UPDATEDDATE = DateTime.Now.ToUniversalTime()
+            });
+            service.SetPrimaryExternalID(service.GetExternalLinksList().Single().SYNCFILEID);
+            var files = new ExternalFilesViewModel(service, dialogs, config, media);
+            files.UpdatePrimaryValue(service.GetPrimaryExternalID(), false);
+
+            Assert.Equal(researcher, service.GetCurrentResearcher().RESEARCHERID);
+        }
+
+        /// <summary>
         /// A repository with two linked media files, opened in its editor (OpenRepository's load),
         /// whose MediaLinksLoadedMessage the media panel takes (RepositoryDataLoaded, made here up to
         /// the grouped view it builds over the links for its grid, which is WPF's CollectionViewSource).
@@ -188,6 +209,25 @@ namespace Fenvalix.Tests
 
             Assert.Equal(new[] { paths[1] }, service.LoadCurrentRepository(id).ReposMediaLinks.Select(l => l.Media.FILEPATH));
             Assert.Empty(dialogProxy.Calls);
+        }
+
+        /// <summary>
+        /// The same repository's links loaded into the panel in read-only mode (the loaded message's
+        /// ReadOnlyMode, set here as EditorDataLoaded sets it): the Unlink item's command is off.
+        /// </summary>
+        [Fact]
+        public void ReadOnlyRecordsMediaLinkCannotBeUnlinked()
+        {
+            long id = Insert(new Fenvalix.DataAccess.REPOSITORY { REPOSITORYNAME = "County Record Office" })[0];
+            long file = Insert(new Fenvalix.DataAccess.MEDIA { FILEPATH = Path.Combine(dir, "baptism.txt"), MEDIATYPE = (int)EMediaType.Text, TITLE = "baptism.txt", THUMBNAIL = new byte[0] })[0];
+            Insert(new Fenvalix.DataAccess.OWNERMEDIALINK { ATTACHID = id, ATTACHTYPE = (long)EMediaOwnerType.REPOSITORY, MEDIAID = file, SEQUENCENO = 0 });
+            REPOSITORYVM repository = service.LoadCurrentRepository(id);
+            var panel = new MediaPanelViewModel(service, dialogs, media, config) { PanelOwnerType = EMediaOwnerType.REPOSITORY };
+            panel.MediaLinks = repository.ReposMediaLinks;
+            panel.ReadOnlyMode = true;
+
+            Set(panel, "MediaPanel", "mediaGrid", "SelectedItem", panel.MediaLinks[0]);
+            Assert.False(((ICommand)Get(panel, "MediaPanel", "unlinkMenuItem", "Command")).CanExecute(null));
         }
 
         long[] Insert<T>(params T[] records) => records.Select(r => service.GetDataAccess().InsertRecord(r)).ToArray();
