@@ -55,7 +55,7 @@ namespace Fenvalix.MainApp
             if (_detailCopyMode && _prevSelectedSubject!=null && _prevSelectedSubject!=_selectedSubject)
             {
                 long subjectId = 0;
-                string subjectIdText = _selectedSubject["SUBJECTID"].ToString();
+                string subjectIdText = _selectedSubject["SUBJECTID"]?.ToString();
                 // An ID that does not parse is treated like an unsaved subject, the same as an ID
                 // of zero or less.
                 if (long.TryParse(subjectIdText, out subjectId))
@@ -156,7 +156,7 @@ namespace Fenvalix.MainApp
                 if (!SelectedSubject.NameLocked)
                 {
                     string fullname;
-                    fullname = SelectedSubject["SUBJECTID"].ToString();
+                    fullname = SelectedSubject["SUBJECTID"]?.ToString();
                     // A subject with no ID or an ID of zero or less shows "New" in its header
                     // instead of its ID.
                     if ((SelectedSubject.SubjectID ?? 0) <= 0)

@@ -72,7 +72,7 @@ namespace Fenvalix.MainApp
                     {
                         // Rows are dynamic, so ids are compared as strings. If several rows match,
                         // the last one stays selected.
-                        if(subjObj["SUBJECTID"].ToString() == msg.SelectSubjectID.ToString())
+                        if(subjObj["SUBJECTID"]?.ToString() == msg.SelectSubjectID.ToString())
                         {
                             ((FormInfoViewModel)DataContext).SelectedSubject = subjObj;
                         }

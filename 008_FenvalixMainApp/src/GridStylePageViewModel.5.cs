@@ -32,7 +32,7 @@ namespace Fenvalix.MainApp
         {
             if (SelectedSubject != null && !SelectedSubject.NameLocked)
             {
-                string subjectId = SelectedSubject["SUBJECTID"].ToString();
+                string subjectId = SelectedSubject["SUBJECTID"]?.ToString();
                 // A null or non-positive SubjectID means the record has not been saved yet, so the
                 // header shows "New" in place of an id and a default name is filled in first.
                 if ((SelectedSubject.SubjectID ?? 0) <= 0)

@@ -43,7 +43,7 @@ namespace Fenvalix.MainApp
                 long SUBJECTID;
                 // A SUBJECTID that does not parse as a number is treated the same as zero or a
                 // negative id, so false is passed.
-                if (long.TryParse((string)_selectedSubject["SUBJECTID"].ToString(), out SUBJECTID))
+                if (long.TryParse((string)_selectedSubject["SUBJECTID"]?.ToString(), out SUBJECTID))
                     _DataService.PrepareDetailData(SUBJECTID > 0, _detailCopyMode, _prevSelectedItem, _selectedSubject);
                 else
                     _DataService.PrepareDetailData(false, _detailCopyMode, _prevSelectedItem, _selectedSubject);

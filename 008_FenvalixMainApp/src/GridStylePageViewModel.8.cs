@@ -40,7 +40,7 @@ namespace Fenvalix.MainApp
 
             // Read before the "New" check so saved subjects show their real SUBJECTID. A null or
             // non-positive SubjectID replaces it, giving e.g. "Smith, John  [New]".
-            string subjectID = SelectedSubject["SUBJECTID"].ToString();
+            string subjectID = SelectedSubject["SUBJECTID"]?.ToString();
 
             // Check to see if SUBJECTID is new so we don't include the SUBJECTID in the NAME
             if ((SelectedSubject.SubjectID ?? 0) <= 0)

@@ -19,7 +19,7 @@ namespace Fenvalix.MainApp
             // to lock.
             string tempType = SelectedSubject["NAME"].ToString();
             //get to the databinding names "NAME", "SUBJECTID" - these are already there in memory and bound to the panel;
-            string reason = SelectedSubject["SUBJECTID"].ToString();
+            string reason = SelectedSubject["SUBJECTID"]?.ToString();
             // A null or non-positive SubjectID means the record is unsaved, so the caption shows
             // "New" instead of an id.
             if ((SelectedSubject.SubjectID ?? 0) <= 0)

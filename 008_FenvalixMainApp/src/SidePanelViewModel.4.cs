@@ -58,7 +58,7 @@ namespace Fenvalix.MainApp
                         _TargetATM = (((FamilyGridModel)rootsel.Model).SourceObject) as AssertedTargetModelVM;
                 }
 
-                string sid = _selectedSubject["SUBJECTID"].ToString();
+                string sid = _selectedSubject["SUBJECTID"]?.ToString();
 
                 // A SUBJECTID that does not parse as a long skips the add and the tree reload, but
                 // the refresh message below is still sent.
