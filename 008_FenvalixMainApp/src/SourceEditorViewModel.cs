@@ -1454,6 +1454,7 @@ namespace Fenvalix.MainApp
                     Serializer.Deserialize<MainGridSettings>(CustomColumns) as MainGridSettings;  //get the saved custom column layout
 
             //Restore any columns which are not currently in our customized settings ( from defaults )
+            if (defaultGridSettings != null)
             foreach (MainGridColumnSettings  col in defaultGridSettings.Columns)
             {
                 if (col.Width > 0)
