@@ -527,6 +527,8 @@ namespace Fenvalix.MainApp {
 					loopItem = loopItem.ParentRec;
 				}
 				if( loopItem == null ) {
+					_CommandInProgress = false;
+					UpdateCommands();
 					return;
 				}
 				if( !FamsRemoved.Contains(loopItem)) {
