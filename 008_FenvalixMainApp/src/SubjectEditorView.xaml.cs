@@ -552,7 +552,10 @@ namespace Fenvalix.MainApp
                     nMsg.Invoke(false);
                 }
                 else
+                {
                     nMsg.Invoke(true);
+                    return;
+                }
             }
             nMsg.Invoke(false);
             Messenger.Default.Unregister<string>(this, MsgMonitor);
