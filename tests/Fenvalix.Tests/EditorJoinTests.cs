@@ -284,6 +284,23 @@ namespace Fenvalix.Tests
             return panel;
         }
 
+        /// <summary>
+        /// The family panel's Generate Families on a new record of two persons, once the participant
+        /// manager has closed with no family made (Manage Members then leaves the panel with no
+        /// family tree): the record's families are looked for and none found, which is said, with no
+        /// error.
+        /// </summary>
+        [Fact]
+        public void GenerateFamiliesOnARecordWithNoFamilySaysNoneWereFound()
+        {
+            var panel = RecordSidePanel(out _, out _, out _, "Jones", "Smith");
+            panel.FamilyItemsSet = null;
+            Button(panel, "FamilyPanel", "autoGenFamiliesBtn").Execute(null);
+
+            Assert.True(dialogProxy.Calls.Last().StartsWith("ShowInfoMessage: No families could be identified."), string.Join("\n", dialogProxy.Calls));
+            Assert.All(dialogProxy.Calls.Take(dialogProxy.Calls.Count - 1), c => Assert.Contains("System.Windows.Thickness", c));
+        }
+
         static void ChooseEvent(SidePanelViewModel panel, Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedEvent = row; panel.SelectedEvents.Clear(); panel.SelectedEvents.Add(row); }
 
         static void ChooseFamilyRow(SidePanelViewModel panel, Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedFamily = row; panel.SelectedFamilys.Clear(); panel.SelectedFamilys.Add(row); }
