@@ -948,6 +948,25 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A repository chosen in the source panel's repository box on a new record (the list as
+        /// the editor's loaded message fills it) is the repository its source is saved with.
+        /// </summary>
+        [Fact]
+        public void RepositoryChosenInTheSourcePanelIsSavedWithTheRecordsSource()
+        {
+            service.CreateNewRepository();
+            service.GetCurrentRepository().REPOSITORYNAME = "County Record Office";
+            service.SaveCurrentRepository();
+            var panel = RecordSourcePanel();
+            panel.RepositoryList = service.GetRepositoriesList();
+            Choose(panel, "SourcePanelView", "reposCombo", "County Record Office");
+            service.SaveCurrentDocument();
+
+            var db = service.GetDataAccess().GetSQLiteConnection();
+            Assert.Equal(new long?[] { panel.RepositoryList.Single().ID }, db.Query<long?>("SELECT s.REPOSITORYID FROM DOCUMENT d JOIN SOURCE s ON s.SOURCEID = d.SOURCEID"));
+        }
+
+        /// <summary>
         /// The source panel's media buttons on a new record's source: Add opens the WPF file dialog
         /// and then adds the file chosen (AddMedia, made here); the record is saved. With the file's
         /// link chosen in the list, Copy to Record sends it to the record's media panel (its links
