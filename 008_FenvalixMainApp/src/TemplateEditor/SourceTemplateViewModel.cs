@@ -463,13 +463,14 @@ namespace Fenvalix.MainApp.TemplateEditor
 
         #region Command Methods
         /// <summary>
-        /// Once the templates are saved, the format model for the selected template is reloaded.
-        /// This makes the descriptors reflect the stored state.
+        /// Once the templates are saved, the format model for the selected template is reloaded,
+        /// unless the descriptors have unsaved changes. This makes the descriptors reflect the
+        /// stored state.
         /// </summary>
         private void ExecuteSaveSourceTemplates()
         {
             _DataService.SaveSourceTemplates(_SourceTemplatesModel);
-            if(_selectedSourceTemplate != null)
+            if(_selectedSourceTemplate != null && AllowSourceTemplateChange)
             { 
                 _SourceTemplateFormatModel = _DataService.GetSourceTemplateFormat(_selectedSourceTemplate.SOURCETEMPLATECODE, _selectedSourceTemplate.SOURCETEMPLATENAME);
                 RaisePropertyChanged("SourceFieldDescCollection");
@@ -724,8 +725,8 @@ namespace Fenvalix.MainApp.TemplateEditor
         }
         /// <summary>
         /// Offers to save or discard unsaved template changes and then unsaved descriptor changes,
-        /// in that order. The template save reloads the format model first, which can leave fewer
-        /// descriptor edits to ask about.
+        /// in that order. The template save or discard keeps unsaved descriptor edits, so they are
+        /// asked about next.
         /// </summary>
         private bool CloseActiveEdit()
         {
