@@ -300,6 +300,26 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// The media tool's search for missing files in a folder that exists (the test's): the scan's
+        /// work (bgMediaFileScanWorker_DoWork, run by the worker that DoAsyncSearch starts after its
+        /// folder dialog, which is WPF) checks the folder's path and goes on to scan it, with no
+        /// warning.
+        /// </summary>
+        [Fact]
+        public void SearchForMissingFilesScansAFolderThatExists()
+        {
+            var tool = new MediaToolViewModel(service, dialogs, config, media);
+            SetField(tool, "_SearchFolder", dir);
+            SetField(tool, "bgMediaFileScanWorker", new System.ComponentModel.BackgroundWorker { WorkerSupportsCancellation = true });
+            var work = new System.ComponentModel.DoWorkEventArgs(null);
+            Call(tool, "bgMediaFileScanWorker_DoWork", null, work);
+
+            Assert.Empty(dialogProxy.Calls);
+            Assert.False(work.Cancel);
+            Assert.NotNull(work.Result);
+        }
+
+        /// <summary>
         /// Bulk edit of two of three information records (DocumentsViewModel.BulkEditItem): the
         /// editor's view (WPF) sets the editor up for records, the personal file ID box is checked and
         /// the ID typed; after OK, BulkEditItem writes it on each selected record that has none.
