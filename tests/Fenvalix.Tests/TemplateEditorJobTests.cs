@@ -164,6 +164,50 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A source template typed into a new row of the source types grid, with no template selected
+        /// yet, is saved by the grid's OK button.
+        /// </summary>
+        [Fact]
+        public void NewSourceTemplateIsSavedByItsOKButtonWithNoTemplateSelected()
+        {
+            const string sourceView = "TemplateEditor/SourceTemplateView";
+            var sources = new SourceTemplateViewModel(service, dialogs);
+            SOURCETEMPLATEVM template = sources.NewSourceTemplate();
+            Rows(sources, sourceView, "SourceTypesGrid").Add(template);
+            TypeInto(template, sourceView, "SourceTemplateColumn", "Parish magazine");
+            Assert.True(EditorJoinTests.Button(sources, sourceView, "STypeOKBtn").CanExecute(null));
+            EditorJoinTests.Button(sources, sourceView, "STypeOKBtn").Execute(null);
+
+            Assert.True(dialogProxy.Calls.Count == 0, string.Join("\n", dialogProxy.Calls));
+            Assert.Contains("Parish magazine", new SourceTemplateViewModel(service, dialogs).SourceTemplateCollection.Select(t => t.SOURCETEMPLATENAME));
+        }
+
+        /// <summary>
+        /// A link added under a saved place format, then the format renamed and saved by the formats'
+        /// OK button: the link is still in the links grid, and the links' OK button stores it.
+        /// </summary>
+        [Fact]
+        public void UnsavedPlaceTypeLinkIsKeptWhenThePlaceFormatsAreSaved()
+        {
+            const string placeView = "TemplateEditor/PlaceFormatView";
+            var places = new PlaceFormatViewModel(service, dialogs);
+            PLACEFORMATLOOKUPVM format = places.NewPlaceFormat();
+            Rows(places, placeView, "PlaceFormatGrid").Add(format);
+            TypeInto(format, placeView, "PlaceFormatColumn", "Town, County");
+            EditorJoinTests.Button(places, placeView, "PFormatOKBtn").Execute(null);
+            ScreenJoinTests.Set(places, placeView, "PlaceFormatGrid", "SelectedItem", format);
+            ScreenJoinTests.Set(places, placeView, "PlaceInfoTypeGrid", "SelectedItem", places.PlaceInfoTypeCollection.Single(t => t.Name == "County"));
+            EditorJoinTests.Button(places, placeView, "AddLinkBtn").Execute(null);
+            TypeInto(format, placeView, "PlaceFormatColumn", "Town, Shire");
+            EditorJoinTests.Button(places, placeView, "PFormatOKBtn").Execute(null);
+
+            Assert.Single(Rows(places, placeView, "PlaceLinkGrid"));
+            EditorJoinTests.Button(places, placeView, "PTLinksOKBtn").Execute(null);
+            Assert.True(dialogProxy.Calls.Count == 0, string.Join("\n", dialogProxy.Calls));
+            Assert.Equal(new[] { "County" }, service.GetPlaceTypeLinks(format.PLACEFORMATCODE).PlaceTypeLinks.Select(l => l.InfoTypeName));
+        }
+
+        /// <summary>
         /// A role deleted on the roles list and the deletion cancelled (its Delete and Cancel
         /// buttons), then the role renamed: the Save button is enabled and writes the new name.
         /// </summary>
