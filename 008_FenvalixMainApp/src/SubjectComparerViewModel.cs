@@ -675,22 +675,12 @@ namespace Fenvalix.MainApp
 
 							if (isParentChildRole != null)
 							{
-								if (isParentChildRole == true)
-								{
-									if (!infoRecModel.PSubjList.Any(g => g.Any(m => m.FamilyGroupID == family.ItemID)))
-										infoRecModel.PSubjList.Add(familySubjects);
-									else // the group is listed once; this subject's own cell in it is still marked as selected
-										foreach (SubjStringModel cell in infoRecModel.PSubjList.SelectMany(g => g).Where(m => m.FamilyGroupID == family.ItemID && m.SubjID == subject.SUBJECTID))
-											cell.SelectedSubjectID = subject.SUBJECTID;
-								}
-								else
-								{
-									if (!infoRecModel.CSubjList.Any(g => g.Any(m => m.FamilyGroupID == family.ItemID)))
-										infoRecModel.CSubjList.Add(familySubjects);
-									else // the group is listed once; this subject's own cell in it is still marked as selected
-										foreach (SubjStringModel cell in infoRecModel.CSubjList.SelectMany(g => g).Where(m => m.FamilyGroupID == family.ItemID && m.SubjID == subject.SUBJECTID))
-											cell.SelectedSubjectID = subject.SUBJECTID;
-								}
+								List<List<SubjStringModel>> groupList = (isParentChildRole == true) ? infoRecModel.PSubjList : infoRecModel.CSubjList;
+								if (!groupList.Any(g => g.Any(m => m.FamilyGroupID == family.ItemID)))
+									groupList.Add(familySubjects);
+								else // the group is listed once; this subject's own cell in it is still marked as selected
+									foreach (SubjStringModel cell in groupList.SelectMany(g => g).Where(m => m.FamilyGroupID == family.ItemID && m.SubjID == subject.SUBJECTID))
+										cell.SelectedSubjectID = subject.SUBJECTID;
 							}
 						}
 					}
