@@ -216,7 +216,7 @@ namespace Fenvalix.Tests
         [Fact]
         public void EachImageViewerCommandIsBoundInTheViewer()
         {
-            string Source(string file, [CallerFilePath] string test = "") => File.ReadAllText(Path.Combine(Path.GetDirectoryName(test), "..", "..", "001_FenvalixCommon", "src", file));
+            string Source(string file, [CallerFilePath] string test = "") => File.ReadAllText(Path.Combine(Path.GetDirectoryName(test), "..", "..", "Fenvalix.Common", "src", file));
             string xaml = Source("FenvalixImageViewer.xaml");
             var commands = Regex.Matches(Source("FenvalixImageViewerViewModel.cs"), @"public DevExpress\.Mvvm\.DelegateCommand (\w+) ").Cast<Match>().Select(m => m.Groups[1].Value).ToList();
             Assert.Equal(28, commands.Count);

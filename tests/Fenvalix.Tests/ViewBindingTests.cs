@@ -51,9 +51,9 @@ namespace Fenvalix.Tests
         {
             foreach (string start in new[] { Path.GetDirectoryName(thisFile), AppDomain.CurrentDomain.BaseDirectory, Directory.GetCurrentDirectory() })
                 for (var d = string.IsNullOrEmpty(start) ? null : new DirectoryInfo(start); d != null; d = d.Parent)
-                    if (File.Exists(Path.Combine(d.FullName, "008_FenvalixMainApp", "src", "MainWindow.xaml")))
-                        return Path.Combine(d.FullName, "008_FenvalixMainApp", "src");
-            throw new DirectoryNotFoundException("008_FenvalixMainApp/src");
+                    if (File.Exists(Path.Combine(d.FullName, "Fenvalix.MainApp", "src", "MainWindow.xaml")))
+                        return Path.Combine(d.FullName, "Fenvalix.MainApp", "src");
+            throw new DirectoryNotFoundException("Fenvalix.MainApp/src");
         }
 
         static IEnumerable<string> XamlFiles() => Directory.GetFiles(SourceFolder(), "*.xaml", SearchOption.AllDirectories);
