@@ -16,7 +16,7 @@ using Xunit;
 namespace Fenvalix.Tests
 {
     /// <summary>
-    /// The editors joined to their view models (issue 27), on a new file made by CreateNewDatabase:
+    /// The editors joined to their view models, on a new file made by CreateNewDatabase:
     /// each button, combo box and name box is reached through what the view's XAML binds it to, on
     /// the view model the program gives that view. WPF does not run under Mono: where a step needs
     /// it, the test makes the calls beneath it in the handler's order.
@@ -306,7 +306,7 @@ namespace Fenvalix.Tests
         static void ChooseFamilyRow(SidePanelViewModel panel, Fenvalix.DataService.Wrappers.TreeGridRecordVM row) { panel.SelectedFamily = row; panel.SelectedFamilys.Clear(); panel.SelectedFamilys.Add(row); }
 
         /// <summary>
-        /// The right-click menus of a record's events and family panels (issue 34): on a saved
+        /// The right-click menus of a record's events and family panels: on a saved
         /// record with two events, each with all of its three persons, and a family of the three,
         /// the events panel's Move Person Up on the second event's second person, its Remove Person
         /// on the third and its Move Up on that event (which renumbers the events, not their
@@ -436,7 +436,7 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// The subject editor (issue 42) on a person of the saved record above, who is also named
+        /// The subject editor on a person of the saved record above, who is also named
         /// with another on a second record and is the target of a research objective. OpenSubject's
         /// SetupSupportedViews builds the WPF tab panels, so the calls before it are made here. The
         /// event and family panels show each row's texts in their columns and the rows under it; the
@@ -515,7 +515,7 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// The rows' own rules (issue 38), on a record with a Birth of Jones, a Baptism of no one, a
+        /// The rows' own rules, on a record with a Birth of Jones, a Baptism of no one, a
         /// family of Jones and his son Smith, one of Smith alone and one of Smith, Brown and Green as
         /// parents, made as above: in its trees as the side panel shows them (rebuilt by the editor's
         /// loaded message), and as the export editor builds them for it. The export editor's load
@@ -698,7 +698,7 @@ namespace Fenvalix.Tests
 
         /// <summary>
         /// A new project's and a new task's title and one more field typed into their editors' forms
-        /// (issue 40) and saved by the Save buttons; the task's Save refuses it until its objective is
+        /// and saved by the Save buttons; the task's Save refuses it until its objective is
         /// chosen. The editors' steps need WPF (OpenProject's and OpenResearchTask's grid Bindings, and
         /// the column layout the save handlers read from the WPF grid first): the calls beneath them
         /// are made in their order (the new record, and OpenResearchTask's choice of the task's project;

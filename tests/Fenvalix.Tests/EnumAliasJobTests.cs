@@ -11,7 +11,7 @@ using Xunit;
 namespace Fenvalix.Tests
 {
     /// <summary>
-    /// Jobs whose two ends name one enum member differently (issue 17): each runs through the code
+    /// Jobs whose two ends name one enum member differently: each runs through the code
     /// the program joins, on a new database made by SQLiteDataService.CreateNewDatabase.
     /// </summary>
     [Collection("DataAccess")]
@@ -23,7 +23,7 @@ namespace Fenvalix.Tests
         /// The transfer screen opens the file under the type its caller passes (DataTransferMgrView's
         /// constructor sets OtherFileType; InitExternalDataService hands it to ExtDataService.Initialize)
         /// and its grid asks for subjects. Driven beneath both: the view model cannot be built yet (its
-        /// constructor loads file-type icons the build lacks, issue 20) and Mono cannot compile
+        /// constructor loads file-type icons the build lacks) and Mono cannot compile
         /// Initialize (it names WPF's OpenFileDialog), so the test makes Initialize's two steps for
         /// a given path, the reader for the type and the file's link record.
         /// </summary>
@@ -40,7 +40,7 @@ namespace Fenvalix.Tests
         /// The import of a person born "12 MAR 1850" (DataTransferMgrViewModel's import command:
         /// SetupImportFromExternal, then DoImportFromExternal, which writes each queued person with
         /// XferInSubject). Both public steps pump WPF (the wait cursor, DBUtils.DoEvents in the
-        /// progress messages; issue 20), so the test queues the person as the setup does and runs
+        /// progress messages), so the test queues the person as the setup does and runs
         /// the per-person step; the transfer list and the step are private.
         /// </summary>
         [Fact]

@@ -15,7 +15,7 @@ using Xunit;
 namespace Fenvalix.Tests
 {
     /// <summary>
-    /// Jobs that stand on the master database's starting rows (issue 30), on a new file made by
+    /// Jobs that stand on the master database's starting rows, on a new file made by
     /// CreateNewDatabase: the standard reports of the reports screen, and the list editor's orphans
     /// and duplicates over its field tree.
     /// </summary>

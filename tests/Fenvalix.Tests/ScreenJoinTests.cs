@@ -17,7 +17,7 @@ using Xunit;
 namespace Fenvalix.Tests
 {
     /// <summary>
-    /// The screens joined to their view models (issue 28): each test reaches the view model's members
+    /// The screens joined to their view models: each test reaches the view model's members
     /// through the bindings of the view's XAML (read from the source tree), on a new file made by
     /// CreateNewDatabase with input the test makes. Where a handler needs WPF (the views themselves,
     /// wait cursors, progress messages that pump WPF), the calls beneath it are made in its order.
@@ -416,7 +416,7 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// The main screens' navigation trees (issue 39), on a file with a marriage and a burial
+        /// The main screens' navigation trees, on a file with a marriage and a burial
         /// record and a layout saved under the subject analysis. Each node the Information screen's
         /// tree lists (its ItemsSource, children by its ChildrenPath) is selected as its two-way
         /// SelectedItem binding does (StartingRowsTests.Select: the setter's ProcessViewNavigation

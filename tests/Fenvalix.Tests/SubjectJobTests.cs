@@ -11,7 +11,7 @@ using Xunit;
 namespace Fenvalix.Tests
 {
     /// <summary>
-    /// The subjects jobs (issue 21) on a new file made by CreateNewDatabase: the subjects list, events
+    /// The subjects jobs on a new file made by CreateNewDatabase: the subjects list, events
     /// and families made on an information record, and the merge of two persons. The screens are the
     /// view models ViewModelLocator registers; where a step needs WPF itself, the test makes the calls
     /// beneath it in the handler's order.

@@ -11,7 +11,7 @@ using Xunit;
 namespace Fenvalix.Tests
 {
     /// <summary>
-    /// The subject kinds other than persons (issue 29) on a new file made by CreateNewDatabase: a
+    /// The subject kinds other than persons on a new file made by CreateNewDatabase: a
     /// business, a building, a ship and an artifact made and opened from the Subjects screen, a
     /// research target for a building, and the analysis drill-down. Where a step needs WPF itself,
     /// the test makes the calls beneath it in the handler's order.

@@ -10,7 +10,7 @@ using Xunit;
 namespace Fenvalix.Tests
 {
     /// <summary>
-    /// The template editor's list tabs (issue 33), on a new file made by CreateNewDatabase, from the
+    /// The template editor's list tabs, on a new file made by CreateNewDatabase, from the
     /// view models their views get from ViewModelLocator (PlaceFormatEditor, SourceTemplateEditor),
     /// made as SimpleIoc makes them.
     /// </summary>
@@ -72,7 +72,7 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// Issue 43: two place parts linked to a new place format with their levels (Add Link refused
+        /// Two place parts linked to a new place format with their levels (Add Link refused
         /// before a part is chosen), a source type and a category form named, a field added to the
         /// Book source type with its column and label width, each saved by its button; an information
         /// type added to the general fields and applied, then moved up on the tab made afresh; each

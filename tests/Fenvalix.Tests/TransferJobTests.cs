@@ -15,7 +15,7 @@ using Xunit;
 namespace Fenvalix.Tests
 {
     /// <summary>
-    /// The data transfer jobs (issue 20), from the transfer manager's view model as ViewModelLocator
+    /// The data transfer jobs, from the transfer manager's view model as ViewModelLocator
     /// registers it, through ExtDataService into a new file made by CreateNewDatabase.
     /// Under Mono the WPF steps on this path cannot run: ExtDataService.Initialize names WPF's
     /// OpenFileDialog (Mono cannot compile it), and the wait cursor (Mouse, Cursors), the progress
@@ -370,7 +370,7 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// An Ancestral Quest file of three clusters (issue 35) opened in the transfer manager: the persons
+        /// An Ancestral Quest file of three clusters opened in the transfer manager: the persons
         /// of the later clusters are numbered on after the blocks of the clusters before (13, 25), and each listed
         /// person is found again by its number, as the subject screen and the link check look it up
         /// (GetExternalPersonByID). A file that is not an Ancestral Quest file is refused, through the
@@ -486,7 +486,7 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// The research import wizard (issue 48) on an import of two persons who each cite a source of
+        /// The research import wizard on an import of two persons who each cite a source of
         /// their own: the research parameters list both sources and select them, as
         /// SetupImportFromExternal does, and ShowResearchImportWizard's steps before its window opens
         /// are made as in the test above. The user names the project and presses Next up to the finish
