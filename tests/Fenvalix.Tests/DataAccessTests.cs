@@ -24,7 +24,7 @@ namespace Fenvalix.Tests
             Directory.CreateDirectory(dir);
             string file = Path.Combine(dir, "test.fvx");
             File.WriteAllBytes(file, new byte[0]);
-            // The first commit's own mock dialog service (internal to Fenvalix.Common).
+            // The program's own mock dialog service (internal to Fenvalix.Common).
             var dialogs = (IFenvalixDialogService)Activator.CreateInstance(typeof(IFenvalixDialogService).Assembly.GetType("Fenvalix.Common.MockDialogService"));
             da = new SQLiteDataAccess(file, dialogs);
             da.ExecuteSQL("CREATE TABLE SYSTEM (ID INTEGER PRIMARY KEY, FIELD TEXT, VALUE TEXT);" +

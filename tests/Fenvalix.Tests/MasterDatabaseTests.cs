@@ -80,7 +80,7 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
-        /// Answers as the first commit's MockDialogService does (Yes/OK, no file chosen), but records
+        /// Answers as Fenvalix.Common's MockDialogService does (Yes/OK, no file chosen), but records
         /// each call and can answer No to Yes/No questions; the mock itself is internal to
         /// Fenvalix.Common and cannot say No.
         /// </summary>
