@@ -19,9 +19,9 @@ namespace Dapper
             var a = Attr(m, name);
             return a == null ? otherwise : (T)a.GetType().GetProperty(prop).GetValue(a);
         }
-        static string Q(string name) => dialect == Dialect.MySQL ? $"`{name}`" : dialect == Dialect.SQLServer ? $"[{name}]" : $"\"{name}\"";
-        static string Table(Type t) => Q(AttrValue(t, "TableAttribute", "Name", t.Name));
-        static string Col(PropertyInfo p) => Q(AttrValue(p, "ColumnAttribute", "Name", p.Name));
+        static string Quote(string name) => dialect == Dialect.MySQL ? $"`{name}`" : dialect == Dialect.SQLServer ? $"[{name}]" : $"\"{name}\"";
+        static string Table(Type t) => Quote(AttrValue(t, "TableAttribute", "Name", t.Name));
+        static string Col(PropertyInfo p) => Quote(AttrValue(p, "ColumnAttribute", "Name", p.Name));
 
         static bool Simple(Type t)
         {
@@ -51,7 +51,7 @@ namespace Dapper
             return dp;
         }
         static string ObjectWhere(object where) => where == null ? "" : " where " + string.Join(" and ",
-            where.GetType().GetProperties().Select(p => p.GetValue(where) == null ? $"{Q(p.Name)} is null" : $"{Q(p.Name)} = @{p.Name}"));
+            where.GetType().GetProperties().Select(p => p.GetValue(where) == null ? $"{Quote(p.Name)} is null" : $"{Quote(p.Name)} = @{p.Name}"));
 
         public static T Get<T>(this IDbConnection connection, object id, IDbTransaction transaction = null, int? commandTimeout = null) =>
             connection.Query<T>($"select * from {Table(typeof(T))}{KeyWhere(typeof(T))}", IdParams(typeof(T), id), transaction, true, commandTimeout).FirstOrDefault();

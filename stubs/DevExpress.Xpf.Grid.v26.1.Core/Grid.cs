@@ -62,7 +62,7 @@ namespace DevExpress.Xpf.Grid
         public EditorEventArgsBase EditorEventArgsBase => this;
     }
 
-    static class P
+    static class DependencyProperties
     {
         internal static DependencyProperty Register<TOwner, T>(string name) => DependencyProperty.Register(name, typeof(T), typeof(TOwner));
     }
@@ -179,7 +179,7 @@ namespace DevExpress.Xpf.Grid
 
     public class GridViewBase : DataViewBase
     {
-        public static readonly DependencyProperty ValidateCellCommandProperty = P.Register<GridViewBase, System.Windows.Input.ICommand>("ValidateCellCommand");
+        public static readonly DependencyProperty ValidateCellCommandProperty = DependencyProperties.Register<GridViewBase, System.Windows.Input.ICommand>("ValidateCellCommand");
         public System.Windows.Input.ICommand ValidateCellCommand { get => (System.Windows.Input.ICommand)GetValue(ValidateCellCommandProperty); set => SetValue(ValidateCellCommandProperty, value); }
     }
 
@@ -227,7 +227,7 @@ namespace DevExpress.Xpf.Grid
 
     public class TreeListView : DataViewBase
     {
-        public static readonly DependencyProperty FocusedRowProperty = P.Register<TreeListView, object>("FocusedRow");
+        public static readonly DependencyProperty FocusedRowProperty = DependencyProperties.Register<TreeListView, object>("FocusedRow");
         public object FocusedRow { get => GetValue(FocusedRowProperty); set => SetValue(FocusedRowProperty, value); }
         public bool AllowConditionalFormattingMenu { get; set; }
         public bool AllowDragDrop { get; set; }
@@ -286,12 +286,12 @@ namespace DevExpress.Xpf.Grid
     [ContentProperty("Columns")]
     public class DataControlBase : Control
     {
-        public static readonly DependencyProperty ItemsSourceProperty = P.Register<DataControlBase, object>("ItemsSource");
-        public static readonly DependencyProperty SelectedItemProperty = P.Register<DataControlBase, object>("SelectedItem");
-        public static readonly DependencyProperty CurrentItemProperty = P.Register<DataControlBase, object>("CurrentItem");
-        public static readonly DependencyProperty ColumnsSourceProperty = P.Register<DataControlBase, IEnumerable>("ColumnsSource");
-        public static readonly DependencyProperty CustomRowFilterCommandProperty = P.Register<DataControlBase, System.Windows.Input.ICommand>("CustomRowFilterCommand");
-        public static readonly DependencyProperty SelectedItemsProperty = P.Register<DataControlBase, IList>("SelectedItems");
+        public static readonly DependencyProperty ItemsSourceProperty = DependencyProperties.Register<DataControlBase, object>("ItemsSource");
+        public static readonly DependencyProperty SelectedItemProperty = DependencyProperties.Register<DataControlBase, object>("SelectedItem");
+        public static readonly DependencyProperty CurrentItemProperty = DependencyProperties.Register<DataControlBase, object>("CurrentItem");
+        public static readonly DependencyProperty ColumnsSourceProperty = DependencyProperties.Register<DataControlBase, IEnumerable>("ColumnsSource");
+        public static readonly DependencyProperty CustomRowFilterCommandProperty = DependencyProperties.Register<DataControlBase, System.Windows.Input.ICommand>("CustomRowFilterCommand");
+        public static readonly DependencyProperty SelectedItemsProperty = DependencyProperties.Register<DataControlBase, IList>("SelectedItems");
         public DataControlBase() { SelectedItems = new ObservableCollection<object>(); }
         public string FilterString { get; set; }
         public void ClearColumnFilter(string fieldName) { }
@@ -367,8 +367,8 @@ namespace DevExpress.Xpf.Grid
 
     public class TreeViewControl : Control
     {
-        public static readonly DependencyProperty ItemsSourceProperty = P.Register<TreeViewControl, object>("ItemsSource");
-        public static readonly DependencyProperty SelectedItemProperty = P.Register<TreeViewControl, object>("SelectedItem");
+        public static readonly DependencyProperty ItemsSourceProperty = DependencyProperties.Register<TreeViewControl, object>("ItemsSource");
+        public static readonly DependencyProperty SelectedItemProperty = DependencyProperties.Register<TreeViewControl, object>("SelectedItem");
         public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
         public object SelectedItem { get => GetValue(SelectedItemProperty); set => SetValue(SelectedItemProperty, value); }
         public string ChildNodesPath { get; set; }

@@ -23,7 +23,7 @@ using System.Windows.Markup;
 
 namespace DevExpress.Xpf.Editors
 {
-    static class P
+    static class DependencyProperties
     {
         internal static DependencyProperty Register<TOwner, T>(string name) => DependencyProperty.Register(name, typeof(T), typeof(TOwner));
     }
@@ -38,8 +38,8 @@ namespace DevExpress.Xpf.Editors
 
     public class BaseEdit : Control, IBaseEdit
     {
-        public static readonly DependencyProperty EditValueProperty = P.Register<BaseEdit, object>("EditValue");
-        public static readonly DependencyProperty IsReadOnlyProperty = P.Register<BaseEdit, bool>("IsReadOnly");
+        public static readonly DependencyProperty EditValueProperty = DependencyProperties.Register<BaseEdit, object>("EditValue");
+        public static readonly DependencyProperty IsReadOnlyProperty = DependencyProperties.Register<BaseEdit, bool>("IsReadOnly");
         public object EditValue { get => GetValue(EditValueProperty); set => SetValue(EditValueProperty, value); }
         public bool IsReadOnly { get => (bool)GetValue(IsReadOnlyProperty); set => SetValue(IsReadOnlyProperty, value); }
         public FrameworkElement EditCore { get; protected set; }
@@ -91,7 +91,7 @@ namespace DevExpress.Xpf.Editors
 
     public class LookUpEditBase : PopupBaseEdit
     {
-        public static readonly DependencyProperty ItemsSourceProperty = P.Register<LookUpEditBase, object>("ItemsSource");
+        public static readonly DependencyProperty ItemsSourceProperty = DependencyProperties.Register<LookUpEditBase, object>("ItemsSource");
         public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
         public string DisplayMember { get; set; }
         public string ValueMember { get; set; }
@@ -106,20 +106,20 @@ namespace DevExpress.Xpf.Editors
     public class MemoEdit : PopupBaseEdit { }
     public class AutoSuggestEdit : TextEdit
     {
-        public static readonly DependencyProperty ItemsSourceProperty = P.Register<AutoSuggestEdit, object>("ItemsSource");
+        public static readonly DependencyProperty ItemsSourceProperty = DependencyProperties.Register<AutoSuggestEdit, object>("ItemsSource");
         public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
         public string DisplayMember { get; set; }
     }
     public class ListBoxEdit : BaseEdit
     {
-        public static readonly DependencyProperty ItemsSourceProperty = P.Register<ListBoxEdit, object>("ItemsSource");
-        public static readonly DependencyProperty SelectedIndexProperty = P.Register<ListBoxEdit, int>("SelectedIndex");
+        public static readonly DependencyProperty ItemsSourceProperty = DependencyProperties.Register<ListBoxEdit, object>("ItemsSource");
+        public static readonly DependencyProperty SelectedIndexProperty = DependencyProperties.Register<ListBoxEdit, int>("SelectedIndex");
         public object ItemsSource { get => GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
         public int SelectedIndex { get => (int)GetValue(SelectedIndexProperty); set => SetValue(SelectedIndexProperty, value); }
     }
     public class SearchControl : Control
     {
-        public static readonly DependencyProperty SearchTextProperty = P.Register<SearchControl, string>("SearchText");
+        public static readonly DependencyProperty SearchTextProperty = DependencyProperties.Register<SearchControl, string>("SearchText");
         public string SearchText { get => (string)GetValue(SearchTextProperty); set => SetValue(SearchTextProperty, value); }
     }
     public class CheckEdit : CheckBox { }
@@ -134,8 +134,8 @@ namespace DevExpress.Xpf.Editors
 
     public class RatingEdit : BaseEdit
     {
-        public static readonly DependencyProperty ItemsCountProperty = P.Register<RatingEdit, int>("ItemsCount");
-        public static readonly DependencyProperty PrecisionProperty = P.Register<RatingEdit, RatingPrecision>("Precision");
+        public static readonly DependencyProperty ItemsCountProperty = DependencyProperties.Register<RatingEdit, int>("ItemsCount");
+        public static readonly DependencyProperty PrecisionProperty = DependencyProperties.Register<RatingEdit, RatingPrecision>("Precision");
         public int ItemsCount { get => (int)GetValue(ItemsCountProperty); set => SetValue(ItemsCountProperty, value); }
         public RatingPrecision Precision { get => (RatingPrecision)GetValue(PrecisionProperty); set => SetValue(PrecisionProperty, value); }
         public double Value { get => EditValue is double d ? d : 0; set => EditValue = value; }

@@ -292,20 +292,20 @@ namespace Devart.Data.SQLite
     public abstract class SQLiteFunction : IDisposable
     {
         [UnmanagedFunctionPointer(CallingConvention.Cdecl)] delegate void XFunc(IntPtr ctx, int n, IntPtr argv);
-        const string L = "sqlite3";
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern int sqlite3_create_function_v2(IntPtr db, byte[] name, int nArg, int enc, IntPtr app, XFunc f, IntPtr step, IntPtr final, IntPtr destroy);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern int sqlite3_value_type(IntPtr v);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern long sqlite3_value_int64(IntPtr v);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern double sqlite3_value_double(IntPtr v);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern IntPtr sqlite3_value_text(IntPtr v);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern IntPtr sqlite3_value_blob(IntPtr v);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern int sqlite3_value_bytes(IntPtr v);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_null(IntPtr ctx);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_int64(IntPtr ctx, long v);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_double(IntPtr ctx, double v);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_text(IntPtr ctx, byte[] v, int n, IntPtr destructor);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_blob(IntPtr ctx, byte[] v, int n, IntPtr destructor);
-        [DllImport(L, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_error(IntPtr ctx, byte[] v, int n);
+        const string SqliteLibrary = "sqlite3";
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern int sqlite3_create_function_v2(IntPtr db, byte[] name, int nArg, int enc, IntPtr app, XFunc f, IntPtr step, IntPtr final, IntPtr destroy);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern int sqlite3_value_type(IntPtr v);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern long sqlite3_value_int64(IntPtr v);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern double sqlite3_value_double(IntPtr v);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern IntPtr sqlite3_value_text(IntPtr v);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern IntPtr sqlite3_value_blob(IntPtr v);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern int sqlite3_value_bytes(IntPtr v);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_null(IntPtr ctx);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_int64(IntPtr ctx, long v);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_double(IntPtr ctx, double v);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_text(IntPtr ctx, byte[] v, int n, IntPtr destructor);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_blob(IntPtr ctx, byte[] v, int n, IntPtr destructor);
+        [DllImport(SqliteLibrary, CallingConvention = CallingConvention.Cdecl)] static extern void sqlite3_result_error(IntPtr ctx, byte[] v, int n);
 
         readonly string name;
         readonly int args;
