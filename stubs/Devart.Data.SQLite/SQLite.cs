@@ -27,7 +27,7 @@ namespace Devart.Data.SQLite
 
     public class SQLiteException : DbException
     {
-        public SQLiteException(M.SqliteException e) : base(e.Message, e) { ErrorCode = (SQLiteErrorCode)(int)e.ErrorCode; }
+        public SQLiteException(M.SqliteException e) : base(e.Message, e) { ErrorCode = (SQLiteErrorCode)e.ErrorCode; }
         public new SQLiteErrorCode ErrorCode { get; }
 
         internal static T Run<T>(Func<T> f)
