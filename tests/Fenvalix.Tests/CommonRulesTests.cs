@@ -19,7 +19,7 @@ namespace Fenvalix.Tests
         [Fact]
         public void EarlyCensusIsKnownByItsTemplateCode()
         {
-            Assert.True(CensusHelpers.IsEarlyCensus(50922030587953652));
+            Assert.True(CensusHelpers.IsEarlyCensus(Constants.Generic_HeadHousehold_Template));
             Assert.False(CensusHelpers.IsEarlyCensus(50922030587953653));
         }
 

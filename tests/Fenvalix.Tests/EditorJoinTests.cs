@@ -341,7 +341,7 @@ namespace Fenvalix.Tests
             ChooseEvent(panel, Person(baptism, persons[1]));
             movePersonUp.Execute(null);
             // The alternate name row under a person is no person of the event: the person items refuse it.
-            ChooseEvent(panel, Person(baptism, persons[0]).Children.Single(c => c.ExportTypeCode == 210));
+            ChooseEvent(panel, Person(baptism, persons[0]).Children.Single(c => c.ExportTypeCode == (int)ExportColumnTypes.AkaNoteSet));
             Assert.False(movePersonUp.CanExecute(null) || removeEventPerson.CanExecute(null));
             ChooseEvent(panel, Person(baptism, persons[2]));
             removeEventPerson.Execute(null);
@@ -376,8 +376,8 @@ namespace Fenvalix.Tests
             var panel = SavedRecord(out _, out _, out long[] persons);
             long record = service.CurrentDocumentID().Value;
             var birth = panel.EventItemsSet[0];
-            birth.Children.Single(c => c.ExportTypeCode == 101).Column2Text = "1850";
-            birth.Children.Single(c => c.ExportTypeCode == 102).Column2Text = "Ohio";
+            birth.Children.Single(c => c.ExportTypeCode == (int)ExportColumnTypes.DetailDate).Column2Text = "1850";
+            birth.Children.Single(c => c.ExportTypeCode == (int)ExportColumnTypes.DetailPlaceSummary).Column2Text = "Ohio";
             ((Fenvalix.DataService.Wrappers.AssertedTargetModelVM)((EventGridModel)birth.Model).SourceObject).SubGroups[0].ISPRINCIPAL = true;
             Button(panel, "EventsPanel", "updateVitalsBtn").Execute(null);
             ChooseEvent(panel, panel.EventItemsSet[1].Children.Single(c => c.ExportTypeCode == 10).Children[2]);
@@ -502,9 +502,9 @@ namespace Fenvalix.Tests
             ICommand up = Button(editor, "FamilyDetailsPanel", "FamPerUpMenuItem"), down = Button(editor, "FamilyDetailsPanel", "FamPerDownMenuItem");
             editor.SelectedFamily = members[0];
             down.Execute(null);
-            editor.SelectedFamily = members[1].Children.Single(c => c.ExportTypeCode == 212);
+            editor.SelectedFamily = members[1].Children.Single(c => c.ExportTypeCode == (int)ExportColumnTypes.DetailRemarks);
             Assert.False(up.CanExecute(null));
-            editor.SelectedFamily = members[2].Children.Single(c => c.ExportTypeCode == 212);
+            editor.SelectedFamily = members[2].Children.Single(c => c.ExportTypeCode == (int)ExportColumnTypes.DetailRemarks);
             up.Execute(null);
             Assert.True(service.CurrentSubjectIsChanged());
             service.SaveCurrentSubject(null);

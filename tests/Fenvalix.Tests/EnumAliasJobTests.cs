@@ -67,7 +67,7 @@ namespace Fenvalix.Tests
         public void SubjectPivotReturnsRowsForLinkedSubjects()
         {
             var data = service.GetDataAccess();
-            long person = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 1 });
+            long person = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = (int)ESubjectType.Person });
             long census = data.InsertRecord(new Fenvalix.DataAccess.DOCUMENT { DESCRIPTION = "Census 1851" });
             data.InsertRecord(new Fenvalix.DataAccess.SUBJECTDOCUMENTLINK { SUBJECTID = person, DOCUMENTID = census, ISPRINCIPALSUBJECT = 1 });
             var media = new MediaService(dialogs);
@@ -93,7 +93,7 @@ namespace Fenvalix.Tests
             planning.SupportedViews.Add(new ViewVM { ViewDisplay = "MainGridView" });
             service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.PROJECT { TITLE = "Smith family", DESCRIPTION = "" });
 
-            service.RefreshPlanningList(EListControlTypes.Grid, 50919782746421329L); // the projects node
+            service.RefreshPlanningList(EListControlTypes.Grid, Constants.PROJECTS_GROUP);
 
             Assert.Equal("Smith family", planning.GridItemsSet.Single().ProjectTitle);
         }
@@ -147,11 +147,11 @@ namespace Fenvalix.Tests
             var groups = typeof(EDocTableType).GetFields().Select(f => (long)f.GetValue(null)).ToArray();
             long template = data.GetSQLiteConnection().Query<long>("SELECT t.TEMPLATECODE FROM TEMPLATE t LEFT JOIN TEMPLATEGROUP g ON t.TEMPLATEGROUPCODE = g.TEMPLATEGROUPCODE "
                 + "WHERE t.TEMPLATEGROUPCODE IN @groups OR g.PARENTGROUPCODE IN @groups", new { groups }).First();
-            long person = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 1 });
+            long person = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = (int)ESubjectType.Person });
             long register = data.InsertRecord(new Fenvalix.DataAccess.DOCUMENT { DESCRIPTION = "Baptism register", TEMPLATECODE = template });
             data.InsertRecord(new Fenvalix.DataAccess.SUBJECTDOCUMENTLINK { SUBJECTID = person, DOCUMENTID = register, ISPRINCIPALSUBJECT = 1 });
             long birth = data.InsertRecord(new Fenvalix.DataAccess.EVENT { DOCUMENTID = register, TITLE = "Birth", DATE = "12 Mar 1850" });
-            data.InsertRecord(new Fenvalix.DataAccess.EVENTASSERTION { DOCUMENTID = register, SUBJECTID = person, SUBJECTTYPE = 1, EVENTID = birth, ISPRINCIPAL = 1 });
+            data.InsertRecord(new Fenvalix.DataAccess.EVENTASSERTION { DOCUMENTID = register, SUBJECTID = person, SUBJECTTYPE = (int)ESubjectType.Person, EVENTID = birth, ISPRINCIPAL = 1 });
 
             service.LoadCurrentSubject(person, ESubjectType.Person);
 

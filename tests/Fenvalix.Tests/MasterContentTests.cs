@@ -89,9 +89,9 @@ namespace Fenvalix.Tests
             Assert.False(screen.ShowNewButton);
             screen.GetNavData(false);
 
-            var repositories = RunStandardListReport(screen, reports, 222189833739529908L).Cast<ReposListItemModel>();
+            var repositories = RunStandardListReport(screen, reports, Constants.REPOS_REPORTS_GROUP).Cast<ReposListItemModel>();
             Assert.Equal(new[] { "County Archive", "State Library" }, repositories.Select(r => r.REPOSITORYNAME).OrderBy(n => n));
-            var subjects = RunStandardListReport(screen, reports, 222189547906090553L).Cast<SubjListItemModel>();
+            var subjects = RunStandardListReport(screen, reports, Constants.SUBJECT_REPORTS_GROUP).Cast<SubjListItemModel>();
             Assert.Equal(new[] { john, mary }, subjects.Select(s => s.SUBJECTID).OrderBy(id => id));
             Assert.Empty(dialogProxy.Calls);
         }

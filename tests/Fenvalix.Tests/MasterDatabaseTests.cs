@@ -73,7 +73,7 @@ namespace Fenvalix.Tests
         {
             Assert.True(service.CreateNewDatabase(Path.Combine(dir, "merge.clz"), false));
             // TARGETTYPE 1 (Person), as the import writes a person target.
-            long id = service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.RESEARCHTARGETLINK { RESEARCHOBJECTIVEID = 1, TARGETID = 5, TARGETTYPE = 1 });
+            long id = service.GetDataAccess().InsertRecord(new Fenvalix.DataAccess.RESEARCHTARGETLINK { RESEARCHOBJECTIVEID = 1, TARGETID = 5, TARGETTYPE = (int)EResearchTargetType.Person });
 
             Assert.True(service.RelinkSubject(5, 6, ESubjectType.Person));
             Assert.Equal(6, service.GetDataAccess().GetRecord<Fenvalix.DataAccess.RESEARCHTARGETLINK>(id).TARGETID);

@@ -24,7 +24,7 @@ namespace Fenvalix.Tests
     public class ReportJobTests : NewFileTests
     {
         // The repositories list report's template group (ReportService.GetDataSourceType).
-        const long RepositoriesGroup = 223458927595998034L;
+        const long RepositoriesGroup = Constants.REPOS_LIST_REPORTS_GROUP;
 
         readonly ReportService.ReportService reports;
 

@@ -94,8 +94,8 @@ namespace Fenvalix.Tests
             panel.AddEventCommand.Execute(null);
             var birth = panel.EventItemsSet.Single();
             birth.Column1Text = "Birth";
-            birth.Children.Single(c => c.ExportTypeCode == 101).Column2Text = "12 Mar 1850";
-            birth.Children.Single(c => c.ExportTypeCode == 102).Column2Text = "Leeds";
+            birth.Children.Single(c => c.ExportTypeCode == (int)ExportColumnTypes.DetailDate).Column2Text = "12 Mar 1850";
+            birth.Children.Single(c => c.ExportTypeCode == (int)ExportColumnTypes.DetailPlaceSummary).Column2Text = "Leeds";
             // The child, selected in the subjects grid, added to the selected event.
             panel.SelectedEvent = birth;
             panel.SelectedEvents.Add(birth);
@@ -144,7 +144,7 @@ namespace Fenvalix.Tests
                 long record = data.InsertRecord(new Fenvalix.DataAccess.DOCUMENT { DESCRIPTION = "Baptism register", TEMPLATECODE = Constants.DOC_GENERIC_TEMPLATECODE });
                 data.InsertRecord(new Fenvalix.DataAccess.SUBJECTDOCUMENTLINK { SUBJECTID = person.ID, DOCUMENTID = record, ISPRINCIPALSUBJECT = 1 });
                 long birth = data.InsertRecord(new Fenvalix.DataAccess.EVENT { DOCUMENTID = record, TITLE = "Birth", DATE = person.Date });
-                data.InsertRecord(new Fenvalix.DataAccess.EVENTASSERTION { DOCUMENTID = record, SUBJECTID = person.ID, SUBJECTTYPE = 1, EVENTID = birth, ISPRINCIPAL = 1 });
+                data.InsertRecord(new Fenvalix.DataAccess.EVENTASSERTION { DOCUMENTID = record, SUBJECTID = person.ID, SUBJECTTYPE = (int)ESubjectType.Person, EVENTID = birth, ISPRINCIPAL = 1 });
             }
             long link = data.InsertRecord(new Fenvalix.DataAccess.RESEARCHTARGETLINK { RESEARCHOBJECTIVEID = 1, TARGETID = merged, TARGETTYPE = (int)EResearchTargetType.Person });
             var ids = new List<long> { kept, merged };

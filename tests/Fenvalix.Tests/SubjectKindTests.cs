@@ -133,12 +133,12 @@ namespace Fenvalix.Tests
             long record = data.InsertRecord(new Fenvalix.DataAccess.DOCUMENT { DESCRIPTION = "Marriage register", TEMPLATECODE = Constants.DOC_GENERIC_TEMPLATECODE });
             long marriage = data.InsertRecord(new Fenvalix.DataAccess.EVENT { DOCUMENTID = record, TITLE = "Marriage", DATE = "1850" });
             long family = data.InsertRecord(new Fenvalix.DataAccess.FAMILYGROUP { DOCUMENTID = record });
-            var couple = new[] { 1L, 2L }.Select(n => data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 1 })).ToList();
+            var couple = new[] { 1L, 2L }.Select(n => data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = (int)ESubjectType.Person })).ToList();
             foreach (long person in couple)
             {
                 data.InsertRecord(new Fenvalix.DataAccess.SUBJECTDOCUMENTLINK { SUBJECTID = person, DOCUMENTID = record });
-                data.InsertRecord(new Fenvalix.DataAccess.EVENTASSERTION { DOCUMENTID = record, EVENTID = marriage, SUBJECTID = person, SUBJECTTYPE = 1, ISPRINCIPAL = 1 });
-                data.InsertRecord(new Fenvalix.DataAccess.FAMILYASSERTION { DOCUMENTID = record, FAMILYGROUPID = family, SUBJECTID = person, SUBJECTTYPE = 1 });
+                data.InsertRecord(new Fenvalix.DataAccess.EVENTASSERTION { DOCUMENTID = record, EVENTID = marriage, SUBJECTID = person, SUBJECTTYPE = (int)ESubjectType.Person, ISPRINCIPAL = 1 });
+                data.InsertRecord(new Fenvalix.DataAccess.FAMILYASSERTION { DOCUMENTID = record, FAMILYGROUPID = family, SUBJECTID = person, SUBJECTTYPE = (int)ESubjectType.Person });
             }
             var analysis = new AnalysisService(dialogs, config, media, service, new SourceService(dialogs, config, media, service));
 
@@ -161,9 +161,9 @@ namespace Fenvalix.Tests
             var data = service.GetDataAccess();
             long record = data.InsertRecord(new Fenvalix.DataAccess.DOCUMENT { DESCRIPTION = "Census", TEMPLATECODE = Constants.DOC_GENERIC_TEMPLATECODE });
             long census = data.InsertRecord(new Fenvalix.DataAccess.EVENT { DOCUMENTID = record, TITLE = "Census", DATE = "1880-06-01" });
-            long person = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 1, EVENT1DATE = "1850-12-20" });
+            long person = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = (int)ESubjectType.Person, EVENT1DATE = "1850-12-20" });
             data.InsertRecord(new Fenvalix.DataAccess.SUBJECTDOCUMENTLINK { SUBJECTID = person, DOCUMENTID = record });
-            data.InsertRecord(new Fenvalix.DataAccess.EVENTASSERTION { DOCUMENTID = record, EVENTID = census, SUBJECTID = person, SUBJECTTYPE = 1, ISPRINCIPAL = 1 });
+            data.InsertRecord(new Fenvalix.DataAccess.EVENTASSERTION { DOCUMENTID = record, EVENTID = census, SUBJECTID = person, SUBJECTTYPE = (int)ESubjectType.Person, ISPRINCIPAL = 1 });
             var analysis = new AnalysisService(dialogs, config, media, service, new SourceService(dialogs, config, media, service));
             var eventRow = analysis.GetAnalysisData(EAnalysisDataSourceTypes.EventsPivot).Single();
             eventRow.ModelType = (int)EListModelType.Event_IR;
