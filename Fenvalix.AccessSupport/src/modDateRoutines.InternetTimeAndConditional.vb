@@ -130,7 +130,7 @@ Partial Public Module modDateRoutines
                     If iii = 0 Then iii = Len(s)
                     If (iii - ii - 3) <= 0 Then Return s
                     sAlt = Trim(Mid(s, ii + 4, iii - ii - 4))
-                    If Gender = 0 Then
+                    If Gender = MALE Then
                         If Len(sActual) Then
                             s = Left(s, ii - 1) & sActual & Mid(s, iii + 1)
                         Else
@@ -212,14 +212,14 @@ L2:
                             sAlt = ""
                         End If
 
-                        If Gender = 1 Then
+                        If Gender = FEMALE Then
                             If Len(sAlt) Then
                                 s = Left(s, ii - 1) & sAlt & Mid(s, iii + 1)
                             Else
                                 s = RTrim(Left(s, ii - 1)) & sAlt & Mid(s, iii + 1)
                             End If
                         Else
-                            If Gender = 0 Or Gender = 2 Then
+                            If Gender = MALE Or Gender = UNKNOWN Then
                                 If Len(sActual) Then
                                     s = Left(s, ii - 1) & sActual & Mid(s, iii + 1)
                                 Else
