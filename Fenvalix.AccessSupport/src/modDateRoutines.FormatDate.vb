@@ -316,7 +316,7 @@ L1:
         sDateSep = "-"
         ' Only formats 0, 1 and 4 take the user separator here. Formats 2 to 5 are built with "."
         ' and converted at the end.
-        If DateFormat_ = 0 Or DateFormat_ = 1 Or DateFormat_ = 4 Then
+        If DateFormat_ = FORMAT_MMMDDYYYY Or DateFormat_ = FORMAT_DDMMMYYYY Or DateFormat_ = FORMAT_YYYYMMMDD Then
             If DateSep_ = 0 Then
                 sDateSep = "/"
             ElseIf DateSep_ = 2 Then
@@ -434,29 +434,29 @@ L1:
         If lDayToL = 0 And lMonthToL = 0 And lYearToL = 0 Then
             If lYearFromL = 0 Then
                 If lDayFromL > 0 And lMonthFromL > 0 Then
-                    If DateFormat_ = 0 Or DateFormat_ = 4 Then
+                    If DateFormat_ = FORMAT_MMMDDYYYY Or DateFormat_ = FORMAT_YYYYMMMDD Then
                         rdt = MonthName(lMonthFromL, MonthName_) & " " & lDayFromL
                         If UseUnderlines_ Then
-                            If DateFormat_ = 0 Then
+                            If DateFormat_ = FORMAT_MMMDDYYYY Then
                                 rdt = MonthName(lMonthFromL, MonthName_) & " " & lDayFromL & "/_____/"
                             Else
                                 rdt = "_____/" & rdt
                             End If
                         End If
                     End If
-                    If DateFormat_ = 1 Then
+                    If DateFormat_ = FORMAT_DDMMMYYYY Then
                         rdt = OneOrTwoDigit(lDayFromL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_)
                         If UseUnderlines_ Then
                             rdt = lDayFromL & " " & MonthName(lMonthFromL, MonthName_) & "/_____/"
                         End If
                     End If
-                    If DateFormat_ = 2 Then
+                    If DateFormat_ = FORMAT_MDY Then
                         rdt = lMonthFromL & "." & lDayFromL
                         If UseUnderlines_ Then
                             rdt = lMonthFromL & "." & lDayFromL & "/_____/"
                         End If
                     End If
-                    If DateFormat_ = 3 Then
+                    If DateFormat_ = FORMAT_DMY Then
                         rdt = lDayFromL & " " & lMonthFromL
                         If UseUnderlines_ Then
                             rdt = lDayFromL & " " & lMonthFromL & "/_____/"
@@ -489,32 +489,32 @@ L1:
                     If DateFormat_ <= 1 Then
                         rdt = MonthName(lMonthFromL, MonthName_)
                         If UseUnderlines_ Then
-                            If DateFormat_ = 0 Then
+                            If DateFormat_ = FORMAT_MMMDDYYYY Then
                                 rdt = MonthName(lMonthFromL, MonthName_) & "/_____/_____"
                             Else
                                 rdt = "_____/" & rdt & "/_____"
                             End If
                         End If
                     End If
-                    If DateFormat_ = 2 Then
+                    If DateFormat_ = FORMAT_MDY Then
                         rdt = d2(lMonthFromL) & ".??.????"
                         If UseUnderlines_ Then
                             rdt = d2(lMonthFromL) & "/_____/_____"
                         End If
                     End If
-                    If DateFormat_ = 3 Then
+                    If DateFormat_ = FORMAT_DMY Then
                         rdt = "??." & d2(lMonthFromL) & ".????"
                         If UseUnderlines_ Then
                             rdt = "_____/" & d2(lMonthFromL) & "/_____"
                         End If
                     End If
-                    If DateFormat_ = 4 Then
+                    If DateFormat_ = FORMAT_YYYYMMMDD Then
                         rdt = "???? " & MonthName(lMonthFromL, MonthName_) & " ??"
                         If UseUnderlines_ Then
                             rdt = "_____/" & MonthName(lMonthFromL, MonthName_) & "/_____"
                         End If
                     End If
-                    If DateFormat_ = 5 Then
+                    If DateFormat_ = FORMAT_YYYYMD Then
                         rdt = "????." & d2(lMonthFromL) & ".??"
                         If UseUnderlines_ Then
                             rdt = "_____/" & d2(lMonthFromL) & "/_____"
@@ -528,13 +528,13 @@ L1:
                         sDummy = NumberSuffix(CInt(lDayFromL))
                         rdt = lDayFromL & sDummy
                     End If
-                    If DateFormat_ = 2 Then
+                    If DateFormat_ = FORMAT_MDY Then
                         rdt = "??." & d2(lDayFromL) & ".????"
                         If UseUnderlines_ Then
                             rdt = "_____/" & d2(lDayFromL) & "/_____"
                         End If
                     End If
-                    If DateFormat_ = 3 Then
+                    If DateFormat_ = FORMAT_DMY Then
                         rdt = d2(lDayFromL) & ".??.????"
                         If UseUnderlines_ Then
                             rdt = d2(lDayFromL) & "/_____/_____"
@@ -546,22 +546,22 @@ L1:
             ElseIf lMonthFromL > 0 And lDayFromL > 0 Then
                 ' Layouts by DateFormat_: 0 "Month D, YYYY", 1 "D<DayPeriod> Month YYYY", 2
                 ' "M.D.YYYY", 3 "D.M.YYYY", 4 "YYYY Month D", 5 "YYYY.M.D".
-                If DateFormat_ = 0 Then
+                If DateFormat_ = FORMAT_MMMDDYYYY Then
                     rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & ", " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 End If
-                If DateFormat_ = 1 Then
+                If DateFormat_ = FORMAT_DDMMMYYYY Then
                     rdt = OneOrTwoDigit(lDayFromL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & " " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 End If
-                If DateFormat_ = 2 Then
+                If DateFormat_ = FORMAT_MDY Then
                     rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & "." & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 End If
-                If DateFormat_ = 3 Then
+                If DateFormat_ = FORMAT_DMY Then
                     rdt = OneOrTwoDigit(lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & "." & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 End If
-                If DateFormat_ = 4 Then
+                If DateFormat_ = FORMAT_YYYYMMMDD Then
                     rdt = D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL) & " " & MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL)
                 End If
-                If DateFormat_ = 5 Then
+                If DateFormat_ = FORMAT_YYYYMD Then
                     rdt = D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL)
                 End If
                 ' MakeSortDate is given lType along with the date parts.
@@ -570,12 +570,12 @@ L1:
                 If Left$(stdt, 1) = "b" Then
                     rdt = MonthName(lMonthFromL, MonthName_) & " q " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 Else
-                    If DateFormat_ = 4 Then
+                    If DateFormat_ = FORMAT_YYYYMMMDD Then
                         rdt = D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL) & " " & MonthName(lMonthFromL, MonthName_)
                         If UseUnderlines_ Then
                             rdt = rdt & "/_____"
                         End If
-                    ElseIf DateFormat_ = 5 Then
+                    ElseIf DateFormat_ = FORMAT_YYYYMD Then
                         rdt = D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL) & "." & OneOrTwoDigit(lMonthFromL)
                         If UseUnderlines_ Then
                             rdt = rdt & "/_____"
@@ -583,7 +583,7 @@ L1:
                     ElseIf DateFormat_ <= 1 Then
                         rdt = MonthName(lMonthFromL, MonthName_) & " " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                         If UseUnderlines_ Then
-                            If DateFormat_ = 0 Then
+                            If DateFormat_ = FORMAT_MMMDDYYYY Then
                                 rdt = MonthName(lMonthFromL, MonthName_) & "/_____/" & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                             Else
                                 rdt = "_____/" & rdt
@@ -592,7 +592,7 @@ L1:
                     ElseIf DateFormat_ >= 2 Then
                         rdt = lMonthFromL & "." & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                         If UseUnderlines_ Then
-                            If DateFormat_ = 2 Then
+                            If DateFormat_ = FORMAT_MDY Then
                                 rdt = lMonthFromL & "./_____/" & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                             Else
                                 rdt = "_____/" & rdt
@@ -644,30 +644,30 @@ L1:
                 End If
             End If
         ElseIf lDayFromL >= 0 And lMonthFromL = 0 And lYearFromL = 0 And lDayToL > 0 And lMonthToL > 0 And lYearToL = 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 1 Then
+            If DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_)
             End If
-            If DateFormat_ = 2 Then
+            If DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 3 Then
+            If DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthFromL)
             End If
-            If DateFormat_ = 4 Then
+            If DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 5 Then
+            If DateFormat_ = FORMAT_YYYYMD Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL)
             End If
             sSort = "0000" & d2(lMonthFromL) & d2(lDayFromL)
         ElseIf lDayFromL > 0 And lMonthFromL = 0 And lYearFromL = 0 And lDayToL > 0 And lMonthToL > 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL) & ", " & D4d(FourDigitYear_, lYearToL, lMonthToL, lDayToL)
             End If
-            If DateFormat_ = 1 Then
+            If DateFormat_ = FORMAT_DDMMMYYYY Then
                 ' Formats 1 and 3 join the days with sSpanTo whenever it is not the plain dash.
                 ' For an "M" code that shows " to " where the other formats show "-".
                 If sSpanTo = "-" Then
@@ -676,99 +676,99 @@ L1:
                     rdt = OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthToL, MonthName_) & " " & D4d(FourDigitYear_, lYearToL, lMonthToL, lDayToL)
                 End If
             End If
-            If DateFormat_ = 2 Then
+            If DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL) & "." & D4d(FourDigitYear_, lYearToL, lMonthToL, lDayToL)
             End If
-            If DateFormat_ = 3 Then
+            If DateFormat_ = FORMAT_DMY Then
                 If sSpanTo = "-" Then
                     rdt = OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthToL) & "." & D4d(FourDigitYear_, lYearToL, lMonthToL, lDayToL)
                 Else
                     rdt = OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthToL) & "." & D4d(FourDigitYear_, lYearToL, lMonthToL, lDayToL)
                 End If
             End If
-            If DateFormat_ = 4 Then
+            If DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = D4d(FourDigitYear_, lYearToL, lMonthToL, lDayToL) & " " & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 5 Then
+            If DateFormat_ = FORMAT_YYYYMD Then
                 rdt = D4d(FourDigitYear_, lYearToL, lMonthToL, lDayToL) & "." & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL)
             End If
             sSort = MakeSortDate(lType, lYearFromL, lMonthFromL, lDayFromL)
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL > 0 And lDayToL > 0 And lMonthToL = 0 And lYearToL = 0 Then
             ' dates within one month
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL) & ", " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
             End If
-            If DateFormat_ = 1 Then
+            If DateFormat_ = FORMAT_DDMMMYYYY Then
                 If sSpanTo = "-" Then
                     rdt = OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & " " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 Else
                     rdt = OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & " " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 End If
             End If
-            If DateFormat_ = 2 Then
+            If DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL) & "." & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
             End If
-            If DateFormat_ = 3 Then
+            If DateFormat_ = FORMAT_DMY Then
                 If sSpanTo = "-" Then
                     rdt = OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthFromL) & "." & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 Else
                     rdt = OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthFromL) & "." & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 End If
             End If
-            If DateFormat_ = 4 Then
+            If DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL) & " " & MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 5 Then
+            If DateFormat_ = FORMAT_YYYYMD Then
                 rdt = D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL)
             End If
             sSort = MakeSortDate(lType, lYearFromL, lMonthFromL, lDayFromL)
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL > 0 And lDayToL > 0 And lMonthToL = 0 And lYearToL = 0 Then
             ' dates within one month
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL) & ", " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
             End If
-            If DateFormat_ = 1 Then
+            If DateFormat_ = FORMAT_DDMMMYYYY Then
                 If sSpanTo = "-" Then
                     rdt = OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & " " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 Else
                     rdt = OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & " " & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 End If
             End If
-            If DateFormat_ = 2 Then
+            If DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL) & "." & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
             End If
-            If DateFormat_ = 3 Then
+            If DateFormat_ = FORMAT_DMY Then
                 If sSpanTo = "-" Then
                     rdt = OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthFromL) & "." & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 Else
                     rdt = OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthFromL) & "." & D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL)
                 End If
             End If
-            If DateFormat_ = 4 Then
+            If DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL) & " " & MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 5 Then
+            If DateFormat_ = FORMAT_YYYYMD Then
                 rdt = D4d(FourDigitYear_, lYearFromL, lMonthFromL, lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & "/" & OneOrTwoDigit(lDayToL)
             End If
             sSort = MakeSortDate(lType, lYearToL, lMonthToL, lDayFromL)
         ElseIf lDayFromL = 0 And lMonthFromL > 0 And lYearFromL = 0 And lDayToL = 0 And lMonthToL > 0 And lYearToL = 0 Then
             ' months
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_)
             End If
-            If DateFormat_ = 1 Then
+            If DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_)
             End If
-            If DateFormat_ = 2 Then
+            If DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL)
             End If
-            If DateFormat_ = 3 Then
+            If DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL)
             End If
-            If DateFormat_ = 4 Then
+            If DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_)
             End If
-            If DateFormat_ = 5 Then
+            If DateFormat_ = FORMAT_YYYYMD Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL)
             End If
             ' For a yearless month span, before sorts on day 30 of the previous month (January
@@ -792,22 +792,22 @@ L1:
             End If
         ElseIf lDayFromL = 0 And lMonthFromL > 0 And lYearFromL = 0 And lDayToL > 0 And lMonthToL > 0 And lYearToL = 0 Then
             ' months
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 1 Then
+            If DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthToL, MonthName_)
             End If
-            If DateFormat_ = 2 Then
+            If DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 3 Then
+            If DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthToL)
             End If
-            If DateFormat_ = 4 Then
+            If DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 5 Then
+            If DateFormat_ = FORMAT_YYYYMD Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & " " & OneOrTwoDigit(lDayToL)
             End If
             If lType = 3 Then
@@ -830,22 +830,22 @@ L1:
             End If
         ElseIf lDayFromL = 0 And lMonthFromL > 0 And lYearFromL = 0 And lDayToL > 0 And lMonthToL > 0 And lYearToL > 0 Then
             ' year given.
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL) & " " & d4(FourDigitYear_, lYearToL)
             End If
-            If DateFormat_ = 1 Then
+            If DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
             End If
-            If DateFormat_ = 2 Then
+            If DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL) & "." & d4(FourDigitYear_, lYearToL)
             End If
-            If DateFormat_ = 3 Then
+            If DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
             End If
-            If DateFormat_ = 4 Then
+            If DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL)
             End If
-            If DateFormat_ = 5 Then
+            If DateFormat_ = FORMAT_YYYYMD Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL) & " " & OneOrTwoDigit(lDayToL)
             End If
             ' For a month span inside one year, the plain key is the 15th of the from month in the
@@ -860,22 +860,22 @@ L1:
             End If
         ElseIf lDayFromL = 0 And lMonthFromL > 0 And lYearFromL = 0 And lDayToL = 0 And lMonthToL > 0 And lYearToL > 0 Then
             ' year given.
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
             End If
-            If DateFormat_ = 1 Then
+            If DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
             End If
-            If DateFormat_ = 2 Then
+            If DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
             End If
-            If DateFormat_ = 3 Then
+            If DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
             End If
-            If DateFormat_ = 4 Then
+            If DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = MonthName(lMonthFromL, MonthName_) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_)
             End If
-            If DateFormat_ = 5 Then
+            If DateFormat_ = FORMAT_YYYYMD Then
                 rdt = OneOrTwoDigit(lMonthFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL)
             End If
             If lType = 3 Then
@@ -887,17 +887,17 @@ L1:
                 sSort = d4(1, lYearToL) & d2(lMonthFromL) & "15"
             End If
         ElseIf lDayFromL = 0 And lMonthFromL > 0 And lYearFromL > 0 And lMonthToL > 0 And lDayToL > 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & ", " & d4(FourDigitYear_, lYearFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & " " & MonthName(lMonthFromL, MonthName_) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & "." & OneOrTwoDigit(lMonthFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL) & " " & OneOrTwoDigit(lDayToL)
             End If
             If lType = 3 Then
@@ -908,17 +908,17 @@ L1:
                 sSort = d4(1, lYearFromL) & d2(lMonthFromL) & "15"
             End If
         ElseIf lDayFromL = 0 And lMonthFromL > 0 And lYearFromL > 0 And lDayToL = 0 And lMonthToL = 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = lMonthFromL & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = lMonthFromL & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthFromL, MonthName_)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthFromL)
             End If
             ' Before sorts on the 14th and after on the 16th of the from month, in the to year.
@@ -931,18 +931,18 @@ L1:
                 sSort = d4(1, lYearFromL) & d2(lMonthFromL) & "15"
             End If
         ElseIf lDayFromL = 0 And lMonthFromL > 0 And lYearFromL > 0 And lDayToL = 0 And lMonthToL > 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & d4(FourDigitYear_, lYearFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & d4(FourDigitYear_, lYearFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = lMonthFromL & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & lMonthToL & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = lMonthFromL & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & lMonthToL & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 ' Formats 4 and 5 join this span with sRange, and the other formats use sSpanTo.
                 rdt = d4(FourDigitYear_, lYearFromL) & " " & MonthName(lMonthFromL, MonthName_) & sRange & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & "." & OneOrTwoDigit(lMonthFromL) & sRange & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL)
             End If
             ' Before uses the 1st of the from month, after the 31st of the to month, and otherwise
@@ -955,17 +955,17 @@ L1:
                 sSort = MakeSortDate(lType, lYearFromL, lMonthFromL, 15)
             End If
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL = 0 And lDayToL > 0 And lMonthToL > 0 And lYearToL = 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = OneOrTwoDigit(lDayFromL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthToL, MonthName_)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL)
             End If
             ' For a yearless day span, before sorts on the from date when its day is above 1, else
@@ -989,17 +989,17 @@ L1:
                 sSort = "0000" & d2(lMonthToL) & d2(lDayToL)
             End If
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL = 0 And lDayToL > 0 And lMonthToL > 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL) & ", " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = OneOrTwoDigit(lDayFromL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL)
             End If
             If lType = 3 Then
@@ -1010,17 +1010,17 @@ L1:
                 sSort = MakeSortDate(lType, lYearToL, lMonthFromL, lDayFromL)
             End If
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL = 0 And lDayToL = 0 And lMonthToL > 0 And lYearToL = 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & MonthName(lMonthToL, MonthName_)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = OneOrTwoDigit(lDayFromL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lMonthToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & MonthName(lMonthToL, MonthName_)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lMonthToL)
             End If
             If lType = 3 Then
@@ -1031,17 +1031,17 @@ L1:
                 sSort = MakeSortDate(lType, lYearToL, lMonthFromL, lDayFromL)
             End If
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL > 0 And lDayToL = 0 And lMonthToL > 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & ", " & d4(FourDigitYear_, lYearFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = OneOrTwoDigit(lDayFromL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & " " & d4(FourDigitYear_, lYearFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & " " & MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & "." & OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL)
             End If
             ' After sorts on the first of the month following the to month. December rolls over to
@@ -1056,17 +1056,17 @@ L1:
                 sSort = MakeSortDate(lType, lYearFromL, lMonthFromL, lDayFromL)
             End If
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL = 0 And lDayToL = 0 And lMonthToL > 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = OneOrTwoDigit(lDayFromL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL)
             End If
             If lType = 4 Then
@@ -1079,17 +1079,17 @@ L1:
                 sSort = MakeSortDate(lType, lYearFromL, lMonthFromL, lDayFromL)
             End If
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL > 0 And lDayToL = 0 And lMonthToL = 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & ", " & d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = OneOrTwoDigit(lDayFromL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & " " & d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & ", " & d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & " " & MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & "." & OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL)
             End If
             ' After sorts on 1 Jan of the to year, and every other type sorts on the from date.
@@ -1099,17 +1099,17 @@ L1:
                 sSort = MakeSortDate(lType, lYearFromL, lMonthFromL, lDayFromL)
             End If
         ElseIf lMonthFromL > 0 And lDayFromL > 0 And lYearFromL > 0 And lMonthToL > 0 And lDayToL > 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & ", " & d4(FourDigitYear_, lYearFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL) & ", " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = OneOrTwoDigit(lDayFromL) & DayPeriod() & " " & MonthName(lMonthFromL, MonthName_) & " " & d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = OneOrTwoDigit(lDayFromL) & "." & OneOrTwoDigit(lMonthFromL) & "." & d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & " " & MonthName(lMonthFromL, MonthName_) & " " & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & "." & OneOrTwoDigit(lMonthFromL) & "." & OneOrTwoDigit(lDayFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL)
             End If
             ' For a full span, after sorts on the to date and every other type sorts on the from
@@ -1120,17 +1120,17 @@ L1:
                 sSort = MakeSortDate(lType, lYearFromL, lMonthFromL, lDayFromL)
             End If
         ElseIf lDayFromL = 0 And lMonthFromL = 0 And lYearFromL > 0 And lDayToL > 0 And lMonthToL > 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & DayPeriod() & " " & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lDayToL) & "." & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_) & " " & OneOrTwoDigit(lDayToL)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL) & " " & OneOrTwoDigit(lDayToL)
             End If
             ' Before sorts on 31 Dec of the year before the from year. The plain key "YYYY0000"
@@ -1143,17 +1143,17 @@ L1:
                 sSort = d4(1, lYearFromL) & "0000"
             End If
         ElseIf lDayFromL = 0 And lMonthFromL = 0 And lYearFromL > 0 And lDayToL = 0 And lMonthToL > 0 And lYearToL > 0 Then
-            If DateFormat_ = 0 Then
+            If DateFormat_ = FORMAT_MMMDDYYYY Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 1 Then
+            ElseIf DateFormat_ = FORMAT_DDMMMYYYY Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & MonthName(lMonthToL, MonthName_) & " " & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 2 Then
+            ElseIf DateFormat_ = FORMAT_MDY Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 3 Then
+            ElseIf DateFormat_ = FORMAT_DMY Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & OneOrTwoDigit(lMonthToL) & "." & d4(FourDigitYear_, lYearToL)
-            ElseIf DateFormat_ = 4 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMMMDD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & " " & MonthName(lMonthToL, MonthName_)
-            ElseIf DateFormat_ = 5 Then
+            ElseIf DateFormat_ = FORMAT_YYYYMD Then
                 rdt = d4(FourDigitYear_, lYearFromL) & sSpanTo & d4(FourDigitYear_, lYearToL) & "." & OneOrTwoDigit(lMonthToL)
             End If
             If lType = 3 Then
@@ -1190,7 +1190,7 @@ L1:
         ' capitals and any other value means lower case. The era markers, qualifier words and
         ' prefixes are added after this step, so MonthCaps_ does not change them. Keep
         ' ConvertToToCaret and ConvertCaretToTo paired around the case change.
-        If DateFormat_ <= 1 Or DateFormat_ = 4 Then
+        If DateFormat_ <= 1 Or DateFormat_ = FORMAT_YYYYMMMDD Then
             rdt = ConvertToToCaret(rdt)
             If MonthCaps_ = 0 Then
                 rdt = InitCaps(rdt, 0, 0)

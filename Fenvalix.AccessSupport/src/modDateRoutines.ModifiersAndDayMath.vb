@@ -800,7 +800,7 @@ dowhile_______:
             If iNumOfMMM Then TheMonth = iNumOfMMM Else GoTo ExitFailure_____
             TheDay = Num1
             TheYear = Num3
-        ElseIf DateInput_ = 0 Then 'Input the American Way: MMDDYY (12/21/2023)
+        ElseIf DateInput_ = INPUT_MDY Then 'Input the American Way: MMDDYY (12/21/2023)
             'American format is MM/DD/YYYY
             If Num1 > 0 And Num1 < 13 And Num2 > 0 And Num2 < 32 And Num3 > 0 Then
                 TheDay = Num2

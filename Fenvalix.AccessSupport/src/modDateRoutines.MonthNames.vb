@@ -125,7 +125,7 @@ Public Module modDateRoutines
 
         DayPeriod = ""
         ' A period is returned only when both DateFormat_ and DayPeriod_ equal 1.
-        If (DateFormat_ = 1) And (DayPeriod_ = 1) Then
+        If (DateFormat_ = FORMAT_DDMMMYYYY) And (DayPeriod_ = 1) Then
             DayPeriod = "."
         End If
 

@@ -991,7 +991,7 @@ NotThisOne:
                 dyear = x2
                 GoTo grlv
 
-            ElseIf DateInput_ = 0 Then
+            ElseIf DateInput_ = INPUT_MDY Then
 
                 ' DateInput_ 0 means month first: "5 23" is 23 May and "5 1900" is May 1900.
                 dmonth = X1
@@ -1182,7 +1182,7 @@ NotThisOne:
                         End If
 
                         ' dd/mm/yyyy, dd.mm.yyyy, dd-mm-yyyy
-                        If DateInput_ = 1 Then
+                        If DateInput_ = INPUT_DMY Then
                             If X1 > 0 And X1 < 32 And x2 > 0 And x2 < 13 And X3 > 32 Then
                                 dday = X1
                                 dmonth = x2
@@ -1192,7 +1192,7 @@ NotThisOne:
                         End If
 
                         ' mm/dd/yyyy, mm.dd.yyyy, mm-dd-yyyy
-                        If DateInput_ = 0 Then
+                        If DateInput_ = INPUT_MDY Then
                             If X1 > 0 And X1 < 13 And x2 > 0 And x2 < 32 And X3 > 32 Then
                                 dday = x2
                                 dmonth = X1
@@ -1454,7 +1454,7 @@ NoDateMatched:
                             GoTo grlv
 
                             ' dd/mm/yyyy, dd.mm.yyyy, dd-mm-yyyy
-                        ElseIf DateInput_ = 1 Then
+                        ElseIf DateInput_ = INPUT_DMY Then
 
                             If X1 > 31 And x2 > 0 And x2 < 32 And X3 > 0 And X3 < 13 And X4 > 31 Then
                                 dyear = X1
@@ -1721,7 +1721,7 @@ LookAtPart01:
             GoTo grlv
         End If
 
-        If DateInput_ = 1 Then
+        If DateInput_ = INPUT_DMY Then
             If X1 > 31 And x2 > 0 And x2 < 32 And X3 > 0 And X3 < 13 And X4 > 31 Then
                 '17.07.1999-2002
                 dyear = X1
@@ -2050,7 +2050,7 @@ not4:
                 ' a date with a zero part, such as "04-12-1834-1-12-1835", is handled below
             Else
 
-                If DateInput_ = 1 Then
+                If DateInput_ = INPUT_DMY Then
                     ' d - m - 1 - y - m - 1 - y
                     If X1 > 0 And X1 < 32 And x2 > 0 And x2 < 13 And X3 > 31 And X4 > 0 And X4 < 13 And X5 > 31 Then
                         dday = X1
@@ -2138,7 +2138,7 @@ skk:
 
             If x2 = 0 Or X1 = 0 Or X3 = 0 Or X5 = 0 Or X4 = 0 Then GoTo IAmHere
 
-            If DateInput_ = 1 Then
+            If DateInput_ = INPUT_DMY Then
 
                 ' d - m - 1 - y - m - 1 - y
                 If X1 > 0 And X1 < 13 And x2 > 31 And X3 > 0 And X3 < 32 And X4 > 0 And X4 < 13 And X5 > 31 Then
@@ -2284,7 +2284,7 @@ IAmHere:
             If x2 = 0 Or X1 = 0 Or X3 = 0 Or X5 = 0 Or X4 = 0 Or X6 = 0 Then
                 GoTo skipit
             Else
-                If DateInput_ = 1 Then
+                If DateInput_ = INPUT_DMY Then
 
                     If X1 > 31 Or x2 > 12 Or X4 > 31 Or X5 > 12 Then
                         GoTo skipit
