@@ -912,7 +912,7 @@ ExitFailure_____:
         GetGMTTimeDifference = (-myTZinfo.Bias) * 60
         ' A return of 2 means daylight time is in effect. DaylightBias, usually -60, is then
         ' subtracted, turning 3600 into 7200.
-        If retVal = 2 Then 'daylight saving time in effect
+        If retVal = TIME_ZONE_ID_DAYLIGHT Then 'daylight saving time in effect
             ' A wMonth of 0 means the zone defines no daylight changeover, so no daylight bias is
             ' applied.
             If myTZinfo.DaylightDate.wMonth <> 0 Then
