@@ -1300,8 +1300,7 @@ Public Module MCommon
         Else
             Dim sqlstring As String = String.Format("SELECT [Value] FROM tblSystem Where [Parameter]='{0}'", ApposDoubler(param))
             Dim cmdSQL As OleDbCommand = New System.Data.OleDb.OleDbCommand(sqlstring, gclsDAFenvalix.Connection)
-            Dim result As String = cmdSQL.ExecuteScalar
-            Return result
+            Return cmdSQL.ExecuteScalar
         End If
     End Function
 
