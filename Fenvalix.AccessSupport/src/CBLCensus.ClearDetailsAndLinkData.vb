@@ -120,7 +120,6 @@ Partial Public Class CBLCensus
     Public Function CensusLinkDataGet(ByVal DocumentType As Common.v3DocTypeEnum, ByVal LinkFromID As String, Optional ByVal Mode As String = "People") As DataSet
         Dim ParamList As New ArrayList
         Dim prmAdd As System.Data.OleDb.OleDbParameter
-        Dim retDS As New DataSet
         Dim strCensusSp As String = String.Empty
 
         ' The command is reached through the shared gclsDAFenvalix object. Parameters left on it
@@ -364,9 +363,7 @@ Partial Public Class CBLCensus
         If String.IsNullOrEmpty(strCensusSp) Then Throw New Exception(String.Format("Unexpected document type {0}, with {1}", DocumentType.ToString, Mode))
 
         ' Errors raised while running the query are not caught here and reach the caller.
-        retDS = MCommon.gclsDAFenvalix.SPExecute(strCensusSp, COLEDBDataAccess.CommandExecuteEnum.enmExecuteQuery, ParamList)
-
-        Return retDS
+        Return MCommon.gclsDAFenvalix.SPExecute(strCensusSp, COLEDBDataAccess.CommandExecuteEnum.enmExecuteQuery, ParamList)
 
     End Function
 

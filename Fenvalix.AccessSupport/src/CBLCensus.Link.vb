@@ -42,7 +42,6 @@ Partial Public Class CBLCensus
         Dim udtPeopleFileLinkUSCensus_F As USCensusDetails_F
         Dim udtPeopleFileLinkCensusSubs As CensusSubstDetails
 
-        Dim intReturnValue As Integer
         Dim lngRecordsAffected As Long = 0
         ' clsParm is passed to SPExecute empty. The insert values are placed on
         ' gclsDAFenvalix.mcomCommand.Parameters instead.
@@ -454,8 +453,7 @@ Partial Public Class CBLCensus
         Catch excError As System.Data.OleDb.OleDbException
 
         End Try
-        intReturnValue = lngRecordsAffected
-        Return intReturnValue
+        Return lngRecordsAffected
 
     End Function
 

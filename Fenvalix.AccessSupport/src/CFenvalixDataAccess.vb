@@ -2137,14 +2137,12 @@ Public Class cFenvalixDataAccess
     Private Function GetTableCount(ByVal tblName As String) As Integer
         Dim cmdCommand As OleDbCommand
         Dim varCount As Object
-        Dim iCount As Integer
 
         cmdCommand = conMain.CreateCommand
         cmdCommand.CommandText = "SELECT COUNT(*) FROM " & tblName
         varCount = cmdCommand.ExecuteScalar
-        iCount = CInt(varCount)
 
-        Return iCount
+        Return CInt(varCount)
 
     End Function
 

@@ -1028,49 +1028,41 @@ Public Class cLegacyImport
     Public Function MaxLegacyPeopleIDGet() As Integer
         Dim comMaxLegacy As OleDbCommand
         Dim sSQLstring As String
-        Dim NewID As Integer
 
         sSQLstring = "Select max(IDIR) as MaxID from tblIR"
         comMaxLegacy = New OleDbCommand(sSQLstring, mDALegacy.Connection)
 
-        NewID = comMaxLegacy.ExecuteScalar()
-        Return NewID
+        Return comMaxLegacy.ExecuteScalar()
     End Function
 
     Public Function MaxLegacyMarriageIDGet() As Integer
         Dim comMaxLegacy As OleDbCommand
         Dim sSQLstring As String
-        Dim NewID As Integer
 
         sSQLstring = "Select max(IDMR) as MaxID from tblMR"
         comMaxLegacy = New OleDbCommand(sSQLstring, mDALegacy.Connection)
 
-        NewID = comMaxLegacy.ExecuteScalar()
-        Return NewID
+        Return comMaxLegacy.ExecuteScalar()
     End Function
 
     Public Function MaxLegacySourceIDGet() As Integer
         Dim comMaxLegacy As OleDbCommand
         Dim sSQLstring As String
-        Dim NewID As Integer
 
         sSQLstring = "Select max(IDSR) as MaxID from tblSR"
         comMaxLegacy = New OleDbCommand(sSQLstring, mDALegacy.Connection)
 
-        NewID = comMaxLegacy.ExecuteScalar()
-        Return NewID
+        Return comMaxLegacy.ExecuteScalar()
     End Function
 
     Public Function MaxLegacyReposIDGet() As Integer
         Dim comMaxLegacy As OleDbCommand
         Dim sSQLstring As String
-        Dim NewID As Integer
 
         sSQLstring = "Select max(IDAR) as MaxID from tblAR"
         comMaxLegacy = New OleDbCommand(sSQLstring, mDALegacy.Connection)
 
-        NewID = comMaxLegacy.ExecuteScalar()
-        Return NewID
+        Return comMaxLegacy.ExecuteScalar()
     End Function
 
     ''' <summary>
