@@ -393,7 +393,7 @@ Partial Public Class clsConversion
         Dim oOldDS As DataSet = New DataSet
         Dim strOldSql As String
         Dim strSql As String
-        Dim macro As DataRelation
+        Dim relDocument As DataRelation
 
         strSql = "select * from Document"
         strOldSql = "select * from PeopleFileLink"
@@ -405,8 +405,8 @@ Partial Public Class clsConversion
         ' Adding the relation also creates constraints. It fails if Document has duplicate
         ' PersonalFileID values, or if a PeopleFileLink row points to no Document. Links are
         ' reached only through their Document row.
-        macro = New System.Data.DataRelation("rlDocument", oOldDS.Tables("Document").Columns("PersonalFileID"), oOldDS.Tables("PeopleFileLink").Columns("PersonalFileID"))
-        oOldDS.Relations.Add(macro)
+        relDocument = New System.Data.DataRelation("rlDocument", oOldDS.Tables("Document").Columns("PersonalFileID"), oOldDS.Tables("PeopleFileLink").Columns("PersonalFileID"))
+        oOldDS.Relations.Add(relDocument)
 
         ' These flags are class fields, set again from the PeopleFileLink columns on each call.
         mblnPFLReference = IsFieldExists(oOldDS.Tables("PeopleFileLink"), "Reference")
@@ -417,7 +417,7 @@ Partial Public Class clsConversion
         FillCountriesList()
         ClearNewFenvalixTable(oNewFenvalixConnect, "tblPeopleFileLinkDocument")  'tblPeopleFileLinkDocument changed from PeopleFileLink
 
-        For Each oRow As DataRow In macro.ParentTable.Rows
+        For Each oRow As DataRow In relDocument.ParentTable.Rows
             Dim oChRows As DataRow()
             oChRows = oRow.GetChildRows("rlDocument")
             For Each oChRow As DataRow In oChRows
