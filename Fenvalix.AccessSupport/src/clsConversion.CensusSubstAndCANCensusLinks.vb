@@ -16,7 +16,7 @@ Partial Public Class clsConversion
         Dim AddNew As Boolean
         Dim oCmd As New OleDbCommand
         Dim dbOld As New OleDbDataAdapter
-        Dim rkid As Integer
+        Dim intDocumentID As Integer
         Dim DocDate As Date
         Dim sCap As String
         Dim DS1 As New DataSet
@@ -86,7 +86,7 @@ Partial Public Class clsConversion
     ByVal i As Integer, Optional ByVal DocType As Fenvalix.Common.v3DocTypeEnum = -1) As Boolean
 
         Dim nGiven, nEthnic, nDay, nMonth, nYear As Object
-        Dim rkid As Integer
+        Dim intDocumentID As Integer
         Dim AddNew As Boolean
         Dim DocDate As Date
         Dim nID As Integer
@@ -94,18 +94,18 @@ Partial Public Class clsConversion
 
         ' Looks the document up in the new database by its old PersonalFileID, so documents must
         ' be converted before their links.
-        rkid = GetDocumentID(OldRowPFL!PersonalFileID, oNewFenvalixConnect)
+        intDocumentID = GetDocumentID(OldRowPFL!PersonalFileID, oNewFenvalixConnect)
 
         Dim oCensusBL As New CBLCensus
         ' Add a link between the document and the person
-        oCensusBL.CensusLink(docType, rkid, OldRowPFL!PersonID, "People")
+        oCensusBL.CensusLink(docType, intDocumentID, OldRowPFL!PersonID, "People")
 
 
         With Details
 
             .ID = MaxIDGet("tblPeopleFileLinkCensusSubst", "ID")
 
-            .DocumentID = rkid
+            .DocumentID = intDocumentID
             .PersonID = OldRowPFL!PersonID
             .DocumentTypeID = DocType
             ' DBNull ids become 0; other ids are copied as they stand.
@@ -235,7 +235,7 @@ Partial Public Class clsConversion
         Dim rowOld, rowOldPFL As DataRow, nGiven As Object
         Dim oCmd As New OleDbCommand
         Dim dbOld As New OleDbDataAdapter
-        Dim rkid As Integer
+        Dim intDocumentID As Integer
         Dim DocDate As Date
         Dim DS1 As New DataSet
         dim DR As DataRelation
