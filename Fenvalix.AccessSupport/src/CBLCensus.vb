@@ -481,10 +481,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_ALL_CENSUS_RACE As String = "Race"
     Friend Const PFL_ALL_CENSUS_YEARRESIDENCE As String = "YearResidence"
     Friend Const PFL_ALL_CENSUS_YEARSCHOOL As String = "YearSchool"
-    ''' <summary>
-    ''' The constant name says AFTERLEFT but the column is AgeLeftSchool.
-    ''' </summary>
-    Friend Const PFL_ALL_CENSUS_AGEAFTERLEFTSCHOOL As String = "AgeLeftSchool"
+    Friend Const PFL_ALL_CENSUS_AGELEFTSCHOOL As String = "AgeLeftSchool"
     Friend Const PFL_ALL_CENSUS_IFSCHOOL As String = "IfSchool"
     Friend Const PFL_ALL_CENSUS_MONTHSCHOOL As String = "MonthSchool"
     Friend Const PFL_ALL_CENSUS_TBLAST5YEARS As String = "TbLast5Years"
@@ -1486,7 +1483,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_CAN_CENSUS_RACE As String = "Race"
     Friend Const PFL_CAN_CENSUS_YEARRESIDENCE As String = "YearResidence"
     Friend Const PFL_CAN_CENSUS_YEARSCHOOL As String = "YearSchool"
-    Friend Const PFL_CAN_CENSUS_AGEAFTERLEFTSCHOOL As String = "AgeLeftSchool"
+    Friend Const PFL_CAN_CENSUS_AGELEFTSCHOOL As String = "AgeLeftSchool"
     Friend Const PFL_CAN_CENSUS_IFSCHOOL As String = "IfSchool"
     Friend Const PFL_CAN_CENSUS_MONTHSCHOOL As String = "MonthSchool"
     Friend Const PFL_CAN_CENSUS_TBLAST5YEARS As String = "TbLast5Years"
