@@ -89,8 +89,8 @@ Partial Public Class CBLCensus
         mb.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_FREECOLOREDMALES_OVER45), IIf(USCensus.FreeColoredMales_Over45 = Nothing, DBNull.Value, USCensus.FreeColoredMales_Over45))
 
         mb.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_FREECOLOREDFEMALES_UNDER14), IIf(USCensus.FreeColoredFemales_Under14 = Nothing, DBNull.Value, USCensus.FreeColoredFemales_Under14))
-        mb.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_FREECOLOREDFEMALES_UNDER1426), IIf(USCensus.FreeColoredFemales_1426 = Nothing, DBNull.Value, USCensus.FreeColoredFemales_1426))
-        mb.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_FREECOLOREDFEMALES_UNDER2645), IIf(USCensus.FreeColoredFemales_2645 = Nothing, DBNull.Value, USCensus.FreeColoredFemales_2645))
+        mb.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_FREECOLOREDFEMALES_1426), IIf(USCensus.FreeColoredFemales_1426 = Nothing, DBNull.Value, USCensus.FreeColoredFemales_1426))
+        mb.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_FREECOLOREDFEMALES_2645), IIf(USCensus.FreeColoredFemales_2645 = Nothing, DBNull.Value, USCensus.FreeColoredFemales_2645))
         mb.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_FREECOLOREDFEMALES_OVER45), IIf(USCensus.FreeColoredFemales_Over45 = Nothing, DBNull.Value, USCensus.FreeColoredFemales_Over45))
 
         mb.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_FREEWHITEMALES_UNDER10), IIf(USCensus.FreeWhiteMales_Under10 = Nothing, DBNull.Value, USCensus.FreeWhiteMales_Under10))

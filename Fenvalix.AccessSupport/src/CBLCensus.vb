@@ -54,10 +54,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_ALL_CENSUS_FISHINGBOATS_Under15 As String = "FishingBoats_Under15"
     Friend Const PFL_ALL_CENSUS_FISHINGBOATS_15TO30 As String = "FishingBoats_15to30"
     Friend Const PFL_ALL_CENSUS_ACRES_OVER30 As String = "Acres_Over30"
-    ''' <summary>
-    ''' The constant name reads POSSESION but the column is Acres_UnderPossession.
-    ''' </summary>
-    Friend Const PFL_ALL_CENSUS_ACRES_UNDERPOSSESION As String = "Acres_UnderPossession"
+    Friend Const PFL_ALL_CENSUS_ACRES_UNDERPOSSESSION As String = "Acres_UnderPossession"
     Friend Const PFL_ALL_CENSUS_ACRES_UNDERCULTIVATION As String = "Acres_UnderCultivation"
     Friend Const PFL_ALL_CENSUS_ACRES_UNDERBUSHELS As String = "Acres_UnderBushels"
     Friend Const PFL_ALL_CENSUS_ACRES_UNDERTONS As String = "Acres_UnderTons"
@@ -88,10 +85,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_ALL_CENSUS_ACRESUNDERCROPS As String = "Acres_UnderCrops"
     Friend Const PFL_ALL_CENSUS_ACRESUNDERPASTURE As String = "Acres_UnderPasture"
     Friend Const PFL_ALL_CENSUS_ACRESUNDERORCHARDS As String = "Acres_UnderOrchards"
-    ''' <summary>
-    ''' The constant name reads UNDERORWOOD but the column is just Acres_Wood.
-    ''' </summary>
-    Friend Const PFL_ALL_CENSUS_ACRESUNDERORWOOD As String = "Acres_Wood"
+    Friend Const PFL_ALL_CENSUS_ACRESWOOD As String = "Acres_Wood"
     Friend Const PFL_ALL_CENSUS_ACRESUNDERCASHVALUEFARM As String = "Acres_CashValueFarm"
     Friend Const PFL_ALL_CENSUS_ACRESUNDERCASHVALUEFARMIMPLEMENTS As String = "Acres_CashValueFarmImplements"
     Friend Const PFL_ALL_CENSUS_FALLACRES As String = "Fall_Acres"
@@ -177,11 +171,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_ALL_CENSUS_PRODUCEORCHARDS As String = "ProduceOrchards"
     Friend Const PFL_ALL_CENSUS_CONCESION As String = "Concesion"
     Friend Const PFL_ALL_CENSUS_LOTOFPART As String = "LotOfPart"
-    ''' <summary>
-    ''' The column is AgeAtDeath_1860 even though the constant name ends in 1960. Go by the
-    ''' quoted value when tracing this column.
-    ''' </summary>
-    Friend Const PFL_ALL_CENSUS_AGEATDEATH1960 As String = "AgeAtDeath_1860"
+    Friend Const PFL_ALL_CENSUS_AGEATDEATH1860 As String = "AgeAtDeath_1860"
     Friend Const PFL_ALL_CENSUS_PREPAGE As String = "PrePage"
     Friend Const PFL_ALL_CENSUS_PRELINE As String = "PreLine"
     Friend Const PFL_ALL_CENSUS_OCCUPIED_RANGE As String = "Occupied_Range"
@@ -278,10 +268,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_ALL_CENSUS_EMPLOYED_MONTHOPERATION As String = "Employed_MonthOperation"
     Friend Const PFL_ALL_CENSUS_EMPLOYED_MALEOVER16 As String = "Employed_MaleOver16"
     Friend Const PFL_ALL_CENSUS_EMPLOYED_FEMALEOVER16 As String = "Employed_FemaleOver16"
-    ''' <summary>
-    ''' The constant name reads BOYES but the column is Employed_BoysUnder16.
-    ''' </summary>
-    Friend Const PFL_ALL_CENSUS_EMPLOYED_BOYESUNDER16 As String = "Employed_BoysUnder16"
+    Friend Const PFL_ALL_CENSUS_EMPLOYED_BOYSUNDER16 As String = "Employed_BoysUnder16"
     Friend Const PFL_ALL_CENSUS_EMPLOYED_GIRLSUNDER16 As String = "Employed_GirlsUnder16"
     Friend Const PFL_ALL_CENSUS_EMPLOYED_PAYED As String = "Employed_Payed"
     Friend Const PFL_ALL_CENSUS_MOVINGPOWER_KIND As String = "MovingPower_Kind"
@@ -336,10 +323,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_ALL_CENSUS_SHOREMEN As String = "Shipping_Shoremen"
     Friend Const PFL_ALL_CENSUS_SHIPPINGNETS As String = "Shipping_Nets"
     Friend Const PFL_ALL_CENSUS_SHIPPINGWEIR As String = "Shipping_Weir"
-    ''' <summary>
-    ''' The constant name reads SHIPPNGGOD but the column is Shipping_Cod.
-    ''' </summary>
-    Friend Const PFL_ALL_CENSUS_SHIPPNGGOD As String = "Shipping_Cod"
+    Friend Const PFL_ALL_CENSUS_SHIPPINGCOD As String = "Shipping_Cod"
     Friend Const PFL_ALL_CENSUS_SHIPPINGHADDOCK As String = "Shipping_Haddock"
     Friend Const PFL_ALL_CENSUS_SHIPPINGSOUNDS As String = "Shipping_Sounds"
     Friend Const PFL_ALL_CENSUS_SHIPPINGHERRINGS As String = "Shipping_Herrings"
@@ -487,16 +471,10 @@ Partial Public Class CBLCensus
     Friend Const PFL_ALL_CENSUS_TBLAST5YEARS As String = "TbLast5Years"
     Friend Const PFL_ALL_CENSUS_TBNOW As String = "TBNow"
     Friend Const PFL_ALL_CENSUS_CHESTXRAY As String = "ChestXRay"
-    ''' <summary>
-    ''' The constant name reads UNMPLOYER but the column is WeeksUnemployer.
-    ''' </summary>
-    Friend Const PFL_ALL_CENSUS_WEEKSUNMPLOYER As String = "WeeksUnemployer"
+    Friend Const PFL_ALL_CENSUS_WEEKSUNEMPLOYER As String = "WeeksUnemployer"
     Friend Const PFL_ALL_CENSUS_WAGES As String = "Wages"
     Friend Const PFL_ALL_CENSUS_PER As String = "Per"
-    ''' <summary>
-    ''' The column name ends in ID (Occupationin1935ID), although the constant name does not.
-    ''' </summary>
-    Friend Const PFL_ALL_CENSUS_OCCUPATIONIN1935 As String = "Occupationin1935ID"
+    Friend Const PFL_ALL_CENSUS_OCCUPATIONIN1935ID As String = "Occupationin1935ID"
 
     ''' <summary>
     ''' The all-census table has delete, update, insert and get-by-document queries here, but no
@@ -628,10 +606,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_DOCUMENTS_Fall_Acres As String = "Fall_Acres"
     Friend Const PFL_DOCUMENTS_Fall_Bushles As String = "Fall_Bushles"
     Friend Const PFL_DOCUMENTS_Spring_Acres As String = "Spring_Acres"
-    ''' <summary>
-    ''' The constant name ends in Bushlese but the column is Spring_Bushles.
-    ''' </summary>
-    Friend Const PFL_DOCUMENTS_Spring_Bushlese As String = "Spring_Bushles"
+    Friend Const PFL_DOCUMENTS_Spring_Bushles As String = "Spring_Bushles"
     Friend Const PFL_DOCUMENTS_Barley_Acres As String = "Barley_Acres"
     Friend Const PFL_DOCUMENTS_Barley_Bushles As String = "Barley_Bushles"
     Friend Const PFL_DOCUMENTS_Rye_Acres As String = "Rye_Acres"
@@ -1211,10 +1186,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_CAN_CENSUS_PRODUCEORCHARDS As String = "ProduceOrchards"
     Friend Const PFL_CAN_CENSUS_CONCESION As String = "Concesion"
     Friend Const PFL_CAN_CENSUS_LOTOFPART As String = "LotOfPart"
-    ''' <summary>
-    ''' The column is AgeAtDeath_1860 even though the constant name ends in 1960.
-    ''' </summary>
-    Friend Const PFL_CAN_CENSUS_AGEATDEATH1960 As String = "AgeAtDeath_1860"
+    Friend Const PFL_CAN_CENSUS_AGEATDEATH1860 As String = "AgeAtDeath_1860"
     Friend Const PFL_CAN_CENSUS_PREPAGE As String = "PrePage"
     Friend Const PFL_CAN_CENSUS_PRELINE As String = "PreLine"
     Friend Const PFL_CAN_CENSUS_OCCUPIED_RANGE As String = "Occupied_Range"
@@ -1629,10 +1601,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_CENSUS_SUBST_Fall_Acres As String = "Fall_Acres"
     Friend Const PFL_CENSUS_SUBST_Fall_Bushles As String = "Fall_Bushles"
     Friend Const PFL_CENSUS_SUBST_Spring_Acres As String = "Spring_Acres"
-    ''' <summary>
-    ''' The constant name ends in Bushlese but the column is Spring_Bushles.
-    ''' </summary>
-    Friend Const PFL_CENSUS_SUBST_Spring_Bushlese As String = "Spring_Bushles"
+    Friend Const PFL_CENSUS_SUBST_Spring_Bushles As String = "Spring_Bushles"
     Friend Const PFL_CENSUS_SUBST_Barley_Acres As String = "Barley_Acres"
     Friend Const PFL_CENSUS_SUBST_Barley_Bushles As String = "Barley_Bushles"
     Friend Const PFL_CENSUS_SUBST_Rye_Acres As String = "Rye_Acres"
@@ -1774,12 +1743,8 @@ Partial Public Class CBLCensus
     ''' The column is FreeColoredFemales_14, while the Over45 counterpart below keeps its Over.
     ''' </summary>
     Friend Const PFL_US_CENSUS_FREECOLOREDFEMALES_UNDER14 As String = "FreeColoredFemales_14"
-    ''' <summary>
-    ''' The constant names say UNDER1426 and UNDER2645, but the columns are
-    ''' FreeColoredFemales_1426 and FreeColoredFemales_2645.
-    ''' </summary>
-    Friend Const PFL_US_CENSUS_FREECOLOREDFEMALES_UNDER1426 As String = "FreeColoredFemales_1426"
-    Friend Const PFL_US_CENSUS_FREECOLOREDFEMALES_UNDER2645 As String = "FreeColoredFemales_2645"
+    Friend Const PFL_US_CENSUS_FREECOLOREDFEMALES_1426 As String = "FreeColoredFemales_1426"
+    Friend Const PFL_US_CENSUS_FREECOLOREDFEMALES_2645 As String = "FreeColoredFemales_2645"
     Friend Const PFL_US_CENSUS_FREECOLOREDFEMALES_OVER45 As String = "FreeColoredFemales_Over45"
     ''' <summary>
     ''' The column is FreeWhiteMales_10 and the Over45 column is FreeWhiteMales_45. Neither
@@ -2034,15 +1999,9 @@ Partial Public Class CBLCensus
     Friend Const PFL_US_CENSUS_RANK As String = "Rank"
     Friend Const PFL_US_CENSUS_COMPANYT As String = "CompanyT"
     Friend Const PFL_US_CENSUS_REGIMENT As String = "Regiment"
-    ''' <summary>
-    ''' The constant name reads ENLISHMENT but the column is Enlisment.
-    ''' </summary>
-    Friend Const PFL_US_CENSUS_ENLISHMENT As String = "Enlisment"
+    Friend Const PFL_US_CENSUS_ENLISMENT As String = "Enlisment"
     Friend Const PFL_US_CENSUS_DISCHARGE As String = "Discharge"
-    ''' <summary>
-    ''' The constant name reads LEGTH but the column is Length.
-    ''' </summary>
-    Friend Const PFL_US_CENSUS_LEGTH As String = "Length"
+    Friend Const PFL_US_CENSUS_LENGTH As String = "Length"
     ''' <summary>
     ''' The prefix drops CENSUS_ from here down. Several values repeat columns already named
     ''' under PFL_US_CENSUS_: Ages, Read, Write, Wages, School, Farm, Children, Deaf,
