@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Public Module modDateRoutines
+Partial Public Module modDateRoutines
 
 
     Public DateFormat_ As Integer
