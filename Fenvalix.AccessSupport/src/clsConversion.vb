@@ -410,7 +410,6 @@ Partial Public Class clsConversion
             ' Row indexes sent to the interface are 1-based, and the returned value is the number
             ' of rows processed.
             m_RowCountAppend += 1
-            Dim nobj As Object
             BeginRowConversion(odr, m_RowCountAppend)
 
             Dim newrow As DataRow = mNewDataSet.Tables(st.OutputTableName).NewRow()
@@ -418,8 +417,7 @@ Partial Public Class clsConversion
             ' table. A missing one throws for the whole table, and Start's per-table catch reports
             ' it. Columns that exist only in the new table stay DBNull.
             For Each ocl As DataColumn In mOldDataSet.Tables(st.InputTableName).Columns
-                nobj = odr.Item(ocl.ColumnName)
-                newrow(ocl.ColumnName) = nobj
+                newrow(ocl.ColumnName) = odr.Item(ocl.ColumnName)
             Next
             mNewDataSet.Tables(st.OutputTableName).Rows.Add(newrow)
             EndRowConversion(m_RowCountAppend)
