@@ -203,7 +203,6 @@ Partial Public Class V3Migration
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
 		_People = New List(Of v3Person)
 		While rdr.Read
-			Dim tmpPeople As v3Person
 			' PersonID is assigned without a DBNull check, so every row must have one. IIf
 			' evaluates both branches, so GetDefDate runs for every row, even when UpdateDate has
 			' a value.
@@ -226,8 +225,7 @@ Partial Public Class V3Migration
 				.SortDeath = SetToString(rdr.Item("SortDeath")),
 				.SortMarriage = SetToString(rdr.Item("SortMarriage"))
 			}
-			tmpPeople = vPerson
-			_People.Add(tmpPeople)
+			_People.Add(vPerson)
 		End While
 		rdr.Close()
 	End Sub
@@ -308,7 +306,6 @@ Partial Public Class V3Migration
 		_Buildings = New List(Of v3Building)
 		While rdr.Read
 			Dim tmpBuild As v3Building
-			Dim tmpHist As v3BldgHistory
 			Dim sbLoc As New System.Text.StringBuilder
 			' SourceID falls back to 0 when TitleID is null. AlternateBuildingID and DateDestroyed
 			' are always empty.
@@ -373,8 +370,7 @@ Partial Public Class V3Migration
 			.HistoricalSignificance = SetToString(rdr.Item("Historical Significance")),
 			.SignificanceStatement = SetToString(rdr.Item("Significance Statement"))
 			}
-			tmpHist = vBldgHist
-			tmpBuild.BldgHistory = tmpHist
+			tmpBuild.BldgHistory = vBldgHist
 			_Buildings.Add(tmpBuild)
 		End While
 		rdr.Close()
@@ -385,7 +381,6 @@ Partial Public Class V3Migration
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
 		_Repositories = New List(Of v3Repository)
 		While rdr.Read
-			Dim tmpRepo As v3Repository
 			Dim vRepo As New v3Repository With {
 			.RepositoryID = rdr.Item("IDAR"),
 			.RepositoryName = SetToString(rdr.Item("AddrName")),
@@ -401,8 +396,7 @@ Partial Public Class V3Migration
 			.HomePageURL = SetToString(rdr.Item("HomePage")),
 			.AddrNotes = SetToString(rdr.Item("AddrNotes"))
 			}
-			tmpRepo = vRepo
-			_Repositories.Add(tmpRepo)
+			_Repositories.Add(vRepo)
 		End While
 		rdr.Close()
 	End Sub
@@ -412,7 +406,6 @@ Partial Public Class V3Migration
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
 		_PhotoLinks = New List(Of v3DocPhotoLink)
 		While rdr.Read
-			Dim tmpPhotoLink As v3DocPhotoLink
 			' Every link gets the default date and an empty UpdatedBy, whatever the row holds.
 			' RefID, PhotoFileID and RefType have no DBNull check, so they must be non-null.
 			Dim vPhotoLink As New v3DocPhotoLink With {
@@ -423,8 +416,7 @@ Partial Public Class V3Migration
 			.UpdateDate = GetDefDate,
 			.UpdatedBy = ""
 			}
-			tmpPhotoLink = vPhotoLink
-			_PhotoLinks.Add(tmpPhotoLink)
+			_PhotoLinks.Add(vPhotoLink)
 		End While
 		rdr.Close()
 	End Sub
@@ -434,7 +426,6 @@ Partial Public Class V3Migration
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
 		_SyncFiles = New List(Of v3SyncFile)
 		While rdr.Read
-			Dim tmpSyncFile As v3SyncFile
 			' FileID and SyncFileType must be non-null. Only UpdateDate has a fallback.
 			Dim vSyncFile As New v3SyncFile With {
 			.FileID = rdr.Item("FileID"),
@@ -443,8 +434,7 @@ Partial Public Class V3Migration
 			.UpdateDate = IIf(IsDBNull(rdr.Item("UpdateDate")), GetDefDate, rdr.Item("UpdateDate")),
 			.UpdatedBy = SetToString(rdr.Item("UpdatedBy"))
 			}
-			tmpSyncFile = vSyncFile
-			_SyncFiles.Add(tmpSyncFile)
+			_SyncFiles.Add(vSyncFile)
 		End While
 		rdr.Close()
 	End Sub
@@ -454,7 +444,6 @@ Partial Public Class V3Migration
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
 		_SyncLinks = New List(Of v3SyncLink)
 		While rdr.Read
-			Dim tmpSyncLink As v3SyncLink
 			' ID, SyncFileID, FenvalixID and FenvalixRecType must be non-null. The text columns go
 			' through SetToString, and UpdateDate falls back to the default date.
 			Dim vSyncLink As New v3SyncLink With {
@@ -470,8 +459,7 @@ Partial Public Class V3Migration
 			.UpdateDate = IIf(IsDBNull(rdr.Item("UpdateDate")), GetDefDate, rdr.Item("UpdateDate")),
 			.UpdatedBy = SetToString(rdr.Item("UpdatedBy"))
 			}
-			tmpSyncLink = vSyncLink
-			_SyncLinks.Add(tmpSyncLink)
+			_SyncLinks.Add(vSyncLink)
 		End While
 		rdr.Close()
 	End Sub
