@@ -1095,7 +1095,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_CAN_CENSUS_FISHINGBOATS_Under15 As String = "FishingBoats_Under15"
     Friend Const PFL_CAN_CENSUS_FISHINGBOATS_15TO30 As String = "FishingBoats_15to30"
     Friend Const PFL_CAN_CENSUS_ACRES_OVER30 As String = "Acres_Over30"
-    Friend Const PFL_CAN_CENSUS_ACRES_UNDERPOSSESION As String = "Acres_UnderPossession"
+    Friend Const PFL_CAN_CENSUS_ACRES_UNDERPOSSESSION As String = "Acres_UnderPossession"
     Friend Const PFL_CAN_CENSUS_ACRES_UNDERCULTIVATION As String = "Acres_UnderCultivation"
     Friend Const PFL_CAN_CENSUS_ACRES_UNDERBUSHELS As String = "Acres_UnderBushels"
     Friend Const PFL_CAN_CENSUS_ACRES_UNDERTONS As String = "Acres_UnderTons"
@@ -1121,7 +1121,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_CAN_CENSUS_ACRESUNDERCROPS As String = "Acres_UnderCrops"
     Friend Const PFL_CAN_CENSUS_ACRESUNDERPASTURE As String = "Acres_UnderPasture"
     Friend Const PFL_CAN_CENSUS_ACRESUNDERORCHARDS As String = "Acres_UnderOrchards"
-    Friend Const PFL_CAN_CENSUS_ACRESUNDERORWOOD As String = "Acres_Wood"
+    Friend Const PFL_CAN_CENSUS_ACRESWOOD As String = "Acres_Wood"
     Friend Const PFL_CAN_CENSUS_ACRESUNDERCASHVALUEFARM As String = "Acres_CashValueFarm"
     Friend Const PFL_CAN_CENSUS_ACRESUNDERCASHVALUEFARMIMPLEMENTS As String = "Acres_CashValueFarmImplements"
     Friend Const PFL_CAN_CENSUS_FALLACRES As String = "Fall_Acres"
@@ -1280,7 +1280,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_CAN_CENSUS_EMPLOYED_MONTHOPERATION As String = "Employed_MonthOperation"
     Friend Const PFL_CAN_CENSUS_EMPLOYED_MALEOVER16 As String = "Employed_MaleOver16"
     Friend Const PFL_CAN_CENSUS_EMPLOYED_FEMALEOVER16 As String = "Employed_FemaleOver16"
-    Friend Const PFL_CAN_CENSUS_EMPLOYED_BOYESUNDER16 As String = "Employed_BoysUnder16"
+    Friend Const PFL_CAN_CENSUS_EMPLOYED_BOYSUNDER16 As String = "Employed_BoysUnder16"
     Friend Const PFL_CAN_CENSUS_EMPLOYED_GIRLSUNDER16 As String = "Employed_GirlsUnder16"
     Friend Const PFL_CAN_CENSUS_EMPLOYED_PAYED As String = "Employed_Payed"
     Friend Const PFL_CAN_CENSUS_MOVINGPOWER_KIND As String = "MovingPower_Kind"
@@ -1332,7 +1332,7 @@ Partial Public Class CBLCensus
     Friend Const PFL_CAN_CENSUS_SHOREMEN As String = "Shipping_Shoremen"
     Friend Const PFL_CAN_CENSUS_SHIPPINGNETS As String = "Shipping_Nets"
     Friend Const PFL_CAN_CENSUS_SHIPPINGWEIR As String = "Shipping_Weir"
-    Friend Const PFL_CAN_CENSUS_SHIPPNGGOD As String = "Shipping_Cod"
+    Friend Const PFL_CAN_CENSUS_SHIPPINGCOD As String = "Shipping_Cod"
     Friend Const PFL_CAN_CENSUS_SHIPPINGHADDOCK As String = "Shipping_Haddock"
     Friend Const PFL_CAN_CENSUS_SHIPPINGSOUNDS As String = "Shipping_Sounds"
     Friend Const PFL_CAN_CENSUS_SHIPPINGHERRINGS As String = "Shipping_Herrings"
@@ -1461,10 +1461,10 @@ Partial Public Class CBLCensus
     Friend Const PFL_CAN_CENSUS_TBLAST5YEARS As String = "TbLast5Years"
     Friend Const PFL_CAN_CENSUS_TBNOW As String = "TBNow"
     Friend Const PFL_CAN_CENSUS_CHESTXRAY As String = "ChestXRay"
-    Friend Const PFL_CAN_CENSUS_WEEKSUNMPLOYER As String = "WeeksUnemployer"
+    Friend Const PFL_CAN_CENSUS_WEEKSUNEMPLOYER As String = "WeeksUnemployer"
     Friend Const PFL_CAN_CENSUS_WAGES As String = "Wages"
     Friend Const PFL_CAN_CENSUS_PER As String = "Per"
-    Friend Const PFL_CAN_CENSUS_OCCUPATIONIN1935 As String = "Occupationin1935ID"
+    Friend Const PFL_CAN_CENSUS_OCCUPATIONIN1935ID As String = "Occupationin1935ID"
     ''' <summary>
     ''' These four columns extend the Canada set only. The PFL_ALL_CENSUS_ set has no constant
     ''' for MilSvc, WhereEmployed, EstablishmentID or Company.
@@ -1498,8 +1498,8 @@ Partial Public Class CBLCensus
     'Census Subst
     Friend Const PFL_CENSUS_SUBST_ID As String = "ID"
     ''' <summary>
-    ''' Same column strings as the PFL_DOCUMENTS_ set, including Acres_UderCrops and the
-    ''' Spring_Bushlese constant name. Only the table and the five query names below differ.
+    ''' Same column strings as the PFL_DOCUMENTS_ set, including Acres_UderCrops. Only the table
+    ''' and the five query names below differ.
     ''' </summary>
     Friend Const PFL_CENSUS_SUBST_PersonID As String = "PersonID"
     Friend Const PFL_CENSUS_SUBST_DocumentID As String = "DocumentID"
