@@ -461,12 +461,11 @@ Partial Public Class CBLCensus
     End Function
 
     ''' <summary>
-    ''' Shortcut that passes the shared gclsDAFenvalix to the three-argument overload and casts the
-    ''' result to UKCensusDetails.
+    ''' Shortcut that passes the shared gclsDAFenvalix to the three-argument overload.
     ''' </summary>
     Public Function UKCensusGet(ByVal CensusType As Fenvalix.Common.v3DocTypeEnum, ByVal ID As Integer) As UKCensusDetails
 
-        UKCensusGet = CType(UKCensusGet(CensusType, ID, gclsDAFenvalix), UKCensusDetails)
+        UKCensusGet = UKCensusGet(CensusType, ID, gclsDAFenvalix)
 
     End Function
 
