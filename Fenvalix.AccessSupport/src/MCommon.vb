@@ -1373,7 +1373,7 @@ Public Module MCommon
     Public Sub SystemDBAltIDTypeSet(ByVal AltIDType As Integer)
         If AltIDType = 0 Then AltIDType = 0
         ' Same update-then-insert pattern as SystemDBInfoSetValue, under AlternateIDType.
-        Dim typeid As Integer = CType(AltIDType, Integer)
+        Dim typeid As Integer = AltIDType
         Dim sqlstring As String = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='AlternateIDType'", typeid.ToString)
         Try
             Dim I As Integer = gclsDAFenvalix.SQLExecuteNoQuery(sqlstring)
@@ -1412,7 +1412,7 @@ Public Module MCommon
     Public Sub SystemDBExtSrcIDTypeSet(ByVal AltIDType As Integer)
         If AltIDType = 0 Then AltIDType = 0
         ' Same update-then-insert pattern as SystemDBInfoSetValue, under ExtSourceIDType.
-        Dim typeid As Integer = CType(AltIDType, Integer)
+        Dim typeid As Integer = AltIDType
         Dim sqlstring As String = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='ExtSourceIDType'", typeid.ToString)
         Try
             Dim I As Integer = gclsDAFenvalix.SQLExecuteNoQuery(sqlstring)
