@@ -87,7 +87,7 @@ namespace Fenvalix.DataService
                      bool allCaps = DataSvc.ConfigService().GetOptions().ShowMonthAllCaps;
                      // This template format forces full month names no matter what the option
                      // says.
-                     if (DataSvc.GetCurrentTemplate().FORMATTYPE == (long)EBirthDateFieldType.LookupAbbrev)
+                     if (DataSvc.GetCurrentTemplate().FORMATTYPE == EBirthDateFieldType.LookupAbbrev)
                      {
                         full = true;
                      }
@@ -355,7 +355,7 @@ namespace Fenvalix.DataService
                   SUBJECTDOCUMENTID = subjDocItem.SUBJDOCLINK.SUBJECTDOCUMENTID,
                   INFODESCCODE = fld.INFODESCCODE,
                   INFOTYPECODE = fld.INFOTYPECODE,
-                  PRIMARYCLASSIFICATION = (int)0,
+                  PRIMARYCLASSIFICATION = 0,
                   SORTVALUE = "",
                   VALUE = fieldVal,
                   SUBJECTTYPE = subjDocItem.Subject.SUBJECTTYPE,
@@ -365,8 +365,8 @@ namespace Fenvalix.DataService
                   ISPLACETYPE = fld.ISPLACETYPE,
                   ISSOURCEDETAIL = fld.ISSOURCEDETAIL,
                   ISSOURCEFIELD = fld.ISSOURCEFIELD,
-                  SORTABLE = (bool)fld.SORTABLE,
-                  SORTTYPE = (ESortType)fld.SORTTYPE,
+                  SORTABLE = fld.SORTABLE,
+                  SORTTYPE = fld.SORTTYPE,
                   ROLECODE = fld.ROLECODE,
                   TABLENAMEID = fld.TABLENAMEID
                };

@@ -40,18 +40,18 @@ namespace Fenvalix.DataService
 					bool IsSpecial = false;
 					switch (field.INFOTYPECODE)
 					{
-						case (long)EDetailInfoTypes.Connection:
-						case (long)EDetailInfoTypes.Company:
-						case (long)EDetailInfoTypes.Person:
-						case (long)EDetailInfoTypes.Prospect:
-						case (long)EDetailInfoTypes.InvoiceInfo:
-						case (long)EDetailInfoTypes.Company_C:
-						case (long)EDetailInfoTypes.Person_C:
-						case (long)EDetailInfoTypes.Prospect_C:
-						case (long)EDetailInfoTypes.SalesOrderInfo_C:
-						case (long)EDetailInfoTypes.InvoiceInfo_C:
-						case (long)EDetailInfoTypes.GoodsDevice:
-						case (long)EDetailInfoTypes.ResultDefRefLinks:
+						case EDetailInfoTypes.Connection:
+						case EDetailInfoTypes.Company:
+						case EDetailInfoTypes.Person:
+						case EDetailInfoTypes.Prospect:
+						case EDetailInfoTypes.InvoiceInfo:
+						case EDetailInfoTypes.Company_C:
+						case EDetailInfoTypes.Person_C:
+						case EDetailInfoTypes.Prospect_C:
+						case EDetailInfoTypes.SalesOrderInfo_C:
+						case EDetailInfoTypes.InvoiceInfo_C:
+						case EDetailInfoTypes.GoodsDevice:
+						case EDetailInfoTypes.ResultDefRefLinks:
 							// Link-type fields are marked special only for linked records, and
 							// special fields are never copied or incremented.
 							IsSpecial = IsLink;
@@ -76,35 +76,35 @@ namespace Fenvalix.DataService
 							
 							case ESubjectType.Person:
 							{
-								if (field.INFOTYPECODE == (long)EDetailInfoTypes.Person)
+								if (field.INFOTYPECODE == EDetailInfoTypes.Person)
 									newRec.Surname = prevRec[infodesccode];
 							}
 							break;
 							
 							case ESubjectType.Organization:
 							{
-								if (field.INFOTYPECODE == (long)EDetailInfoTypes.Company)
+								if (field.INFOTYPECODE == EDetailInfoTypes.Company)
 									newRec.Surname = prevRec[infodesccode];
 							}
 							break;
 
 							case ESubjectType.Prospect:
 							{
-								if (field.INFOTYPECODE == (long)EDetailInfoTypes.Prospect)																	
+								if (field.INFOTYPECODE == EDetailInfoTypes.Prospect)																	
 									newRec.Surname = prevRec[infodesccode];																	
 							}
 							break;
 
 							case ESubjectType.SalesOrder:
 							{
-								if (field.INFOTYPECODE == (long)EDetailInfoTypes.SalesOrderInfo)								
+								if (field.INFOTYPECODE == EDetailInfoTypes.SalesOrderInfo)								
 									newRec.Surname = prevRec[infodesccode];								
 							}
 							break;
 							
 							case ESubjectType.Invoice:
 							{
-								if (field.INFOTYPECODE == (long)EDetailInfoTypes.InvoiceInfo)
+								if (field.INFOTYPECODE == EDetailInfoTypes.InvoiceInfo)
 									newRec.Surname = prevRec[infodesccode];
 
 							}
@@ -112,7 +112,7 @@ namespace Fenvalix.DataService
 
 							case ESubjectType.ALL:
 							{
-								if (field.INFOTYPECODE == (long)EDetailInfoTypes.ConnectionName) 								
+								if (field.INFOTYPECODE == EDetailInfoTypes.ConnectionName) 								
 									newRec.Surname = prevRec[infodesccode];								
 							}
 							break;

@@ -33,13 +33,13 @@ namespace Fenvalix.DataService
       if (!templateCode.HasValue && !documentID.HasValue)
       {
         LogUtil.Log("DataService.GetDocumentModel: Failed because both template and document id's were null.", ELogPriority.Error);
-        return (DocumentDataModelVM) null;
+        return null;
       }
       DocumentDataModel doc = new DocumentDataModel()
       {
-        DocumentID = documentID.GetValueOrDefault((long) -1),
+        DocumentID = documentID.GetValueOrDefault(-1),
         TEMPLATECODE = templateCode,
-        SOURCEID = new long?((long) -1),
+        SOURCEID = new long?(-1),
         DESCRIPTION = "",
         USERFILEID = "",
         YEAR = "",
@@ -105,7 +105,7 @@ namespace Fenvalix.DataService
         // A template code of 0 after the reset means the template could not be loaded, so no new
         // document is built.
         if (this._TemplateLib.GetTemplateVM().TEMPLATECODE == 0L)
-          return (DocumentDataModelVM) null;
+          return null;
         doc.SOURCE = this.CreateNewSourceModel(new long?(), out extraContent);
         if (!doc.EVENTTYPECODE.HasValue)
           doc.EVENTTYPECODE = this._TemplateLib.GetTemplateVM().EVENTTYPECODE;

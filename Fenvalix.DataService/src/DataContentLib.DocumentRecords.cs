@@ -302,7 +302,7 @@ namespace Fenvalix.DataService
 
             FenvalixDataAccess.DOCUMENT doc = new FenvalixDataAccess.DOCUMENT
             {
-                DOCUMENTID = document.V3DocID <= 0 ? (long?)null : document.V3DocID,
+                DOCUMENTID = document.V3DocID <= 0 ? null : document.V3DocID,
                 TEMPLATECODE = docModel.TEMPLATECODE,
                 SOURCEID = docModel.SOURCEID,
                 DESCRIPTION = docModel.DESCRIPTION,
@@ -369,9 +369,9 @@ namespace Fenvalix.DataService
 
             // Only birth, marriage and death events can be a prime source, and only when the
             // document's event type equals the target's type.
-            if ((targetTypeCode == (long)EMasterEventType.BirthEvents) ||
-                (targetTypeCode == (long)EMasterEventType.MarriageEvents) ||
-                (targetTypeCode == (long)EMasterEventType.DeathEvents))
+            if ((targetTypeCode == EMasterEventType.BirthEvents) ||
+                (targetTypeCode == EMasterEventType.MarriageEvents) ||
+                (targetTypeCode == EMasterEventType.DeathEvents))
             {
                 if (eventTypeCode != null && eventTypeCode == targetTypeCode
                     && isMainEvent == true)
@@ -639,15 +639,15 @@ namespace Fenvalix.DataService
                     {
                         switch (field.INFOTYPECODE)
                         {
-                            case (long)EDocumentInfoType.FirstName:
-                            case (long)EDocumentInfoType.NickName:
-                            case (long)EDocumentInfoType.LastName:
-                            case (long)EDocumentInfoType.MiddleName:
-                            case (long)EDocumentInfoType.FullName:
-                            case (long)EDocumentInfoType.ReligiousName:
-                            case (long)EDocumentInfoType.Suffix:
-                            case (long)EDocumentInfoType.Prefix:
-                            case (long)EDocumentInfoType.GroupName:
+                            case EDocumentInfoType.FirstName:
+                            case EDocumentInfoType.NickName:
+                            case EDocumentInfoType.LastName:
+                            case EDocumentInfoType.MiddleName:
+                            case EDocumentInfoType.FullName:
+                            case EDocumentInfoType.ReligiousName:
+                            case EDocumentInfoType.Suffix:
+                            case EDocumentInfoType.Prefix:
+                            case EDocumentInfoType.GroupName:
                                 _nameInfoDescs.Add(field.INFODESCCODE.ToString());
                                 break;
                         }
@@ -673,7 +673,7 @@ namespace Fenvalix.DataService
                 // grab the 1st page of document details -- pass in which page as param if this becomes necessary (multipage templates)
                 foreach (FieldModelVM field in _TemplateLib.GetDetailsLayout().Pages[0].Fields)
                 {
-                    if (field.INFOTYPECODE == (long)EDocumentInfoType.Sex)
+                    if (field.INFOTYPECODE == EDocumentInfoType.Sex)
                     {
                         if (field.ROLECODE == null)
                         {

@@ -520,7 +520,7 @@ namespace Fenvalix.DataService
         // handle nulls
         altTarg.ALTERNATETARGETID = null;
         altTarg.TARGETID = usedSubjVM.Subject.SUBJECTID;
-        altTarg.TARGETTYPE = (long)usedSubjVM.Subject.SUBJECTTYPE;
+        altTarg.TARGETTYPE = usedSubjVM.Subject.SUBJECTTYPE;
         altTarg.GROUPID = 1;
         altTarg.DOCUMENTID = documentDataModelVM.DocumentID;
         altTarg.DETAILNOTES = "";
@@ -602,7 +602,7 @@ namespace Fenvalix.DataService
         case EInfoValueType.Date:
           // A null or empty date string gives no value; an unparseable one throws here. RoundtripKind
           // keeps the DateTimeKind shown in the text, such as a trailing Z for UTC.
-          obj = string.IsNullOrEmpty(str) ? null : (object)DateTime.Parse(str, null, System.Globalization.DateTimeStyles.RoundtripKind);
+          obj = string.IsNullOrEmpty(str) ? null : DateTime.Parse(str, null, System.Globalization.DateTimeStyles.RoundtripKind);
           break;
         default:
           obj = null;

@@ -162,7 +162,7 @@ namespace Fenvalix.DataService
                 LogUtil.LogException(ex);
                 // A failure part way through leaves the target partly updated. The fields assigned
                 // before the exception keep their new values.
-                DataSvc.DialogService().ShowExceptionMessage("Unable transfer the source content to the new source.", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                DataSvc.DialogService().ShowExceptionMessage("Unable transfer the source content to the new source.", "Contact Fenvalix support.", ex.Message, true, null);
             }
         }
 
@@ -182,7 +182,7 @@ namespace Fenvalix.DataService
                 HIDDEN = false,
                 USERDEFINED = false
             };
-            DateTime updatedDate = (DateTime)DateTime.Now;
+            DateTime updatedDate = DateTime.Now;
             model.UPDATEDDATE = updatedDate.ToUniversalTime();
 
             // Codes of zero or less skip the lookup and return the blank default model with its
@@ -200,9 +200,9 @@ namespace Fenvalix.DataService
                     }
 
                     model.ID = et.ID.GetValueOrDefault();
-                    model.EVENTTYPECODE = (long)et.EVENTTYPECODE;
+                    model.EVENTTYPECODE = et.EVENTTYPECODE;
                     model.EVENTTYPENAME = et.EVENTTYPENAME;
-                    model.NUMPRINCIPALS = (short)et.NUMPRINCIPALS;
+                    model.NUMPRINCIPALS = et.NUMPRINCIPALS;
                     // The database stores flags as 1/0 values. Only 1 counts as true.
                     model.HIDDEN = (et.HIDDEN == 1);
                     model.USERDEFINED = (et.USERDEFINED == 1);
@@ -211,7 +211,7 @@ namespace Fenvalix.DataService
                 catch (Exception ex)
                 {
                     LogUtil.LogException(ex);
-                    DataSvc.DialogService().ShowExceptionMessage("Selected event type is missing from the database", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                    DataSvc.DialogService().ShowExceptionMessage("Selected event type is missing from the database", "Contact Fenvalix support.", ex.Message, true, null);
                     // On a read error the code is set to 0 while the rest of the default model is
                     // kept, so callers can tell a failure apart from a blank new type.
                     model.EVENTTYPECODE = 0;
@@ -253,7 +253,7 @@ namespace Fenvalix.DataService
                     catch (Exception ex)
                     {
                         LogUtil.LogException(ex);
-                        DataSvc.DialogService().ShowExceptionMessage("The new event type could not be added to the database.", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                        DataSvc.DialogService().ShowExceptionMessage("The new event type could not be added to the database.", "Contact Fenvalix support.", ex.Message, true, null);
                     }
                 }
                 else if (et != null)
@@ -265,7 +265,7 @@ namespace Fenvalix.DataService
             catch (Exception ex)
             {
                 LogUtil.LogException(ex);
-                DataSvc.DialogService().ShowExceptionMessage("Event type name could not be added to the database", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                DataSvc.DialogService().ShowExceptionMessage("Event type name could not be added to the database", "Contact Fenvalix support.", ex.Message, true, null);
                 return null;
             }
         }
@@ -280,7 +280,7 @@ namespace Fenvalix.DataService
                 if (et != null)
                 {
                     model.ID = et.ID.GetValueOrDefault();
-                    model.EVENTTYPECODE = (long)et.EVENTTYPECODE;
+                    model.EVENTTYPECODE = et.EVENTTYPECODE;
                 }
             }
 
@@ -307,7 +307,7 @@ namespace Fenvalix.DataService
                 catch (Exception ex)
                 {
                     LogUtil.LogException(ex);
-                    DataSvc.DialogService().ShowExceptionMessage("The new event type could not be added to the database.", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                    DataSvc.DialogService().ShowExceptionMessage("The new event type could not be added to the database.", "Contact Fenvalix support.", ex.Message, true, null);
                 }
             }
             else
@@ -333,7 +333,7 @@ namespace Fenvalix.DataService
                 catch (Exception ex)
                 {
                     LogUtil.LogException(ex);
-                    DataSvc.DialogService().ShowExceptionMessage("The modified event type is missing from the database.", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                    DataSvc.DialogService().ShowExceptionMessage("The modified event type is missing from the database.", "Contact Fenvalix support.", ex.Message, true, null);
                 }
             }
         }
@@ -352,7 +352,7 @@ namespace Fenvalix.DataService
             catch (Exception ex)
             {
                 LogUtil.LogException(ex);
-                DataSvc.DialogService().ShowExceptionMessage("The Event Type is missing from the database.", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                DataSvc.DialogService().ShowExceptionMessage("The Event Type is missing from the database.", "Contact Fenvalix support.", ex.Message, true, null);
             }
         }
         public EventTypesModelVM GetEventTypes()
@@ -369,9 +369,9 @@ namespace Fenvalix.DataService
                     Fenvalix.Models.EVENTTYPELOOKUP model = new Fenvalix.Models.EVENTTYPELOOKUP()
                     {
                         ID = et.ID.GetValueOrDefault(),
-                        EVENTTYPECODE = (long)et.EVENTTYPECODE,
+                        EVENTTYPECODE = et.EVENTTYPECODE,
                         EVENTTYPENAME = et.EVENTTYPENAME,
-                        NUMPRINCIPALS = (short)et.NUMPRINCIPALS,
+                        NUMPRINCIPALS = et.NUMPRINCIPALS,
                         USERDEFINED = (et.USERDEFINED == 1),
                         HIDDEN = (et.HIDDEN == 1),
                         UPDATEDDATE = et.UPDATEDDATE
@@ -397,13 +397,13 @@ namespace Fenvalix.DataService
                 // Save all the added ones
                 foreach (EVENTTYPELOOKUPVM et in EventTypesModel.EventTypes.AddedItems)
                 {
-                    et.UPDATEDDATE = (DateTime)DateTime.Now.ToUniversalTime();
+                    et.UPDATEDDATE = DateTime.Now.ToUniversalTime();
                     SaveEventType(et.Model);
                 }
                 // Update the  modified ones
                 foreach (EVENTTYPELOOKUPVM et in EventTypesModel.EventTypes.ModifiedItems)
                 {
-                    et.UPDATEDDATE = (DateTime)DateTime.Now.ToUniversalTime();
+                    et.UPDATEDDATE = DateTime.Now.ToUniversalTime();
                     SaveEventType(et.Model);
                 }
             }

@@ -186,7 +186,7 @@ namespace Fenvalix.DataService
                 {
                     syncFile = new Fenvalix.DataAccess.EXTERNALSYNCFILE
                     {
-                        SYNCFILEID = extFileVM.V3FileID <= 0 ? (long?)null : extFileVM.V3FileID,
+                        SYNCFILEID = extFileVM.V3FileID <= 0 ? null : extFileVM.V3FileID,
                         SYNCFILEPATH = extFileVM.SYNCFILEPATH ?? string.Empty,
                         SYNCFILETYPE = extFileVM.SYNCFILETYPE,
                         CREATEDBYID = extFileVM.CREATEDBYID ?? this.DataSvc.GetCurrentResearcher().RESEARCHERID,

@@ -604,7 +604,7 @@ namespace Fenvalix.DataService {
                     pf.ID = pfl.ID.GetValueOrDefault();
                     pf.PLACEFORMATCODE = pfl.PLACEFORMATCODE;
                     pf.FORMATNAME = pfl.FORMATNAME;
-                    pf.USERDEFINED = pfl.USERDEFINED == (short)1;
+                    pf.USERDEFINED = pfl.USERDEFINED == 1;
                     pf.UPDATEDDATE = pfl.UPDATEDDATE;
                 }
                 catch (Exception ex)

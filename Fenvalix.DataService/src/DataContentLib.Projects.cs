@@ -119,7 +119,7 @@ namespace Fenvalix.DataService
             PROJECT project = GetProject(projectID);
             // If GetProject fails, the PROJECT comes back with PROJECTID -1 while objectives are
             // still read for the requested id.
-            project.ResearchObjectives = GetResearchObjectivesForProject((long)(projectID ?? -1));
+            project.ResearchObjectives = GetResearchObjectivesForProject(projectID ?? -1);
             project.CustomObjectiveColumns = "";
 
             return new PROJECTVM(project);
@@ -290,7 +290,7 @@ namespace Fenvalix.DataService
                     };
                     // The new id is written back before the objectives are saved, since
                     // SaveProjectModel reads PROJECTID right after this call.
-                    projectVM.PROJECTID = (long)GetDataAccess().InsertRecord<Fenvalix.DataAccess.PROJECT>(tableProject);
+                    projectVM.PROJECTID = GetDataAccess().InsertRecord<Fenvalix.DataAccess.PROJECT>(tableProject);
                     projectVM.CREATEDDATE = tableProject.CREATEDDATE;
                     projectVM.UPDATEDDATE = tableProject.UPDATEDDATE;
                 }

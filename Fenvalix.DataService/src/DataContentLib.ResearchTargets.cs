@@ -564,7 +564,7 @@ namespace Fenvalix.DataService
                     // The cast picks the BaseListItemModel member, which the info type apparently
                     // declares under the same name as another member. The same cast is used for
                     // DESCRIPTION, USERRATING and FILENAME.
-                    resultLink.ALTERNATEID = ((BaseListItemModel)info).ALTERNATEID;
+                    resultLink.ALTERNATEID = info.ALTERNATEID;
                     resultLink.Country = info.Country;
                     resultLink.CREATEDDATE = info.CREATEDDATE;
                     resultLink.CreatedDateStr = info.CreatedDateStr;
@@ -577,15 +577,15 @@ namespace Fenvalix.DataService
                     resultLink.SourceLabel = info.SourceLabel;
                     resultLink.SourceTitle = info.SourceTitle;
                     resultLink.RepositoryName = info.RepositoryName;
-                    resultLink.DESCRIPTION = ((BaseListItemModel)info).DESCRIPTION;
+                    resultLink.DESCRIPTION = info.DESCRIPTION;
                     resultLink.YEAR = info.YEAR;
                     resultLink.SORTDATE = info.SORTDATE;
                     resultLink.REMARKS = info.REMARKS;
 
-                    resultLink.ALTERNATEID = ((BaseListItemModel)info).ALTERNATEID;
+                    resultLink.ALTERNATEID = info.ALTERNATEID;
                     resultLink.EventType = info.EventType;
                     resultLink.Country = info.Country;
-                    resultLink.USERRATING = ((BaseListItemModel)info).USERRATING;
+                    resultLink.USERRATING = info.USERRATING;
                     resultLink.AUTHORED = info.AUTHORED;
                     resultLink.ORIGINALITY = info.ORIGINALITY;
                     resultLink.SUBJECT = info.SUBJECT;
@@ -595,7 +595,7 @@ namespace Fenvalix.DataService
                     resultLink.ACCESSDATE = info.ACCESSDATE;
                     resultLink.AccessDateStr = info.AccessDateStr;
                     resultLink.THUMBNAIL = info.THUMBNAIL;
-                    resultLink.FILENAME = ((BaseListItemModel)info).FILENAME;
+                    resultLink.FILENAME = info.FILENAME;
                     resultLink.URL = info.URL;
                 }
             }

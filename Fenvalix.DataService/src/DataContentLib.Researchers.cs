@@ -79,7 +79,7 @@ namespace Fenvalix.DataService
                     // On a read failure the error is logged and shown, and the method still
                     // returns a blank record with id -1 rather than throwing.
                     DataSvc.DialogService().ShowExceptionMessage("Selected Researcher is missing from the database", "Contact Fenvalix support.",
-                        ex.Message, true, (System.Windows.Window)null);
+                        ex.Message, true, null);
                     objResearcher.RESEARCHERID = -1;
                 }
             }
@@ -93,7 +93,7 @@ namespace Fenvalix.DataService
             {
                 // GetResearcher(-1) only builds the blank defaults and never reaches the database,
                 // so this costs no query.
-                RESEARCHERVM newResearcher = new RESEARCHERVM(GetResearcher((Int64)(-1))) { NAME = researcherName };
+                RESEARCHERVM newResearcher = new RESEARCHERVM(GetResearcher(-1)) { NAME = researcherName };
                 // With saveNew false, the returned view model keeps RESEARCHERID -1 and is only
                 // held in memory until it is saved.
                 if (saveNew)
@@ -144,7 +144,7 @@ namespace Fenvalix.DataService
                 {
                     LogUtil.LogException(ex);
                     DataSvc.DialogService().ShowExceptionMessage("The new researcher could not be added to the database.", "Contact Fenvalix support.",
-                        ex.Message, true, (System.Windows.Window)null);
+                        ex.Message, true, null);
                 }
             }
             else if (researcher.IsChanged)
@@ -180,7 +180,7 @@ namespace Fenvalix.DataService
                 {
                     LogUtil.LogException(ex);
                     DataSvc.DialogService().ShowExceptionMessage("The modified researcher is missing from the database.", "Contact Fenvalix support.",
-                        ex.Message, true, (System.Windows.Window)null);
+                        ex.Message, true, null);
                 }
             }
         }
@@ -196,7 +196,7 @@ namespace Fenvalix.DataService
             {
                 LogUtil.LogException(ex);
                 DataSvc.DialogService().ShowExceptionMessage("The researcher is missing from the database.", "Contact Fenvalix support.",
-                    ex.Message, true, (System.Windows.Window)null);
+                    ex.Message, true, null);
             }
         }
 
@@ -226,7 +226,7 @@ namespace Fenvalix.DataService
                 {
                     LogUtil.LogException(ex);
                     DataSvc.DialogService().ShowExceptionMessage("Error while generating the list of Researchers.", "Contact Fenvalix support.",
-                        ex.Message, true, (System.Windows.Window)null);
+                        ex.Message, true, null);
                 }
             }
             // Both the not-ready case and the failure case fall through to an empty collection, so
@@ -259,7 +259,7 @@ namespace Fenvalix.DataService
             {
                 LogUtil.LogException(ex);
                 DataSvc.DialogService().ShowExceptionMessage("Error while generating the list of Researchers.", "Contact Fenvalix support.",
-                    ex.Message, true, (System.Windows.Window)null);
+                    ex.Message, true, null);
             }
             // Only the failure path returns null; callers must check for it, unlike
             // ResearcherNameList, which always returns a collection.

@@ -80,7 +80,7 @@ namespace Fenvalix.DataService
         {
             long taskID = _currentResearchTask.TASKID;
             UpdateSearchResults(_currentResearchTask.ResultInfoRecs,
-                        new ChangeTrackingCollection<SEARCHRESULTLINKVM>(((IEnumerable<SEARCHRESULTLINK>)GetSearchResultsByTask(taskID)).Select<SEARCHRESULTLINK, SEARCHRESULTLINKVM>(r =>
+                        new ChangeTrackingCollection<SEARCHRESULTLINKVM>(GetSearchResultsByTask(taskID).Select<SEARCHRESULTLINK, SEARCHRESULTLINKVM>(r =>
                             {
                                return new SEARCHRESULTLINKVM(r);
                          })));

@@ -67,7 +67,7 @@ namespace Fenvalix.DataService
                     // Text fields use empty strings instead of null.
                     DataAccess.SOURCE item = new DataAccess.SOURCE()
                     {
-                        SOURCEID = source.V3SourceID > 0 ? source.V3SourceID : (long?)null,
+                        SOURCEID = source.V3SourceID > 0 ? source.V3SourceID : null,
                         ALTERNATEID = source.ALTERNATEID?? String.Empty,
 
                         SOURCELABEL = source.SOURCELABEL?? String.Empty,

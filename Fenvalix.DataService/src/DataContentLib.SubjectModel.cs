@@ -32,34 +32,34 @@ namespace Fenvalix.DataService
                 // New subjects get empty record lists, but their custom column definitions are
                 // still loaded so the grids show the right columns before anything is saved.
                 subjDataModel.CensusDocuments = new List<SubjectDocDataModel>();
-                subjDataModel.CustomCensusColumns = GetCustomColumns((long)ECustomColTableMapping.CustomCensus);
+                subjDataModel.CustomCensusColumns = GetCustomColumns(ECustomColTableMapping.CustomCensus);
 
                 subjDataModel.Directories = new List<SubjectDocDataModel>();
-                subjDataModel.CustomDirColumns = GetCustomColumns((long)ECustomColTableMapping.CustomDirectory);
+                subjDataModel.CustomDirColumns = GetCustomColumns(ECustomColTableMapping.CustomDirectory);
 
                 subjDataModel.CivilRecs = new List<SubjectDocDataModel>();
-                subjDataModel.CustomCivilColumns = GetCustomColumns((long)ECustomColTableMapping.CustomCivil);
+                subjDataModel.CustomCivilColumns = GetCustomColumns(ECustomColTableMapping.CustomCivil);
 
                 subjDataModel.GenericRecs = new List<SubjectDocDataModel>();
-                subjDataModel.CustomGenericColumns = GetCustomColumns((long)ECustomColTableMapping.CustomGeneric);
+                subjDataModel.CustomGenericColumns = GetCustomColumns(ECustomColTableMapping.CustomGeneric);
 
                 subjDataModel.CommunicationRecs = new List<SubjectDocDataModel>();
-                subjDataModel.CustomCommunicationColumns = GetCustomColumns((long)ECustomColTableMapping.CustomCommunication);
+                subjDataModel.CustomCommunicationColumns = GetCustomColumns(ECustomColTableMapping.CustomCommunication);
 
                 subjDataModel.ReligiousRecs = new List<SubjectDocDataModel>();
-                subjDataModel.CustomReligiousColumns = GetCustomColumns((long)ECustomColTableMapping.CustomReligious);
+                subjDataModel.CustomReligiousColumns = GetCustomColumns(ECustomColTableMapping.CustomReligious);
 
                 subjDataModel.LandRecords = new List<SubjectDocDataModel>();
-                subjDataModel.CustomLandColumns = GetCustomColumns((long)ECustomColTableMapping.CustomLandRecords);
+                subjDataModel.CustomLandColumns = GetCustomColumns(ECustomColTableMapping.CustomLandRecords);
 
                 subjDataModel.NewsRecords = new List<SubjectDocDataModel>();
-                subjDataModel.CustomNewsColumns = GetCustomColumns((long)ECustomColTableMapping.CustomNews);
+                subjDataModel.CustomNewsColumns = GetCustomColumns(ECustomColTableMapping.CustomNews);
 
                 subjDataModel.BusinessRecs = new List<SubjectDocDataModel>();
-                subjDataModel.CustomBusinessColumns = GetCustomColumns((long)ECustomColTableMapping.CustomBusiness);
+                subjDataModel.CustomBusinessColumns = GetCustomColumns(ECustomColTableMapping.CustomBusiness);
 
                 subjDataModel.HistoricalRecs = new List<SubjectDocDataModel>();
-                subjDataModel.CustomHistColumns = GetCustomColumns((long)ECustomColTableMapping.CustomHistorical);
+                subjDataModel.CustomHistColumns = GetCustomColumns(ECustomColTableMapping.CustomHistorical);
 
                 // OtherRecords starts empty for a new subject. Only its column set depends on the
                 // subject type.
@@ -67,55 +67,55 @@ namespace Fenvalix.DataService
                 switch ((ESubjectType)SubjectType)
                 {
                     case ESubjectType.Person:
-                        subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherIndividual);
+                        subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherIndividual);
                         break;
                     case ESubjectType.HISTEVENT:
-                        subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherHistEvent);
+                        subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherHistEvent);
                         break;
                     case ESubjectType.HOUSEHOLD:
-                        subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherHousehold);
+                        subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherHousehold);
                         break;
                     case ESubjectType.BUSINESSHOUSEHOLD:
-                        subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherBusinessHousehold);
+                        subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherBusinessHousehold);
                         break;
                     case ESubjectType.HOUSE:
-                        subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherHouse);
+                        subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherHouse);
                         break;
                     // Unknown subject types fall back to the individual column set, matching the
                     // existing-subject branch below.
                     default:
-                        subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherIndividual);
+                        subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherIndividual);
                         break;
                 }
 
                 subjDataModel.ImageDocuments = new List<SubjectDocDataModel>();
-                subjDataModel.CustomImageColumns = GetCustomColumns((long)ECustomColTableMapping.CustomImage);
+                subjDataModel.CustomImageColumns = GetCustomColumns(ECustomColTableMapping.CustomImage);
 
                 subjDataModel.Events = new List<AssertedTargetModel>();
-                subjDataModel.CustomEventColumns = GetCustomColumns((long)ECustomColTableMapping.CustomEvent);
+                subjDataModel.CustomEventColumns = GetCustomColumns(ECustomColTableMapping.CustomEvent);
                 subjDataModel.Families = new List<AssertedTargetModel>();
-                subjDataModel.CustomFamilyColumns = GetCustomColumns((long)ECustomColTableMapping.CustomFamily);
+                subjDataModel.CustomFamilyColumns = GetCustomColumns(ECustomColTableMapping.CustomFamily);
                 subjDataModel.Groups = new List<AssertedTargetModel>();
-                subjDataModel.CustomGroupColumns = GetCustomColumns((long)ECustomColTableMapping.CustomGroup);
+                subjDataModel.CustomGroupColumns = GetCustomColumns(ECustomColTableMapping.CustomGroup);
 
                 subjDataModel.Tasks = new List<TaskPanelRecord>();
-                subjDataModel.CustomResearchColumns = GetCustomColumns((long)ECustomColTableMapping.CustomResearchPlan);
+                subjDataModel.CustomResearchColumns = GetCustomColumns(ECustomColTableMapping.CustomResearchPlan);
 
                 subjDataModel.Links = new List<EXTERNALSYNC>();
-                subjDataModel.CustomLinkColumns = GetCustomColumns((long)ECustomColTableMapping.CustomLinkedFile);
+                subjDataModel.CustomLinkColumns = GetCustomColumns(ECustomColTableMapping.CustomLinkedFile);
             }
             else
             { // subject exists, so get all related data
-                subjDataModel.CensusDocuments = GetDocumentsForSubject((long)EDocTableType.Census, subjDataModel.SUBJECT.SUBJECTID);
-                subjDataModel.Directories = GetDocumentsForSubject((long)EDocTableType.Directory, subjDataModel.SUBJECT.SUBJECTID);
-                subjDataModel.CivilRecs = GetDocumentsForSubject((long)EDocTableType.Civil, subjDataModel.SUBJECT.SUBJECTID);
-                subjDataModel.GenericRecs = GetDocumentsForSubject((long)EDocTableType.Generic, subjDataModel.SUBJECT.SUBJECTID);
-                subjDataModel.CommunicationRecs = GetDocumentsForSubject((long)EDocTableType.Communication, subjDataModel.SUBJECT.SUBJECTID);
-                subjDataModel.ReligiousRecs = GetDocumentsForSubject((long)EDocTableType.Religious, subjDataModel.SUBJECT.SUBJECTID);
-                subjDataModel.LandRecords = GetDocumentsForSubject((long)EDocTableType.LandRecord, subjDataModel.SUBJECT.SUBJECTID);
-                subjDataModel.NewsRecords = GetDocumentsForSubject((long)EDocTableType.News, subjDataModel.SUBJECT.SUBJECTID);
-                subjDataModel.BusinessRecs = GetDocumentsForSubject((long)EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID);
-                subjDataModel.HistoricalRecs = GetDocumentsForSubject((long)EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.CensusDocuments = GetDocumentsForSubject(EDocTableType.Census, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.Directories = GetDocumentsForSubject(EDocTableType.Directory, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.CivilRecs = GetDocumentsForSubject(EDocTableType.Civil, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.GenericRecs = GetDocumentsForSubject(EDocTableType.Generic, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.CommunicationRecs = GetDocumentsForSubject(EDocTableType.Communication, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.ReligiousRecs = GetDocumentsForSubject(EDocTableType.Religious, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.LandRecords = GetDocumentsForSubject(EDocTableType.LandRecord, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.NewsRecords = GetDocumentsForSubject(EDocTableType.News, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.BusinessRecs = GetDocumentsForSubject(EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID);
+                subjDataModel.HistoricalRecs = GetDocumentsForSubject(EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID);
 
                 // OtherRecords is rebuilt from other document tables, and which tables it uses
                 // depends on the subject type. A document already in a type-specific list such as
@@ -128,11 +128,11 @@ namespace Fenvalix.DataService
                     // the goto, none of the images, columns, events, tasks or links below would
                     // load for that type.
                     case ESubjectType.Person:
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
@@ -140,45 +140,45 @@ namespace Fenvalix.DataService
                         // is complete.
                         goto default;
                     case ESubjectType.HISTEVENT:
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Religious, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Religious, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
                         goto default;
                     case ESubjectType.HOUSEHOLD:
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Census, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Census, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Religious, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Religious, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
                         goto default;
                     case ESubjectType.BUSINESSHOUSEHOLD:
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
                         goto default;
                     case ESubjectType.HOUSE:
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Historical, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
-                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject((long)EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID))
+                        foreach (SubjectDocDataModel doc in GetDocumentsForSubject(EDocTableType.Business, subjDataModel.SUBJECT.SUBJECTID))
                         {
                             subjDataModel.OtherRecords.Add(doc);
                         }
@@ -186,46 +186,46 @@ namespace Fenvalix.DataService
                     // This is reached by every subject type, either directly or through the goto
                     // in each case. An unrecognised type arrives with OtherRecords left empty.
                     default:
-                        subjDataModel.ImageDocuments = GetDocumentsForSubject((long)EDocTableType.Image, subjDataModel.SUBJECT.SUBJECTID);
-                        subjDataModel.CustomCensusColumns = GetCustomColumns((long)ECustomColTableMapping.CustomCensus);
-                        subjDataModel.CustomDirColumns = GetCustomColumns((long)ECustomColTableMapping.CustomDirectory);
-                        subjDataModel.CustomGenericColumns = GetCustomColumns((long)ECustomColTableMapping.CustomGeneric);
-                        subjDataModel.CustomCommunicationColumns = GetCustomColumns((long)ECustomColTableMapping.CustomCommunication);
-                        subjDataModel.CustomCivilColumns = GetCustomColumns((long)ECustomColTableMapping.CustomCivil);
-                        subjDataModel.CustomReligiousColumns = GetCustomColumns((long)ECustomColTableMapping.CustomReligious);
-                        subjDataModel.CustomLandColumns = GetCustomColumns((long)ECustomColTableMapping.CustomLandRecords);
-                        subjDataModel.CustomNewsColumns = GetCustomColumns((long)ECustomColTableMapping.CustomNews);
-                        subjDataModel.CustomBusinessColumns = GetCustomColumns((long)ECustomColTableMapping.CustomBusiness);
-                        subjDataModel.CustomHistColumns = GetCustomColumns((long)ECustomColTableMapping.CustomHistorical);
+                        subjDataModel.ImageDocuments = GetDocumentsForSubject(EDocTableType.Image, subjDataModel.SUBJECT.SUBJECTID);
+                        subjDataModel.CustomCensusColumns = GetCustomColumns(ECustomColTableMapping.CustomCensus);
+                        subjDataModel.CustomDirColumns = GetCustomColumns(ECustomColTableMapping.CustomDirectory);
+                        subjDataModel.CustomGenericColumns = GetCustomColumns(ECustomColTableMapping.CustomGeneric);
+                        subjDataModel.CustomCommunicationColumns = GetCustomColumns(ECustomColTableMapping.CustomCommunication);
+                        subjDataModel.CustomCivilColumns = GetCustomColumns(ECustomColTableMapping.CustomCivil);
+                        subjDataModel.CustomReligiousColumns = GetCustomColumns(ECustomColTableMapping.CustomReligious);
+                        subjDataModel.CustomLandColumns = GetCustomColumns(ECustomColTableMapping.CustomLandRecords);
+                        subjDataModel.CustomNewsColumns = GetCustomColumns(ECustomColTableMapping.CustomNews);
+                        subjDataModel.CustomBusinessColumns = GetCustomColumns(ECustomColTableMapping.CustomBusiness);
+                        subjDataModel.CustomHistColumns = GetCustomColumns(ECustomColTableMapping.CustomHistorical);
                         // The column set for OtherRecords follows the requested SubjectType
                         // argument, as in the new-subject branch.
                         switch ((ESubjectType)SubjectType)
                         {
                             case ESubjectType.Person:
-                                subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherIndividual);
+                                subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherIndividual);
                                 break;
                             case ESubjectType.HISTEVENT:
-                                subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherHistEvent);
+                                subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherHistEvent);
                                 break;
                             case ESubjectType.HOUSEHOLD:
-                                subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherHousehold);
+                                subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherHousehold);
                                 break;
                             case ESubjectType.BUSINESSHOUSEHOLD:
-                                subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherBusinessHousehold);
+                                subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherBusinessHousehold);
                                 break;
                             case ESubjectType.HOUSE:
-                                subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherHouse);
+                                subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherHouse);
                                 break;
                             default:
-                                subjDataModel.CustomOtherColumns = GetCustomColumns((long)ECustomColTableMapping.CustomOtherIndividual);
+                                subjDataModel.CustomOtherColumns = GetCustomColumns(ECustomColTableMapping.CustomOtherIndividual);
                                 break;
                         }
-                        subjDataModel.CustomImageColumns = GetCustomColumns((long)ECustomColTableMapping.CustomImage);
-                        subjDataModel.CustomEventColumns = GetCustomColumns((long)ECustomColTableMapping.CustomEvent);
-                        subjDataModel.CustomFamilyColumns = GetCustomColumns((long)ECustomColTableMapping.CustomFamily);
-                        subjDataModel.CustomGroupColumns = GetCustomColumns((long)ECustomColTableMapping.CustomGroup);
-                        subjDataModel.CustomResearchColumns = GetCustomColumns((long)ECustomColTableMapping.CustomResearchPlan);
-                        subjDataModel.CustomLinkColumns = GetCustomColumns((long)ECustomColTableMapping.CustomLinkedFile);
+                        subjDataModel.CustomImageColumns = GetCustomColumns(ECustomColTableMapping.CustomImage);
+                        subjDataModel.CustomEventColumns = GetCustomColumns(ECustomColTableMapping.CustomEvent);
+                        subjDataModel.CustomFamilyColumns = GetCustomColumns(ECustomColTableMapping.CustomFamily);
+                        subjDataModel.CustomGroupColumns = GetCustomColumns(ECustomColTableMapping.CustomGroup);
+                        subjDataModel.CustomResearchColumns = GetCustomColumns(ECustomColTableMapping.CustomResearchPlan);
+                        subjDataModel.CustomLinkColumns = GetCustomColumns(ECustomColTableMapping.CustomLinkedFile);
 
                         // Events, families and groups are filled here and purged of obsolete
                         // entries after the view model is built. The true argument is passed to

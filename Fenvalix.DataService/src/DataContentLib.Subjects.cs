@@ -269,7 +269,7 @@ namespace Fenvalix.DataService
             {
                 Fenvalix.DataAccess.SUBJECT sub = new Fenvalix.DataAccess.SUBJECT()
                 {
-                    SUBJECTID = subject.SUBJECTID <= 0 ? (long?)null : subject.SUBJECTID,
+                    SUBJECTID = subject.SUBJECTID <= 0 ? null : subject.SUBJECTID,
                     SUBJECTTYPE = subject.SUBJECTTYPE,
                     NAMEID1 = subject.NAMEID1,
                     NAMEID2 = subject.NAMEID2,

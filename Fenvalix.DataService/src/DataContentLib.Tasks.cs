@@ -187,71 +187,71 @@ namespace Fenvalix.DataService
 				var value = "";
 				switch (field.INFOTYPECODE)
 				{
-					case (long)ETInfoObject.RESEARCH_TASK_TYPE:
+					case ETInfoObject.RESEARCH_TASK_TYPE:
 						value = ((EResearchTaskType)taskModelVM.TASKTYPE).ToString();
 						break;
-					case (long)ETInfoObject.RESEARCH_TITLE:
+					case ETInfoObject.RESEARCH_TITLE:
 						value = taskModelVM.TITLE;
 						break;
-					case (long)ETInfoObject.RESEARCH_ID:
+					case ETInfoObject.RESEARCH_ID:
 						value = taskModelVM.ALTERNATEID;
 						break;
-					case (long)ETInfoObject.RESEARCH_STARTDATE:
+					case ETInfoObject.RESEARCH_STARTDATE:
 						value = taskModelVM.STARTDATE != null ? taskModelVM.STARTDATE.ToString() : "";
 						break;
-					case (long)ETInfoObject.RESEARCH_COMPLETIONDATE:
+					case ETInfoObject.RESEARCH_COMPLETIONDATE:
 						value = taskModelVM.COMPLETIONDATE != null ? taskModelVM.COMPLETIONDATE.ToString() : "";
 						break;
-					case (long)ETInfoObject.RESEARCH_STATUS:
+					case ETInfoObject.RESEARCH_STATUS:
 						value = taskModelVM.STATUSNOTE;
 						break;
-					case (long)ETInfoObject.RESEARCH_RESEARCHERID:
+					case ETInfoObject.RESEARCH_RESEARCHERID:
 						value = taskModelVM.RESEARCHERID.GetValueOrDefault().ToString();
 						break;
-					case (long)ETInfoObject.RESEARCH_DESCRIPTION:
+					case ETInfoObject.RESEARCH_DESCRIPTION:
 						value = taskModelVM.DESCRIPTION;
 						break;
-					case (long)ETInfoObject.RESEARCH_RESULTS:
+					case ETInfoObject.RESEARCH_RESULTS:
 						value = taskModelVM.RESULTS;
 						break;
-					case (long)ETInfoObject.RESEARCH_SEARCHPARAMETERS:
+					case ETInfoObject.RESEARCH_SEARCHPARAMETERS:
 						value = taskModelVM.SEARCHPARAMETERS;
 						break;
-					case (long)ETInfoObject.RESEARCH_COMMENTS:
+					case ETInfoObject.RESEARCH_COMMENTS:
 						value = taskModelVM.COMMENTS;
 						break;
-					case (long)ETInfoObject.RESEARCH_PRIORITY:
+					case ETInfoObject.RESEARCH_PRIORITY:
 						value = taskModelVM.PRIORITYRATING.ToString();
 						break;
-					case (long)ETInfoObject.RESEARCH_USERRATING:
+					case ETInfoObject.RESEARCH_USERRATING:
 						value = taskModelVM.USERRATING.ToString();
 						break;
-					case (long)ETInfoObject.RESEARCH_COMPLETED:
+					case ETInfoObject.RESEARCH_COMPLETED:
 						// Flags are written as "1" or "0"; PostToTaskModel reads any value other
 						// than "0" as true.
 						value = taskModelVM.COMPLETED ? "1" : "0";
 						break;
-					case (long)ETInfoObject.RESEARCH_HIDDEN:
+					case ETInfoObject.RESEARCH_HIDDEN:
 						value = taskModelVM.HIDDEN ? "1" : "0";
 						break;
-					case (long)ETInfoObject.RESEARCH_URL:
+					case ETInfoObject.RESEARCH_URL:
 						value = taskModelVM.URL;
 						break;
-					case (long)ETInfoObject.RESEARCH_TASKID:
+					case ETInfoObject.RESEARCH_TASKID:
 						// A TASKID of zero or less means the task is not stored yet, so the form
 						// shows "New" instead of a number.
 						value = (taskModelVM.TASKID <= 0) ? "New" : taskModelVM.TASKID.ToString();
 						break;
-					case (long)ETInfoObject.RESEARCH_OBJECTIVE_INFO:
+					case ETInfoObject.RESEARCH_OBJECTIVE_INFO:
 						value = string.Format("[{0}]   {1}", taskModelVM.ResearchObjective.RESEARCHOBJECTIVEID.ToString(), taskModelVM.ResearchObjective.TITLE);
 						break;
-					case (long)ETInfoObject.RESEARCH_PROJECT_INFO:
+					case ETInfoObject.RESEARCH_PROJECT_INFO:
 						value = string.Format("[{0}]   {1}", taskModelVM.ProjectID.ToString(), taskModelVM.ProjectTitle);
 						break;
-					case (long)ETInfoObject.RESEARCH_CREATEDDATE:
+					case ETInfoObject.RESEARCH_CREATEDDATE:
 						value = DateTimeUtils.DateTimeString(taskModelVM.CREATEDDATE);
 						break;
-					case (long)ETInfoObject.RESEARCH_UPDATEDDATE:
+					case ETInfoObject.RESEARCH_UPDATEDDATE:
 						value = DateTimeUtils.DateTimeString(taskModelVM.UPDATEDDATE);
 						break;
 				}
@@ -271,7 +271,7 @@ namespace Fenvalix.DataService
 			var val = ObjectToText(value, valueType);
 			switch (infoTypeCode)
 			{
-				case (long)ETInfoObject.RESEARCH_TASK_TYPE:
+				case ETInfoObject.RESEARCH_TASK_TYPE:
 					// The task type is matched on its description text; if nothing matches,
 					// TASKTYPE keeps its current value.
 					foreach (var item in EnumBindingExt.GetEnumList<EResearchTaskType>())
@@ -280,13 +280,13 @@ namespace Fenvalix.DataService
 							_currentResearchTask.TASKTYPE = item.IntValue;
 					}
 					break;
-				case (long)ETInfoObject.RESEARCH_TITLE:
+				case ETInfoObject.RESEARCH_TITLE:
 					_currentResearchTask.TITLE = val;
 					break;
-				case (long)ETInfoObject.RESEARCH_ID:
+				case ETInfoObject.RESEARCH_ID:
 					_currentResearchTask.ALTERNATEID = val;
 					break;
-				case (long)ETInfoObject.RESEARCH_STARTDATE:
+				case ETInfoObject.RESEARCH_STARTDATE:
 					// Dates are held as long values; text that does not parse, including empty
 					// text, clears the date to null.
 					long ds = 0;
@@ -295,44 +295,44 @@ namespace Fenvalix.DataService
 					else
 						_currentResearchTask.STARTDATE = null;
 					break;
-				case (long)ETInfoObject.RESEARCH_COMPLETIONDATE:
+				case ETInfoObject.RESEARCH_COMPLETIONDATE:
 					long dc = 0;
 					if (long.TryParse(val, out dc))
 						_currentResearchTask.COMPLETIONDATE = dc;
 					else
 						_currentResearchTask.COMPLETIONDATE = null;
 					break;
-				case (long)ETInfoObject.RESEARCH_STATUS:
+				case ETInfoObject.RESEARCH_STATUS:
 					_currentResearchTask.STATUSNOTE = val;
 					break;
-				case (long)ETInfoObject.RESEARCH_DESCRIPTION:
+				case ETInfoObject.RESEARCH_DESCRIPTION:
 					_currentResearchTask.DESCRIPTION = val;
 					break;
-				case (long)ETInfoObject.RESEARCH_RESULTS:
+				case ETInfoObject.RESEARCH_RESULTS:
 					_currentResearchTask.RESULTS = val;
 					break;
-				case (long)ETInfoObject.RESEARCH_SEARCHPARAMETERS:
+				case ETInfoObject.RESEARCH_SEARCHPARAMETERS:
 					_currentResearchTask.SEARCHPARAMETERS = val;
 					break;
-				case (long)ETInfoObject.RESEARCH_COMMENTS:
+				case ETInfoObject.RESEARCH_COMMENTS:
 					_currentResearchTask.COMMENTS = val;
 					break;
-				case (long)ETInfoObject.RESEARCH_PRIORITY:
+				case ETInfoObject.RESEARCH_PRIORITY:
 					// long.Parse throws on empty or non-numeric text, so the priority text must
 					// hold a number.
 					_currentResearchTask.PRIORITYRATING = long.Parse(val);
 					break;
-				case (long)ETInfoObject.RESEARCH_USERRATING:
+				case ETInfoObject.RESEARCH_USERRATING:
 					_currentResearchTask.USERRATING = long.Parse(val);
 					break;
-				case (long)ETInfoObject.RESEARCH_COMPLETED:
+				case ETInfoObject.RESEARCH_COMPLETED:
 					// Only the exact text "0" means false; any other text sets the flag.
 					_currentResearchTask.COMPLETED = (val != "0");
 					break;
-				case (long)ETInfoObject.RESEARCH_HIDDEN:
+				case ETInfoObject.RESEARCH_HIDDEN:
 					_currentResearchTask.HIDDEN = (val != "0");
 					break;
-				case (long)ETInfoObject.RESEARCH_URL:
+				case ETInfoObject.RESEARCH_URL:
 					_currentResearchTask.URL = val;
 					break;
 				default:
@@ -495,7 +495,7 @@ namespace Fenvalix.DataService
 
 					// The ID returned by the insert replaces -1 on the view model, so later saves
 					// of this task take the update branch.
-					taskVM.TASKID = (long)GetDataAccess().InsertRecord<DataAccess.RESEARCHTASK>(record);
+					taskVM.TASKID = GetDataAccess().InsertRecord<DataAccess.RESEARCHTASK>(record);
 
 					// The stored dates are copied back so the view model shows the same values
 					// that were written.
@@ -594,15 +594,15 @@ namespace Fenvalix.DataService
 			// they are when roleCode is not above NONE.
 			ROLELOOKUP result = new ROLELOOKUP()
 			{
-				ID = (long)ETInfoObject.NONE,
+				ID = ETInfoObject.NONE,
 				ROLECODE = UniqueID.NewID(),
 				ROLEDESCRIPTOR = "",
-				INFOTYPECODE = (long)ETInfoObject.NONE,
+				INFOTYPECODE = ETInfoObject.NONE,
 				STANDARD = true,
 				UPDATEDDATE = DateTime.Now.ToUniversalTime()
 			};
 
-			if (roleCode > (long)ETInfoObject.NONE)
+			if (roleCode > ETInfoObject.NONE)
 			{
 				try
 				{
@@ -623,7 +623,7 @@ namespace Fenvalix.DataService
 						"The role field will be cleared.", ex.Message, true);
 					// On failure ROLECODE is set to NONE, which callers can check to clear the
 					// role field.
-					result.ROLECODE = (long)ETInfoObject.NONE;
+					result.ROLECODE = ETInfoObject.NONE;
 				}
 			}
 
@@ -634,7 +634,7 @@ namespace Fenvalix.DataService
 		{
 			// An ID equal to NONE marks a role that has never been stored, so it is inserted with
 			// a new ROLECODE.
-			if (roleLookup.ID == (long)ETInfoObject.NONE) // New model item - do insert
+			if (roleLookup.ID == ETInfoObject.NONE) // New model item - do insert
 				InsertRole(roleLookup.Model);
 			else
 			// Model modified - do update

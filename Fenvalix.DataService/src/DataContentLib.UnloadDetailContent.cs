@@ -388,7 +388,7 @@ namespace Fenvalix.DataService
                         // and always for Rtf templates.
                         bool isMonthNames = DataSvc.ConfigService().GetOptions().MonthNameFormat == EDateNameFormat.Default ? true : false;
                         bool isAllCaps = DataSvc.ConfigService().GetOptions().ShowMonthAllCaps;
-                        if (DataSvc.GetCurrentTemplate().FORMATTYPE == (long)EFormatType.Rtf)
+                        if (DataSvc.GetCurrentTemplate().FORMATTYPE == EFormatType.Rtf)
                             isMonthNames = true; // always names.
 
                         ELangType langCode = (ELangType)DataSvc.GetCurrentTemplate().LANGUAGE;
