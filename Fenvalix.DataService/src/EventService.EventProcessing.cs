@@ -96,7 +96,7 @@ namespace Fenvalix.DataService
             // district, registrar's district, sub-district, enumeration district.
             if (tClass == ETemplateGroupClass.Census)
             {
-                string censusLocation = this._dataService.GetPartialPlaceSummary(this._DocDataVM, (int)ESummaryType.District, 1);
+                string censusLocation = this._dataService.GetPartialPlaceSummary(this._DocDataVM, ESummaryType.District, 1);
                 if (!String.IsNullOrEmpty(censusLocation))
                 {
                     sDetail.Append(censusLocation + ", ");
@@ -172,7 +172,7 @@ namespace Fenvalix.DataService
 
             // Article-specific parts are added only for the Finds assertion type. They are placed
             // between the memorial ID and the description.
-            if (evtSubj.TargetTypeCode == (long)EAssertionType.Finds)
+            if (evtSubj.TargetTypeCode == EAssertionType.Finds)
             {
                 string type = GetCurrentSource().COLLECTIONNAME;
                 string articleName = GetCurrentSource().ARTICLETITLE;
@@ -730,15 +730,15 @@ namespace Fenvalix.DataService
             }
             switch (roleCode)
             {
-                case (long)EDocumentAssertionType.Resided_in:
+                case EDocumentAssertionType.Resided_in:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.Residence1935LocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
                     break;
-                case (long)EDocumentAssertionType.Born:
+                case EDocumentAssertionType.Born:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.BirthLocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
                     break;
-                case (long)EDocumentAssertionType.Buried:
+                case EDocumentAssertionType.Buried:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.BurialLocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
 
@@ -749,31 +749,31 @@ namespace Fenvalix.DataService
                         s = GetDetailStringValue(docSubject, d, EDocumentDetailContentType.Address, roleCode);
                     }
                     break;
-                case (long)EDocumentAssertionType.Died:
+                case EDocumentAssertionType.Died:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.DeathLocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
                     break;
-                case (long)EDocumentAssertionType.Father:
+                case EDocumentAssertionType.Father:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.ResidenceFatherLocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
                     break;
-                case (long)EDocumentAssertionType.FuneralOf:
+                case EDocumentAssertionType.FuneralOf:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.FuneralLocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
                     break;
-                case (long)EDocumentAssertionType.Married:
+                case EDocumentAssertionType.Married:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.MarriageLocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
                     break;
-                case (long)EDocumentAssertionType.Mother:
+                case EDocumentAssertionType.Mother:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.ResidenceMotherLocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
                     break;
-                case (long)EDocumentAssertionType.Original_Address:
+                case EDocumentAssertionType.Original_Address:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.PrevResidenceLocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
                     break;
-                case (long)EDocumentAssertionType.Resident_of:
+                case EDocumentAssertionType.Resident_of:
                     s = this.GetDocSubjPlaceSummary(t.PLACEFORMATCODE.GetValueOrDefault(), docSubject,
                         roleCode, this.ContentDir.ResidenceLocDict, noUnknowns, out hasVariablePlace, out e, out bChanged);
                     break;

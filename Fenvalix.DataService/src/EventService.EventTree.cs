@@ -380,7 +380,7 @@ namespace Fenvalix.DataService
                                 if (evtTypeRec != null)
                                 {
                                     //All types defined or inserted usring the datainit process, including USERDEFINED types will be found and IDs will be properly updated
-                                    egm.NumPrincipals = (int)evtTypeRec.NUMPRINCIPALS;
+                                    egm.NumPrincipals = evtTypeRec.NUMPRINCIPALS;
                                     ((AssertedTargetModelVM)egm.SourceObject).eventTypeRec = evtTypeRec;
                                     ((AssertedTargetModelVM)egm.SourceObject).TargetTypeCode = evtTypeRec.EVENTTYPECODE;
                                     ((AssertedTargetModelVM)egm.SourceObject).TargetTypeName = value;
@@ -659,7 +659,7 @@ namespace Fenvalix.DataService
             evt = this._dataService.GetEventType(evtTarget.TargetTypeCode.GetValueOrDefault());
             if (evt != null)
             {
-                numPrincipals = (int)evt.NUMPRINCIPALS;
+                numPrincipals = evt.NUMPRINCIPALS;
             }
             else
             {
@@ -721,7 +721,7 @@ namespace Fenvalix.DataService
             evt = this._dataService.GetEventType(evtTarget.TargetTypeCode.GetValueOrDefault());
             if (evt != null)
             {
-                numPrincipals = (int)evt.NUMPRINCIPALS;
+                numPrincipals = evt.NUMPRINCIPALS;
             }
             else
             {

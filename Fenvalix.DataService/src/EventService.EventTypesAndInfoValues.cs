@@ -60,7 +60,7 @@ namespace Fenvalix.DataService
             // splits into "25", "y", "3", "m" as separate tokens.
             for (int i = 0, loopTo = age.Length - 1; i <= loopTo; i += 1)
             {
-                if (char.IsNumber((char)age[i]))
+                if (char.IsNumber(age[i]))
                 {
                     foundNum = true;
                     if (!foundAlpha)
@@ -74,7 +74,7 @@ namespace Fenvalix.DataService
                         foundAlpha = false;
                     }
                 }
-                else if (!char.IsLetter((char)age[i]))
+                else if (!char.IsLetter(age[i]))
                 {
                     newAge.Append(age.Substring(i, 1));
                     foundNum = false;
@@ -816,7 +816,7 @@ namespace Fenvalix.DataService
             if (string.IsNullOrEmpty(targetEvent.Role1))
             {
                 targetEvent.Role1 = "Principal";
-                targetEvent.ROLE1CODE = (long)Special_ContentValues.Role_Principal;
+                targetEvent.ROLE1CODE = Special_ContentValues.Role_Principal;
             }
 
             targetEvent.REMARKS = GetRemarksDetail(docSubj);

@@ -576,7 +576,7 @@ namespace Fenvalix.DataService
             {
                 // Events are renumbered 1..N in sorted order. isPersonType is false: these are
                 // event rows, so the number is not carried down into their participant rows.
-                SetSequenceNo(item, (long)count, events.Count, false);
+                SetSequenceNo(item, count, events.Count, false);
                 Events.Add(item);
                 count++;
             }
@@ -609,7 +609,7 @@ namespace Fenvalix.DataService
             {
                 string nextDay = this.GetCommonStringForInfoType(50922524714202988);
                 string nextMonth = this.GetCommonStringForInfoType(50922524713957059);
-                int nextMonthAlt = (int)this.GetCommonIntForInfoType(50922524713693617);
+                int nextMonthAlt = this.GetCommonIntForInfoType(50922524713693617);
                 // The month name comes from the numeric month, and the result is laid out as day,
                 // month name, then the other field. Trim removes the spaces when parts are empty.
                 String tmp = String.Format("{0} {1} {2}", nextDay, ClzDateResources.GetMonthName(nextMonthAlt, EDateLanguage.dlEnglish), nextMonth).Trim();

@@ -27,22 +27,22 @@ namespace Fenvalix.DataService
 
             // A main event that is already a Travel event stops this method, so no second travel
             // event is built for the same voyage.
-            if (mainEvent != null && mainEvent.TargetTypeCode.GetValueOrDefault() == (long)EEventType.Travel)
+            if (mainEvent != null && mainEvent.TargetTypeCode.GetValueOrDefault() == EEventType.Travel)
                 return false;
             // Only the exact stored value "1" counts as a yes answer to "died on voyage". Any
             // other value, including empty, ends the method with no event.
-            if (GetDetailValue(docSubj, ContentDir.DiedOnVoyageYN, (long)ETemplateDetailType.DiedOnVoyage, null) != "1")
+            if (GetDetailValue(docSubj, ContentDir.DiedOnVoyageYN, ETemplateDetailType.DiedOnVoyage, null) != "1")
                 return false;
 
             // The new event takes its changed flag from the main event, so it stays false when
             // there is no main event.
             HadChanges = mainEvent != null && mainEvent.HadChanges;
             TravelDate = GetTravelDate(mainEvent);
-            PlaceDetail = GetCommonStringValue(ContentDir.cShipName, (long)ETemplateCommonInfoType.SHIPNAME);
+            PlaceDetail = GetCommonStringValue(ContentDir.cShipName, ETemplateCommonInfoType.SHIPNAME);
 
             TravelMethod = "Died at sea";
-            Departure = GetCommonStringValue(ContentDir.cDeparturePort, (long)ETemplateCommonInfoType.DEPARTURE_PT);
-            Arrival = GetCommonStringValue(ContentDir.cArrivalPort, (long)ETemplateCommonInfoType.ARRIVAL_PT);
+            Departure = GetCommonStringValue(ContentDir.cDeparturePort, ETemplateCommonInfoType.DEPARTURE_PT);
+            Arrival = GetCommonStringValue(ContentDir.cArrivalPort, ETemplateCommonInfoType.ARRIVAL_PT);
             if (!String.IsNullOrEmpty(Departure))
                 Departure = "Left from: " + Departure;
             if (!String.IsNullOrEmpty(Arrival))
@@ -53,7 +53,7 @@ namespace Fenvalix.DataService
             // null.
             if (!String.IsNullOrEmpty(TravelDate) || !String.IsNullOrEmpty(PlaceDetail)) //new travel event
             {
-                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)EEventType.Travel));
+                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, EEventType.Travel));
 
                 int TargetSORTDATE;
                 string TargetDATE;
@@ -76,14 +76,14 @@ namespace Fenvalix.DataService
                 if (string.IsNullOrEmpty(EventPerson.Role1))
                 {
                     EventPerson.Role1 = "Deceased";
-                    EventPerson.ROLE1CODE = (long)EEventRole.Deceased;
+                    EventPerson.ROLE1CODE = EEventRole.Deceased;
                 }
                 EventPerson.REMARKS = GetRemarksDetail(docSubj);
                 EventPerson.Page = GetPageDetail(docSubj);
                 EventPerson.Line = GetLineDetail(docSubj);
                 EventPerson.Column = GetColumnDetail(docSubj);
-                string cause = GetDetailStringValue(docSubj, ContentDir.CauseOfDeath, (long)ECauseOfDeath.Primary_Cause, null);
-                string causeContrib = GetDetailStringValue(docSubj, ContentDir.ContribCauseDeath, (long)ECauseOfDeath.Contributing_Cause, null);
+                string cause = GetDetailStringValue(docSubj, ContentDir.CauseOfDeath, ECauseOfDeath.Primary_Cause, null);
+                string causeContrib = GetDetailStringValue(docSubj, ContentDir.ContribCauseDeath, ECauseOfDeath.Contributing_Cause, null);
                 if (!string.IsNullOrEmpty(causeContrib))
                 {
                     // Example: a cause of "Fever" with a contributing cause of "Exposure" gives
@@ -114,7 +114,7 @@ namespace Fenvalix.DataService
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent == null)
                 return false;
-            if (mainEvent.TargetTypeCode != (long)EEventType.DiedDate)
+            if (mainEvent.TargetTypeCode != EEventType.DiedDate)
                 return false;
 
             bool HadChanges;
@@ -123,12 +123,12 @@ namespace Fenvalix.DataService
             // The changed flag is read from the death-date detail before its value is fetched. It
             // is copied onto the new event below.
             HadChanges = DetailValueChanged(docSubj, ContentDir.DeathDate);
-            DeathDate = GetDetailStringValue(docSubj, ContentDir.DeathDate, (long)ETemplateDetailType.DeathDate, null);
+            DeathDate = GetDetailStringValue(docSubj, ContentDir.DeathDate, ETemplateDetailType.DeathDate, null);
            
             if (!string.IsNullOrEmpty(DeathDate))
                 return false;
 
-            if (mainEvent.TargetTypeCode != (long)EEventType.DiedDate)
+            if (mainEvent.TargetTypeCode != EEventType.DiedDate)
                 return false;
             if (!string.IsNullOrEmpty(mainEvent.TargetDATE))
                 DeathDate = "Before " + mainEvent.TargetDATE;
@@ -140,7 +140,7 @@ namespace Fenvalix.DataService
             // DeathDate.
             if (!String.IsNullOrEmpty(DeathDate) || !String.IsNullOrEmpty(TravelMethod)) //new death event
             {
-                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)Data.ETypesOfStandardEvent.Death));
+                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, Data.ETypesOfStandardEvent.Death));
 
                 int TargetSORTDATE;
                 string TargetDATE;
@@ -157,7 +157,7 @@ namespace Fenvalix.DataService
                 if (String.IsNullOrEmpty(EventPerson.Role1))
                 {
                     EventPerson.Role1 = "Deceased";
-                    EventPerson.ROLE1CODE = (long)EEventRole.Deceased;
+                    EventPerson.ROLE1CODE = EEventRole.Deceased;
                 }
                 EventPerson.REMARKS = GetRemarksDetail(docSubj);
                 EventPerson.Page = GetPageDetail(docSubj);
@@ -201,9 +201,9 @@ namespace Fenvalix.DataService
             // The school name on the person's own detail wins. The document-wide school name is
             // used only when the personal one is empty after trimming. An existing place detail is
             // overwritten only by a non-empty school name.
-            string school = GetDetailStringValue(docSubj, ContentDir.SchoolName, (long)ETemplateCommonInfoType.SCHOOL_NAME).Trim();
+            string school = GetDetailStringValue(docSubj, ContentDir.SchoolName, ETemplateCommonInfoType.SCHOOL_NAME).Trim();
             if (String.IsNullOrEmpty(school))
-                school = GetCommonStringValue(ContentDir.cSchoolName, (long)ETemplateCommonInfoType.SCHOOL_NAME).Trim();
+                school = GetCommonStringValue(ContentDir.cSchoolName, ETemplateCommonInfoType.SCHOOL_NAME).Trim();
             if (!string.IsNullOrEmpty(school))
             {
                 mainEvent.PLACEDETAIL = school;
@@ -218,7 +218,7 @@ namespace Fenvalix.DataService
             if (string.IsNullOrEmpty(EventPerson.Role1))
             {
                 EventPerson.Role1 = "Principal";
-                EventPerson.ROLE1CODE = (long)EEventRole.Principal;
+                EventPerson.ROLE1CODE = EEventRole.Principal;
             }
             EventPerson.REMARKS = GetRemarksDetail(docSubj);
             EventPerson.Page = GetPageDetail(docSubj);
@@ -261,7 +261,7 @@ namespace Fenvalix.DataService
             if (string.IsNullOrEmpty(EventPerson.Role1))
             {
                 EventPerson.Role1 = "Principal";
-                EventPerson.ROLE1CODE = (long)EEventRole.Principal;
+                EventPerson.ROLE1CODE = EEventRole.Principal;
             }
             EventPerson.REMARKS = GetRemarksDetail(docSubj);
             EventPerson.Page = GetPageDetail(docSubj);
@@ -288,20 +288,20 @@ namespace Fenvalix.DataService
             if (mainEvent == null)
                 return false;
 
-            string descr = GetDetailStringValue(docSubj, ContentDir.PropertyDesc, (long)ETemplateGroupType.USBLM);
+            string descr = GetDetailStringValue(docSubj, ContentDir.PropertyDesc, ETemplateGroupType.USBLM);
             // This length comparison assumes DESCRIPTION is non-null on the main event.
             if (!String.IsNullOrEmpty(descr) && (descr.Length > mainEvent.DESCRIPTION.Length))
             {
                 mainEvent.DESCRIPTION = descr;
             }
 
-            descr = GetDetailStringValue(docSubj, ContentDir.PropertyDesc, (long)ETemplateGroupType.USPatentRights);
+            descr = GetDetailStringValue(docSubj, ContentDir.PropertyDesc, ETemplateGroupType.USPatentRights);
             if (!String.IsNullOrEmpty(descr) && (descr.Length > mainEvent.DESCRIPTION.Length))
             {
                 mainEvent.DESCRIPTION = descr;
             }
 
-            descr = GetDetailStringValue(docSubj, ContentDir.PropertyDesc, (long)ETemplateGroupType.USHomestead);
+            descr = GetDetailStringValue(docSubj, ContentDir.PropertyDesc, ETemplateGroupType.USHomestead);
             if (!String.IsNullOrEmpty(descr) && (descr.Length > mainEvent.DESCRIPTION.Length))
             {
                 mainEvent.DESCRIPTION = descr;
@@ -317,7 +317,7 @@ namespace Fenvalix.DataService
             if (string.IsNullOrEmpty(EventPerson.Role1))
             {
                 EventPerson.Role1 = "Principal";
-                EventPerson.ROLE1CODE = (long)EEventRole.Principal;
+                EventPerson.ROLE1CODE = EEventRole.Principal;
             }
             EventPerson.REMARKS = GetRemarksDetail(docSubj);
             EventPerson.Page = GetPageDetail(docSubj);
@@ -343,7 +343,7 @@ namespace Fenvalix.DataService
             if (mainEvent == null)
                 return false;
 
-            string descr = GetDetailStringValue(docSubj, ContentDir.PropertyDesc, (long)ETemplateGroupType.USBLM);
+            string descr = GetDetailStringValue(docSubj, ContentDir.PropertyDesc, ETemplateGroupType.USBLM);
             if (!String.IsNullOrEmpty(descr))
             {
                 mainEvent.DESCRIPTION = descr;
@@ -354,7 +354,7 @@ namespace Fenvalix.DataService
             if (string.IsNullOrEmpty(EventPerson.Role1))
             {
                 EventPerson.Role1 = "Principal";
-                EventPerson.ROLE1CODE = (long)EEventRole.Principal;
+                EventPerson.ROLE1CODE = EEventRole.Principal;
             }
             EventPerson.REMARKS = GetRemarksDetail(docSubj);
             EventPerson.Page = GetPageDetail(docSubj);
@@ -382,11 +382,11 @@ namespace Fenvalix.DataService
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent != null)
             {
-                if (mainEvent.TargetTypeCode.GetValueOrDefault() == (long)EEventType.Naturalization && !UseMainEvent)
+                if (mainEvent.TargetTypeCode.GetValueOrDefault() == EEventType.Naturalization && !UseMainEvent)
                     return false;
             }
             string NatDate = GetNaturalizationYearDetail(docSubj);
-            string place = GetDetailStringValue(docSubj, ContentDir.CourtName, (long)ETemplateDetailType.CourtName);
+            string place = GetDetailStringValue(docSubj, ContentDir.CourtName, ETemplateDetailType.CourtName);
 
             // Without UseMainEvent, a naturalization year is required. With UseMainEvent, an empty
             // year still proceeds, but if mainEvent is null the else branch creates a new event
@@ -403,7 +403,7 @@ namespace Fenvalix.DataService
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)EEventType.Naturalization));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, EEventType.Naturalization));
 
                     int TargetSORTDATE;
                     string TargetDATE;
@@ -422,7 +422,7 @@ namespace Fenvalix.DataService
                 if (!UseMainEvent || String.IsNullOrEmpty(EventPerson.Role1))
                 {
                     EventPerson.Role1 = "Principal";
-                    EventPerson.ROLE1CODE = (long)EEventRole.Principal;
+                    EventPerson.ROLE1CODE = EEventRole.Principal;
                 }
                 EventPerson.REMARKS = GetRemarksDetail(docSubj);
                 EventPerson.Page = GetPageDetail(docSubj);
@@ -452,12 +452,12 @@ namespace Fenvalix.DataService
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent != null)
             {
-                if (mainEvent.TargetTypeCode.GetValueOrDefault() == (long)EEventType.Immigration && !UseMainEvent)
+                if (mainEvent.TargetTypeCode.GetValueOrDefault() == EEventType.Immigration && !UseMainEvent)
                     return false;
             }
             string ImmDate = GetImmigrationYearDetail(docSubj);
 
-            string shipName = GetCommonStringValue(ContentDir.cShipName, (long)ETemplateCommonInfoType.SHIPNAME);
+            string shipName = GetCommonStringValue(ContentDir.cShipName, ETemplateCommonInfoType.SHIPNAME);
             if (!String.IsNullOrEmpty(shipName))
                 shipName = "on the ship: " + shipName;
             
@@ -469,7 +469,7 @@ namespace Fenvalix.DataService
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)EEventType.Immigration));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, EEventType.Immigration));
 
                     int TargetSORTDATE;
                     string TargetDATE;
@@ -486,7 +486,7 @@ namespace Fenvalix.DataService
                 if (!UseMainEvent || String.IsNullOrEmpty(EventPerson.Role1))
                 {
                     EventPerson.Role1 = "Principal";
-                    EventPerson.ROLE1CODE = (long)EEventRole.Principal;
+                    EventPerson.ROLE1CODE = EEventRole.Principal;
                 }
                 EventPerson.REMARKS = GetRemarksDetail(docSubj);
                 EventPerson.Page = GetPageDetail(docSubj);
@@ -515,7 +515,7 @@ namespace Fenvalix.DataService
                 return false;
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             string TravelDate;
-            if (mainEvent.TargetTypeCode.GetValueOrDefault() == (long)EEventType.Immigration)
+            if (mainEvent.TargetTypeCode.GetValueOrDefault() == EEventType.Immigration)
             {
                 mainEvent.TargetTitle = "Immigration";
                 mainEvent.TargetTypeName = "Immigration";
@@ -524,11 +524,11 @@ namespace Fenvalix.DataService
             else
                 TravelDate = GetTravelDate(mainEvent);
 
-            string shipName = GetCommonStringValue(ContentDir.cShipName, (long)ETemplateCommonInfoType.SHIPNAME);
+            string shipName = GetCommonStringValue(ContentDir.cShipName, ETemplateCommonInfoType.SHIPNAME);
             if (!String.IsNullOrEmpty(shipName))
                 shipName = "on the ship: " + shipName;
-            string departurePort = GetCommonStringValue(ContentDir.cDeparturePort, (long)ETemplateCommonInfoType.DEPARTURE_PT);
-            string arrivalPort= GetCommonStringValue(ContentDir.cArrivalPort, (long)ETemplateCommonInfoType.ARRIVAL_PT);
+            string departurePort = GetCommonStringValue(ContentDir.cDeparturePort, ETemplateCommonInfoType.DEPARTURE_PT);
+            string arrivalPort= GetCommonStringValue(ContentDir.cArrivalPort, ETemplateCommonInfoType.ARRIVAL_PT);
 
             if (!string.IsNullOrEmpty(TravelDate))
             {
@@ -558,7 +558,7 @@ namespace Fenvalix.DataService
                 if (string.IsNullOrEmpty(EventPerson.Role1))
                 {
                     EventPerson.Role1 = "Principal";
-                    EventPerson.ROLE1CODE = (long)EEventRole.Principal;
+                    EventPerson.ROLE1CODE = EEventRole.Principal;
                 }
                 EventPerson.REMARKS = GetRemarksDetail(docSubj);
                 EventPerson.Page = GetPageDetail(docSubj);
@@ -588,8 +588,8 @@ namespace Fenvalix.DataService
             if (mainEvent == null)
                 return false;
             
-            string destination = BuildDocSubjPlaceSummary(docSubj, (long)ETemplateInfoType.EmigrationPortDestn, false, out string sortString, out bool isPhysical);
-            string residence = GetDetailStringForInfoType(docSubj, (long)ETemplateInfoType.EmigrationLastResidence, null);
+            string destination = BuildDocSubjPlaceSummary(docSubj, ETemplateInfoType.EmigrationPortDestn, false, out string sortString, out bool isPhysical);
+            string residence = GetDetailStringForInfoType(docSubj, ETemplateInfoType.EmigrationLastResidence, null);
             // The destination is trimmed so that a summary made only of spaces counts as empty in
             // the test below. The residence is not trimmed.
             destination = destination.Trim();
@@ -611,7 +611,7 @@ namespace Fenvalix.DataService
                 if (string.IsNullOrEmpty(EventPerson.Role1))
                 {
                     EventPerson.Role1 = "Principal";
-                    EventPerson.ROLE1CODE = (long)EEventRole.Principal;
+                    EventPerson.ROLE1CODE = EEventRole.Principal;
                 }
                 EventPerson.REMARKS = GetRemarksDetail(docSubj);
                 EventPerson.Page = GetPageDetail(docSubj);
@@ -641,15 +641,15 @@ namespace Fenvalix.DataService
             ETemplateGroupClass groupClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             if (mainEvent != null)
             {
-                if (mainEvent.TargetTypeCode.GetValueOrDefault() == (long)EEventType.MilitaryService && !UseMainEvent)
+                if (mainEvent.TargetTypeCode.GetValueOrDefault() == EEventType.MilitaryService && !UseMainEvent)
                     return false;
             }
-            string EnlistDate = GetDetailStringValue(docSubj, ContentDir.EnlistmentDate, (long)ETemplateDetailType.EnlistmentDate);
-            string DischDate = GetDetailStringValue(docSubj, ContentDir.DischargeDate, (long)ETemplateDetailType.DischargeDate);
-            string Branch = GetDetailStringValue(docSubj, ContentDir.MilitarySvcBranch, (long)ETemplateDetailType.MilitarySvcBranch);
-            string MeansOfEntry = GetDetailStringValue(docSubj, ContentDir.MilitaryMeansOfEntry, (long)ETemplateDetailType.OptionValue);
-            bool IsVeteran = GetDetailStringValue(docSubj, ContentDir.Veteran, (long)ETemplateDetailType.YesNoValue) == "1";
-            string War = GetDetailStringValue(docSubj, ContentDir.WhichWar, (long)ETemplateDetailType.WhichWar);
+            string EnlistDate = GetDetailStringValue(docSubj, ContentDir.EnlistmentDate, ETemplateDetailType.EnlistmentDate);
+            string DischDate = GetDetailStringValue(docSubj, ContentDir.DischargeDate, ETemplateDetailType.DischargeDate);
+            string Branch = GetDetailStringValue(docSubj, ContentDir.MilitarySvcBranch, ETemplateDetailType.MilitarySvcBranch);
+            string MeansOfEntry = GetDetailStringValue(docSubj, ContentDir.MilitaryMeansOfEntry, ETemplateDetailType.OptionValue);
+            bool IsVeteran = GetDetailStringValue(docSubj, ContentDir.Veteran, ETemplateDetailType.YesNoValue) == "1";
+            string War = GetDetailStringValue(docSubj, ContentDir.WhichWar, ETemplateDetailType.WhichWar);
 
             if ((!string.IsNullOrEmpty(Branch) || !string.IsNullOrEmpty(War) || !string.IsNullOrEmpty(EnlistDate) || IsVeteran))
             {
@@ -674,7 +674,7 @@ namespace Fenvalix.DataService
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)EEventType.MilitaryService));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, EEventType.MilitaryService));
                 }
                 newEvent.TargetDATE = FormatDate(TravelDate, out int TargetSORTDATE, out string TargetSORTSTRING);
                 newEvent.TargetSORTDATE = TargetSORTDATE;
@@ -703,7 +703,7 @@ namespace Fenvalix.DataService
                 if (!UseMainEvent || String.IsNullOrEmpty(EventPerson.Role1))
                 {
                     EventPerson.Role1 = "Principal";
-                    EventPerson.ROLE1CODE = (long)EEventRole.Principal;
+                    EventPerson.ROLE1CODE = EEventRole.Principal;
                 }
                 EventPerson.REMARKS = GetRemarksDetail(docSubj);
                 EventPerson.Page = GetPageDetail(docSubj);

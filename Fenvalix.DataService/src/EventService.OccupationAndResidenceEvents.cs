@@ -31,7 +31,7 @@ namespace Fenvalix.DataService
             {
                 // A main event that is already a civil occupation holds this data, so no second
                 // occupation event is built.
-                if (mainEvent.TargetTypeCode == (long)TARGETTYPES.CIVILOCCUPATION)
+                if (mainEvent.TargetTypeCode == TARGETTYPES.CIVILOCCUPATION)
                     return false;
             }
 
@@ -46,7 +46,7 @@ namespace Fenvalix.DataService
             // event may still be built from the work position and place details.
             if (!string.IsNullOrEmpty(occupationDetail))
             {
-                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)TARGETTYPES.CIVILOCCUPATION));
+                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, TARGETTYPES.CIVILOCCUPATION));
 
                 bool isSort;
                 ApplyEventDate(newEvent, docSubj, out isSort);
@@ -91,7 +91,7 @@ namespace Fenvalix.DataService
                 }
 
                 //report only "before DATE"
-                if (!string.IsNullOrEmpty(newEvent.TargetDATE) && _CurrentTemplate.TEMPLATECODE == (long)TEMPLATECODE.LISTHISTORY
+                if (!string.IsNullOrEmpty(newEvent.TargetDATE) && _CurrentTemplate.TEMPLATECODE == TEMPLATECODE.LISTHISTORY
                     && docSubj.SUBJDOCLINK.ISPRINCIPALSUBJECT)
                 {
                     // For principal subjects on list-history templates, the document date is only
@@ -112,7 +112,7 @@ namespace Fenvalix.DataService
 
                 appliedEvent.ISPRINCIPAL = true;
                 appliedEvent.Role1 = "Principal";
-                appliedEvent.ROLE1CODE = (long)OCCUPATIONTYPECODE.PRINCIPAL;
+                appliedEvent.ROLE1CODE = OCCUPATIONTYPECODE.PRINCIPAL;
                 // This overwrites the occupation remarks set on newEvent only if
                 // ApplyPersonToEvent returns the same instance.
                 appliedEvent.REMARKS = GetRemarksDetail(docSubj);
@@ -136,7 +136,7 @@ namespace Fenvalix.DataService
                 string employeeRecord = GetDetailStringValue(docSubj, ContentDir.WorkPosition, 117616368408155507, null);
 
                 //create a new employment event to hold the work position details
-                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)TARGETTYPES.EMPLOYMENT));
+                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, TARGETTYPES.EMPLOYMENT));
 
                 bool isSort;
                 ApplyEventDate(newEvent, docSubj, out isSort);
@@ -185,7 +185,7 @@ namespace Fenvalix.DataService
                     }
 
                     //report only "before DATE"
-                    if (!string.IsNullOrEmpty(newEvent.TargetDATE) && _CurrentTemplate.TEMPLATECODE == (long)TEMPLATECODE.LISTHISTORY
+                    if (!string.IsNullOrEmpty(newEvent.TargetDATE) && _CurrentTemplate.TEMPLATECODE == TEMPLATECODE.LISTHISTORY
                         && docSubj.SUBJDOCLINK.ISPRINCIPALSUBJECT)
                     {
                         newEvent.TargetDATE = "Before " + newEvent.TargetDATE;
@@ -206,7 +206,7 @@ namespace Fenvalix.DataService
 
                     appliedEvent.ISPRINCIPAL = true;
                     appliedEvent.Role1 = @"Principal";
-                    appliedEvent.ROLE1CODE = (long)OCCUPATIONTYPECODE.PRINCIPAL;
+                    appliedEvent.ROLE1CODE = OCCUPATIONTYPECODE.PRINCIPAL;
                     appliedEvent.REMARKS = GetRemarksDetail(docSubj);
                     appliedEvent.Page = GetPageDetail(docSubj);
                     appliedEvent.Line = GetLineDetail(docSubj);
@@ -238,7 +238,7 @@ namespace Fenvalix.DataService
 
             if (mainEvent != null)
             {
-                if (mainEvent.TargetTypeCode == (long)TARGETTYPES.PHYSDESCRIPTION)
+                if (mainEvent.TargetTypeCode == TARGETTYPES.PHYSDESCRIPTION)
                     return false;
             }
 
@@ -248,15 +248,15 @@ namespace Fenvalix.DataService
 
             //Build the complete descriptive phrase from smaller details
             //apparel, height, weight, complexion, eyes, hair, marks
-            string apparel = GetDetailStringValue(docSubj, ContentDir.PhysDescGeneral, (long)PHYSDESCTYPECODE.APPAREL).Trim();
-            string height = GetDetailStringValue(docSubj, ContentDir.PhysDescHeight, (long)PHYSDESCTYPECODE.HEIGHT).Trim();
-            string weight = GetDetailStringValue(docSubj, ContentDir.PhysDescWeight, (long)PHYSDESCTYPECODE.WEIGHT).Trim();
-            string heightFt = GetDetailStringValue(docSubj, ContentDir.PhysDescHgtFt, (long)PHYSDESCTYPECODE.HEIGHTFT).Trim();
-            string heightInch = GetDetailStringValue(docSubj, ContentDir.PhysDescHgtIn, (long)PHYSDESCTYPECODE.HEIGHTINCH).Trim();
-            string complex = GetDetailStringValue(docSubj, ContentDir.PhysDescComplex, (long)PHYSDESCTYPECODE.COMPLEXION).Trim();
-            string eyes = GetDetailStringValue(docSubj, ContentDir.PhysDescEye, (long)PHYSDESCTYPECODE.EYES).Trim();
-            string hair = GetDetailStringValue(docSubj, ContentDir.PhysDescHair, (long)PHYSDESCTYPECODE.HAIR).Trim();
-            string marks = GetDetailStringValue(docSubj, ContentDir.PhysDescMarks, (long)PHYSDESCTYPECODE.MARKS).Trim();
+            string apparel = GetDetailStringValue(docSubj, ContentDir.PhysDescGeneral, PHYSDESCTYPECODE.APPAREL).Trim();
+            string height = GetDetailStringValue(docSubj, ContentDir.PhysDescHeight, PHYSDESCTYPECODE.HEIGHT).Trim();
+            string weight = GetDetailStringValue(docSubj, ContentDir.PhysDescWeight, PHYSDESCTYPECODE.WEIGHT).Trim();
+            string heightFt = GetDetailStringValue(docSubj, ContentDir.PhysDescHgtFt, PHYSDESCTYPECODE.HEIGHTFT).Trim();
+            string heightInch = GetDetailStringValue(docSubj, ContentDir.PhysDescHgtIn, PHYSDESCTYPECODE.HEIGHTINCH).Trim();
+            string complex = GetDetailStringValue(docSubj, ContentDir.PhysDescComplex, PHYSDESCTYPECODE.COMPLEXION).Trim();
+            string eyes = GetDetailStringValue(docSubj, ContentDir.PhysDescEye, PHYSDESCTYPECODE.EYES).Trim();
+            string hair = GetDetailStringValue(docSubj, ContentDir.PhysDescHair, PHYSDESCTYPECODE.HAIR).Trim();
+            string marks = GetDetailStringValue(docSubj, ContentDir.PhysDescMarks, PHYSDESCTYPECODE.MARKS).Trim();
 
             StringBuilder sb = new StringBuilder();
 
@@ -324,7 +324,7 @@ namespace Fenvalix.DataService
             // An event is built only if at least one descriptive field was present.
             if (!string.IsNullOrEmpty(desc))
             {
-                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)TARGETTYPES.PHYSDESCRIPTION));
+                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, TARGETTYPES.PHYSDESCRIPTION));
 
                 //date and sorting value come from the main event
                 if (mainEvent != null)
@@ -348,7 +348,7 @@ namespace Fenvalix.DataService
 
                 appliedEvent.ISPRINCIPAL = true;
                 appliedEvent.Role1 = "Principal";
-                appliedEvent.ROLE1CODE = (long)OCCUPATIONTYPECODE.PRINCIPAL;
+                appliedEvent.ROLE1CODE = OCCUPATIONTYPECODE.PRINCIPAL;
                 appliedEvent.REMARKS = GetRemarksDetail(docSubj);
                 appliedEvent.Page = GetPageDetail(docSubj);
                 appliedEvent.Line = GetLineDetail(docSubj);
@@ -382,20 +382,20 @@ namespace Fenvalix.DataService
             {
                 // When UseMainEvent is set, an SSN main event is reused and filled in instead of
                 // being skipped.
-                if (mainEvent.TargetTypeCode == (long)TARGETTYPES.SSSCARD && !UseMainEvent)
+                if (mainEvent.TargetTypeCode == TARGETTYPES.SSSCARD && !UseMainEvent)
                     return false;
             }
 
             ETemplateGroupClass grpClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
 
-            string ssn = GetDetailStringValue(docSubj, ContentDir.SSN, (long)SSDETAILSINFOTYPES.SSN);
+            string ssn = GetDetailStringValue(docSubj, ContentDir.SSN, SSDETAILSINFOTYPES.SSN);
 
             string residence, resStreet;
             GetResidencePlaceSummary(docSubj, mainEvent, out residence, out resStreet);
 
             if (!string.IsNullOrEmpty(ssn))
             {
-                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)TARGETTYPES.SSSCARD));
+                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, TARGETTYPES.SSSCARD));
 
                 // Reusing the main event replaces the SSSCARD event built just above, so the main
                 // event is modified in place.
@@ -406,7 +406,7 @@ namespace Fenvalix.DataService
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)TARGETTYPES.SSSCARD));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, TARGETTYPES.SSSCARD));
                     bool isSort;
                     ApplyEventDate(newEvent, docSubj, out isSort);
                 }
@@ -422,7 +422,7 @@ namespace Fenvalix.DataService
 
                 appliedEvent.ISPRINCIPAL = true;
                 appliedEvent.Role1 = "Principal";
-                appliedEvent.ROLE1CODE = (long)OCCUPATIONTYPECODE.PRINCIPAL;
+                appliedEvent.ROLE1CODE = OCCUPATIONTYPECODE.PRINCIPAL;
                 appliedEvent.REMARKS = GetRemarksDetail(docSubj);
                 appliedEvent.Page = GetPageDetail(docSubj);
                 appliedEvent.Line = GetLineDetail(docSubj);
@@ -529,7 +529,7 @@ namespace Fenvalix.DataService
                 switch (mainEvent.TargetTypeCode)
                 {
                     //do not duplicate religion in an event on these
-                    case (long)TARGETTYPES.RELIGION:
+                    case TARGETTYPES.RELIGION:
                     case 50921392431732041:
                     case 81658910404653512:
                     case 91977176404258984:
@@ -541,21 +541,21 @@ namespace Fenvalix.DataService
 
             // The document's religion value becomes "X religion"; if none, a common church name
             // becomes "associated with X".
-            string religion = GetDetailStringValue(docSubj, ContentDir.Religion, (long)RELIGIONINFOTYPES.RELIGION).Trim();
+            string religion = GetDetailStringValue(docSubj, ContentDir.Religion, RELIGIONINFOTYPES.RELIGION).Trim();
             if (!string.IsNullOrEmpty(religion))
                 religion = string.Format(@"{0} religion", religion);
             if (string.IsNullOrEmpty(religion))
             {
-                religion = GetCommonStringForInfoType((long)RELIGIONINFOTYPES.CHURCHNAME).Trim();
+                religion = GetCommonStringForInfoType(RELIGIONINFOTYPES.CHURCHNAME).Trim();
                 if (!string.IsNullOrEmpty(religion))
                     religion = string.Format(@"associated with {0}", religion);
             }
 
-            string church = GetDetailStringValue(docSubj, ContentDir.ChurchName, (long)RELIGIONINFOTYPES.CHURCHNAME);
+            string church = GetDetailStringValue(docSubj, ContentDir.ChurchName, RELIGIONINFOTYPES.CHURCHNAME);
             // The subject's own church name is preferred; the common church value is only the
             // fallback.
             if (string.IsNullOrEmpty(church))
-                church = GetCommonStringValue(ContentDir.cChurchName, (long)RELIGIONINFOTYPES.CHURCHNAME).Trim();
+                church = GetCommonStringValue(ContentDir.cChurchName, RELIGIONINFOTYPES.CHURCHNAME).Trim();
 
             //if the church and religion are the same thing, we must only use one
             if (!string.IsNullOrEmpty(church))
@@ -575,11 +575,11 @@ namespace Fenvalix.DataService
                     newEvent = mainEvent;
                     // The main event becomes the prime source only when the document itself uses
                     // the religion template.
-                    newEvent.PrimeSource = (_DocDataVM.TEMPLATECODE == (long)TEMPLATECODE.RELIGION);
+                    newEvent.PrimeSource = (_DocDataVM.TEMPLATECODE == TEMPLATECODE.RELIGION);
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)TARGETTYPES.RELIGION));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, TARGETTYPES.RELIGION));
 
                     bool isSort = false;
                     ApplyEventDate(newEvent, docSubj, out isSort);
@@ -603,7 +603,7 @@ namespace Fenvalix.DataService
                 if (!UseMainEvent || string.IsNullOrEmpty(appliedEvent.Role1))
                 {
                     appliedEvent.Role1 = "Principal";
-                    appliedEvent.ROLE1CODE = (long)OCCUPATIONTYPECODE.PRINCIPAL;
+                    appliedEvent.ROLE1CODE = OCCUPATIONTYPECODE.PRINCIPAL;
                 }
                 // An unknown sex is inferred from the role code and written back to the subject as
                 // well as the event.
@@ -654,7 +654,7 @@ namespace Fenvalix.DataService
                 // Only these main event types have house number and street read from the document.
                 if (mainEvent.TargetTypeCode == 50921392431450691
                     || mainEvent.TargetTypeCode == 50921392431541729
-                    || mainEvent.TargetTypeCode == (long)TARGETTYPES.RESIDENCE
+                    || mainEvent.TargetTypeCode == TARGETTYPES.RESIDENCE
                     || mainEvent.TargetTypeCode == 50921392431885840
                     || mainEvent.TargetTypeCode == 50921392431924792)
                 {
@@ -664,8 +664,8 @@ namespace Fenvalix.DataService
 
             if (showResidence)
             {
-                streetName = GetDetailStringValue(docSubj, this.ContentDir.Street, (long)PLACESINFOTYPES.STREET).Trim();
-                houseNum = GetDetailStringValue(docSubj, this.ContentDir.HouseNum, (long)PLACESINFOTYPES.HOUSENUM).Trim();
+                streetName = GetDetailStringValue(docSubj, this.ContentDir.Street, PLACESINFOTYPES.STREET).Trim();
+                houseNum = GetDetailStringValue(docSubj, this.ContentDir.HouseNum, PLACESINFOTYPES.HOUSENUM).Trim();
                 // House number comes before street; an empty part leaves only the other after
                 // Trim, as "12 High St" or "High St".
                 streetName = string.Format("{0} {1}", houseNum, streetName);
@@ -674,14 +674,14 @@ namespace Fenvalix.DataService
 
             //use any residence place type
             bool usedMainEvents;
-            residence = this.BuildDocSubjPlaceSummary(docSubj, (long)PLACETYPE.RESIDENCE, false, out resStreet, out usedMainEvents).Trim();
+            residence = this.BuildDocSubjPlaceSummary(docSubj, PLACETYPE.RESIDENCE, false, out resStreet, out usedMainEvents).Trim();
 
             //try fall back to old data
             if (string.IsNullOrEmpty(streetName))
             {
                 // With no street yet, the older will-style residence street is used, and also as
                 // the residence when no place summary was found.
-                streetName = this.GetDetailStringForInfoType(docSubj, (long)WILLPLACEINFOTYPES.RESSTREET).Trim();
+                streetName = this.GetDetailStringForInfoType(docSubj, WILLPLACEINFOTYPES.RESSTREET).Trim();
                 if (string.IsNullOrEmpty(residence))
                     residence = streetName;
             }
@@ -725,7 +725,7 @@ namespace Fenvalix.DataService
 
             if (mainEvent != null)
             {
-                if (mainEvent.TargetTypeCode == (long)TARGETTYPES.RESIDENCE && !UseMainEvent)
+                if (mainEvent.TargetTypeCode == TARGETTYPES.RESIDENCE && !UseMainEvent)
                     return false;
             }
 
@@ -759,7 +759,7 @@ namespace Fenvalix.DataService
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)TARGETTYPES.RESIDENCE));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, TARGETTYPES.RESIDENCE));
 
                     bool isSort;
                     ApplyEventDate(newEvent, docSubj, out isSort);
@@ -775,7 +775,7 @@ namespace Fenvalix.DataService
                 if (!UseMainEvent || string.IsNullOrEmpty(appliedEvent.Role1))
                 {
                     appliedEvent.Role1 = "Resident";
-                    appliedEvent.ROLE1CODE = (long)OCCUPATIONTYPECODE.PRINCIPAL;
+                    appliedEvent.ROLE1CODE = OCCUPATIONTYPECODE.PRINCIPAL;
                 }
                 appliedEvent.REMARKS = GetRemarksDetail(docSubj);
                 appliedEvent.Page = GetPageDetail(docSubj);

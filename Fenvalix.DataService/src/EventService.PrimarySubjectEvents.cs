@@ -157,7 +157,7 @@ namespace Fenvalix.DataService
                                 // set. The title is then looked up by the new type code.
                                 if (mainAtmEVT.TargetTypeCode != null && mainAtmEVT.TargetTypeCode == 81658910404653512)
                                 {
-                                    if (GetBoolCommonString((long)FREEDMANCOMMON_XREF.MOTHERSUPPRESSIONSWITCH))
+                                    if (GetBoolCommonString(FREEDMANCOMMON_XREF.MOTHERSUPPRESSIONSWITCH))
                                     {
                                         mainAtmEVT.TargetTypeCode = 115729097255000166;
                                         EVENTTYPELOOKUP et = _dataService.GetEventType((long)mainAtmEVT.TargetTypeCode);
@@ -207,7 +207,7 @@ namespace Fenvalix.DataService
                                 break;
                             case 50921392431433241:
                                 // In US Immigration: allowed to specify multiple selected persons, not just one.
-                                bool isImmigrant = GetBoolDetailString(docSubj, (long)IMMIGRATIONTREERECKEYWRAPPER.IMMIGRANT);
+                                bool isImmigrant = GetBoolDetailString(docSubj, IMMIGRATIONTREERECKEYWRAPPER.IMMIGRANT);
                                 // The first principal fixes the event type: immigration if marked
                                 // as an immigrant, travel if not. Later principals keep that type
                                 // whether or not they agree with it.
@@ -605,10 +605,10 @@ namespace Fenvalix.DataService
         public string GetNameUsedDetail(DocumentSubjectModelVM docSubj, out string surname, out string givenname,
             out string prefix, out string suffix)
         {
-            surname = GetDetailStringValue(docSubj, ContentDir.ActualSurname, (long)PERSONDETAILREFVIEW.SURNAME_RECORD);
-            givenname = GetDetailStringValue(docSubj, ContentDir.ActualGiven, (long)PERSONDETAILREFVIEW.GIVEN_RECORD);
-            prefix = GetDetailStringValue(docSubj, ContentDir.ActualTitle, (long)PERSONDETAILREFLOOKUP.PREFIXDETAILINFOTYPE);
-            suffix = GetDetailStringValue(docSubj, ContentDir.ActualSuffix, (long)PERSONDETAILREFLOOKUP.SUFFIXDETAILINFOTYPE);
+            surname = GetDetailStringValue(docSubj, ContentDir.ActualSurname, PERSONDETAILREFVIEW.SURNAME_RECORD);
+            givenname = GetDetailStringValue(docSubj, ContentDir.ActualGiven, PERSONDETAILREFVIEW.GIVEN_RECORD);
+            prefix = GetDetailStringValue(docSubj, ContentDir.ActualTitle, PERSONDETAILREFLOOKUP.PREFIXDETAILINFOTYPE);
+            suffix = GetDetailStringValue(docSubj, ContentDir.ActualSuffix, PERSONDETAILREFLOOKUP.SUFFIXDETAILINFOTYPE);
             // The name parts returned through out are taken from the detail values, while the full
             // name is built from the link's ACTUALNAME fields.
             return _dataService.BuildFullName(docSubj.SUBJDOCLINK.ACTUALNAME1, docSubj.SUBJDOCLINK.ACTUALNAME2,
@@ -616,20 +616,20 @@ namespace Fenvalix.DataService
         }
         private string GetPageDetail(DocumentSubjectModelVM docSubj)
         {
-            return GetDetailStringValue(docSubj, ContentDir.Page, (long)PERSONDETAILREFVIEW.RECORDPAGE_RECORD).Trim();
+            return GetDetailStringValue(docSubj, ContentDir.Page, PERSONDETAILREFVIEW.RECORDPAGE_RECORD).Trim();
         }
         private string GetLineDetail(DocumentSubjectModelVM docSubj)
         {
-            return GetDetailStringValue(docSubj, ContentDir.Line, (long)PERSONDETAILREFVIEW.LINENUM_RECORD).Trim();
+            return GetDetailStringValue(docSubj, ContentDir.Line, PERSONDETAILREFVIEW.LINENUM_RECORD).Trim();
         }
         private string GetColumnDetail(DocumentSubjectModelVM docSubj)
         {
-            return GetDetailStringValue(docSubj, ContentDir.Column, (long)PERSONDETAILREFVIEW.COLUMNNUM_RECORD).Trim();
+            return GetDetailStringValue(docSubj, ContentDir.Column, PERSONDETAILREFVIEW.COLUMNNUM_RECORD).Trim();
         }
 
         public string GetSexDetail(DocumentSubjectModelVM docSubj)
         {
-            string sexCode = GetDetailStringForInfoType(docSubj, (long)PERSONDETAILREFVIEW.GENDER_RECORD);
+            string sexCode = GetDetailStringForInfoType(docSubj, PERSONDETAILREFVIEW.GENDER_RECORD);
             // The gender recorded on the document takes precedence; the subject's stored sex is
             // used only when none was recorded.
             if (string.IsNullOrEmpty(sexCode) && docSubj.Subject != null)
@@ -640,7 +640,7 @@ namespace Fenvalix.DataService
         private string GetMaritalStatusDetail(DocumentSubjectModelVM docSubj)
         {
             string sex = GetSexDetail(docSubj) ?? "";
-            string mstr = GetDetailStringValue(docSubj, ContentDir.MaritalStatus, (long)PERSONDETAILREFVIEW.MARITALSTATUS_RECORD);
+            string mstr = GetDetailStringValue(docSubj, ContentDir.MaritalStatus, PERSONDETAILREFVIEW.MARITALSTATUS_RECORD);
             string initial = "";
             if (!string.IsNullOrEmpty(mstr))
             {
@@ -689,12 +689,12 @@ namespace Fenvalix.DataService
             {
                 case 50922030587998642:
                 case 76253058399989489:
-                    ageStr = GetDetailStringValue(docSubj, ContentDir.AgeNxt, (long)PERSONDETAILREFVIEW.AGEATNEXTBIRTHDAY);
+                    ageStr = GetDetailStringValue(docSubj, ContentDir.AgeNxt, PERSONDETAILREFVIEW.AGEATNEXTBIRTHDAY);
                     break;
                 case 50922030587784804:
                 case 50922030589447752:
                 case 50922030589368577:
-                    ageStr = GetDetailStringValue(docSubj, ContentDir.Age5, (long)PERSONDETAILREFVIEW.AGEROUNDEDDOWN);
+                    ageStr = GetDetailStringValue(docSubj, ContentDir.Age5, PERSONDETAILREFVIEW.AGEROUNDEDDOWN);
                     break;
                 case 183102457633775115:
                 case 183216772826641841:      // city dir
@@ -702,8 +702,8 @@ namespace Fenvalix.DataService
                 case 183276239531258306:       // old house dir with age: x y or x m
                 case 333719193599435169:      // retail dir with financial data
                 case 183277409255823024:      // new,mkted house dir-age: x y or x m
-                    string ageY = GetDetailStringValue(docSubj, ContentDir.AgeYears, (long)PERSONDETAILREFVIEW.DIR_AGEYEARS).Trim();
-                    string ageM = GetDetailStringValue(docSubj, ContentDir.AgeMonths, (long)PERSONDETAILREFVIEW.DIR_AGEMONTHS).Trim();
+                    string ageY = GetDetailStringValue(docSubj, ContentDir.AgeYears, PERSONDETAILREFVIEW.DIR_AGEYEARS).Trim();
+                    string ageM = GetDetailStringValue(docSubj, ContentDir.AgeMonths, PERSONDETAILREFVIEW.DIR_AGEMONTHS).Trim();
                     StringBuilder age = new StringBuilder();
                     age.Append(ageY);
                     int ydummy;
@@ -720,7 +720,7 @@ namespace Fenvalix.DataService
                     ageStr = age.ToString().Trim();
                     break;
                 case 191228873866150243:
-                    ageStr = GetDetailStringValue(docSubj, ContentDir.Age, (long)PERSONDETAILREFVIEW.AGE_RECORD);
+                    ageStr = GetDetailStringValue(docSubj, ContentDir.Age, PERSONDETAILREFVIEW.AGE_RECORD);
                     int cb = ClzDateResources.GetMonthNumByName(ageStr);
                     if (cb > 0)
                     {
@@ -734,7 +734,7 @@ namespace Fenvalix.DataService
                     }
                     break;
                 default:
-                    ageStr = GetDetailStringValue(docSubj, ContentDir.Age, (long)PERSONDETAILREFVIEW.AGE_RECORD);
+                    ageStr = GetDetailStringValue(docSubj, ContentDir.Age, PERSONDETAILREFVIEW.AGE_RECORD);
                     break;
             }
 
@@ -777,7 +777,7 @@ namespace Fenvalix.DataService
                     break;
                 case 191228873866150243:      // Draft
                     // will return month name if exact; blank if not (will need help to derive age from DOB).
-                    ageStr = GetDetailStringValue(docSubj, ContentDir.Age, (long)PERSONDETAILREFVIEW.AGE_RECORD);
+                    ageStr = GetDetailStringValue(docSubj, ContentDir.Age, PERSONDETAILREFVIEW.AGE_RECORD);
                     int cb = ClzDateResources.GetMonthNumByName(ageStr);
                     if (cb > 0)
                     {

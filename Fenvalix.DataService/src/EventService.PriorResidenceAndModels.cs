@@ -55,11 +55,11 @@ namespace Fenvalix.DataService
 
 
             fullStreet = GetDetailStringForInfoType(docSubj,
-                (long)EInformationInfoType.CI_WW1DRAFT_ATSIGNING_STREET,
+                EInformationInfoType.CI_WW1DRAFT_ATSIGNING_STREET,
                 114395988593335118).Trim();
 
             street = GetDetailStringForInfoType(docSubj,
-               (long)EInformationInfoType.CI_WW1D_STREET,
+               EInformationInfoType.CI_WW1D_STREET,
                114395988593335118).Trim();
 
             // Street number and draft street are joined as "street fullStreet" and trimmed, so
@@ -69,7 +69,7 @@ namespace Fenvalix.DataService
             if (string.IsNullOrEmpty(fullStreet))
             {
                 fullStreet = GetDetailStringForInfoType(docSubj,
-               (long)EInformationInfoType.CI_STREET,
+               EInformationInfoType.CI_STREET,
                114395988593335118).Trim();
             }
 
@@ -148,7 +148,7 @@ namespace Fenvalix.DataService
                 // Remember who they are used for
                 AssertedTargetModelVM pers = ApplyPersonToEvent(docSubj, newEvent, false);
                 pers.ISPRINCIPAL = true;
-                pers.ROLE1CODE = (long)ECensusEventRoles.Resident;
+                pers.ROLE1CODE = ECensusEventRoles.Resident;
                 // The role is stored without a trailing period because some templates append text
                 // such as "Resident's ..." to it on labels.
                 pers.Role1 = "Resident"; // No period because some tempaltes add "Resident's ..") to be put on the labels
@@ -254,7 +254,7 @@ namespace Fenvalix.DataService
                 // Remember who they are used for
                 AssertedTargetModelVM pers = ApplyPersonToEvent(docSubj, newEvent, false);
                 pers.ISPRINCIPAL = true;
-                pers.ROLE1CODE = (long)ECensusEventRoles.Resident;
+                pers.ROLE1CODE = ECensusEventRoles.Resident;
                 pers.Role1 = "Resident"; // Not period so it won't put period in odd position
 
                 // Set the source line
@@ -350,7 +350,7 @@ namespace Fenvalix.DataService
                 // As in the other builders, the person is always the principal with the Resident
                 // role code.
                 pers.ISPRINCIPAL = true;
-                pers.ROLE1CODE = (long)ECensusEventRoles.Resident;
+                pers.ROLE1CODE = ECensusEventRoles.Resident;
                 pers.Role1 = "Resident"; // No period so can do unexpecte things like Resident's wife
 
                 // Set the source line

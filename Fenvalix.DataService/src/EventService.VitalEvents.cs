@@ -26,7 +26,7 @@ namespace Fenvalix.DataService
             // Only Person subjects can have a birth. Returns true with newEvent set when a birth
             // event was filled or built, and false with newEvent null otherwise.
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ETARGETTYPES.Person) //Person
+            if (docSubj.Subject.SUBJECTTYPE != ETARGETTYPES.Person) //Person
                 return false;
 
             ETemplateGroupClass templateClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
@@ -35,14 +35,14 @@ namespace Fenvalix.DataService
 
             // When the document's main event is already a birth but the caller chose not to reuse
             // it, no second birth event is built for this subject.
-            if (mainEvent != null && mainEvent.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Birth && !UseMainEvent)
+            if (mainEvent != null && mainEvent.TargetTypeCode == Data.ETypesOfStandardEvent.Birth && !UseMainEvent)
                 return false;
 
             //get vals from docSubj 
-            bool birthChanges = DetailValueChanged(docSubj, (int)ContentDir.BirthDate);
+            bool birthChanges = DetailValueChanged(docSubj, ContentDir.BirthDate);
             // A full birth date takes priority. The day, month and year parts are read only when
             // this is empty.
-            string dateVal = GetDetailStringValue(docSubj, (int)ContentDir.BirthDate, (long)EINFOTYPES.BirthDate).Trim();
+            string dateVal = GetDetailStringValue(docSubj, ContentDir.BirthDate, EINFOTYPES.BirthDate).Trim();
 
             //Birthplace is the branched more complex method of manually adding? any? doc subj "Birth place details"?
             //That manual overrides the main edocument PlaceSummary
@@ -56,12 +56,12 @@ namespace Fenvalix.DataService
             {
                 // The flag is true only when the main event is itself a birth. placeChanges is
                 // merged into birthChanges so a place edit alone still marks the event as changed.
-                placeVal = BuildDocSubjPlaceSummary(docSubj, (long)EINFOTYPES.BirthPlaceGeneral, mainEvent?.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Birth, out placeDetail, out var placeChanges);
+                placeVal = BuildDocSubjPlaceSummary(docSubj, EINFOTYPES.BirthPlaceGeneral, mainEvent?.TargetTypeCode == Data.ETypesOfStandardEvent.Birth, out placeDetail, out var placeChanges);
                 birthChanges |= placeChanges;
             }
             // Extended directions go in front of any detail already built, e.g. "Rear cottage" +
             // "Mill Lane" gives "Rear cottage, Mill Lane".
-            string placeInfAdd = GetDetailStringForInfoType(docSubj, (long)EINFOTYPES.DirectionsExtended).Trim();
+            string placeInfAdd = GetDetailStringForInfoType(docSubj, EINFOTYPES.DirectionsExtended).Trim();
             if (!string.IsNullOrEmpty(placeInfAdd))
             {
                 if (!string.IsNullOrEmpty(placeDetail))
@@ -79,11 +79,11 @@ namespace Fenvalix.DataService
             {
                 // Changes to the separate day, month or year parts count only when no full date
                 // was given.
-                birthChanges = birthChanges || DetailValueChanged(docSubj, (int)ContentDir.BirthDay) || DetailValueChanged(docSubj, (int)ContentDir.BirthMonth) || DetailValueChanged(docSubj, (int)ContentDir.BirthYear);
+                birthChanges = birthChanges || DetailValueChanged(docSubj, ContentDir.BirthDay) || DetailValueChanged(docSubj, ContentDir.BirthMonth) || DetailValueChanged(docSubj, ContentDir.BirthYear);
                 //That didn't find, so now we fall back to day month year
-                string dayVal = GetDetailStringValue(docSubj, (int)ContentDir.BirthDay, (long)EINFOTYPES.BirthDay).Trim();
-                monthVal = GetDetailStringValue(docSubj, (int)ContentDir.BirthMonth, (long)EINFOTYPES.BirthMonth).Trim();
-                yearVal = GetDetailStringValue(docSubj, (int)ContentDir.BirthYear, (long)EINFOTYPES.BirthYear).Trim();
+                string dayVal = GetDetailStringValue(docSubj, ContentDir.BirthDay, EINFOTYPES.BirthDay).Trim();
+                monthVal = GetDetailStringValue(docSubj, ContentDir.BirthMonth, EINFOTYPES.BirthMonth).Trim();
+                yearVal = GetDetailStringValue(docSubj, ContentDir.BirthYear, EINFOTYPES.BirthYear).Trim();
 
                 // Missing parts collapse only at the ends. For example, "" + "May" + "1850" gives
                 // "May 1850". A missing middle part leaves a double space, as in "12  1850".
@@ -147,11 +147,11 @@ namespace Fenvalix.DataService
                     newEvent.HadChanges = mainEvent.HadChanges | birthChanges;
                     // The reused event is marked as the prime source only when the document uses
                     // the birth vital-record template.
-                    newEvent.PrimeSource = _DocDataVM.TEMPLATECODE == (long)Data.EKnownTemplates.VitalRecord_Birth;
+                    newEvent.PrimeSource = _DocDataVM.TEMPLATECODE == Data.EKnownTemplates.VitalRecord_Birth;
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)Data.ETypesOfStandardEvent.Birth));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, Data.ETypesOfStandardEvent.Birth));
                     // FormatDate is called even when newdate is empty, which happens when only a
                     // place was found.
                     newEvent.TargetDATE = FormatDate(newdate, out var sortDate, out _);
@@ -173,7 +173,7 @@ namespace Fenvalix.DataService
                     if (!UseMainEvent || string.IsNullOrEmpty(subject.Role1))
                     {
                         subject.Role1 = "Principal";
-                        subject.ROLE1CODE = (long)ERoles.Principal;
+                        subject.ROLE1CODE = ERoles.Principal;
                     }
                 }
                 //Get remarks, page, line and column.
@@ -212,15 +212,15 @@ namespace Fenvalix.DataService
             // Builds a birth event whose date is estimated from age at death and the death date.
             // Returns false when no estimate can be made.
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ETARGETTYPES.Person) //Person
+            if (docSubj.Subject.SUBJECTTYPE != ETARGETTYPES.Person) //Person
                 return false;
 
 
             ETemplateGroupClass templateClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             //Try to get a date of death
-            string DDeathVal = GetDetailStringValue(docSubj, (int)ContentDir.DeathDate, (long)EINFOTYPES.DeathDate).Trim();
+            string DDeathVal = GetDetailStringValue(docSubj, ContentDir.DeathDate, EINFOTYPES.DeathDate).Trim();
             // No birth is estimated when the document's main event is already a birth.
-            if (mainEvent != null && mainEvent.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Birth)
+            if (mainEvent != null && mainEvent.TargetTypeCode == Data.ETypesOfStandardEvent.Birth)
                 return false;
 
             string message = "";
@@ -233,9 +233,9 @@ namespace Fenvalix.DataService
             }
             if (string.IsNullOrEmpty(DDeathVal))
             {
-                var day = GetDetailStringValue(docSubj, (int)ContentDir.DeathDay, (long)EINFOTYPES.DeathDay).Trim();
-                var month = GetDetailStringValue(docSubj, (int)ContentDir.DeathMonth, (long)EINFOTYPES.DeathMonth).Trim();
-                var year = GetDetailStringValue(docSubj, (int)ContentDir.DeathYear, (long)EINFOTYPES.DeathYear).Trim();
+                var day = GetDetailStringValue(docSubj, ContentDir.DeathDay, EINFOTYPES.DeathDay).Trim();
+                var month = GetDetailStringValue(docSubj, ContentDir.DeathMonth, EINFOTYPES.DeathMonth).Trim();
+                var year = GetDetailStringValue(docSubj, ContentDir.DeathYear, EINFOTYPES.DeathYear).Trim();
 
                 int t1 = 0;
                 int.TryParse(day, out t1);
@@ -252,7 +252,7 @@ namespace Fenvalix.DataService
             //Important - this must NOT be an estimated date
             //If/When it is, we will take the est date and attempt to run a ton more code that will not work, as date est cannot estimate an est date.
             //Should either use a separate estimator, or a flag from the GetDetailStringValue (detect non native event detail)
-            var tAge = GetDetailStringValue(docSubj, (int)ContentDir.AgeAtDeath, (long)EINFOTYPES.AgeAtDeath).Trim();
+            var tAge = GetDetailStringValue(docSubj, ContentDir.AgeAtDeath, EINFOTYPES.AgeAtDeath).Trim();
             var popup = "";
             // An empty result means no birth event is created. popup is read here but not applied
             // to the event.
@@ -262,7 +262,7 @@ namespace Fenvalix.DataService
 
             if (!string.IsNullOrEmpty(DBirthVal))
             {
-                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)Data.ETypesOfStandardEvent.Birth));
+                newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, Data.ETypesOfStandardEvent.Birth));
                 newEvent.TargetDATE = FormatDate(DBirthVal, out var sortDate, out _);
                 newEvent.TargetSORTDATE = sortDate;
                 // The place comes only from the birth-place details, with no fallback to the
@@ -276,7 +276,7 @@ namespace Fenvalix.DataService
                 if (string.IsNullOrEmpty(subject.Role1))
                 {
                     subject.Role1 = "Principal";
-                    subject.ROLE1CODE = (long)ERoles.Principal;
+                    subject.ROLE1CODE = ERoles.Principal;
                 }
 
                 //Get remarks, page, line and column.
@@ -302,24 +302,24 @@ namespace Fenvalix.DataService
             bool UseMainEvent, out AssertedTargetModelVM newEvent)
         {
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ETARGETTYPES.Person) //Person
+            if (docSubj.Subject.SUBJECTTYPE != ETARGETTYPES.Person) //Person
                 return false;
 
             ETemplateGroupClass templateClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
             // A death event is not duplicated when the main event is a death and the caller did
             // not ask to reuse it.
-            if (mainEvent != null && mainEvent.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Death && !UseMainEvent)
+            if (mainEvent != null && mainEvent.TargetTypeCode == Data.ETypesOfStandardEvent.Death && !UseMainEvent)
                 return false;
 
             //get vals from docSubj 
-            bool dethChanges = DetailValueChanged(docSubj, (int)ContentDir.DeathDate);
-            string dateVal = GetDetailStringValue(docSubj, (int)ContentDir.DeathDate, (long)EINFOTYPES.DeathDate).Trim();
-            string placeVal = GetDetailStringValue(docSubj, (int)ContentDir.DeathPlaceName, (long)EINFOTYPES.DeathPlaceName);
+            bool dethChanges = DetailValueChanged(docSubj, ContentDir.DeathDate);
+            string dateVal = GetDetailStringValue(docSubj, ContentDir.DeathDate, EINFOTYPES.DeathDate).Trim();
+            string placeVal = GetDetailStringValue(docSubj, ContentDir.DeathPlaceName, EINFOTYPES.DeathPlaceName);
 
             string placeDetail = "";
             // The place summary always comes from the document subject's general death place. The
             // named death place goes into the detail instead.
-            string docPlace = BuildDocSubjPlaceSummary(docSubj, (long)EINFOTYPES.DeathPlaceGeneral, mainEvent?.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Death, out placeDetail, out var placeChanges);
+            string docPlace = BuildDocSubjPlaceSummary(docSubj, EINFOTYPES.DeathPlaceGeneral, mainEvent?.TargetTypeCode == Data.ETypesOfStandardEvent.Death, out placeDetail, out var placeChanges);
             dethChanges |= placeChanges;
 
             // The named place goes in front of the detail, e.g. "St Mary's Hospital, Ward 4".
@@ -337,11 +337,11 @@ namespace Fenvalix.DataService
             string newdate = dateVal;
             if (string.IsNullOrEmpty(dateVal))
             {
-                dethChanges = dethChanges || DetailValueChanged(docSubj, (int)ContentDir.DeathDay) ||
-                    DetailValueChanged(docSubj, (int)ContentDir.DeathMonth) || DetailValueChanged(docSubj, (int)ContentDir.DeathYear);
-                dayVal = GetDetailStringValue(docSubj, (int)ContentDir.DeathDay, (long)EINFOTYPES.DeathDay).Trim();
-                monthVal = GetDetailStringValue(docSubj, (int)ContentDir.DeathMonth, (long)EINFOTYPES.DeathMonth).Trim();
-                yearVal = GetDetailStringValue(docSubj, (int)ContentDir.DeathYear, (long)EINFOTYPES.DeathYear).Trim();
+                dethChanges = dethChanges || DetailValueChanged(docSubj, ContentDir.DeathDay) ||
+                    DetailValueChanged(docSubj, ContentDir.DeathMonth) || DetailValueChanged(docSubj, ContentDir.DeathYear);
+                dayVal = GetDetailStringValue(docSubj, ContentDir.DeathDay, EINFOTYPES.DeathDay).Trim();
+                monthVal = GetDetailStringValue(docSubj, ContentDir.DeathMonth, EINFOTYPES.DeathMonth).Trim();
+                yearVal = GetDetailStringValue(docSubj, ContentDir.DeathYear, EINFOTYPES.DeathYear).Trim();
 
                 newdate = $"{dayVal} {monthVal} {yearVal}".Trim();
             }
@@ -364,11 +364,11 @@ namespace Fenvalix.DataService
                     if (!string.IsNullOrEmpty(placeDetail))
                         newEvent.PLACEDETAIL = placeDetail;
                     newEvent.HadChanges = mainEvent.HadChanges | dethChanges;
-                    newEvent.PrimeSource = _DocDataVM.TEMPLATECODE == (long)Data.EKnownTemplates.VitalRecord_Death;
+                    newEvent.PrimeSource = _DocDataVM.TEMPLATECODE == Data.EKnownTemplates.VitalRecord_Death;
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)Data.ETypesOfStandardEvent.Death));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, Data.ETypesOfStandardEvent.Death));
                     newEvent.TargetDATE = FormatDate(newdate, out var sortDate, out _);
                     newEvent.TargetSORTDATE = sortDate;
                     newEvent.PLACESUMMARY = docPlace;
@@ -385,7 +385,7 @@ namespace Fenvalix.DataService
                 if (!UseMainEvent || string.IsNullOrEmpty(subject.Role1))
                 {
                     subject.Role1 = "Deceased";
-                    subject.ROLE1CODE = (long)Data.ERoles.Deceased;
+                    subject.ROLE1CODE = Data.ERoles.Deceased;
                 }
 
                 //Get remarks, page, line and column.
@@ -394,8 +394,8 @@ namespace Fenvalix.DataService
                 subject.Line = GetLineDetail(docSubj);
                 subject.Column = GetColumnDetail(docSubj);
 
-                var causeDeath = GetDetailStringValue(docSubj, ContentDir.CauseOfDeath, (long)EINFOTYPES.CauseOfDeath);
-                var conCauseDeath = GetDetailStringValue(docSubj, ContentDir.ContribCauseDeath, (long)EINFOTYPES.ContribCauseDeath);
+                var causeDeath = GetDetailStringValue(docSubj, ContentDir.CauseOfDeath, EINFOTYPES.CauseOfDeath);
+                var conCauseDeath = GetDetailStringValue(docSubj, ContentDir.ContribCauseDeath, EINFOTYPES.ContribCauseDeath);
                 // The contributing cause is appended in brackets, e.g. "Pneumonia (Contributing
                 // cause: Influenza)".
                 if (!string.IsNullOrEmpty(conCauseDeath))
@@ -418,7 +418,7 @@ namespace Fenvalix.DataService
             bool UseMainEvent, out AssertedTargetModelVM newEvent)
         {
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ETARGETTYPES.Person) //Person
+            if (docSubj.Subject.SUBJECTTYPE != ETARGETTYPES.Person) //Person
                 return false;
 
             // Burial events are built only for the document's principal subject.
@@ -426,23 +426,23 @@ namespace Fenvalix.DataService
                 return false;
 
             ETemplateGroupClass templateClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
-            if (mainEvent != null && mainEvent.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Burial && !UseMainEvent)
+            if (mainEvent != null && mainEvent.TargetTypeCode == Data.ETypesOfStandardEvent.Burial && !UseMainEvent)
                 return false;
 
             //get vals from docSubj 
-            string dateVal = GetDetailStringValue(docSubj, ContentDir.BurialDate, (long)EINFOTYPES.BurialDate).Trim();
-            string placeVal = GetDetailStringValue(docSubj, (int)ContentDir.BurialPlaceName, (long)EINFOTYPES.BurialPlaceName);
+            string dateVal = GetDetailStringValue(docSubj, ContentDir.BurialDate, EINFOTYPES.BurialDate).Trim();
+            string placeVal = GetDetailStringValue(docSubj, ContentDir.BurialPlaceName, EINFOTYPES.BurialPlaceName);
 
             string placeDetail = "";
             // The place summary is built from the Residence info type, and any change flag from it
             // is discarded.
-            string docPlace = BuildDocSubjPlaceSummary(docSubj, (long)EINFOTYPES.Residence, mainEvent?.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Burial, out placeDetail, out _);
+            string docPlace = BuildDocSubjPlaceSummary(docSubj, EINFOTYPES.Residence, mainEvent?.TargetTypeCode == Data.ETypesOfStandardEvent.Burial, out placeDetail, out _);
 
             // For burial documents or gravestone inscriptions, a missing burial place falls back
             // to the value shared across the document.
-            if ((_DocDataVM.EVENTTYPECODE == (long)Data.ETypesOfStandardEvent.Burial || _DocDataVM.TEMPLATECODE == (long)Data.EKnownTemplates.Inscriptions_Gravestone)
+            if ((_DocDataVM.EVENTTYPECODE == Data.ETypesOfStandardEvent.Burial || _DocDataVM.TEMPLATECODE == Data.EKnownTemplates.Inscriptions_Gravestone)
                 && string.IsNullOrEmpty(placeVal))
-                placeVal = GetCommonStringForInfoType((long)EINFOTYPES.BurialPlaceName);
+                placeVal = GetCommonStringForInfoType(EINFOTYPES.BurialPlaceName);
 
             if (!string.IsNullOrEmpty(placeVal))
             {
@@ -454,7 +454,7 @@ namespace Fenvalix.DataService
 
             // On the same documents, an empty place summary falls back to the document's own place
             // summary.
-            if ((_DocDataVM.EVENTTYPECODE == (long)Data.ETypesOfStandardEvent.Burial || _DocDataVM.TEMPLATECODE == (long)Data.EKnownTemplates.Inscriptions_Gravestone)
+            if ((_DocDataVM.EVENTTYPECODE == Data.ETypesOfStandardEvent.Burial || _DocDataVM.TEMPLATECODE == Data.EKnownTemplates.Inscriptions_Gravestone)
                  && string.IsNullOrEmpty(docPlace))
                 docPlace = _DocDataVM.PLACESUMMARY;
 
@@ -477,11 +477,11 @@ namespace Fenvalix.DataService
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)Data.ETypesOfStandardEvent.Burial));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, Data.ETypesOfStandardEvent.Burial));
 
                     // With no burial date and a death as the main event, the date becomes "After
                     // <death date>", so the burial sorts after the death.
-                    if (string.IsNullOrEmpty(dateVal) && mainEvent?.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Death)
+                    if (string.IsNullOrEmpty(dateVal) && mainEvent?.TargetTypeCode == Data.ETypesOfStandardEvent.Death)
                     {
                         dateVal = $"After {mainEvent.TargetDATE}";
                     }
@@ -498,7 +498,7 @@ namespace Fenvalix.DataService
                 if (!UseMainEvent || string.IsNullOrEmpty(subject.Role1))
                 {
                     subject.Role1 = "Deceased";
-                    subject.ROLE1CODE = (long)Data.ERoles.Deceased;
+                    subject.ROLE1CODE = Data.ERoles.Deceased;
                 }
 
                 subject.REMARKS = GetRemarksDetail(docSubj);
@@ -507,8 +507,8 @@ namespace Fenvalix.DataService
                 subject.Column = GetColumnDetail(docSubj);
 
                 subject.ISPRINCIPAL = true;
-                var causeDeath = GetDetailStringValue(docSubj, ContentDir.CauseOfDeath, (long)EINFOTYPES.CauseOfDeath);
-                var conCauseDeath = GetDetailStringValue(docSubj, ContentDir.ContribCauseDeath, (long)EINFOTYPES.ContribCauseDeath);
+                var causeDeath = GetDetailStringValue(docSubj, ContentDir.CauseOfDeath, EINFOTYPES.CauseOfDeath);
+                var conCauseDeath = GetDetailStringValue(docSubj, ContentDir.ContribCauseDeath, EINFOTYPES.ContribCauseDeath);
                 if (!string.IsNullOrEmpty(conCauseDeath))
                     causeDeath = $"{causeDeath} (Contributing cause: {conCauseDeath})";
                 subject.CAUSE = causeDeath;
@@ -528,7 +528,7 @@ namespace Fenvalix.DataService
             bool UseMainEvent, out AssertedTargetModelVM newEvent)
         {
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ETARGETTYPES.Person) //Person
+            if (docSubj.Subject.SUBJECTTYPE != ETARGETTYPES.Person) //Person
                 return false;
 
             // Will events are built only for the document's principal subject.
@@ -536,11 +536,11 @@ namespace Fenvalix.DataService
                 return false;
 
             ETemplateGroupClass templateClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
-            if (mainEvent != null && mainEvent.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Will && !UseMainEvent)
+            if (mainEvent != null && mainEvent.TargetTypeCode == Data.ETypesOfStandardEvent.Will && !UseMainEvent)
                 return false;
 
             //get vals from docSubj 
-            string dateVal = GetDetailStringValue(docSubj, ContentDir.BurialDate, (long)EINFOTYPES.BurialDate).Trim();
+            string dateVal = GetDetailStringValue(docSubj, ContentDir.BurialDate, EINFOTYPES.BurialDate).Trim();
 
             //Doc Summary place to be used for place.
             string placeVal = _DocDataVM.PLACESUMMARY;
@@ -568,7 +568,7 @@ namespace Fenvalix.DataService
                 if (!UseMainEvent || string.IsNullOrEmpty(subject.Role1))
                 {
                     subject.Role1 = "Testator";
-                    subject.ROLE1CODE = (long)Data.ERoles.Testator;
+                    subject.ROLE1CODE = Data.ERoles.Testator;
                 }
 
                 subject.REMARKS = GetRemarksDetail(docSubj);
@@ -588,21 +588,21 @@ namespace Fenvalix.DataService
             bool UseMainEvent, out AssertedTargetModelVM newEvent)
         {
             newEvent = null;
-            if (docSubj.Subject.SUBJECTTYPE != (long)ETARGETTYPES.Person) //Person
+            if (docSubj.Subject.SUBJECTTYPE != ETARGETTYPES.Person) //Person
                 return false;
 
             ETemplateGroupClass templateClass = (ETemplateGroupClass)_CurrentTemplateGroup.GROUPCLASS;
-            if (mainEvent != null && mainEvent.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Funeral && !UseMainEvent)
+            if (mainEvent != null && mainEvent.TargetTypeCode == Data.ETypesOfStandardEvent.Funeral && !UseMainEvent)
                 return false;
 
             //get vals from docSubj 
-            string dateVal = GetDetailStringValue(docSubj, ContentDir.FuneralDate, (long)EINFOTYPES.FuneralDate).Trim();
-            string placeVal = GetDetailStringValue(docSubj, ContentDir.FuneralPlaceName, (long)EINFOTYPES.FuneralPlaceName);
+            string dateVal = GetDetailStringValue(docSubj, ContentDir.FuneralDate, EINFOTYPES.FuneralDate).Trim();
+            string placeVal = GetDetailStringValue(docSubj, ContentDir.FuneralPlaceName, EINFOTYPES.FuneralPlaceName);
 
             string placeDetail = "";
             // The summary comes from the general funeral place. The named funeral place is put in
             // front of the detail below.
-            string docPlace = BuildDocSubjPlaceSummary(docSubj, (long)EINFOTYPES.FuneralPlaceGeneral, mainEvent?.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Funeral, out placeDetail, out _);
+            string docPlace = BuildDocSubjPlaceSummary(docSubj, EINFOTYPES.FuneralPlaceGeneral, mainEvent?.TargetTypeCode == Data.ETypesOfStandardEvent.Funeral, out placeDetail, out _);
 
             if (!string.IsNullOrEmpty(placeVal))
             {
@@ -630,11 +630,11 @@ namespace Fenvalix.DataService
                 }
                 else
                 {
-                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, (long)Data.ETypesOfStandardEvent.Funeral));
+                    newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, Data.ETypesOfStandardEvent.Funeral));
 
                     // With no funeral date and a death as the main event, the date becomes "After
                     // <death date>", matching the burial rule.
-                    if (string.IsNullOrEmpty(dateVal) && mainEvent?.TargetTypeCode == (long)Data.ETypesOfStandardEvent.Death)
+                    if (string.IsNullOrEmpty(dateVal) && mainEvent?.TargetTypeCode == Data.ETypesOfStandardEvent.Death)
                     {
                         dateVal = $"After {mainEvent.TargetDATE}";
                     }
@@ -651,7 +651,7 @@ namespace Fenvalix.DataService
                 if (!UseMainEvent || string.IsNullOrEmpty(subject.Role1))
                 {
                     subject.Role1 = "Deceased";
-                    subject.ROLE1CODE = (long)Data.ERoles.Deceased;
+                    subject.ROLE1CODE = Data.ERoles.Deceased;
                 }
 
                 subject.REMARKS = GetRemarksDetail(docSubj);
@@ -660,8 +660,8 @@ namespace Fenvalix.DataService
                 subject.Column = GetColumnDetail(docSubj);
 
                 subject.ISPRINCIPAL = true;
-                var causeDeath = GetDetailStringValue(docSubj, ContentDir.CauseOfDeath, (long)EINFOTYPES.CauseOfDeath);
-                var conCauseDeath = GetDetailStringValue(docSubj, ContentDir.ContribCauseDeath, (long)EINFOTYPES.ContribCauseDeath);
+                var causeDeath = GetDetailStringValue(docSubj, ContentDir.CauseOfDeath, EINFOTYPES.CauseOfDeath);
+                var conCauseDeath = GetDetailStringValue(docSubj, ContentDir.ContribCauseDeath, EINFOTYPES.ContribCauseDeath);
                 if (!string.IsNullOrEmpty(conCauseDeath))
                     causeDeath = $"{causeDeath} (Contributing cause: {conCauseDeath})";
                 subject.CAUSE = causeDeath;
