@@ -14,7 +14,7 @@ namespace Fenvalix.DataService
     {
         private void ExpandProjectwithObjectives(TransferRules rules, long projectID)
         {
-            var objectives = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<RESEARCHOBJECTIVE>((long)projectID, "PROJECTID");
+            var objectives = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<RESEARCHOBJECTIVE>(projectID, "PROJECTID");
 
             // Assumes RuleSet[0] has at least two sub-rules: the first for subjects, the second
             // for tasks.
@@ -50,7 +50,7 @@ namespace Fenvalix.DataService
 
         private void ExpandObjectivewithSubjects(TransferRules rules, long objectiveID)
         {
-            var targetLinks = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<RESEARCHTARGETLINK>((long)objectiveID, "RESEARCHOBJECTIVEID");
+            var targetLinks = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<RESEARCHTARGETLINK>(objectiveID, "RESEARCHOBJECTIVEID");
 
             if (targetLinks != null)
             {
@@ -127,7 +127,7 @@ namespace Fenvalix.DataService
                 }
             }
 
-            var tasks = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<RESEARCHTASK>((long)objectiveID, "RESEARCHOBJECTIVEID");
+            var tasks = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<RESEARCHTASK>(objectiveID, "RESEARCHOBJECTIVEID");
 
             if (tasks != null)
             {
@@ -195,7 +195,7 @@ namespace Fenvalix.DataService
 
         private void ExpandTaskwithInfoRecs(TransferRules rules, long taskID)
         {
-            var documents = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<SEARCHRESULTLINK>((long)taskID, "TASKID");
+            var documents = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<SEARCHRESULTLINK>(taskID, "TASKID");
 
             if (documents != null)
             {
@@ -219,7 +219,7 @@ namespace Fenvalix.DataService
 
         private void ExpandRepositorywithSources(TransferRules rules, long reposID)
         {
-            var sources = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<SOURCE>((long)reposID, "REPOSITORYID");
+            var sources = _fenvalix2DataService.GetDataAccess().GetFilteredRecords<SOURCE>(reposID, "REPOSITORYID");
 
             if (sources != null)
             {
@@ -827,7 +827,7 @@ namespace Fenvalix.DataService
                     {
                         // A null externalID becomes 0 here, unlike the repository path, which uses
                         // -1 for the same case.
-                        ownerMedias = GetOwnerMediaLinks(fenvalixID, (long)(externalID ?? 0), clzObj.IsNew, EMediaOwnerType.SOURCE);
+                        ownerMedias = GetOwnerMediaLinks(fenvalixID, (externalID ?? 0), clzObj.IsNew, EMediaOwnerType.SOURCE);
                         // sometimes if the dialog has to be shown, it will return to the app with the wrong cursor (or if the user 
                         // cancels, it will show the spinner permanently. This prevents it. So the Overriding cursor has to be reset each time
                         // the dialog is shown in a process of iterated dialog shows.
@@ -904,7 +904,7 @@ namespace Fenvalix.DataService
                 writeRec.RepositoryID = repository.REPOSITORYID ?? -1;
                 // -1 marks "no external ID yet" for a new repository; ExportSelectedRepository is
                 // expected to fill IDAR when it creates the record.
-                writeRec.IDAR = (long)(externalID ?? -1);
+                writeRec.IDAR = (externalID ?? -1);
                 writeRec.AddrName = repository.REPOSITORYNAME;
                 writeRec.Address1 = repository.ADDRESS1;
                 writeRec.Address2 = repository.ADDRESS2;
@@ -923,7 +923,7 @@ namespace Fenvalix.DataService
 
                 if (rules.AlwaysIncludeMedia)
                 {
-                    ownerMedias = GetOwnerMediaLinks(fenvalixID, (long)(externalID ?? -1), clzObj.IsNew, EMediaOwnerType.REPOSITORY);
+                    ownerMedias = GetOwnerMediaLinks(fenvalixID, (externalID ?? -1), clzObj.IsNew, EMediaOwnerType.REPOSITORY);
                     if (ownerMedias != null && ownerMedias.Count > 0)
                     {
                         if (_mediaService.MediaCopyAction == null)

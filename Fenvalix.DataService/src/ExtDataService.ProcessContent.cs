@@ -412,7 +412,7 @@ namespace Fenvalix.DataService
                             // Nobility subjects keep ACTUALNAME2 unchanged, and CASenate subjects
                             // keep ACTUALNAME3 unchanged, so those slots are not treated as list
                             // codes for those types.
-                            if (subject.SUBJECTTYPE != (long)SubjectType.Nobility && !String.IsNullOrEmpty(item.ACTUALNAME2))
+                            if (subject.SUBJECTTYPE != SubjectType.Nobility && !String.IsNullOrEmpty(item.ACTUALNAME2))
                             {
                                 if (Int64.TryParse(item.ACTUALNAME2, out newValue2))
                                 {
@@ -429,7 +429,7 @@ namespace Fenvalix.DataService
 
                                 }
                             }
-                            if (subject.SUBJECTTYPE != (long)SubjectType.CASenate && !String.IsNullOrEmpty(item.ACTUALNAME3))
+                            if (subject.SUBJECTTYPE != SubjectType.CASenate && !String.IsNullOrEmpty(item.ACTUALNAME3))
                             {
                                 if (Int64.TryParse(item.ACTUALNAME3, out newValue3))
                                 {

@@ -447,7 +447,7 @@ namespace Fenvalix.DataService
 
                         //Media Update
                         if (null != rp.DISPLAYONEDIT && rp.DISPLAYONEDIT > 0)
-                            rp.DISPLAYONEDIT = MediaDict.TryGetValue((long)rp.DISPLAYONEDIT, out var mediaId) ? (long?)mediaId : null;
+                            rp.DISPLAYONEDIT = MediaDict.TryGetValue((long)rp.DISPLAYONEDIT, out var mediaId) ? mediaId : null;
 
 
                         //Update CreatedBy
@@ -675,8 +675,8 @@ namespace Fenvalix.DataService
                         var newpk = _dataService.AddFenvalixEntity<EXTERNALSYNCFILE>(fl);
 
                         // only return new pk if a new record was created
-                        if (null != (long?)newpk)
-                            this.SyncFileDict.Add(flPKID, (long)newpk);
+                        if (null != newpk)
+                            this.SyncFileDict.Add(flPKID, newpk);
 
                     } // External file objects for loop.
                 } // Paging-Loop

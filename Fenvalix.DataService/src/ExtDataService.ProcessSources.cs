@@ -101,14 +101,14 @@ namespace Fenvalix.DataService
                         {
                             // The mapping is registered before the insert. UpdateID then points it
                             // at the value returned by AddNewExtSyncLink for the new row.
-                            _sourceTransfers.AddObject((long)oldSourceID, false,
+                            _sourceTransfers.AddObject(oldSourceID, false,
                                 PickSourceName(item.SOURCETITLE, item.SOURCELABEL), item.REPOSITORYID.GetValueOrDefault());
                             // SOURCEID is cleared so the insert receives a new identifier instead
                             // of reusing the old database's value.
                             item.SOURCEID = null;
                             var extID = _dataService.AddFenvalixEntity(item);
                             // The old identifier is passed twice as the link's text values.
-                            _sourceTransfers.UpdateID((long)oldSourceID, AddNewExtSyncLink(extID, ESyncType.Source,
+                            _sourceTransfers.UpdateID(oldSourceID, AddNewExtSyncLink(extID, ESyncType.Source,
                                 oldSourceID.ToString(), oldSourceID.ToString()));
                         }
                     }
@@ -216,11 +216,11 @@ namespace Fenvalix.DataService
                         else
                         {
                             // Information records are registered with an empty name.
-                            _documentTransfers.AddObject((long)oldDocumentID, false, "");
+                            _documentTransfers.AddObject(oldDocumentID, false, "");
                             // DOCUMENTID is cleared so the insert receives a new identifier.
                             item.DOCUMENTID = null;
                             var extID = _dataService.AddFenvalixEntity(item);
-                            _documentTransfers.UpdateID((long)oldDocumentID, AddNewExtSyncLink(extID, ESyncType.InfoRecord,
+                            _documentTransfers.UpdateID(oldDocumentID, AddNewExtSyncLink(extID, ESyncType.InfoRecord,
                                 oldDocumentID.ToString(), oldDocumentID.ToString()));
                         }
                     }
@@ -307,11 +307,11 @@ namespace Fenvalix.DataService
                         }
                         else
                         {
-                            _taskTransfers.AddObject((long)oldTaskID, false, "");
+                            _taskTransfers.AddObject(oldTaskID, false, "");
                             // TASKID is cleared so the insert receives a new identifier.
                             item.TASKID = null;
                             var extID = _dataService.AddFenvalixEntity(item);
-                            _taskTransfers.UpdateID((long)oldTaskID, AddNewExtSyncLink(extID, ESyncType.Task,
+                            _taskTransfers.UpdateID(oldTaskID, AddNewExtSyncLink(extID, ESyncType.Task,
                                 oldTaskID.ToString(), oldTaskID.ToString()));
                         }
                     }

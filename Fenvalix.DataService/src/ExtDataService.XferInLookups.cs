@@ -199,7 +199,7 @@ namespace Fenvalix.DataService
                 }
                 // The code, not the row ID, is the key recorded in EventTypeDict. ID is nulled so
                 // the save creates a new row.
-                var externalID = (long)eventType.EVENTTYPECODE;
+                var externalID = eventType.EVENTTYPECODE;
                 eventType.ID = null;
                 var newID = _dataService.SaveFenvalixLookup(eventType);
                 if (newID != null)
@@ -236,7 +236,7 @@ namespace Fenvalix.DataService
                 {
                     return result = null;
                 }
-                var externalID = (long)ro.ROLECODE;
+                var externalID = ro.ROLECODE;
                 ro.ID = null;
                 var newID = _dataService.SaveFenvalixLookup(ro);
                 if (newID != null)
@@ -272,7 +272,7 @@ namespace Fenvalix.DataService
                 {
                     return result = null;
                 }
-                var externalID = (long)gt.GROUPTYPECODE;
+                var externalID = gt.GROUPTYPECODE;
                 gt.ID = null;
                 var newID = _dataService.SaveFenvalixLookup(gt);
                 if (newID != null)
@@ -310,7 +310,7 @@ namespace Fenvalix.DataService
                     item = _fenvalix2DataService.GetFenvalixEntity<LISTVALUELOOKUP>(extID);
                 }
                 else
-                    item = new LISTVALUELOOKUP { LISTVALUEID = -1, INFOTYPECODE = infotype, VALUE = (string)value };
+                    item = new LISTVALUELOOKUP { LISTVALUEID = -1, INFOTYPECODE = infotype, VALUE = value };
 
                 if (item == null)
                 {
@@ -365,7 +365,7 @@ namespace Fenvalix.DataService
                             }
                         }
                         else
-                            name1 = new NAME1LOOKUP { NAMEID = -1, SUBJECTTYPE = 1, NAMETEXT = (string)name };
+                            name1 = new NAME1LOOKUP { NAMEID = -1, SUBJECTTYPE = 1, NAMETEXT = name };
                         // The old id is captured before being nulled so the save inserts a new
                         // row. The old-to-new pair is then recorded for database imports only.
                         var externalID1 = name1.NAMEID.GetValueOrDefault();
@@ -389,7 +389,7 @@ namespace Fenvalix.DataService
                             }
                         }
                         else
-                            name2 = new NAME2LOOKUP { NAMEID = -1, SUBJECTTYPE = 1, NAMETEXT = (string)name };
+                            name2 = new NAME2LOOKUP { NAMEID = -1, SUBJECTTYPE = 1, NAMETEXT = name };
                         var externalID2 = name2.NAMEID.GetValueOrDefault();
                         name2.NAMEID = null;
                         newID = _dataService.SaveFenvalixLookup(name2);
@@ -411,7 +411,7 @@ namespace Fenvalix.DataService
                             }
                         }
                         else
-                            name3 = new NAME3LOOKUP { NAMEID = -1, SUBJECTTYPE = 1, NAMETEXT = (string)name };
+                            name3 = new NAME3LOOKUP { NAMEID = -1, SUBJECTTYPE = 1, NAMETEXT = name };
                         var externalID3 = name3.NAMEID.GetValueOrDefault();
                         name3.NAMEID = null;
                         newID = _dataService.SaveFenvalixLookup(name3);
@@ -435,7 +435,7 @@ namespace Fenvalix.DataService
 
                         }
                         else
-                            name4 = new NAME4LOOKUP { NAMEID = -1, SUBJECTTYPE = 1, NAMETEXT = (string)name };
+                            name4 = new NAME4LOOKUP { NAMEID = -1, SUBJECTTYPE = 1, NAMETEXT = name };
                         var externalID4 = name4.NAMEID.GetValueOrDefault();
                         name4.NAMEID = null;
                         newID = _dataService.SaveFenvalixLookup(name4);
@@ -499,13 +499,13 @@ namespace Fenvalix.DataService
                         CREATEDDATE = DateTime.Now.ToUniversalTime(),
                         UPDATEDDATE = DateTime.Now.ToUniversalTime(),
                         MADEBY = "",
-                        FILINGREF = (mediaRec.FileRef == null || mediaRec.FileRef == "") ? "" : (string)mediaRec.FileRef,
+                        FILINGREF = (mediaRec.FileRef == null || mediaRec.FileRef == "") ? "" : mediaRec.FileRef,
                         THUMBHEIGHT = 0,
                         THUMBWIDTH = 0,
                         THUMBNAIL = null,
                         TITLE = mediaRec.Caption == null || mediaRec.Caption == ""
                                     ? System.IO.Path.GetFileName(mediaRec.FilePath)
-                                    : (string)mediaRec.Caption,
+                                    : mediaRec.Caption,
                         TAGS = "",
                         VIEWSETTINGS = ""
                     };

@@ -37,18 +37,18 @@ namespace Fenvalix.DataService
                 // Event types, list values, place parts and media are transferred on demand. Each
                 // call returns the ID in the current database, which replaces the foreign key read
                 // from the second one.
-                if (document.EVENTTYPECODE != null && document.EVENTTYPECODE > 0) { document.EVENTTYPECODE = XferInEventType((long)(document.EVENTTYPECODE ?? 0)); }
-                if (document.SUBEVENTID != null && document.SUBEVENTID > 0) { document.SUBEVENTID = XferInListValue((long)(document.SUBEVENTID ?? 0), 0, ""); }
-                if (document.ADM0PLACEPARTID != null && document.ADM0PLACEPARTID > 0) { document.ADM0PLACEPARTID = XferInPlacePart((long)(document.ADM0PLACEPARTID ?? 0)); }
-                if (document.ADM1PLACEPARTID != null && document.ADM1PLACEPARTID > 0) { document.ADM1PLACEPARTID = XferInPlacePart((long)(document.ADM1PLACEPARTID ?? 0)); }
-                if (document.ADM2PLACEPARTID != null && document.ADM2PLACEPARTID > 0) { document.ADM2PLACEPARTID = XferInPlacePart((long)(document.ADM2PLACEPARTID ?? 0)); }
-                if (document.ADM3PLACEPARTID != null && document.ADM3PLACEPARTID > 0) { document.ADM3PLACEPARTID = XferInPlacePart((long)(document.ADM3PLACEPARTID ?? 0)); }
-                if (document.ADM4PLACEPARTID != null && document.ADM4PLACEPARTID > 0) { document.ADM4PLACEPARTID = XferInPlacePart((long)(document.ADM4PLACEPARTID ?? 0)); }
-                if (document.ADM5PLACEPARTID != null && document.ADM5PLACEPARTID > 0) { document.ADM5PLACEPARTID = XferInPlacePart((long)(document.ADM5PLACEPARTID ?? 0)); }
-                if (document.PRIMARYMEDIAID != null && document.PRIMARYMEDIAID > 0) { document.PRIMARYMEDIAID = XferInMedia((long)(document.PRIMARYMEDIAID ?? 0)); }
-                if (document.VENUENAME1ID != null && document.VENUENAME1ID > 0) { document.VENUENAME1ID=XferInListValue((long)(document.VENUENAME1ID ?? 0), 0, ""); }
-                if (document.VENUENAME2ID != null && document.VENUENAME2ID > 0) { document.VENUENAME2ID=XferInListValue((long)(document.VENUENAME2ID ?? 0), 0, ""); }
-                if (document.DISPLAYONEDIT != null && document.DISPLAYONEDIT > 0) { document.DISPLAYONEDIT = XferInMedia((long)(document.DISPLAYONEDIT ?? 0)); }
+                if (document.EVENTTYPECODE != null && document.EVENTTYPECODE > 0) { document.EVENTTYPECODE = XferInEventType(document.EVENTTYPECODE ?? 0); }
+                if (document.SUBEVENTID != null && document.SUBEVENTID > 0) { document.SUBEVENTID = XferInListValue(document.SUBEVENTID ?? 0, 0, ""); }
+                if (document.ADM0PLACEPARTID != null && document.ADM0PLACEPARTID > 0) { document.ADM0PLACEPARTID = XferInPlacePart(document.ADM0PLACEPARTID ?? 0); }
+                if (document.ADM1PLACEPARTID != null && document.ADM1PLACEPARTID > 0) { document.ADM1PLACEPARTID = XferInPlacePart(document.ADM1PLACEPARTID ?? 0); }
+                if (document.ADM2PLACEPARTID != null && document.ADM2PLACEPARTID > 0) { document.ADM2PLACEPARTID = XferInPlacePart(document.ADM2PLACEPARTID ?? 0); }
+                if (document.ADM3PLACEPARTID != null && document.ADM3PLACEPARTID > 0) { document.ADM3PLACEPARTID = XferInPlacePart(document.ADM3PLACEPARTID ?? 0); }
+                if (document.ADM4PLACEPARTID != null && document.ADM4PLACEPARTID > 0) { document.ADM4PLACEPARTID = XferInPlacePart(document.ADM4PLACEPARTID ?? 0); }
+                if (document.ADM5PLACEPARTID != null && document.ADM5PLACEPARTID > 0) { document.ADM5PLACEPARTID = XferInPlacePart(document.ADM5PLACEPARTID ?? 0); }
+                if (document.PRIMARYMEDIAID != null && document.PRIMARYMEDIAID > 0) { document.PRIMARYMEDIAID = XferInMedia(document.PRIMARYMEDIAID ?? 0); }
+                if (document.VENUENAME1ID != null && document.VENUENAME1ID > 0) { document.VENUENAME1ID=XferInListValue(document.VENUENAME1ID ?? 0, 0, ""); }
+                if (document.VENUENAME2ID != null && document.VENUENAME2ID > 0) { document.VENUENAME2ID=XferInListValue(document.VENUENAME2ID ?? 0, 0, ""); }
+                if (document.DISPLAYONEDIT != null && document.DISPLAYONEDIT > 0) { document.DISPLAYONEDIT = XferInMedia(document.DISPLAYONEDIT ?? 0); }
                 // Researcher IDs are remapped even when they are zero or negative, unlike the
                 // other links, which are only remapped when they are greater than zero.
                 if (document.UPDATEDBYID != null) { document.UPDATEDBYID = XferInResearcher((long)document.UPDATEDBYID); }

@@ -237,7 +237,7 @@ namespace Fenvalix.DataService
 						OTHERSURNAMES = pSource.MarriedNames,
 						SEX = pSource.Sex,
 						ISLIVING = pSource.IsLiving != false ? (short)1 : (short)0,
-						ISCOMPOSITE = (short)0,
+						ISCOMPOSITE = 0,
 						REMARKS = pSource.Remarks,
 						URL = "",
 						UIDLIST = UIDUtils.CombineUIDLists(subjectUIDList, pSource.UID),
@@ -319,9 +319,9 @@ namespace Fenvalix.DataService
 
 					// Each non-empty city, state or country is saved as a place part of the
 					// matching system type. Empty values stay null.
-					long? cityId = !string.IsNullOrEmpty(rSource.City) ? _dataService.SavePlacePart(rSource.City, (long)ESystemPlacePart.City) : null;
-					long? stateId = !string.IsNullOrEmpty(rSource.State) ? _dataService.SavePlacePart(rSource.State, (long)ESystemPlacePart.State) : null;
-					long? countryId = !string.IsNullOrEmpty(rSource.Country) ? _dataService.SavePlacePart(rSource.Country, (long)ESystemPlacePart.Country) : null;
+					long? cityId = !string.IsNullOrEmpty(rSource.City) ? _dataService.SavePlacePart(rSource.City, ESystemPlacePart.City) : null;
+					long? stateId = !string.IsNullOrEmpty(rSource.State) ? _dataService.SavePlacePart(rSource.State, ESystemPlacePart.State) : null;
+					long? countryId = !string.IsNullOrEmpty(rSource.Country) ? _dataService.SavePlacePart(rSource.Country, ESystemPlacePart.Country) : null;
 
 					rep = new REPOSITORY()
 					{
