@@ -34,9 +34,9 @@ namespace Fenvalix.DataService
                // Each non-empty place part goes through SavePlacePart with a fixed place-type
                // code, and the returned lookup ID is stored. Null or empty text gives a null ID,
                // so no lookup entry is created for a missing city, state or country.
-               repRepository.CITYID = string.IsNullOrEmpty(repository.CITY) ? (long?)null : SavePlacePart(repository.CITY, 50922524714645677L);
-               repRepository.STATEID = string.IsNullOrEmpty(repository.STATE) ? (long?)null : SavePlacePart(repository.STATE, 50922524721441076L);
-               repRepository.COUNTRYID = string.IsNullOrEmpty(repository.COUNTRY) ? (long?)null : SavePlacePart(repository.COUNTRY, 50922524710717917L);
+               repRepository.CITYID = string.IsNullOrEmpty(repository.CITY) ? null : SavePlacePart(repository.CITY, 50922524714645677L);
+               repRepository.STATEID = string.IsNullOrEmpty(repository.STATE) ? null : SavePlacePart(repository.STATE, 50922524721441076L);
+               repRepository.COUNTRYID = string.IsNullOrEmpty(repository.COUNTRY) ? null : SavePlacePart(repository.COUNTRY, 50922524710717917L);
                repRepository.POSTALCODE = (repository.POSTALCODE == null) ? string.Empty : repository.POSTALCODE;
                repRepository.PHONE1 = (repository.PHONE1 == null) ? string.Empty : repository.PHONE1;
                repRepository.PHONE2 = (repository.PHONE2 == null) ? string.Empty : repository.PHONE2;
@@ -64,7 +64,7 @@ namespace Fenvalix.DataService
         public long? CurrentDocumentID()
         {
             if ((DataContentLib != null) && (DataContentLib.GetCurrentDocument() != null))
-                return (long?)DataContentLib.GetCurrentDocument().DocumentID;
+                return DataContentLib.GetCurrentDocument().DocumentID;
 
             return null;
         }

@@ -146,8 +146,8 @@ namespace Fenvalix.DataService
 
             // The KXTREATMENT documents come first, then CLOOZDOC. BuildDocumentsList never
             // returns null, so Add is always valid. subjTabType is not used.
-            docList = BuildDocumentsList(currentListType, (long)ESubject.KXTREATMENT);
-            foreach (DocListItemModel d in BuildDocumentsList(currentListType, (long)ESubject.CLOOZDOC))
+            docList = BuildDocumentsList(currentListType, ESubject.KXTREATMENT);
+            foreach (DocListItemModel d in BuildDocumentsList(currentListType, ESubject.CLOOZDOC))
                 docList.Add(d);
             return docList;
         }
@@ -366,7 +366,7 @@ namespace Fenvalix.DataService
                 if (extLinkModelVM.ExternalFile.IsChanged || extLinkModelVM.ExternalFile.SYNCFILEID <= 0)
                     SaveExternalFile(extLinkModelVM.ExternalFile);
                 // The cast throws if SYNCFILEID is still null after the save.
-                long newSyncFileId = (long)extLinkModelVM.ExternalFile.SYNCFILEID;
+                long newSyncFileId = extLinkModelVM.ExternalFile.SYNCFILEID;
 
 
                 SaveExternalLinks(extLinkModelVM.ExternalSubjectLinks, newSyncFileId);

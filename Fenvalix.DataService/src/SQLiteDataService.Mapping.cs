@@ -452,7 +452,7 @@ namespace Fenvalix.DataService
                             // Only fields that the visible mapping lists leave out are handled
                             // here: hidden fields, or ContentTable or ContentPanel content.
                             // Repeating fields are taken only when they sit on page 0.
-                            if ((!sField.ISVISIBLE || sField.CONTENTTYPE == (long)EContentTypes.ContentTable || sField.CONTENTTYPE == (long)EContentTypes.ContentPanel)
+                            if ((!sField.ISVISIBLE || sField.CONTENTTYPE == EContentTypes.ContentTable || sField.CONTENTTYPE == EContentTypes.ContentPanel)
                                 && (sField.PAGE == 0 || !(sField.IsRepeatingField)))
                             {
                                 if (sField.ISDETAIL)

@@ -100,7 +100,7 @@ namespace Fenvalix.DataService
                         if (XRefSources.ContainsKey(media.SourceID))
                         {
                             doc.SOURCEID = XRefSources[media.SourceID];
-                            doc.SOURCE = (SOURCEVM)GetSource((long)doc.SOURCEID);
+                            doc.SOURCE = GetSource((long)doc.SOURCEID);
                         }
                         else
                         { // This will be a true database integrity issue in v4
@@ -142,7 +142,7 @@ namespace Fenvalix.DataService
                     }
 
                     /*---    Add people subject links  ---*/
-                    List<Dictionary<string, string>> useThis = v3Data.GetDetailsForMediaDoc((long)v3_photoFileID,
+                    List<Dictionary<string, string>> useThis = v3Data.GetDetailsForMediaDoc(v3_photoFileID,
                         media.DocumentTypeID, "People");
                     // One index counter runs across person links and then business links, so each
                     // link on a document gets its own position.
@@ -187,7 +187,7 @@ namespace Fenvalix.DataService
                         // Business link rows for a media document are stored in v3 under the next
                         // document type ID.
                         long linkDocType = media.DocumentTypeID + 1; // It is always true in v3 DB structure
-                        useThis = v3Data.GetDetailsForMediaDoc((long)v3_photoFileID, linkDocType, "Business");
+                        useThis = v3Data.GetDetailsForMediaDoc(v3_photoFileID, linkDocType, "Business");
                         foreach (Dictionary<string, string> record in useThis)
                         {
                             long v3_businessid = 0;

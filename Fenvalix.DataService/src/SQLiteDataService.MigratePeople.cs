@@ -875,12 +875,12 @@ namespace Fenvalix.DataService
                 DataContentLib.UpdateEntityID(subj);
 
                 // Address parts
-                subj.ADM0PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM0PLACE, (long)EPlacePartField.Country);
-                subj.ADM1PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM1PLACE, (long)EPlacePartField.State);
-                subj.ADM2PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM2PLACE, (long)EPlacePartField.County);
-                subj.ADM3PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM3PLACE, (long)EPlacePartField.Parish);
-                subj.ADM4PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM4PLACE, (long)EPlacePartField.Township);
-                subj.ADM5PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM5PLACE, (long)EPlacePartField.City);
+                subj.ADM0PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM0PLACE, EPlacePartField.Country);
+                subj.ADM1PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM1PLACE, EPlacePartField.State);
+                subj.ADM2PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM2PLACE, EPlacePartField.County);
+                subj.ADM3PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM3PLACE, EPlacePartField.Parish);
+                subj.ADM4PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM4PLACE, EPlacePartField.Township);
+                subj.ADM5PLACEPARTID = DataContentLib.SavePlacePart(subj.ADM5PLACE, EPlacePartField.City);
 
                 DataContentLib.InsertSubject(subj);
                 // The buildingIDs link to subject IDs

@@ -100,7 +100,7 @@ namespace Fenvalix.DataService
                         if (doc.TEMPLATECODE != tCode)
                         {
                             IEnumerable<CommonFieldModel> fields = null;
-                            fields = (IEnumerable<CommonFieldModel>)_SQLiteDataAccess.GetTemplateV3FieldsInfoDescriptors((long)doc.TEMPLATECODE);
+                            fields = _SQLiteDataAccess.GetTemplateV3FieldsInfoDescriptors((long)doc.TEMPLATECODE);
                             if (fields != null)
                             {
                                 tCode = doc.TEMPLATECODE;
@@ -208,7 +208,7 @@ namespace Fenvalix.DataService
                         doc.DocSubjects.Add(DataContentLib.NewSubjDocument(linkIndex, (int)ESubjectType.Building, doc));
                         doc.DocSubjects[linkIndex].SUBJDOCLINK.SUBJECTID = v4BldgID;
                         // the subject itself also needs the building's subject ID
-                        doc.DocSubjects[linkIndex].Subject.SUBJECTID = (long)v4BldgID;
+                        doc.DocSubjects[linkIndex].Subject.SUBJECTID = v4BldgID;
                         doc.DocSubjects[linkIndex].Subject.AcceptChanges();
                         index++;
                         BuildDynDetails(buildingInfo, index, doc, ESubjectType.Building, templateFields);
@@ -273,7 +273,7 @@ namespace Fenvalix.DataService
                 DataContentLib.SaveRepository(new REPOSITORYVM(r));
                 // A repeated version 3 repository ID makes Add throw. This loop has no try block,
                 // so that ends the repository conversion.
-                XRefRepositories.Add(v3Id, (long)r.REPOSITORYID);
+                XRefRepositories.Add(v3Id, r.REPOSITORYID);
                 EndRowConversion(XRefRepositories.Count);
             }
             EndConversionTask();
@@ -410,7 +410,7 @@ namespace Fenvalix.DataService
                         if (doc.TEMPLATECODE != tCode)
                         {
                             IEnumerable<CommonFieldModel> fields = null;
-                            fields = (IEnumerable<CommonFieldModel>)_SQLiteDataAccess.GetTemplateV3FieldsInfoDescriptors((long)doc.TEMPLATECODE);
+                            fields = _SQLiteDataAccess.GetTemplateV3FieldsInfoDescriptors((long)doc.TEMPLATECODE);
                             if (fields != null)
                             {
                                 tCode = doc.TEMPLATECODE;

@@ -104,9 +104,9 @@ namespace Fenvalix.DataService
             day = 0;
             if (datefield.DateType == EDateType.Literal && datefield.Dates.Count > 0)
             {
-                year = (int)datefield.Dates[0].Year;
-                month = (int)datefield.Dates[0].Month;
-                day = (int)datefield.Dates[0].Day;
+                year = datefield.Dates[0].Year;
+                month = datefield.Dates[0].Month;
+                day = datefield.Dates[0].Day;
                 return;
             }
             // For these two types, Dates is indexed at both 0 and 1, so it must hold at least two
@@ -117,12 +117,12 @@ namespace Fenvalix.DataService
                 {
                     // The year is averaged only when both ends fall strictly between 0 and 9999.
                     // For example, 1850 and 1860 give 1855.
-                    year = (int)(datefield.Dates[0].Year + datefield.Dates[1].Year) / 2;
+                    year = (datefield.Dates[0].Year + datefield.Dates[1].Year) / 2;
                 }
                 int y1;
                 int y0;
-                y1 = (int)datefield.Dates[1].Month;
-                y0 = (int)datefield.Dates[0].Month;
+                y1 = datefield.Dates[1].Month;
+                y0 = datefield.Dates[0].Month;
                 if (y0 > 0 && y0 < 13 && y1 > 0 && y1 < 13)
                 {
                     // A month span that wraps the year end is unrolled before averaging. For

@@ -433,7 +433,7 @@ namespace Fenvalix.DataService
 
                 // Only person subjects get role and age in the name column. Every other subject
                 // type gets a name built from the first name part and its entity type.
-                if (item.SUBJECTTYPE == (long)EInfoEntityType.Person)
+                if (item.SUBJECTTYPE == EInfoEntityType.Person)
                 {
                     item.COLUMN2 = StringBuilderHelpers.BuildActualNameStr(item.ACTUALNAME1, item.ACTUALNAME2, item.ACTUALNAME3,
                         item.ACTUALNAME4, item.ROLEDESC, item.AGE);

@@ -42,7 +42,7 @@ namespace Fenvalix.DataService
                 //******   SO we have to get the ORIGINAL unchanged (as far as the template) content later.                ***
                 //************************************************************************************************
 
-                DataContentLib1.LoadCurrentDocument((long)oCurDoc.DocumentID);
+                DataContentLib1.LoadCurrentDocument(oCurDoc.DocumentID);
                 DocumentDataModelVM oDoc1 = DataContentLib1.GetCurrentDocument();
                 //Get the old template format type.
                 ETemplateFormatType iOldTemplateID = (ETemplateFormatType)TemplateLib1.GetTemplateVM().FORMATTYPE;

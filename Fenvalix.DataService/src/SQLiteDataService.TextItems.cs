@@ -37,7 +37,7 @@ namespace Fenvalix.DataService
                 hasLookupType |= mergeItem.IsLookupTableType;
             }
             if (MergeLookupIDs.Count > 1 & hasLookupType)
-                _dialogService.ShowInfoMessage("There are multiple list types involved in your merge selections.  Fenvalix will only merge items within the individual lists, so future searches may continue to show duplicate text items that actually come from different lists.", "Merge Information Notice", (Window)null);
+                _dialogService.ShowInfoMessage("There are multiple list types involved in your merge selections.  Fenvalix will only merge items within the individual lists, so future searches may continue to show duplicate text items that actually come from different lists.", "Merge Information Notice", null);
             // True only when this call opened the transaction. A caller's transaction is joined
             // and left for that caller to commit or roll back.
             bool ownsTransaction = false;
@@ -299,7 +299,7 @@ namespace Fenvalix.DataService
                 // Errors are logged and shown to the user, not rethrown. Only a transaction opened
                 // here is rolled back.
                 LogUtil.LogException(ex);
-                _dialogService.ShowExceptionMessage("An error occurred while merging text values.", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                _dialogService.ShowExceptionMessage("An error occurred while merging text values.", "Contact Fenvalix support.", ex.Message, true, null);
                 if (ownsTransaction)
                     _SQLiteDataAccess.CloseTransaction(false);
             }
@@ -366,7 +366,7 @@ namespace Fenvalix.DataService
             catch (Exception ex)
             {
                 LogUtil.LogException(ex);
-                _dialogService.ShowExceptionMessage("The value could not be deleted from the database.", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                _dialogService.ShowExceptionMessage("The value could not be deleted from the database.", "Contact Fenvalix support.", ex.Message, true, null);
                 if (ownsTransaction)
                     _SQLiteDataAccess.CloseTransaction(false);
             }
@@ -438,7 +438,7 @@ namespace Fenvalix.DataService
                                 ROLECODE = UniqueID.NewID(),
                                 ROLEDESCRIPTOR = text,
                                 INFOTYPECODE = infoTypeCode,
-                                STANDARD = (short)0,
+                                STANDARD = 0,
                                 UPDATEDDATE = new DateTime?(DateTime.Now.ToUniversalTime())
                             };
                             GetDataAccess().InsertRecord<ROLELOOKUP>(record3);
@@ -449,9 +449,9 @@ namespace Fenvalix.DataService
                             {
                                 EVENTTYPECODE = UniqueID.NewID(),
                                 EVENTTYPENAME = text,
-                                NUMPRINCIPALS = (short)99,
-                                HIDDEN = (short)0,
-                                USERDEFINED = (short)1,
+                                NUMPRINCIPALS = 99,
+                                HIDDEN = 0,
+                                USERDEFINED = 1,
                                 UPDATEDDATE = new DateTime?(DateTime.Now.ToUniversalTime())
                             };
                             GetDataAccess().InsertRecord<EVENTTYPELOOKUP>(record4);
@@ -473,7 +473,7 @@ namespace Fenvalix.DataService
                     _SQLiteDataAccess.CloseTransaction(true);
                 // The activity is recorded after the commit, labelled with the item's information
                 // type.
-                AddActivity(EActivityAction.Added, (object)string.Format("List content ({0})", (object)addedItem.InfoTypeLabel));
+                AddActivity(EActivityAction.Added, string.Format("List content ({0})", addedItem.InfoTypeLabel));
                 long? nullable = ID;
                 long minimumID = 0;
                 // Only negative ids become null. An id of 0 is returned as is. For example, an id
@@ -485,7 +485,7 @@ namespace Fenvalix.DataService
             catch (Exception ex)
             {
                 LogUtil.LogException(ex);
-                _dialogService.ShowExceptionMessage("The new list value could not be added to the database.", "Contact Fenvalix support.", ex.Message, true, (Window)null);
+                _dialogService.ShowExceptionMessage("The new list value could not be added to the database.", "Contact Fenvalix support.", ex.Message, true, null);
                 if (ownsTransaction)
                     _SQLiteDataAccess.CloseTransaction(false);
                 // Any failure returns null, whatever ID held before the error.
