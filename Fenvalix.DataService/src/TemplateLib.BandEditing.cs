@@ -145,7 +145,7 @@ namespace Fenvalix.DataService
 			if (ParentBand != null)
 			{
 				field.Parent = ParentBand;
-				field.Height = (long)this._pagedBandsCollection[pageno].BaseHeaderHeight;
+				field.Height = this._pagedBandsCollection[pageno].BaseHeaderHeight;
 				field.FieldID = Guid.NewGuid();
 				if (!ParentBand.ChildItems.Contains(field)) ParentBand.ChildItems.Add(field);
 				if (!_pagedColumnsCollection[pageno].Fields.Contains(field)) _pagedColumnsCollection[pageno].Fields.Add(field);

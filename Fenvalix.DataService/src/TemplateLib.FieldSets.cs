@@ -92,7 +92,7 @@ namespace Fenvalix.DataService
 						AUTOCAPS = fieldDesc.AUTOCAPS,
 						C3TABLENAMEID = fieldDesc.C3TABLENAMEID.GetValueOrDefault(),
 						INPLACESUMMARY = (fieldDesc.INPLACESUMMARY == 1) ? true : false,
-						COLSORTORDER = (int)fieldDesc.COLSORTORDER,
+						COLSORTORDER = fieldDesc.COLSORTORDER,
 						UPDATEDDESCDATE = fieldDesc.UPDATEDDATE
 					};
 
@@ -330,7 +330,7 @@ namespace Fenvalix.DataService
 						AUTOCAPS = _field.AUTOCAPS,
 						C3TABLENAMEID = _field.C3TABLENAMEID.GetValueOrDefault(),
 						INPLACESUMMARY = (_field.INPLACESUMMARY == 1) ? true : false,
-						COLSORTORDER = (int)_field.COLSORTORDER,
+						COLSORTORDER = _field.COLSORTORDER,
 						UPDATEDDESCDATE = _field.UPDATEDDATE
 					};
 
@@ -775,15 +775,15 @@ namespace Fenvalix.DataService
 						INFODESCCODE = fieldDesc.FIELDDESCCODE.GetValueOrDefault(),
 						INFOTYPECODE = fieldDesc.INFOTYPECODE.GetValueOrDefault(),
 						TEMPLATECODE = fieldDesc.SOURCETEMPLATECODE.GetValueOrDefault(),
-						SUBJECTTYPE = (long)0,
+						SUBJECTTYPE = 0,
 						ISDETAIL = false,
 						HEADERCELLFORMAT = new HeaderCellFormat(),
 						HEADERLABEL = fieldDesc.EDITFORMLABEL,
 						HEADERFORMAT = "",
 						ROLECODE = null,
-						LABELWIDTH = (double)fieldDesc.LABELWIDTH,
+						LABELWIDTH = fieldDesc.LABELWIDTH,
 						CONTROLHEIGHT = 26.00000,
-						CONTROLWIDTH = (double)fieldDesc.CONTROLWIDTH,
+						CONTROLWIDTH = fieldDesc.CONTROLWIDTH,
 						XPOSITION = (int)fieldDesc.COLUMNNO,
 						YPOSITION = (int)fieldDesc.SEQUENCENO,
 						HINT = fieldDesc.HELPTEXT,

@@ -567,7 +567,7 @@ namespace Fenvalix.DataService
                     FieldModelVM newField = this.GetNewField(ETemplateLevelType.Details, _TemplateVM.TEMPLATECODE, 50922524713751600);
                     newField.PAGE = pageno;
                     newField.YPOSITION = 0;
-                    newField.XPOSITION = (int)(this.DetailsFieldPagesSetVM.Pages[pageno].Fields.Count + 1);
+                    newField.XPOSITION = (this.DetailsFieldPagesSetVM.Pages[pageno].Fields.Count + 1);
                     newField.IsHeaderBand = false;
                     AddNewField(pageno, newField);
                 }

@@ -59,7 +59,7 @@ namespace Fenvalix.DataService
                 C3DOCTYPE = 0,
                 LANGUAGE = (long)ELangType.English,
                 ISMULTISUBJTYPE = false,
-                SUBJECTTYPE = (long)SUBJTYPE.SINGLE,
+                SUBJECTTYPE = SUBJTYPE.SINGLE,
                 BANDHEADERS = new BandHeaderBlock(),
                 ClearOldCommonOnSave = false,
                 ClearOldDetailsOnSave = false,
@@ -293,7 +293,7 @@ namespace Fenvalix.DataService
                 SHOW = true,
                 NAVIGATIONCLASS = (long)ENavigation_Class.eNavUser,
                 IMAGENAME = "",
-                LEVEL = (int)EGroup_Level.eNavLevel1,
+                LEVEL = EGroup_Level.eNavLevel1,
                 SORTORDER = 0,
                 GROUPCLASS = (long)ETemplateGroupClass.Group,
                 PARENTGROUPCODE = parentTmplGroupCode,
@@ -325,7 +325,7 @@ namespace Fenvalix.DataService
                     tmpl.IMAGENAME = tmplGroup.IMAGENAME ?? string.Empty;
                     tmpl.LEVEL = tmplGroup.LEVEL;
                     tmpl.SORTORDER = tmplGroup.SORTORDER;
-                    tmpl.GROUPCLASS = (long)tmplGroup.GROUPCLASS;
+                    tmpl.GROUPCLASS = tmplGroup.GROUPCLASS;
                     tmpl.PARENTGROUPCODE = tmplGroup.PARENTGROUPCODE;
                     tmpl.DEFAULTCOLUMNS = tmplGroup.DEFAULTCOLUMNS ?? String.Empty;
                     tmpl.UPDATEDDATE = tmplGroup.UPDATEDDATE;
