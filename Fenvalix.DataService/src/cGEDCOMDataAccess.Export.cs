@@ -762,7 +762,7 @@ namespace Fenvalix.DataService
             cGedcomIndividualRecord indiRecord;
 
             // The person is exported with no source (0), no source detail, and a file ID of "0".
-            indiRecord = ExportPerson(udtPerson, 0, (SourceDetailModel)null, TextUtils.ObjectToString(0));
+            indiRecord = ExportPerson(udtPerson, 0, null, TextUtils.ObjectToString(0));
             GEDFile.AddIndiRecord(indiRecord);
             // lINDIXREF is never assigned, so this override always returns 0.
             return lINDIXREF;

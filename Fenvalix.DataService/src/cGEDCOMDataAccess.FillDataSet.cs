@@ -1220,7 +1220,7 @@ namespace Fenvalix.DataService
                                                 bIsFam = true;  
                                                 // The first attribute becomes the family XREF;
                                                 // GetAttribute(0) throws when the element has none.
-                                                oFamily.XREF = ((String)this.gedcomReader.GetAttribute(0)) ?? "";
+                                                oFamily.XREF = (this.gedcomReader.GetAttribute(0)) ?? "";
                                                 oFamily.HUSBXREF = "";
                                                 oFamily.WIFEXREF = "";
                                                 oFamily.MARRDATE = "";
@@ -1255,7 +1255,7 @@ namespace Fenvalix.DataService
                                                 // element carries no attributes, which ends the load
                                                 // through the catch block.
                                                 oIndividual.UID = this.gedcomReader.GetAttribute(0);
-                                                oIndividual.XREF = ((String)(this.gedcomReader.GetAttribute(0))) ?? "";
+                                                oIndividual.XREF = (this.gedcomReader.GetAttribute(0)) ?? "";
                                                 oIndividual.Name = "";
                                                 oIndividual.GIVN = "";
                                                 oIndividual.NPFX = "";
@@ -1288,7 +1288,7 @@ namespace Fenvalix.DataService
                                                 // record's direct children, so CONC and CONT
                                                 // directly under the record extend the text.
                                                 iNoteLevel = iLevel + 1;
-                                                oNote.Xfer = ((String)(this.gedcomReader.GetAttribute(0))) ?? "";
+                                                oNote.Xfer = (this.gedcomReader.GetAttribute(0)) ?? "";
                                                 oNote.Text = this.gedcomReader.GetAttribute(this.gedcomReader.AttributeCount-1);
                                                 break;
 
@@ -1296,7 +1296,7 @@ namespace Fenvalix.DataService
 
                                                 bIsSour = true;
                                                 String sourID = this.gedcomReader.GetAttribute(0);
-                                                sourID = (String)(sourID) ?? "";
+                                                sourID = sourID ?? "";
 
                                                 // A source record without an ID is logged and
                                                 // skipped. With bIsSour off, its children fall
@@ -1334,7 +1334,7 @@ namespace Fenvalix.DataService
 
                                                 bIsRepo = true;
                                                 String repoID = this.gedcomReader.GetAttribute(0);
-                                                repoID = (String)(repoID) ?? "";
+                                                repoID = repoID ?? "";
                                                 oRepo.XREF = repoID;
                                                 oRepo.NAME = "";
                                                 oRepo.ADR1 = "";
@@ -1355,7 +1355,7 @@ namespace Fenvalix.DataService
 
                                                 bIsObje = true;
                                                 String objID = this.gedcomReader.GetAttribute(0);
-                                                objID = (String)(objID) ?? string.Empty;
+                                                objID = objID ?? string.Empty;
 
                                                 // A top-level OBJE record with no ID, or with a
                                                 // non-numeric one, stops the whole load with false

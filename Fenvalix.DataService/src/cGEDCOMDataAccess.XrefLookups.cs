@@ -446,7 +446,7 @@ namespace Fenvalix.DataService
 
             // Returns -1 for names not in LegacyEventNames.
             if (dictEventTypeIndex.ContainsKey(pName))
-                return (int)dictEventTypeIndex[pName];
+                return dictEventTypeIndex[pName];
             else
                 return -1;
         }
@@ -558,7 +558,7 @@ namespace Fenvalix.DataService
             // dictionary. Failing that, a "CLZ" + FenvalixID placeholder is used, e.g. "CLZ42".
             if (pFMember.RIN <= 0)
             {
-                retVal = this.GetIndiXrefFromDict((long)pFMember.FenvalixID) >= 0 ? this.GetIndiXrefFromDict((long)pFMember.FenvalixID).ToString() : "";
+                retVal = this.GetIndiXrefFromDict(pFMember.FenvalixID) >= 0 ? this.GetIndiXrefFromDict(pFMember.FenvalixID).ToString() : "";
                 if (retVal == "")
                 {
                     retVal = "CLZ" + pFMember.FenvalixID.ToString();
@@ -627,7 +627,7 @@ namespace Fenvalix.DataService
         {
             // The offset is advanced before use. For example, MaxObjeXREF 10 with offset 0 returns
             // 11, then 12. MaxObjeXREF itself is not changed here.
-            this.MaxObjeXREFOffset = (long)(this.MaxObjeXREFOffset + 1);
+            this.MaxObjeXREFOffset = (this.MaxObjeXREFOffset + 1);
             return (this.MaxObjeXREF + this.MaxObjeXREFOffset);
         }
         protected virtual object GetOBJEXREF(string pTitle, string pFilename, string pFilingRef)

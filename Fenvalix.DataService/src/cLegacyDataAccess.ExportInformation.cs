@@ -567,117 +567,117 @@ namespace Fenvalix.DataService
                             switch (xEvent.FenvalixEventType)
                             {
                                 case EFenvalixEventType.MedicalEvent:
-                                    xEvent.EventTypeName = LegacyEventNames[ (int)ETypeRefDetail.CaesareanSection];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.CaesareanSection];
                                     break;
 
                                 case EFenvalixEventType.Common:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Common];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Common];
                                     break;
 
                                 case EFenvalixEventType.Unclassified:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Unclassified];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Unclassified];
                                     break;
 
                                 case EFenvalixEventType.Consanguinity:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Consanguinity];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Consanguinity];
                                     break;
 
                                 /* Birth Event Classes */
                                 case EFenvalixEventType.LiveBirth:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.LiveBirth];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.LiveBirth];
                                     break;
 
                                 case EFenvalixEventType.FetalDeath:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.FetalDeath];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.FetalDeath];
                                     break;
 
                                 case EFenvalixEventType.MultipleBirth:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.MultipleBirth];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.MultipleBirth];
                                     break;
 
                                 case EFenvalixEventType.IllegitimateBirth:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.IllegitimateBirth];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.IllegitimateBirth];
                                     break;
 
                                 case EFenvalixEventType.Miscarriage:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Miscarriage];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Miscarriage];
                                     break;
 
                                 case EFenvalixEventType.StillBirth:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.StillBirth];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.StillBirth];
                                     break;
 
                                 case EFenvalixEventType.DoT:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.DoT];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.DoT];
                                     break;
 
                                 case EFenvalixEventType.LegalBirthEvent:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.LegalBirthEvent];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.LegalBirthEvent];
                                     break;
 
                                 case EFenvalixEventType.Adoption:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Adoption];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Adoption];
                                     break;
 
                                 /* Marriage Event Classes */
                                 case EFenvalixEventType.MarriageIntention:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.MarriageIntention];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.MarriageIntention];
                                     break;
 
                                 case EFenvalixEventType.MarriageSettlement:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.MarriageSettlement];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.MarriageSettlement];
                                     break;
 
                                 case EFenvalixEventType.MarriageContract:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.MarriageContract];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.MarriageContract];
                                     break;
 
                                 case EFenvalixEventType.Banns:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Banns];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Banns];
                                     break;
 
                                 case EFenvalixEventType.Licence:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Licence];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Licence];
                                     break;
 
                                 case EFenvalixEventType.Trothal:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Trothal];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Trothal];
                                     break;
 
                                 case EFenvalixEventType.Wedding:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Wedding];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Wedding];
                                     break;
 
                                 case EFenvalixEventType.Divorce:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Divorce];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Divorce];
                                     break;
 
                                 case EFenvalixEventType.Coroners:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Coroners];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Coroners];
                                     break;
 
                                 case EFenvalixEventType.Burial:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Burial];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Burial];
                                     break;
 
                                 case EFenvalixEventType.Inquest:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Inquest];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Inquest];
                                     break;
 
                                 case EFenvalixEventType.Cremation:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Cremation];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Cremation];
                                     break;
 
                                 case EFenvalixEventType.Probate:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Probate];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Probate];
                                     break;
 
                                 case EFenvalixEventType.Graduation:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Graduation];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Graduation];
                                     break;
 
                                 case EFenvalixEventType.Dictionary:
-                                    xEvent.EventTypeName = LegacyEventNames[(int)ETypeRefDetail.Dictionary];
+                                    xEvent.EventTypeName = LegacyEventNames[ETypeRefDetail.Dictionary];
                                     break;
 
                                 default:
@@ -690,11 +690,11 @@ namespace Fenvalix.DataService
                         // individual-event type.
                         if (string.Compare(xEvent.EventTypeName, "Birth", false) == 0)
                         {
-                            ididt = (byte)IDERTYPE_BIRTH;
+                            ididt = IDERTYPE_BIRTH;
                         }
                         else if (string.Compare(xEvent.EventTypeName, "Death", false) == 0)
                         {
-                            ididt = (byte)IDERTYPE_DEATH;
+                            ididt = IDERTYPE_DEATH;
                         }
                         else if (string.Compare(xEvent.EventTypeName, "Christening", false) == 0
                             || string.Compare(xEvent.EventTypeName, "Baptism", false) == 0)
@@ -706,7 +706,7 @@ namespace Fenvalix.DataService
                                 if (mbLegacyUseBaptism)
                                 {
                                     // Use Legacy Baptism.
-                                    ididt = (byte)IDERTYPE_BAPTISM;
+                                    ididt = IDERTYPE_BAPTISM;
                                 }
                                 else
                                 {
@@ -727,18 +727,18 @@ namespace Fenvalix.DataService
                                 else
                                 {
                                     // Use Legacy Baptism.
-                                    ididt = (byte)IDERTYPE_BAPTISM;
+                                    ididt = IDERTYPE_BAPTISM;
                                 }
                             }
                         }
                         else if (string.Compare(xEvent.EventTypeName, "Burial", false) == 0
                             || string.Compare(xEvent.EventTypeName, "Buried", false) == 0)
                         {
-                            ididt = (byte)IDERTYPE_BURIAL;
+                            ididt = IDERTYPE_BURIAL;
                         }
                         else if (string.Compare(xEvent.EventTypeName, "Marriage", false) == 0)
                         {
-                            ididt = (byte)IDERTYPE_MARRIAGE;
+                            ididt = IDERTYPE_MARRIAGE;
                         }
                         else
                         {
@@ -755,7 +755,7 @@ namespace Fenvalix.DataService
                         {
                             // Marriage events go through ExportMarriage with the event object
                             // itself. Every other type is exported by its index.
-                            if (ididt != (byte)IDERTYPE_MARRIAGE)
+                            if (ididt != IDERTYPE_MARRIAGE)
                             {
                                 Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Exporting Event: {0}", SyncExport.Events[intEventIndex].EventTypeName), TechInfo = string.Format("EIndex: {0}, IDType: {1}, IDET: {2}, IDSR: {3}", intEventIndex, ididt, lngIDET, lngSourceID), TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
                                 ExportEvent(SyncExport, intEventIndex, lngIDET, ididt, lngSourceID);

@@ -64,12 +64,12 @@ namespace Fenvalix.DataService
 						oleDbCommand.CommandText = $"{oleDbCommand.CommandText}{"IDIR ="}?";
 						// A numeric LinkedID binds as a long and anything else binds as the raw
 						// string. For example, "42" becomes 42L, while "A42" is sent as text.
-						oleDbCommand.Parameters.AddWithValue("@IDIR", long.TryParse(person.LinkedID, out var linkedValue) ? (object)linkedValue : person.LinkedID);
+						oleDbCommand.Parameters.AddWithValue("@IDIR", long.TryParse(person.LinkedID, out var linkedValue) ? linkedValue : person.LinkedID);
 					}
 					else
 					{
 						oleDbCommand.CommandText = $"{oleDbCommand.CommandText}{"ID ="}?";
-						oleDbCommand.Parameters.AddWithValue("@ID", long.TryParse(person.UniqueID, out var uniqueValue) ? (object)uniqueValue : person.UniqueID);
+						oleDbCommand.Parameters.AddWithValue("@ID", long.TryParse(person.UniqueID, out var uniqueValue) ? uniqueValue : person.UniqueID);
 					}
 					OleDbDataReader oleDbDataReader = oleDbCommand.ExecuteReader();
 					// Include stays false unless a row is read. That keeps marriage processing

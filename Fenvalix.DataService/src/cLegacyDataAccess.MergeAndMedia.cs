@@ -184,14 +184,14 @@ namespace Fenvalix.DataService
                 // A null sort date counts as the sentinel -99999999, so only a real sort date
                 // marks the event as set. The same goes for a date of ":" alone or an empty one, a
                 // location id of 1 or less, and an empty note.
-                if ((reader[evtField].IsDBNull() ? (object)(-99999999) : reader[evtField]).ObjectToInt() > -99999999)
+                if ((reader[evtField].IsDBNull() ? -99999999 : reader[evtField]).ObjectToInt() > -99999999)
                     retBool = true;
                 strResult = reader[evtDate].IsDBNull() ? "" : reader[evtDate].ToString();
                 if (string.Compare(strResult, ":", false) == 0)
                     strResult = "";
                 if (strResult.Length > 0)
                     retBool = true;
-                if ((reader[evtLoc].IsDBNull() ? (object)0 : reader[evtLoc]).ObjectToInt() > 1)
+                if ((reader[evtLoc].IsDBNull() ? 0 : reader[evtLoc]).ObjectToInt() > 1)
                     retBool = true;
                 strResult = reader[evtNoteField].IsDBNull() ? "" : reader[evtNoteField].ToString();
                 if (strResult.Length > 0)
@@ -310,7 +310,7 @@ namespace Fenvalix.DataService
                         // Worked example: version "10B" gives major 10 and minor "B", so
                         // mDBVersion = 10*100 + 66 = 1066. A "9C" gives 900 + 67 = 967. When the
                         // string is empty, minor stays " " and the sum adds 32.
-                        mDBVersion = mDBMajorVersion * 100 + (int)mDBMinorVersion[0];
+                        mDBVersion = mDBMajorVersion * 100 + mDBMinorVersion[0];
                     }
                     if (mLegacyHROptions.ContainsKey("SrcRefresh"))
                     {
@@ -921,7 +921,7 @@ namespace Fenvalix.DataService
                 {
                     // Types below the Event value are linked to the person, so ider is replaced by
                     // idir for them.
-                    if (iderType < (int)DBIdSelfDefine.Event)
+                    if (iderType < DBIdSelfDefine.Event)
                         ider = idir;
                     bool bOK = AddFileToLegacy(mediaRecModel.FilePath, ider, iderType, mediaRecModel);
 

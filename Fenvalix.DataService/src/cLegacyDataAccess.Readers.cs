@@ -78,9 +78,9 @@ namespace Fenvalix.DataService
                 if (!string.IsNullOrEmpty(sTmp) && sTmp.Length > 0x4)
                 {
                     if (int.TryParse(sTmp.Substring(0, 0x2), out iHr))
-                        person.UpdateDate = person.UpdateDate.AddHours((double)iHr);
+                        person.UpdateDate = person.UpdateDate.AddHours(iHr);
                     if (int.TryParse(sTmp.Substring(0x3, 0x2), out iMn))
-                        person.UpdateDate = person.UpdateDate.AddMinutes((double)iMn);
+                        person.UpdateDate = person.UpdateDate.AddMinutes(iMn);
                 }
             }
         }

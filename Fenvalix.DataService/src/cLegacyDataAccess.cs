@@ -179,7 +179,7 @@ namespace Fenvalix.DataService
 
 				if (mediaRecs != null && mediaRecs.Count > 0) {
 					foreach (MediaRecModel media in mediaRecs) {
-						AddFileToLegacy(media.FilePath, udtSource.ExternalID, (int)EFenvalixSOType.Source, media);
+						AddFileToLegacy(media.FilePath, udtSource.ExternalID, EFenvalixSOType.Source, media);
 					}
 				}
 			}
@@ -223,7 +223,7 @@ namespace Fenvalix.DataService
 
 				if (mediaRecs != null && mediaRecs.Count > 0) {
 					foreach (MediaRecModel media in mediaRecs) {
-						AddFileToLegacy(media.FilePath, udtRepos.IDAR, (int)EFenvalixSOType.Repository, media);
+						AddFileToLegacy(media.FilePath, udtRepos.IDAR, EFenvalixSOType.Repository, media);
 					}
 				}
 			}
@@ -260,7 +260,7 @@ namespace Fenvalix.DataService
 						strSQL = "";
 						evtid = AddEventRecord(docevent, IDERTYPE_MARRIAGE, strSQL, idet, id);
 						EventPersonModel alpersonmr = new EventPersonModel();
-						AddEventLinkRecord(docevent, (int)IDERTYPE_MARRIAGE, alpersonmr, evtid, idmr, IDERTYPE_MARRIAGE);
+						AddEventLinkRecord(docevent, IDERTYPE_MARRIAGE, alpersonmr, evtid, idmr, IDERTYPE_MARRIAGE);
 					} else {
 						//There's no role possible with an alt marriage event, the maer_PK is in this record
 						strSQL = "";
