@@ -1604,7 +1604,7 @@ namespace Fenvalix.DataService
                             // in.
                             if (_MemberList.Count > 0)
                             {
-                                this._FreeWhiteYearRanges.Add(new CensusYearRange() { EarlyYear = year, LaterYear = (long)2000, YearRangeLabel = "After " + year.ToString() });
+                                this._FreeWhiteYearRanges.Add(new CensusYearRange() { EarlyYear = year, LaterYear = 2000, YearRangeLabel = "After " + year.ToString() });
                             }
                             else
                             {
@@ -2597,7 +2597,7 @@ namespace Fenvalix.DataService
 
         private void AddFamilies(ExtendedFamily extendedFamily)
         {
-            IEnumerable<FAMILYASSERTION> subjectFamilies = this._dataService.GetDataAccess().GetRecordList<FAMILYASSERTION>("where SUBJECTID = @sID", new { sID = (long)extendedFamily.PrimarySubjectID });
+            IEnumerable<FAMILYASSERTION> subjectFamilies = this._dataService.GetDataAccess().GetRecordList<FAMILYASSERTION>("where SUBJECTID = @sID", new { sID = extendedFamily.PrimarySubjectID });
             foreach (FAMILYASSERTION family in subjectFamilies)
             {
                 // A missing family group ID is read as 0.
@@ -2619,7 +2619,7 @@ namespace Fenvalix.DataService
 
         private void AddAssociates(ExtendedFamily extendedFamily)
         {
-            IEnumerable<SUBJECTDOCUMENTLINK> subjectDocs = this._dataService.GetDataAccess().GetRecordList<SUBJECTDOCUMENTLINK>("where SUBJECTID = @sID", new { sID = (long)extendedFamily.PrimarySubjectID });
+            IEnumerable<SUBJECTDOCUMENTLINK> subjectDocs = this._dataService.GetDataAccess().GetRecordList<SUBJECTDOCUMENTLINK>("where SUBJECTID = @sID", new { sID = extendedFamily.PrimarySubjectID });
             foreach (SUBJECTDOCUMENTLINK link in subjectDocs)
             {
                 List<SubjectInfo> members = _dataService.GetDataAccess().GetAssociatedSubjectsList(link.DOCUMENTID.GetValueOrDefault());
@@ -2769,7 +2769,7 @@ namespace Fenvalix.DataService
             }
             catch (Exception ex)
             {
-                LogUtil.Log(String.Format("Attempting to get family info related to external file ID {0}", (string)PrimaryExternalFileID.ToString()), ELogPriority.Information, null);
+                LogUtil.Log(String.Format("Attempting to get family info related to external file ID {0}", PrimaryExternalFileID.ToString()), ELogPriority.Information, null);
                 this._dialogService.ShowExceptionMessage("An error occurred while trying to retrieve information about the external file.",
                     "Contact support@helpdesk.example", ex, true, null);
                 PrimaryExternalFileID = null;

@@ -1214,17 +1214,17 @@ namespace Fenvalix.DataService
                         iDay = this.PartValues[i];
                         this.PartTypes[i] = DatePartType.Day;
                     }
-                    else if (index == 1 && iMonth == 0 && (this.PartValues[i] <= this.NumMonths) && (int) DateFormatStatus == 0 && i < endIndex)
+                    else if (index == 1 && iMonth == 0 && (this.PartValues[i] <= this.NumMonths) && DateFormatStatus == 0 && i < endIndex)
                     {
                         iMonth = this.PartValues[i];
                         this.PartTypes[i] = DatePartType.Month;
                     }
-                    else if (useBdayBasedOnPeriodFormat && iDay == 0 && (int) DateFormatStatus == 0)
+                    else if (useBdayBasedOnPeriodFormat && iDay == 0 && DateFormatStatus == 0)
                     {
                         iDay = this.PartValues[i];
                         this.PartTypes[i] = DatePartType.Day;
                     }
-                    else if ((int) DateFormatStatus == 0)
+                    else if (DateFormatStatus == 0)
                     { 
                         if(this.PartValues[i] > this.NumMonths && iDay > 0 && iMonth == 0)  // un-recognized format?
                         {

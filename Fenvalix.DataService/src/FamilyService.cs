@@ -2134,7 +2134,7 @@ namespace Fenvalix.DataService
                             {
                                 // Check for syncID and merged update sets.
                                 var cc = _dataService.GetExternalLinksByIDToFile(ESyncType.Subject,
-                                        subj.Subject.SUBJECTID, (long)fileID.GetValueOrDefault());
+                                        subj.Subject.SUBJECTID, fileID.GetValueOrDefault());
                                 rin = 0;
                                 int matchingRin;
                                 if (cc != null && int.TryParse(cc.SYNCID1, out matchingRin))
@@ -2249,7 +2249,7 @@ namespace Fenvalix.DataService
                         {
                             // Check for syncID and merged update sets.
                             var cc = _dataService.GetExternalLinksByIDToFile(ESyncType.Subject,
-                                    subj.Subject.SUBJECTID, (long)fileID.GetValueOrDefault());
+                                    subj.Subject.SUBJECTID, fileID.GetValueOrDefault());
                             rin = 0;
 							int matchingRin;
                             if (cc != null && int.TryParse(cc.SYNCID1, out matchingRin))
@@ -2555,7 +2555,7 @@ namespace Fenvalix.DataService
 
             atm.TargetTypeCode = null;
             atm.TargetTitle = docSubj.Subject.Name1 == null ? string.Empty : docSubj.Subject.Name1;
-            atm.SUBJECT1TYPE = (long)docSubj.Subject.SUBJECTTYPE;
+            atm.SUBJECT1TYPE = docSubj.Subject.SUBJECTTYPE;
             atm.SUBJECT1ID = docSubj.Subject.SUBJECTID;
             atm.ROLE1CODE = null;
             atm.Role1 = string.Empty;
@@ -2690,7 +2690,7 @@ namespace Fenvalix.DataService
         private AssertedTargetModel BuildNewFamily(long? documentID)
         {
             AssertedTargetModel atm = _dataService.GetNewAssertedTargetModel(
-                documentID, true, (long?)null, EAssertionSubjType.PersonGroup);
+                documentID, true, null, EAssertionSubjType.PersonGroup);
             return atm;
         }
 

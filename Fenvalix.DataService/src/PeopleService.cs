@@ -558,7 +558,7 @@ namespace Fenvalix.DataService
         public void AddPersonMedia(TreeGridRecordVM parentPGM, DocumentDataModelVM currentDoc, bool defChkd)
         {
             ChangeTrackingCollection<MediaLinkModelVM> mediaItems = currentDoc.MediaLinks;
-            string strDate = ClzDateResources.FormatSingleDate((int)currentDoc.MONTH.GetValueOrDefault(), Common.EDateLanguage.dlEnglish, this._configService.GetOptions().MonthNameFormat, this._configService.GetOptions().ShowMonthAllCaps, currentDoc.DAY, currentDoc.YEAR);
+            string strDate = ClzDateResources.FormatSingleDate(currentDoc.MONTH.GetValueOrDefault(), Common.EDateLanguage.dlEnglish, this._configService.GetOptions().MonthNameFormat, this._configService.GetOptions().ShowMonthAllCaps, currentDoc.DAY, currentDoc.YEAR);
 
             string strText = $"{mediaItems.Count} item(s) is/are attached to the Information Record.";
             if (mediaItems.Count == 0)

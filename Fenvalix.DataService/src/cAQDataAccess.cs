@@ -1261,7 +1261,7 @@ namespace Fenvalix.DataService
 					short nLen = this.BufrRdr.ReadInt16();
 					if (nLen > 0)
 					{
-						byte[] bits = this.BufrRdr.ReadBytes((int)nLen);
+						byte[] bits = this.BufrRdr.ReadBytes(nLen);
 						string name = Encoding.UTF8.GetString(bits).Trim('\0');
 						this.BufrRdr.ReadByte();
 						return name;
@@ -1298,7 +1298,7 @@ namespace Fenvalix.DataService
 					short nLen = this.AQRdr.ReadInt16();
 					if (nLen > 0)
 					{
-						byte[] bits = this.AQRdr.ReadBytes((int)nLen);
+						byte[] bits = this.AQRdr.ReadBytes(nLen);
 						sName = Encoding.UTF8.GetString(bits).Trim('\0');
 						this.AQRdr.ReadByte();
 					}
@@ -1357,7 +1357,7 @@ namespace Fenvalix.DataService
 		private int FindWhichBlock(int iCluster, int lRin, int iRecsPerBlock, int iRecType)
 		{
 			int result;
-			int[] FMappedBlock = (int[])this.FMapBlocks[iCluster];
+			int[] FMappedBlock = this.FMapBlocks[iCluster];
 			int j = FMappedBlock[iRecType - 1] + (lRin - 1) / iRecsPerBlock;
 			if (j < this.FMaxBlockTypes || j >= this.FMaxBlockTypes + this.FBlockTotalSize)
 			{
@@ -1481,7 +1481,7 @@ namespace Fenvalix.DataService
 			{
 				if (mapBlock[i] > 0 && mapBlock[i] <= A16_MAX_BLOCK_TYPES)
 				{
-					blockcount[(int)mapBlock[i] - 1]++;
+					blockcount[mapBlock[i] - 1]++;
 				}
 				else if (mapBlock[i] > 0)
 				{
@@ -2528,7 +2528,7 @@ namespace Fenvalix.DataService
         private string epochDate(int epoch)
         {
             DateTime modifydate = new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc);
-            modifydate = modifydate.AddSeconds((double)epoch);
+            modifydate = modifydate.AddSeconds(epoch);
             return modifydate.ToShortDateString();
         }
 
@@ -3456,7 +3456,7 @@ namespace Fenvalix.DataService
             {
                 DateField fld;
 
-                if (DMM == (int)3 || DMM == (int)5)
+                if (DMM == 3 || DMM == 5)
                 {
                     fld = new DateField(dateText, _configService, _dialogService, EDateNameFormat.Abbreviated, EDateNameFormat.Abbreviated, ECapsUseage.Always, ECapsUseage.Never, true);
                 }
@@ -3864,7 +3864,7 @@ namespace Fenvalix.DataService
                     aq_repository retData = ReadRepository(Pos);
                     if (retData.deleted == 'N' && (retData.name > 0))
                     {
-						repository.IDAR = (long)iRec;
+						repository.IDAR = iRec;
                         repository.AddrName = LookupMiscName(retData.name);
                         repository.Address1 = LookupDataName(retData.address1);
                         StringBuilder addrNotes = new StringBuilder();
@@ -4098,8 +4098,8 @@ namespace Fenvalix.DataService
 				person.UpdateDate = DateTimeUtils.DateTimeFromLong(iUniqueDate).GetValueOrDefault();
 				if (!string.IsNullOrEmpty(sUniqueTime) && sUniqueTime.Length > 4)
 				{
-					if (int.TryParse(sUniqueTime.Substring(0, 2), out iTimeHours)) person.UpdateDate.AddHours((double)iTimeHours);
-					if (int.TryParse(sUniqueTime.Substring(3, 2), out iTimeMinutes)) person.UpdateDate.AddMinutes((double)iTimeMinutes);
+					if (int.TryParse(sUniqueTime.Substring(0, 2), out iTimeHours)) person.UpdateDate.AddHours(iTimeHours);
+					if (int.TryParse(sUniqueTime.Substring(3, 2), out iTimeMinutes)) person.UpdateDate.AddMinutes(iTimeMinutes);
 				}
 			}
 			return;
@@ -4528,7 +4528,7 @@ namespace Fenvalix.DataService
 					TransferMode = mbDocumentExportInProgress ? EDataTransferType.SynchronizationExport : EDataTransferType.SynchronizationImport
 				});
 			}
-			return (long)0;
+			return 0;
 		}
 
         public override IEnumerable<MediaRecModel> GetMediaLinks(long attachedID, EMediaOwnerType attachType)

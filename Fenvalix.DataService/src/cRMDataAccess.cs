@@ -2539,7 +2539,7 @@ namespace Fenvalix.DataService
             person.FSID = TextUtils.ObjectToString(pRow["FSID"]);
             person.UID = TextUtils.ObjectToString(pRow["UID"]);
             person.Remarks = TextUtils.ObjectToString(pRow["Remarks"]);
-            int iSex = TextUtils.ObjectToInt((Convert.IsDBNull(pRow["Sex"]) ? (object)2 : pRow["Sex"]));
+            int iSex = TextUtils.ObjectToInt((Convert.IsDBNull(pRow["Sex"]) ? 2 : pRow["Sex"]));
             if (iSex == (int)ERMSex.Male)
             {
                 person.Sex = "M";
@@ -2713,7 +2713,7 @@ namespace Fenvalix.DataService
         {
             try
             {
-                SQLiteCommand cmdSrc = (SQLiteCommand)this.Connection.CreateCommand();
+                SQLiteCommand cmdSrc = this.Connection.CreateCommand();
                 // OwnerType 3 is a source owner. Only the first linked address is returned.
                 cmdSrc.CommandText = string.Format("SELECT AddressID FROM AddressLinkTable WHERE [AddressLinkTable].[OwnerType] = 3 AND [AddressLinkTable].[OwnerID] = {0}", IDSR.ToString());
                 long idar = TextUtils.ObjectToLong(cmdSrc.ExecuteScalar());

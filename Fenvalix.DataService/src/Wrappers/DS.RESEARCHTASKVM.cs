@@ -70,14 +70,14 @@ namespace Fenvalix.DataService.Wrappers {
     public override IEnumerable<ValidationResult> Validate( ValidationContext validationContext ) {
       // Null, zero and negative IDs all count as "not set". A freshly created task with a default
       // ID of 0 fails here until an objective is assigned.
-      if( this.RESEARCHOBJECTIVEID == null || this.RESEARCHOBJECTIVEID <= (long)0 ) {
+      if( this.RESEARCHOBJECTIVEID == null || this.RESEARCHOBJECTIVEID <= 0 ) {
         yield return new ValidationResult(
             "Designation of the containing Objective is required.",
             new[] { "RESEARCHOBJECTIVEID" } );
       }
       // ProjectID is a support property and not a primary model field. It must still be filled in
       // before the task can pass validation.
-      if( this.ProjectID == null || this.ProjectID <= (long)0 ) {
+      if( this.ProjectID == null || this.ProjectID <= 0 ) {
         yield return new ValidationResult(
             "Designation of the containing Project is required.",
             new[] { "ProjectID" } );

@@ -518,7 +518,7 @@ namespace Fenvalix.DataService.Wrappers
             {
                 // The test needs every bit of the type to be present in the mask, not just some of
                 // them.
-                if ((SUBJECTTYPE & (long)eType.IntValue) == (long)eType.IntValue)
+                if ((SUBJECTTYPE & eType.IntValue) == eType.IntValue)
                     allowedSubjectTypes.Add(eType);                
             }
 
