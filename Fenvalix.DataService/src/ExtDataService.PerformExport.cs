@@ -667,23 +667,23 @@ namespace Fenvalix.DataService
 		{
 			_fileType = fileType;
 
-			string trialOpt;
+			string dialogTitle;
 			switch (fileType)
 			{
 				case EFileInterfaceType.FTMDirect:
 				case EFileInterfaceType.LegacyFamilyTreeDB:
 				case EFileInterfaceType.FTMSyncLink:
 				case EFileInterfaceType.AncestralQuest5:
-					trialOpt = "Select file to transfer data to/from";
+					dialogTitle = "Select file to transfer data to/from";
 					break;
 				case EFileInterfaceType.Fenvalix_42:
 				case EFileInterfaceType.GEDCOM_RM:
 				case EFileInterfaceType.PastPerfectJourneyDB:
 				case EFileInterfaceType.FTMSyncFile:
-					trialOpt = "Select file to transfer data from";
+					dialogTitle = "Select file to transfer data from";
 					break;
 				default:
-					trialOpt = "Select file to transfer data from";
+					dialogTitle = "Select file to transfer data from";
 					break;
 			}
 
@@ -760,7 +760,7 @@ namespace Fenvalix.DataService
 						dialog.DefaultExt = selstr;
 						dialog.Filter = selectionstr;
 						dialog.FileName = extFilePath;
-						dialog.Title = trialOpt;
+						dialog.Title = dialogTitle;
 						dialog.CheckFileExists = true;
 						dialog.CheckPathExists = true;
 
