@@ -47,18 +47,18 @@ namespace Fenvalix.DataService
                                 // unchanged.
                                 switch (fieldVM.INFOTYPECODE)
                                 {
-                                    case 50922524713815216L:
+                                    case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:
                                         // When more than one layout field carries the same type
                                         // code, the last one met in page and field order wins.
                                         FirstName = subject[code].ToString();
                                         break;
-                                    case 50922524713932581L:
+                                    case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:
                                         MidName = subject[code].ToString();
                                         break;
-                                    case 50922524721962890L:
+                                    case Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE:
                                         LastName = subject[code].ToString();
                                         break;
-                                    case 50922524721816677L:
+                                    case Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE:
                                         OrgName = subject[code].ToString();
                                         break;
                                 }
@@ -66,25 +66,25 @@ namespace Fenvalix.DataService
                             case ESubjectType.Business:
                                 // Kinds other than Person keep their single identifying field in
                                 // FirstName, with the other parts left empty.
-                                if (fieldVM.INFOTYPECODE == 50922524721245718L)
+                                if (fieldVM.INFOTYPECODE == Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE)
                                 {
                                     FirstName = subject[code].ToString();
                                 }
                                 break;
                             case ESubjectType.Tracking:
-                                if (fieldVM.INFOTYPECODE == 50922524721169605L)
+                                if (fieldVM.INFOTYPECODE == Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE)
                                 {
                                     FirstName = subject[code].ToString();
                                 }
                                 break;
                             case ESubjectType.Ship:
-                                if (fieldVM.INFOTYPECODE == 256397323669853457L)
+                                if (fieldVM.INFOTYPECODE == Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE)
                                 {
                                     FirstName = subject[code].ToString();
                                 }
                                 break;
                             case ESubjectType.Artifact:
-                                if (fieldVM.INFOTYPECODE == 200583198874438432L)
+                                if (fieldVM.INFOTYPECODE == Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE)
                                 {
                                     FirstName = subject[code].ToString();
                                 }

@@ -39,19 +39,19 @@ namespace Fenvalix.DataService
                     // These extra codes are mapped to the same year column as Date_Year;
                     // UpdateDocumentCommonData uses the same list, so a code added here must be
                     // added there too or edits will not be written back.
-                    case long yearCode when yearCode == 50922524713957059L || yearCode == 50922524713979081L:
+                    case long yearCode when yearCode == Constants.DOC_EVENT_YEAR_INFOTYPECODE || yearCode == Constants.DOC_YEAR_INFOTYPECODE:
                         value = docModel.YEAR;
                         break;
                     case InfoTypeCodes.Date_Month:
                     // Same rule as the year case: keep this code list in step with the month case
                     // in UpdateDocumentCommonData.
-                    case long monthCode when monthCode == 50922524713693617L || monthCode == 50922524713768157L:
+                    case long monthCode when monthCode == Constants.DOC_EVENT_MONTH_INFOTYPECODE || monthCode == Constants.DOC_MONTH_INFOTYPECODE:
                         value = docModel.MONTH.HasValue ? docModel.MONTH.ToString() : "";
                         break;
                     case InfoTypeCodes.Date_Day:
                     // Same rule as the year case: keep this code list in step with the day case in
                     // UpdateDocumentCommonData.
-                    case long dayCode when dayCode == 50922524714065293L || dayCode == 50922524714202988L:
+                    case long dayCode when dayCode == Constants.DOC_DAY_INFOTYPECODE || dayCode == Constants.DOC_EVENT_DAY_INFOTYPECODE:
                         value = docModel.DAY;
                         break;
                     case InfoTypeCodes.Event_Type:
@@ -419,12 +419,12 @@ namespace Fenvalix.DataService
                         dr.AcceptChanges();
                         break;
                     case InfoTypeCodes.Date_Year:
-                    case long yearCode when yearCode == 50922524713957059L || yearCode == 50922524713979081L:
+                    case long yearCode when yearCode == Constants.DOC_EVENT_YEAR_INFOTYPECODE || yearCode == Constants.DOC_YEAR_INFOTYPECODE:
                         rec.YEAR = val;
                         dr.AcceptChanges();
                         break;
                     case InfoTypeCodes.Date_Month:
-                    case long monthCode when monthCode == 50922524713693617L || monthCode == 50922524713768157L:
+                    case long monthCode when monthCode == Constants.DOC_EVENT_MONTH_INFOTYPECODE || monthCode == Constants.DOC_MONTH_INFOTYPECODE:
                         // A month that does not parse as a short clears MONTH rather than keeping
                         // the old one.
                         short res = 0;
@@ -435,7 +435,7 @@ namespace Fenvalix.DataService
                         dr.AcceptChanges();
                         break;
                     case InfoTypeCodes.Date_Day:
-                    case long dayCode when dayCode == 50922524714065293L || dayCode == 50922524714202988L:
+                    case long dayCode when dayCode == Constants.DOC_DAY_INFOTYPECODE || dayCode == Constants.DOC_EVENT_DAY_INFOTYPECODE:
                         rec.DAY = val;
                         dr.AcceptChanges();
                         break;

@@ -158,7 +158,7 @@ namespace Fenvalix.DataService
 									continue;
 								}
 								continue;
-							case 80964300511058584L:
+							case Constants.PLACE_MARRIAGE:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -222,7 +222,7 @@ namespace Fenvalix.DataService
 							break;
 						// This extra code takes the same header value as the code below it, so a
 						// detail field of either type gets slot 2.
-						case 50922524713302401L:
+						case Constants.PLACE_INFOTYPE_STATE:
 						case 50922524721441076L:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str2))
 							{
@@ -230,7 +230,7 @@ namespace Fenvalix.DataService
 							}
 							break;
 						// As with slot 2, two detail type codes map onto slot 3.
-						case 50922524713326748L:
+						case Constants.PLACE_INFOTYPE_COUNTY:
 						case 50922524721093122L:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str3))
 							{
@@ -262,7 +262,7 @@ namespace Fenvalix.DataService
 								newRec[key.ToString()] = str7;
 							}
 							break;
-						case 80964300511058584L:
+						case Constants.PLACE_MARRIAGE:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str8))
 							{
 								newRec[key.ToString()] = str8;

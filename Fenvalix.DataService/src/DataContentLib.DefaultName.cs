@@ -36,7 +36,7 @@ namespace Fenvalix.DataService
                                 case ESubjectType.Person:
                                     switch (field.INFOTYPECODE)
                                     {
-                                        case 50922524713815216:
+                                        case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:
                                             // When locked, a stored surname is kept and only an
                                             // empty one is filled; when not locked, the entered
                                             // value always replaces it.
@@ -49,21 +49,21 @@ namespace Fenvalix.DataService
                                             // current parts.
                                             subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Person);
                                             break;
-                                        case 50922524713932581:
+                                        case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:
                                             if (string.IsNullOrEmpty(subject.GivenName) || !isLocked)
                                             {
                                                 subject.GivenName = subject[key].ToString();
                                             }
                                             subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Person);
                                             break;
-                                        case 50922524721962890:
+                                        case Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE:
                                             if (string.IsNullOrEmpty(subject.Title) || !isLocked)
                                             {
                                                 subject.Title = subject[key].ToString();
                                             }
                                             subject["ACTUALNAME"] = TextUtils.BuildFullName(subject.Surname, subject.GivenName, subject.Title, subject.Suffix, ESubjectType.Person);
                                             break;
-                                        case 50922524721816677:
+                                        case Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE:
                                             if (string.IsNullOrEmpty(subject.Suffix) || !isLocked)
                                             {
                                                 subject.Suffix = subject[key].ToString();
@@ -77,7 +77,7 @@ namespace Fenvalix.DataService
                                     }
                                     break;
                                 case ESubjectType.ProSolution:
-                                    if (field.INFOTYPECODE == 50922524721245718)
+                                    if (field.INFOTYPECODE == Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE)
                                         {
                                             // Here the surname is overwritten whatever isLocked
                                             // says.
@@ -89,7 +89,7 @@ namespace Fenvalix.DataService
                                         }
                                     break;
                                 case ESubjectType.TSE:
-                                    if (field.INFOTYPECODE == 50922524721169605)
+                                    if (field.INFOTYPECODE == Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE)
                                         {
                                             subject.Surname = subject[key].ToString();
                                             if (string.IsNullOrEmpty(subject["ACTUALNAME"].ToString()))
@@ -97,7 +97,7 @@ namespace Fenvalix.DataService
                                         }
                                     break;
                                 case ESubjectType.STP:
-                                    if (field.INFOTYPECODE == 256397323669853457)
+                                    if (field.INFOTYPECODE == Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE)
                                         {
                                             subject.Surname = subject[key].ToString();
                                             if (string.IsNullOrEmpty(subject["ACTUALNAME"].ToString()))
@@ -106,7 +106,7 @@ namespace Fenvalix.DataService
                                     break;
                                     
                                 case ESubjectType.Artifact:
-                                    if (field.INFOTYPECODE == 200583198874438432)
+                                    if (field.INFOTYPECODE == Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE)
                                         {
                                             subject.Surname = subject[key].ToString();
                                             if (string.IsNullOrEmpty(subject["ACTUALNAME"].ToString()))

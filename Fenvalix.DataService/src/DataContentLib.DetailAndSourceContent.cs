@@ -214,35 +214,35 @@ namespace Fenvalix.DataService
                 // Each branch matches a fixed info type code of the source layout to the SOURCE
                 // column that holds its value; a layout field with none of these codes leaves
                 // field empty and is skipped.
-                if (item.INFOTYPECODE == 77796439747425673L)          // source id
+                if (item.INFOTYPECODE == Constants.SOURCE_ID_INFOTYPECODE)          // source id
                     field = srcModel.SOURCEID < 0 ? "New" : srcModel.SOURCEID.ToString();
-                else if (item.INFOTYPECODE == 77446341275453667L)     // source title
+                else if (item.INFOTYPECODE == Constants.SOURCE_TITLE_INFOTYPECODE)     // source title
                     field = srcModel.SOURCETITLE;
-                else if (item.INFOTYPECODE == 227828759825790315L)    // alternate id
+                else if (item.INFOTYPECODE == Constants.SOURCE_ALTERNATEID_INFOTYPECODE)    // alternate id
                     field = srcModel.ALTERNATEID;
-                else if (item.INFOTYPECODE == 77446541792033949L)     // source label
+                else if (item.INFOTYPECODE == Constants.SOURCE_LABEL_INFOTYPECODE)     // source label
                     field = srcModel.SOURCELABEL;
-                else if (item.INFOTYPECODE == 77446710276827771L)     // source author id
+                else if (item.INFOTYPECODE == Constants.SOURCE_AUTHORID_INFOTYPECODE)     // source author id
                     field = srcModel.SOURCEAUTHORID.HasValue ? srcModel.SOURCEAUTHORID.ToString() : "";
-                else if (item.INFOTYPECODE == 226269192341769017L)    // website owner id
+                else if (item.INFOTYPECODE == Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE)    // website owner id
                     field = srcModel.WEBSITEOWNERID.HasValue ? srcModel.WEBSITEOWNERID.ToString() : "";
-                else if (item.INFOTYPECODE == 77446859820997381L)     // publisher id
+                else if (item.INFOTYPECODE == Constants.SOURCE_PUBLISHERID_INFOTYPECODE)     // publisher id
                     field = srcModel.PUBLISHERID.HasValue ? srcModel.PUBLISHERID.ToString() : "";
-                else if (item.INFOTYPECODE == 77446507955593618L)     // url
+                else if (item.INFOTYPECODE == Constants.SOURCE_SRCURL_INFOTYPECODE)     // url
                     field = srcModel.URL;
-                else if (item.INFOTYPECODE == 208889786541007581L)    // quick url
+                else if (item.INFOTYPECODE == Constants.SOURCE_QUICKCAPTUREURL_INFOTYPECODE)    // quick url
                     field = srcModel.QUICKURL;
-                else if (item.INFOTYPECODE == 77446691887644885L)     // article title
+                else if (item.INFOTYPECODE == Constants.SOURCE_ARTICLETITLE_INFOTYPECODE)     // article title
                     field = srcModel.ARTICLETITLE;
-                else if (item.INFOTYPECODE == 77446827613822494L)     // collection name
+                else if (item.INFOTYPECODE == Constants.SOURCE_FILEORCOLLECTIONNAME_INFOTYPECODE)     // collection name
                     field = srcModel.COLLECTIONNAME;
                 else if (item.INFOTYPECODE == 77446841385181009L)     // access date
                     field = srcModel.ACCESSDATE.HasValue ? srcModel.ACCESSDATE.ToString() : "";
-                else if (item.INFOTYPECODE == 124451996257303595L)    // user rating
+                else if (item.INFOTYPECODE == Constants.DOC_USER_RATING_INFOTYPECODE)    // user rating
                     field = srcModel.USERRATING.HasValue ? srcModel.USERRATING.ToString() : "";
-                else if (item.INFOTYPECODE == 77447242398366979L)     // media type
+                else if (item.INFOTYPECODE == Constants.SOURCE_MEDIATYPEID_INFOTYPECODE)     // media type
                     field = srcModel.MEDIATYPEID.HasValue ? srcModel.MEDIATYPEID.ToString() : "";
-                else if (item.INFOTYPECODE == 77446553633773434L)     // source location
+                else if (item.INFOTYPECODE == Constants.SOURCE_SOURCELOCATION_INFOTYPECODE)     // source location
                     field = srcModel.SOURCELOCATION;
 
                 // Fields with no value get no content row; AddMissingDefaults later supplies empty

@@ -196,16 +196,16 @@ namespace Fenvalix.DataService
                   case (int)ESubjectType.Person:
                      switch (fld.INFOTYPECODE)
                      {
-                        case 50922524713815216L:
+                        case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME1;
                            break;
-                        case 50922524713932581L:
+                        case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME2;
                            break;
-                        case 50922524721962890L:
+                        case Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME3;
                            break;
-                        case 50922524721816677L:
+                        case Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME4;
                            break;
                      }
@@ -213,21 +213,21 @@ namespace Fenvalix.DataService
                   case (int)ESubjectType.Business:
                      switch (fld.INFOTYPECODE)
                      {
-                        case 50922524721245718L:
+                        case Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME1;
                            nameIdx = 1;
                            break;
-                        case 50922524713815216L:
+                        case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:
                         // For a business, two type codes share the second name slot.
-                        case 50922524721797043L:
+                        case Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME2;
                            nameIdx = 2;
                            break;
-                        case 50922524713932581L:
+                        case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME3;
                            nameIdx = 3;
                            break;
-                        case 79695149254341597L:
+                        case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
                            // This type code maps to the fourth slot only for these two description
                            // codes; any other description code goes to the first slot.
                            if (fld.INFODESCCODE == 50923311288518178L ||
@@ -247,21 +247,21 @@ namespace Fenvalix.DataService
                   case (int)ESubjectType.Building:
                      switch (fld.INFOTYPECODE)
                      {
-                        case 50922524721169605L:
-                        case 79695149254341597L:
-                        case 79768377692413626L:
+                        case Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE:
+                        case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
+                        case Constants.SUBJ_DOC_PLACE_HABITATION_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME1;
                            nameIdx = 1;
                            break;
-                        case 50922524713732858L:
+                        case Constants.SUBJ_DOC_HOUSENUM_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME2;
                            nameIdx = 2;
                            break;
-                        case 50922524714161339L:
+                        case Constants.SUBJ_DOC_STREET_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME3;
                            nameIdx = 3;
                            break;
-                        case 50922524721911197L:
+                        case Constants.SUBJ_DOC_FORMERLY_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME4;
                            nameIdx = 4;
                            break;
@@ -270,20 +270,20 @@ namespace Fenvalix.DataService
                   case (int)ESubjectType.Ship:
                      switch (fld.INFOTYPECODE)
                      {
-                        case 79695149254341597L:
-                        case 256397323669853457L:
+                        case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
+                        case Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME1;
                            nameIdx = 1;
                            break;
-                        case 200732512290985530L:
+                        case Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME2;
                            nameIdx = 2;
                            break;
-                        case 200903824592535146L:
+                        case Constants.SUBJ_DOC_SHIPCALLSIGN_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME3;
                            nameIdx = 3;
                            break;
-                        case 204042399644568900L:
+                        case Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME4;
                            nameIdx = 4;
                            break;
@@ -292,20 +292,20 @@ namespace Fenvalix.DataService
                   case (int)ESubjectType.EventIndex:
                      switch (fld.INFOTYPECODE)
                      {
-                        case 79695149254341597L:
-                        case 200583198874438432L:
+                        case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
+                        case Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME1;
                            nameIdx = 1;
                            break;
-                        case 200732604127353960L:
+                        case Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME2;
                            nameIdx = 2;
                            break;
-                        case 200732625134553461L:
+                        case Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME3;
                            nameIdx = 3;
                            break;
-                        case 200732657043759779L:
+                        case Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE:
                            fieldVal = subjDocItem.SUBJDOCLINK.ACTUALNAME4;
                            nameIdx = 4;
                            break;
@@ -319,13 +319,13 @@ namespace Fenvalix.DataService
             // come straight from the link.
             switch (fld.INFOTYPECODE)
             {
-               case 50922524721086872L:
+               case Constants.SUBJ_DOC_PRINCIPAL_INFOTYPECODE:
                   fieldVal = subjDocItem.SUBJDOCLINK.ISPRINCIPALSUBJECT ? "1" : "0";
                   break;
-               case 50922524714726524L:
+               case Constants.SUBJ_DOC_ROLE_INFOTYPECODE:
                   fieldVal = subjDocItem.SUBJDOCLINK.ROLECODE != null ? subjDocItem.SUBJDOCLINK.ROLECODE.ToString() : "";
                   break;
-               case 50922524720807730L:
+               case Constants.SUBJ_DOC_RELATION_INFOTYPECODE:
                   // With fewer than two roles on the first page, the second-role field falls back
                   // to the first role code, so a one-role layout still shows a role.
                   if (_TemplateLib.GetDetailsLayout().Pages[0].RoleCount >= 2)
@@ -333,13 +333,13 @@ namespace Fenvalix.DataService
                   else
                      fieldVal = subjDocItem.SUBJDOCLINK.ROLECODE != null ? subjDocItem.SUBJDOCLINK.ROLECODE.ToString() : "";
                   break;
-               case 50922524713849788L:
+               case Constants.SUBJ_DOC_PAGE_INFOTYPECODE:
                   fieldVal = subjDocItem.SUBJDOCLINK.PAGE;
                   break;
-               case 50922524713702291L:
+               case Constants.SUBJ_DOC_LINE_INFOTYPECODE:
                   fieldVal = subjDocItem.SUBJDOCLINK.LINE;
                   break;
-               case 223381801116012728L:
+               case Constants.SUBJ_DOC_COLUMN_INFOTYPECODE:
                   fieldVal = subjDocItem.SUBJDOCLINK.COLNUMBER;
                   break;
             }
@@ -507,15 +507,15 @@ namespace Fenvalix.DataService
                   {
                      switch (detail.INFOTYPECODE)
                      {
-                        case 50922524720610339L:
+                        case Constants.SUBJ_DOC_BIRTHDATE_INFOTYPECODE:
                            dict.Add("BIRTHDATESORTVALUE", GetSortDate(detail.VALUE));
                            break;
-                        case 76247490993570318L:
-                        case 118752670665837020L:
-                        case 118757653798070029L:
+                        case Constants.DOC_EVENT_DATE_INFOTYPECODE:
+                        case Constants.SUBJ_DOC_BURIALDATE_INFOTYPECODE:
+                        case Constants.SUBJ_DOC_ENUMDATE_INFOTYPECODE:
                            dict.Add("EVENTDATESORTVALUE", GetSortDate(detail.VALUE));
                            break;
-                        case 50922524721291744L:
+                        case Constants.SUBJ_DOC_DEATHDATE_INFOTYPECODE:
                            dict.Add("DEATHDATESORTVALUE", GetSortDate(detail.VALUE));
                            break;
                      }

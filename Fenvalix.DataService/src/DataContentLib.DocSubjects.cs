@@ -34,9 +34,9 @@ namespace Fenvalix.DataService
                 {
                     // Two different info type codes each count as one role field, so a page
                     // holding one field of each code gives a RoleCount of 2.
-                    if (aField.INFOTYPECODE == 50922524714726524L)
+                    if (aField.INFOTYPECODE == Constants.SUBJ_DOC_ROLE_INFOTYPECODE)
                         _TemplateLib.GetDetailsLayout().Pages[0].RoleCount++;
-                    if (aField.INFOTYPECODE == 50922524720807730L)
+                    if (aField.INFOTYPECODE == Constants.SUBJ_DOC_RELATION_INFOTYPECODE)
                         _TemplateLib.GetDetailsLayout().Pages[0].RoleCount++;
                 }
             }

@@ -211,7 +211,7 @@ namespace Fenvalix.DataService
         // Only documents on these three templates get a primary media item. For every other
         // template the stored PRIMARYMEDIAID is written back unchanged, without checking it
         // against the media links.
-        bool hasIdentities = templateCodeValue == 50922030588982680L || templateCodeValue == 50922030588526043L || templateCodeValue == 50922030589897915L;
+        bool hasIdentities = templateCodeValue == Constants.PHOTO_TEMPLATE || templateCodeValue == Constants.MAP_TEMPLATE || templateCodeValue == Constants.VIDEO_TEMPLATE;
         if (displayOnEditId.HasValue)
         {
           foreach (MediaLinkModel mediaLink in doc.MediaLinks)

@@ -39,7 +39,7 @@ namespace Fenvalix.DataService
                 // IF the rec is not a reference AND there is a FIELFIELDDESCRIPTOR
                 // THEN try adding to the source content records
 
-                if (rec.INFOTYPECODE != 77796439747425673L
+                if (rec.INFOTYPECODE != Constants.SOURCE_ID_INFOTYPECODE
                     && rec.FIELDDESCCODE != null)
                 {
 

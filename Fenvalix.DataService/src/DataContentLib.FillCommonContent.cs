@@ -29,29 +29,29 @@ namespace Fenvalix.DataService
             {
                 switch(infotypecode)
                 {
-                    case 50922524713815216:
-                    case 50922524721169605:
-                    case 50922524721245718:
-                    case 200583198874438432:
-                    case 256397323669853457:
+                    case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE:
                         return DataSvc.GetDataAccess().GetIndexedNameValues(1);
 
-                    case 50922524713932581:
-                    case 50922524721797043:
-                    case 200732512290985530:
-                    case 200732604127353960:
+                    case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE:
                         return DataSvc.GetDataAccess().GetIndexedNameValues(2);
 
-                    case 50922524714161339:
-                    case 50922524721962890:
-                    case 200732625134553461:
-                    case 200903824592535146:
+                    case Constants.SUBJ_DOC_STREET_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_SHIPCALLSIGN_INFOTYPECODE:
                         return DataSvc.GetDataAccess().GetIndexedNameValues(3);
 
-                    case 50922524721816677:
-                    case 50922524721911197:
-                    case 200732657043759779:
-                    case 204042399644568900:
+                    case Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_FORMERLY_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE:
                         return DataSvc.GetDataAccess().GetIndexedNameValues(4);
                 }
             }
@@ -108,58 +108,58 @@ namespace Fenvalix.DataService
             {
                 case EChildListTabType.Person:
                     UpdateSubjDocDataModels(CurrentSubjectVM.GenericRecs,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746649404, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.GENERIC_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
                 case EChildListTabType.Censuses:
                     UpdateSubjDocDataModels(CurrentSubjectVM.CensusDocuments,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(82928144543919057, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.ALL_CENSUSES, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
                 case EChildListTabType.Civil:
                     UpdateSubjDocDataModels(CurrentSubjectVM.CivilRecs,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(82926535877273819, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.CIVIL_RECORDS_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
                 case EChildListTabType.Religious:
                     UpdateSubjDocDataModels(CurrentSubjectVM.ReligiousRecs,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746476683, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.RELIGIOUS_RECS_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
                 case EChildListTabType.Directories:
                     UpdateSubjDocDataModels(CurrentSubjectVM.Directories,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746299556, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.DIRECTORIES_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
                 case EChildListTabType.Land:
                     UpdateSubjDocDataModels(CurrentSubjectVM.LandRecords,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746372850, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.LAND_PROP_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
                 case EChildListTabType.News:
                     UpdateSubjDocDataModels(CurrentSubjectVM.NewsRecords,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746392794, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.NEWSPAPERS_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
                 case EChildListTabType.Communications:
                     UpdateSubjDocDataModels(CurrentSubjectVM.CommunicationRecs,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746225440, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.CORRESPONDENCE_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
                 case EChildListTabType.Business:
                     UpdateSubjDocDataModels(CurrentSubjectVM.BusinessRecs,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(50919782746301421, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.BUSINESS_RECS_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
 
                 case EChildListTabType.Historical:
                     UpdateSubjDocDataModels(CurrentSubjectVM.HistoricalRecs,
-                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(84516745283697346, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
+                        new ChangeTrackingCollection<SubjectDocDataModelVM>(GetDocumentsForSubject(Constants.HISTORICAL_RECS_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID).Select(sdl => { return new SubjectDocDataModelVM(sdl); })));
                     break;
                 case EChildListTabType.Images:
                     docList = new List<SubjectDocDataModelVM>();
                     // Image links are built one by one rather than by a Select, because THUMBNAIL
                     // is copied onto each view model after construction.
-                    foreach (SubjectDocDataModel docModel in GetDocumentsForSubject(50919782746216930, CurrentSubjectVM.SUBJECT.SUBJECTID))
+                    foreach (SubjectDocDataModel docModel in GetDocumentsForSubject(Constants.IMAGES_GROUP, CurrentSubjectVM.SUBJECT.SUBJECTID))
                     {
                         SubjectDocDataModelVM thumbDocModel = new SubjectDocDataModelVM(docModel);
                         thumbDocModel.THUMBNAIL = docModel.THUMBNAIL;

@@ -153,37 +153,37 @@ namespace Fenvalix.DataService {
                         // template here. A name detail that already has a saved value leaves its
                         // key empty, so the check further down is not added for it. If several
                         // template details share one info type, the last one wins.
-                        if (fieldModel.INFOTYPECODE == 50922524713815216L)
+                        if (fieldModel.INFOTYPECODE == Common.Constants.SUBJ_DOC_SURNAME_INFOTYPECODE)
                         {
                             personNameKey1 = infoDescCode.ToString();
                         }
 
-                        if (fieldModel.INFOTYPECODE == 50922524713932581L)
+                        if (fieldModel.INFOTYPECODE == Common.Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE)
                         {
                             personNameKey2 = infoDescCode.ToString();
                         }
 
-                        if (fieldModel.INFOTYPECODE == 256397323669853457L)
+                        if (fieldModel.INFOTYPECODE == Common.Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE)
                         {
                             shipNameKey = infoDescCode.ToString();
                         }
 
-                        if (fieldModel.INFOTYPECODE == 50922524721169605L)
+                        if (fieldModel.INFOTYPECODE == Common.Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE)
                         {
                             buildingNameKey = infoDescCode.ToString();
                         }
 
-                        if (fieldModel.INFOTYPECODE == 50922524721245718L)
+                        if (fieldModel.INFOTYPECODE == Common.Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE)
                         {
                             businessNameKey = infoDescCode.ToString();
                         }
 
-                        if (fieldModel.INFOTYPECODE == 79695149254341597L)
+                        if (fieldModel.INFOTYPECODE == Common.Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE)
                         {
                             nameValueKey = infoDescCode.ToString();
                         }
 
-                        if (fieldModel.INFOTYPECODE == 200583198874438432L)
+                        if (fieldModel.INFOTYPECODE == Common.Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE)
                         {
                             artifactNameKey = infoDescCode.ToString();
                         }

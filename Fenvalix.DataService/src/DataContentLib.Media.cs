@@ -760,7 +760,7 @@ namespace Fenvalix.DataService
             {
                 long? templateCode = document.TEMPLATECODE;
                 // Only documents with these template codes take their path from the media links.
-                if (templateCode == 50919782746216930 || templateCode == 50922030588982680 || templateCode == 50922030588526043 || templateCode == 50922030589909349 || templateCode == 50922030589897915)
+                if (templateCode == Constants.IMAGES_GROUP || templateCode == Constants.PHOTO_TEMPLATE || templateCode == Constants.MAP_TEMPLATE || templateCode == Constants.AUDIO_TEMPLATE || templateCode == Constants.VIDEO_TEMPLATE)
                 {
                     // Take the primary item, otherwise take the first item in the list
                     if (document.PRIMARYMEDIAID != null && document.PRIMARYMEDIAID > 0)

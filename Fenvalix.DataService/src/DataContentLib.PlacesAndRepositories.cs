@@ -99,7 +99,7 @@ namespace Fenvalix.DataService
             List<Fenvalix.Models.PLACEFORMATINFOTYPELINK> pList = new List<Fenvalix.Models.PLACEFORMATINFOTYPELINK>();
             // Codes of zero or less, and the default link code, produce an empty link list without
             // a database query.
-            if ((placeFormatCode > 0) && (placeFormatCode != 80888703471576237L)) //Default tlReferences link for new PlaceFormat
+            if ((placeFormatCode > 0) && (placeFormatCode != Constants.PLACE_FORMAT_NONE)) //Default tlReferences link for new PlaceFormat
             {
                 IEnumerable<dynamic> placeTypesQry = DataSvc.GetDataAccess().GetPlaceTypeLinks(placeFormatCode);
                 if (placeTypesQry != null)

@@ -419,86 +419,86 @@ namespace Fenvalix.DataService
                 string valText = "";
                 switch (fieldVM.INFOTYPECODE)
                 {
-                    case 130149011777540362:
+                    case Constants.RESEARCH_ALTID_INFOTYPECODE:
                         {
                             valText = projectModelVM.ALTERNATEID;
                             break;
                         }
 
-                    case 130149252175074644:
+                    case Constants.RESEARCH_COMMENTS_INFOTYPECODE:
                         {
                             valText = projectModelVM.COMMENTS;
                             break;
                         }
 
-                    case 130149317878180894:
+                    case Constants.RESEARCH_COMPLETED_INFOTYPECODE:
                         {
                             valText = (projectModelVM.COMPLETED ? "1" : "0");
                             break;
                         }
 
-                    case 130149239476454840:
+                    case Constants.RESEARCH_DESC_INFOTYPECODE:
                         {
                             valText = projectModelVM.DESCRIPTION;
                             break;
                         }
 
-                    case 130149338730928745:
+                    case Constants.RESEARCH_HIDDEN_INFOTYPECODE:
                         {
                             valText = (projectModelVM.HIDDEN ? "1" : "0");
                             break;
                         }
 
-                    case 130149360198672003:
+                    case Constants.RESEARCH_ID_INFOTYPECODE:
                         {
                             // Unsaved projects show "New" instead of the -1 placeholder id.
                             valText = (projectModelVM.PROJECTID > 0 ? projectModelVM.PROJECTID.ToString() : "New");
                             break;
                         }
 
-                    case 130149286881543050:
+                    case Constants.RESEARCH_PRIORITY_INFOTYPECODE:
                         {
                             valText = projectModelVM.PRIORITYRATING.ToString();
                             break;
                         }
 
-                    case 130149200491573633:
+                    case Constants.RESEARCH_PURPOSE_INFOTYPECODE:
                         {
                             valText = projectModelVM.PURPOSE;
                             break;
                         }
 
-                    case 130149033690769550:
+                    case Constants.RESEARCH_STATUS_INFOTYPECODE:
                         {
                             valText = projectModelVM.STATUSNOTE;
                             break;
                         }
 
-                    case 130148934418327662:
+                    case Constants.RESEARCH_TITLE_INFOTYPECODE:
                         {
                             valText = projectModelVM.TITLE;
                             break;
                         }
 
-                    case 130149437622055970:
+                    case Constants.RESEARCH_USERRATING_INFOTYPECODE:
                         {
                             valText = projectModelVM.USERRATING.ToString();
                             break;
                         }
 
-                    case 130214658422669781:
+                    case Constants.DATE_CREATED_INFOTYPECODE:
                         {
                             valText = DateTimeUtils.DateTimeString(projectModelVM.CREATEDDATE);
                             break;
                         }
 
-                    case 130214676049067803:
+                    case Constants.DATE_UPDATED_INFOTYPECODE:
                         {
                             valText = DateTimeUtils.DateTimeString(projectModelVM.UPDATEDDATE);
                             break;
                         }
 
-                    case 303613502379114910:
+                    case Constants.DOC_URL:
                         {
                             valText = projectModelVM.URL;
                             break;
@@ -525,37 +525,37 @@ namespace Fenvalix.DataService
 
             switch (infoTypeCode)
             {
-                case 130148934418327662:
+                case Constants.RESEARCH_TITLE_INFOTYPECODE:
                     {
                         _currentProject.TITLE = valText;
                         break;
                     }
 
-                case 130149011777540362:
+                case Constants.RESEARCH_ALTID_INFOTYPECODE:
                     {
                         _currentProject.ALTERNATEID = valText;
                         break;
                     }
 
-                case 130149200491573633:
+                case Constants.RESEARCH_PURPOSE_INFOTYPECODE:
                     {
                         _currentProject.PURPOSE = valText;
                         break;
                     }
 
-                case 130149033690769550:
+                case Constants.RESEARCH_STATUS_INFOTYPECODE:
                     {
                         _currentProject.STATUSNOTE = valText;
                         break;
                     }
 
-                case 130149239476454840:
+                case Constants.RESEARCH_DESC_INFOTYPECODE:
                     {
                         _currentProject.DESCRIPTION = valText;
                         break;
                     }
 
-                case 130149437622055970:
+                case Constants.RESEARCH_USERRATING_INFOTYPECODE:
                     {
                         // long.Parse throws on empty or non-numeric text, so the ratings need text
                         // that parses as a number.
@@ -563,32 +563,32 @@ namespace Fenvalix.DataService
                         break;
                     }
 
-                case 130149286881543050:
+                case Constants.RESEARCH_PRIORITY_INFOTYPECODE:
                     {
                         _currentProject.PRIORITYRATING = long.Parse(valText);
                         break;
                     }
 
-                case 130149252175074644:
+                case Constants.RESEARCH_COMMENTS_INFOTYPECODE:
                     {
                         _currentProject.COMMENTS = valText;
                         break;
                     }
 
-                case 130149317878180894:
+                case Constants.RESEARCH_COMPLETED_INFOTYPECODE:
                     {
                         // Any text other than "0" counts as true, including an empty string.
                         _currentProject.COMPLETED = (valText != "0");
                         break;
                     }
 
-                case 130149338730928745:
+                case Constants.RESEARCH_HIDDEN_INFOTYPECODE:
                     {
                         _currentProject.HIDDEN = (valText != "0");
                         break;
                     }
 
-                case 303613502379114910:
+                case Constants.DOC_URL:
                     {
                         _currentProject.URL = valText;
                         break;

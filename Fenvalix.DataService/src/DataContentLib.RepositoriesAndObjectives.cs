@@ -355,7 +355,7 @@ namespace Fenvalix.DataService
             RESEARCHOBJECTIVE model = GetResearchObjective(projectID, objectiveID);
             // The same template group code is used for the custom columns and the default columns
             // below.
-            model.CustomTaskColumns = GetCustomColumns(130987118591740995L);
+            model.CustomTaskColumns = GetCustomColumns(Constants.PLANNING_TASKS_LIST);
             _currentResearchObjective = new RESEARCHOBJECTIVEVM(model);
             }
         else
@@ -363,7 +363,7 @@ namespace Fenvalix.DataService
             if (_currentResearchObjective is null)
                 {
                 RESEARCHOBJECTIVE model = GetResearchObjective(projectID, objectiveID);
-                model.CustomTaskColumns = GetCustomColumns(130987118591740995L);
+                model.CustomTaskColumns = GetCustomColumns(Constants.PLANNING_TASKS_LIST);
                 _currentResearchObjective = new RESEARCHOBJECTIVEVM(model);
                 }
             }
@@ -390,7 +390,7 @@ namespace Fenvalix.DataService
             _currentResearchObjective.HIDDEN = true;
 
         _currentResearchObjective.Validate(null);
-        _currentResearchObjective.DefaultColumns = GetDataAccess().GetTemplateGroupByCode(130987118591740995L).DEFAULTCOLUMNS;
+        _currentResearchObjective.DefaultColumns = GetDataAccess().GetTemplateGroupByCode(Constants.PLANNING_TASKS_LIST).DEFAULTCOLUMNS;
 
         // Hidden projects are included in the list when either the objective or its project is
         // hidden, so the currently assigned project can still be chosen.

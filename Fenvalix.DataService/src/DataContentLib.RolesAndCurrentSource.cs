@@ -185,7 +185,7 @@ namespace Fenvalix.DataService
             {
                 CurrentSourceVM = new SOURCEVM(CreateNewSourceModel(sourceTemplateCode, out outSourceContent));
                 CurrentSourceVM.SourceContent = outSourceContent;
-                CurrentSourceVM.DefaultColumns = this.GetDataAccess().GetTemplateGroupByCode(131762954243777787).DEFAULTCOLUMNS;
+                CurrentSourceVM.DefaultColumns = this.GetDataAccess().GetTemplateGroupByCode(Constants.PLANNING_SEARCHRESULTS_LIST).DEFAULTCOLUMNS;
             }
             else
             {
@@ -205,7 +205,7 @@ namespace Fenvalix.DataService
             {
                 CurrentSourceVM = new SOURCEVM(LoadSourceModel(sourceID, out outSourceContent));
                 CurrentSourceVM.SourceContent = outSourceContent;
-                CurrentSourceVM.DefaultColumns = this.GetDataAccess().GetTemplateGroupByCode(131762954243777787).DEFAULTCOLUMNS;
+                CurrentSourceVM.DefaultColumns = this.GetDataAccess().GetTemplateGroupByCode(Constants.PLANNING_SEARCHRESULTS_LIST).DEFAULTCOLUMNS;
             }
             else
             {
@@ -317,7 +317,7 @@ namespace Fenvalix.DataService
             // code, so a new source always has a template.
             if (srcTemplateCode == null || srcTemplateCode <= 0)
                 srcTemplateCode = _TemplateLib.GetTemplateVM().DEFAULTCITETEMPLATE;
-            if (srcTemplateCode == null) srcTemplateCode = 77765119095430818;
+            if (srcTemplateCode == null) srcTemplateCode = Constants.SOURCE_TEMPLATE_REGISTER;
             retval = new SOURCE()
             {
                 ALTERNATEID = "",
@@ -440,35 +440,35 @@ namespace Fenvalix.DataService
             // other template uses the media type field.
             switch(retval.SOURCETEMPLATECODE)
             {
-                case 77729153271532533:
-                    lTemplateFieldID = 273908250448047249;
+                case Constants.SOURCE_TEMPLATE_BOOK:
+                    lTemplateFieldID = Constants.SOURCE_BOOK_INFORECS_LIST;
                     break;
-                case 77761008260643179:
-                    lTemplateFieldID = 273908272593753978;
+                case Constants.SOURCE_TEMPLATE_CERTIFICATE:
+                    lTemplateFieldID = Constants.SOURCE_CERT_INFORECS_LIST;
                     break;
-                case 77765906724393739:
-                    lTemplateFieldID = 273908383012261688;
+                case Constants.SOURCE_TEMPLATE_COMMUNICATIONS:
+                    lTemplateFieldID = Constants.SOURCE_COMMS_INFORECS_LIST;
                     break;
-                case 77765378580141533:
-                    lTemplateFieldID = 273908296104579926;
+                case Constants.SOURCE_TEMPLATE_DOCUMENT:
+                    lTemplateFieldID = Constants.SOURCE_DOC_INFORECS_LIST;
                     break;
-                case 77765382027983851:
-                    lTemplateFieldID = 273908305103689131;
+                case Constants.SOURCE_TEMPLATE_IMAGE:
+                    lTemplateFieldID = Constants.SOURCE_IMAGE_INFORECS_LIST;
                     break;
-                case 77763030526919243:
-                    lTemplateFieldID = 273908280185512363;
+                case Constants.SOURCE_TEMPLATE_JOURNAL:
+                    lTemplateFieldID = Constants.SOURCE_JOURNAL_INFORECS_LIST;
                     break;
-                case 77764373485236449:
-                    lTemplateFieldID = 273908287583886614;
+                case Constants.SOURCE_TEMPLATE_NEWSPAPER:
+                    lTemplateFieldID = Constants.SOURCE_NEWS_INFORECS_LIST;
                     break;
-                case 77765119095430818:
-                    lTemplateFieldID = 273908292018955009;
+                case Constants.SOURCE_TEMPLATE_REGISTER:
+                    lTemplateFieldID = Constants.SOURCE_REG_INFORECS_LIST;
                     break;
-                case 77765383651985061:
-                    lTemplateFieldID = 273908374288193502;
+                case Constants.SOURCE_TEMPLATE_WEBSITE:
+                    lTemplateFieldID = Constants.SOURCE_WEBSITE_INFORECS_LIST;
                     break;
                 default:
-                    lTemplateFieldID = 131762954243777788; // MEDIATYPE
+                    lTemplateFieldID = Constants.SOURCE_INFORECS_LIST; // MEDIATYPE
                     break;
             }
             // Custom columns are loaded only when a positive template code is known; a null code

@@ -152,7 +152,7 @@ namespace Fenvalix.DataService
             {
                 string sums = "";
                 // When the template has no place format, this fixed code is used in its place.
-                long placeFormatCode = _TemplateLib.GetTemplateVM().PLACEFORMATCODE ?? 50921468921123578L;
+                long placeFormatCode = _TemplateLib.GetTemplateVM().PLACEFORMATCODE ?? Constants.CLASSIC_PLACEFORMATCODE;
 
                 // A single placeInfo object is reused for every record, so GetPlaceFormatLevel
                 // must set LEVEL and PRIORITY on every call, or values from the previous record

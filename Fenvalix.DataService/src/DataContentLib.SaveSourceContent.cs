@@ -63,7 +63,7 @@ namespace Fenvalix.DataService
                         // For this info type the display shows the source ID, or "New" while the
                         // source has a negative (unsaved) ID. UnloadSourceContent turns "New" back
                         // into "-1".
-                        if (newField.INFOTYPECODE == 77796439747425673L) {
+                        if (newField.INFOTYPECODE == Constants.SOURCE_ID_INFOTYPECODE) {
                             if (newField.SOURCEID < 0)
                                 stringValue = "New";
                             else
@@ -123,7 +123,7 @@ namespace Fenvalix.DataService
                         String valueStr = ObjectToText(valueObj, srcModelVM.SourceContentRecs[index].VALUETYPE);
                         // Reverses the display substitution made in NewSourceContent, so a new
                         // source's ID field is stored as "-1" and not as the text "New".
-                        if (srcModelVM.SourceContentRecs[index].INFOTYPECODE == 77796439747425673L && valueStr == "New") {
+                        if (srcModelVM.SourceContentRecs[index].INFOTYPECODE == Constants.SOURCE_ID_INFOTYPECODE && valueStr == "New") {
                                 valueStr = "-1";
                         }
                         // The typed text is kept in FIELDVALUESTRING before a lookup replaces
@@ -423,23 +423,23 @@ namespace Fenvalix.DataService
                 contentItem.ISCONTENT = false;
                 switch (contentItem.INFOTYPECODE)
                 {
-                    case 77446341275453667L:
+                    case Constants.SOURCE_TITLE_INFOTYPECODE:
                         sourceVM.SOURCETITLE = fieldValue ?? "";
                         contentItem.AcceptChanges();
                         break;
-                    case 77446541792033949L:
+                    case Constants.SOURCE_LABEL_INFOTYPECODE:
                         sourceVM.SOURCELABEL = fieldValue ?? "";
                         contentItem.AcceptChanges();
                         break;
-                    case 77446827613822494L:
+                    case Constants.SOURCE_FILEORCOLLECTIONNAME_INFOTYPECODE:
                         sourceVM.COLLECTIONNAME = fieldValue ?? "";
                         contentItem.AcceptChanges();
                         break;
-                    case 77446691887644885L:
+                    case Constants.SOURCE_ARTICLETITLE_INFOTYPECODE:
                         sourceVM.ARTICLETITLE = fieldValue ?? "";
                         contentItem.AcceptChanges();
                         break;
-                    case 77446710276827771L:
+                    case Constants.SOURCE_AUTHORID_INFOTYPECODE:
                         // Numeric columns become null when the text does not parse, for example an
                         // empty field.
                         if (Int64.TryParse(fieldValue, out Int64 authorID))
@@ -452,7 +452,7 @@ namespace Fenvalix.DataService
                         }
                         contentItem.AcceptChanges();
                         break;
-                    case 226269192341769017L:
+                    case Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE:
                         if (Int64.TryParse(fieldValue, out Int64 interviewerID))
                         {
                             sourceVM.WEBSITEOWNERID = interviewerID;
@@ -463,7 +463,7 @@ namespace Fenvalix.DataService
                         }
                         contentItem.AcceptChanges();
                         break;
-                    case 77446859820997381L:
+                    case Constants.SOURCE_PUBLISHERID_INFOTYPECODE:
                         if (Int64.TryParse(fieldValue, out Int64 publisherID))
                         {
                             sourceVM.PUBLISHERID = publisherID;
@@ -474,11 +474,11 @@ namespace Fenvalix.DataService
                         }
                         contentItem.AcceptChanges();
                         break;
-                    case 77446507955593618L:
+                    case Constants.SOURCE_SRCURL_INFOTYPECODE:
                         sourceVM.URL = fieldValue ?? "";
                         contentItem.AcceptChanges();
                         break;
-                    case 208889786541007581L:
+                    case Constants.SOURCE_QUICKCAPTUREURL_INFOTYPECODE:
                         sourceVM.QUICKURL = fieldValue ?? "";
                         contentItem.AcceptChanges();
                         break;
@@ -493,7 +493,7 @@ namespace Fenvalix.DataService
                         }
                         contentItem.AcceptChanges();
                         break;
-                    case 124451996257303595L:
+                    case Constants.DOC_USER_RATING_INFOTYPECODE:
                         if (Int32.TryParse(fieldValue, out Int32 userRating))
                         {
                             sourceVM.USERRATING = userRating;
@@ -504,7 +504,7 @@ namespace Fenvalix.DataService
                         }
                         contentItem.AcceptChanges();
                         break;
-                    case 77447242398366979L:
+                    case Constants.SOURCE_MEDIATYPEID_INFOTYPECODE:
                         if (Int64.TryParse(fieldValue, out Int64 mediaType))
                         {
                             sourceVM.MEDIATYPEID = mediaType;
@@ -515,17 +515,17 @@ namespace Fenvalix.DataService
                         }
                         contentItem.AcceptChanges();
                         break;
-                    case 77446553633773434L:
+                    case Constants.SOURCE_SOURCELOCATION_INFOTYPECODE:
                         sourceVM.SOURCELOCATION = fieldValue ?? "";
                         contentItem.AcceptChanges();
                         break;               
-                    case 227828759825790315L:
+                    case Constants.SOURCE_ALTERNATEID_INFOTYPECODE:
                         sourceVM.ALTERNATEID = fieldValue ?? "";
                         contentItem.AcceptChanges();
                         break;
                     // The source ID field is display-only: it is neither copied nor saved as
                     // content.
-                    case 77796439747425673L:
+                    case Constants.SOURCE_ID_INFOTYPECODE:
                         break;
                     default:
                         if (contentItem.IsChanged)

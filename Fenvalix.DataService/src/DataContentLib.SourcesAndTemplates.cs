@@ -307,10 +307,10 @@ namespace Fenvalix.DataService
             if (CurrentSourceVM != null)
             {
                 // source title
-                if (infoTypeCode == 77446341275453667L)
+                if (infoTypeCode == Constants.SOURCE_TITLE_INFOTYPECODE)
                     CurrentSourceVM.SOURCETITLE = outputValue;
                 // source label
-                else if (infoTypeCode == 77446541792033949L)
+                else if (infoTypeCode == Constants.SOURCE_LABEL_INFOTYPECODE)
                     CurrentSourceVM.SOURCELABEL = outputValue;
             }
         }

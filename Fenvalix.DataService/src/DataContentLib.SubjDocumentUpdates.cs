@@ -79,12 +79,12 @@ namespace Fenvalix.DataService
                 {
                     // Fields with either of these two info type codes each add one to RoleCount. A
                     // field list with neither code leaves the count at zero.
-                    if (fvm.INFOTYPECODE == 50922524714726524L)
+                    if (fvm.INFOTYPECODE == Constants.SUBJ_DOC_ROLE_INFOTYPECODE)
                     {
                         _TemplateLib.GetDetailsLayout().Pages[0].RoleCount++;
                     }
 
-                    if (fvm.INFOTYPECODE == 50922524720807730L)
+                    if (fvm.INFOTYPECODE == Constants.SUBJ_DOC_RELATION_INFOTYPECODE)
                     {
                         _TemplateLib.GetDetailsLayout().Pages[0].RoleCount++;
                     }
@@ -155,59 +155,59 @@ namespace Fenvalix.DataService
             {
                 switch (subjDocModelVM.DetailContentRecs[i].INFOTYPECODE)
                 {
-                    case 50922524714202988L:
+                    case Constants.DOC_EVENT_DAY_INFOTYPECODE:
                         eventYearIndex = i;
                         break;
-                    case 50922524713693617L:
+                    case Constants.DOC_EVENT_MONTH_INFOTYPECODE:
                         eventMonthIndex = i;
                         break;
-                    case 50922524713957059L:
+                    case Constants.DOC_EVENT_YEAR_INFOTYPECODE:
                         eventDayIndex = i;
                         break;
-                    case 76247490993570318L:
+                    case Constants.DOC_EVENT_DATE_INFOTYPECODE:
                         eventDateIndex = i;
                         break;
 
-                    case 50922524714201076L:
+                    case Constants.SUBJ_DOC_BIRTHDAY_INFOTYPECODE:
                         event2YearIndex = i;
                         break;
-                    case 50922524714063248L:
+                    case Constants.SUBJ_DOC_BIRTHMONTH_INFOTYPECODE:
                         event2MonthIndex = i;
                         break;
-                    case 50922524713841696L:
+                    case Constants.SUBJ_DOC_BIRTHYEAR_INFOTYPECODE:
                         event2DayIndex = i;
                         break;
-                    case 50922524720610339L:
+                    case Constants.SUBJ_DOC_BIRTHDATE_INFOTYPECODE:
                         event2DateIndex = i;
                         break;
 
-                    case 50922524720550486L:
+                    case Constants.SUBJ_DOC_DEATHDAY_INFOTYPECODE:
                         event3YearIndex = i;
                         break;
-                    case 50922524720513289L:
+                    case Constants.SUBJ_DOC_DEATHMONTH_INFOTYPECODE:
                         event3MonthIndex = i;
                         break;
-                    case 50922524720763598L:
+                    case Constants.SUBJ_DOC_DEATHYEAR_INFOTYPECODE:
                         event3DayIndex = i;
                         break;
-                    case 50922524721291744L:
+                    case Constants.SUBJ_DOC_DEATHDATE_INFOTYPECODE:
                         event3DateIndex = i;
                         break;
 
-                    case 50922524714610257L:
+                    case Constants.SUBJ_DOC_ENUMDAY_INFOTYPECODE:
                         event4YearIndex = i;
                         break;
-                    case 50922524714607544L:
+                    case Constants.SUBJ_DOC_ENUMMONTH_INFOTYPECODE:
                         event4MonthIndex = i;
                         break;
-                    case 50922524714630385L:
+                    case Constants.SUBJ_DOC_ENUMYEAR_INFOTYPECODE:
                         event4DayIndex = i;
                         break;
-                    case 118757653798070029L:
+                    case Constants.SUBJ_DOC_ENUMDATE_INFOTYPECODE:
                         event4DateIndex = i;
                         break;
 
-                    case 118752652144786496L:
+                    case Constants.SUBJ_DOC_FUNERALDATE_INFOTYPECODE:
                         eventClaratHistIndex = i;
                         break;
                 }
@@ -329,7 +329,7 @@ namespace Fenvalix.DataService
             }
             // For this event type only, the first event's year, month and day parts are also
             // copied into the eventClaratHist field, using the same format.
-            if (eventType == 50921392431819928L && eventClaratHistIndex > -1)
+            if (eventType == Constants.BURIAL_EVENTTYPE && eventClaratHistIndex > -1)
             {
                 if (eventYearIndex > -1 || eventMonthIndex > -1 || eventDayIndex > -1)
                 {

@@ -241,16 +241,16 @@ namespace Fenvalix.DataService
                 switch (subject.SUBJECTTYPE)
                 {
                     case 2:
-                        type = 200729218838089937;
+                        type = Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE;
                         break;
                     case 4:
-                        type = 200729335670194580;
+                        type = Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE;
                         break;
                     case 8:
-                        type = 200729387923433806;
+                        type = Constants.SUBJ_SHIPTYPE_INFOTYPECODE;
                         break;
                     case 16:
-                        type = 200729414757766841;
+                        type = Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE;
                         break;
                 }
                 if (type > 0)
@@ -384,16 +384,16 @@ namespace Fenvalix.DataService
                 switch (subject.SUBJECTTYPE)
                 {
                     case 2:
-                        type = 200729218838089937;
+                        type = Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE;
                         break;
                     case 4:
-                        type = 200729335670194580;
+                        type = Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE;
                         break;
                     case 8:
-                        type = 200729387923433806;
+                        type = Constants.SUBJ_SHIPTYPE_INFOTYPECODE;
                         break;
                     case 16:
-                        type = 200729414757766841;
+                        type = Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE;
                         break;
                 }
                 if (type > 0)

@@ -96,19 +96,19 @@ namespace Fenvalix.DataService
                     case (int)ESubjectType.Person:  
                         switch (contentItem.INFOTYPECODE)  // Look for specific index: type
                         {
-                            case 50922524713815216L:
+                            case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME1 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 50922524713932581L:
+                            case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME2 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 50922524721962890L:
+                            case Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME3 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 50922524721816677L:
+                            case Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME4 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
@@ -121,20 +121,20 @@ namespace Fenvalix.DataService
                     case (int)ESubjectType.Cluster:  
                         switch (contentItem.INFOTYPECODE)  // Look for specific index: type
                         {
-                            case 50922524721245718L:
+                            case Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME1 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 50922524713815216L:
-                            case 50922524721797043L:
+                            case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:
+                            case Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME2 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 50922524713932581L:
+                            case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME3 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 79695149254341597L:
+                            case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
                                 // For this code, the info description code decides whether the
                                 // value is the fourth name or the first.
                                 if (contentItem.INFODESCCODE == 50923311288518178L ||
@@ -154,21 +154,21 @@ namespace Fenvalix.DataService
                     case (int)ESubjectType.Building:  
                         switch (contentItem.INFOTYPECODE)  // Look for specific index: type
                         {
-                            case 50922524721169605L:
-                            case 79695149254341597L:
-                            case 79768377692413626L:
+                            case Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE:
+                            case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
+                            case Constants.SUBJ_DOC_PLACE_HABITATION_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME1 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 50922524713732858L:
+                            case Constants.SUBJ_DOC_HOUSENUM_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME2 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 50922524714161339L:
+                            case Constants.SUBJ_DOC_STREET_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME3 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 50922524721911197L:
+                            case Constants.SUBJ_DOC_FORMERLY_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME4 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
@@ -181,20 +181,20 @@ namespace Fenvalix.DataService
                     case (int)ESubjectType.Note:  
                         switch (contentItem.INFOTYPECODE)  // Look for specific index: type
                         {
-                            case 79695149254341597L:
-                            case 256397323669853457L:
+                            case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
+                            case Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME1 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 200732512290985530L:
+                            case Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME2 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 200903824592535146L:
+                            case Constants.SUBJ_DOC_SHIPCALLSIGN_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME3 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 204042399644568900L:
+                            case Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME4 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
@@ -207,20 +207,20 @@ namespace Fenvalix.DataService
                     case (int)ESubjectType.Artifact:
                         switch (contentItem.INFOTYPECODE)  // Look for specific index: type
                         {
-                            case 79695149254341597L:
-                            case 200583198874438432L:
+                            case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
+                            case Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME1 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 200732604127353960L:
+                            case Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME2 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 200732625134553461L:
+                            case Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME3 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
-                            case 200732657043759779L:
+                            case Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE:
                                 subjDocModelVM.SUBJDOCLINK.ACTUALNAME4 = fieldValue;
                                 contentItem.ISCONTENT = false;
                                 break;
