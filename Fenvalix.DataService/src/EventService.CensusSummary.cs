@@ -40,9 +40,9 @@ namespace Fenvalix.DataService
                 // Every head-of-household template replaces the role the person came in with. It
                 // sets a fixed role code and marks the role as not a relation, so the summary
                 // reads as a household tally rather than a personal entry.
-                case 50922030588121483:
+                case Common.Constants.US_1790_Census_Template:
                     evtPerson.Role1 = "Head of Household";
-                    evtPerson.ROLE1CODE = 118617003851170819;
+                    evtPerson.ROLE1CODE = Common.Constants.ROLECODE_HEADOFHOUSEHOLD;
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
@@ -84,10 +84,10 @@ namespace Fenvalix.DataService
 
                 // Both template codes share the same layout and the same info types, so they
                 // produce the same abstract.
-                case 50922030588626241:
-                case 50922030588873096:
+                case Common.Constants.US_1810_Census_Template:
+                case Common.Constants.US_1800_Census_Template:
                     evtPerson.Role1 = "Head of Household";
-                    evtPerson.ROLE1CODE = 118617003851170819;
+                    evtPerson.ROLE1CODE = Common.Constants.ROLECODE_HEADOFHOUSEHOLD;
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
@@ -122,9 +122,9 @@ namespace Fenvalix.DataService
                         evtPerson.EventSummary.Append(counts.ToString());
                     break;
 
-                case 50922030588941674:
+                case Common.Constants.US_1820_Census_Template:
                     evtPerson.Role1 = "Head of Household";
-                    evtPerson.ROLE1CODE = 118617003851170819;
+                    evtPerson.ROLE1CODE = Common.Constants.ROLECODE_HEADOFHOUSEHOLD;
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
@@ -196,10 +196,10 @@ namespace Fenvalix.DataService
 
                 // Both template codes share the thirteen five- and ten-year bands for whites and
                 // the six wider bands for the other groups.
-                case 50922030589299932:
-                case 50922030589503851:
+                case Common.Constants.US_1840_Census_Template:
+                case Common.Constants.US_1830_Census_Template:
                     evtPerson.Role1 = "Head of Household";
-                    evtPerson.ROLE1CODE = 118617003851170819;
+                    evtPerson.ROLE1CODE = Common.Constants.ROLECODE_HEADOFHOUSEHOLD;
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
@@ -284,12 +284,12 @@ namespace Fenvalix.DataService
                     break;
 
                 // All four template codes share the same layout and the same info types.
-                case 50922030589548530:
-                case 50922030589615851:
-                case 64506852105617868:
-                case 75414069352256020:
+                case Common.Constants.CanadaFr_1831_Census_Template:
+                case Common.Constants.CanadaFr_1825_Census_Template:
+                case Common.Constants.CanadaE_1825_Census_Template:
+                case Common.Constants.CanadaE_1831_Census_Template:
                     evtPerson.Role1 = "Head of Household";
-                    evtPerson.ROLE1CODE = 118617003851170819;
+                    evtPerson.ROLE1CODE = Common.Constants.ROLECODE_HEADOFHOUSEHOLD;
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
@@ -329,11 +329,11 @@ namespace Fenvalix.DataService
                     break;
 
                 // All three template codes share the same layout and the same info types.
-                case 50922030590033899:
-                case 74919061280166030:
-                case 98480318249237878:
+                case Common.Constants.CanadaFr_1842_Census_Template:
+                case Common.Constants.CanadaE_1842_Census_Template:
+                case Common.Constants.CanadaWEng_1842_Census_Template:
                     evtPerson.Role1 = "Head of Household";
-                    evtPerson.ROLE1CODE = 118617003851170819;
+                    evtPerson.ROLE1CODE = Common.Constants.ROLECODE_HEADOFHOUSEHOLD;
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
@@ -372,9 +372,9 @@ namespace Fenvalix.DataService
                 // This template reuses some codes from the older bands, such as the male 20, 30
                 // and 40 band codes. It gives them new labels with inclusive "thru" ranges, so the
                 // same stored field is shown under a different heading here.
-                case 50922030589503614:
+                case Common.Constants.CanadaNS_1851_Census_Template:
                     evtPerson.Role1 = "Head of Household";
-                    evtPerson.ROLE1CODE = 118617003851170819;
+                    evtPerson.ROLE1CODE = Common.Constants.ROLECODE_HEADOFHOUSEHOLD;
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
@@ -404,9 +404,9 @@ namespace Fenvalix.DataService
                     // after the female section.
                     break;
 
-                case 50922030589523941:
+                case Common.Constants.CanadaNS_1861_Census_Template:
                     evtPerson.Role1 = "Head of Household";
-                    evtPerson.ROLE1CODE = 118617003851170819;
+                    evtPerson.ROLE1CODE = Common.Constants.ROLECODE_HEADOFHOUSEHOLD;
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
@@ -467,9 +467,9 @@ namespace Fenvalix.DataService
 
                 // In this template the bands do not share endpoints. For example, 0 to 4 is
                 // followed by 5 to 15 and 16 to 20, so each label shows its own inclusive range.
-                case 76383665865855795:
+                case Common.Constants.CanadaPEI_1861_Census_Template:
                     evtPerson.Role1 = "Head of Household";
-                    evtPerson.ROLE1CODE = 118617003851170819;
+                    evtPerson.ROLE1CODE = Common.Constants.ROLECODE_HEADOFHOUSEHOLD;
                     evtPerson.RoleIsRelation = false;
 
                     counts = new StringBuilder();
@@ -543,7 +543,7 @@ namespace Fenvalix.DataService
                         case 50922030588395742:
                         case 50922030588813690:
                             evtPerson.Role1 = "Deceased";
-                            evtPerson.ROLE1CODE = 118617003841950684;
+                            evtPerson.ROLE1CODE = Common.Constants.ROLECODE_DECEASED;
                             isDeceased = true;
                             break;
                     }
@@ -551,9 +551,9 @@ namespace Fenvalix.DataService
                     // The person's details are written only if at least one of these three info
                     // types is present. || stops at the first one found, and docs is overwritten
                     // by each call that runs. docs is not read after this point.
-                    if (HasInfoType(50922524714169122, true, out List<long> docs)
-                        || HasInfoType(50922524714489499, true, out docs)
-                        || HasInfoType(50922524714005540, true, out docs))
+                    if (HasInfoType(Common.Constants.SUBJ_DOC_SEX_INFOTYPECODE, true, out List<long> docs)
+                        || HasInfoType(Common.Constants.SUBJ_DOC_MARITALSTATUS_INFOTYPECODE, true, out docs)
+                        || HasInfoType(Common.Constants.SUBJ_DOC_AGE_INFOTYPECODE, true, out docs))
                     {
                         // Each UpdateCensusSummary2 call adds its value to the person's summary
                         // using the given format. The order of these calls is the order of the
@@ -576,26 +576,26 @@ namespace Fenvalix.DataService
                         // The dollar sign is in the format string, so the stored value should hold
                         // only the number. A stored value such as 500 prints as "$500 real
                         // estate".
-                        UpdateCensusSummary2(evtPerson.EventSummary, "${0} real estate", GetDetailStringForInfoType(docSubj, 50922524715481387)); //PERSONREALESTATE
-                        UpdateCensusSummary2(evtPerson.EventSummary, "${0} personal estate", GetDetailStringForInfoType(docSubj, 50922524719738680));
+                        UpdateCensusSummary2(evtPerson.EventSummary, "${0} real estate", GetDetailStringForInfoType(docSubj, Common.Constants.SUBJ_DOC_REALESTATE_INFOTYPECODE)); //PERSONREALESTATE
+                        UpdateCensusSummary2(evtPerson.EventSummary, "${0} personal estate", GetDetailStringForInfoType(docSubj, Common.Constants.SUBJ_DOC_PERSONALESTATE_INFOTYPECODE));
 
                         // The marriage items come in pairs, the age at first marriage and then the
                         // years married. They are kept together so they read as one part of the
                         // abstract.
-                        UpdateCensusSummary2(evtPerson.EventSummary, "first married age {0}", GetDetailStringForInfoType(docSubj, 50922524720574864));
-                        UpdateCensusSummary2(evtPerson.EventSummary, "married {0} years", GetDetailStringForInfoType(docSubj, 50922524720173115)); //PERSONMARRIEDYEARS
+                        UpdateCensusSummary2(evtPerson.EventSummary, "first married age {0}", GetDetailStringForInfoType(docSubj, Common.Constants.SUBJ_DOC_AGEFIRSTMARRIAGE_INFOTYPECODE));
+                        UpdateCensusSummary2(evtPerson.EventSummary, "married {0} years", GetDetailStringForInfoType(docSubj, Common.Constants.SUBJ_DOC_YEARSMARRIED_INFOTYPECODE)); //PERSONMARRIEDYEARS
 
                         // Children born is written before children still living. This keeps the
                         // two counts next to each other in the abstract.
-                        UpdateCensusSummary2(evtPerson.EventSummary, "{0} children born", GetDetailStringForInfoType(docSubj, 50922524720398754)); //PERSONCHILDRENCOUNT
-                        UpdateCensusSummary2(evtPerson.EventSummary, "{0} children still living", GetDetailStringForInfoType(docSubj, 50922524714545885)); //PERSONCHILDRENLIVINGCOUNT
+                        UpdateCensusSummary2(evtPerson.EventSummary, "{0} children born", GetDetailStringForInfoType(docSubj, Common.Constants.SUBJ_DOC_CHILDRENBORN_INFOTYPECODE)); //PERSONCHILDRENCOUNT
+                        UpdateCensusSummary2(evtPerson.EventSummary, "{0} children still living", GetDetailStringForInfoType(docSubj, Common.Constants.SUBJ_DOC_CHILDRENLIVING_INFOTYPECODE)); //PERSONCHILDRENLIVINGCOUNT
                         // The length of illness is written only for the deceased templates picked
                         // above. For every other template this info type is not read.
                         if (isDeceased)
                         {
-                            UpdateCensusSummary2(evtPerson.EventSummary, "length of illiness was {0}", GetDetailStringForInfoType(docSubj, 50922524721385083)); //PERSONILLNESSLENGTH
+                            UpdateCensusSummary2(evtPerson.EventSummary, "length of illiness was {0}", GetDetailStringForInfoType(docSubj, Common.Constants.SUBJ_DOC_NUMBERDAYSILL_INFOTYPECODE)); //PERSONILLNESSLENGTH
                         }
-                        GetDetailStringForInfoType(docSubj, 50922524714169122);
+                        GetDetailStringForInfoType(docSubj, Common.Constants.SUBJ_DOC_SEX_INFOTYPECODE);
                     }
                     break;
             }

@@ -206,7 +206,7 @@ namespace Fenvalix.DataService
                 {
                     // The two vital checks are passed different flags here: true for the birth
                     // lookup and false for the death lookup.
-                    case 50921392429831852L:
+                    case Constants.BIRTH_EVENTTYPE:
                         //check for both, and just mark primary date if birth is found, and continue as normal
                         Wrappers.AssertedTargetModelVM birthEvent;
                         if (BuildBirthEvent(docSubjVM, primeDocEvent, true, out birthEvent))
@@ -222,7 +222,7 @@ namespace Fenvalix.DataService
 
                     // Mirror of the case above: the death lookup gets true. A birth computed from
                     // age at death is used only when no direct birth is found.
-                    case 50921392431870872L:
+                    case Constants.DEATH_EVENTTYPE:
                         //check for both, and just mark primary date if death is found, and continue as normal
                         Wrappers.AssertedTargetModelVM deathEvent;
                         if (BuildDeathEvent(docSubjVM, primeDocEvent, true, out deathEvent))
@@ -246,7 +246,7 @@ namespace Fenvalix.DataService
                         break;
                     // The document's own event is returned as a vital event only when it has a
                     // date or a place.
-                    case 50921392431732041L:
+                    case Constants.MARRIAGE_EVENTTYPE:
                         if (!string.IsNullOrEmpty(primeDocEvent.TargetDATE) || !string.IsNullOrEmpty(primeDocEvent.PLACESUMMARY))
                         {
                             VitalEvents.Add(primeDocEvent);
@@ -718,13 +718,13 @@ namespace Fenvalix.DataService
                 bChanged = bChanged || content.VALUEIsChanged;
                 switch (pair.Key)
                 {
-                    case 50922524720833481L:
+                    case Constants.SUBJ_DOC_ADDRESS_INFOTYPECODE:
                         PlaceDetailAddress = GetDetailStringValue(docSubj, pair.Value, pair.Key, roleCode);
                         break;
-                    case 50922524713732858L:
+                    case Constants.SUBJ_DOC_HOUSENUM_INFOTYPECODE:
                         PlaceDetailVillage = GetDetailStringValue(docSubj, pair.Value, pair.Key, roleCode);
                         break;
-                    case 50922524714161339L:
+                    case Constants.SUBJ_DOC_STREET_INFOTYPECODE:
                         PlaceDetailCity = GetDetailStringValue(docSubj, pair.Value, pair.Key, roleCode);
                         break;
                     default:
@@ -812,38 +812,38 @@ namespace Fenvalix.DataService
         {
             // Tries each detail type in turn and uses the first non-empty result; the fallbacks
             // depend on the document's template code.
-            string retVal = GetDetailStringForInfoType(docSubj, 50922524714147297L, roleCode);
+            string retVal = GetDetailStringForInfoType(docSubj, Constants.SUBJ_DOC_BPLACE_GENERAL_INFOTYPECODE, roleCode);
             if (string.IsNullOrEmpty(retVal))
             {
-                retVal = GetDetailStringForInfoType(docSubj, 50922524721337851L, roleCode);
+                retVal = GetDetailStringForInfoType(docSubj, Constants.SUBJ_DOC_BPLACE_US_INFOTYPECODE, roleCode);
                 if (string.IsNullOrEmpty(retVal))
                 {
-                    retVal = GetDetailStringForInfoType(docSubj, 50922524721094436L, roleCode);
+                    retVal = GetDetailStringForInfoType(docSubj, Constants.SUBJ_DOC_BPLACECANADA_INFOTYPECODE, roleCode);
                     if (string.IsNullOrEmpty(retVal))
                     {
                         long tempCode = _DocDataVM.TEMPLATECODE ?? 0;
-                        if (GetBoolDetailString(docSubj, 50922524720980022L))
+                        if (GetBoolDetailString(docSubj, Constants.SUBJ_DOC_BORNSAMECOUNTY_INFOTYPECODE))
                         {
                             retVal = _dataService.GetPartialPlaceSummary(_DocDataVM, 2, 0);
                         }
                         else if (tempCode == 50922030589368577L)
                         {
-                            retVal = GetDetailStringForInfoType(docSubj, 50922524720945819L, roleCode);
+                            retVal = GetDetailStringForInfoType(docSubj, Constants.SUBJ_DOC_BPLACE_ENG_IRELAND_INFOTYPECODE, roleCode);
                         }
                         else if (tempCode == 50922030589447752L)
                         {
-                            retVal = GetDetailStringForInfoType(docSubj, 50922524720964333L, roleCode);
+                            retVal = GetDetailStringForInfoType(docSubj, Constants.SUBJ_DOC_BPLACE_ENG_SCOT_IREL_INFOTYPECODE, roleCode);
                         }
                         else if (tempCode == 50922030587784804L)
                         {
-                            retVal = GetDetailStringForInfoType(docSubj, 50922524720911742L, roleCode);
+                            retVal = GetDetailStringForInfoType(docSubj, Constants.SUBJ_DOC_BPLACE_SCOT_IREL_INFOTYPECODE, roleCode);
                         }
                         //parish records
                         else if (tempCode == 50922030587479010L)
                         {
                             // " Parish" is appended even when the lookup returns empty, giving "
                             // Parish" alone in that case.
-                            retVal = GetDetailStringForInfoType(docSubj, 114452674930478259L, roleCode);
+                            retVal = GetDetailStringForInfoType(docSubj, Constants.SUBJ_DOC_BPLACE_PARISH_INFOTYPECODE, roleCode);
                             retVal += " Parish";
                         }
                     }

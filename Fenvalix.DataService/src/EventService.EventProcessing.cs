@@ -261,8 +261,8 @@ namespace Fenvalix.DataService
             }
             
 
-            string certNumber = GetCommonStringForInfoType(77446637764541726L);
-            string naturalizationNo = GetDetailStringForInfoType(docSubj, 77446637764541726L);
+            string certNumber = GetCommonStringForInfoType(Constants.SUBJ_DOC_CERTIFICATENUM_INFOTYPECODE);
+            string naturalizationNo = GetDetailStringForInfoType(docSubj, Constants.SUBJ_DOC_CERTIFICATENUM_INFOTYPECODE);
             // The shared document-level value is preferred. The per-subject value with the same
             // information type is used only when the shared one is empty, so "Certificate #"
             // appears at most once.

@@ -234,7 +234,7 @@ namespace Fenvalix.DataService
             // the token, so later matches change nothing.
             foreach (AssertedTargetModelVM vmEvent in _DocDataVM.Events)
             {
-                if (vmEvent.TargetTypeCode == 50921392429831852L)
+                if (vmEvent.TargetTypeCode == Constants.BIRTH_EVENTTYPE)
                 {
                     foreach (AssertedTargetModelVM sub in vmEvent.SubGroups)
                     {

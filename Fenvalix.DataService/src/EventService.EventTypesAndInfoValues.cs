@@ -643,9 +643,9 @@ namespace Fenvalix.DataService
         {
             // The departure and arrival fields are built before the null check, so the stored
             // values are read even when no event is given.
-            DateField dFld = new DateField(GetCommonStringValue(ContentDir.cDepartureDate, 118752617940303518L),
+            DateField dFld = new DateField(GetCommonStringValue(ContentDir.cDepartureDate, Constants.DOC_DEPARTURE_DATE_INFOTYPECODE),
                                            _configService, _dialogService, false);
-            DateField rFld = new DateField(GetCommonStringValue(ContentDir.cArrivalDate, 50922524721187123L),
+            DateField rFld = new DateField(GetCommonStringValue(ContentDir.cArrivalDate, Constants.DOC_ARRIVAL_DATE_INFOTYPECODE),
                                            _configService, _dialogService, false);
 
             if (anEvent == null)
@@ -691,9 +691,9 @@ namespace Fenvalix.DataService
         public string GetArrivalDate(AssertedTargetModelVM anEvent)
         {
             string sDateEntry = string.Empty;
-            DateField dFld = new DateField(GetCommonStringValue(ContentDir.cDepartureDate, 118752617940303518L),
+            DateField dFld = new DateField(GetCommonStringValue(ContentDir.cDepartureDate, Constants.DOC_DEPARTURE_DATE_INFOTYPECODE),
                                            _configService, _dialogService, false);
-            DateField rFld = new DateField(GetCommonStringValue(ContentDir.cArrivalDate, 50922524721187123L),
+            DateField rFld = new DateField(GetCommonStringValue(ContentDir.cArrivalDate, Constants.DOC_ARRIVAL_DATE_INFOTYPECODE),
                                            _configService, _dialogService, false);
             // anEvent is used without a null check, unlike in GetTravelDate.
             DateField evFld = new DateField(anEvent.TargetDATE, _configService, _dialogService, false);
@@ -731,9 +731,9 @@ namespace Fenvalix.DataService
 
         public string GetDepartureDate()
         {
-            DateField dFld = new DateField(GetCommonStringValue(ContentDir.cDepartureDate, 118752617940303518L),
+            DateField dFld = new DateField(GetCommonStringValue(ContentDir.cDepartureDate, Constants.DOC_DEPARTURE_DATE_INFOTYPECODE),
                                            _configService, _dialogService, false);
-            DateField rFld = new DateField(GetCommonStringValue(ContentDir.cArrivalDate, 50922524721187123L),
+            DateField rFld = new DateField(GetCommonStringValue(ContentDir.cArrivalDate, Constants.DOC_ARRIVAL_DATE_INFOTYPECODE),
                                            _configService, _dialogService, false);
             string sDateEntry = string.Empty;
             // With no departure, the arrival date serves as a By bound; the departure is returned

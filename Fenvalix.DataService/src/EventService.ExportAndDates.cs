@@ -81,7 +81,7 @@ namespace Fenvalix.DataService
                 {
                     switch (evt.TargetTypeCode)
                     {
-                        case 50921392431819928L: // funeral
+                        case Constants.BURIAL_EVENTTYPE: // funeral
                             // The length is recorded before the comma-joined group so the closing
                             // newline is only written when at least one of Section, Lot or Grave
                             // was added. With none of them present, no blank line appears.
@@ -97,26 +97,26 @@ namespace Fenvalix.DataService
                             // The stored cremation value compares as "1", not as the displayed
                             // Yes/No/Unknown text. Trim and ToUpper make the check tolerant of
                             // padding.
-                            if (GetDetailValue(docSubj, ContentDir.Cremated, 50922524721028725L).Trim().ToUpper() == "1") //'"Yes"/"No"/"Unknown"
+                            if (GetDetailValue(docSubj, ContentDir.Cremated, Constants.SUBJ_DOC_CREMATED_INFOTYPECODE).Trim().ToUpper() == "1") //'"Yes"/"No"/"Unknown"
                             {
                                 UpdateEventSummary(evtPerson.EventSummary, "{0}", "Was cremated.");
                             }
                             break;
-                        case 50921392431870872L: // cremation
-                            if (GetDetailValue(docSubj, ContentDir.Cremated, 50922524721028725L).Trim().ToUpper() == "1") //'"Yes"/"No"/"Unknown"
+                        case Constants.DEATH_EVENTTYPE: // cremation
+                            if (GetDetailValue(docSubj, ContentDir.Cremated, Constants.SUBJ_DOC_CREMATED_INFOTYPECODE).Trim().ToUpper() == "1") //'"Yes"/"No"/"Unknown"
                             {
                                 // This case writes through UpdateCensusSummary2, unlike the
                                 // funeral case, which uses UpdateEventSummary.
                                 UpdateCensusSummary2(evtPerson.EventSummary, "{0}", "Was cremated.");
                             }
                             break;
-                        case 115729328586320163L: // withdrawn
+                        case Constants.GRADUATION_EVENTTYPE: // withdrawn
                             UpdateEventSummary(evtPerson.EventSummary, "Program of Study: {0}", GetDetailStringValue(docSubj, ContentDir.StudyProgram, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Level of study completed: {0}", GetDetailStringValue(docSubj, ContentDir.Accomplishment, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Honors and recognitions: {0}", GetDetailStringValue(docSubj, ContentDir.HonorsAndRecognitions, 0, null));
                             break;
-                        case 50921392431450268L:
-                        case 50921392431924792L:
+                        case Constants.DEED_EVENTTYPE:
+                        case Constants.LAND_EVENTTYPE:
                             UpdateEventSummary(evtPerson.EventSummary, "Name of Place: {0}", GetDetailStringValue(docSubj, ContentDir.PropertyName, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Size of Plot: {0}", GetDetailStringValue(docSubj, ContentDir.PlotSize, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Acres: {0}", GetDetailStringValue(docSubj, ContentDir.Acres, 0, null));
@@ -133,7 +133,7 @@ namespace Fenvalix.DataService
                                 evtPerson.EventSummary.Append(Environment.NewLine);
                             }
                             break;
-                        case 50921392431872523L:
+                        case Constants.EDUCATION_EVENTTYPE:
                             UpdateEventSummary(evtPerson.EventSummary, "Date of admission: {0}", GetDetailStringValue(docSubj, ContentDir.AdmissionDate, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Date of discharge: {0}", GetDetailStringValue(docSubj, ContentDir.DischargeDate, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Highest level completed: {0}", GetDetailStringValue(docSubj, ContentDir.SchoolGradeCompleted, 0, null));
@@ -143,7 +143,7 @@ namespace Fenvalix.DataService
                             UpdateEventSummary(evtPerson.EventSummary, "Offices held: {0}", GetDetailStringValue(docSubj, ContentDir.OfficesHeld, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Activities: {0}", GetDetailStringValue(docSubj, ContentDir.ActivitiesDesc, 0, null));
                             break;
-                        case 50921392431732041L:
+                        case Constants.MARRIAGE_EVENTTYPE:
                             string maritalStatus = GetMaritalStatusDetail(docSubj);
                             string actualGiven = GetDetailStringValue(docSubj, ContentDir.ActualGiven, 0, null);
                             bool hideRole;
@@ -181,21 +181,21 @@ namespace Fenvalix.DataService
                             }
                             UpdateEventSummary(evtPerson.EventSummary, "Spouse: {0}", GetDetailStringValue(docSubj, ContentDir.SpouseFullName, 0, null));
                             break;
-                        case 115729339238234716L:
+                        case Constants.PROBATE_SETTLEMENT_EVENTTYPE:
                             UpdateEventSummary(evtPerson.EventSummary, "Action petitioned or reported: {0}", GetDetailStringValue(docSubj, ContentDir.General1, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Real Estate: {0}", GetDetailStringValue(docSubj, ContentDir.General2, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Personal Property: {0}", GetDetailStringValue(docSubj, ContentDir.General3, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Financial/Accounting: {0}", GetDetailStringValue(docSubj, ContentDir.General4, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Other information: {0}", GetDetailStringValue(docSubj, ContentDir.General5, 0, null));
                             break;
-                        case 50921392431433241L:
+                        case Constants.TRAVEL_EVENTTYPE:
                             UpdateEventSummary(evtPerson.EventSummary, "Passage paid by: {0}", GetDetailStringValue(docSubj, ContentDir.PassagePaidBy, 0, null));
-                            if (GetDetailValue(docSubj, ContentDir.PlansToBeCitizen, 116986823819535242L).Trim().ToUpper() == "1") //'Yes/No/Unknown
+                            if (GetDetailValue(docSubj, ContentDir.PlansToBeCitizen, Constants.SUBJ_DOC_PLANSTOBECITIZEN_INFOTYPECODE).Trim().ToUpper() == "1") //'Yes/No/Unknown
                             {
                                 UpdateEventSummary(evtPerson.EventSummary, "{0}", "Wants to become citizen.");
                             }
                             break;
-                        case 115729388025810582L: // will/probate
+                        case Constants.WILL_EVENTTYPE: // will/probate
                             UpdateEventSummary(evtPerson.EventSummary, "Beneficiaries: {0}", GetDetailStringValue(docSubj, ContentDir.General1, 0, null));
                             UpdateEventSummary(evtPerson.EventSummary, "Other Information: {0}", GetDetailStringValue(docSubj, ContentDir.General2, 0, null));
                             break;
@@ -206,7 +206,7 @@ namespace Fenvalix.DataService
             {
                 // Non-principal participants receive only the inheritance line, and only for the
                 // will/probate event type.
-                if (evt.TargetTypeCode != null && evt.TargetTypeCode == 115729388025810582L)
+                if (evt.TargetTypeCode != null && evt.TargetTypeCode == Constants.WILL_EVENTTYPE)
                 {
                     UpdateEventSummary(evtPerson.EventSummary, "Inheritance: {0}", GetDetailStringValue(docSubj, ContentDir.General1, 0, null));
                 }
@@ -597,7 +597,7 @@ namespace Fenvalix.DataService
             evt.TargetDATE = "";
             evt.TargetSORTDATE = 0;
             evt.DocDateForEvent = false;
-            evt.TargetDATE = GetCommonStringForInfoType(76247490993570318).Trim(); //'Date( from Information table, "Event Date" or maybe some "Other Date"?
+            evt.TargetDATE = GetCommonStringForInfoType(Constants.DOC_EVENT_DATE_INFOTYPECODE).Trim(); //'Date( from Information table, "Event Date" or maybe some "Other Date"?
             int tmpSort;
             string storedFormat;
             if (!string.IsNullOrEmpty(evt.TargetDATE))
@@ -607,9 +607,9 @@ namespace Fenvalix.DataService
             }
             else
             {
-                string nextDay = this.GetCommonStringForInfoType(50922524714202988);
-                string nextMonth = this.GetCommonStringForInfoType(50922524713957059);
-                int nextMonthAlt = this.GetCommonIntForInfoType(50922524713693617);
+                string nextDay = this.GetCommonStringForInfoType(Constants.DOC_EVENT_DAY_INFOTYPECODE);
+                string nextMonth = this.GetCommonStringForInfoType(Constants.DOC_EVENT_YEAR_INFOTYPECODE);
+                int nextMonthAlt = this.GetCommonIntForInfoType(Constants.DOC_EVENT_MONTH_INFOTYPECODE);
                 // The month name comes from the numeric month, and the result is laid out as day,
                 // month name, then the other field. Trim removes the spaces when parts are empty.
                 String tmp = String.Format("{0} {1} {2}", nextDay, ClzDateResources.GetMonthName(nextMonthAlt, EDateLanguage.dlEnglish), nextMonth).Trim();
@@ -624,9 +624,9 @@ namespace Fenvalix.DataService
             }
             if (string.IsNullOrEmpty(evt.TargetDATE))
             {
-                string d = this.GetCommonStringForInfoType(50922524714065293);
-                string m = this.GetCommonStringForInfoType(50922524713768157);
-                string y = this.GetCommonStringForInfoType(50922524713979081);
+                string d = this.GetCommonStringForInfoType(Constants.DOC_DAY_INFOTYPECODE);
+                string m = this.GetCommonStringForInfoType(Constants.DOC_MONTH_INFOTYPECODE);
+                string y = this.GetCommonStringForInfoType(Constants.DOC_YEAR_INFOTYPECODE);
                 String tmp2 = String.Format("{0} {1} {2}", d, m, y).Trim();
                 // When forceAbt is set, the document's own date is marked approximate by prefixing
                 // "about". An empty date stays empty and is not prefixed.
@@ -701,7 +701,7 @@ namespace Fenvalix.DataService
                 return "";
             }
             bChanged = this.DetailValueChanged(docSubj, this.ContentDir.EventDate);
-            tmp = this.GetDetailStringValue(docSubj, this.ContentDir.EventDate, 76247490993570318L).Trim();
+            tmp = this.GetDetailStringValue(docSubj, this.ContentDir.EventDate, Constants.DOC_EVENT_DATE_INFOTYPECODE).Trim();
             string unusedStoredFmt;
             tmp = this.FormatDate(tmp, out iPkDate, out unusedStoredFmt);
             return tmp; 

@@ -402,8 +402,8 @@ namespace Fenvalix.DataService
                 case EMainEventMode.CreateSingleMainEventForPrimaryPersonsOnly:
                 case EMainEventMode.CreateMultipleMainEventsForPrimaryPersonsOnly:
                     BuildEventsForPrimarySubjects(mode);
-                    if (_DocDataVM.TEMPLATECODE == 50922030587102069L)
-                        BuildAlternateMainEvent(mode, 121134352343122171L);
+                    if (_DocDataVM.TEMPLATECODE == Constants.DOC_OBITUARY_TEMPLATECODE)
+                        BuildAlternateMainEvent(mode, Constants.OBITUARY_EVENTTYPE);
                     break;
                 default:
                     break;
@@ -423,7 +423,7 @@ namespace Fenvalix.DataService
         {
             AssertedTargetModelVM mainEvent = null;
 
-            if (_DocDataVM.EVENTTYPECODE != null && _DocDataVM.EVENTTYPECODE != 50921392431600557L
+            if (_DocDataVM.EVENTTYPECODE != null && _DocDataVM.EVENTTYPECODE != Constants.NONE_EVENTTYPE
                 && _DocDataVM.EVENTTYPECODE != 50921392431738966L && _DocDataVM.EVENTTYPECODE > 0)
             {
                 // Add creation of main event (in default mode)
@@ -471,7 +471,7 @@ namespace Fenvalix.DataService
 
                         // For this target type the document-level place and date are used. Every
                         // other type takes place and date from the subject's own fields.
-                        if(mainEvent.TargetTypeCode == 50921392431450691L)
+                        if(mainEvent.TargetTypeCode == Constants.CENSUS_EVENTTYPE)
                         {
                             mainEvent.PLACESUMMARY = _DocDataVM.PLACESUMMARY;
                             ApplyCommonEventDate(mainEvent);
@@ -488,49 +488,49 @@ namespace Fenvalix.DataService
 
 						switch (_DocDataVM.EVENTTYPECODE)
 						{
-							case 50921392431580834L:
+							case Constants.RESIDENCE_EVENTTYPE:
 								AssertedTargetModelVM residenceEvent;
 								if (BuildResidenceEvent(docSubj, mainEvent, true, out residenceEvent))
 									WorkingEvents.Add(residenceEvent);
 								break;
-							case 50921392431698928L:
+							case Constants.RELIGION_EVENTTYPE:
 								AssertedTargetModelVM religionEvent;
 								if (BuildReligionEvent(docSubj, mainEvent, true, out religionEvent))
 									WorkingEvents.Add(religionEvent);
 								break;
-							case 50921392431450268L:
-							case 50921392431885840L:
-							case 50921392431924792L:
+							case Constants.DEED_EVENTTYPE:
+							case Constants.TAXES_EVENTTYPE:
+							case Constants.LAND_EVENTTYPE:
 								if (BuildLandEvent(docSubj, mainEvent))
 									WorkingEvents.Add(mainEvent);
 								break;
-							case 50921392431872523L:
-							case 115729328586320163L:
+							case Constants.EDUCATION_EVENTTYPE:
+							case Constants.GRADUATION_EVENTTYPE:
 								if (BuildEducationEvent(docSubj, mainEvent))
 									WorkingEvents.Add(mainEvent);
 								break;
-							case 50921392429831852L:
+							case Constants.BIRTH_EVENTTYPE:
 								AssertedTargetModelVM birthEvent;
 								if (BuildBirthEvent(docSubj, mainEvent, true, out birthEvent))
 									WorkingEvents.Add(birthEvent);
 								break;
-							case 50921392431870872L:
+							case Constants.DEATH_EVENTTYPE:
 								AssertedTargetModelVM deathEvent;
 								if (BuildDeathEvent(docSubj, mainEvent, true, out deathEvent))
 									WorkingEvents.Add(deathEvent);
 								break;
-							case 50921392431470987L:
+							case Constants.FUNERAL_EVENTTYPE:
 								AssertedTargetModelVM funeralEvent;
 								if (BuildFuneralEvent(docSubj, mainEvent, true, out funeralEvent))
 									WorkingEvents.Add(funeralEvent);
 								break;
-							case 50921392431819928L:
+							case Constants.BURIAL_EVENTTYPE:
 								AssertedTargetModelVM burialEvent;
 								if (BuildBurialEvent(docSubj, mainEvent, true, out burialEvent))
 									WorkingEvents.Add(burialEvent);
 								break;
-							case 50921392431433241L:
-								bool isImmigrant = GetBoolDetailString(docSubj, 80967806839498637L);
+							case Constants.TRAVEL_EVENTTYPE:
+								bool isImmigrant = GetBoolDetailString(docSubj, Constants.SUBJ_DOC_TREAT_IMMIGRANT_INFOTYPECODE);
 								// No target type or no subgroups means immigration versus travel
 								// was not settled beforehand. Each subject's immigrant flag
 								// decides it here.
@@ -539,9 +539,9 @@ namespace Fenvalix.DataService
 									// From a UI selection in Designate Events, we did not resolve this do figure out if Immigration
 									// or Travel, so this is an inline sub-event here
 									if (isImmigrant)
-										mainEvent.TargetTypeCode = 50921392431492977L;
+										mainEvent.TargetTypeCode = Constants.IMMIGRATION_EVENTTYPE;
 									else
-										mainEvent.TargetTypeCode = 50921392431433241L;
+										mainEvent.TargetTypeCode = Constants.TRAVEL_EVENTTYPE;
 
 									if (BuildTravelEvent(docSubj, mainEvent))
 										WorkingEvents.Add(mainEvent);													
@@ -549,7 +549,7 @@ namespace Fenvalix.DataService
 								else
 								{
 									// Make sure the status for this main person agrees with the overall known status of the set
-									if (isImmigrant != (mainEvent.TargetTypeCode == 50921392431492977L))
+									if (isImmigrant != (mainEvent.TargetTypeCode == Constants.IMMIGRATION_EVENTTYPE))
 										if(!SilentMode)
 											_dialogService.ShowWarningMessage(@"Some primary persons were marked as immigrants, but not all." + Environment.NewLine +
 												"Only those persons will be in the Immigration event (no travel event generated).",
@@ -558,21 +558,21 @@ namespace Fenvalix.DataService
 										WorkingEvents.Add(mainEvent);
 								}
 								break;
-							case 50921392431492977L:
+							case Constants.IMMIGRATION_EVENTTYPE:
 								AssertedTargetModelVM immigrationEvent;
 								if (BuildImmigrationEvent(docSubj, mainEvent, true, out immigrationEvent))
 									WorkingEvents.Add(immigrationEvent);
 								break;
-							case 115729253151174818L:
+							case Constants.EMIGRATION_EVENTTYPE:
 								if (BuildEmigrationEvent(docSubj, mainEvent))
 									WorkingEvents.Add(mainEvent);
 								break;
-                            case 50921392431777052L:
+                            case Constants.SSDI_EVENTTYPE:
                                 AssertedTargetModelVM ssdiEvent;
                                 if (BuildSSDIEvent(docSubj, mainEvent, true, out ssdiEvent))
                                     WorkingEvents.Add(ssdiEvent);
                                 break;
-                            case 50921392431450691L:
+                            case Constants.CENSUS_EVENTTYPE:
                                 ProcessSubjectEvent(docSubj, mainEvent, currTGClass, placeDetail);
                                 if (placeDetail.Length > 0)
                                     mainEvent.PLACEDETAIL = placeDetail.ToString();
@@ -582,13 +582,13 @@ namespace Fenvalix.DataService
                                 break;
                             // These event types get no type-specific event, only the secondary
                             // events filled below.
-                            case 50921392431665739L:
-                            case 50921392431732041L:
-                            case 84550605452925861L:
-                            case 84550614959679256L:
-                            case 92010092700004715L:
-                            case 117627203879010089L:
-                            case 117685280548710729L:
+                            case Constants.NATURALIZATION_EVENTTYPE:
+                            case Constants.MARRIAGE_EVENTTYPE:
+                            case Constants.BUILD_BUILT_EVENTTYPE:
+                            case Constants.BUILD_DESTROYED_EVENTTYPE:
+                            case Constants.BUILD_HISTORY_EVENTTYPE:
+                            case Constants.MEMBERSHIP_EVENTTYPE:
+                            case Constants.CITIZENSHIP_EVENTTYPE:
                                 break;
 							default:
 								// Special case for template / modes that don't relate to a selected event type...i.e. PrepareAsSubEvent
@@ -600,7 +600,7 @@ namespace Fenvalix.DataService
 
                         // Parent and secondary events for the main events only; ProcessSubjectEvent
                         // has already filled them for a named person under the census type above.
-                        if (!(_DocDataVM.EVENTTYPECODE == 50921392431450691L
+                        if (!(_DocDataVM.EVENTTYPECODE == Constants.CENSUS_EVENTTYPE
                             && docSubj.Subject.SUBJECTTYPE == (int)ESubjectType.Person
                             && !string.IsNullOrWhiteSpace(docSubj.NAME)))
                             FillSecondaryEvents(docSubj, mainEvent);
@@ -672,7 +672,7 @@ namespace Fenvalix.DataService
 
                 // An empty role under this target type is filled with a default: "Head of
                 // Household" for early censuses, "Household Member" otherwise.
-                if (mainEvent.TargetTypeCode == 50921392431450691L && String.IsNullOrEmpty(childEvent.Role1))
+                if (mainEvent.TargetTypeCode == Constants.CENSUS_EVENTTYPE && String.IsNullOrEmpty(childEvent.Role1))
                 {
 					if (_DocDataVM != null && CensusHelpers.IsEarlyCensus(_DocDataVM.TEMPLATECODE ?? 0))
 						childEvent.Role1 = "Head of Household";

@@ -133,7 +133,7 @@ namespace Fenvalix.DataService
             {
                 // The work position is read under the same info type code that
                 // GetOccupationDetails reports as "Work Position".
-                string employeeRecord = GetDetailStringValue(docSubj, ContentDir.WorkPosition, 117616368408155507, null);
+                string employeeRecord = GetDetailStringValue(docSubj, ContentDir.WorkPosition, Constants.SUBJ_DOC_WORKPOSITION_INFOTYPECODE, null);
 
                 //create a new employment event to hold the work position details
                 newEvent = new AssertedTargetModelVM(BuildNewEvent(_DocDataVM.DocumentID, TARGETTYPES.EMPLOYMENT));
@@ -455,7 +455,7 @@ namespace Fenvalix.DataService
                 switch (infoRec.INFOTYPECODE)
                 {
                     ////cdir::cos_name           "OS Residence"
-                    case 50922524714186014:
+                    case Constants.SUBJ_DOC_EMPLOYERNAME_INFOTYPECODE:
                         if (!string.IsNullOrEmpty(placeDetail))
                             locEmployment = placeDetail;
                         // The first OS residence value fills placeDetail; a second one pushes the
@@ -465,7 +465,7 @@ namespace Fenvalix.DataService
                         break;
 
                     ////cdir::cls_name           "LS Residence"
-                    case 50922524721187985:
+                    case Constants.SUBJ_DOC_PLACEEMPLOYMENT_INFOTYPECODE:
                         // An LS residence only becomes place detail when no OS value came first;
                         // otherwise it becomes the employment location. Record order in
                         // DetailContentRecs therefore decides which field each value lands in.
@@ -476,19 +476,19 @@ namespace Fenvalix.DataService
                         break;
 
                     ////cdir::cOccupation        "Occupation"
-                    case 117616368408155507:
+                    case Constants.SUBJ_DOC_WORKPOSITION_INFOTYPECODE:
                         if (!string.IsNullOrEmpty(infoRec.VALUE.ToString()))
                             remarks.AppendLine(@"Work Position: " + infoRec.VALUE.ToString());
                         break;
 
                     ////cdir::cJob               "Job"
-                    case 117616439320417192:
+                    case Constants.SUBJ_DOC_JOBDESC_INFOTYPECODE:
                         if (!string.IsNullOrEmpty(infoRec.VALUE.ToString()))
                             remarks.AppendLine(@"Job Description: " + infoRec.VALUE.ToString());
                         break;
 
                     ////cdir::cEmployDt          "Employ Dt"
-                    case 117616181144697881:
+                    case Constants.SUBJ_DOC_STARTDATE_EMPLOYMENT_INFOTYPECODE:
                         if (!string.IsNullOrEmpty(infoRec.VALUE.ToString()))
                             remarks.AppendLine(@"Starting date of employment: " + infoRec.VALUE.ToString());
                         break;
@@ -496,7 +496,7 @@ namespace Fenvalix.DataService
                     // Each employment line is added only when its value is non-empty, and each
                     // line ends with a newline, so occRemarks is empty when none of these codes
                     // carry a value.
-                    case 117616289219424856:
+                    case Constants.SUBJ_DOC_ENDDATE_EMPLOYMENT_INFOTYPECODE:
                         if (!string.IsNullOrEmpty(infoRec.VALUE.ToString()))
                             remarks.AppendLine(@"Ending date of employment: " + infoRec.VALUE.ToString());
                         break;
@@ -530,11 +530,11 @@ namespace Fenvalix.DataService
                 {
                     //do not duplicate religion in an event on these
                     case TARGETTYPES.RELIGION:
-                    case 50921392431732041:
-                    case 81658910404653512:
-                    case 91977176404258984:
-                    case 91977182521265146:
-                    case 117626109396214176:
+                    case Constants.MARRIAGE_EVENTTYPE:
+                    case Constants.BAPTISM_EVENTTYPE:
+                    case Constants.CONFIRMATION_EVENTTYPE:
+                    case Constants.BAR_MITZVAH_EVENTTYPE:
+                    case Constants.BAT_MITZVAH_EVENTTYPE:
                         return false;
                 }
             }
@@ -609,12 +609,12 @@ namespace Fenvalix.DataService
                 // well as the event.
                 if (appliedEvent.Sex == "?" || appliedEvent.Sex.Equals("U"))
                 {
-                    if (appliedEvent.ROLE1CODE == 50923478584565040)
+                    if (appliedEvent.ROLE1CODE == Constants.ROLECODE_GROOM)
                     {
                         appliedEvent.Sex = "M";
                         docSubj.Subject.SEX = "M";
                     }
-                    else if(appliedEvent.ROLE1CODE == 50923478584421595)
+                    else if(appliedEvent.ROLE1CODE == Constants.ROLECODE_BRIDE)
                     {
                         appliedEvent.Sex = "F";
                         docSubj.Subject.SEX = "F";
@@ -652,11 +652,11 @@ namespace Fenvalix.DataService
             if (mainEvent != null)
             {
                 // Only these main event types have house number and street read from the document.
-                if (mainEvent.TargetTypeCode == 50921392431450691
-                    || mainEvent.TargetTypeCode == 50921392431541729
+                if (mainEvent.TargetTypeCode == Constants.CENSUS_EVENTTYPE
+                    || mainEvent.TargetTypeCode == Constants.VOTER_REG_EVENTTYPE
                     || mainEvent.TargetTypeCode == TARGETTYPES.RESIDENCE
-                    || mainEvent.TargetTypeCode == 50921392431885840
-                    || mainEvent.TargetTypeCode == 50921392431924792)
+                    || mainEvent.TargetTypeCode == Constants.TAXES_EVENTTYPE
+                    || mainEvent.TargetTypeCode == Constants.LAND_EVENTTYPE)
                 {
                     showResidence = true;
                 }

@@ -143,7 +143,7 @@ namespace Fenvalix.DataService
                                 // code. Other types under a census template use the non-census
                                 // summary.
                                 if ((tgEvent.TargetTypeCode ?? 0) ==
-                                    50921392431450691L)
+                                    Constants.CENSUS_EVENTTYPE)
                                 {
                                     // Sets Role1 on the asserted target itself, so the default
                                     // role stays on the model and later shows in the person row's
@@ -545,9 +545,9 @@ namespace Fenvalix.DataService
 
             // Cause of death is shown only for these two target type codes.
             if ((evtTarget.TargetTypeCode ?? 0) ==
-                50921392431870872L ||
+                Constants.DEATH_EVENTTYPE ||
                 (evtTarget.TargetTypeCode ?? 0) ==
-                50921392431819928L)
+                Constants.BURIAL_EVENTTYPE)
             {
                 // add cause
                 parentEGM.Children.Add(

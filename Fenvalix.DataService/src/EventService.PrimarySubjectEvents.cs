@@ -67,7 +67,7 @@ namespace Fenvalix.DataService
                         // in ALLPRIMARIESAREEVENT mode, rolled back.
                         string srcEvtDate = string.Copy(mainAtmEVT.TargetDATE);
                         int srcEvtSortDate = mainAtmEVT.TargetSORTDATE;
-                        bool isFreedman = (_DocDataVM.TEMPLATECODE == 117763316331499440 || _DocDataVM.TEMPLATECODE == 50922030587102069) ? true : false;
+                        bool isFreedman = (_DocDataVM.TEMPLATECODE == Constants.DOC_NEWSARTICLE_TEMPLATECODE || _DocDataVM.TEMPLATECODE == Constants.DOC_OBITUARY_TEMPLATECODE) ? true : false;
                         bool onlyOneTravelReference;
                         ApplyEventDate(mainAtmEVT, docSubj, out onlyOneTravelReference, isFreedman);
                         if (!string.IsNullOrEmpty(srcEvtDate) && string.Compare(mainAtmEVT.TargetDATE, srcEvtDate, StringComparison.CurrentCultureIgnoreCase) != 0)
@@ -143,36 +143,36 @@ namespace Fenvalix.DataService
                         // Handle events associated with document type.
                         switch (_DocDataVM.EVENTTYPECODE)
                         {
-                            case 50921392431580834:
-                            case 50921392431885840:
+                            case Constants.RESIDENCE_EVENTTYPE:
+                            case Constants.TAXES_EVENTTYPE:
                                 evtResult = BuildResidenceEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM resATM);
                                 break;
-                            case 50921392431698928:
-                            case 50921392431732041:
-                            case 81658910404653512:
-                            case 91977176404258984:
-                            case 91977182521265146:
-                            case 117626109396214176:
+                            case Constants.RELIGION_EVENTTYPE:
+                            case Constants.MARRIAGE_EVENTTYPE:
+                            case Constants.BAPTISM_EVENTTYPE:
+                            case Constants.CONFIRMATION_EVENTTYPE:
+                            case Constants.BAR_MITZVAH_EVENTTYPE:
+                            case Constants.BAT_MITZVAH_EVENTTYPE:
                                 // This type is replaced only when the mother suppression switch is
                                 // set. The title is then looked up by the new type code.
-                                if (mainAtmEVT.TargetTypeCode != null && mainAtmEVT.TargetTypeCode == 81658910404653512)
+                                if (mainAtmEVT.TargetTypeCode != null && mainAtmEVT.TargetTypeCode == Constants.BAPTISM_EVENTTYPE)
                                 {
                                     if (GetBoolCommonString(FREEDMANCOMMON_XREF.MOTHERSUPPRESSIONSWITCH))
                                     {
-                                        mainAtmEVT.TargetTypeCode = 115729097255000166;
+                                        mainAtmEVT.TargetTypeCode = Constants.CHRISTENING_EVENTTYPE;
                                         EVENTTYPELOOKUP et = _dataService.GetEventType((long)mainAtmEVT.TargetTypeCode);
                                         if (et != null)
                                             mainAtmEVT.TargetTitle = et.EVENTTYPENAME;
                                         mainAtmEVT.TargetTypeName = mainAtmEVT.TargetTitle;
                                     }
                                 }
-                                else if (mainAtmEVT.TargetTypeCode != null && mainAtmEVT.TargetTypeCode == 91977182521265146)
+                                else if (mainAtmEVT.TargetTypeCode != null && mainAtmEVT.TargetTypeCode == Constants.BAR_MITZVAH_EVENTTYPE)
                                 {
                                     // Subjects whose sex begins with F, K or W switch to the
                                     // alternate event type. This assumes SEX is not null.
                                     if (docSubj.Subject.SEX.ToUpper().StartsWith("F") || docSubj.Subject.SEX.ToUpper().StartsWith("K") || docSubj.Subject.SEX.ToUpper().StartsWith("W"))
                                     {
-                                        mainAtmEVT.TargetTypeCode = 117626109396214176;
+                                        mainAtmEVT.TargetTypeCode = Constants.BAT_MITZVAH_EVENTTYPE;
                                         EVENTTYPELOOKUP et = _dataService.GetEventType((long)mainAtmEVT.TargetTypeCode);
                                         if (et != null)
                                             mainAtmEVT.TargetTitle = et.EVENTTYPENAME;
@@ -182,30 +182,30 @@ namespace Fenvalix.DataService
 
                                 evtResult = BuildReligionEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM rel1920ATM);
                                 break;
-                            case 50921392431450268:
-                            case 50921392431924792:
+                            case Constants.DEED_EVENTTYPE:
+                            case Constants.LAND_EVENTTYPE:
                                 evtResult = BuildLandEvent(docSubj, mainAtmEVT);
                                 break;
-                            case 50921392431872523:
-                            case 115729328586320163:
+                            case Constants.EDUCATION_EVENTTYPE:
+                            case Constants.GRADUATION_EVENTTYPE:
                                 evtResult = BuildEducationEvent(docSubj, mainAtmEVT);
                                 break;
-                            case 50921392429831852:
+                            case Constants.BIRTH_EVENTTYPE:
                                 evtResult = BuildBirthEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM birthATM);
                                 break;
-                            case 50921392431870872:
+                            case Constants.DEATH_EVENTTYPE:
                                 evtResult = BuildDeathEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM deathATM);
                                 break;
-                            case 50921392431470987:
+                            case Constants.FUNERAL_EVENTTYPE:
                                 evtResult = BuildFuneralEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM funATM);
                                 break;
-                            case 50921392431819928:
+                            case Constants.BURIAL_EVENTTYPE:
                                 evtResult = BuildBurialEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM burATM);
                                 break;
-                            case 115729388025810582:
+                            case Constants.WILL_EVENTTYPE:
                                 evtResult = BuildWillEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM willATM);
                                 break;
-                            case 50921392431433241:
+                            case Constants.TRAVEL_EVENTTYPE:
                                 // In US Immigration: allowed to specify multiple selected persons, not just one.
                                 bool isImmigrant = GetBoolDetailString(docSubj, IMMIGRATIONTREERECKEYWRAPPER.IMMIGRANT);
                                 // The first principal fixes the event type: immigration if marked
@@ -213,7 +213,7 @@ namespace Fenvalix.DataService
                                 // whether or not they agree with it.
                                 if (mainAtmEVT.TargetTypeCode == null || mainAtmEVT.SubGroups.Count == 0)
                                 {
-                                    mainAtmEVT.TargetTypeCode = (isImmigrant ? 50921392431492977 : 50921392431433241);
+                                    mainAtmEVT.TargetTypeCode = (isImmigrant ? Constants.IMMIGRATION_EVENTTYPE : Constants.TRAVEL_EVENTTYPE);
                                     evtResult = BuildTravelEvent(docSubj, mainAtmEVT);
                                 }
                                 else
@@ -221,7 +221,7 @@ namespace Fenvalix.DataService
                                     // When a later principal's immigrant flag disagrees with the
                                     // event type already chosen, the user is warned but the
                                     // subject is still added to the same event.
-                                    if (isImmigrant != (mainAtmEVT.TargetTypeCode == 50921392431492977))
+                                    if (isImmigrant != (mainAtmEVT.TargetTypeCode == Constants.IMMIGRATION_EVENTTYPE))
                                     {
                                         if (false == SilentMode)
                                         {
@@ -234,25 +234,25 @@ namespace Fenvalix.DataService
                                     evtResult = BuildTravelEvent(docSubj, mainAtmEVT);
                                 }
                                 break;
-                            case 115729253151174818:
+                            case Constants.EMIGRATION_EVENTTYPE:
                                 evtResult = BuildEmigrationEvent(docSubj, mainAtmEVT);
                                 break;
-                            case 50921392431665739:
+                            case Constants.NATURALIZATION_EVENTTYPE:
                                 evtResult = BuildNaturalizationEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM naturATM);
                                 break;
-                            case 117626916012031277:
+                            case Constants.MILITARY_SERVICE_EVENTTYPE:
                                 evtResult = BuildMilitaryServiceEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM militaryATM);
                                 break;
-                            case 50921392431777052:
+                            case Constants.SSDI_EVENTTYPE:
                                 evtResult = BuildSSDIEvent(docSubj, mainAtmEVT, true, out AssertedTargetModelVM currentServerEvent);
                                 break;
-                            case 117626036423745432:
-                            case 117627203879010089:
-                            case 117685280548710729:
+                            case Constants.EMPLOYMENT_EVENTTYPE:
+                            case Constants.MEMBERSHIP_EVENTTYPE:
+                            case Constants.CITIZENSHIP_EVENTTYPE:
                                 break;
                             default:
                                 if (mainAtmEVT != null && mainAtmEVT.IsMainEvent && _DocDataVM.EVENTTYPECODE > 0 &&
-                                    (_DocDataVM.TEMPLATECODE == 50922030588839667 || _DocDataVM.TEMPLATECODE == 50922030589683320))
+                                    (_DocDataVM.TEMPLATECODE == Constants.DOC_GENERIC_TEMPLATECODE || _DocDataVM.TEMPLATECODE == Constants.DOC_GENERIC_TABULAR_TEMPLATECODE))
                                 {
                                     evtResult = BuildGenericEvent(docSubj, mainAtmEVT);
                                 }
@@ -289,7 +289,7 @@ namespace Fenvalix.DataService
                     {
                         // For this event and template combination, no non-principal subjects are
                         // attached to the main event.
-                        if (_DocDataVM.EVENTTYPECODE == 50921392431870872 && _DocDataVM.TEMPLATECODE == 50922030587102069)
+                        if (_DocDataVM.EVENTTYPECODE == Constants.DEATH_EVENTTYPE && _DocDataVM.TEMPLATECODE == Constants.DOC_OBITUARY_TEMPLATECODE)
                             continue;
                         if (!docSubj.SUBJDOCLINK.ISPRINCIPALSUBJECT)
                         {

@@ -46,7 +46,7 @@ namespace Fenvalix.DataService
             {
                 // Returns false when the main event is already a Residence, so no second residence
                 // event is made for it.
-                if (mainEvent.TargetTypeCode == 50921392431580834) // Residence
+                if (mainEvent.TargetTypeCode == Constants.RESIDENCE_EVENTTYPE) // Residence
                     return false;
             }
 
@@ -56,11 +56,11 @@ namespace Fenvalix.DataService
 
             fullStreet = GetDetailStringForInfoType(docSubj,
                 EInformationInfoType.CI_WW1DRAFT_ATSIGNING_STREET,
-                114395988593335118).Trim();
+                Constants.ROLECODE_PREVRESIDENCE).Trim();
 
             street = GetDetailStringForInfoType(docSubj,
                EInformationInfoType.CI_WW1D_STREET,
-               114395988593335118).Trim();
+               Constants.ROLECODE_PREVRESIDENCE).Trim();
 
             // Street number and draft street are joined as "street fullStreet" and trimmed, so
             // either part alone still gives a clean value; "12" and "Main St" become "12 Main St",
@@ -70,7 +70,7 @@ namespace Fenvalix.DataService
             {
                 fullStreet = GetDetailStringForInfoType(docSubj,
                EInformationInfoType.CI_STREET,
-               114395988593335118).Trim();
+               Constants.ROLECODE_PREVRESIDENCE).Trim();
             }
 
             bool placeExists = false;
@@ -78,7 +78,7 @@ namespace Fenvalix.DataService
             string placeDetail = "";
 
             placeSummary = BuildDocSubjPlaceSummary(docSubj, 
-                114395988593335118,
+                Constants.ROLECODE_PREVRESIDENCE,
                 false, out placeDetail,out placeExists).Trim();
 
             // The street stands in for place detail only when the place summary produced none, so
@@ -94,7 +94,7 @@ namespace Fenvalix.DataService
                 // Ok we're good here. Create the event
                 newEvent = new AssertedTargetModelVM(BuildNewEvent(
                                                     _DocDataVM.DocumentID,
-                                                    50921392431580834)); // Residence
+                                                    Constants.RESIDENCE_EVENTTYPE)); // Residence
 
                 // Set the date of the event
                 bool prior;
@@ -197,7 +197,7 @@ namespace Fenvalix.DataService
 
             if (mainEvent != null)
             {
-                if (mainEvent.TargetTypeCode == 50921392431580834) // Residence
+                if (mainEvent.TargetTypeCode == Constants.RESIDENCE_EVENTTYPE) // Residence
                     return false;
             }
 
@@ -206,19 +206,19 @@ namespace Fenvalix.DataService
             string placeDetail = "";
             // Only these two subject role codes lead on; each picks its own place info type. Any
             // other role, or a null role, returns false with newEvent left null.
-            if (subjectRoleCode == 50923478584723244)
+            if (subjectRoleCode == Constants.ROLECODE_MOTHER)
             {
                 bool placeExists = false;
                 placeSummary = BuildDocSubjPlaceSummary(docSubj,
-                    114395194885741917,
+                    Constants.ROLECODE_MOTHERRESIDENCE,
                     false, out placeDetail, out placeExists);
             }
-            else if (subjectRoleCode == 50923478584588921)
+            else if (subjectRoleCode == Constants.ROLECODE_FATHER)
             {
                 bool placeExists = false;
 
                 placeSummary = BuildDocSubjPlaceSummary(docSubj,
-                    114395194887627174,
+                    Constants.ROLECODE_FATHERRESIDENCE,
                     false, out placeDetail,out placeExists);
             }
             else
@@ -232,7 +232,7 @@ namespace Fenvalix.DataService
                 // Ok we're good here. Create the event
                 newEvent = new AssertedTargetModelVM(BuildNewEvent(
                                                     _DocDataVM.DocumentID,
-                                                    50921392431580834)); // Residence
+                                                    Constants.RESIDENCE_EVENTTYPE)); // Residence
 
                 // Set the date of the event
                 bool isPrior;
@@ -315,7 +315,7 @@ namespace Fenvalix.DataService
             // The place summary is trimmed, so a summary of spaces only counts as empty and
             // creates no event.
             placeSummary = BuildDocSubjPlaceSummary(docSubj,
-                117418739037077512,
+                Constants.ROLECODE_1935RESIDENCE,
                 false, out placeDetail,out placeExists).Trim();
 
 
@@ -325,7 +325,7 @@ namespace Fenvalix.DataService
                 // Ok we're good here. Create the event
                 newEvent = new AssertedTargetModelVM(BuildNewEvent(
                                                     _DocDataVM.DocumentID,
-                                                    50921392431580834)); // Residence
+                                                    Constants.RESIDENCE_EVENTTYPE)); // Residence
 
                 // Set the date of the event
                 int rearrangeDate;
