@@ -228,7 +228,7 @@ namespace Fenvalix.DataService
                 string extLabel = extSource.SOURCELABEL;
                 // This lookup differs from the one above: it matches the author by field ID
                 // together with a fixed info-type code, and then shows the raw FIELDVALUE.
-                SOURCEFIELDCONTENTVM extAuthor = extSource.SourceContentRecs.Where(c => c.FIELDID == extSource.SOURCEAUTHORID.GetValueOrDefault() && c.INFOTYPECODE == 77446710276827771L).FirstOrDefault();
+                SOURCEFIELDCONTENTVM extAuthor = extSource.SourceContentRecs.Where(c => c.FIELDID == extSource.SOURCEAUTHORID.GetValueOrDefault() && c.INFOTYPECODE == Constants.SOURCE_AUTHORID_INFOTYPECODE).FirstOrDefault();
                 string extAuthorName = extAuthor != null ? extAuthor.FIELDVALUE : "";
 
                 Conflicts.Add(new Conflict() { FieldName = "Fenvalix ID", SourceValue = extSource.SOURCEID.ToString(), TargetValue = fenvalixSource.SOURCEID.ToString()}); //Row 1 headers

@@ -59,13 +59,13 @@ namespace Fenvalix.DataService
                     long DocTemplate = 0;
                     switch (MediaType) {
                         case EMediaType.Picture:
-                            DocTemplate = 50922030588982680L;
+                            DocTemplate = Constants.PHOTO_TEMPLATE;
                             break;
                         case EMediaType.Audio:
-                            DocTemplate = 50922030589909349L;
+                            DocTemplate = Constants.AUDIO_TEMPLATE;
                             break;
                         case EMediaType.Video:
-                            DocTemplate = 50922030589897915L;
+                            DocTemplate = Constants.VIDEO_TEMPLATE;
                             break;
                         case EMediaType.Text:
                         default:

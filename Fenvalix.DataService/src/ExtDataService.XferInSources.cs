@@ -122,50 +122,50 @@ namespace Fenvalix.DataService
                             // field. Codes the template has but this switch lacks are left empty.
                             switch (infoTypeCode)
                             {
-                                case 77446341275453667: // Source Title
+                                case Constants.SOURCE_TITLE_INFOTYPECODE: // Source Title
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.SourceTitle,
-                                        77446341275453667, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_TITLE_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
-                                case 77446541792033949: // Source Label
+                                case Constants.SOURCE_LABEL_INFOTYPECODE: // Source Label
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.SourceLabel,
-                                        77446541792033949, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_LABEL_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
-                                case 77446691887644885: // Article Title
+                                case Constants.SOURCE_ARTICLETITLE_INFOTYPECODE: // Article Title
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.ArticleTitle,
-                                        77446691887644885, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_ARTICLETITLE_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
-                                case 77446710276827771: // Author
+                                case Constants.SOURCE_AUTHORID_INFOTYPECODE: // Author
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.tAuthor,
-                                        77446710276827771, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_AUTHORID_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
-                                case 77446859820997381: // Publisher
+                                case Constants.SOURCE_PUBLISHERID_INFOTYPECODE: // Publisher
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.tPublisher,
-                                        77446859820997381, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_PUBLISHERID_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
-                                case 77446553633773434: // File As
+                                case Constants.SOURCE_SOURCELOCATION_INFOTYPECODE: // File As
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.FilingRef,
-                                        77446553633773434, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_SOURCELOCATION_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
-                                case 77447203235627144: // Source Call Num
+                                case Constants.SOURCE_SRCCALLNUM_INFOTYPECODE: // Source Call Num
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.SrcCallNum,
-                                        77447203235627144, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_SRCCALLNUM_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
-                                case 77446507955593618: // URL
-                                    _dataService.AddValueToSourceContentData(fieldID, currentObj.URL, 77446507955593618,
+                                case Constants.SOURCE_SRCURL_INFOTYPECODE: // URL
+                                    _dataService.AddValueToSourceContentData(fieldID, currentObj.URL, Constants.SOURCE_SRCURL_INFOTYPECODE,
                                         fenvalixSource.SourceContentRecs, newitem);
                                     break;
                                 // QuickURL is filled from the same URL as the URL field.
-                                case 208889786541007581: // QuickURL
+                                case Constants.SOURCE_QUICKCAPTUREURL_INFOTYPECODE: // QuickURL
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.URL,
-                                        208889786541007581, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_QUICKCAPTUREURL_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
-                                case 77446893406756347: // AlwaysCapture
+                                case Constants.SOURCE_BULKCAPTURE_INFOTYPECODE: // AlwaysCapture
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.BulkCapture,
-                                        77446893406756347, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_BULKCAPTURE_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
-                                case 77446946852777403: // SrcNote
+                                case Constants.SOURCE_SRCNOTE_INFOTYPECODE: // SrcNote
                                     _dataService.AddValueToSourceContentData(fieldID, currentObj.SrcNote,
-                                        77446946852777403, fenvalixSource.SourceContentRecs, newitem);
+                                        Constants.SOURCE_SRCNOTE_INFOTYPECODE, fenvalixSource.SourceContentRecs, newitem);
                                     break;
                             }
                         }
