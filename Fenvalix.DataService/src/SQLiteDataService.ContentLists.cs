@@ -307,13 +307,13 @@ namespace Fenvalix.DataService
 
       switch (idCode)
       {
-        case 50919782746565912L:
+        case Constants.EXTERNAL_LINKS_LIST:
           _SQLiteDataAccess.UpdateCustomColumnSettings(customColumns, "", idCode);
           break;
-        case 113467256832813813L:
-        case 113472437378033361L:
-        case 113472448921606353L:
-        case 113472477268758699L:
+        case Constants.SUBJECT_EVENTS_LIST:
+        case Constants.SUBJECT_FAMILY_LIST:
+        case Constants.SUBJECT_GROUPS_LIST:
+        case Constants.SUBJECT_TASKS_LIST:
           _SQLiteDataAccess.UpdateCustomColumnSettings(customColumns, "", idCode);
           break;
         default:
@@ -357,103 +357,103 @@ namespace Fenvalix.DataService
             // This class adds no header of its own; its fields reuse the parent ID saved in tmp.
             // tmp is only set by the "Place fields" class, so if this class comes before that one,
             // tmp is still 0 and its fields land at the root.
-            case 50922413178722776L:
+            case Constants.CLASSCODE_PLACESOLD:
               lastParentID = tmp;
               break;
 
-            case 50922413180353321L:
+            case Constants.CLASSCODE_PERSINFO:
               AddClass(classs.CLASSCODE, "Personal Information (Names, General)", ref lstTree);
               break;
 
-            case 50922413180343997L:
+            case Constants.CLASSCODE_VITALS:
               AddClass(classs.CLASSCODE, "Birth / Marriage / Death fields", ref lstTree);
               break;
 
-            case 50922413180398136L:
+            case Constants.CLASSCODE_HEALTH:
               AddClass(classs.CLASSCODE, "Health fields", ref lstTree);
               break;
 
-            case 50922413180471417L:
+            case Constants.CLASSCODE_DATES:
               AddClass(classs.CLASSCODE, "Date fields", ref lstTree);
               break;
 
-            case 50922413180475978L:
+            case Constants.CLASSCODE_EDUCATION:
               AddClass(classs.CLASSCODE, "Education fields", ref lstTree);
               break;
 
-            case 50922413180501161L:
+            case Constants.CLASSCODE_RECORDINFO:
               AddClass(classs.CLASSCODE, "Information Record fields", ref lstTree);
               break;
 
-            case 50922413180405936L:
+            case Constants.CLASSCODE_FAMILY:
               AddClass(classs.CLASSCODE, "Family Information fields", ref lstTree);
               break;
 
-            case 50922413180448933L:
+            case Constants.CLASSCODE_SOURCECITEDETAILS:
               AddClass(classs.CLASSCODE, "Source citation details", ref lstTree);
               break;
 
-            case 50922413180470792L:
+            case Constants.CLASSCODE_PLACESUK:
               lastParentID = tmp;
               break;
 
-            case 50922413180427994L:
+            case Constants.CLASSCODE_GENERAL:
               AddClass(classs.CLASSCODE, "General fields", ref lstTree);
               break;
 
-            case 50922413180444581L:
+            case Constants.CLASSCODE_EARLYCENSUS:
               AddClass(classs.CLASSCODE, "Early Census fields", ref lstTree);
               break;
 
-            case 50922413180445582L:
+            case Constants.CLASSCODE_MILITARY:
               AddClass(classs.CLASSCODE, "Military fields", ref lstTree);
               break;
 
-            case 50922413180450920L:
+            case Constants.CLASSCODE_PLACESDETAILS:
               AddClass(classs.CLASSCODE, "Place-related details", ref lstTree);
               break;
 
-            case 50922413180623668L:
+            case Constants.CLASSCODE_CENSUSDETAILS:
               AddClass(classs.CLASSCODE, "Census related place/administration fields", ref lstTree);
               break;
 
             // Remembers the "Place fields" header ID so that later header-less classes can attach
             // their fields under it. This only works when this class is enumerated before those
             // classes.
-            case 50922413180704052L:
+            case Constants.CLASSCODE_PLACESPARTS:
               tmp = lastParentID;
               AddClass(classs.CLASSCODE, "Place fields", ref lstTree);
               break;
 
-            case 50922413180825997L:
+            case Constants.CLASSCODE_PROPERTY:
               AddClass(classs.CLASSCODE, "Property related fields", ref lstTree);
               break;
 
-            case 79346954872637283L:
+            case Constants.CLASSCODE_MEDIA:
               AddClass(classs.CLASSCODE, "Media fields", ref lstTree);
               break;
 
-            case 172156305456899178L:
+            case Constants.CLASSCODE_BUSS_BUILDINGS:
               AddClass(classs.CLASSCODE, "Business, Real Estate, Ships, Artifacts", ref lstTree);
               break;
 
-            case 172156451196377864L:
+            case Constants.CLASSCODE_OCCUPATION:
               AddClass(classs.CLASSCODE, "Occupation / Employment fields", ref lstTree);
               break;
 
-            case 172156464048542913L:
+            case Constants.CLASSCODE_RELIGION:
               AddClass(classs.CLASSCODE, "Religion related fields", ref lstTree);
               break;
 
-            case 172156518120461030L:
+            case Constants.CLASSCODE_IMMIGRATION:
               AddClass(classs.CLASSCODE, "Immigration / Nationality", ref lstTree);
               break;
 
-            case 130148900718438308L:
+            case Constants.CLASSCODE_RESEARCH:
               AddClass(classs.CLASSCODE, "Research fields", ref lstTree);
               break;
 
-            case 77445659750203144L:
+            case Constants.CLASSCODE_SOURCECITEFIELDS:
               AddClass(classs.CLASSCODE, "Source citation fields", ref lstTree);
               break;
 
@@ -471,10 +471,10 @@ namespace Fenvalix.DataService
             switch (item.ListTableType)
             {
               case EContentListTable.LineageList:
-                if (item.InfoTypeCode == 77446710276827771L || 
-                    item.InfoTypeCode == 77446859820997381L ||
-                    item.InfoTypeCode == 77447242398366979L ||
-                    item.InfoTypeCode == 226269192341769017L)
+                if (item.InfoTypeCode == Constants.SOURCE_AUTHORID_INFOTYPECODE || 
+                    item.InfoTypeCode == Constants.SOURCE_PUBLISHERID_INFOTYPECODE ||
+                    item.InfoTypeCode == Constants.SOURCE_MEDIATYPEID_INFOTYPECODE ||
+                    item.InfoTypeCode == Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE)
                 {
                   item.ID = lstTree.Count + 1;
                   item.ParentID = lastParentID;
@@ -544,7 +544,7 @@ namespace Fenvalix.DataService
         ParentID = parentID,
         Text = "Role",
         ListTableType = EContentListTable.RoleList,
-        InfoTypeCode = 50922524714726524L
+        InfoTypeCode = Constants.SUBJ_DOC_ROLE_INFOTYPECODE
       });
       listtree.Add(new ListEditorTreeModel()
       {
@@ -552,7 +552,7 @@ namespace Fenvalix.DataService
         ParentID = parentID,
         Text = "Relationship",
         ListTableType = EContentListTable.RoleList,
-        InfoTypeCode = 50922524720807730L
+        InfoTypeCode = Constants.SUBJ_DOC_RELATION_INFOTYPECODE
       });
       listtree.Add(new ListEditorTreeModel()
       {
@@ -560,7 +560,7 @@ namespace Fenvalix.DataService
         ParentID = parentID,
         Text = "Relationship to Informant (interview, correspondence)",
         ListTableType = EContentListTable.RoleList,
-        InfoTypeCode = 110936979892539194L
+        InfoTypeCode = Constants.SUBJ_DOC_RELATIONTOINFORMANT_INFOTYPECODE
       });
     }
     private void AddEventFieldList(int parentID, ref List<ListEditorTreeModel> listtree)
@@ -587,7 +587,7 @@ namespace Fenvalix.DataService
         ParentID = parentID,
         Text = "User Defined Sub-Events",
         ListTableType = EContentListTable.NameList,
-        InfoTypeCode = 110946717861716070,
+        InfoTypeCode = Constants.DOC_SUBEVENTID_INFOTYPECODE,
       });
     }
 
@@ -631,12 +631,12 @@ namespace Fenvalix.DataService
     {
       switch (infoTypeCode)
       {
-        case 77446341275453667L:
+        case Constants.SOURCE_TITLE_INFOTYPECODE:
           return new ChangeTrackingCollection<ListItemContentModelVM>(
              from e in _SQLiteDataAccess.GetSourceContentList(infoTypeCode)
              select new ListItemContentModelVM(e)
           );
-        case 77446541792033949L:
+        case Constants.SOURCE_LABEL_INFOTYPECODE:
           return new ChangeTrackingCollection<ListItemContentModelVM>(
              from e in _SQLiteDataAccess.GetSourceContentList(infoTypeCode)
              select new ListItemContentModelVM(e)

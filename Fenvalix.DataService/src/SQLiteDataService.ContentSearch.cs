@@ -166,7 +166,7 @@ namespace Fenvalix.DataService
           usageCount = GetDataAccess().GetDocContentCount(contentModel.Text, infoTypeCode);
           // For this info type code, subject sex records are added to the document count, so the
           // total spans both.
-          if (infoTypeCode == 50922524714169122L)
+          if (infoTypeCode == Constants.SUBJ_DOC_SEX_INFOTYPECODE)
           {   // check as subject sex
             usageCount += GetDataAccess().GetSubjectSexCount(contentModel.Text);
           }
@@ -189,10 +189,10 @@ namespace Fenvalix.DataService
           // GetContentUsageList and in the UserDetails branch.
           switch (infoTypeCode)
           {
-            case 77446710276827771L:
-            case 77446859820997381L:
-            case 77447242398366979L:
-            case 226269192341769017L:
+            case Constants.SOURCE_AUTHORID_INFOTYPECODE:
+            case Constants.SOURCE_PUBLISHERID_INFOTYPECODE:
+            case Constants.SOURCE_MEDIATYPEID_INFOTYPECODE:
+            case Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE:
               usageCount = GetDataAccess().GetListIDUsageCount(infoTypeCode, contentModel.LookupID);
               break;
             default:
@@ -230,10 +230,10 @@ namespace Fenvalix.DataService
           // UserDetails has no default branch, so any code outside the four returns 0.
           switch (infoTypeCode)
           {
-            case 77446710276827771L:
-            case 77446859820997381L:
-            case 77447242398366979L:
-            case 226269192341769017L:
+            case Constants.SOURCE_AUTHORID_INFOTYPECODE:
+            case Constants.SOURCE_PUBLISHERID_INFOTYPECODE:
+            case Constants.SOURCE_MEDIATYPEID_INFOTYPECODE:
+            case Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE:
               usageCount = GetDataAccess().GetListIDUsageCount(infoTypeCode, contentModel.LookupID);
               break;
           }
@@ -274,10 +274,10 @@ namespace Fenvalix.DataService
         case EContentListTable.ListValues:
           switch (infoTypeCode)
           {
-            case 77446710276827771L:
-            case 77446859820997381L:
-            case 77447242398366979L:
-            case 226269192341769017L:
+            case Constants.SOURCE_AUTHORID_INFOTYPECODE:
+            case Constants.SOURCE_PUBLISHERID_INFOTYPECODE:
+            case Constants.SOURCE_MEDIATYPEID_INFOTYPECODE:
+            case Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE:
               usageList = GetDataAccess().GetListIDContentUsage(infoTypeCode, contentModel.LookupID);
               break;
             default:
@@ -313,10 +313,10 @@ namespace Fenvalix.DataService
         case EContentListTable.UserDetails:
           switch (infoTypeCode)
           {
-            case 77446710276827771L:
-            case 77446859820997381L:
-            case 77447242398366979L:
-            case 226269192341769017L:
+            case Constants.SOURCE_AUTHORID_INFOTYPECODE:
+            case Constants.SOURCE_PUBLISHERID_INFOTYPECODE:
+            case Constants.SOURCE_MEDIATYPEID_INFOTYPECODE:
+            case Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE:
               usageList = GetDataAccess().GetListIDContentUsage(infoTypeCode, contentModel.LookupID);
               break;
           }
@@ -390,7 +390,7 @@ namespace Fenvalix.DataService
           case EContentListTable.Documents:
             // Documents merge only for this info type code. Any other Documents code is left
             // unchanged without notice.
-            if (mergeItems[0].InfoTypeCode == 50922524714169122L)
+            if (mergeItems[0].InfoTypeCode == Constants.SUBJ_DOC_SEX_INFOTYPECODE)
             {
               MergeContentListItems(mergeItems, keyItem.Text);
               // if this is the sex field.

@@ -810,10 +810,10 @@ namespace Fenvalix.DataService
                         UpdateDatabaseContent(CurrentVersion);
 
                         // Census Venue studied changes code
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524721152629, 100459589787504573);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524714527011, 50922030587582698);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524714527011, 91976872617800188);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(80956340184419648, 50922524721152629, 50922030588667240);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524721152629, 100459589787504573);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524714527011, 50922030587582698);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524714527011, 91976872617800188);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(80956340184419648, 50922524721152629, Constants.DOC_BURIAL_TEMPLATECODE);
                         // Probate venue studied changes code
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 100459448469458278);
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 50922030584369387);
@@ -822,7 +822,7 @@ namespace Fenvalix.DataService
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 91976809984853605);
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 91975861698674214);
 
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524714527011, 50922030588667240);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524714527011, Constants.DOC_BURIAL_TEMPLATECODE);
                     }
 
                     // This runs after the venue block, so a file that gains SUBEVENTID here has
@@ -946,10 +946,10 @@ namespace Fenvalix.DataService
                         _SQLiteDataAccess.ExecuteSQL(update);
 
                         // Census Venue studied changes code
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524721152629, 100459589787504573);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524714527011, 50922030587582698);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524714527011, 91976872617800188);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(80956340184419648, 50922524721152629, 50922030588667240);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524721152629, 100459589787504573);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524714527011, 50922030587582698);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524714527011, 91976872617800188);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(80956340184419648, 50922524721152629, Constants.DOC_BURIAL_TEMPLATECODE);
                         // Probate venue studied changes code
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 100459448469458278);
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 50922030584369387);
@@ -958,7 +958,7 @@ namespace Fenvalix.DataService
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 91976809984853605);
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 91975861698674214);
 
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524714527011, 50922030588667240);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524714527011, Constants.DOC_BURIAL_TEMPLATECODE);
                     }
                     else
                     {
@@ -973,7 +973,7 @@ namespace Fenvalix.DataService
                     }
 
                     // This runs on both paths, after the content refresh.
-                    _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(50923311272877595, 77446432680513854, 50922524714002578);
+                    _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(50923311272877595, Constants.SOURCE_NUMBEROFVOLUMES_INFOTYPECODE, Constants.SUBJ_DOC_OCCUPATION_INFOTYPECODE);
 
                     LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
@@ -1000,9 +1000,9 @@ namespace Fenvalix.DataService
 
                     UpdateDatabaseContent(CurrentVersion);
 
-                    _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(200869209262603262, 60483484773791206, 79695149254341597);
+                    _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(200869209262603262, 60483484773791206, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
 
-                    _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(100459830945197275, 50922524713751600, 50922524714726524);
+                    _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(100459830945197275, 50922524713751600, Constants.SUBJ_DOC_ROLE_INFOTYPECODE);
 
                     LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }
@@ -1042,10 +1042,10 @@ namespace Fenvalix.DataService
                         UpdateDatabaseContent(CurrentVersion);
 
                         // Census Venue studied changes code
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524721152629, 100459589787504573);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524714527011, 50922030587582698);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524714527011, 91976872617800188);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(80956340184419648, 50922524721152629, 50922030588667240);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524721152629, 100459589787504573);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524714527011, 50922030587582698);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524714527011, 91976872617800188);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(80956340184419648, 50922524721152629, Constants.DOC_BURIAL_TEMPLATECODE);
                         // Probate venue studied changes code
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 100459448469458278);
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 50922030584369387);
@@ -1054,7 +1054,7 @@ namespace Fenvalix.DataService
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 91976809984853605);
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 91975861698674214);
 
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524714527011, 50922030588667240);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524714527011, Constants.DOC_BURIAL_TEMPLATECODE);
                     }
 
                     if (needDeeds)
@@ -1155,8 +1155,8 @@ namespace Fenvalix.DataService
                         _SQLiteDataAccess.AddColumn("SUBJECTDOCUMENTLINK", "COLNUMBER TEXT NOT NULL DEFAULT ''");
                     }
 
-                    _SQLiteDataAccess.ClearDocumentCustomColumns(117763316331499440);
-                    _SQLiteDataAccess.ClearDocumentCustomColumns(50922030587102069);
+                    _SQLiteDataAccess.ClearDocumentCustomColumns(Constants.DOC_NEWSARTICLE_TEMPLATECODE);
+                    _SQLiteDataAccess.ClearDocumentCustomColumns(Constants.DOC_OBITUARY_TEMPLATECODE);
 
                     CurrentVersion = 91;
                     LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
@@ -1196,10 +1196,10 @@ namespace Fenvalix.DataService
                         UpdateDatabaseContent(CurrentVersion);
 
                         // Census Venue studied changes code
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524721152629, 100459589787504573);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524714527011, 50922030587582698);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524721001405, 50922524714527011, 91976872617800188);
-                        _SQLiteDataAccess.UpdateCommonVenueContent(80956340184419648, 50922524721152629, 50922030588667240);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524721152629, 100459589787504573);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524714527011, 50922030587582698);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(Constants.SUBJ_DOC_NAME_PLACE_INFOTYPECODE, 50922524714527011, 91976872617800188);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(80956340184419648, 50922524721152629, Constants.DOC_BURIAL_TEMPLATECODE);
                         // Probate venue studied changes code
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 100459448469458278);
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 50922030584369387);
@@ -1208,7 +1208,7 @@ namespace Fenvalix.DataService
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 91976809984853605);
                         _SQLiteDataAccess.UpdateCommonVenueContent(50922524721152629, 91975861698674214);
 
-                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524714527011, 50922030588667240);
+                        _SQLiteDataAccess.UpdateCommonVenueContent(50922524714527011, Constants.DOC_BURIAL_TEMPLATECODE);
                     }
 
                     _SQLiteDataAccess.ClearDocumentCustomColumns(50922030584369387);
@@ -1270,7 +1270,7 @@ namespace Fenvalix.DataService
                     UpdateDatabaseContent(CurrentVersion);
 
                     _SQLiteDataAccess.ClearDocumentCustomColumns(50922030587582698);
-                    _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(100456181297025219, 50922524714002578, 226067049658966845);
+                    _SQLiteDataAccess.UpdateDetailsInfoTypeCodeInDescriptor(100456181297025219, Constants.SUBJ_DOC_OCCUPATION_INFOTYPECODE, Constants.SUBJ_DOC_GRAVEMARKERTYPE_INFOTYPECODE);
 
                     CurrentVersion = 95;
                     LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
@@ -1530,10 +1530,10 @@ namespace Fenvalix.DataService
             {
                 try
                 {
-                    _SQLiteDataAccess.ClearDocumentCustomColumns(117267338762739724);
+                    _SQLiteDataAccess.ClearDocumentCustomColumns(Constants.DOC_AUSIE_VOTINGROLLS_TEMPLATECODE);
                     // The column set is deleted together with the matching document custom
                     // columns, so no document keeps columns from a set that no longer exists.
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 117267338762739724 });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.DOC_AUSIE_VOTINGROLLS_TEMPLATECODE });
 
                     CurrentVersion = 104;
                     LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
@@ -1554,9 +1554,9 @@ namespace Fenvalix.DataService
             {
                 try
                 {
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 50919782746550724 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 50919782746421329 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 129128648335416395 });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.RESEARCH_OBJECTIVES_GROUP });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.PROJECTS_GROUP });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.RESEARCH_TASKS_GROUP });
 
                     if (!_SQLiteDataAccess.ColumnExists("SOURCE", "QUICKURL"))
                     {
@@ -1666,24 +1666,24 @@ namespace Fenvalix.DataService
                     tableName = new TABLENAMELOOKUP() { ID = 12, TABLENAME = "NAME4LOOKUP" };
                     _SQLiteDataAccess.InsertRecord(tableName);
 
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 96511117867637844 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 77729153271532533 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 77761008260643179 });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.ALL_SOURCES });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SOURCE_TEMPLATE_BOOK });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SOURCE_TEMPLATE_CERTIFICATE });
 
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 77763030526919243 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 77764373485236449 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 77765119095430818 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 77765378580141533 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 77765382027983851 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 77765383651985061 });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SOURCE_TEMPLATE_JOURNAL });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SOURCE_TEMPLATE_NEWSPAPER });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SOURCE_TEMPLATE_REGISTER });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SOURCE_TEMPLATE_DOCUMENT });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SOURCE_TEMPLATE_IMAGE });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SOURCE_TEMPLATE_WEBSITE });
 
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 77765906724393739 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 50919782746392794 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 50922030587102069 });
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 117763316331499440 });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SOURCE_TEMPLATE_COMMUNICATIONS });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.NEWSPAPERS_GROUP });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.DOC_OBITUARY_TEMPLATECODE });
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.DOC_NEWSARTICLE_TEMPLATECODE });
 
-                    _SQLiteDataAccess.ClearDocumentCustomColumns(117763316331499440);
-                    _SQLiteDataAccess.ClearDocumentCustomColumns(50922030587102069);
+                    _SQLiteDataAccess.ClearDocumentCustomColumns(Constants.DOC_NEWSARTICLE_TEMPLATECODE);
+                    _SQLiteDataAccess.ClearDocumentCustomColumns(Constants.DOC_OBITUARY_TEMPLATECODE);
 
                     // These reference updates run before the SUBJECT and SOURCE rebuilds below, so
                     // the rebuilt tables copy the updated values.
@@ -1803,7 +1803,7 @@ namespace Fenvalix.DataService
                 {
                     _SQLiteDataAccess.ExecuteSQL("UPDATE ROLELOOKUP SET ROLEDESCRIPTOR = 'Step' WHERE ROLECODE = 5;");
                     _SQLiteDataAccess.ExecuteSQL("UPDATE ROLELOOKUP SET ROLEDESCRIPTOR = 'Sealed' WHERE ROLECODE = 6;");
-                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = 113472437378033361 }); // remove old standard sets        
+                    _SQLiteDataAccess.DeleteRecords<CUSTOMCOLUMNSET>($"Where {nameof(CUSTOMCOLUMNSET.COLUMNSETCODE)} = @CSC", new { CSC = Constants.SUBJECT_FAMILY_LIST }); // remove old standard sets        
                     CurrentVersion = 115;
                     LogUtil.Log("Schema updated to rev: ", CurrentVersion.ToString(), ELogPriority.Information);
                 }

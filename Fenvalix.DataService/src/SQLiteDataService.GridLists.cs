@@ -27,7 +27,7 @@ namespace Fenvalix.DataService
                 {
                     // This code number stands for all source types, so it takes the same path as a
                     // null code and loads every source.
-                    if (sourceTemplateCode != null && (long)sourceTemplateCode != 96511117867637844)
+                    if (sourceTemplateCode != null && (long)sourceTemplateCode != Constants.ALL_SOURCES)
                     {
                         // Assume any "standard" builtin source types are less than some extremely high number
                         // 96511117867637844 is a Global/All SourceType, We do not customize this code "code number"; if Sources tagged with this code are read
@@ -312,11 +312,11 @@ namespace Fenvalix.DataService
                 {
                     // Age lookups run in a fixed order of detail codes; each later lookup runs
                     // only while AGE is still null or empty, so the first code with content wins.
-                    subjectItem.AGE = _SQLiteDataAccess.GetDetailContentItem(50922524714005540, subjectItem.SUBJECTDOCUMENTID);
+                    subjectItem.AGE = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGE_INFOTYPECODE, subjectItem.SUBJECTDOCUMENTID);
 
                     if (String.IsNullOrEmpty(subjectItem.AGE))
                     {
-                        subjectItem.AGE = _SQLiteDataAccess.GetDetailContentItem(50922524720815894, subjectItem.SUBJECTDOCUMENTID);
+                        subjectItem.AGE = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGERND5_INFOTYPECODE, subjectItem.SUBJECTDOCUMENTID);
                         // Only whole numbers are changed; text that does not parse is kept as
                         // read.
                         if (!String.IsNullOrEmpty(subjectItem.AGE) && int.TryParse(subjectItem.AGE.Trim(), out int iAge))
@@ -330,7 +330,7 @@ namespace Fenvalix.DataService
 
                     if (String.IsNullOrEmpty(subjectItem.AGE))
                     {
-                        subjectItem.AGE = _SQLiteDataAccess.GetDetailContentItem(50922524720713004, subjectItem.SUBJECTDOCUMENTID);
+                        subjectItem.AGE = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGENEXT_INFOTYPECODE, subjectItem.SUBJECTDOCUMENTID);
                         if (!String.IsNullOrEmpty(subjectItem.AGE) && int.TryParse(subjectItem.AGE.Trim(), out int iAge))
                         {
                             // This detail is stored one higher than the age shown, e.g. 31
@@ -345,8 +345,8 @@ namespace Fenvalix.DataService
                     {
                         // Years and months are read separately and combined, e.g. 2 and 6 give "2y
                         // 6m"; months alone give "6m", years alone the bare number.
-                        string ageYears = _SQLiteDataAccess.GetDetailContentItem(183105698916426549, subjectItem.SUBJECTDOCUMENTID);
-                        string ageMonths = _SQLiteDataAccess.GetDetailContentItem(183105810514736472, subjectItem.SUBJECTDOCUMENTID);
+                        string ageYears = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGEYEAR_INFOTYPECODE, subjectItem.SUBJECTDOCUMENTID);
+                        string ageMonths = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGEMONTHS_INFOTYPECODE, subjectItem.SUBJECTDOCUMENTID);
                         if (!String.IsNullOrEmpty(ageYears) && !String.IsNullOrEmpty(ageMonths))
                             subjectItem.AGE = ageYears + "y " + ageMonths + "m";
                         else if (!String.IsNullOrEmpty(ageYears))
@@ -359,7 +359,7 @@ namespace Fenvalix.DataService
                     {
                         // The role detail holds a numeric role code; text that does not parse as a
                         // long leaves ROLEDESC empty.
-                        string roleString = _SQLiteDataAccess.GetDetailContentItem(110936979892539194, subjectItem.SUBJECTDOCUMENTID);
+                        string roleString = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_RELATIONTOINFORMANT_INFOTYPECODE, subjectItem.SUBJECTDOCUMENTID);
                         if (!string.IsNullOrEmpty(roleString))
                             if (long.TryParse(roleString, out long roleValue))
                                 subjectItem.ROLEDESC = _SQLiteDataAccess.GetRoleByCode(roleValue).ROLEDESCRIPTOR;

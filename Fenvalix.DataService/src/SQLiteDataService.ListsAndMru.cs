@@ -196,7 +196,7 @@ namespace Fenvalix.DataService
             // falls through and returns null, the same as when the database is unavailable.
             if (FenvalixDBReady())
             {
-                if (infotypecode == 77446541792033949)
+                if (infotypecode == Constants.SOURCE_LABEL_INFOTYPECODE)
                 {
                     var detaillist = _SQLiteDataAccess.GetSourceNamesList();
 
@@ -204,7 +204,7 @@ namespace Fenvalix.DataService
 
                     return new ObservableCollection<IndexedNameListItem>(detaillist.ToList());
                 }
-                else if (infotypecode == 77446341275453667)
+                else if (infotypecode == Constants.SOURCE_TITLE_INFOTYPECODE)
                 {
                     var detaillist = _SQLiteDataAccess.GetSourceTitlesList();
 
@@ -212,7 +212,7 @@ namespace Fenvalix.DataService
 
                     return new ObservableCollection<IndexedNameListItem>(detaillist.ToList());
                 }
-                else if (infotypecode == 77446827613822494)
+                else if (infotypecode == Constants.SOURCE_FILEORCOLLECTIONNAME_INFOTYPECODE)
                 {
                     var detaillist = _SQLiteDataAccess.GetSourceCollectionList();
 
@@ -220,7 +220,7 @@ namespace Fenvalix.DataService
 
                     return new ObservableCollection<IndexedNameListItem>(detaillist.ToList());
                 }
-                else if (infotypecode == 208889786541007581)
+                else if (infotypecode == Constants.SOURCE_QUICKCAPTUREURL_INFOTYPECODE)
                 {
                     var detaillist = _SQLiteDataAccess.GetSourceQUICKURLList();
 
@@ -228,7 +228,7 @@ namespace Fenvalix.DataService
 
                     return new ObservableCollection<IndexedNameListItem>(detaillist.ToList());
                 }
-                else if (infotypecode == 77446507955593618)
+                else if (infotypecode == Constants.SOURCE_SRCURL_INFOTYPECODE)
                 {
                     var detaillist = _SQLiteDataAccess.GetSourceURLList();
 
@@ -674,17 +674,17 @@ namespace Fenvalix.DataService
             {
                 try
                 {
-                    if (templateGroup == 50919782746421329)
+                    if (templateGroup == Constants.PROJECTS_GROUP)
                     {
                         planningListItems = _SQLiteDataAccess.GetProjectListModels(true);
                         ListDataUpdated?.Invoke(this, new ListRefreshEventArgs { DataType = EClzScreenTypes.ListData, UpdatedListType = currentListType, TemplateCode = 0, TemplateGroupCode = templateGroup });
                     }
-                    else if (templateGroup == 50919782746550724)
+                    else if (templateGroup == Constants.RESEARCH_OBJECTIVES_GROUP)
                     {
                         planningListItems = _SQLiteDataAccess.GetObjectiveListModel(true);
                         ListDataUpdated?.Invoke(this, new ListRefreshEventArgs { DataType = EClzScreenTypes.ListData, UpdatedListType = currentListType, TemplateCode = 0, TemplateGroupCode = templateGroup });
                     }
-                    else if (templateGroup == 129128648335416395)
+                    else if (templateGroup == Constants.RESEARCH_TASKS_GROUP)
                     {
                         planningListItems = _SQLiteDataAccess.GetTaskListModel(true);
                         ListDataUpdated?.Invoke(this, new ListRefreshEventArgs { DataType = EClzScreenTypes.ListData, UpdatedListType = currentListType, TemplateCode = 0, TemplateGroupCode = templateGroup });
@@ -736,15 +736,15 @@ namespace Fenvalix.DataService
             {
                 try
                 {
-                    if (templateGroup == 50919782746421329)
+                    if (templateGroup == Constants.PROJECTS_GROUP)
                     {
                         count = _SQLiteDataAccess.GetProjectListModels(false).Count;
                     }
-                    else if (templateGroup == 50919782746550724)
+                    else if (templateGroup == Constants.RESEARCH_OBJECTIVES_GROUP)
                     {
                         count = _SQLiteDataAccess.GetObjectiveListModel(false).Count;
                     }
-                    else if (templateGroup == 129128648335416395)
+                    else if (templateGroup == Constants.RESEARCH_TASKS_GROUP)
                     {
                         count = _SQLiteDataAccess.GetTaskListModel(false).Count;
                     }

@@ -246,7 +246,7 @@ namespace Fenvalix.DataService
                                     // rewritten records get a sort value for the new text.
                                     UpdateContentRecords(item.TextOriginalValue, item.Text, item.InfoTypeCode, sortvalue);
                                 }
-                                else if (item.ParentType == EUsageTableType.SUBJECT && item.InfoTypeCode == 50922524714169122L)
+                                else if (item.ParentType == EUsageTableType.SUBJECT && item.InfoTypeCode == Constants.SUBJ_DOC_SEX_INFOTYPECODE)
                                 {
                                     GetDataAccess().UpdateSubjectSex(item.TextOriginalValue, item.Text);
                                 }
@@ -278,12 +278,12 @@ namespace Fenvalix.DataService
                                 // The document info type code selects which flex field, 1, 2 or 3,
                                 // is rewritten from the old text to the new. Codes outside these
                                 // three are ignored without a log entry.
-                                if (item.InfoTypeCode == 79347745612503560L)
+                                if (item.InfoTypeCode == Constants.MEDIA_SUBJECT_INFOTYPECODE)
                                 {
                                     _SQLiteDataAccess.UpdateDocumentFlexField(item.TextOriginalValue, item.Text, 1);
                                     isReloadNeeded = true;
                                 }
-                                if (item.InfoTypeCode == 110936863349209388L)
+                                if (item.InfoTypeCode == Constants.DOC_NAME_INFORMANT_INFOTYPECODE)
                                 {
                                     _SQLiteDataAccess.UpdateDocumentFlexField(item.TextOriginalValue, item.Text, 2);
                                     isReloadNeeded = true;
@@ -357,10 +357,10 @@ namespace Fenvalix.DataService
 
             if (peopleIncl)
             {
-                autofillList.Add(SetupLookupList(50922524713815216L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(50922524713932581L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(50922524721962890L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(50922524721816677L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_SURNAME_INFOTYPECODE, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE, EValueLookupTable.None, false, false));
             }
             else
             {
@@ -374,8 +374,8 @@ namespace Fenvalix.DataService
 
             if (placesIncl)
             {
-                autofillList.Add(SetupLookupList(50922524721797043L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(200729218838089937L, EValueLookupTable.ListValue, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE, EValueLookupTable.ListValue, false, false));
             }
             else
             {
@@ -385,15 +385,15 @@ namespace Fenvalix.DataService
 
             if (eventInclLegacy)
             {
-                autofillList.Add(SetupLookupList(50922524714161339L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(50922524721911197L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_STREET_INFOTYPECODE, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_FORMERLY_INFOTYPECODE, EValueLookupTable.None, false, false));
                 autofillList.Add(SetupLookupList(50922524710717917L, EValueLookupTable.PLACEPARTS, false, false));
                 autofillList.Add(SetupLookupList(50922524721441076L, EValueLookupTable.PLACEPARTS, false, false));
                 autofillList.Add(SetupLookupList(50922524721093122L, EValueLookupTable.PLACEPARTS, false, false));
                 autofillList.Add(SetupLookupList(50922524713265689L, EValueLookupTable.PLACEPARTS, false, false));
                 autofillList.Add(SetupLookupList(50922524713647603L, EValueLookupTable.PLACEPARTS, false, false));
                 autofillList.Add(SetupLookupList(50922524713571722L, EValueLookupTable.PLACEPARTS, false, false));
-                autofillList.Add(SetupLookupList(200729335670194580L, EValueLookupTable.ListValue, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE, EValueLookupTable.ListValue, false, false));
             }
             else
             {
@@ -413,8 +413,8 @@ namespace Fenvalix.DataService
 
             if (groupIncl)
             {
-                autofillList.Add(SetupLookupList(200732512290985530L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(200729387923433806L, EValueLookupTable.ListValue, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_SHIPTYPE_INFOTYPECODE, EValueLookupTable.ListValue, false, false));
             }
             else
             {
@@ -424,10 +424,10 @@ namespace Fenvalix.DataService
 
             if (ideasIncl)
             {
-                autofillList.Add(SetupLookupList(200732604127353960L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(200732625134553461L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(200732657043759779L, EValueLookupTable.None, false, false));
-                autofillList.Add(SetupLookupList(200729414757766841L, EValueLookupTable.ListValue, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE, EValueLookupTable.ListValue, false, false));
             }
             else
             {
@@ -441,7 +441,7 @@ namespace Fenvalix.DataService
             // first group block without shifting the topic indexes.
             if (groupIncl)
             {
-                autofillList.Add(SetupLookupList(204042399644568900L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE, EValueLookupTable.None, false, false));
             }
             else
             {
@@ -452,7 +452,7 @@ namespace Fenvalix.DataService
             // than a name table.
             if (peopleIncl)
             {
-                autofillList.Add(SetupLookupList(50922524714169122L, EValueLookupTable.None, false, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_SEX_INFOTYPECODE, EValueLookupTable.None, false, false));
             }
             else
             {
@@ -463,7 +463,7 @@ namespace Fenvalix.DataService
             {
                 // This is the only list built with isDetail true, so it comes from detail content
                 // rather than common content.
-                autofillList.Add(SetupLookupList(256430139743633605L, EValueLookupTable.None, true, false));
+                autofillList.Add(SetupLookupList(Constants.SUBJ_DOC_BLDG_OWNERNAME_INFOTYPECODE, EValueLookupTable.None, true, false));
             }
             else
             {
@@ -512,82 +512,82 @@ namespace Fenvalix.DataService
                     // branch below.
                     switch (infoTypeCode)
                     {
-                        case 50922524713815216L:
+                        case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:
                             subjectType = ESubjectType.PEOPLE;
                             nameListTable = 1;
                             break;
-                        case 79695149254341597L:
+                        case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
                             subjectType = ESubjectType.ALL;
                             nameListTable = 1;
                             break;
-                        case 50922524721245718L:
+                        case Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE:
                             subjectType = ESubjectType.PLACES;
                             nameListTable = 1;
                             break;
-                        case 50922524721169605L:
+                        case Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE:
                             subjectType = ESubjectType.EVENTS;
                             nameListTable = 1;
                             break;
-                        case 50922524713932581L:
+                        case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:
                             subjectType = ESubjectType.PEOPLE;
                             nameListTable = 2;
                             break;
-                        case 50922524721797043L:
+                        case Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE:
                             subjectType = ESubjectType.PLACES;
                             nameListTable = 2;
                             break;
-                        case 50922524721962890L:
+                        case Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE:
                             subjectType = ESubjectType.PEOPLE;
                             nameListTable = 3;
                             break;
-                        case 50922524714161339L:
+                        case Constants.SUBJ_DOC_STREET_INFOTYPECODE:
                             subjectType = ESubjectType.EVENTS;
                             nameListTable = 3;
                             break;
-                        case 50922524721816677L:
+                        case Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE:
                             subjectType = ESubjectType.PEOPLE;
                             nameListTable = 4;
                             break;
-                        case 50922524721911197L:
+                        case Constants.SUBJ_DOC_FORMERLY_INFOTYPECODE:
                             subjectType = ESubjectType.EVENTS;
                             nameListTable = 4;
                             break;
-                        case 200583198874438432L:
+                        case Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE:
                             subjectType = ESubjectType.TOPICS;
                             nameListTable = 1;
                             break;
-                        case 200732604127353960L:
+                        case Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE:
                             subjectType = ESubjectType.TOPICS;
                             nameListTable = 2;
                             break;
-                        case 200732625134553461L:
+                        case Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE:
                             subjectType = ESubjectType.TOPICS;
                             nameListTable = 3;
                             break;
-                        case 200732657043759779L:
+                        case Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE:
                             subjectType = ESubjectType.TOPICS;
                             nameListTable = 4;
                             break;
-                        case 256397323669853457L:
+                        case Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE:
                             subjectType = ESubjectType.GROUPS;
                             nameListTable = 1;
                             break;
-                        case 200732512290985530L:
+                        case Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE:
                             subjectType = ESubjectType.GROUPS;
                             nameListTable = 2;
                             break;
-                        case 200903824592535146L:
+                        case Constants.SUBJ_DOC_SHIPCALLSIGN_INFOTYPECODE:
                             subjectType = ESubjectType.GROUPS;
                             nameListTable = 3;
                             break;
-                        case 204042399644568900L:
+                        case Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE:
                             subjectType = ESubjectType.GROUPS;
                             nameListTable = 4;
                             break;
 
                         // This code returns straight away with the subject sex list, bypassing the
                         // name table and content branches.
-                        case 50922524714169122L:
+                        case Constants.SUBJ_DOC_SEX_INFOTYPECODE:
                             var relationNameList = DetailContentList(infoTypeCode);
                             return GetSubjectSexList(relationNameList);
                     }
@@ -617,11 +617,11 @@ namespace Fenvalix.DataService
                                 {
                                     // These source codes draw their suggestions from source
                                     // titles. All other source codes use source content.
-                                    case 77446341275453667L:
-                                    case 77446507955593618L:
-                                    case 77446541792033949L:
-                                    case 77446827613822494L:
-                                    case 208889786541007581L:
+                                    case Constants.SOURCE_TITLE_INFOTYPECODE:
+                                    case Constants.SOURCE_SRCURL_INFOTYPECODE:
+                                    case Constants.SOURCE_LABEL_INFOTYPECODE:
+                                    case Constants.SOURCE_FILEORCOLLECTIONNAME_INFOTYPECODE:
+                                    case Constants.SOURCE_QUICKCAPTUREURL_INFOTYPECODE:
                                         result = SourceTitlesList(infoTypeCode);
                                         break;
                                     default:

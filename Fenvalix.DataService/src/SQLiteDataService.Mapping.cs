@@ -382,19 +382,19 @@ namespace Fenvalix.DataService
         {
             if (infotype1 == 50922524721441076L) //Place-Description
             {
-                if (infotype2 == 50922524713302401L  //Place-GeoPlitical
+                if (infotype2 == Constants.PLACE_INFOTYPE_STATE  //Place-GeoPlitical
                 || infotype2 == 50922524713672901L)   //Place-GeoPolitical
                 {
                     return true;
                 }
             }
-            if ((infotype1 == 50922524713302401L)  &&  //Place-GeoPlitical
+            if ((infotype1 == Constants.PLACE_INFOTYPE_STATE)  &&  //Place-GeoPlitical
                 (infotype2 == 50922524713672901L))   //Place-GeoPolitical
             {
                 return true;
             }
             if (infotype1 == 50922524721093122L       //Place-Latitude
-                && infotype2 == 50922524713326748L)  //Place-Latitude
+                && infotype2 == Constants.PLACE_INFOTYPE_COUNTY)  //Place-Latitude
             {
                 return true;
             }
@@ -419,7 +419,7 @@ namespace Fenvalix.DataService
             {
                 // Alias fields are skipped entirely, so they get no hidden or extended-value
                 // conversion from this method.
-                if (sField.INFOTYPECODE != 50922524720682173L) //Alias
+                if (sField.INFOTYPECODE != Constants.LABEL_ONLY_INFOTYPECODE) //Alias
                 {
 
                     // Every target field is tried against the source field. One source field can

@@ -222,17 +222,17 @@ namespace Fenvalix.DataService
                         // There were certain versions 3 templates that had place info outside the name table
                         switch (v4DataModelVM.TEMPLATECODE)
                         {
-                            case 50922030588495297:
-                            case 50922030588621468:
-                            case 50922030588627883:
-                            case 50922030588667240:
-                            case 50922030588689107:
-                            case 50922030588696673:
-                            case 50922030588760339:
-                            case 50922030588762716:
-                            case 50922030588797220:
-                            case 50922030588839667:
-                            case 50922030588873597:
+                            case Constants.DOC_VOTERSLIST_TEMPLATECODE:
+                            case Constants.DOC_IRISHVAL_TEMPLATECODE:
+                            case Constants.DOC_BIRTH_TEMPLATECODE:
+                            case Constants.DOC_BURIAL_TEMPLATECODE:
+                            case Constants.DOC_DEATH_TEMPLATECODE:
+                            case Constants.DOC_MARRIAGE_TEMPLATECODE:
+                            case Constants.DOC_IRISHTITHE_TEMPLATECODE:
+                            case Constants.DOC_SSDI_TEMPLATECODE:
+                            case Constants.DOC_DEED_TEMPLATECODE:
+                            case Constants.DOC_GENERIC_TEMPLATECODE:
+                            case Constants.DOC_NATURALIZATION_TEMPLATECODE:
                                 this.FillDocCommonPlaces(v4DataModelVM, iDescList);
                                 break;
                         }

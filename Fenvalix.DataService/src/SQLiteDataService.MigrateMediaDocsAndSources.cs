@@ -450,35 +450,35 @@ namespace Fenvalix.DataService
                 switch (v3code)
                 {
                     case 95:
-                        temp = 77729153271532533;
+                        temp = Constants.SOURCE_TEMPLATE_BOOK;
                         break;
 
                     case 96:
-                        temp = 77761008260643179;
+                        temp = Constants.SOURCE_TEMPLATE_CERTIFICATE;
                         break;
 
                     case 97:
-                        temp = 77765378580141533;
+                        temp = Constants.SOURCE_TEMPLATE_DOCUMENT;
                         break;
 
                     case 98:
-                        temp = 77765382027983851;
+                        temp = Constants.SOURCE_TEMPLATE_IMAGE;
                         break;
 
                     case 99:
-                        temp = 77763030526919243;
+                        temp = Constants.SOURCE_TEMPLATE_JOURNAL;
                         break;
 
                     case 100:
-                        temp = 77764373485236449;
+                        temp = Constants.SOURCE_TEMPLATE_NEWSPAPER;
                         break;
 
                     case 101:
-                        temp = 77765119095430818;
+                        temp = Constants.SOURCE_TEMPLATE_REGISTER;
                         break;
 
                     case 102:
-                        temp = 77765383651985061;
+                        temp = Constants.SOURCE_TEMPLATE_WEBSITE;
                         break;
 
                     default:
@@ -609,7 +609,7 @@ namespace Fenvalix.DataService
                     // repository ID is rewritten as an ArticleAuthorID field holding the
                     // repository name. The key is renamed before the skip list below, so this
                     // field is stored and not skipped as IDAR.
-                    if (cachedSrcTmplCode == 77761008260643179L)
+                    if (cachedSrcTmplCode == Constants.SOURCE_TEMPLATE_CERTIFICATE)
                     {
                         if (key == "IDAR")
                         {
@@ -751,7 +751,7 @@ namespace Fenvalix.DataService
                 // An access date is stored only for sources on this one template code, and only
                 // when year, month and day are all positive. A missing or unparsable year leaves
                 // accessYear at 0, so no date is stored even though month and day default to 1.
-                if (accessYear > 0 && accessMonth > 0 && accessDay > 0 && source.SOURCETEMPLATECODE == 77765383651985061L)
+                if (accessYear > 0 && accessMonth > 0 && accessDay > 0 && source.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE)
                 {
                     // Packs the access date as yyyymmdd in one integer, e.g. year 2015, month 3,
                     // day 7 gives 2015*10000 + 3*100 + 7 = 20150307. Month and day must stay below

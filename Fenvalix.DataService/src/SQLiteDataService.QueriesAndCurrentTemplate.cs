@@ -44,7 +44,7 @@ namespace Fenvalix.DataService
             long placeFormatCode = 0;
             if (tmplatVM != null)
             {
-                placeFormatCode = tmplatVM.PLACEFORMATCODE ?? 50921468921123578; //DataConstants.PlaceFormatFullNameCode
+                placeFormatCode = tmplatVM.PLACEFORMATCODE ?? Constants.CLASSIC_PLACEFORMATCODE; //DataConstants.PlaceFormatFullNameCode
             }
             // One link object is reused for every field. GetPlaceFormatLevel writes LEVEL and
             // PRIORITY back into it, so these are read again after each call rather than kept from
@@ -149,7 +149,7 @@ namespace Fenvalix.DataService
             }
             // Unlike UpdatePlaceSummary, the template is read here with no null check, so this
             // method expects a current template to exist.
-            long placeFormatCode = TemplateLib.GetTemplateVM().PLACEFORMATCODE ?? 50921468921123578; //DataConstants.PlaceFormatFullNameCode
+            long placeFormatCode = TemplateLib.GetTemplateVM().PLACEFORMATCODE ?? Constants.CLASSIC_PLACEFORMATCODE; //DataConstants.PlaceFormatFullNameCode
             PLACEFORMATINFOTYPELINK linkModel = new PLACEFORMATINFOTYPELINK();
             List<PLACEFORMATINFOTYPELINK> admnPlaceList = new List<PLACEFORMATINFOTYPELINK>();
             for (int lvl = 0; lvl < 6; lvl++)
@@ -379,10 +379,10 @@ namespace Fenvalix.DataService
             {
                 // Age columns are tried in a fixed order, and each later lookup runs only if the
                 // earlier ones gave nothing. When a field is empty, the next source is tried.
-                item.AGE = _SQLiteDataAccess.GetDetailContentItem(50922524714005540, item.SUBJECTDOCUMENTID);
+                item.AGE = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGE_INFOTYPECODE, item.SUBJECTDOCUMENTID);
                 if (String.IsNullOrEmpty(item.AGE))
                 {
-                    item.AGE = _SQLiteDataAccess.GetDetailContentItem(50922524720815894, item.SUBJECTDOCUMENTID);
+                    item.AGE = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGERND5_INFOTYPECODE, item.SUBJECTDOCUMENTID);
                     // Whole numbers above 15 are shown as a five-year span, so 20 becomes "20-24".
                     // Values of 15 or less, and text that is not a whole number, are kept as read.
                     if (!String.IsNullOrEmpty(item.AGE) && int.TryParse(item.AGE.Trim(), out int val) && val > 15)
@@ -392,7 +392,7 @@ namespace Fenvalix.DataService
                 }
                 if (String.IsNullOrEmpty(item.AGE))
                 {
-                    item.AGE = _SQLiteDataAccess.GetDetailContentItem(50922524720713004, item.SUBJECTDOCUMENTID);
+                    item.AGE = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGENEXT_INFOTYPECODE, item.SUBJECTDOCUMENTID);
                     // The stored number is reduced by one, so 5 becomes "4". A stored 1 is shown
                     // as "< 1" in place of "0". Text that is not a number is kept as read.
                     if (!String.IsNullOrEmpty(item.AGE) && int.TryParse(item.AGE.Trim(), out int val))
@@ -409,8 +409,8 @@ namespace Fenvalix.DataService
                     // Years and months are read as separate fields and joined, so 3 years and 6
                     // months gives "3y 6m". A value given only in months keeps its "m" suffix,
                     // while a value given only in years has no suffix.
-                    string yrValue = _SQLiteDataAccess.GetDetailContentItem(183105698916426549, item.SUBJECTDOCUMENTID);
-                    string moValue = _SQLiteDataAccess.GetDetailContentItem(183105810514736472, item.SUBJECTDOCUMENTID);
+                    string yrValue = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGEYEAR_INFOTYPECODE, item.SUBJECTDOCUMENTID);
+                    string moValue = _SQLiteDataAccess.GetDetailContentItem(Constants.SUBJ_DOC_AGEMONTHS_INFOTYPECODE, item.SUBJECTDOCUMENTID);
                     if (!String.IsNullOrEmpty(yrValue) && !String.IsNullOrEmpty(moValue))
                     {
                         item.AGE = yrValue + "y " + moValue + "m";
@@ -585,13 +585,13 @@ namespace Fenvalix.DataService
                 // Only the fields of the layout object returned here are relabelled.
                 foreach (FieldModelVM fld in fieldSetModel.Fields)
                 {
-                    if (fld.INFOTYPECODE == 61115316273134452) //DataConstants.BaseUserField1
+                    if (fld.INFOTYPECODE == Constants.DOC_USERFLD1_INFOTYPECODE) //DataConstants.BaseUserField1
                     {
                         fld.LABEL = _configService.GetOptions().IRUserField1Header;
                         fld.HEADERLABEL = _configService.GetOptions().IRUserField1Header;
                         fld.REPORTINGLABEL = _configService.GetOptions().IRUserField1Header;
                     }
-                    if (fld.INFOTYPECODE == 61115336805190286) //DataConstants.BaseUserField2
+                    if (fld.INFOTYPECODE == Constants.DOC_USERFLD2_INFOTYPECODE) //DataConstants.BaseUserField2
                     {
                         fld.LABEL = _configService.GetOptions().IRUserField2Header;
                         fld.HEADERLABEL = _configService.GetOptions().IRUserField2Header;

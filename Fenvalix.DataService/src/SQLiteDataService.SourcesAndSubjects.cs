@@ -492,7 +492,7 @@ namespace Fenvalix.DataService
                     // Only the fields of the first page are searched, and the first field whose
                     // info type code equals this constant decides the result. Any later match is
                     // ignored.
-                    if (fld.INFOTYPECODE == 50922524714169122L) 
+                    if (fld.INFOTYPECODE == Constants.SUBJ_DOC_SEX_INFOTYPECODE) 
                     {
                         ExpandoVM sd = (ExpandoVM)subjectDetail;
                         IDictionary<string, object> expandoDso = sd.Model as IDictionary<string, object>;

@@ -138,7 +138,7 @@ namespace Fenvalix.DataService
                 // The first account-number record found is used, and later matches are ignored.
                 foreach (DOCUMENTCOMMONCONTENTVM curContent in oCurDoc.CommonContentRecs)
                 {
-                    if (curContent.INFOTYPECODE == 50922524713898100L)
+                    if (curContent.INFOTYPECODE == Constants.DOC_DESC_INFOTYPECODE)
                     {
                         oldAccountNum = curContent.INFODESCCODE.ToString();
                         break;
@@ -352,7 +352,7 @@ namespace Fenvalix.DataService
                             foreach (DOCUMENTDETAILSCONTENTVM curContent in vmSub.DetailContentRecs)
                             {
                                 //This is true for English and Russian
-                                if (curContent.INFOTYPECODE == 62454807022302365L || curContent.INFOTYPECODE == 50922524714162516L)
+                                if (curContent.INFOTYPECODE == Constants.DOC_REMARKS_GRID_INFOTYPECODE || curContent.INFOTYPECODE == Constants.DOC_REMARKS_MEMO_INFOTYPECODE)
                                 {
                                     // The first matching detail record wins. When none matches,
                                     // oldAccountNum stays empty and this subject's notes are
@@ -379,7 +379,7 @@ namespace Fenvalix.DataService
                             foreach (DOCUMENTDETAILSCONTENTVM curContent in vmSub.DetailContentRecs)
                             {
                                 //This is true for English and Russian
-                                if (curContent.INFOTYPECODE == 62454807022302365L || curContent.INFOTYPECODE == 50922524714162516L)
+                                if (curContent.INFOTYPECODE == Constants.DOC_REMARKS_GRID_INFOTYPECODE || curContent.INFOTYPECODE == Constants.DOC_REMARKS_MEMO_INFOTYPECODE)
                                 {
                                     oldAccountNum = curContent.INFODESCCODE.ToString();
                                     break;
@@ -402,7 +402,7 @@ namespace Fenvalix.DataService
                             foreach (DOCUMENTDETAILSCONTENTVM curContent in vmSub.DetailContentRecs)
                             {
                                 //This is true for English and Russian
-                                if (curContent.INFOTYPECODE == 62454807022302365L || curContent.INFOTYPECODE == 50922524714162516L)
+                                if (curContent.INFOTYPECODE == Constants.DOC_REMARKS_GRID_INFOTYPECODE || curContent.INFOTYPECODE == Constants.DOC_REMARKS_MEMO_INFOTYPECODE)
                                 {
                                     oldAccountNum = curContent.INFODESCCODE.ToString();
                                     break;
@@ -425,7 +425,7 @@ namespace Fenvalix.DataService
                             foreach (DOCUMENTDETAILSCONTENTVM curContent in vmSub.DetailContentRecs)
                             {
                                 //This is true for English and Russian
-                                if (curContent.INFOTYPECODE == 62454807022302365L || curContent.INFOTYPECODE == 50922524714162516L)
+                                if (curContent.INFOTYPECODE == Constants.DOC_REMARKS_GRID_INFOTYPECODE || curContent.INFOTYPECODE == Constants.DOC_REMARKS_MEMO_INFOTYPECODE)
                                 {
                                     oldAccountNum = curContent.INFODESCCODE.ToString();
                                     break;
@@ -448,7 +448,7 @@ namespace Fenvalix.DataService
                             foreach (DOCUMENTDETAILSCONTENTVM curContent in vmSub.DetailContentRecs)
                             {
                                 //This is true for English and Russian
-                                if (curContent.INFOTYPECODE == 62454807022302365L || curContent.INFOTYPECODE == 50922524714162516L)
+                                if (curContent.INFOTYPECODE == Constants.DOC_REMARKS_GRID_INFOTYPECODE || curContent.INFOTYPECODE == Constants.DOC_REMARKS_MEMO_INFOTYPECODE)
                                 {
                                     oldAccountNum = curContent.INFODESCCODE.ToString();
                                     break;

@@ -293,7 +293,7 @@ namespace Fenvalix.DataService
                     {
                         // If several fields carry this code, the last one in list order sets the
                         // anchor row, column and height.
-                        if (fm.INFOTYPECODE == 124451996257303595) // user rating
+                        if (fm.INFOTYPECODE == Constants.DOC_USER_RATING_INFOTYPECODE) // user rating
                         {
                             yPos = fm.YPOSITION;
                             xPos = fm.XPOSITION;

@@ -252,14 +252,14 @@ namespace Fenvalix.DataService
                                         if (mergeItem.ParentType == EUsageTableType.Usage)
                                         {
                                             UpdateContentRecords(mergeItem.Text, keyText, mergeItem.InfoTypeCode, sortValue);
-                                            if (mergeItem.InfoTypeCode == 50922524714169122L)
+                                            if (mergeItem.InfoTypeCode == Constants.SUBJ_DOC_SEX_INFOTYPECODE)
                                             {
                                                 GetDataAccess().UpdateSubjectSex(mergeItem.Text, keyText);
                                                 continue;
                                             }
                                             continue;
                                         }
-                                        if (mergeItem.ParentType == EUsageTableType.AttributeDetail && mergeItem.InfoTypeCode == 50922524714169122L)
+                                        if (mergeItem.ParentType == EUsageTableType.AttributeDetail && mergeItem.InfoTypeCode == Constants.SUBJ_DOC_SEX_INFOTYPECODE)
                                         {
                                             GetDataAccess().UpdateSubjectSex(mergeItem.Text, keyText);
                                             continue;
@@ -275,9 +275,9 @@ namespace Fenvalix.DataService
                                         // Each of these three information type codes maps to one
                                         // document flex field, numbered 1 to 3. Any other code
                                         // changes nothing.
-                                        if (mergeItem.InfoTypeCode == 79347745612503560L)
+                                        if (mergeItem.InfoTypeCode == Constants.MEDIA_SUBJECT_INFOTYPECODE)
                                             _SQLiteDataAccess.UpdateDocumentFlexField(mergeItem.Text, keyText, 1);
-                                        if (mergeItem.InfoTypeCode == 110936863349209388L)
+                                        if (mergeItem.InfoTypeCode == Constants.DOC_NAME_INFORMANT_INFOTYPECODE)
                                             _SQLiteDataAccess.UpdateDocumentFlexField(mergeItem.Text, keyText, 2);
                                         if (mergeItem.InfoTypeCode == 110936921912337417L)
                                             _SQLiteDataAccess.UpdateDocumentFlexField(mergeItem.Text, keyText, 3);

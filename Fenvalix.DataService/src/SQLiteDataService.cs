@@ -743,7 +743,7 @@ namespace Fenvalix.DataService
             }
         }
 
-        public ObservableCollection<ReportsListItemModel> ListAllReports(EReportTypes reportType, long specialTemplateGroup, long rptTemplateGroupCode = 222273121447557028L)
+        public ObservableCollection<ReportsListItemModel> ListAllReports(EReportTypes reportType, long specialTemplateGroup, long rptTemplateGroupCode = Constants.ALL_REPORTS_GROUP)
         {
             return (ReportLib.ListAllReports(reportType, specialTemplateGroup, rptTemplateGroupCode));
         }
