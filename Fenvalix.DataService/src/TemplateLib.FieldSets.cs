@@ -98,7 +98,7 @@ namespace Fenvalix.DataService
 
 					//override the header with the configured user field headers (IDs 61115316273134452L and 61115336805190286L).
 
-					if (fieldDesc.INFOTYPECODE.GetValueOrDefault() == 61115316273134452L)
+					if (fieldDesc.INFOTYPECODE.GetValueOrDefault() == Constants.DOC_USERFLD1_INFOTYPECODE)
 					{
 						// The edit-form header always ends with a colon, while the reporting label
 						// keeps the option text as entered. For example, "Notes" gives a header of
@@ -112,7 +112,7 @@ namespace Fenvalix.DataService
 						fieldDescModel.REPORTINGLABEL = this.DataSvc.ConfigService().GetOptions().IRUserField1Header;
 					}
 
-					if (fieldDesc.INFOTYPECODE.GetValueOrDefault() == 61115336805190286L)
+					if (fieldDesc.INFOTYPECODE.GetValueOrDefault() == Constants.DOC_USERFLD2_INFOTYPECODE)
 					{
 						fieldDescModel.HEADERLABEL = this.DataSvc.ConfigService().GetOptions().IRUserField2Header;
 						if (!fieldDescModel.HEADERLABEL.EndsWith(":"))
@@ -718,7 +718,7 @@ namespace Fenvalix.DataService
 						fieldSetCollectionVM.Pages[0].HasPrimaryField = false;
 						foreach (var field in fieldSetCollectionVM.Pages[0].Fields)
 						{
-							if (field.INFOTYPECODE == 50922524721086872L) // Primary field ID
+							if (field.INFOTYPECODE == Constants.SUBJ_DOC_PRINCIPAL_INFOTYPECODE) // Primary field ID
 							{
 								fieldSetCollectionVM.Pages[0].HasPrimaryField = true;
 								break;

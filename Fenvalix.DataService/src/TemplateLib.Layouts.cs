@@ -725,7 +725,7 @@ namespace Fenvalix.DataService
                     case ETemplateLevelType.Project:
                         // Each research level loads from its own fixed template code. It is loaded
                         // once and then cached until its field set is cleared.
-                        tmpltCode = 130148875943155461;
+                        tmpltCode = Constants.RESEARCH_PROJECT_TEMPLATE;
                         if (ProjectFieldSetVM == null)
                         {
                             TEMPLATEVM projectTEMPLATEvm = new TEMPLATEVM(this.GetTemplate(tmpltCode, 0));
@@ -733,7 +733,7 @@ namespace Fenvalix.DataService
                         }
                         break;
                     case ETemplateLevelType.Objective:
-                        tmpltCode = 130150608030171064;
+                        tmpltCode = Constants.RESEARCH_OBJECTIVE_TEMPLATE;
                         if (ObjectiveFieldSetVM == null)
                         {
                             TEMPLATEVM projectTEMPLATEvm = new TEMPLATEVM(this.GetTemplate(tmpltCode, 0));
@@ -741,7 +741,7 @@ namespace Fenvalix.DataService
                         }
                         break;
                     case ETemplateLevelType.Task:
-                        tmpltCode = 130151962444383733;
+                        tmpltCode = Constants.RESEARCH_TASK_TEMPLATE;
                         if (TaskFieldSetVM == null)
                         {
                             TEMPLATEVM projectTEMPLATEvm = new TEMPLATEVM(this.GetTemplate(tmpltCode, 0));

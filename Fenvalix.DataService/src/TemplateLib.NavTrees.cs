@@ -290,23 +290,23 @@ namespace Fenvalix.DataService
                                         case ENavigation_Class.Census:
                                             switch (t.ItemID)
                                             {
-                                                case 50919782746262116: t.Show = DataSvc.ConfigService().GetOptions().US_Censuses; // US censuses
+                                                case Constants.Nav_USCensuses: t.Show = DataSvc.ConfigService().GetOptions().US_Censuses; // US censuses
                                                     break;
-                                                case 50919782746494364: t.Show = DataSvc.ConfigService().GetOptions().UK_Censuses; // UK censuses
+                                                case Constants.Nav_UKCensuses: t.Show = DataSvc.ConfigService().GetOptions().UK_Censuses; // UK censuses
                                                     break;
-                                                case 50919782746273033: t.Show = DataSvc.ConfigService().GetOptions().Canadian_Censuses; // Canadian censuses
+                                                case Constants.Nav_CanadianCensuses: t.Show = DataSvc.ConfigService().GetOptions().Canadian_Censuses; // Canadian censuses
                                                     break;
-                                                case 50919782746296172: t.Show = DataSvc.ConfigService().GetOptions().Irish_Censuses; // Irish censuses
+                                                case Constants.Nav_IrishCensuses: t.Show = DataSvc.ConfigService().GetOptions().Irish_Censuses; // Irish censuses
                                                     break;
-                                                case 50919782746614251: t.Show = DataSvc.ConfigService().GetOptions().German_Censuses; // German censuses
+                                                case Constants.Nav_GermanCensuses: t.Show = DataSvc.ConfigService().GetOptions().German_Censuses; // German censuses
                                                     break;
-                                                case 50919782746268206: t.Show = DataSvc.ConfigService().GetOptions().Norwegian_Censuses; // Norwegian censuses
+                                                case Constants.Nav_NorwegianCensuses: t.Show = DataSvc.ConfigService().GetOptions().Norwegian_Censuses; // Norwegian censuses
                                                     break;
-                                                case 126075609019805425: t.Show = DataSvc.ConfigService().GetOptions().Denmark_Censuses; // Danish censuses
+                                                case Constants.Nav_DenmarkCensuses: t.Show = DataSvc.ConfigService().GetOptions().Denmark_Censuses; // Danish censuses
                                                     break;
-                                                case 258080074383368926: t.Show = DataSvc.ConfigService().GetOptions().Netherlands_Censuses; // Dutch censuses
+                                                case Constants.Nav_NetherlandsCensuses: t.Show = DataSvc.ConfigService().GetOptions().Netherlands_Censuses; // Dutch censuses
                                                     break;
-                                                case 50919782746671041: t.Show = DataSvc.ConfigService().GetOptions().French_Censuses; // French censuses
+                                                case Constants.Nav_FrenchCensuses: t.Show = DataSvc.ConfigService().GetOptions().French_Censuses; // French censuses
                                                     break;
                                             }
                                             break;

@@ -663,31 +663,31 @@ namespace Fenvalix.DataService
                         // other code keeps an empty url, so its entry shows no image.
                         switch (sourceItem.TEMPLATECODE)
                         {
-                            case 77729153271532533:
+                            case Constants.SOURCE_TEMPLATE_BOOK:
                                 url = @"\Resources\book@32px.png";
                                 break;
-                            case 77761008260643179:
+                            case Constants.SOURCE_TEMPLATE_CERTIFICATE:
                                 url = @"\Resources\certificate@32px.png";
                                 break;
-                            case 77765378580141533:
+                            case Constants.SOURCE_TEMPLATE_DOCUMENT:
                                 url = @"\Resources\documentSrc@32px.png";
                                 break;
-                            case 77765382027983851:
+                            case Constants.SOURCE_TEMPLATE_IMAGE:
                                 url = @"\Resources\image@32px.png";
                                 break;
-                            case 77763030526919243:
+                            case Constants.SOURCE_TEMPLATE_JOURNAL:
                                 url = @"\Resources\journal@32px.png";
                                 break;
-                            case 77764373485236449:
+                            case Constants.SOURCE_TEMPLATE_NEWSPAPER:
                                 url = @"\Resources\news@32px.png";
                                 break;
-                            case 77765119095430818:
+                            case Constants.SOURCE_TEMPLATE_REGISTER:
                                 url = @"\Resources\register@32px.png";
                                 break;
-                            case 77765383651985061:
+                            case Constants.SOURCE_TEMPLATE_WEBSITE:
                                 url = @"\Resources\internet@32px.png";
                                 break;
-                            case 77765906724393739:
+                            case Constants.SOURCE_TEMPLATE_COMMUNICATIONS:
                                 url = @"\Resources\mail@32px.png";
                                 break;
                             default:
@@ -705,7 +705,7 @@ namespace Fenvalix.DataService
                                                     ImageFilename = url,
                                                     ItemID = sourceItem.TEMPLATECODE,
                                                     Level = -1,
-                                                    ParentItemID = 50919782746622472,
+                                                    ParentItemID = Constants.SOURCES_SCREEN,
                                                     SortOrder = indx,
                                                     Show = sourceItem.SHOW == 1,
                                                     CustomGridColumns = templateColList,
