@@ -788,7 +788,7 @@ namespace Fenvalix.DataService
 
           
           drSource["SrcNote"] = string.IsNullOrEmpty(source.NOTE) ? "" : source.NOTE;
-          drSource["TemplateCode"] = 77765378580141533L;
+          drSource["TemplateCode"] = Constants.SOURCE_TEMPLATE_DOCUMENT;
 
           this.dsDataSet.Tables["tblSource"].Rows.Add(drSource);
         }

@@ -390,27 +390,27 @@ namespace Fenvalix.DataService
             // as set by the base method.
             if (source.SrcType.ToUpper().Contains("BOOK"))
             {
-                source.TemplateCode = 77729153271532533;
+                source.TemplateCode = Constants.SOURCE_TEMPLATE_BOOK;
             }
             else if (source.SrcType.ToUpper().Contains("JOURNAL"))
             {
-                source.TemplateCode = 77763030526919243;
+                source.TemplateCode = Constants.SOURCE_TEMPLATE_JOURNAL;
             }
             else if (source.SrcType.ToUpper().Contains("NEWSPAPER"))
             {
-                source.TemplateCode = 77764373485236449;
+                source.TemplateCode = Constants.SOURCE_TEMPLATE_NEWSPAPER;
             }
             else if (source.SrcType.ToUpper().Contains("WEBSITE"))
             {
-                source.TemplateCode = 77765383651985061;
+                source.TemplateCode = Constants.SOURCE_TEMPLATE_WEBSITE;
             }
             else if (source.SourceTitle.ToUpper().Contains("CERTIFICATE"))
             {
-                source.TemplateCode = 77761008260643179;
+                source.TemplateCode = Constants.SOURCE_TEMPLATE_CERTIFICATE;
             }
             else if (source.SourceTitle.ToUpper().Contains("CENSUS"))
             {
-                source.TemplateCode = 77765119095430818;
+                source.TemplateCode = Constants.SOURCE_TEMPLATE_REGISTER;
             }
 
             // URL, BulkCapture and Location are cleared before being filled so that values from
