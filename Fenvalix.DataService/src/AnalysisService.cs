@@ -528,10 +528,10 @@ namespace Fenvalix.DataService
                             {
                                 // The age shown is the first one found: a calculated age, then an
                                 // age bucket, then a less-than-one value, then years and months.
-                                string age = daccess.GetDetailContentItem(50922524714005540L, model.SUBJECTDOCUMENTID); // calculated age
+                                string age = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGE_INFOTYPECODE, model.SUBJECTDOCUMENTID); // calculated age
                                 if (string.IsNullOrEmpty(age))
                                 {
-                                    age = daccess.GetDetailContentItem(50922524720815894L, model.SUBJECTDOCUMENTID); // age bucket
+                                    age = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGERND5_INFOTYPECODE, model.SUBJECTDOCUMENTID); // age bucket
                                     if (!string.IsNullOrEmpty(age))
                                     {
                                         int iAgeLo;
@@ -550,7 +550,7 @@ namespace Fenvalix.DataService
                                 }
                                 if (string.IsNullOrEmpty(age))
                                 {
-                                    age = daccess.GetDetailContentItem(50922524720713004L, model.SUBJECTDOCUMENTID); // less than one
+                                    age = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGENEXT_INFOTYPECODE, model.SUBJECTDOCUMENTID); // less than one
                                     if (!string.IsNullOrEmpty(age))
                                     {
                                         int iAgeLo;
@@ -568,8 +568,8 @@ namespace Fenvalix.DataService
                                 }
                                 if (string.IsNullOrEmpty(age))
                                 {
-                                    string ageY = daccess.GetDetailContentItem(183105698916426549L, model.SUBJECTDOCUMENTID); // year
-                                    string ageM = daccess.GetDetailContentItem(183105810514736472L, model.SUBJECTDOCUMENTID); // months
+                                    string ageY = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGEYEAR_INFOTYPECODE, model.SUBJECTDOCUMENTID); // year
+                                    string ageM = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGEMONTHS_INFOTYPECODE, model.SUBJECTDOCUMENTID); // months
                                     if (!string.IsNullOrEmpty(ageY) && !string.IsNullOrEmpty(ageM))
                                     {
                                         age = ageY + "y " + ageM + "m";
@@ -586,7 +586,7 @@ namespace Fenvalix.DataService
                                 // Get role if not already linked
                                 if (string.IsNullOrEmpty(model.ROLEDESC)) // role from subject category, not infoRec
                                 {
-                                    string roleCode = daccess.GetDetailContentItem(110936979892539194L, model.SUBJECTDOCUMENTID); // role from detail
+                                    string roleCode = daccess.GetDetailContentItem(Constants.SUBJ_DOC_RELATIONTOINFORMANT_INFOTYPECODE, model.SUBJECTDOCUMENTID); // role from detail
                                     long lroleCode;
                                     if (!string.IsNullOrEmpty(roleCode) && long.TryParse(roleCode, out lroleCode))
                                     {
@@ -623,10 +623,10 @@ namespace Fenvalix.DataService
                                 // event and birth dates.
                                 if (model.IsMainEvent)
                                 {
-                                    age = daccess.GetDetailContentItem(50922524714005540L, model.SUBJECTDOCUMENTID); // calculated age
+                                    age = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGE_INFOTYPECODE, model.SUBJECTDOCUMENTID); // calculated age
                                     if (string.IsNullOrEmpty(age))
                                     {
-                                        age = daccess.GetDetailContentItem(50922524720815894L, model.SUBJECTDOCUMENTID); // age bucket
+                                        age = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGERND5_INFOTYPECODE, model.SUBJECTDOCUMENTID); // age bucket
                                         if (!string.IsNullOrEmpty(age))
                                         {
                                             int iAgeLo;
@@ -641,7 +641,7 @@ namespace Fenvalix.DataService
                                     }
                                     if (string.IsNullOrEmpty(age))
                                     {
-                                        age = daccess.GetDetailContentItem(50922524720713004L, model.SUBJECTDOCUMENTID); // less than one
+                                        age = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGENEXT_INFOTYPECODE, model.SUBJECTDOCUMENTID); // less than one
                                         if (!string.IsNullOrEmpty(age))
                                         {
                                             int iAgeLo;
@@ -657,8 +657,8 @@ namespace Fenvalix.DataService
                                     }
                                     if (string.IsNullOrEmpty(age))
                                     {
-                                        string ageY = daccess.GetDetailContentItem(183105698916426549L, model.SUBJECTDOCUMENTID); // year
-                                        string ageM = daccess.GetDetailContentItem(183105810514736472L, model.SUBJECTDOCUMENTID); // months
+                                        string ageY = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGEYEAR_INFOTYPECODE, model.SUBJECTDOCUMENTID); // year
+                                        string ageM = daccess.GetDetailContentItem(Constants.SUBJ_DOC_AGEMONTHS_INFOTYPECODE, model.SUBJECTDOCUMENTID); // months
                                         if (!string.IsNullOrEmpty(ageY) && !string.IsNullOrEmpty(ageM))
                                         {
                                             age = ageY + "y " + ageM + "m";
@@ -885,23 +885,23 @@ namespace Fenvalix.DataService
         {
             ObservableCollection<EarlyCensusObject> list = new ObservableCollection<EarlyCensusObject>();
 
-            AddEarlyCensusesToList(50922030587953652L, "Generic Head of Household Censuses", list, false);
-            AddEarlyCensusesToList(50922030588121483L, "1790 US Census", list, false);
-            AddEarlyCensusesToList(50922030588873096L, "1800 US Census", list, false);
-            AddEarlyCensusesToList(50922030588626241L, "1810 US Census", list, false);
-            AddEarlyCensusesToList(50922030588941674L, "1820 US Census", list, false);
-            AddEarlyCensusesToList(50922030589503851L, "1830 US Census", list, false);
-            AddEarlyCensusesToList(50922030589299932L, "1840 US Census", list, false);
-            AddEarlyCensusesToList(64506852105617868L, "1825 Census for Lower Canada (English)", list, false);
-            AddEarlyCensusesToList(50922030589615851L, "1825 Census for Lower Canada (French)", list, false);
-            AddEarlyCensusesToList(75414069352256020L, "1831 Census for Lower Canada (English)", list, false);
-            AddEarlyCensusesToList(50922030589548530L, "1831 Census for Lower Canada (French)", list, false);
-            AddEarlyCensusesToList(74919061280166030L, "1842 Census for East Canada (English)", list, false);
-            AddEarlyCensusesToList(50922030590033899L, "1842 Census for East Canada (French)", list, false);
-            AddEarlyCensusesToList(98480318249237878L, "1842 Census for Canada (West)", list, false);
-            AddEarlyCensusesToList(50922030589503614L, "1851/2 Nova Scotia Census", list, false);
-            AddEarlyCensusesToList(50922030589523941L, "1861 Nova Scotia Census", list, false);
-            AddEarlyCensusesToList(76383665865855795L, "1861 Prince Edward Island", list, false);
+            AddEarlyCensusesToList(Constants.Generic_HeadHousehold_Template, "Generic Head of Household Censuses", list, false);
+            AddEarlyCensusesToList(Constants.US_1790_Census_Template, "1790 US Census", list, false);
+            AddEarlyCensusesToList(Constants.US_1800_Census_Template, "1800 US Census", list, false);
+            AddEarlyCensusesToList(Constants.US_1810_Census_Template, "1810 US Census", list, false);
+            AddEarlyCensusesToList(Constants.US_1820_Census_Template, "1820 US Census", list, false);
+            AddEarlyCensusesToList(Constants.US_1830_Census_Template, "1830 US Census", list, false);
+            AddEarlyCensusesToList(Constants.US_1840_Census_Template, "1840 US Census", list, false);
+            AddEarlyCensusesToList(Constants.CanadaE_1825_Census_Template, "1825 Census for Lower Canada (English)", list, false);
+            AddEarlyCensusesToList(Constants.CanadaFr_1825_Census_Template, "1825 Census for Lower Canada (French)", list, false);
+            AddEarlyCensusesToList(Constants.CanadaE_1831_Census_Template, "1831 Census for Lower Canada (English)", list, false);
+            AddEarlyCensusesToList(Constants.CanadaFr_1831_Census_Template, "1831 Census for Lower Canada (French)", list, false);
+            AddEarlyCensusesToList(Constants.CanadaE_1842_Census_Template, "1842 Census for East Canada (English)", list, false);
+            AddEarlyCensusesToList(Constants.CanadaFr_1842_Census_Template, "1842 Census for East Canada (French)", list, false);
+            AddEarlyCensusesToList(Constants.CanadaWEng_1842_Census_Template, "1842 Census for Canada (West)", list, false);
+            AddEarlyCensusesToList(Constants.CanadaNS_1851_Census_Template, "1851/2 Nova Scotia Census", list, false);
+            AddEarlyCensusesToList(Constants.CanadaNS_1861_Census_Template, "1861 Nova Scotia Census", list, false);
+            AddEarlyCensusesToList(Constants.CanadaPEI_1861_Census_Template, "1861 Prince Edward Island", list, false);
 
             // Later censuses are offered only when at least one early census has records, because
             // their worksheets are built from an early census layout.
@@ -912,8 +912,8 @@ namespace Fenvalix.DataService
                 // These two template codes are also listed above as early censuses. When both have
                 // records, each appears twice, once as an early entry and once as an extended
                 // entry.
-                AddEarlyCensusesToList(74919061280166030L, "1842 Census for Canada (East, English)", list, true);
-                AddEarlyCensusesToList(50922030590033899L, "1842 Census for Canada (East, French)", list, true);
+                AddEarlyCensusesToList(Constants.CanadaE_1842_Census_Template, "1842 Census for Canada (East, English)", list, true);
+                AddEarlyCensusesToList(Constants.CanadaFr_1842_Census_Template, "1842 Census for Canada (East, French)", list, true);
                 AddEarlyCensusesToList(50922030587998642L, "1851/2 Census for Canada (East and West)", list, true);
                 AddEarlyCensusesToList(50922030589086288L, "1851/2 New Brunswick Census", list, true);
                 AddEarlyCensusesToList(50922030588181404L, "1871 Canadian Census", list, true);
@@ -1106,7 +1106,7 @@ namespace Fenvalix.DataService
             {
                 switch (eco.TemplateID)
                 {
-                    case 50922030588121483: // 1790 US Census
+                    case Constants.US_1790_Census_Template: // 1790 US Census
                         // A layout is built once per template code, so a repeated census of the
                         // same template does not add its birth years twice. Header labels are
                         // still set on every census object.
@@ -1132,7 +1132,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 50922030588873096: // 1800 US Census
+                    case Constants.US_1800_Census_Template: // 1800 US Census
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1800USEarlyCensusLayout());
@@ -1152,7 +1152,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 50922030588626241: // 1810 US Census
+                    case Constants.US_1810_Census_Template: // 1810 US Census
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1810USEarlyCensusLayout());
@@ -1172,7 +1172,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 50922030588941674: // 1820 US Census
+                    case Constants.US_1820_Census_Template: // 1820 US Census
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1820USEarlyCensusLayout());
@@ -1194,7 +1194,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 50922030589503851: // 1830 US Census
+                    case Constants.US_1830_Census_Template: // 1830 US Census
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1830USEarlyCensusLayout());
@@ -1216,7 +1216,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 50922030589299932: // 1840 US Census
+                    case Constants.US_1840_Census_Template: // 1840 US Census
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1840USEarlyCensusLayout());
@@ -1238,7 +1238,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 64506852105617868: // 1825 Lower Canada
+                    case Constants.CanadaE_1825_Census_Template: // 1825 Lower Canada
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1825LwrCanEarlyCensusLayout());
@@ -1262,7 +1262,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyCanYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 75414069352256020: // 1831 Lower Canada
+                    case Constants.CanadaE_1831_Census_Template: // 1831 Lower Canada
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1831LwrCanEarlyCensusLayout());
@@ -1286,9 +1286,9 @@ namespace Fenvalix.DataService
                             this._MaxEarlyCanYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 98480318249237878: // 1842 Canada West
-                    case 74919061280166030: // 1842 Canada East
-                    case 50922030590033899: // 1842 Canada East (French)
+                    case Constants.CanadaWEng_1842_Census_Template: // 1842 Canada West
+                    case Constants.CanadaE_1842_Census_Template: // 1842 Canada East
+                    case Constants.CanadaFr_1842_Census_Template: // 1842 Canada East (French)
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1842CanEarlyCensusLayout());
@@ -1312,7 +1312,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyCanYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 50922030589503614: // 1851/2 Nova Scotia Census
+                    case Constants.CanadaNS_1851_Census_Template: // 1851/2 Nova Scotia Census
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1851NovaScotiaEarlyCensusLayout());
@@ -1335,7 +1335,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyNVPEIYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 50922030589523941: // 1861 Nova Scotia Census
+                    case Constants.CanadaNS_1861_Census_Template: // 1861 Nova Scotia Census
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1861NovaScotiaEarlyCensusLayout());
@@ -1361,7 +1361,7 @@ namespace Fenvalix.DataService
                             this._MaxEarlyNVPEIYearTemplID = eco.TemplateID;
                         }
                         break;
-                    case 76383665865855795: // 1861 PEI
+                    case Constants.CanadaPEI_1861_Census_Template: // 1861 PEI
                         if (!CensusWorksheetLayout.ContainsKey(eco.TemplateID))
                         {
                             CensusWorksheetLayout.Add(eco.TemplateID, Build1861PEIEarlyCensusLayout());
@@ -1385,7 +1385,7 @@ namespace Fenvalix.DataService
                         break;
                     // Generic censuses have one layout per year. The maximum template id for them
                     // is the year, which matches the key used in CensusWorksheetLayout.
-                    case 50922030587953652: // Generic
+                    case Constants.Generic_HeadHousehold_Template: // Generic
                         if (!CensusWorksheetLayout.ContainsKey(eco.Year))
                         {
                             CensusWorksheetLayout.Add(eco.Year, BuildGenericEarlyCensusLayout(eco.Year));
@@ -1522,12 +1522,12 @@ namespace Fenvalix.DataService
                                     this.CensusWorksheetLayout[eco.TemplateID].Add(1, CreateCellModel(1, ECensusType.FreeWhite, eco.Year, 1, 0, boysMinAge, true));
                                     switch (this._MaxEarlyCensusTemplateID)
                                     {
-                                        case 50922030588121483: // 1790 US
-                                        case 50922030588626241: // 1810 US
-                                        case 50922030588873096: // 1800 US
-                                        case 50922030588941674: // 1820 US
-                                        case 50922030589299932: // 1840 US
-                                        case 50922030589503851: // 1830 US
+                                        case Constants.US_1790_Census_Template: // 1790 US
+                                        case Constants.US_1810_Census_Template: // 1810 US
+                                        case Constants.US_1800_Census_Template: // 1800 US
+                                        case Constants.US_1820_Census_Template: // 1820 US
+                                        case Constants.US_1840_Census_Template: // 1840 US
+                                        case Constants.US_1830_Census_Template: // 1830 US
                                             this.CensusWorksheetLayout[eco.TemplateID].Add(3, CreateCellModel(3, ECensusType.FreeColored, eco.Year, 0, 0, boysMinAge, true));
                                             this.CensusWorksheetLayout[eco.TemplateID].Add(4, CreateCellModel(4, ECensusType.FreeColored, eco.Year, 1, 0, boysMinAge, true));
                                             break;
@@ -1541,7 +1541,7 @@ namespace Fenvalix.DataService
                                     // into columns 0 and 1. For the Canadian bases below, columns
                                     // 1 and 3 are used. Each copy is keyed by the source key, so
                                     // the same key cannot be copied twice into one target.
-                                    case 50922030589523941: // 1861 NS
+                                    case Constants.CanadaNS_1861_Census_Template: // 1861 NS
                                         if (kvp.Value.ColOffset == 1)
                                         {
                                             this.CensusWorksheetLayout[eco.TemplateID].Add(kvp.Key, CreateCellModel(kvp.Value.InfoTypeCode, kvp.Value.CensusType, eco.Year, 0, minAge, maxAge, true));
@@ -1551,11 +1551,11 @@ namespace Fenvalix.DataService
                                             this.CensusWorksheetLayout[eco.TemplateID].Add(kvp.Key, CreateCellModel(kvp.Value.InfoTypeCode, kvp.Value.CensusType, eco.Year, 1, minAge, maxAge, true));
                                         }
                                         break;
-                                    case 50922030590033899: // 1842 Canada East (French)
-                                    case 64506852105617868: // 1825 Lower Canada
-                                    case 74919061280166030: // 1842 Canada East
-                                    case 75414069352256020: // 1831 Lower Canada
-                                    case 98480318249237878: // 1842 Canada West
+                                    case Constants.CanadaFr_1842_Census_Template: // 1842 Canada East (French)
+                                    case Constants.CanadaE_1825_Census_Template: // 1825 Lower Canada
+                                    case Constants.CanadaE_1842_Census_Template: // 1842 Canada East
+                                    case Constants.CanadaE_1831_Census_Template: // 1831 Lower Canada
+                                    case Constants.CanadaWEng_1842_Census_Template: // 1842 Canada West
                                         if (kvp.Value.ColOffset == 1)
                                         {
                                             this.CensusWorksheetLayout[eco.TemplateID].Add(kvp.Key, CreateCellModel(kvp.Value.InfoTypeCode, kvp.Value.CensusType, eco.Year, 0, minAge, maxAge, true));
@@ -2459,7 +2459,7 @@ namespace Fenvalix.DataService
             long TemplateCode = eco.TemplateID;
             // Generic censuses are stored in the layout under their year, not their template code,
             // so the lookup key is switched here to match.
-            if (TemplateCode == 50922030587953652)  // Generic Early Census
+            if (TemplateCode == Constants.Generic_HeadHousehold_Template)  // Generic Early Census
             {
                 TemplateCode = eco.Year;
             }

@@ -73,7 +73,7 @@ namespace Fenvalix.DataService
                         // These two info type codes use the name editors, which pick
                         // case-sensitive lookup and start capitalization from the model's
                         // settings.
-                        if (fm.InfoTypeCode == 50922524713815216 || fm.InfoTypeCode == 50922524713932581)
+                        if (fm.InfoTypeCode == Constants.SUBJ_DOC_SURNAME_INFOTYPECODE || fm.InfoTypeCode == Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE)
                         {
                             if (fm.CaseSensitiveNameLookups)
                             {
@@ -123,7 +123,7 @@ namespace Fenvalix.DataService
 
                         // The title editor writes a level-specific sample prompt into the model as
                         // a side effect of template selection.
-                        if (fm.FieldModel.INFOTYPECODE == 130148934418327662) // Project.Title, Objective.Title, Task.Title
+                        if (fm.FieldModel.INFOTYPECODE == Constants.RESEARCH_TITLE_INFOTYPECODE) // Project.Title, Objective.Title, Task.Title
                         {
                             switch (fm.LevelType)
                             {

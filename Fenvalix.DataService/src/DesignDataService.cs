@@ -400,7 +400,7 @@ namespace Fenvalix.DataService
         /// The default templateGroup value is passed through unchanged. Nothing is returned for any
         /// group.
         /// </summary>
-        public ObservableCollection<ReportsListItemModel> ListAllReports(EReportTypes reportType, long specialTemplateGroup, long templateGroup = 222273121447557028L)
+        public ObservableCollection<ReportsListItemModel> ListAllReports(EReportTypes reportType, long specialTemplateGroup, long templateGroup = Constants.ALL_REPORTS_GROUP)
         {
             return null;
         }

@@ -1002,7 +1002,7 @@ namespace Fenvalix.DataService
 
                         // This code has no named InfoType constant. It is compared as a literal,
                         // so a change to the constants table will not reach it.
-                        case 50922524721337851L:
+                        case Constants.SUBJ_DOC_BPLACE_US_INFOTYPECODE:
                             FatherBirthPlace = idx;
                             break;
 
@@ -1049,7 +1049,7 @@ namespace Fenvalix.DataService
                             break;
 
                         // Literal info type code, matched the same way as in the father branch.
-                        case 50922524721337851L:
+                        case Constants.SUBJ_DOC_BPLACE_US_INFOTYPECODE:
                             MotherBirthPlace = idx;
                             break;
 

@@ -747,7 +747,7 @@ namespace Fenvalix.DataService
                                 string sex = string.Empty;
                                 foreach (DOCUMENTDETAILSCONTENTVM content in docSubj.DetailContentRecs)
                                 {
-                                    if (content.INFOTYPECODE == 50922524714169122)
+                                    if (content.INFOTYPECODE == Constants.SUBJ_DOC_SEX_INFOTYPECODE)
                                     {
                                         sex = content.VALUE.ToString();
                                         break;
@@ -2529,10 +2529,10 @@ namespace Fenvalix.DataService
         /// </summary>
         private string GetRoleForPerson(DocumentSubjectModelVM docSubj)
         {
-            long? roleContentType = _DocDataVM.GetContentInfoDesc(50922524714726524, true);
+            long? roleContentType = _DocDataVM.GetContentInfoDesc(Constants.SUBJ_DOC_ROLE_INFOTYPECODE, true);
             if (!roleContentType.HasValue)      //census issue
             {
-                roleContentType = _DocDataVM.GetContentInfoDesc(50922524720807730, true);
+                roleContentType = _DocDataVM.GetContentInfoDesc(Constants.SUBJ_DOC_RELATION_INFOTYPECODE, true);
             }
             if (!roleContentType.HasValue)
                 return "";

@@ -138,7 +138,7 @@ namespace Fenvalix.DataService {
         /// when listing reports from any other template group; specialTemplateGroup is a separate
         /// argument with no default.
         /// </summary>
-        ObservableCollection<ReportsListItemModel> ListAllReports(EReportTypes reportType, long specialTemplateGroup, long rptTemplateGroupCode = 222273121447557028L);
+        ObservableCollection<ReportsListItemModel> ListAllReports(EReportTypes reportType, long specialTemplateGroup, long rptTemplateGroupCode = Constants.ALL_REPORTS_GROUP);
         void DeleteReport(long rID);
 
         #region Report Model Handling

@@ -629,10 +629,10 @@ namespace Fenvalix.DataService
             // Each flag ORs in the one before it, so extraDetail is true for any of the four
             // template codes. Those templates take the place and the per-subject names from detail
             // records.
-            bool isTemplate1 = currentDoc.TEMPLATECODE.GetValueOrDefault() == 50922030588982680L;
-            bool isTemplate2 = isTemplate1 | currentDoc.TEMPLATECODE.GetValueOrDefault() == 50922030588526043L;
-            bool isTemplate3 = isTemplate2 | currentDoc.TEMPLATECODE.GetValueOrDefault() == 50922030589909349L;
-            bool extraDetail = isTemplate3 | currentDoc.TEMPLATECODE.GetValueOrDefault() == 50922030589897915L;
+            bool isTemplate1 = currentDoc.TEMPLATECODE.GetValueOrDefault() == Constants.PHOTO_TEMPLATE;
+            bool isTemplate2 = isTemplate1 | currentDoc.TEMPLATECODE.GetValueOrDefault() == Constants.MAP_TEMPLATE;
+            bool isTemplate3 = isTemplate2 | currentDoc.TEMPLATECODE.GetValueOrDefault() == Constants.AUDIO_TEMPLATE;
+            bool extraDetail = isTemplate3 | currentDoc.TEMPLATECODE.GetValueOrDefault() == Constants.VIDEO_TEMPLATE;
 
             _ = _dataService.GetCurrentDocument().USERFILEID;
 
@@ -642,7 +642,7 @@ namespace Fenvalix.DataService
             // An event type other than the one excluded code puts "EventName: place" in the
             // caption when the media has no title. Otherwise the same text goes first in the
             // description.
-            if (currentDoc.EVENTTYPECODE != null && currentDoc.EVENTTYPECODE > 0 && currentDoc.EVENTTYPECODE != 50921392431600557L)
+            if (currentDoc.EVENTTYPECODE != null && currentDoc.EVENTTYPECODE > 0 && currentDoc.EVENTTYPECODE != Constants.NONE_EVENTTYPE)
             {
                 if (string.IsNullOrEmpty(mediaItem.Media.TITLE))
                 {
@@ -652,7 +652,7 @@ namespace Fenvalix.DataService
                     {
                         // A missing info description gives placeID 0, and a lookup by "0" normally
                         // finds no record, so no place is appended.
-                        long placeID = currentDoc.GetContentInfoDesc(79347745612503560L, false) ?? 0;
+                        long placeID = currentDoc.GetContentInfoDesc(Constants.MEDIA_SUBJECT_INFOTYPECODE, false) ?? 0;
                         var commonRec = currentDoc.GetCommonContentRec(placeID.ToString());
                         if (commonRec != null)
                         {
@@ -674,7 +674,7 @@ namespace Fenvalix.DataService
                     descriptionV.Append(": ");
                     if (extraDetail)
                     {
-                        long placeID = currentDoc.GetContentInfoDesc(79347745612503560L, false) ?? 0;
+                        long placeID = currentDoc.GetContentInfoDesc(Constants.MEDIA_SUBJECT_INFOTYPECODE, false) ?? 0;
                         var commonRec = currentDoc.GetCommonContentRec(placeID.ToString());
                         if (commonRec != null)
                         {
@@ -696,7 +696,7 @@ namespace Fenvalix.DataService
                     captionV.Append(mediaItem.Media.TITLE);
                 if (extraDetail)
                 {
-                    long placeID = currentDoc.GetContentInfoDesc(79347745612503560L, false) ?? 0;
+                    long placeID = currentDoc.GetContentInfoDesc(Constants.MEDIA_SUBJECT_INFOTYPECODE, false) ?? 0;
                     var commonRec = currentDoc.GetCommonContentRec(placeID.ToString());
                     if (commonRec != null)
                     {
@@ -714,11 +714,11 @@ namespace Fenvalix.DataService
 
             if (extraDetail)
             {
-                long key1 = currentDoc.GetContentInfoDesc(50922524713815216L, true) ?? 0;
-                long key2 = currentDoc.GetContentInfoDesc(50922524713932581L, true) ?? 0;
-                long key3 = currentDoc.GetContentInfoDesc(50922524721962890L, true) ?? 0;
-                long key4 = currentDoc.GetContentInfoDesc(50922524721816677L, true) ?? 0;
-                long key5 = currentDoc.GetContentInfoDesc(50922524714005540L, true) ?? 0;
+                long key1 = currentDoc.GetContentInfoDesc(Constants.SUBJ_DOC_SURNAME_INFOTYPECODE, true) ?? 0;
+                long key2 = currentDoc.GetContentInfoDesc(Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE, true) ?? 0;
+                long key3 = currentDoc.GetContentInfoDesc(Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE, true) ?? 0;
+                long key4 = currentDoc.GetContentInfoDesc(Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE, true) ?? 0;
+                long key5 = currentDoc.GetContentInfoDesc(Constants.SUBJ_DOC_AGE_INFOTYPECODE, true) ?? 0;
 
                 // On these templates PLACESUMMARY is added here too. It follows any place already
                 // written above.

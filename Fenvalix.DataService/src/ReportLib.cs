@@ -436,35 +436,35 @@ namespace Fenvalix.DataService
             {
                 #region Repository Reports ///////////////////////////////////////////////////
                 case "R":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223458927595998034L : 223458912287023746L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.REPOS_LIST_REPORTS_GROUP : Constants.REPOS_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 410L : 401L;
                     nReportName = isWindowsListDataLayout ? "Repository List Report" : "Repository Record Report";
                     break;
                 #endregion
                 #region Project Reports //////////////////////////////////////////////////////
                 case "RP":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223459049951370593L : 223459036385755448L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.PROJECT_LIST_REPORTS_GROUP : Constants.PROJECT_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 510L : 301L;
                     nReportName = isWindowsListDataLayout ? "Project List Report" : "Project Record Report";
                     break;
                 #endregion
                 #region Research Objective Reports ///////////////////////////////////////////
                 case "RO":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223459089547281081L : 223459075632221701L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.OBJECTIVE_LIST_REPORTS_GROUP : Constants.OBJECTIVE_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 610L : 601L;
                     nReportName = isWindowsListDataLayout ? "Research Objective List Report" : "Research Objective Record Report";
                     break;
                 #endregion
                 #region Research Task Report /////////////////////////////////////////////////
                 case "RT":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223459303811382814L : 223459222455182307L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.TASK_LIST_REPORTS_GROUP : Constants.TASK_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 710L : 701L;
                     nReportName = isWindowsListDataLayout ? "Research Task List Report" : "Research Task Record Report";
                     break;
                 #endregion
                 #region Info Rec Reports /////////////////////////////////////////////////////
                 case "IR":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223458184393465657L : 223457996854470768L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.INFOREC_LIST_REPORTS_GROUP : Constants.INFOREC_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 120L : 105L;
                     nReportName = isWindowsListDataLayout ? "Information Record List" : "Information Record Report";
                     break;
@@ -474,32 +474,32 @@ namespace Fenvalix.DataService
                 // All subject subcategories share the same two template group codes and differ
                 // only in sort order and name.
                 case "S":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223457817010915066L : 223457779808357841L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.SUBJECT_LIST_REPORTS_GROUP : Constants.SUBJECT_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 205L : 201L;
                     nReportName = isWindowsListDataLayout ? "Subject List Report" : "Subject Record Report";
                     break;
                 case "SP":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223457817010915066L : 223457779808357841L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.SUBJECT_LIST_REPORTS_GROUP : Constants.SUBJECT_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 215L : 202L;
                     nReportName = isWindowsListDataLayout ? "Subject List Report - People" : "Subject Record Report - People";
                     break;
                 case "SB":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223457817010915066L : 223457779808357841L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.SUBJECT_LIST_REPORTS_GROUP : Constants.SUBJECT_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 225L : 203L;
                     nReportName = isWindowsListDataLayout ? "Subject List Report - Businesses" : "Subject Record Report - Businesses";
                     break;
                 case "SR":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223457817010915066L : 223457779808357841L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.SUBJECT_LIST_REPORTS_GROUP : Constants.SUBJECT_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 235L : 204L;
                     nReportName = isWindowsListDataLayout ? "Subject List Report - Real Estate/Buildings" : "Subject Record Report - Real Estate/Buildings";
                     break;
                 case "SA":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223457817010915066L : 223457779808357841L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.SUBJECT_LIST_REPORTS_GROUP : Constants.SUBJECT_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 255L : 206L;
                     nReportName = isWindowsListDataLayout ? "Subject List Report - Artifacts" : "Subject Record Report - Artifacts";
                     break;
                 case "SS":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223457817010915066L : 223457779808357841L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.SUBJECT_LIST_REPORTS_GROUP : Constants.SUBJECT_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 245L : 205L;
                     nReportName = isWindowsListDataLayout ? "Subject List Report - Ships" : "Subject Record Report - Ships";
                     break;
@@ -507,7 +507,7 @@ namespace Fenvalix.DataService
 
                 #region Source Reports ///////////////////////////////////////////////////////
                 case "Src":
-                    nReportTemplateCode = isWindowsListDataLayout ? 223458848489601616L : 223458837172730157L;
+                    nReportTemplateCode = isWindowsListDataLayout ? Constants.SOURCE_LIST_REPORTS_GROUP : Constants.SOURCE_REC_REPORTS_GROUP;
                     nReportSortOrder = isWindowsListDataLayout ? 310L : 301L;
                     nReportName = isWindowsListDataLayout ? "Source List Report" : "Source Record Report";
                     break;
@@ -614,7 +614,7 @@ namespace Fenvalix.DataService
             {
                 try
                 {
-                    if ((rptTemplateGroupCode != null) && (rptTemplateGroupCode != 222273121447557028L))
+                    if ((rptTemplateGroupCode != null) && (rptTemplateGroupCode != Constants.ALL_REPORTS_GROUP))
                         reportCollection = new ObservableCollection<ReportsListItemModel>(DataSvc.GetDataAccess().GetReportListModels(0, rptTemplateGroupCode.GetValueOrDefault()).ToList<ReportsListItemModel>());
                     else
                         reportCollection = new ObservableCollection<ReportsListItemModel>(DataSvc.GetDataAccess().GetReportListModels(0, rptTemplateGroupCode.GetValueOrDefault()).ToList<ReportsListItemModel>());
@@ -636,7 +636,7 @@ namespace Fenvalix.DataService
         /// entries tied to a different special group are dropped. Entries with no special group
         /// (zero or less) are always kept.
         /// </summary>
-        public ObservableCollection<ReportsListItemModel> ListAllReports(EReportTypes reportType, long specialTemplateGroup, long templateGroup = 222273121447557028L)
+        public ObservableCollection<ReportsListItemModel> ListAllReports(EReportTypes reportType, long specialTemplateGroup, long templateGroup = Constants.ALL_REPORTS_GROUP)
         {
             List<ReportsListItemModel> reportCollection = DataSvc.GetDataAccess().GetReportListModels((long)reportType, templateGroup).ToList();
             if (specialTemplateGroup > 0)

@@ -305,7 +305,7 @@ namespace Fenvalix.DataService
                 }
             }
 
-            if (returnSource.TemplateCode == 77764373485236449L || returnSource.TemplateCode == 77763030526919243L || returnSource.TemplateCode == 77765383651985061L)
+            if (returnSource.TemplateCode == Constants.SOURCE_TEMPLATE_NEWSPAPER || returnSource.TemplateCode == Constants.SOURCE_TEMPLATE_JOURNAL || returnSource.TemplateCode == Constants.SOURCE_TEMPLATE_WEBSITE)
             {
                 // Document article title and date are used only when the field contents gave no
                 // article title; the date is copied only if a year is present.

@@ -392,7 +392,7 @@ namespace Fenvalix.DataService {
             if (long.TryParse(TextUtils.ObjectToString(srcRow["TemplateCode"]), out long templ_code)) {
                 source.TemplateCode = templ_code;
             } else {
-                source.TemplateCode = 77765378580141533;
+                source.TemplateCode = Constants.SOURCE_TEMPLATE_DOCUMENT;
             }
 
             // A repository ID is kept only when it resolves to a real repository row. An unknown

@@ -1565,65 +1565,65 @@ namespace Fenvalix.DataService
                                         if (tempField.Contains("BOOK"))
                                         {
                                             if (tempField.Contains("CHURCH") || tempField.Contains("COURT"))
-                                                udtSource.TemplateCode = 77765119095430818;
+                                                udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_REGISTER;
                                             else
-                                                udtSource.TemplateCode = 77729153271532533;
+                                                udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_BOOK;
                                         }
                                         else if (tempField.Contains("CENSUS") || udtSource.SrcType.ToUpper().Contains("DIRECTORY"))
                                         {
-                                            udtSource.TemplateCode = 77765119095430818;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_REGISTER;
                                         }
                                         else if (tempField.Contains("CERTIFICATE"))
                                         {
-                                            udtSource.TemplateCode = 77761008260643179;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_CERTIFICATE;
                                         }
                                         else if (tempField.Contains("NEWS") || tempField.Contains("OBITUARY"))
                                         {
-                                            udtSource.TemplateCode = 77764373485236449;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_NEWSPAPER;
                                         }
                                         else if (tempField.Contains("JOURNAL") || tempField.Contains("MAGAZINE") || tempField.Contains("ARTICLE"))
                                         {
-                                            udtSource.TemplateCode = 77763030526919243;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_JOURNAL;
                                         }
                                         else if (tempField.Contains("WEBSITE") || tempField.Contains("ONLINE") || tempField.Contains("ON-LINE"))
                                         {
-                                            udtSource.TemplateCode = 77765383651985061;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_WEBSITE;
                                         }
                                         else
-                                            udtSource.TemplateCode = 77765378580141533;                 // Put to bulk capture window.
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_DOCUMENT;                 // Put to bulk capture window.
                                     }
                                     else if (!string.IsNullOrEmpty(sBibFootnote))
                                     {
                                         udtSource.BulkCapture = sBibFootnote;
                                         udtSource.URL = string.Empty;   //Default only - overridden if the URL exists.
-                                        udtSource.TemplateCode = 77765378580141533;            // Default to Bulk Capture window 
+                                        udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_DOCUMENT;            // Default to Bulk Capture window 
                                         // For free-form sources, the same keywords are matched
                                         // against the fallback text instead of the type name. The
                                         // default is set first and kept when nothing matches.
                                         string tempField = udtSource.BulkCapture.ToUpper();
                                         if (tempField.Contains("BOOK"))
                                         {
-                                            udtSource.TemplateCode = 77729153271532533;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_BOOK;
                                         }
                                         else if (tempField.Contains("CENSUS") || tempField.Contains("DIRECTORY"))
                                         {
-                                            udtSource.TemplateCode = 77765119095430818;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_REGISTER;
                                         }
                                         else if (tempField.Contains("CERTIFICATE"))
                                         {
-                                            udtSource.TemplateCode = 77761008260643179;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_CERTIFICATE;
                                         }
                                         else if (tempField.Contains("JOURNAL") || udtSource.BulkCapture.ToUpper().Contains("MAGAZINE"))
                                         {
-                                            udtSource.TemplateCode = 77763030526919243;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_JOURNAL;
                                         }
                                         else if (tempField.Contains("NEWS"))
                                         {
-                                            udtSource.TemplateCode = 77764373485236449;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_NEWSPAPER;
                                         }
                                         else if (tempField.Contains("WEBSITE") || tempField.Contains("ONLINE") || tempField.Contains("ON-LINE"))
                                         {
-                                            udtSource.TemplateCode = 77765383651985061;
+                                            udtSource.TemplateCode = Constants.SOURCE_TEMPLATE_WEBSITE;
                                         }
                                     }
                                 }

@@ -567,7 +567,7 @@ namespace Fenvalix.DataService.Wrappers
                 {
                     // The first field with this exact INFOTYPECODE counts as the primary field,
                     // and the search stops there.
-                    if (field.INFOTYPECODE == 50922524721086872L)
+                    if (field.INFOTYPECODE == Constants.SUBJ_DOC_PRINCIPAL_INFOTYPECODE)
                     {
                         _hasPrimaryField = true;
                         break;
