@@ -626,9 +626,9 @@ namespace Fenvalix.DataService
             newAssertion.SUBJECT1ID = subjectID;
             // The view model wraps the same model object that is returned, so changes to the
             // returned model show in the target's SubGroups.
-            targetModel.SubGroups.Add(new AssertedTargetModelVM(newAssertion as AssertedTargetModel));
+            targetModel.SubGroups.Add(new AssertedTargetModelVM(newAssertion));
 
-            return newAssertion as AssertedTargetModel;
+            return newAssertion;
         }
 
         /// <summary>

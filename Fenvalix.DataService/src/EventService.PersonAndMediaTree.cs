@@ -87,7 +87,7 @@ namespace Fenvalix.DataService
 
             // Throws if the current template is not a TEMPLATEVM or has no group, because
             // GROUPCLASS is read without a null check.
-            _CurrentTemplate = _dataService.GetCurrentTemplate() as TEMPLATEVM;
+            _CurrentTemplate = _dataService.GetCurrentTemplate();
             _CurrentTemplateGroup = _dataService.GetTemplateGroup(
                 _CurrentTemplate.TEMPLATEGROUPCODE ?? 0, 0);
 

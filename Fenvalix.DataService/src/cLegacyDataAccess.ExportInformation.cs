@@ -763,7 +763,7 @@ namespace Fenvalix.DataService
                             else
                             {
                                 Messenger.Default.Send<ImportExportLogMessage>(new ImportExportLogMessage() { Priority = ELogPriority.Information, Description = string.Format("Exporting Marriage Event: {0}", SyncExport.Events[intEventIndex].EventTypeName), TechInfo = string.Format("EIndex: {0}, IDType: {1}, IDET: {2}, IDSR: {3}", intEventIndex, ididt, lngIDET, lngSourceID), TransferMode = mbDocumentExportInProgress ? EDataTransferType.DocumentExport : EDataTransferType.InformationExport });
-                                var ere = SyncExport.Events[intEventIndex] as DocumentEventModel;
+                                var ere = SyncExport.Events[intEventIndex];
                                 ExportMarriage(SyncExport, ere, lngIDET, ididt, lngSourceID);
                             }
                         }
