@@ -285,8 +285,7 @@ namespace Fenvalix.DataService
         }
         public RESEARCHOBJECTIVEVM CreateNewResearchObjective(long projectID, bool immediateSave = false)
         {
-            RESEARCHOBJECTIVEVM objective = null;
-            return objective;
+            return null;
         }
         public RESEARCHOBJECTIVEVM LoadCurrentResearchObjective(long projectID, long objectiveID)
         {
@@ -324,8 +323,7 @@ namespace Fenvalix.DataService
         }
         public RESEARCHTASKVM CreateNewTask(long projectID, long objectiveID, long? sourceID, bool immediateSave = false)
         {
-            RESEARCHTASKVM task = null;
-            return task;
+            return null;
         }
         public RESEARCHTASKVM LoadCurrentResearchTask(long projectID, long objectiveID, long taskID)
         {
@@ -367,20 +365,17 @@ namespace Fenvalix.DataService
         // for BaseListItemModel, parameter type will be PROJECT
         public List<PlanningListItemModel> GetObjectivesByProject(BaseListItemModel parentProject)
         {
-            List<PlanningListItemModel> objectives = new List<PlanningListItemModel>();
-            return objectives;
+            return new List<PlanningListItemModel>();
         }
 
         // for BaseListItemModel, parameter type will be RESEARCHOBJECTIVE
         public List<PlanningListItemModel> GetTasksByObjective(BaseListItemModel parentObjective)
         {
-            List<PlanningListItemModel> objectives = new List<PlanningListItemModel>();
-            return objectives;
+            return new List<PlanningListItemModel>();
         }
         public List<PlanningListItemModel> GetTasksBySourceID(long sourceID)
         {
-            List<PlanningListItemModel> tasks = new List<PlanningListItemModel>();
-            return tasks;
+            return new List<PlanningListItemModel>();
         }
         public ObservableCollection<PlanningListItemModel> GetPlanningListItems()
         {
@@ -837,8 +832,7 @@ namespace Fenvalix.DataService
                 ParentItemID = 0,
                 SortOrder = 0
             };
-            List<NavTreeModel> navList = new List<NavTreeModel> { nav };
-            return navList;
+            return new List<NavTreeModel> { nav };
         }
 
         public void UpdateCustomColumnSet(NavTreeModel treeItem) { }
@@ -942,8 +936,7 @@ namespace Fenvalix.DataService
                 ParentItemID = 0,
                 SortOrder = 0
             };
-            List<NavTreeModel> navList = new List<NavTreeModel> { nav };
-            return navList;
+            return new List<NavTreeModel> { nav };
         }
 
         /// <summary>
@@ -1134,8 +1127,7 @@ namespace Fenvalix.DataService
 
         public NavTreeModel FillLayoutTreeModel()
         {
-            NavTreeModel rootItem = new NavTreeModel();
-            return rootItem;
+            return new NavTreeModel();
         }
 
         #endregion
@@ -1212,8 +1204,7 @@ namespace Fenvalix.DataService
 
         public ObservableCollection<IndexedNameListItem> SourceContentList(long infotypecode)
         {
-            ObservableCollection<IndexedNameListItem> oilist = new ObservableCollection<IndexedNameListItem>();
-            return oilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
 
         public void ChangeOfSourceType(long newCiteTemplateCode) { }
@@ -1386,8 +1377,7 @@ namespace Fenvalix.DataService
 
         public RESEARCHER GetCurrentResearcher()
         {
-            RESEARCHER researcher = new RESEARCHER();
-            return researcher;
+            return new RESEARCHER();
         }
         public void SetCurrentResearcherID(long currentID) { }
         public RESEARCHERVM GetResearcherByName(string userName) { return null; }
@@ -1468,32 +1458,27 @@ namespace Fenvalix.DataService
 
         public List<TreeMapInfoModel> GetSubjectMapCounts()
         {
-            List<TreeMapInfoModel> ti = new List<TreeMapInfoModel>();
-            return ti;
+            return new List<TreeMapInfoModel>();
         }
 
         public List<TreeMapInfoModel> GetSourceMapCounts()
         {
-            List<TreeMapInfoModel> ti = new List<TreeMapInfoModel>();
-            return ti;
+            return new List<TreeMapInfoModel>();
         }
 
         public List<TreeMapInfoModel> GetReposSourceMapCounts()
         {
-            List<TreeMapInfoModel> ti = new List<TreeMapInfoModel>();
-            return ti;
+            return new List<TreeMapInfoModel>();
         }
 
         public List<TreeMapInfoModel> GetProjectMapCounts()
         {
-            List<TreeMapInfoModel> ti = new List<TreeMapInfoModel>();
-            return ti;
+            return new List<TreeMapInfoModel>();
         }
 
         public List<TreeMapInfoModel> GetInfoRecMapCounts(int level)
         {
-            List<TreeMapInfoModel> ti = new List<TreeMapInfoModel>();
-            return ti;
+            return new List<TreeMapInfoModel>();
         }
 
         #endregion
@@ -1772,73 +1757,60 @@ namespace Fenvalix.DataService
         }
         public ObservableCollection<IndexedNameListItem> RoleList(long infotypecode)
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
         public ObservableCollection<IndexedNameListItem> StandardRoleList()
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
         public ObservableCollection<IndexedNameListItem> ListValueList(long infotypecode)
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
         public ObservableCollection<IndexedNameListItem> PlacePartsList(long infotypecode)
         {
-            var ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
         public List<string> PlacePartLookupList(long infotypecode)
         {
-            var ilist = new List<string>();
-            return ilist;
+            return new List<string>();
         }
         public ObservableCollection<IndexedNameListItem> DetailContentList(long infotypecode)
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
         public ObservableCollection<IndexedNameListItem> CommonContentList(long infotypecode)
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
 
         public ObservableCollection<IndexedNameListItem> C3FieldList()
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
         public ObservableCollection<IndexedNameListItem> C3TablenameList()
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
 
         public IEnumerable<IndexedNameListItem> GetSourceTemplatesList()
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
 
         public ObservableCollection<IndexedNameListItem> GetSourceTitlesList()
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
 
         public List<string> GetQuickURLList()
         {
-            List<string> ilist = new List<string>();
-            return ilist;
+            return new List<string>();
         }
 
         public ObservableCollection<IndexedNameListItem> GetTemplateList()
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
         #endregion
 
@@ -1851,8 +1823,7 @@ namespace Fenvalix.DataService
         /// </summary>
         public REPOSITORYVM GetRepositoryVM(long? reposID)
         {
-            REPOSITORYVM repos = new REPOSITORYVM(new REPOSITORY());
-            return repos;
+            return new REPOSITORYVM(new REPOSITORY());
         }
         public void ClearCurrentRepository() { }
         /// <summary>
@@ -1893,8 +1864,7 @@ namespace Fenvalix.DataService
 
         public ObservableCollection<IndexedNameListItem> FamilyRelationshipList(bool isParent)
         {
-            ObservableCollection<IndexedNameListItem> ilist = new ObservableCollection<IndexedNameListItem>();
-            return ilist;
+            return new ObservableCollection<IndexedNameListItem>();
         }
         #region List Editor Handling
         public List<ListEditorTreeModel> GetListTree(long? templateCodeFilter)
@@ -2032,8 +2002,7 @@ namespace Fenvalix.DataService
                 ID = 0,
                 ISDOCFIELD = false
             };
-            List<C3DOCTYPE> c3dlist = new List<C3DOCTYPE> { c3d };
-            return c3dlist;
+            return new List<C3DOCTYPE> { c3d };
         }
 
         /// <summary>
@@ -2046,8 +2015,7 @@ namespace Fenvalix.DataService
                 ID = 0,
                 TABLENAME = "Document Content"
             };
-            List<TABLENAMELOOKUP> tnlist = new List<TABLENAMELOOKUP> { tnl };
-            return tnlist;
+            return new List<TABLENAMELOOKUP> { tnl };
         }
         #endregion
 

@@ -454,14 +454,12 @@ namespace Fenvalix.DataService
 
         public int GetTotalFileCount()
         {
-            int count = this.Items.Where(i => i.LocType == EMediaTreeRecType.File).Count();
-            return count;
+            return this.Items.Where(i => i.LocType == EMediaTreeRecType.File).Count();
         }
 
         public int GetMissingFileCount()
         {
-            int count = this.Items.Where(i => i.LocType == EMediaTreeRecType.File && !i.Exists).Count();
-            return count;
+            return this.Items.Where(i => i.LocType == EMediaTreeRecType.File && !i.Exists).Count();
         }
     }
 }

@@ -199,8 +199,7 @@ namespace Fenvalix.DataService
 
     public T GetFenvalixEntity<T>(long recID)
     {
-      T record = _SQLiteDataAccess.GetRecord<T>(recID);
-      return record;
+      return _SQLiteDataAccess.GetRecord<T>(recID);
     }
     /// <summary>
     /// Builds the display name for a subject. Only persons get the "Surname Suffix, Title Given"

@@ -521,8 +521,7 @@ namespace Fenvalix.DataService
 
         public List<ALTERNATETARGETLINK> GetAlternateTargetLinks()
         {
-            var result = GetDataAccess().GetAllRecords<ALTERNATETARGETLINK>().ToList();
-            return result;
+            return GetDataAccess().GetAllRecords<ALTERNATETARGETLINK>().ToList();
         }
 
         public long CurrentTemplateCode()
@@ -607,8 +606,7 @@ namespace Fenvalix.DataService
         }
         public FieldModel GetCommonFieldModel(long? infoDescCode)
         {
-            var model = TemplateLib.GetCommonFieldModel(infoDescCode);
-            return model;
+            return TemplateLib.GetCommonFieldModel(infoDescCode);
         }
         public FieldSetModelVM GetCurrentSourceLayout()
         {
@@ -640,8 +638,7 @@ namespace Fenvalix.DataService
         }
         public FieldModel GetDetailsFieldModel(long? infoDescCode)
         {
-            var model = TemplateLib.GetDetailsFieldModel(infoDescCode);
-            return model;
+            return TemplateLib.GetDetailsFieldModel(infoDescCode);
         }
         public void AddNewDetailsPage(int tabPsn, out int psnIdx)
         {

@@ -658,33 +658,28 @@ namespace Fenvalix.DataService
         {
             // The limit passed here is fixed; the same 200 is used for subjects, sources,
             // repositories and projects.
-            List<TreeMapInfoModel> list = GetDataAccess().SubjectCountData(200);
-            return list;
+            return GetDataAccess().SubjectCountData(200);
         }
 
         public List<TreeMapInfoModel> GetSourceMapCounts()
         {
-            List<TreeMapInfoModel> list = GetDataAccess().SourceCountData(200);
-            return list;
+            return GetDataAccess().SourceCountData(200);
         }
 
         public List<TreeMapInfoModel> GetReposSourceMapCounts()
         {
-            List<TreeMapInfoModel> list = GetDataAccess().ReposCountData(200);
-            return list;
+            return GetDataAccess().ReposCountData(200);
         }
 
         public List<TreeMapInfoModel> GetProjectMapCounts()
         {
-            List<TreeMapInfoModel> list = GetDataAccess().ProjectCountData(200);
-            return list;
+            return GetDataAccess().ProjectCountData(200);
         }
 
         public List<TreeMapInfoModel> GetInfoRecMapCounts(int level)
         {
             // The level argument does not change the query; the limit is always 300.
-            List<TreeMapInfoModel> list = GetDataAccess().InfoRecCountData(300);
-            return list;
+            return GetDataAccess().InfoRecCountData(300);
         }
         #endregion
 

@@ -4514,8 +4514,7 @@ namespace Fenvalix.DataService
 
 				aq_source retSource = ReadSource(recPos);
 
-				var amConNum = retSource.repo_ptr;
-				return amConNum;
+				return retSource.repo_ptr;
 			}
 			catch (Exception ex)
 			{

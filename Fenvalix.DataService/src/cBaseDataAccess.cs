@@ -627,8 +627,7 @@ namespace Fenvalix.DataService {
         }
 
         public virtual ObservableCollection<DetailSummaryModel> GetSubjectLinkDetails(long subjectID) {
-            var detailsList = new ObservableCollection<DetailSummaryModel>();
-            return detailsList;
+            return new ObservableCollection<DetailSummaryModel>();
         }
 
         public virtual ObservableCollection<DetailSummaryModel> GetSourceDetails(long sourceID, out string headerText) {
@@ -682,8 +681,7 @@ namespace Fenvalix.DataService {
         }
 
         public virtual ObservableCollection<DetailSummaryModel> GetSourceLinkDetails(long sourceID) {
-            var detailsList = new ObservableCollection<DetailSummaryModel>();
-            return detailsList;
+            return new ObservableCollection<DetailSummaryModel>();
         }
 
         public virtual ObservableCollection<DetailSummaryModel> GetRepositoryDetails(long repositoryID, out string headerText) {
@@ -726,8 +724,7 @@ namespace Fenvalix.DataService {
         }
 
         public virtual ObservableCollection<DetailSummaryModel> GetRepositoryLinkDetails(long repositoryID) {
-            var detailsList = new ObservableCollection<DetailSummaryModel>();
-            return detailsList;
+            return new ObservableCollection<DetailSummaryModel>();
         }
 
         public virtual string GetPublString(CSource Src) {

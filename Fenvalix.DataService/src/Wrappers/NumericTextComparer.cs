@@ -16,8 +16,7 @@ namespace Fenvalix.DataService.Wrappers
         public override int Compare(object x, object y)
         {
             //< 0 = x comes before y. = 0 they are equal(and order does not matter).> 0 x comes after y.  
-            int intXCompareY = base.Compare(x, y);
-            return intXCompareY;
+            return base.Compare(x, y);
         }
     }
 
