@@ -7,7 +7,6 @@ namespace Fenvalix.DataAccess
 {
     public partial class SQLiteDataAccess
     {
-        private SQLiteConnection _CynetraConnection => _ClzConnection;
 
         
         /// <summary>
@@ -26,7 +25,7 @@ namespace Fenvalix.DataAccess
 
                     // Rows come back as dynamic, so ID and FAMILYGROUPID are only resolved at run
                     // time and must be named exactly as in the SELECT.
-                    foreach (var trans in _CynetraConnection.Query(sqlStmt))
+                    foreach (var trans in _ClzConnection.Query(sqlStmt))
                     {
                         // A repeated ID appends to its existing list, so rows (1,5) and (1,7) give
                         // 1 -> [5, 7]; a repeated pair is kept twice.
@@ -50,7 +49,7 @@ namespace Fenvalix.DataAccess
                 case EAnalysisDataSourceTypes.SubjIRPivot:
                     sqlStmt = "SELECT s.SUBJECTID as ID, f.FAMILYGROUPID FROM SUBJECT s INNER JOIN FAMILYASSERTION f ON f.SUBJECTID = s.SUBJECTID; ";
 
-                    foreach (var trans in _CynetraConnection.Query(sqlStmt))
+                    foreach (var trans in _ClzConnection.Query(sqlStmt))
                     {
                         if (resutDict.ContainsKey(trans.ID))
                         {

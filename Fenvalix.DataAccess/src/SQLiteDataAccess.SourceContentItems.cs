@@ -27,7 +27,7 @@ namespace Fenvalix.DataAccess
 
 			// The untyped query returns dynamic rows, so member names are bound only when the
 			// projection runs on enumeration.
-			var data = _CynetraConnection.Query(sql, new { SrcID = sourceID });
+			var data = _ClzConnection.Query(sql, new { SrcID = sourceID });
 			// Integer flags map to true when nonzero. Enum casts accept any stored number
 			// unchecked.
 			return data.Select(t => new DataContentModel

@@ -60,15 +60,15 @@ namespace Fenvalix.DataAccess
         /// </summary>
         public bool SetSystemValue(string fieldstr, string valuestr)
         {
-            if (_CynetraConnection.State == ConnectionState.Open)
+            if (_ClzConnection.State == ConnectionState.Open)
             {
                 // Only the first row matching FIELD is read and updated; any further rows with the
                 // same FIELD keep their old VALUE.
-                var record = _CynetraConnection.GetList<SYSTEM>(new { FIELD = fieldstr }).FirstOrDefault();
+                var record = _ClzConnection.GetList<SYSTEM>(new { FIELD = fieldstr }).FirstOrDefault();
                 if (record == null)
                 {
                     // insert a new record with the field value
-                    _CynetraConnection.Insert(new SYSTEM() { FIELD = fieldstr, VALUE = valuestr });
+                    _ClzConnection.Insert(new SYSTEM() { FIELD = fieldstr, VALUE = valuestr });
                 }
                 else
                 {
@@ -76,7 +76,7 @@ namespace Fenvalix.DataAccess
                     if(string.Compare(record.VALUE, valuestr) != 0)
                     {
                         record.VALUE = valuestr;
-                        _CynetraConnection.Update<SYSTEM>(record);
+                        _ClzConnection.Update<SYSTEM>(record);
                     }
                 }
             }
@@ -84,19 +84,19 @@ namespace Fenvalix.DataAccess
         }
         public IEnumerable<TABLENAMELOOKUP> GetTableNames()
         {
-            return _CynetraConnection.GetList<TABLENAMELOOKUP>().OrderBy(TABLENAMELOOKUP => TABLENAMELOOKUP.TABLENAME);
+            return _ClzConnection.GetList<TABLENAMELOOKUP>().OrderBy(TABLENAMELOOKUP => TABLENAMELOOKUP.TABLENAME);
         }
 
         public IEnumerable<TEMPLATE> GetTemplateByC3Code(long v3DocTypeID)
         {
-            return _CynetraConnection.GetList<TEMPLATE>("where C3DOCTYPE = @C3DT", new { C3DT = v3DocTypeID });
+            return _ClzConnection.GetList<TEMPLATE>("where C3DOCTYPE = @C3DT", new { C3DT = v3DocTypeID });
         }
 
         public TEMPLATE GetTemplateByCode(long templateCode)
         {
             // Returns null when no template matches; if codes repeat, only the first row is
             // returned.
-            var record = _CynetraConnection.GetList<TEMPLATE>("where TEMPLATECODE = @TCode", new { TCode = templateCode}).FirstOrDefault();
+            var record = _ClzConnection.GetList<TEMPLATE>("where TEMPLATECODE = @TCode", new { TCode = templateCode}).FirstOrDefault();
             return record;
         }
 
@@ -104,13 +104,13 @@ namespace Fenvalix.DataAccess
         {
             // Deletes every row with this code and does not touch rows that reference the
             // template.
-            _CynetraConnection.DeleteList<TEMPLATE>("where TEMPLATECODE = @TCode", new { TCode = templateCode });
+            _ClzConnection.DeleteList<TEMPLATE>("where TEMPLATECODE = @TCode", new { TCode = templateCode });
         }
 
         public IEnumerable<TEMPLATE> GetTemplates()
         {
             // Sorting by group and then SORTORDER lets callers group templates in one pass.
-            return _CynetraConnection.GetList<TEMPLATE>("Order by TEMPLATEGROUPCODE, SORTORDER");
+            return _ClzConnection.GetList<TEMPLATE>("Order by TEMPLATEGROUPCODE, SORTORDER");
         }
 
 
@@ -118,26 +118,26 @@ namespace Fenvalix.DataAccess
         {
             string sqlStr = "SELECT TEMPLATECODE, TITLE FROM TEMPLATE ORDER By TITLE;";
             
-            return _CynetraConnection.Query(sqlStr).Select(t => new IndexedNameListItem() { ID = t.TEMPLATECODE, Name = t.TITLE });
+            return _ClzConnection.Query(sqlStr).Select(t => new IndexedNameListItem() { ID = t.TEMPLATECODE, Name = t.TITLE });
 
         }
 
         public IEnumerable<TEMPLATEGROUP> GetTemplateGroups()
         {
             // LEVEL comes first so parent levels are listed before their children.
-            return _CynetraConnection.GetList<TEMPLATEGROUP>("Order by LEVEL, SORTORDER");
+            return _ClzConnection.GetList<TEMPLATEGROUP>("Order by LEVEL, SORTORDER");
         }
 
         public TEMPLATEGROUP GetTemplateGroupByCode(long templateGroupCode)
         {
-            var record = _CynetraConnection.GetList<TEMPLATEGROUP>("where TEMPLATEGROUPCODE = @TCode", new { TCode = templateGroupCode }).FirstOrDefault();
+            var record = _ClzConnection.GetList<TEMPLATEGROUP>("where TEMPLATEGROUPCODE = @TCode", new { TCode = templateGroupCode }).FirstOrDefault();
             return record;
         }
 
         public void DeleteTemplateGroupByCode(long templateGroupCode)
         {
             // Child templates and subgroups that reference this group code are left in place.
-            _CynetraConnection.DeleteList<TEMPLATEGROUP>("where TEMPLATEGROUPCODE = @TCode", new { TCode = templateGroupCode });
+            _ClzConnection.DeleteList<TEMPLATEGROUP>("where TEMPLATEGROUPCODE = @TCode", new { TCode = templateGroupCode });
         }
 
         /// <summary>
@@ -149,7 +149,7 @@ namespace Fenvalix.DataAccess
             var tmp = GetTemplateByCode(templateCode);
             tmp.DEFAULTCOLUMNS = newSettings;
             tmp.UPDATEDDATE = DateTime.Now.ToUniversalTime();
-            _CynetraConnection.Update<TEMPLATE>(tmp);
+            _ClzConnection.Update<TEMPLATE>(tmp);
         }
 
         /// <summary>
@@ -160,7 +160,7 @@ namespace Fenvalix.DataAccess
             var tmpg = GetTemplateGroupByCode(templateGroupCode);
             tmpg.DEFAULTCOLUMNS = newSettings;
             tmpg.UPDATEDDATE = DateTime.Now.ToUniversalTime();
-            _CynetraConnection.Update<TEMPLATEGROUP>(tmpg);
+            _ClzConnection.Update<TEMPLATEGROUP>(tmpg);
         }
 
         public IEnumerable<TemplateNavItem> GetNavTreeItems()
@@ -173,7 +173,7 @@ namespace Fenvalix.DataAccess
                 "FROM TEMPLATE tmp LEFT JOIN CUSTOMCOLUMNSET ccs on tmp.TEMPLATECODE = ccs.COLUMNSETCODE " +
                 "Order by tmp.TEMPLATEGROUPCODE, tmp.SORTORDER";
 
-            var t = _CynetraConnection.Query<TemplateNavItem>(sql);
+            var t = _ClzConnection.Query<TemplateNavItem>(sql);
             return t;
         }
 
@@ -186,7 +186,7 @@ namespace Fenvalix.DataAccess
                 " ccs.GRIDCOLUMNS, ccs.COMPOSITECOLUMNS " +
                 "FROM SOURCETEMPLATE tmp LEFT JOIN CUSTOMCOLUMNSET ccs on tmp.SOURCETEMPLATECODE = ccs.COLUMNSETCODE; ";
 
-            var t = _CynetraConnection.Query<TemplateNavItem>(sql);
+            var t = _ClzConnection.Query<TemplateNavItem>(sql);
             return t;
         }
 
@@ -197,7 +197,7 @@ namespace Fenvalix.DataAccess
                 "tg.LEVEL, tg.UPDATEDDATE, tg.HELPTEXT, ccs.GRIDCOLUMNS, ccs.COMPOSITECOLUMNS " +
                 "FROM TEMPLATEGROUP tg LEFT JOIN CUSTOMCOLUMNSET ccs on tg.TEMPLATEGROUPCODE = ccs.COLUMNSETCODE " +
                 "Order by tg.LEVEL, tg.SORTORDER";
-            var t = _CynetraConnection.Query<TemplateGroupNavItem>(sql);
+            var t = _ClzConnection.Query<TemplateGroupNavItem>(sql);
             return t;
         }
 
@@ -252,12 +252,12 @@ namespace Fenvalix.DataAccess
             // get source field usage items
             string sql = "SELECT s.SOURCETEMPLATECODE, s.SOURCETEMPLATENAME AS TITLE " +
                 "FROM SOURCETEMPLATE s INNER JOIN SOURCEFIELDDESCRIPTOR d ON s.SOURCETEMPLATECODE = d.SOURCETEMPLATECODE WHERE d.INFOTYPECODE = @IType;";
-            source_items = _CynetraConnection.Query(sql, new { IType = infoTypeCode }).Select(t => new InfoTypeUsageModel()
+            source_items = _ClzConnection.Query(sql, new { IType = infoTypeCode }).Select(t => new InfoTypeUsageModel()
             { RecType = "Source", Title = t.TITLE }).ToList();
             
             // get template field usage items
             sql = "SELECT t.TEMPLATECODE, t.TITLE FROM TEMPLATE t INNER JOIN INFORMATIONDESCRIPTOR d ON t.TEMPLATECODE = d.TEMPLATECODE WHERE d.INFOTYPECODE = @IType;";
-            template_items = _CynetraConnection.Query(sql, new { IType = infoTypeCode }).Select(t => new InfoTypeUsageModel()
+            template_items = _ClzConnection.Query(sql, new { IType = infoTypeCode }).Select(t => new InfoTypeUsageModel()
             { RecType = "Information", Title = t.TITLE }).ToList();
 
 
@@ -292,14 +292,14 @@ namespace Fenvalix.DataAccess
         {
             // example  ALTER TABLE CONTACT ADD COLUMN TEST TEXT
             string sql = $"ALTER TABLE {tableName} ADD COLUMN {columnDef}";
-            _CynetraConnection.Execute(sql);
+            _ClzConnection.Execute(sql);
             string[] parms = columnDef.Split(new char[] { ' ' });
             Fenvalix.Common.LogUtil.Log($"Column {parms[0]} added to table {tableName}", ELogPriority.Information);
         }
 
         public bool TableExists(string tablename)
         {
-            var t = _CynetraConnection.GetSchema("Tables");
+            var t = _ClzConnection.GetSchema("Tables");
             // Doubling single quotes keeps a name containing ' from breaking the DataTable filter
             // expression.
             var exists = t.Select($"Name='{tablename?.Replace("'", "''")}' ");
@@ -308,7 +308,7 @@ namespace Fenvalix.DataAccess
 
         public bool ColumnExists(string tablename, string columnname)
         {
-            var t = _CynetraConnection.GetSchema("Columns");
+            var t = _ClzConnection.GetSchema("Columns");
             var exists = t.Select($"Name='{columnname?.Replace("'", "''")}' AND Table='{tablename?.Replace("'", "''")}'");
             return exists.Length > 0;
         }
@@ -317,7 +317,7 @@ namespace Fenvalix.DataAccess
         {
             // sample  ALTER TABLE CONTACT RENAME COLUMN NEWCOLUMN TO TEST
             string sql = $"ALTER TABLE {tableName} RENAME COLUMN {oldColumn} TO {newColumn}";
-            _CynetraConnection.Execute(sql);
+            _ClzConnection.Execute(sql);
             Fenvalix.Common.LogUtil.Log($"Column {oldColumn} in table {tableName} renamed to {newColumn}", ELogPriority.Information);
         }
 
@@ -325,7 +325,7 @@ namespace Fenvalix.DataAccess
         {
             //  Example =>>>(ALTER TABLE table_name DROP COLUMN column_name;)
             string sql = $"ALTER TABLE {tableName} DROP COLUMN {column}";
-            _CynetraConnection.Execute(sql);
+            _ClzConnection.Execute(sql);
             Fenvalix.Common.LogUtil.Log($"Column {column} dropped from table {tableName}", ELogPriority.Information);
 
         }
@@ -338,7 +338,7 @@ namespace Fenvalix.DataAccess
         /// </summary>
         public void CreateTable(string createTableStr)
         {
-            _CynetraConnection.Execute(createTableStr);
+            _ClzConnection.Execute(createTableStr);
 
             //extract table name from datGenScript
             string wip = createTableStr.Replace("CREATE TABLE ", "");
@@ -356,7 +356,7 @@ namespace Fenvalix.DataAccess
         {
             // SQLite or Postgresql - ALTER TABLE table_name RENAME TO new_table_name; ----- sample --> (ALTER TABLE CONTACTS1 RENAME TO CONTACTS2;)
             string sql = $"ALTER TABLE {oldName} RENAME TO {newName};";
-            _CynetraConnection.Execute(sql);
+            _ClzConnection.Execute(sql);
             Fenvalix.Common.LogUtil.Log($"Named table {oldName} to {newName}", ELogPriority.Information);
         }
 
@@ -368,7 +368,7 @@ namespace Fenvalix.DataAccess
         {
             // SQLite or Postgresql           Example->> DROP TABLE cities;
             string sql = $"DROP TABLE {tableName};";
-            _CynetraConnection.Execute(sql);
+            _ClzConnection.Execute(sql);
             Fenvalix.Common.LogUtil.Log($"Dropped table {tableName}.", ELogPriority.Information);
         }
 
@@ -387,7 +387,7 @@ namespace Fenvalix.DataAccess
             {
                 sql = $"CREATE INDEX IF NOT EXISTS {indexName} ON {tableName} ({columnDefs});";
             }
-            _CynetraConnection.Execute(sql);
+            _ClzConnection.Execute(sql);
             Fenvalix.Common.LogUtil.Log($"Added index ({indexName}) to table {tableName}", ELogPriority.Information);
         }
 
@@ -398,7 +398,7 @@ namespace Fenvalix.DataAccess
         {
             // SQLite - DROP INDEX index_name;
             string sql = $"DROP INDEX {indexName};";
-            _CynetraConnection.Execute(sql);
+            _ClzConnection.Execute(sql);
             Fenvalix.Common.LogUtil.Log($"Dropped index {indexName}", ELogPriority.Information);
         }
 
