@@ -60,9 +60,9 @@ namespace Fenvalix.DataAccess
 
         public void RegenerateMediaThumbnails(List<string> fileExts, IMediaService mediaService)
         {
-            double thmh, thmw;
+            double thumbHeight, thumbWidth;
             bool isError = false;
-            bool isio;
+            bool hadError;
 
             try
             {
@@ -94,11 +94,11 @@ namespace Fenvalix.DataAccess
                                         // with the record, replacing the older stored type.
                                         me.MEDIATYPE = 0;
                                     }
-                                    me.THUMBNAIL = mediaService.CreateThumbnailBytes(me.FILEPATH, (EMediaType)me.MEDIATYPE, out thmh, out thmw, out isio);
+                                    me.THUMBNAIL = mediaService.CreateThumbnailBytes(me.FILEPATH, (EMediaType)me.MEDIATYPE, out thumbHeight, out thumbWidth, out hadError);
                                     // Thumbnail sizes come back as doubles and are truncated, so
                                     // 120.9 is stored as 120.
-                                    me.THUMBHEIGHT = (int)thmh;
-                                    me.THUMBWIDTH = (int)thmw;
+                                    me.THUMBHEIGHT = (int)thumbHeight;
+                                    me.THUMBWIDTH = (int)thumbWidth;
 
                                     UpdateRecord<MEDIA>(me);
                                 }
