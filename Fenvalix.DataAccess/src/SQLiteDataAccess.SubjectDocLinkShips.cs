@@ -29,7 +29,7 @@ namespace Fenvalix.DataAccess
                 {
                     // outname keeps the id parsed from ACTUALNAME1 and stays 0 when that field is
                     // empty or not numeric.
-                    long outname = 0; var xf = "";
+                    long outname = 0; var name1Value = "";
                     // ACTUALNAME2 and ACTUALNAME4 are read as plain text, and null becomes empty
                     // so it is skipped below. ACTUALNAME3 is copied through unchanged.
                     var names1 = (string)r.ACTUALNAME2 ?? "";var names2 = (string)r.ACTUALNAME4 ?? "";
@@ -37,13 +37,13 @@ namespace Fenvalix.DataAccess
                     // its VALUE is fetched before it is re-added as a name lookup.
                     if ((!string.IsNullOrEmpty(r.ACTUALNAME1)) && (long.TryParse(r.ACTUALNAME1, out outname)))
                     {
-                        xf = GetRecord<LISTVALUELOOKUP>(outname).VALUE ?? "";
+                        name1Value = GetRecord<LISTVALUELOOKUP>(outname).VALUE ?? "";
                     }
 
-                    if (!string.IsNullOrEmpty(xf))
+                    if (!string.IsNullOrEmpty(name1Value))
                     {
                         // The last argument matches the column being converted: 1, 2 or 4.
-                        long? outname2 = AddActualToNameLookups(xf, 8, 1);
+                        long? outname2 = AddActualToNameLookups(name1Value, 8, 1);
                         // When no id comes back, the column keeps its old value.
                         if (outname2 != null) r.ACTUALNAME1 = outname2.ToString();
                     }
