@@ -92,7 +92,7 @@ namespace Fenvalix.DataAccess
                                     {
                                         // Type zero is passed to CreateThumbnailBytes and saved
                                         // with the record, replacing the older stored type.
-                                        me.MEDIATYPE = 0;
+                                        me.MEDIATYPE = (int)EMediaType.Picture;
                                     }
                                     me.THUMBNAIL = mediaService.CreateThumbnailBytes(me.FILEPATH, (EMediaType)me.MEDIATYPE, out thumbHeight, out thumbWidth, out hadError);
                                     // Thumbnail sizes come back as doubles and are truncated, so

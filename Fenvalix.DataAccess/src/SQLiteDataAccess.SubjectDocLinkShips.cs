@@ -43,7 +43,7 @@ namespace Fenvalix.DataAccess
                     if (!string.IsNullOrEmpty(name1Value))
                     {
                         // The last argument matches the column being converted: 1, 2 or 4.
-                        long? outname2 = AddActualToNameLookups(name1Value, 8, 1);
+                        long? outname2 = AddActualToNameLookups(name1Value, (int)ESubjectType.Ship, 1);
                         // When no id comes back, the column keeps its old value.
                         if (outname2 != null) r.ACTUALNAME1 = outname2.ToString();
                     }
@@ -51,7 +51,7 @@ namespace Fenvalix.DataAccess
 
                     if (!string.IsNullOrEmpty(names1))
                     {
-                        long? outname3 = AddActualToNameLookups(names1, 8, 2);
+                        long? outname3 = AddActualToNameLookups(names1, (int)ESubjectType.Ship, 2);
                         // The stored text is replaced by the lookup id, for example "Smith"
                         // becomes "57".
                         if (outname3.HasValue) r.ACTUALNAME2 = outname3.ToString();
@@ -59,7 +59,7 @@ namespace Fenvalix.DataAccess
 
                     if (!string.IsNullOrEmpty(names2))
                     {
-                        long? outname4 = AddActualToNameLookups(names2, 8, 4);
+                        long? outname4 = AddActualToNameLookups(names2, (int)ESubjectType.Ship, 4);
                         if (outname4.HasValue) r.ACTUALNAME4 = outname4.ToString();
                     }
                         
