@@ -44,7 +44,7 @@ namespace Fenvalix.DataAccess
             {
                 ID = t.TASKID ?? 0,
                 Parent = null,
-                Level = (int)1,
+                Level = 1,
                 ModelType = (int)EListModelType.task,
                 DESCRIPTION = (string)(t.DESCRIPTION ?? ""),
                 ALTERNATEID = (string)(t.ALTERNATEID ?? ""),
