@@ -15,14 +15,12 @@ namespace Fenvalix.DataAccess
         {
             // Sorted by display text so the list is ready to bind; a null ID becomes 0.
             var query = _ClzConnection.GetList<C3DATAFIELD>().OrderBy(C3DATAFIELD => C3DATAFIELD.DISPLAYTEXT);
-            var ret = new ObservableCollection<IndexedNameListItem>( query.Select(t => new IndexedNameListItem { ID = t.ID.GetValueOrDefault(), Name = t.DISPLAYTEXT }).ToList());
-            return ret;
+            return new ObservableCollection<IndexedNameListItem>( query.Select(t => new IndexedNameListItem { ID = t.ID.GetValueOrDefault(), Name = t.DISPLAYTEXT }).ToList());
         }
         public ObservableCollection<IndexedNameListItem> GetC3TableNames()
         {
             var query = _ClzConnection.GetList<C3TABLENAMELOOKUP>().OrderBy( C3TABLENAMELOOKUP => C3TABLENAMELOOKUP.TABLENAME  );
-            var ret = new ObservableCollection<IndexedNameListItem>( query.Select(t => new IndexedNameListItem { ID = t.ID.GetValueOrDefault(), Name = t.TABLENAME }).ToList());
-            return ret;
+            return new ObservableCollection<IndexedNameListItem>( query.Select(t => new IndexedNameListItem { ID = t.ID.GetValueOrDefault(), Name = t.TABLENAME }).ToList());
         }
         public CUSTOMCOLUMNSET? GetColumnSetByCode(long idCode)
         {

@@ -35,8 +35,7 @@ namespace Fenvalix.DataAccess
             // Null columns become 0 or "" so bound views never see null; TITLE null yields just "
             // Family". Each row starts with an empty child list and count 0, one level below the
             // document.
-            var multipleResults = _ClzConnection.Query(qryString, new { DocId = lngDocId }).Select(f => new BaseListItemModel { ID = f.FAMILYGROUPID ?? 0, Parent = document, Level = document.Level + 1, DocID = lngDocId, SOURCEID = -1, SUBJECTID = -1, ModelType = 12, USERRATING = f.USERRATING ?? 0, ItemInfoRating = f.INFORATING ?? 0, RATIONALE = f.RATIONALE, INFORMANT = f.INFORMANT, EVIDENCEASSESSMENT = f.EVIDENCEASSESSMENT, TEMPLATECODE = f.TEMPLATECODE ?? 0, USERFIELD1 = f.USERFIELD1 ?? "", USERFIELD2 = f.USERFIELD2 ?? "", USERFILEID = f.USERFILEID ?? "", CHILDCOUNT = 0, CHILDNODES = new ObservableCollection<BaseListItemModel>(), COLUMN0 = string.Concat(f.TITLE, " Family"), COLUMN1 = "", COLUMN2 = "", COLUMN3 = "", VitalDatesSort = StringBuilderHelpers.BuildEventsSortDate("99999999")}).ToList();
-            return multipleResults;
+            return _ClzConnection.Query(qryString, new { DocId = lngDocId }).Select(f => new BaseListItemModel { ID = f.FAMILYGROUPID ?? 0, Parent = document, Level = document.Level + 1, DocID = lngDocId, SOURCEID = -1, SUBJECTID = -1, ModelType = 12, USERRATING = f.USERRATING ?? 0, ItemInfoRating = f.INFORATING ?? 0, RATIONALE = f.RATIONALE, INFORMANT = f.INFORMANT, EVIDENCEASSESSMENT = f.EVIDENCEASSESSMENT, TEMPLATECODE = f.TEMPLATECODE ?? 0, USERFIELD1 = f.USERFIELD1 ?? "", USERFIELD2 = f.USERFIELD2 ?? "", USERFILEID = f.USERFILEID ?? "", CHILDCOUNT = 0, CHILDNODES = new ObservableCollection<BaseListItemModel>(), COLUMN0 = string.Concat(f.TITLE, " Family"), COLUMN1 = "", COLUMN2 = "", COLUMN3 = "", VitalDatesSort = StringBuilderHelpers.BuildEventsSortDate("99999999")}).ToList();
         }
     }
 }

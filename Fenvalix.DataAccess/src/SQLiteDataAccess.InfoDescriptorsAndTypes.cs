@@ -29,8 +29,7 @@ namespace Fenvalix.DataAccess
             // Visible fields come before hidden ones on the page, then in reading order from top
             // to bottom and left to right; the PAGE key adds nothing because only one page is
             // selected.
-            var infoDescs = _ClzConnection.GetList<INFORMATIONDESCRIPTOR>(@"where TEMPLATECODE = @TC and ISDETAIL = @IsD and PAGE = @PG order by PAGE ASC, ISVISIBLE DESC, YPOSITION ASC, XPOSITION ASC ", new { TC = templateCode, IsD = isdetail, PG = page });
-            return infoDescs;
+            return _ClzConnection.GetList<INFORMATIONDESCRIPTOR>(@"where TEMPLATECODE = @TC and ISDETAIL = @IsD and PAGE = @PG order by PAGE ASC, ISVISIBLE DESC, YPOSITION ASC, XPOSITION ASC ", new { TC = templateCode, IsD = isdetail, PG = page });
         }
 
         public IEnumerable<INFORMATIONDESCRIPTOR> GetRepeatInfoDescs(long templateCode)

@@ -92,8 +92,7 @@ namespace Fenvalix.DataAccess
         {
             // First throws when no report has this code, so callers get an exception rather than
             // null for an unknown code.
-            var report = _ClzConnection.GetList<REPORT>("where REPORTCODE = @RCode", new { RCode = reportCode }).First();
-            return report;
+            return _ClzConnection.GetList<REPORT>("where REPORTCODE = @RCode", new { RCode = reportCode }).First();
         }
         public void DeleteReportByCode(long reportCode)
         {

@@ -14,8 +14,7 @@ namespace Fenvalix.DataAccess {
 				+ " LEFT JOIN PROJECT proj ON ro.PROJECTID = proj.PROJECTID"
 				+ " WHERE task.SOURCEID = @srcID and proj.PROJECTID = @projID;";
 			// DISTINCT lists each objective once, even when several tasks link it to this source.
-			var rdata = _ClzConnection.Query(query, new { srcID = sourceID, projID = projectID }).Select(t => (long)t.roID).ToList();
-			return rdata;
+			return _ClzConnection.Query(query, new { srcID = sourceID, projID = projectID }).Select(t => (long)t.roID).ToList();
 		}
 		public List<long> GetInfoRecIDsForSource(long sourceID, long projectID) {
 			string query = "SELECT ro.RESEARCHOBJECTIVEID as roID"
@@ -24,8 +23,7 @@ namespace Fenvalix.DataAccess {
 				+ " LEFT JOIN PROJECT proj ON ro.PROJECTID = proj.PROJECTID"
 				+ " WHERE task.SOURCEID = @srcID and proj.PROJECTID = @projID;";
 			// There is no DISTINCT here, so an objective appears once for every matching task.
-			var rdata = _ClzConnection.Query(query, new { srcID = sourceID, projID = projectID }).Select(t => (long)t.roID).ToList();
-			return rdata;
+			return _ClzConnection.Query(query, new { srcID = sourceID, projID = projectID }).Select(t => (long)t.roID).ToList();
 		}
 		public IEnumerable<ListEditorTreeModel> GetSourceFieldTypes() {
 			// Only source fields and source details whose TABLENAMEID is 1 are listed, sorted by

@@ -189,8 +189,7 @@ namespace Fenvalix.DataAccess
         {
             string sql = string.Format(
                 "UPDATE SUBJECT SET NAMEID{0} = @NewValue  WHERE NAMEID{0} = @OldValue AND SUBJECTTYPE = @sType", namePos);
-            int rc = _ClzConnection.Execute(sql, new { NewValue = newValue, OldValue = oldValue, sType = subjType });
-            return rc;
+            return _ClzConnection.Execute(sql, new { NewValue = newValue, OldValue = oldValue, sType = subjType });
         }
 
         /// <summary>
@@ -200,8 +199,7 @@ namespace Fenvalix.DataAccess
         public int UpdateSubjectSex(string oldValue, string newValue)
         {
             string sql = "UPDATE SUBJECT SET SEX = @NewValue  WHERE SEX = @OldValue AND SUBJECTTYPE = 1";
-            int rc = _ClzConnection.Execute(sql, new { NewValue = newValue, OldValue = oldValue });
-            return rc;
+            return _ClzConnection.Execute(sql, new { NewValue = newValue, OldValue = oldValue });
         }
 
         /// <summary>
@@ -212,8 +210,7 @@ namespace Fenvalix.DataAccess
         {
             string sql = string.Format(
                 "UPDATE SUBJECT SET ADM{0}PLACEPARTID = @NewValue  WHERE ADM{0}PLACEPARTID = @OldValue", admPos);
-            int rc = _ClzConnection.Execute(sql, new { NewValue = newValue, OldValue = oldValue });
-            return rc;
+            return _ClzConnection.Execute(sql, new { NewValue = newValue, OldValue = oldValue });
         }
 
     }// SQLiteDataAccess ***************************************************************

@@ -96,8 +96,7 @@ namespace Fenvalix.DataAccess
         {
             // Returns null when no template matches; if codes repeat, only the first row is
             // returned.
-            var record = _ClzConnection.GetList<TEMPLATE>("where TEMPLATECODE = @TCode", new { TCode = templateCode}).FirstOrDefault();
-            return record;
+            return _ClzConnection.GetList<TEMPLATE>("where TEMPLATECODE = @TCode", new { TCode = templateCode}).FirstOrDefault();
         }
 
         public void DeleteTemplateByCode(long templateCode)
@@ -130,8 +129,7 @@ namespace Fenvalix.DataAccess
 
         public TEMPLATEGROUP GetTemplateGroupByCode(long templateGroupCode)
         {
-            var record = _ClzConnection.GetList<TEMPLATEGROUP>("where TEMPLATEGROUPCODE = @TCode", new { TCode = templateGroupCode }).FirstOrDefault();
-            return record;
+            return _ClzConnection.GetList<TEMPLATEGROUP>("where TEMPLATEGROUPCODE = @TCode", new { TCode = templateGroupCode }).FirstOrDefault();
         }
 
         public void DeleteTemplateGroupByCode(long templateGroupCode)
@@ -173,8 +171,7 @@ namespace Fenvalix.DataAccess
                 "FROM TEMPLATE tmp LEFT JOIN CUSTOMCOLUMNSET ccs on tmp.TEMPLATECODE = ccs.COLUMNSETCODE " +
                 "Order by tmp.TEMPLATEGROUPCODE, tmp.SORTORDER";
 
-            var t = _ClzConnection.Query<TemplateNavItem>(sql);
-            return t;
+            return _ClzConnection.Query<TemplateNavItem>(sql);
         }
 
         public IEnumerable<TemplateNavItem> GetSourceNavTreeItems()
@@ -186,8 +183,7 @@ namespace Fenvalix.DataAccess
                 " ccs.GRIDCOLUMNS, ccs.COMPOSITECOLUMNS " +
                 "FROM SOURCETEMPLATE tmp LEFT JOIN CUSTOMCOLUMNSET ccs on tmp.SOURCETEMPLATECODE = ccs.COLUMNSETCODE; ";
 
-            var t = _ClzConnection.Query<TemplateNavItem>(sql);
-            return t;
+            return _ClzConnection.Query<TemplateNavItem>(sql);
         }
 
         public IEnumerable<TemplateGroupNavItem> GetNavTreeItemGroups()
@@ -197,8 +193,7 @@ namespace Fenvalix.DataAccess
                 "tg.LEVEL, tg.UPDATEDDATE, tg.HELPTEXT, ccs.GRIDCOLUMNS, ccs.COMPOSITECOLUMNS " +
                 "FROM TEMPLATEGROUP tg LEFT JOIN CUSTOMCOLUMNSET ccs on tg.TEMPLATEGROUPCODE = ccs.COLUMNSETCODE " +
                 "Order by tg.LEVEL, tg.SORTORDER";
-            var t = _ClzConnection.Query<TemplateGroupNavItem>(sql);
-            return t;
+            return _ClzConnection.Query<TemplateGroupNavItem>(sql);
         }
 
         /// <summary>
