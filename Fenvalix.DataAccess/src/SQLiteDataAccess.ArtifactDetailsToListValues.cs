@@ -26,7 +26,7 @@ namespace Fenvalix.DataAccess
                 foreach (var link in links)
                 {
                     // Rows come back dynamic, so ids are cast explicitly before use.
-                    var documentId = (long)HasInfoTypeField((long)link.DOCUMENTID, 79695149254341597);
+                    var documentId = (long)HasInfoTypeField((long)link.DOCUMENTID, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
                     string string1 = link.ACTUALNAME1 ?? "";
                     string string2 = link.ACTUALNAME2 ?? "";
                     string string3 = link.ACTUALNAME3 ?? "";
@@ -47,9 +47,9 @@ namespace Fenvalix.DataAccess
                             // has the info-type field checked on line 26. Names 2 to 4 each use
                             // one fixed category.
                             if(documentId > 0)
-                                id1 = AddListValueLookup(name1.NAMETEXT, 79695149254341597).GetValueOrDefault();
+                                id1 = AddListValueLookup(name1.NAMETEXT, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE).GetValueOrDefault();
                             else
-                                id1 = AddListValueLookup(name1.NAMETEXT, 200583198874438432).GetValueOrDefault();
+                                id1 = AddListValueLookup(name1.NAMETEXT, Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE).GetValueOrDefault();
                         }
                         else
                         {
@@ -67,7 +67,7 @@ namespace Fenvalix.DataAccess
                         name2 = GetRecord<NAME2LOOKUP>(id2);
                         if (name2 != null)
                         {
-                            id2 = AddListValueLookup(name2.NAMETEXT, 200732604127353960).GetValueOrDefault();
+                            id2 = AddListValueLookup(name2.NAMETEXT, Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE).GetValueOrDefault();
                         }
                         else
                         {
@@ -83,7 +83,7 @@ namespace Fenvalix.DataAccess
                         name3 = GetRecord<NAME3LOOKUP>(id3);
                         if (name3 != null)
                         {
-                            id3 = AddListValueLookup(name3.NAMETEXT, 200732625134553461).GetValueOrDefault();
+                            id3 = AddListValueLookup(name3.NAMETEXT, Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE).GetValueOrDefault();
                         }
                         else
                         {
@@ -99,7 +99,7 @@ namespace Fenvalix.DataAccess
                         name4 = GetRecord<NAME4LOOKUP>(id4);
                         if (name4 != null)
                         {
-                            id4 = AddListValueLookup(name4.NAMETEXT, 200732657043759779).GetValueOrDefault();
+                            id4 = AddListValueLookup(name4.NAMETEXT, Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE).GetValueOrDefault();
                         }
                         else
                         {

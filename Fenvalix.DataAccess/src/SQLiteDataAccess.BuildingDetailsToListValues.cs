@@ -30,7 +30,7 @@ namespace Fenvalix.DataAccess
                 {
                     // Looked up once per row because it decides both which list the converted name
                     // joins and which detail entry, if any, is moved below.
-                    long locPropertyInfoType = HasInfoTypeField((long)row.DOCUMENTID, 79695149254341597L);
+                    long locPropertyInfoType = HasInfoTypeField((long)row.DOCUMENTID, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
                     string originalBuildingInfo = row.ACTUALNAME1 ?? "";
                     string originalBuildingInfoRear = row.ACTUALNAME2 ?? "";
                     string originalBuildingInfoLeft = row.ACTUALNAME3 ?? "";
@@ -57,9 +57,9 @@ namespace Fenvalix.DataAccess
                             // GetValueOrDefault turns a null result into 0, which makes
                             // ACTUALNAME1 fall back to originalBuildingInfo.
                             if (locPropertyInfoType > 0)
-                                buildingInfo = AddListValueLookup(existing.NAMETEXT, 79695149254341597L).GetValueOrDefault();
+                                buildingInfo = AddListValueLookup(existing.NAMETEXT, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE).GetValueOrDefault();
                             else
-                                buildingInfo = AddListValueLookup(existing.NAMETEXT, 50922524721169605L).GetValueOrDefault();
+                                buildingInfo = AddListValueLookup(existing.NAMETEXT, Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE).GetValueOrDefault();
                         }
                         else
                         {
@@ -82,7 +82,7 @@ namespace Fenvalix.DataAccess
                             // Moving the entry only changes its info type code; its value and link
                             // stay, so a second run finds it again only through the old
                             // description code.
-                            docDetailsContent.INFOTYPECODE = 50922524721245718L;
+                            docDetailsContent.INFOTYPECODE = Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE;
                             _ClzConnection.Update(docDetailsContent);
                         }
                     }
@@ -94,7 +94,7 @@ namespace Fenvalix.DataAccess
                         if (docDetailsContent != null)
                         {
                             originalBuildingInfo = docDetailsContent.VALUE;
-                            docDetailsContent.INFOTYPECODE = 50922524721245718L;
+                            docDetailsContent.INFOTYPECODE = Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE;
                             _ClzConnection.Update(docDetailsContent);
                         }
                     }

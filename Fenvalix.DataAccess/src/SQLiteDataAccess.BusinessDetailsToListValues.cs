@@ -29,7 +29,7 @@ namespace Fenvalix.DataAccess
                     // A non-zero result selects which list the ACTUALNAME1 lookup is converted
                     // into. It also decides whether the district or physical-contact content is
                     // moved in.
-                    long fieldtype = HasInfoTypeField((long)rec.DOCUMENTID, 79695149254341597);
+                    long fieldtype = HasInfoTypeField((long)rec.DOCUMENTID, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
                     string otherdetail = rec.ACTUALNAME1 ?? "";
                     string otherdetail2 = rec.ACTUALNAME2 ?? "";
                     string otherdetail3 = rec.ACTUALNAME3 ?? "";
@@ -51,7 +51,7 @@ namespace Fenvalix.DataAccess
                             {
                                 if (fieldtype > 0)
                                 {
-                                    idotherdetail = AddListValueLookup(_item.NAMETEXT, 79695149254341597).GetValueOrDefault();
+                                    idotherdetail = AddListValueLookup(_item.NAMETEXT, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE).GetValueOrDefault();
                                     // For these two field types the new list-value id goes into
                                     // ACTUALNAME4 rather than ACTUALNAME1, and ACTUALNAME1 is
                                     // cleared so the content-table value found below can take its
@@ -65,7 +65,7 @@ namespace Fenvalix.DataAccess
                                 }
                                 else
                                 {
-                                    idotherdetail = AddListValueLookup(_item.NAMETEXT, 50922524721245718).GetValueOrDefault();
+                                    idotherdetail = AddListValueLookup(_item.NAMETEXT, Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE).GetValueOrDefault();
                                 }
                             }
                             else
@@ -108,7 +108,7 @@ namespace Fenvalix.DataAccess
                             NAME2LOOKUP _item = GetRecord<NAME2LOOKUP>(idotherdetail2);
                             if (_item != null)
                             {
-                                idotherdetail2 = AddListValueLookup(_item.NAMETEXT, 50922524721797043).GetValueOrDefault();
+                                idotherdetail2 = AddListValueLookup(_item.NAMETEXT, Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE).GetValueOrDefault();
                             }
                             else
                             {

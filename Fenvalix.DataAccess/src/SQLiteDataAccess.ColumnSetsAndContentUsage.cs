@@ -135,7 +135,7 @@ namespace Fenvalix.DataAccess
                 }
             }
             // This is a special case - the value is also used as the sex of subjects
-            if (infoTypeCode == 50922524714169122 )
+            if (infoTypeCode == Constants.SUBJ_DOC_SEX_INFOTYPECODE )
             {
                 string sql2 = "SELECT s.SUBJECTID as SUBJECTID FROM SUBJECT s WHERE s.SEX = @sex;";
                 var queryResults2 = _ClzConnection.Query(sql2, new { sex = value }).ToList();

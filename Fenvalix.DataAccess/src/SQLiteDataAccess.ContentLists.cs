@@ -87,7 +87,7 @@ namespace Fenvalix.DataAccess
                 {
                     LookupID = -99,
                     Text = t.VALUE,
-                    InfoTypeCode = 79347745612503560,
+                    InfoTypeCode = Constants.MEDIA_SUBJECT_INFOTYPECODE,
                     InfoTypeLabel = "Media Subject",
                     IsLookupTableType = false,
                     TableType = EContentListTable.DOCUMENT,
@@ -106,7 +106,7 @@ namespace Fenvalix.DataAccess
                 {
                     LookupID = -99,
                     Text = t.VALUE,
-                    InfoTypeCode = 79347745612503560,
+                    InfoTypeCode = Constants.MEDIA_SUBJECT_INFOTYPECODE,
                     InfoTypeLabel = "Media Subject",
                     IsLookupTableType = false,
                     TableType = EContentListTable.DOCUMENT,

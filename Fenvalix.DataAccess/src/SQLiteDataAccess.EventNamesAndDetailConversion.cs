@@ -220,7 +220,7 @@ namespace Fenvalix.DataAccess
 
         public void UpdateDocURL()
         {
-            long infoCode = 303613502379114910;
+            long infoCode = Constants.DOC_URL;
             // Each content row of this info type holds a document's link. It is moved onto
             // DOCUMENT.URL.
             IEnumerable<DOCUMENTCOMMONCONTENT> returnVals = SimpleCRUD.GetList<DOCUMENTCOMMONCONTENT>(_ClzConnection, "where INFOTYPECODE = @itc", new { itc = infoCode });
@@ -400,24 +400,24 @@ namespace Fenvalix.DataAccess
                 // listed give 0 and are skipped.
                 switch (infoTypeCode)
                 {
-                    case 50922524721169605:
-                    case 50922524721245718:
-                    case 79695149254341597:
-                    case 200583198874438432:
-                    case 256397323669853457:
+                    case Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE:
                         tblNo = 1;
                         break;
 
-                    case 50922524721797043:
-                    case 200732512290985530:
-                    case 200732604127353960:
+                    case Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE:
                         tblNo = 2;
                         break;
-                    case 200732625134553461:
+                    case Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE:
                         tblNo = 3;
                         break;
-                    case 200732657043759779:
-                    case 204042399644568900:
+                    case Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE:
+                    case Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE:
                         tblNo = 4;
                         break;
                     default:
@@ -448,17 +448,17 @@ namespace Fenvalix.DataAccess
             //And return a string of old values to delete from the the Name tables assuming no other document contains them.
             deletesDict = new Dictionary<long, string>();
 
-            UpdateDetailContents(79695149254341597);
-            UpdateDetailContents(50922524721245718);
-            UpdateDetailContents(256397323669853457);
-            UpdateDetailContents(50922524721169605);
-            UpdateDetailContents(200583198874438432);
-            UpdateDetailContents(50922524721797043);
-            UpdateDetailContents(200732604127353960);
-            UpdateDetailContents(200732512290985530);
-            UpdateDetailContents(200732625134553461);
-            UpdateDetailContents(200732657043759779);
-            UpdateDetailContents(204042399644568900);
+            UpdateDetailContents(Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE);
+            UpdateDetailContents(Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE);
 
 
             return deletesDict;

@@ -30,7 +30,7 @@ namespace Fenvalix.DataAccess
             {
                 LookupID = t.VALUEID,
                 Text = t.VALUE,
-                InfoTypeCode = 60485731686735675,
+                InfoTypeCode = Constants.DOC_EVENTTYPE_INFOTYPECODE,
                 InfoTypeLabel = userDefined == 0 ? "Event Type [Fixed]" : "Event Type",
                 UseCount = t.UseCount,
                 IsLookupTableType = true,
@@ -57,7 +57,7 @@ namespace Fenvalix.DataAccess
                                 {
                                     LookupID = t.VALUEID,
                                     Text = t.VALUE,
-                                    InfoTypeCode = 60485731686735675,
+                                    InfoTypeCode = Constants.DOC_EVENTTYPE_INFOTYPECODE,
                                     InfoTypeLabel = userDefined == 0 ? "Event Type [Fixed]" : "Event Type",
                                     UseCount = null, // use count was not in the sql search query
                                     IsLookupTableType = true,

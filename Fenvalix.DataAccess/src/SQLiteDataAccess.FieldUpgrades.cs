@@ -241,7 +241,7 @@ namespace Fenvalix.DataAccess
 
                 if (sID > 0)
                 {
-                    SOURCEFIELDCONTENT? sfc96 = GetSourceFieldContent(sID, 77446507955593618L);
+                    SOURCEFIELDCONTENT? sfc96 = GetSourceFieldContent(sID, Constants.SOURCE_SRCURL_INFOTYPECODE);
 
                     if (sfc96 is not null)
                     {
@@ -249,7 +249,7 @@ namespace Fenvalix.DataAccess
                         DeleteRecord<SOURCEFIELDCONTENT>(sfc96.FIELDID.GetValueOrDefault());
                     }
 
-                    SOURCEFIELDCONTENT? sfc99 = GetSourceFieldContent(sID, 77446691887644885L);
+                    SOURCEFIELDCONTENT? sfc99 = GetSourceFieldContent(sID, Constants.SOURCE_ARTICLETITLE_INFOTYPECODE);
 
                     if (sfc99 is not null)
                     {
@@ -257,7 +257,7 @@ namespace Fenvalix.DataAccess
                         DeleteRecord<SOURCEFIELDCONTENT>(sfc99.FIELDID.GetValueOrDefault());
                     }
 
-                    SOURCEFIELDCONTENT? sfc100 = GetSourceFieldContent(sID, 77446827613822494L);  
+                    SOURCEFIELDCONTENT? sfc100 = GetSourceFieldContent(sID, Constants.SOURCE_FILEORCOLLECTIONNAME_INFOTYPECODE);  
 
                     if (sfc100 is not null)
                     {
@@ -292,16 +292,16 @@ namespace Fenvalix.DataAccess
                     switch (subject.SUBJECTTYPE)
                     {
                         case 2:
-                            infotypecode = 200729218838089937L;
+                            infotypecode = Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE;
                             break;
                         case 4:
-                            infotypecode = 200729335670194580L;
+                            infotypecode = Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE;
                             break;
                         case 8:
-                            infotypecode = 200729387923433806L;
+                            infotypecode = Constants.SUBJ_SHIPTYPE_INFOTYPECODE;
                             break;
                         case 16:
-                            infotypecode = 200729414757766841L;
+                            infotypecode = Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE;
                             break;
                     }
 
@@ -340,7 +340,7 @@ namespace Fenvalix.DataAccess
 
                 if (sID > 0)
                 {
-                    SOURCEFIELDCONTENT sfc = GetSourceFieldContent(sID, 77447242398366979L);
+                    SOURCEFIELDCONTENT sfc = GetSourceFieldContent(sID, Constants.SOURCE_MEDIATYPEID_INFOTYPECODE);
 
                     if(sfc != null)
                     {
@@ -364,7 +364,7 @@ namespace Fenvalix.DataAccess
                         }
                     }  
 
-                    SOURCEFIELDCONTENT sfc96 = GetSourceFieldContent(sID, 77446553633773434L);
+                    SOURCEFIELDCONTENT sfc96 = GetSourceFieldContent(sID, Constants.SOURCE_SOURCELOCATION_INFOTYPECODE);
 
                     if (sfc96 != null)
                     {
@@ -380,7 +380,7 @@ namespace Fenvalix.DataAccess
         // This updates all existing Document records with SubEvent value and removes the common element.
         public void UpdateSubEventID()
         {
-            long infotype = 110946717861716070L;
+            long infotype = Constants.DOC_SUBEVENTID_INFOTYPECODE;
 
             IEnumerable<DOCUMENTCOMMONCONTENT>? list = _ClzConnection.GetList<DOCUMENTCOMMONCONTENT>("where INFOTYPECODE = @itc", new { itc = infotype});
             
@@ -522,11 +522,11 @@ namespace Fenvalix.DataAccess
                                 // Only the two venue type codes write a column; any other new type
                                 // still saves the document and deletes the common row, losing the
                                 // value.
-                                if(newInfoType == 50922524721152629L)
+                                if(newInfoType == Constants.SUBJ_DOC_NAMECHURCH_INFOTYPECODE)
                                 {
                                     document.VENUENAME1ID = newValue;
                                 }
-                                else if (newInfoType == 50922524714527011L)
+                                else if (newInfoType == Constants.SUBJ_DOC_NAMEBURIALPLACE_INFOTYPECODE)
                                 {
                                     document.VENUENAME2ID = newValue;
                                 }
@@ -574,11 +574,11 @@ namespace Fenvalix.DataAccess
                                     throw new Exception("DOCUMENTCOMMONCONTENT value could not be parsed.");
                                 }
                                 
-                                if (InfoType == 50922524721152629L)
+                                if (InfoType == Constants.SUBJ_DOC_NAMECHURCH_INFOTYPECODE)
                                 {
                                     document.VENUENAME1ID = lvlKey;
                                 }
-                                else if (InfoType == 50922524714527011L)
+                                else if (InfoType == Constants.SUBJ_DOC_NAMEBURIALPLACE_INFOTYPECODE)
                                 {
                                     document.VENUENAME2ID = lvlKey;
                                 }

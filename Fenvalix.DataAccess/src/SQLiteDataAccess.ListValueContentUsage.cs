@@ -61,25 +61,25 @@ namespace Fenvalix.DataAccess
 
             // Venue usage counts a document if the value sits in either venue column. A document
             // whose two venue columns both hold the value is still returned once.
-            if ((infoTypeCode == 50922524714527011)
-                || (infoTypeCode == 50922524721152629)
-                || (infoTypeCode == 80956340184419648))
+            if ((infoTypeCode == Constants.SUBJ_DOC_NAMEBURIALPLACE_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_DOC_NAMECHURCH_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_DOC_NAMEFUNERALPLACE_INFOTYPECODE))
             {
                 if (subjectVenueContentUsage != null)
                     foreach (var item in subjectVenueContentUsage)
                         contentUsage.Add(BuildDocUsageModel(item.DOCUMENTID));
             }
-            if (infoTypeCode == 110946717861716070)
+            if (infoTypeCode == Constants.DOC_SUBEVENTID_INFOTYPECODE)
             {
                 if (eventContentUsage != null)
                     foreach (var item in eventContentUsage)
                         contentUsage.Add(BuildDocUsageModel(item.DOCUMENTID));
             }
 
-            if ((infoTypeCode == 50922524721169605)
-                || (infoTypeCode == 50922524721245718)
-                || (infoTypeCode == 200583198874438432)
-                || (infoTypeCode == 256397323669853457))
+            if ((infoTypeCode == Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE))
             {
                 var contentClass1Usage = _ClzConnection.Query(iPTC1Usage, new { LV = listValueID }).ToList();
                 if (contentClass1Usage != null)
@@ -89,7 +89,7 @@ namespace Fenvalix.DataAccess
 
             // This information type can appear in the first and fourth ACTUALNAME columns, so both
             // are searched. A document matching both yields two entries.
-            if (infoTypeCode == 79695149254341597)
+            if (infoTypeCode == Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE)
             {
                 var contentClass1Usage = _ClzConnection.Query(iPTC1Usage, new { LV = listValueID }).ToList();
                 if (contentClass1Usage != null)
@@ -102,9 +102,9 @@ namespace Fenvalix.DataAccess
                         contentUsage.Add(BuildDocUsageModel(item.DOCUMENTID));
             }
 
-            if ((infoTypeCode == 50922524721797043)
-                || (infoTypeCode == 200732512290985530)
-                || (infoTypeCode == 200732604127353960))
+            if ((infoTypeCode == Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE))
             {
                 var contentClass2Usage = _ClzConnection.Query(iPTC2Usage, new { LV = listValueID }).ToList();
                 if (contentClass2Usage != null)
@@ -112,8 +112,8 @@ namespace Fenvalix.DataAccess
                         contentUsage.Add(BuildDocUsageModel(item.DOCUMENTID));
             }
 
-            if ((infoTypeCode == 50922524714161339)
-                || (infoTypeCode == 200732625134553461))
+            if ((infoTypeCode == Constants.SUBJ_DOC_STREET_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE))
             {
                 var contentClass3Usage = _ClzConnection.Query(iPTC3Usage, new { LV = listValueID }).ToList();
                 if (contentClass3Usage != null)
@@ -122,8 +122,8 @@ namespace Fenvalix.DataAccess
             }
 
             // These information types share the fourth ACTUALNAME column with the one above.
-            if ((infoTypeCode == 200732657043759779)
-                || (infoTypeCode == 204042399644568900))
+            if ((infoTypeCode == Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE))
             {
                 var clzPartOfContentClassUsage = _ClzConnection.Query(iPTC4Usage, new { LV = listValueID }).ToList();
                 if (clzPartOfContentClassUsage != null)
@@ -133,10 +133,10 @@ namespace Fenvalix.DataAccess
 
             // Entity-type usage is matched on SUBJECT.ENTITYTYPEID alone. The result is one
             // subject entry per subject, not per document.
-            if ((infoTypeCode == 200729387923433806)
-                || (infoTypeCode == 200729414757766841)
-                || (infoTypeCode == 200729335670194580)
-                || (infoTypeCode == 200729218838089937))
+            if ((infoTypeCode == Constants.SUBJ_SHIPTYPE_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE)
+                || (infoTypeCode == Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE))
             {
                 var itcSubjectUsage = _ClzConnection.Query(enttyTypeUsage, new { ITCode = infoTypeCode, LV = listValueID }).ToList();
                 if (itcSubjectUsage != null)

@@ -70,24 +70,24 @@ namespace Fenvalix.DataAccess
             // adds them; for any other code those results are never counted.
             switch (infoTypeCode)
             {
-                case 110946717861716070L:
+                case Constants.DOC_SUBEVENTID_INFOTYPECODE:
                     if (eventDocumentID != null)
                     {
                         count = count + eventDocumentID.Count();
                     }
                     break;
-                case 50922524714527011L:
-                case 50922524721152629L:
-                case 80956340184419648L:
+                case Constants.SUBJ_DOC_NAMEBURIALPLACE_INFOTYPECODE:
+                case Constants.SUBJ_DOC_NAMECHURCH_INFOTYPECODE:
+                case Constants.SUBJ_DOC_NAMEFUNERALPLACE_INFOTYPECODE:
                     if (venueDocumentID != null)
                     {
                         count = count + venueDocumentID.Count();
                     }
                     break;
-                case 50922524721169605L:
-                case 50922524721245718L:
-                case 200583198874438432L:
-                case 256397323669853457L:
+                case Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE:
+                case Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE:
+                case Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE:
+                case Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE:
                     // GROUP BY yields one row per document, so several subject links in the same
                     // document add only one to the total.
                     sql = "SELECT sdl.DOCUMENTID AS DOCUMENTID FROM SUBJECTDOCUMENTLINK sdl WHERE sdl.ACTUALNAME1 = @LV GROUP BY sdl.DOCUMENTID;";
@@ -102,7 +102,7 @@ namespace Fenvalix.DataAccess
                     break;
                 // This code checks two name columns, so a document whose ACTUALNAME1 and
                 // ACTUALNAME4 both hold the value is counted once by each query.
-                case 79695149254341597L:
+                case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
                     sql = "SELECT sdl.DOCUMENTID AS DOCUMENTID FROM SUBJECTDOCUMENTLINK sdl WHERE sdl.ACTUALNAME1 = @LV GROUP BY sdl.DOCUMENTID;";
 
                     var associate1And4 = (from as1 in _ClzConnection.Query(sql, new { LV = listValueID })
@@ -123,9 +123,9 @@ namespace Fenvalix.DataAccess
                         count = count + associate4And1.Count();
                     }
                     break;
-                case 50922524721797043L:
-                case 200732512290985530L:
-                case 200732604127353960L:
+                case Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE:
+                case Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE:
+                case Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE:
                     sql = "SELECT sdl.DOCUMENTID AS DOCUMENTID FROM SUBJECTDOCUMENTLINK sdl WHERE sdl.ACTUALNAME2 = @LV GROUP BY sdl.DOCUMENTID;";
 
                     var associate2 = (from as2 in _ClzConnection.Query(sql, new { LV = listValueID })
@@ -136,8 +136,8 @@ namespace Fenvalix.DataAccess
                         count = count + associate2.Count();
                     }
                     break;
-                case 50922524714161339L:
-                case 200732625134553461L:
+                case Constants.SUBJ_DOC_STREET_INFOTYPECODE:
+                case Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE:
                     sql = "SELECT sdl.DOCUMENTID AS DOCUMENTID FROM SUBJECTDOCUMENTLINK sdl WHERE sdl.ACTUALNAME3 = @LV GROUP BY sdl.DOCUMENTID;";
 
                     var associate3 = (from as3 in _ClzConnection.Query(sql, new { LV = listValueID })
@@ -148,8 +148,8 @@ namespace Fenvalix.DataAccess
                         count = count + associate3.Count();
                     }
                     break;
-                case 200732657043759779L:
-                case 204042399644568900L:
+                case Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE:
+                case Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE:
                     sql = "SELECT sdl.DOCUMENTID AS DOCUMENTID FROM SUBJECTDOCUMENTLINK sdl WHERE sdl.ACTUALNAME4 = @LV GROUP BY sdl.DOCUMENTID;";
 
                     var associate4 = (from as4 in _ClzConnection.Query(sql, new { LV = listValueID })
@@ -168,10 +168,10 @@ namespace Fenvalix.DataAccess
             // the first switch already added.
             switch (infoTypeCode)
             {
-                case 200729387923433806L:
-                case 200729414757766841L:
-                case 200729335670194580L:
-                case 200729218838089937L:
+                case Constants.SUBJ_SHIPTYPE_INFOTYPECODE:
+                case Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE:
+                case Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE:
+                case Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE:
                     // Each subject whose entity type is this value is counted, whether or not it
                     // is linked to any document.
                     sql = "SELECT s.SUBJECTID as SUBJECTID FROM SUBJECT s WHERE ENTITYTYPEID = @LV;";

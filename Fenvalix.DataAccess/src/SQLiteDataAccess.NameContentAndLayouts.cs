@@ -162,14 +162,14 @@ namespace Fenvalix.DataAccess
 						// Slot order is None, Person, Business, Place, Ship, Artifact. Slot 0 is
 						// always blank so that unknown types resolve to an empty entry.
 						label = new string[] { "", "Surname", "Business Name", "Building Name", "Ship Name", "Artifact Name" };
-						infoTypeCode = new long[] { 0, 241833475002632240, 50922524721245718, 50922524721169605, 256397323669853457, 200583198874438432 };
+						infoTypeCode = new long[] { 0, Constants.SUBJ_SURNAME_INFOTYPECODE, Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE, Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE, Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE, Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE };
 						break;
 					}
 				case 2:
 					{
 						sql = "SELECT nm.NAMEID as VALUEID, nm.NAMETEXT as VALUE, nm.SUBJECTTYPE FROM NAME2LOOKUP nm WHERE nm.NAMETEXT LIKE @stxt;";
 						label = new string[] { "", "Given Name", "Owner Name", "Street Number", "Country of Registration", "Artifact Maker" };
-						infoTypeCode = new long[] { 0, 241833616058944025, 241834275273569021, 50922524713732858, 241834314842008942, 241834389700114128 };
+						infoTypeCode = new long[] { 0, Constants.SUBJ_GIVENNAME_INFOTYPECODE, Constants.SUBJ_OWNERNAME_INFOTYPECODE, Constants.SUBJ_DOC_HOUSENUM_INFOTYPECODE, Constants.SUBJ_SHIPREGISTRATION_INFOTYPECODE, Constants.SUBJ_ARTIFACTMAKER_INFOTYPECODE };
 						break;
 					}
 				case 3:
@@ -178,14 +178,14 @@ namespace Fenvalix.DataAccess
 						// An empty label with code 0 in the Business slot means this table has no
 						// field for that subject type.
 						label = new string[] { "", "Prefix (name)", "", "Street Name", "Ship Call Sign", "Artifact Orginal Owner" };
-						infoTypeCode = new long[] { 0, 241833695499691893, 0, 241834129576851828, 200903824592535146, 241834412513279678 };
+						infoTypeCode = new long[] { 0, Constants.SUBJ_PREFIXNAME_INFOTYPECODE, 0, Constants.SUBJ_CURRENTSTREET_INFOTYPECODE, Constants.SUBJ_DOC_SHIPCALLSIGN_INFOTYPECODE, Constants.SUBJ_ARTIFACT_ORIG_OWNER_INFOTYPECODE };
 						break;
 					}
 				case 4:
 					{
 						sql = "SELECT nm.NAMEID as VALUEID, nm.NAMETEXT as VALUE, nm.SUBJECTTYPE FROM NAME4LOOKUP nm WHERE nm.NAMETEXT LIKE @stxt;";
 						label = new string[] { "", "Suffix (name)", "", "Former Street Name", "Ship Owner/Line", "Artifact Current Owner" };
-						infoTypeCode = new long[] { 0, 241833757182418203, 0, 241834204099079403, 241834349139299790, 241834438913711185 };
+						infoTypeCode = new long[] { 0, Constants.SUBJ_SUFFIXNAME_INFOTYPECODE, 0, Constants.SUBJ_FORMERSTREET_INFOTYPECODE, Constants.SUBJ_SHIPOWNER_INFOTYPECODE, Constants.SUBJ_ARTIFACT_CURRENT_OWNER_INFOTYPECODE };
 						break;
 					}
 				default:

@@ -109,49 +109,49 @@ namespace Fenvalix.DataAccess
             string datatype;
             switch (code)
             {
-                case 222189547906090553:
-                case 223457779808357841:
-                case 223457817010915066:
+                case Constants.SUBJECT_REPORTS_GROUP:
+                case Constants.SUBJECT_REC_REPORTS_GROUP:
+                case Constants.SUBJECT_LIST_REPORTS_GROUP:
                     datatype = "Subjects";
                     break;
-                case 222189675071699035:
-                case 223457996854470768:
-                case 223458184393465657:
+                case Constants.INFOREC_REPORTS_GROUP:
+                case Constants.INFOREC_REC_REPORTS_GROUP:
+                case Constants.INFOREC_LIST_REPORTS_GROUP:
                     datatype = "Information Records";
                     break;
-                case 222189724222748428:
-                case 223458837172730157:
-                case 223458848489601616:
+                case Constants.SOURCE_REPORTS_GROUP:
+                case Constants.SOURCE_REC_REPORTS_GROUP:
+                case Constants.SOURCE_LIST_REPORTS_GROUP:
                     datatype = "Sources";
                     break;
-                case 223458912287023746:
-                case 223458927595998034:
-                case 222189833739529908:
+                case Constants.REPOS_REC_REPORTS_GROUP:
+                case Constants.REPOS_LIST_REPORTS_GROUP:
+                case Constants.REPOS_REPORTS_GROUP:
                     datatype = "Repositories";
                     break;
-                case 222188855211987091:
-                case 223459036385755448:
-                case 223459049951370593:
+                case Constants.PROJECT_REPORTS_GROUP:
+                case Constants.PROJECT_REC_REPORTS_GROUP:
+                case Constants.PROJECT_LIST_REPORTS_GROUP:
                     datatype = "Research Projects";
                     break;
-                case 222188919774534357:
-                case 223459075632221701:
-                case 223459089547281081:
+                case Constants.OBJECTIVE_REPORTS_GROUP:
+                case Constants.OBJECTIVE_REC_REPORTS_GROUP:
+                case Constants.OBJECTIVE_LIST_REPORTS_GROUP:
                     datatype = "Research Objectives";
                     break;
-                case 222189144048679426:
-                case 223459222455182307:
-                case 223459303811382814:
+                case Constants.TASK_REPORTS_GROUP:
+                case Constants.TASK_REC_REPORTS_GROUP:
+                case Constants.TASK_LIST_REPORTS_GROUP:
                     datatype = "Research Tasks";
                     break;
-                case 223459395275022184:
-                case 223459778015198384:
-                case 223459804901736673:
+                case Constants.MEDIA_REPORTS_GROUP:
+                case Constants.MEDIA_REC_REPORTS_GROUP:
+                case Constants.MEDIA_LIST_REPORTS_GROUP:
                     datatype = "Other: Media";
                     break;
-                case 223459478187491773:
-                case 223459518108962065:
-                case 223459552308998883:
+                case Constants.EXTFILES_REPORTS_GROUP:
+                case Constants.EXTFILES_REC_REPORTS_GROUP:
+                case Constants.EXTFILES_LIST_REPORTS_GROUP:
                     datatype = "Other: External Links";
                     break;
                 default:

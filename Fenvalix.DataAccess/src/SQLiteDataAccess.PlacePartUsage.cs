@@ -161,9 +161,9 @@ namespace Fenvalix.DataAccess
                 // When several items share a code, the last one read wins.
                 foreach (var itm in dataContentRecList)
                 {
-                    if (itm.INFOTYPECODE.GetValueOrDefault() == 77446364636571272)
+                    if (itm.INFOTYPECODE.GetValueOrDefault() == Constants.SOURCE_PUBLYEAR_INFOTYPECODE)
                         yearValue = itm.VALUE;
-                    if (itm.INFOTYPECODE.GetValueOrDefault() == 77447258426737022)
+                    if (itm.INFOTYPECODE.GetValueOrDefault() == Constants.SOURCE_CDPUBLYEAR_INFOTYPECODE)
                         yearFromCitationDateValue = itm.VALUE;
                 }
                 if (string.IsNullOrEmpty(yearValue))

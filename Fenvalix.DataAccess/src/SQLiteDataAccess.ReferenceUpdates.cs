@@ -84,16 +84,16 @@ namespace Fenvalix.DataAccess
                 // the method returns without changes.
                 case ESubjectType.ALL: return;    // none
                 case ESubjectType.Person: return;    // none
-                case ESubjectType.Business: infoType = 200729218838089937; break;
+                case ESubjectType.Business: infoType = Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE; break;
                 // Thing converts two info types: this one first, then the one set below, which is
                 // converted after the switch.
                 case ESubjectType.Building: // list of named thingTypes
-                    infoType = 200729335670194580;
+                    infoType = Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE;
                     ChangeDetailtoListLink(infoType);
-                    infoType = 256430139743633605;
+                    infoType = Constants.SUBJ_DOC_BLDG_OWNERNAME_INFOTYPECODE;
                     break;
-                case ESubjectType.Ship: infoType = 200729387923433806; break;
-                case ESubjectType.Artifact: infoType = 200729414757766841; break;
+                case ESubjectType.Ship: infoType = Constants.SUBJ_SHIPTYPE_INFOTYPECODE; break;
+                case ESubjectType.Artifact: infoType = Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE; break;
                 default: return;
             }
             // Runs a second time on data already converted would look up the stored ids as values

@@ -24,7 +24,7 @@ namespace Fenvalix.DataAccess
             IEnumerable<ReportsListItemModel> retValue = null;
 
             // For this group code the reportType argument is ignored, and no group lookup is done.
-            if (rptTemplateGroupCode != 222273121447557028L)
+            if (rptTemplateGroupCode != Constants.ALL_REPORTS_GROUP)
             {
                 if (reportType == 0)
                 {

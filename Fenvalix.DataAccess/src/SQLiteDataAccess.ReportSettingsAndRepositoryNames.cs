@@ -59,7 +59,7 @@ namespace Fenvalix.DataAccess
             {
                 LookupID = (long)t.REPOSID,
                 Text = (string)t.REPOSITORYNAME,
-                InfoTypeCode = 77447014846768789L,
+                InfoTypeCode = Constants.SOURCE_REPOSITORYID_INFOTYPECODE,
                 IsLookupTableType = false,
                 TableType = EContentListTable.REPOSITORY,
                 UseCount = null

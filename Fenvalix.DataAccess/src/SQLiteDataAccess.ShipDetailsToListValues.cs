@@ -36,7 +36,7 @@ namespace Fenvalix.DataAccess
                 {
                     // Decides which list the NAME1 text goes to; checked per document, so links on
                     // different documents can land in different lists.
-                    long hasInfoType = HasInfoTypeField((long)item.DOCUMENTID, 79695149254341597L);
+                    long hasInfoType = HasInfoTypeField((long)item.DOCUMENTID, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
 
                     string name1 = item.ACTUALNAME1 ?? "";
                     string name2 = item.ACTUALNAME2 ?? "";
@@ -67,11 +67,11 @@ namespace Fenvalix.DataAccess
                                 // A missing result from AddListValueLookup becomes 0, which makes
                                 // the field below keep its old text, still pointing at the old
                                 // table.
-                                val1 = AddListValueLookup(lookup1.NAMETEXT, 79695149254341597L).GetValueOrDefault();
+                                val1 = AddListValueLookup(lookup1.NAMETEXT, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE).GetValueOrDefault();
                             }
                             else
                             {
-                                val1 = AddListValueLookup(lookup1.NAMETEXT, 256397323669853457L).GetValueOrDefault();
+                                val1 = AddListValueLookup(lookup1.NAMETEXT, Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE).GetValueOrDefault();
                             }
                         }
                         else
@@ -87,7 +87,7 @@ namespace Fenvalix.DataAccess
                         NAME2LOOKUP lookup2 = GetRecord<NAME2LOOKUP>(val2);
                         if (lookup2 != null)
                         {
-                            val2 = AddListValueLookup(lookup2.NAMETEXT, 200732512290985530L).GetValueOrDefault();
+                            val2 = AddListValueLookup(lookup2.NAMETEXT, Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE).GetValueOrDefault();
                         }
                         else
                         {
@@ -100,7 +100,7 @@ namespace Fenvalix.DataAccess
                         NAME4LOOKUP lookup4 = GetRecord<NAME4LOOKUP>(val4);
                         if (lookup4 != null)
                         {
-                            val4 = AddListValueLookup(lookup4.NAMETEXT, 204042399644568900L).GetValueOrDefault();
+                            val4 = AddListValueLookup(lookup4.NAMETEXT, Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE).GetValueOrDefault();
                         }
                         else
                         {

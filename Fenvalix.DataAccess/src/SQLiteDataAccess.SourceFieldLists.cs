@@ -46,13 +46,13 @@ namespace Fenvalix.DataAccess {
 			if (infoTypeCode > 0) {
 				string query;
 				switch (infoTypeCode) {
-					case 77446341275453667L:
+					case Constants.SOURCE_TITLE_INFOTYPECODE:
 						// Grouping by VALUE gives one row per distinct title, and UseCount is how
 						// many sources share it. Three sources titled "Census" give one item with
 						// UseCount 3. SOURCEID comes from one row of that group.
 						query = "SELECT s.SOURCEID as SOURCEID, s.SOURCETITLE as VALUE, IFNULL(Count(*), 0) AS UseCount   FROM SOURCE s GROUP BY VALUE ORDER By VALUE;";
 						break;
-					case 77446541792033949L:
+					case Constants.SOURCE_LABEL_INFOTYPECODE:
 						query = "SELECT s.SOURCEID as SOURCEID, s.SOURCELABEL as VALUE, IFNULL(Count(*), 0) AS UseCount   FROM SOURCE s GROUP BY VALUE ORDER By VALUE;";
 						break;
 					default:

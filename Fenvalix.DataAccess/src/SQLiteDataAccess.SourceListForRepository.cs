@@ -49,8 +49,8 @@ item.SOURCEID = t.SOURCEID ?? 0;
 item.ALTERNATEID = t.ALTERNATEID;
 // Sources with this template code keep their site name here and get a composed title below; all
 // other sources leave the website name empty.
-item.WEBSITENAME = t.SOURCETEMPLATECODE == 77765383651985061L ? t.SOURCETITLE : string.Empty;
-item.SOURCETITLE = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE;
+item.WEBSITENAME = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? t.SOURCETITLE : string.Empty;
+item.SOURCETITLE = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE;
 item.SOURCELABEL = t.SOURCELABEL;
 item.SOURCETEMPLATECODE = t.SOURCETEMPLATECODE;
 item.SOURCETEMPLATENAME = t.SOURCETEMPLATENAME;
@@ -88,7 +88,7 @@ item.ExportDate = null;
 item.ExportDateStr = String.Empty;
 // Invariant culture with no decimals keeps the ID text the same on every locale.
 item.COLUMN0 = t.SOURCEID.ToString("F0", System.Globalization.CultureInfo.InvariantCulture);
-item.COLUMN1 = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE;
+item.COLUMN1 = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE;
 item.COLUMN2 = t.AUTHORNAME ?? string.Empty;
 item.COLUMN3 = t.SOURCELABEL;
 return item;

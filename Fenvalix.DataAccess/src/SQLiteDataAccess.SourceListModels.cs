@@ -23,7 +23,7 @@ namespace Fenvalix.DataAccess
 
 			// A null code or the code 96511117867637844 both take the unfiltered branch, which
 			// lists sources of every template.
-			if (sourceTemplateCode.HasValue && sourceTemplateCode != 96511117867637844L)
+			if (sourceTemplateCode.HasValue && sourceTemplateCode != Constants.ALL_SOURCES)
 			{
 				// The DOCUMENT join gives one row per attached document. GROUP BY src.SOURCEID
 				// collapses these back to one row per source. COUNT(doc.DOCUMENTID) skips the
@@ -71,8 +71,8 @@ namespace Fenvalix.DataAccess
 						ModelType = (long)EListModelType.source,
 						SOURCEID = t.SOURCEID ?? 0,
 						ALTERNATEID = t.ALTERNATEID,
-						WEBSITENAME = t.SOURCETEMPLATECODE == 77765383651985061L ? t.SOURCETITLE : string.Empty,
-						SOURCETITLE = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+						WEBSITENAME = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? t.SOURCETITLE : string.Empty,
+						SOURCETITLE = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
 						SOURCELABEL = t.SOURCELABEL,
 						SOURCETEMPLATECODE = t.SOURCETEMPLATECODE,
 						SOURCETEMPLATENAME = t.SOURCETEMPLATENAME,
@@ -101,7 +101,7 @@ namespace Fenvalix.DataAccess
 						CHILDCOUNT = t.DocCount ?? 0,
 						REMARKS = t.REMARKS ?? string.Empty,
 						COLUMN0 = t.SOURCEID.ToString("F0", System.Globalization.CultureInfo.InvariantCulture),
-						COLUMN1 = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+						COLUMN1 = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
 						COLUMN2 = (t.AUTHORNAME ?? string.Empty),
 						COLUMN3 = t.SOURCELABEL,
 					};
@@ -153,8 +153,8 @@ namespace Fenvalix.DataAccess
 						ModelType = (long)EListModelType.source,
 						SOURCEID = t.SOURCEID ?? 0,
 						ALTERNATEID = t.ALTERNATEID,
-						WEBSITENAME = t.SOURCETEMPLATECODE == 77765383651985061L ? t.SOURCETITLE : string.Empty,
-						SOURCETITLE = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+						WEBSITENAME = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? t.SOURCETITLE : string.Empty,
+						SOURCETITLE = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
 						SOURCELABEL = t.SOURCELABEL,
 						SOURCETEMPLATECODE = t.SOURCETEMPLATECODE,
 						SOURCETEMPLATENAME = t.SOURCETEMPLATENAME,
@@ -183,7 +183,7 @@ namespace Fenvalix.DataAccess
 						CHILDCOUNT = t.DocCount ?? 0,
 						REMARKS = t.REMARKS ?? string.Empty,
 						COLUMN0 = t.SOURCEID.ToString("F0", System.Globalization.CultureInfo.InvariantCulture),
-						COLUMN1 = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+						COLUMN1 = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
 						COLUMN2 = (t.AUTHORNAME ?? string.Empty),
 						COLUMN3 = t.SOURCELABEL,
 					};

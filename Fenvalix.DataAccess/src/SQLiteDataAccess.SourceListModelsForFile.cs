@@ -27,7 +27,7 @@ namespace Fenvalix.DataAccess
             // Build Sql string
             string sql = string.Empty;
             // Return sources of a specific type
-            if (sourceTemplateCode != null && sourceTemplateCode != 96511117867637844L)
+            if (sourceTemplateCode != null && sourceTemplateCode != Constants.ALL_SOURCES)
             {
                 // SY.* follows src.*, so the sync table's columns with the same names may replace
                 // the source's values in the dynamic row. The source's own dates are therefore not
@@ -83,8 +83,8 @@ namespace Fenvalix.DataAccess
                     ModelType = (long)EListModelType.source,
                     SOURCEID = t.SOURCEID ?? 0,
                     ALTERNATEID = t.ALTERNATEID,
-                    WEBSITENAME = t.SOURCETEMPLATECODE == 77765383651985061L ? t.SOURCETITLE : string.Empty,
-                    SOURCETITLE = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                    WEBSITENAME = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? t.SOURCETITLE : string.Empty,
+                    SOURCETITLE = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                     SOURCELABEL = t.SOURCELABEL,
                     SOURCETEMPLATECODE = t.SOURCETEMPLATECODE,
                     SOURCETEMPLATENAME = t.SOURCETEMPLATENAME,
@@ -117,7 +117,7 @@ namespace Fenvalix.DataAccess
                     CHILDCOUNT = t.DocCount ?? 0,
                     REMARKS = t.REMARKS ?? string.Empty,
                     COLUMN0 = (t.SOURCEID).ToString("F0", System.Globalization.CultureInfo.InvariantCulture),
-                    COLUMN1 = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                    COLUMN1 = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                     COLUMN2 = t.AUTHORNAME ?? string.Empty,
                     COLUMN3 = t.SOURCELABEL,
                 });
@@ -159,8 +159,8 @@ namespace Fenvalix.DataAccess
                     ModelType = (long)EListModelType.source,
                     SOURCEID = t.SOURCEID ?? 0,
                     ALTERNATEID = t.ALTERNATEID,
-                    WEBSITENAME = t.SOURCETEMPLATECODE == 77765383651985061L ? t.SOURCETITLE : string.Empty,
-                    SOURCETITLE = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                    WEBSITENAME = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? t.SOURCETITLE : string.Empty,
+                    SOURCETITLE = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                     SOURCELABEL = t.SOURCELABEL,
                     SOURCETEMPLATECODE = t.SOURCETEMPLATECODE,
                     SOURCETEMPLATENAME = t.SOURCETEMPLATENAME,
@@ -193,7 +193,7 @@ namespace Fenvalix.DataAccess
                     CHILDCOUNT = t.DocCount ?? 0,
                     REMARKS = t.REMARKS ?? string.Empty,
                     COLUMN0 = (t.SOURCEID).ToString("F0", System.Globalization.CultureInfo.InvariantCulture),
-                    COLUMN1 = t.SOURCETEMPLATECODE == 77765383651985061L ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                    COLUMN1 = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                     COLUMN2 = t.AUTHORNAME ?? string.Empty,
                     COLUMN3 = t.SOURCELABEL,
                 });

@@ -40,8 +40,8 @@ namespace Fenvalix.DataAccess
                 ModelType = 2,
                 SOURCEID = t.SOURCEID ?? 0,
                 ALTERNATEID = t.ALTERNATEID,
-                WEBSITENAME = t.SOURCETEMPLATECODE == 77765383651985061 ? t.SOURCETITLE : string.Empty,
-                SOURCETITLE = t.SOURCETEMPLATECODE == 77765383651985061 ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                WEBSITENAME = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? t.SOURCETITLE : string.Empty,
+                SOURCETITLE = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                 SOURCELABEL = t.SOURCELABEL,
                 SOURCETEMPLATECODE = t.SOURCETEMPLATECODE,
                 SOURCETEMPLATENAME = t.SOURCETEMPLATENAME,
@@ -68,7 +68,7 @@ namespace Fenvalix.DataAccess
                 CHILDCOUNT = t.DocCount ?? 0,
 
                 COLUMN0 = t.SOURCEID.ToString("F0", System.Globalization.CultureInfo.InvariantCulture),
-                COLUMN1 = t.SOURCETEMPLATECODE == 77765383651985061 ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
+                COLUMN1 = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? GetWebTitle(t.SOURCETITLE, t.ARTICLETITLE, t.COLLECTIONNAME) : t.SOURCETITLE,
                 COLUMN2 = t.AUTHORNAME ?? string.Empty,
                 COLUMN3 = t.SOURCELABEL,
 

@@ -190,7 +190,7 @@ namespace Fenvalix.DataAccess
             // Find all SubjectDocLinks that refer to documents created using the Document Manager Template 
             // document type ('Collection of Subject Documents'), move ROLECODE to ROLECODE2.
             var documents = _ClzConnection.GetList<DOCUMENT>("where TEMPLATECODE = @tmc",
-                new { tmc = 50922030587102069L });
+                new { tmc = Constants.DOC_OBITUARY_TEMPLATECODE });
             if (documents != null)
             {
                 foreach (var doc in documents)
@@ -210,7 +210,7 @@ namespace Fenvalix.DataAccess
                             {
                                 // Only roles under the subject information type are moved to
                                 // ROLECODE2; other links are still rewritten unchanged.
-                                if (roleVal.INFOTYPECODE == 50922524720807730L) //subject
+                                if (roleVal.INFOTYPECODE == Constants.SUBJ_DOC_RELATION_INFOTYPECODE) //subject
                                 {
                                     sdLink.ROLECODE2 = sdLink.ROLECODE;
                                     sdLink.ROLECODE = null;
@@ -253,7 +253,7 @@ namespace Fenvalix.DataAccess
             { 
                 foreach (var td in tdList) 
                 { 
-                    if (td.INFOTYPECODE.GetValueOrDefault() == 50922524721086872L) 
+                    if (td.INFOTYPECODE.GetValueOrDefault() == Constants.SUBJ_DOC_PRINCIPAL_INFOTYPECODE) 
                     { 
                         return true; 
                     } 

@@ -43,7 +43,7 @@ namespace Fenvalix.DataAccess
         {
             // Fixed info type code for the sex field; its labels and reporting priority are copied
             // onto every item, person items included.
-            INFORMATIONTYPE InfoType = GetInformationTypeByCode(50922524714169122L);
+            INFORMATIONTYPE InfoType = GetInformationTypeByCode(Constants.SUBJ_DOC_SEX_INFOTYPECODE);
 
             // One row per distinct VALUE for the sex info type; DOCUMENTID is from one link row in
             // the group. LEFT JOIN keeps values with no link, and COUNT of the null

@@ -211,36 +211,36 @@ namespace Fenvalix.DataAccess
             // entry.
             switch (infoTypeCode)
             {
-                case 241833475002632240L:
-                case 241833616058944025L:
-                case 241833695499691893L:
-                case 241833757182418203L:
+                case Constants.SUBJ_SURNAME_INFOTYPECODE:
+                case Constants.SUBJ_GIVENNAME_INFOTYPECODE:
+                case Constants.SUBJ_PREFIXNAME_INFOTYPECODE:
+                case Constants.SUBJ_SUFFIXNAME_INFOTYPECODE:
                     rec_static_items.Add(new InfoTypeUsageModel() { RecType = "Subject", Title = "Person" });
                     break;
-                case 200729218838089937L:
-                case 241834275273569021L:
+                case Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE:
+                case Constants.SUBJ_OWNERNAME_INFOTYPECODE:
                     rec_static_items.Add(new InfoTypeUsageModel() { RecType = "Subject", Title = "Business" });
                     break;
-                case 50922524710717917L:
-                case 50922524713265689L:
-                case 50922524713571722L:
-                case 50922524713647603L:
-                case 50922524721093122L:
-                case 50922524721441076L:
-                case 200729335670194580L:
-                case 241834129576851828L:
-                case 241834204099079403L:
+                case Constants.LOC_COUNTRY_INFOTYPECODE:
+                case Constants.LOC_PARISH_INFOTYPECODE:
+                case Constants.LOC_LOCALITY_INFOTYPECODE:
+                case Constants.LOC_TOWNSHIP_INFOTYPECODE:
+                case Constants.LOC_2ND_ORDER_INFOTYPECODE:
+                case Constants.LOC_1ST_ORDER_INFOTYPECODE:
+                case Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE:
+                case Constants.SUBJ_CURRENTSTREET_INFOTYPECODE:
+                case Constants.SUBJ_FORMERSTREET_INFOTYPECODE:
                     rec_static_items.Add(new InfoTypeUsageModel() { RecType = "Subject", Title = "Real Estate/Building" });
                     break;
-                case 200729387923433806L:
-                case 241834314842008942L:
-                case 241834349139299790L:
+                case Constants.SUBJ_SHIPTYPE_INFOTYPECODE:
+                case Constants.SUBJ_SHIPREGISTRATION_INFOTYPECODE:
+                case Constants.SUBJ_SHIPOWNER_INFOTYPECODE:
                     rec_static_items.Add(new InfoTypeUsageModel() { RecType = "Subject", Title = "Ship/Vessel" });
                     break;
-                case 200729414757766841L:
-                case 241834389700114128L:
-                case 241834412513279678L:
-                case 241834438913711185L:
+                case Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE:
+                case Constants.SUBJ_ARTIFACTMAKER_INFOTYPECODE:
+                case Constants.SUBJ_ARTIFACT_ORIG_OWNER_INFOTYPECODE:
+                case Constants.SUBJ_ARTIFACT_CURRENT_OWNER_INFOTYPECODE:
                     rec_static_items.Add(new InfoTypeUsageModel() { RecType = "Subject", Title = "Artifact" });
                     break;
             }
