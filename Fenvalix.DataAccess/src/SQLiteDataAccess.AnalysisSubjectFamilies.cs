@@ -96,7 +96,7 @@ namespace Fenvalix.DataAccess
                 item.SUBJECTID = subj.SUBJECTID ?? 0;
                 item.SUBJECTTYPE = subj.SUBJECTTYPE;
                 item.TEMPLATECODE = subj.TEMPLATECODE ?? 0;
-                item.ModelType = 4;
+                item.ModelType = (long)EListModelType.subject;
                 item.Name1 = subj.NAMEID1 != null ? subj.Name1 : "";
                 item.Name2 = subj.NAMEID2 != null ? subj.Name2 : "";
                 item.Name3 = subj.NAMEID3 != null ? subj.Name3 : "";

@@ -78,7 +78,7 @@ namespace Fenvalix.DataAccess
                 DOCUMENTID = t.DOCUMENTID,
                 Parent = source,
                 Level = source.Level + 1,
-                ModelType = 3,
+                ModelType = (long)EListModelType.document,
                 TEMPLATECODE = t.TEMPLATECODE ?? 0,
                 TEMPLATETITLE = string.IsNullOrEmpty(t.SubEventName) ? (t.TITLE ?? "").Trim() : TextUtils.UpdateEventDesc(t.EVENTTYPENAME ?? "", t.SHORTLABEL ?? "", t.SubEventName ?? ""),
                 SOURCEID = t.SOURCEID ?? 0,

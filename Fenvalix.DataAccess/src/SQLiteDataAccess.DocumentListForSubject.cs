@@ -75,7 +75,7 @@ namespace Fenvalix.DataAccess
                 {
                     ID = t.DOCUMENTID,
                     DOCUMENTID = t.DOCUMENTID,
-                    ModelType = 3,
+                    ModelType = (long)EListModelType.document,
                     Parent = subject,
                     Level = subject.Level + 1,
                     TEMPLATECODE = t.TEMPLATECODE ?? 0,

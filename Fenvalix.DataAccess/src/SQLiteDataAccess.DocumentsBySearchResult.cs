@@ -40,7 +40,7 @@ namespace Fenvalix.DataAccess
                     DOCUMENTID = t.DOCUMENTID,
                     Parent = activity,
                     Level = activity.Level + 1,
-                    ModelType = 3,
+                    ModelType = (long)EListModelType.document,
                     TEMPLATECODE = t.TEMPLATECODE ?? 0,
                     TEMPLATETITLE = string.IsNullOrEmpty(t.SubEventName) ?
                                     (t.TITLE ?? "").Trim()

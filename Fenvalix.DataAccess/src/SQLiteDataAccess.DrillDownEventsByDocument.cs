@@ -46,7 +46,7 @@ namespace Fenvalix.DataAccess
                 obj.DocID = id;
                 obj.Parent = document;
                 obj.Level = document.Level + 1;
-                obj.ModelType = 11;
+                obj.ModelType = (long)EListModelType.analysisEvent;
                 obj.SUBJECTID = -1;
                 obj.SOURCEID = -1;
                 obj.USERRATING = e.USERRATING ?? 0;

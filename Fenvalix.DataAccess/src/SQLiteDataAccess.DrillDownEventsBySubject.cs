@@ -61,7 +61,7 @@ namespace Fenvalix.DataAccess
                                DocID = subj.DocID,
                                SOURCEID = -1,
                                TEMPLATECODE = e.TEMPLATECODE ?? 0,
-                               ModelType = 11L,
+                               ModelType = (long)EListModelType.analysisEvent,
                                SUBJECTTYPE = e.SUBJECTTYPE,
                                CHILDCOUNT = 0,
                                CHILDNODES = new ObservableCollection<BaseListItemModel>(),

@@ -51,7 +51,7 @@ namespace Fenvalix.DataAccess
                 COLUMN3 = "",
                 Parent = subj,
                 Level = subj.Level + 1,
-                ModelType = 12,
+                ModelType = (long)EListModelType.analysisFamily,
                 SUBJECTID = subj.ID,
                 DocID = subj.DocID,
                 SOURCEID = -1,

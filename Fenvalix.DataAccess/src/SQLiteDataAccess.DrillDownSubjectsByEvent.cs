@@ -81,7 +81,7 @@ namespace Fenvalix.DataAccess
 				SUBJECTID = (long)(subj.SUBJECTID ?? 0),
 				DocID = (long)(subj.DOCUMENTID ?? 0),
 				SOURCEID = -1,	// used in sorting DrillDown Selection Screen
-				ModelType = 13,
+				ModelType = (long)EListModelType.analysisSubject,
 				USERRATING = (long?)(subj.USERRATING ?? 0),
 				ItemInfoRating = (long)(subj.INFORATING ?? 0),
 				RATIONALE = subj.RATIONALE,

@@ -43,7 +43,7 @@ namespace Fenvalix.DataAccess
                 ID = t.RESEARCHOBJECTIVEID ?? 0,
                 Parent = parentProject,
                 Level = parentProject.Level + 1,
-                ModelType = 6,
+                ModelType = (long)EListModelType.researchobj,
                 DESCRIPTION = "",
                 ALTERNATEID = t.ALTERNATEID ?? "",
                 RIN = "",

@@ -64,7 +64,7 @@ namespace Fenvalix.DataAccess
                     ID = t.PROJECTID ?? 0,
                     Parent = null,
                     Level = 1,
-                    ModelType = 5,
+                    ModelType = (long)EListModelType.project,
                     USERRATING = t.USERRATING,
                     CreatedBy = t.CrByName ?? string.Empty,
                     CreatedDateStr = DateTimeUtils.DateTimeString(t.CREATEDDATE),

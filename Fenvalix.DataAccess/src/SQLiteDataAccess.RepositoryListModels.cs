@@ -46,7 +46,7 @@ public partial class SQLiteDataAccess
          ID = t.REPOSITORYID,
          Parent = null,
          Level = 1,
-         ModelType = 1,
+         ModelType = (long)EListModelType.repos,
          REPOSITORYID = t.REPOSITORYID,
          REPOSITORYNAME = t.REPOSITORYNAME,
          ALTERNATEID = t.ALTERNATEID,

@@ -37,7 +37,7 @@ namespace Fenvalix.DataAccess
                 ID = t.SOURCEID,
                 Parent = srchResult,
                 Level = srchResult.Level + 1,
-                ModelType = 2,
+                ModelType = (long)EListModelType.source,
                 SOURCEID = t.SOURCEID ?? 0,
                 ALTERNATEID = t.ALTERNATEID,
                 WEBSITENAME = t.SOURCETEMPLATECODE == Constants.SOURCE_TEMPLATE_WEBSITE ? t.SOURCETITLE : string.Empty,

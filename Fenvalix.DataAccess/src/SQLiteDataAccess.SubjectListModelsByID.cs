@@ -81,7 +81,7 @@ GROUP BY SUBJ.SUBJECTID
                     ID = subj.SUBJECTID,
                     SUBJECTID = subj.SUBJECTID ?? 0,
                     SUBJECTTYPE = subj.SUBJECTTYPE,
-                    ModelType = 4,
+                    ModelType = (long)EListModelType.subject,
 
                     Name1 = (subj.NAMEID1 != null) ? subj.Name1 : "",
                     Name2 = (subj.NAMEID2 != null) ? subj.Name2 : "",

@@ -96,7 +96,7 @@ namespace Fenvalix.DataAccess
                     Level = 1,                          // Level of [BaseListItemModel]
                     SUBJECTID = subj.SUBJECTID ?? 0,    // SUBJECTID from the database
                     SUBJECTTYPE = subj.SUBJECTTYPE,
-                    ModelType = 4L,
+                    ModelType = (long)EListModelType.subject,
                     Name1 = subj.Name1 ?? "",   // NOTE - these MUST have a value (for subsequent sorting, at the very least)
                     Name2 = subj.Name2 ?? "",
                     Name3 = subj.Name3 ?? "",

@@ -84,7 +84,7 @@ GROUP BY SUBJ.SUBJECTID; ";
                     Level = 1,
                     SUBJECTID = (long)(subj.SUBJECTID ?? 0),
                     SUBJECTTYPE = (long)subj.SUBJECTTYPE,
-                    ModelType = 4,
+                    ModelType = (long)EListModelType.subject,
                     Name1 = subj.Name1 ?? "",
                     Name2 = subj.Name2 ?? "",
                     Name3 = subj.Name3 ?? "",

@@ -69,7 +69,7 @@ namespace Fenvalix.DataAccess
                         Level = 1,
                         SUBJECTID = subj.SUBJECTID ?? 0,
                         SUBJECTTYPE = subj.SUBJECTTYPE,
-                        ModelType = 4,
+                        ModelType = (long)EListModelType.subject,
                         Name1 = subj.NAMEID1 != null ? subj.Name1 : "",
                         Name2 = subj.NAMEID2 != null ? subj.Name2 : "",
                         Name3 = subj.NAMEID3 != null ? subj.Name3 : "",

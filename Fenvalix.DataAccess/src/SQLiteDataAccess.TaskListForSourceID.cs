@@ -60,7 +60,7 @@ namespace Fenvalix.DataAccess
                 ID = t.TASKID ?? 0,
                 Parent = null,
                 Level = 5,
-                ModelType = 7,
+                ModelType = (long)EListModelType.task,
                 DESCRIPTION = t.DESCRIPTION ?? "",
                 ALTERNATEID = t.ALTERNATEID ?? "",
                 RIN = "",
