@@ -29,37 +29,37 @@ namespace Fenvalix.DataAccess
             // types are always a plain rename even if later tests would also match. A change that
             // matches none stays Unhandled and its rows only get the new type code with their
             // value unchanged.
-            if (oldinfoType.VALUETYPE != 5 && oldinfoType.VALUETYPE == newinfoType.VALUETYPE)
+            if (oldinfoType.VALUETYPE != (int)EInfoValueType.LookupIndex && oldinfoType.VALUETYPE == newinfoType.VALUETYPE)
             {
                 // Just a text change from old to new, no valuetype change
                 thisCase = ChangeCases.NoValueChange;
             }
-            else if (oldinfoType.VALUETYPE != 5 && newinfoType.VALUETYPE != 5)
+            else if (oldinfoType.VALUETYPE != (int)EInfoValueType.LookupIndex && newinfoType.VALUETYPE != (int)EInfoValueType.LookupIndex)
             {
                 // This is a change in value type from textbox to something
                 thisCase = ChangeCases.ValueTypeChange;
                 
             }
-            else if (oldinfoType.VALUETYPE == 5 && oldinfoType.TABLENAMEID == 1 &&
-                     newinfoType.VALUETYPE == 5 && newinfoType.TABLENAMEID == 1)
+            else if (oldinfoType.VALUETYPE == (int)EInfoValueType.LookupIndex && oldinfoType.TABLENAMEID == 1 &&
+                     newinfoType.VALUETYPE == (int)EInfoValueType.LookupIndex && newinfoType.TABLENAMEID == 1)
             {
                 // Old and New are each set to the ListValueLookup Table
                 thisCase = ChangeCases.UpdateListLookupITC;
             }
-            else if (oldinfoType.VALUETYPE == 0 && newinfoType.VALUETYPE == 5 &&
+            else if (oldinfoType.VALUETYPE == (int)EInfoValueType.String && newinfoType.VALUETYPE == (int)EInfoValueType.LookupIndex &&
                     newinfoType.TABLENAMEID == 1)
             {
                 // Old is textbox and new could be ListValuelookup
                 thisCase = ChangeCases.AddtoListLookup;
             }
-            else if (oldinfoType.VALUETYPE == 0 && newinfoType.VALUETYPE == 5 &&
+            else if (oldinfoType.VALUETYPE == (int)EInfoValueType.String && newinfoType.VALUETYPE == (int)EInfoValueType.LookupIndex &&
                     newinfoType.TABLENAMEID == 3)
             {
                 // Old is a textbox and new could be a RoleLookup
                 thisCase = ChangeCases.AddtoRoleLookup;
             }
-            else if (oldinfoType.VALUETYPE == 5 && oldinfoType.TABLENAMEID == 1 &&
-                     newinfoType.VALUETYPE == 0)
+            else if (oldinfoType.VALUETYPE == (int)EInfoValueType.LookupIndex && oldinfoType.TABLENAMEID == 1 &&
+                     newinfoType.VALUETYPE == (int)EInfoValueType.String)
             {
                 // Old was ListValueLookup and new is a  textbox
                 thisCase = ChangeCases.ExtractFromListLookup;
@@ -81,7 +81,7 @@ namespace Fenvalix.DataAccess
 
                 // A list lookup stores the lookup row id as text in VALUE; it must parse as a
                 // number or the whole change stops with an exception.
-                if(oldinfoType.VALUETYPE == 5 && oldinfoType.TABLENAMEID == 1)
+                if(oldinfoType.VALUETYPE == (int)EInfoValueType.LookupIndex && oldinfoType.TABLENAMEID == 1)
                 {
                     // old type was a list lookup so get the text value 
                     if(!long.TryParse(dataItem.VALUE, out lvlKey))

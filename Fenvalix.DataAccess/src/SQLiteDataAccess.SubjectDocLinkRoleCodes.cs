@@ -24,29 +24,29 @@ namespace Fenvalix.DataAccess
             // VALUETYPE 5 marks a lookup-backed field; TABLENAMEID 1 selects the list lookup and 3
             // the role lookup. Any combination not matched below stays Unhandled and is rejected
             // before anything is written.
-            if (oldit.VALUETYPE != 5 && oldit.VALUETYPE == newit.VALUETYPE) // VALUETYPE does not include ListValuesLookup
+            if (oldit.VALUETYPE != (int)EInfoValueType.LookupIndex && oldit.VALUETYPE == newit.VALUETYPE) // VALUETYPE does not include ListValuesLookup
             {
                 caseOfChange = ChangeCases.NoValueChange; // insert normal case:  return value unchanged.
             }
-            else if (oldit.VALUETYPE != 5 && newit.VALUETYPE != 5)
+            else if (oldit.VALUETYPE != (int)EInfoValueType.LookupIndex && newit.VALUETYPE != (int)EInfoValueType.LookupIndex)
             {
                 caseOfChange = ChangeCases.ValueTypeChange; // unusual case:  not handled
             }
-            else if (oldit.VALUETYPE == 5 && oldit.TABLENAMEID == 1 && 
-                newit.VALUETYPE == 5 && newit.TABLENAMEID == 1)
+            else if (oldit.VALUETYPE == (int)EInfoValueType.LookupIndex && oldit.TABLENAMEID == 1 && 
+                newit.VALUETYPE == (int)EInfoValueType.LookupIndex && newit.TABLENAMEID == 1)
             {
                 caseOfChange = ChangeCases.UpdateListLookupITC; // update normal case: find all corresponding
             }                                                   // DOCUMENTDETAILSCONTENT items and update their
                                                                 // INFOTYPECODE to the newinfoTypeCode
-            else if (oldit.VALUETYPE == 0 && newit.VALUETYPE == 5 && newit.TABLENAMEID == 1)
+            else if (oldit.VALUETYPE == (int)EInfoValueType.String && newit.VALUETYPE == (int)EInfoValueType.LookupIndex && newit.TABLENAMEID == 1)
             {
                 caseOfChange = ChangeCases.AddtoListLookup; // add to list case:  add Value to ListValueLookup with infoTypeCode = new
             }
-            else if (oldit.VALUETYPE == 0 && newit.VALUETYPE == 5 && newit.TABLENAMEID == 3)
+            else if (oldit.VALUETYPE == (int)EInfoValueType.String && newit.VALUETYPE == (int)EInfoValueType.LookupIndex && newit.TABLENAMEID == 3)
             {
                 caseOfChange = ChangeCases.AddtoRoleLookup; // add to role case:  add Value to RoleLookup with infoTypeCode = new
             }
-            else if (oldit.VALUETYPE == 5 && oldit.TABLENAMEID == 1 && newit.VALUETYPE == 0)
+            else if (oldit.VALUETYPE == (int)EInfoValueType.LookupIndex && oldit.TABLENAMEID == 1 && newit.VALUETYPE == (int)EInfoValueType.String)
             {
                 caseOfChange = ChangeCases.ExtractFromListLookup;       // extract normal case:  find all corresponding
             }                                                           // DOCUMENTDETAILSCONTENT items and replace the Value
@@ -70,7 +70,7 @@ namespace Fenvalix.DataAccess
                 // Values of list-lookup fields must parse as a lookup row id; otherwise
                 // tempLongVal stays -1 and the usage counts below are skipped, leaving usageCount
                 // at 0.
-                if (oldit.VALUETYPE == 5 && oldit.TABLENAMEID == 1 
+                if (oldit.VALUETYPE == (int)EInfoValueType.LookupIndex && oldit.TABLENAMEID == 1 
                     && !long.TryParse(dd.VALUE, out tempLongVal))
                 {
                     throw new Exception("DOCUMENTDETAILSCONTENT value could not be parsed.");
