@@ -138,7 +138,7 @@ namespace Fenvalix.DataAccess
                 // 2's.
                 item.COLUMN2 = Fenvalix.Common.StringBuilderHelpers.BuildVitalLocsString(
                         subj.EVENT1LOCATION,
-                        subj.SUBJECTTYPE == 1 ? subj.EVENT3LOCATION : subj.EVENT2LOCATION,
+                        subj.SUBJECTTYPE == (int)ESubjectType.Person ? subj.EVENT3LOCATION : subj.EVENT2LOCATION,
                         (ESubjectType)subj.SUBJECTTYPE
                         );
                 item.COLUMN3 = Fenvalix.Common.StringBuilderHelpers.BuildOtherSubjectNames(

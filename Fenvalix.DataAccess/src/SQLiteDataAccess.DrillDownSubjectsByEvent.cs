@@ -102,7 +102,7 @@ namespace Fenvalix.DataAccess
 				SUBJECTTYPE = (long)(subj.SUBJECTTYPE ?? 0),
 				TEMPLATECODE = (long)(subj.TEMPLATECODE ?? 0),
 				SUBJECTDOCUMENTID = (long)(subj.SUBJECTDOCUMENTID ?? 0),
-				BirthDate = (subj.SUBJECTTYPE == 1)?(subj.EVENT1DATE ?? ""):"",
+				BirthDate = (subj.SUBJECTTYPE == (int)ESubjectType.Person)?(subj.EVENT1DATE ?? ""):"",
 				EvtDate = (subj.DATE ?? string.Empty),
 				IsMainEvent = subj.ISMAINEVENT != 0,
 				CHILDCOUNT = 0,

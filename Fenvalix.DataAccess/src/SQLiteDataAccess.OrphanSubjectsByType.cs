@@ -17,7 +17,7 @@ namespace Fenvalix.DataAccess
             // Type 1 also counts an EXTERNALSYNC row with CLOOZRECTYPE = 1 as a reference, so a
             // subject kept only by a sync record is not reported as orphaned; other types check
             // document links alone.
-            if (subjectType == 1)
+            if (subjectType == (int)ESubjectType.Person)
                 strSelect = "SELECT SUBJ.SUBJECTID AS SUBJECTID, SUBJ.SUBJECTTYPE AS SUBJECTTYPE, N1.NAMETEXT AS Name1, N2.NAMETEXT AS Name2, N1.NAMEID AS NAMEID1, " +
                             "N2.NAMEID AS NAMEID2, N3.NAMETEXT As Name3, N4.NAMETEXT As Name4, SUBJ.NAMEID1, SUBJ.NAMEID2, SUBJ.NAMEID3, SUBJ.NAMEID4 FROM SUBJECT SUBJ " +
                             "LEFT JOIN NAME1LOOKUP N1 ON SUBJ.NAMEID1 = N1.NAMEID LEFT JOIN NAME2LOOKUP N2 ON SUBJ.NAMEID2 = N2.NAMEID LEFT JOIN NAME3LOOKUP N3 ON SUBJ.NAMEID3 = N3.NAMEID " +
