@@ -118,16 +118,16 @@ namespace Fenvalix.DataAccess
                     // type leaves grantorvalue at 0 and the row untouched.
                     switch (subjectType)
                     {
-                        case 2:
+                        case (long)ESubjectType.Business:
                             grantorvalue = 205735319889079464;
                             break;
-                        case 4:
+                        case (long)ESubjectType.Building:
                             grantorvalue = 205735320974635560;
                             break;
-                        case 8:
+                        case (long)ESubjectType.Ship:
                             grantorvalue = 205735322159158886;
                             break;
-                        case 16:
+                        case (long)ESubjectType.Artifact:
                             grantorvalue = 205735325225073696;
                             break;
                     }
