@@ -241,28 +241,28 @@ namespace Fenvalix.DataAccess
 
                 if (sID > 0)
                 {
-                    SOURCEFIELDCONTENT? sfc96 = GetSourceFieldContent(sID, Constants.SOURCE_SRCURL_INFOTYPECODE);
+                    SOURCEFIELDCONTENT? urlField = GetSourceFieldContent(sID, Constants.SOURCE_SRCURL_INFOTYPECODE);
 
-                    if (sfc96 is not null)
+                    if (urlField is not null)
                     {
-                        source.URL = sfc96.FIELDVALUE.ToString();
-                        DeleteRecord<SOURCEFIELDCONTENT>(sfc96.FIELDID.GetValueOrDefault());
+                        source.URL = urlField.FIELDVALUE.ToString();
+                        DeleteRecord<SOURCEFIELDCONTENT>(urlField.FIELDID.GetValueOrDefault());
                     }
 
-                    SOURCEFIELDCONTENT? sfc99 = GetSourceFieldContent(sID, Constants.SOURCE_ARTICLETITLE_INFOTYPECODE);
+                    SOURCEFIELDCONTENT? articleTitleField = GetSourceFieldContent(sID, Constants.SOURCE_ARTICLETITLE_INFOTYPECODE);
 
-                    if (sfc99 is not null)
+                    if (articleTitleField is not null)
                     {
-                        source.ARTICLETITLE = sfc99.FIELDVALUE.ToString();
-                        DeleteRecord<SOURCEFIELDCONTENT>(sfc99.FIELDID.GetValueOrDefault());
+                        source.ARTICLETITLE = articleTitleField.FIELDVALUE.ToString();
+                        DeleteRecord<SOURCEFIELDCONTENT>(articleTitleField.FIELDID.GetValueOrDefault());
                     }
 
-                    SOURCEFIELDCONTENT? sfc100 = GetSourceFieldContent(sID, Constants.SOURCE_FILEORCOLLECTIONNAME_INFOTYPECODE);  
+                    SOURCEFIELDCONTENT? collectionNameField = GetSourceFieldContent(sID, Constants.SOURCE_FILEORCOLLECTIONNAME_INFOTYPECODE);  
 
-                    if (sfc100 is not null)
+                    if (collectionNameField is not null)
                     {
-                        source.COLLECTIONNAME = sfc100.FIELDVALUE.ToString();
-                        DeleteRecord<SOURCEFIELDCONTENT>(sfc100.FIELDID.GetValueOrDefault());
+                        source.COLLECTIONNAME = collectionNameField.FIELDVALUE.ToString();
+                        DeleteRecord<SOURCEFIELDCONTENT>(collectionNameField.FIELDID.GetValueOrDefault());
                     }
 
                     // The source is saved even when no field was found, rewriting it unchanged.
@@ -364,12 +364,12 @@ namespace Fenvalix.DataAccess
                         }
                     }  
 
-                    SOURCEFIELDCONTENT sfc96 = GetSourceFieldContent(sID, Constants.SOURCE_SOURCELOCATION_INFOTYPECODE);
+                    SOURCEFIELDCONTENT sourceLocationField = GetSourceFieldContent(sID, Constants.SOURCE_SOURCELOCATION_INFOTYPECODE);
 
-                    if (sfc96 != null)
+                    if (sourceLocationField != null)
                     {
-                        source.SOURCELOCATION = sfc96.FIELDVALUE.ToString();
-                        DeleteRecord<SOURCEFIELDCONTENT>(sfc96.FIELDID.GetValueOrDefault());
+                        source.SOURCELOCATION = sourceLocationField.FIELDVALUE.ToString();
+                        DeleteRecord<SOURCEFIELDCONTENT>(sourceLocationField.FIELDID.GetValueOrDefault());
                     }
 
                     UpdateRecord<SOURCE>(source);
