@@ -136,11 +136,11 @@ namespace Fenvalix.DataAccess
                         var newLookupVal = new LISTVALUELOOKUP() { INFOTYPECODE = newinfoTypeCode, VALUE = dd.VALUE };
                         // An existing lookup row with the same type code and text is reused so
                         // that repeated plain values do not create duplicate list entries.
-                        var shadow = _ClzConnection.GetList<LISTVALUELOOKUP>("where INFOTYPECODE = @newITC AND VALUE = @val", 
+                        var matchingLookup = _ClzConnection.GetList<LISTVALUELOOKUP>("where INFOTYPECODE = @newITC AND VALUE = @val", 
                             new { newITC = newinfoTypeCode.ToString(), val = dd.VALUE }).FirstOrDefault();
-                        if (shadow != null)
+                        if (matchingLookup != null)
                         {
-                            dd.VALUE = shadow.LISTVALUEID.GetValueOrDefault().ToString();
+                            dd.VALUE = matchingLookup.LISTVALUEID.GetValueOrDefault().ToString();
                         }
                         else
                         {
@@ -230,11 +230,11 @@ namespace Fenvalix.DataAccess
         private long MoveValueToListLookup(string valstr, long infoType)
         {
             var newLookupVal = new LISTVALUELOOKUP() { INFOTYPECODE = infoType, VALUE = valstr };
-            var shadow = _ClzConnection.GetList<LISTVALUELOOKUP>("where INFOTYPECODE = @newITC AND VALUE = @val",
+            var matchingLookup = _ClzConnection.GetList<LISTVALUELOOKUP>("where INFOTYPECODE = @newITC AND VALUE = @val",
                 new { newITC = infoType.ToString(), val = valstr }).FirstOrDefault();
-            if (shadow != null)
+            if (matchingLookup != null)
             {
-                return shadow.LISTVALUEID.GetValueOrDefault();
+                return matchingLookup.LISTVALUEID.GetValueOrDefault();
             }
             else
             {
