@@ -1,8 +1,0 @@
-using Fenvalix.Common;
-
-namespace Fenvalix.MainApp
-{
-    public partial class GridStylePageViewModel : FenvalixPanelViewModel
-    {
-    }
-}
