@@ -43,7 +43,7 @@ namespace Fenvalix.MainApp
                     {
                         // Every case updates the subject first and the main record second, each
                         // with the same field and option.
-                        case 50921392429831852:     // BIRTH
+                        case BirthTypeCode:     // BIRTH
 
                             // Subject
                             UpdateSubjectEvent(et, "EVENT1DATE", et.PrimeSource, "birth", contentData, _ConfigService.GetOptions().AskToOverwriteBirth);
@@ -51,7 +51,7 @@ namespace Fenvalix.MainApp
                             UpdateMainEvent(et, "EVENT1DATE", et.PrimeSource, "birth", contentData, _ConfigService.GetOptions().AskToOverwriteBirth);
 
                             break;
-                        case 50921392431732041:     // MARRIAGE
+                        case MarriageTypeCode:     // MARRIAGE
 
                             // Subject
                             UpdateSubjectEvent(et, "EVENT2DATE", et.PrimeSource, "marriage", contentData, _ConfigService.GetOptions().AskToOverwriteMarriage);
@@ -59,7 +59,7 @@ namespace Fenvalix.MainApp
                             UpdateMainEvent(et, "EVENT2DATE", et.PrimeSource, "marriage", contentData, _ConfigService.GetOptions().AskToOverwriteMarriage);
 
                             break;
-                        case 50921392431870872:     // DEATH
+                        case DeathTypeCode:     // DEATH
 
                             // Subject
                             UpdateSubjectEvent(et, "EVENT3DATE", et.PrimeSource, "death", contentData, _ConfigService.GetOptions().AskToOverwriteDeath);
@@ -79,7 +79,7 @@ namespace Fenvalix.MainApp
                     {
                         // Same type codes as the date switch, so adding an event type means adding
                         // a case to both switches.
-                        case 50921392429831852:     // BIRTH
+                        case BirthTypeCode:     // BIRTH
 
                             // Subject
                             UpdateSubjectEvent(et, "EVENT1LOCATION", et.PrimeSource, "birth", contentData, _ConfigService.GetOptions().AskToOverwriteBirth);
@@ -87,7 +87,7 @@ namespace Fenvalix.MainApp
                             UpdateMainEvent(et, "EVENT1LOCATION", et.PrimeSource, "birth", contentData, _ConfigService.GetOptions().AskToOverwriteBirth);
 
                             break;
-                        case 50921392431732041:     // MARRIAGE
+                        case MarriageTypeCode:     // MARRIAGE
 
                             // Subject
                             UpdateSubjectEvent(et, "EVENT2LOCATION", et.PrimeSource, "marriage", contentData, _ConfigService.GetOptions().AskToOverwriteMarriage);
@@ -95,7 +95,7 @@ namespace Fenvalix.MainApp
                             UpdateMainEvent(et, "EVENT2LOCATION", et.PrimeSource, "marriage", contentData, _ConfigService.GetOptions().AskToOverwriteMarriage);
 
                             break;
-                        case 50921392431870872:     // DEATH
+                        case DeathTypeCode:     // DEATH
 
                             // Subject
                             UpdateSubjectEvent(et, "EVENT3LOCATION", et.PrimeSource, "death", contentData, _ConfigService.GetOptions().AskToOverwriteDeath);
