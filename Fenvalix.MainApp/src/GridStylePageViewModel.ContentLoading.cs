@@ -62,22 +62,22 @@ namespace Fenvalix.MainApp
 
 								// When several fields share one type code, the last one met in
 								// page and field order sets the name part.
-								if (pFieldModel.INFOTYPECODE == 50922524713815216L)
+								if (pFieldModel.INFOTYPECODE == LastnameTypeCode)
 								{
 									pRow.Surname = pRow[sFieldNo].ToString();
 								}
 
-								if (pFieldModel.INFOTYPECODE == 50922524713932581L)
+								if (pFieldModel.INFOTYPECODE == FirstnameTypeCode)
 								{
 									pRow.GivenName = pRow[sFieldNo].ToString();
 								}
 
-								if (pFieldModel.INFOTYPECODE == 50922524721962890L)
+								if (pFieldModel.INFOTYPECODE == PrefixTypeCode)
 								{
 									pRow.Title = pRow[sFieldNo].ToString();
 								}
 
-								if (pFieldModel.INFOTYPECODE == 50922524721816677L)
+								if (pFieldModel.INFOTYPECODE == SuffixTypeCode)
 								{
 									pRow.Suffix = pRow[sFieldNo].ToString();
 								}
