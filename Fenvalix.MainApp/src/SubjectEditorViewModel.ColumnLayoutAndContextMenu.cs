@@ -141,12 +141,12 @@ namespace Fenvalix.MainApp
             List<MainGridColumnSettings> columns = new List<MainGridColumnSettings>();
             // Nothing is ever added to this list, so every default layout starts with no sort
             // applied.
-            List<GridSortSettings> sorderowders = new List<GridSortSettings>();
+            List<GridSortSettings> sortSettings = new List<GridSortSettings>();
 
             MainGridSettings defaultSettings = new MainGridSettings()
             {
                 Columns = columns,
-                SortDescriptions = sorderowders
+                SortDescriptions = sortSettings
             };
 
             // for each tab, add its default columns
