@@ -734,7 +734,7 @@ namespace Fenvalix.MainApp
 
 			SelectedCountText = $"You have selected {selCount.ToString()} {entityType} for import.";
 
-			ResearchImportWizardView rireView = new ResearchImportWizardView() {Owner = Application.Current.MainWindow};
+			ResearchImportWizardView wizardView = new ResearchImportWizardView() {Owner = Application.Current.MainWindow};
 			
 			// Raised after the properties are set and before ShowDialog, so the wizard's bindings
 			// start from these values.
@@ -746,9 +746,9 @@ namespace Fenvalix.MainApp
 			
 			LogUtil.Log(@"Opening Research Import Wizard.", ELogPriority.Information);
 		
-			rireView.ShowDialog();
+			wizardView.ShowDialog();
 
-			if (rireView.FinishOK)
+			if (wizardView.FinishOK)
 			{
 				LogUtil.Log(@"Wizard closed, OK", ELogPriority.Information);
 			}
@@ -760,8 +760,8 @@ namespace Fenvalix.MainApp
 				LogUtil.Log(@"Wizard closed: Failed or Cancelled", ELogPriority.Information);
 			}
 
-			rireView.Owner = null;
-			rireView.Close();
+			wizardView.Owner = null;
+			wizardView.Close();
 
 			//Linked cached list that was used here was already updated at this point.
 

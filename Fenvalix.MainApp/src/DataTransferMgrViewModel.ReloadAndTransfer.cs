@@ -40,29 +40,29 @@ namespace Fenvalix.MainApp
 
             foreach (DTMGridModelVM item in FenvalixGridItemsSet)
             {
-                CPerson surce = new CPerson();
+                CPerson sourcePerson = new CPerson();
                 // "?" and empty mean the item has no usable link, so there is no person to read
                 // facts from.
                 if(!String.IsNullOrEmpty(item.SYNCID1) && item.SYNCID1 != "?")
                 {
                     if (syncFileType == EFileInterfaceType.Fenvalix)
                     {
-                        surce = _ExtDataService.GetExtFenvalixPerson(item);
+                        sourcePerson = _ExtDataService.GetExtFenvalixPerson(item);
                     }
                     else
                     {
-                        surce = _ExtDataService.GetExtOtherDataAccess().GetPersonByLinkedID(item.SYNCID1);
+                        sourcePerson = _ExtDataService.GetExtOtherDataAccess().GetPersonByLinkedID(item.SYNCID1);
                     }
 
                     //Prepare to check the differences
-                    bool birthDate = String.IsNullOrEmpty(item.Event1Date) && !String.IsNullOrEmpty(surce.BirthYear);
-                    bool birthLoc = String.IsNullOrEmpty(item.Event1Loc) && !String.IsNullOrEmpty(surce.BirthLoc);
-                    bool marDate = String.IsNullOrEmpty(item.Event2Date) && !String.IsNullOrEmpty(surce.MarriageYear);
-                    bool marLoc = String.IsNullOrEmpty(item.Event2Loc) && !String.IsNullOrEmpty(surce.MarriageLoc);
-                    bool deathDate = String.IsNullOrEmpty(item.Event3Date) && !String.IsNullOrEmpty(surce.DeathYear);
-                    bool deathLoc = String.IsNullOrEmpty(item.Event3Loc) && !String.IsNullOrEmpty(surce.DeathLoc);
-                    bool name1 = String.IsNullOrEmpty(item.NameCol1) && !String.IsNullOrEmpty(surce.Surname);
-                    bool name2 = String.IsNullOrEmpty(item.NameCol2) && !String.IsNullOrEmpty(surce.Given);
+                    bool birthDate = String.IsNullOrEmpty(item.Event1Date) && !String.IsNullOrEmpty(sourcePerson.BirthYear);
+                    bool birthLoc = String.IsNullOrEmpty(item.Event1Loc) && !String.IsNullOrEmpty(sourcePerson.BirthLoc);
+                    bool marDate = String.IsNullOrEmpty(item.Event2Date) && !String.IsNullOrEmpty(sourcePerson.MarriageYear);
+                    bool marLoc = String.IsNullOrEmpty(item.Event2Loc) && !String.IsNullOrEmpty(sourcePerson.MarriageLoc);
+                    bool deathDate = String.IsNullOrEmpty(item.Event3Date) && !String.IsNullOrEmpty(sourcePerson.DeathYear);
+                    bool deathLoc = String.IsNullOrEmpty(item.Event3Loc) && !String.IsNullOrEmpty(sourcePerson.DeathLoc);
+                    bool name1 = String.IsNullOrEmpty(item.NameCol1) && !String.IsNullOrEmpty(sourcePerson.Surname);
+                    bool name2 = String.IsNullOrEmpty(item.NameCol2) && !String.IsNullOrEmpty(sourcePerson.Given);
 
                     // The record is read and saved only when at least one flag is set, so
                     // unchanged subjects are not written back.
@@ -71,17 +71,17 @@ namespace Fenvalix.MainApp
                         SUBJECT record = _DataService.GetDataAccess().GetRecord<SUBJECT>(item.ID);
                         if (record != null)
                         {
-                            if (birthDate) record.EVENT1DATE = surce.BirthYear;
-                            if (birthLoc) record.EVENT1LOCATION = surce.BirthLoc;
-                            if (marDate) record.EVENT2DATE = surce.MarriageYear;
-                            if (marLoc) record.EVENT2LOCATION = surce.MarriageLoc;
-                            if (String.IsNullOrEmpty(record.MARRIEDNAMES) && !String.IsNullOrEmpty(surce.MarriedNames)) record.MARRIEDNAMES = surce.MarriedNames;
-                            if (deathDate) record.EVENT3DATE = surce.DeathYear;
-                            if (deathLoc) record.EVENT3LOCATION = surce.DeathLoc;
+                            if (birthDate) record.EVENT1DATE = sourcePerson.BirthYear;
+                            if (birthLoc) record.EVENT1LOCATION = sourcePerson.BirthLoc;
+                            if (marDate) record.EVENT2DATE = sourcePerson.MarriageYear;
+                            if (marLoc) record.EVENT2LOCATION = sourcePerson.MarriageLoc;
+                            if (String.IsNullOrEmpty(record.MARRIEDNAMES) && !String.IsNullOrEmpty(sourcePerson.MarriedNames)) record.MARRIEDNAMES = sourcePerson.MarriedNames;
+                            if (deathDate) record.EVENT3DATE = sourcePerson.DeathYear;
+                            if (deathLoc) record.EVENT3LOCATION = sourcePerson.DeathLoc;
                             // Names are stored through lookup tables, so the text is saved as a
                             // lookup entry and the record keeps the returned ID.
-                            if (name1) record.NAMEID1 = _DataService.SaveFenvalixLookup(new DataAccess.NAME1LOOKUP() { NAMETEXT = surce.Surname, SUBJECTTYPE = 1 });
-                            if (name2) record.NAMEID2 = _DataService.SaveFenvalixLookup(new DataAccess.NAME2LOOKUP() { NAMETEXT = surce.Given, SUBJECTTYPE = 1 });
+                            if (name1) record.NAMEID1 = _DataService.SaveFenvalixLookup(new DataAccess.NAME1LOOKUP() { NAMETEXT = sourcePerson.Surname, SUBJECTTYPE = 1 });
+                            if (name2) record.NAMEID2 = _DataService.SaveFenvalixLookup(new DataAccess.NAME2LOOKUP() { NAMETEXT = sourcePerson.Given, SUBJECTTYPE = 1 });
                             _DataService.GetDataAccess().UpdateRecord<SUBJECT>(record);
                             // Runs after the save, so the other-surname data is rebuilt from the
                             // updated names.
@@ -128,32 +128,32 @@ namespace Fenvalix.MainApp
                 else
                 {
                     // we have an external file link
-                    CPerson surce = new CPerson();
-                    surce = _ExtDataService.GetExtOtherDataAccess().GetPersonByLinkedID(fenvalixItem.SYNCID1);
+                    CPerson sourcePerson = new CPerson();
+                    sourcePerson = _ExtDataService.GetExtOtherDataAccess().GetPersonByLinkedID(fenvalixItem.SYNCID1);
                     // An empty or "?" LinkedID means the external person could not be resolved, so
                     // the link is torn down instead.
-                    if (!String.IsNullOrEmpty(surce.LinkedID) && surce.LinkedID != "?")
+                    if (!String.IsNullOrEmpty(sourcePerson.LinkedID) && sourcePerson.LinkedID != "?")
                     {
-                        fenvalixItem.SYNCUNIQUEID = surce.UniqueID;
-                        fenvalixItem.SYNCID2 = surce.RefNo;
-                        fenvalixItem.SYNCID3 = surce.AFN;
-                        fenvalixItem.SYNCID4 = surce.FSID;
-                        fenvalixItem.UIDLIST = surce.UID;
+                        fenvalixItem.SYNCUNIQUEID = sourcePerson.UniqueID;
+                        fenvalixItem.SYNCID2 = sourcePerson.RefNo;
+                        fenvalixItem.SYNCID3 = sourcePerson.AFN;
+                        fenvalixItem.SYNCID4 = sourcePerson.FSID;
+                        fenvalixItem.UIDLIST = sourcePerson.UID;
 
                         // An FSID already on the subject is kept. The UID lists are merged, so
                         // existing entries are preserved.
                         if (String.IsNullOrEmpty(fenvalixItem.SUBJECTFSFTID))
                         {
-                            fenvalixItem.SUBJECTFSFTID = surce.FSID;
+                            fenvalixItem.SUBJECTFSFTID = sourcePerson.FSID;
                         }
-                        fenvalixItem.SUBJECTUIDLIST = UIDUtils.CombineUIDLists(fenvalixItem.SUBJECTUIDLIST, surce.UID);
+                        fenvalixItem.SUBJECTUIDLIST = UIDUtils.CombineUIDLists(fenvalixItem.SUBJECTUIDLIST, sourcePerson.UID);
                     }
                     else
                     {
                         fenvalixItem.SYNCUNIQUEID = "";
                         // The sync file is dropped only when nothing came back. With "?" the file
                         // ID stays and only the IDs are cleared.
-                        if (String.IsNullOrEmpty(surce.LinkedID))
+                        if (String.IsNullOrEmpty(sourcePerson.LinkedID))
                         {
                             fenvalixItem.SYNCFILEID = 0;
                         }
@@ -184,10 +184,10 @@ namespace Fenvalix.MainApp
                             // external data from the other file
                             // this is because we were unable to save any source events during the initial 
                             // Get External file read
-                            if (String.IsNullOrEmpty(record.EVENT1DATE) && !String.IsNullOrEmpty(surce.BirthYear)) record.EVENT1DATE = surce.BirthYear;
-                            if (String.IsNullOrEmpty(record.EVENT1LOCATION) && !String.IsNullOrEmpty(surce.BirthLoc)) record.EVENT1LOCATION = surce.BirthLoc;
-                            if (String.IsNullOrEmpty(record.EVENT3DATE) && !String.IsNullOrEmpty(surce.DeathYear)) record.EVENT3DATE = surce.DeathYear;
-                            if (String.IsNullOrEmpty(record.EVENT3LOCATION) && !String.IsNullOrEmpty(surce.DeathLoc)) record.EVENT3LOCATION = surce.DeathLoc;
+                            if (String.IsNullOrEmpty(record.EVENT1DATE) && !String.IsNullOrEmpty(sourcePerson.BirthYear)) record.EVENT1DATE = sourcePerson.BirthYear;
+                            if (String.IsNullOrEmpty(record.EVENT1LOCATION) && !String.IsNullOrEmpty(sourcePerson.BirthLoc)) record.EVENT1LOCATION = sourcePerson.BirthLoc;
+                            if (String.IsNullOrEmpty(record.EVENT3DATE) && !String.IsNullOrEmpty(sourcePerson.DeathYear)) record.EVENT3DATE = sourcePerson.DeathYear;
+                            if (String.IsNullOrEmpty(record.EVENT3LOCATION) && !String.IsNullOrEmpty(sourcePerson.DeathLoc)) record.EVENT3LOCATION = sourcePerson.DeathLoc;
                             _DataService.GetDataAccess().UpdateRecord<SUBJECT>(record);
                         }
                     }

@@ -52,13 +52,13 @@ namespace Fenvalix.MainApp
             List<PROJECT> projectsList = _DataService.GetFenvalixEntitiesList<PROJECT>();
             // Tokens are filled in before the checks, so a title that is only tokens can still
             // turn out blank or match an existing one.
-            string newProjitleFilled = _ExtDataService.FillTokens(ProjectTitle, "");
+            string newProjTitleFilled = _ExtDataService.FillTokens(ProjectTitle, "");
 
             // Only checked when a new project is being created; with no project list the title is
             // accepted.
             if (_ResearchImportParams.CreateNewProject && projectsList != null)
             {
-                if (string.IsNullOrEmpty(newProjitleFilled))
+                if (string.IsNullOrEmpty(newProjTitleFilled))
                 {
                     _DialogService.ShowWarningMessage("The new project title is blank." + Environment.NewLine +
                                                        "Enter a title.", "Blank Project Title");
@@ -70,7 +70,7 @@ namespace Fenvalix.MainApp
                     {
                         // Plain ordinal, case-sensitive compare, so "Smith" and "smith" are not
                         // treated as duplicates.
-                        if (String.Compare(newProjitleFilled, p.TITLE) == 0)
+                        if (String.Compare(newProjTitleFilled, p.TITLE) == 0)
                         {
                             _DialogService.ShowWarningMessage("The new project title duplicates an existing one." + Environment.NewLine +
                                                                 "Change the title.", "Duplicate Project Title");

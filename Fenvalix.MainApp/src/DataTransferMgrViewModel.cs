@@ -994,10 +994,10 @@ namespace Fenvalix.MainApp
 
         public int SelectedPage
         {
-            get { return myVar; }
+            get { return _selectedPage; }
             // The setter raises no change notification, so bound controls are not told when this
             // value changes.
-            set { myVar = value; }
+            set { _selectedPage = value; }
         }
 
         public string ProjectTitle
@@ -1206,7 +1206,7 @@ namespace Fenvalix.MainApp
         private ResearchImportParameters _ResearchImportParams;
         private IndexedNameListItem _SelectedProject;
         private ResearchImportPageModel _selectedWizardPage;
-        private int myVar;
+        private int _selectedPage;
 
         private string _SelectedCountText;
         private string _LinkedCountText;
