@@ -26,11 +26,11 @@ namespace Fenvalix.MainApp
             _cleanupInProgress = true;
             if (_DataService.GetCurrentTemplate().BANDHEADERS != null)
             {
-                foreach (GridBandedPageVM mplate in _DataService.GetCurrentTemplate().BANDHEADERS.BandedPages)
+                foreach (GridBandedPageVM bandedPage in _DataService.GetCurrentTemplate().BANDHEADERS.BandedPages)
                 {
-                    if (mplate != null)
+                    if (bandedPage != null)
                     {
-                        foreach (FenvalixTemplateHeaderBandVM band in mplate.PageBands)
+                        foreach (FenvalixTemplateHeaderBandVM band in bandedPage.PageBands)
                         {
                             foreach (FenvalixTemplateColumnVM column in band.ChildColumns)
                             {

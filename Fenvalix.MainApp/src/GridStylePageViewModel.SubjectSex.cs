@@ -16,30 +16,30 @@ namespace Fenvalix.MainApp
         /// </summary>
         public void UpdateSubjectSex()
         {
-            string sse = null;
+            string sex = null;
             if (SelectedSubject != null && !SelectedSubject.SexLocked)
             {
-                if (_DataService.FindDocSubjSex(SelectedSubject, out sse))
+                if (_DataService.FindDocSubjSex(SelectedSubject, out sex))
                 {
                     if ((ESubjectType)SelectedSubject.SubjectType != ESubjectType.Person)
                         return;
 
-                    if (!string.IsNullOrEmpty(sse))
+                    if (!string.IsNullOrEmpty(sex))
                     {
                         // The first-letter check is case-sensitive, so a lowercase "f" counts as
                         // unrecognised.
-                        string first = sse.Substring(0, 1);
+                        string first = sex.Substring(0, 1);
                         if (first == "F" || first == "M")
                         {
                             if (string.IsNullOrEmpty(SelectedSubject.Sex))
-                                SelectedSubject.Sex = sse;
+                                SelectedSubject.Sex = sex;
                             else if (!(SelectedSubject.Sex.ToUpper().StartsWith("M") || SelectedSubject.Sex.ToUpper().StartsWith("F")))
-                                SelectedSubject.Sex = sse;
+                                SelectedSubject.Sex = sex;
                         }
                         else if (string.IsNullOrEmpty(SelectedSubject.Sex))
-                            SelectedSubject.Sex = sse;
+                            SelectedSubject.Sex = sex;
                     }
-                    // Runs even when sse is empty. It also runs when nothing was assigned, as
+                    // Runs even when sex is empty. It also runs when nothing was assigned, as
                     // long as Sex is not null.
                     if (SelectedSubject.Sex != null)
                         SelectedSubject["SEX"] = string.Copy(SelectedSubject.Sex);
