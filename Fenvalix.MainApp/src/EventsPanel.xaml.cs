@@ -89,10 +89,10 @@ namespace Fenvalix.MainApp
                 EventsTreeList.FocusedNode = targetNode;
                 vtEvents.CurrentColumn = vtEvents.Columns[1];
                 vtEvents.Focus();
-                var simu = new InputSimulator();
+                var inputSimulator = new InputSimulator();
                 // Sends a real Shift+Tab keystroke to whatever window holds focus, moving keyboard
                 // focus one cell back from the second column chosen above.
-                simu.Keyboard.ModifiedKeyStroke(VirtualKeyCode.SHIFT, VirtualKeyCode.TAB);
+                inputSimulator.Keyboard.ModifiedKeyStroke(VirtualKeyCode.SHIFT, VirtualKeyCode.TAB);
 
             }));
             }

@@ -501,9 +501,9 @@ namespace Fenvalix.MainApp
                     {
                         if (item.IsSeparator)
                         {
-                            var bils = new BarItemLinkSeparator();
-                            BarItemLinkActionBase.SetItemLinkIndex(bils, index);
-                            e.Customizations.Add(bils);
+                            var separatorLink = new BarItemLinkSeparator();
+                            BarItemLinkActionBase.SetItemLinkIndex(separatorLink, index);
+                            e.Customizations.Add(separatorLink);
                         }
                         else
                         {

@@ -39,10 +39,10 @@ namespace Fenvalix.MainApp
         /// </summary>
         private void OnCustomColumnSort(object sender, CustomColumnSortEventArgs e)
         {
-            var comerParser = GridSortComparers.GetComparer(e.Column.FieldName);
-            if (comerParser != null)
+            var comparer = GridSortComparers.GetComparer(e.Column.FieldName);
+            if (comparer != null)
             {
-                e.Result = comerParser.Compare(e.Row1, e.Row2);
+                e.Result = comparer.Compare(e.Row1, e.Row2);
                 e.Handled = true;
             }
         }
