@@ -1031,11 +1031,11 @@ namespace Fenvalix.MainApp
 			try
 			{
 				//Get pivot definitions 
-				string xmlPivotDature = _SelectedTreeItem.DefaultGridColumns;
+				string defaultPivotDefinition = _SelectedTreeItem.DefaultGridColumns;
 
 				if (_SelectedTreeItem.CustomGridColumns == null || _SelectedTreeItem.CustomGridColumns == "")
 				{
-					xmlPivotDataDefinition = xmlPivotDature;
+					xmlPivotDataDefinition = defaultPivotDefinition;
 				}
 				else
 				{

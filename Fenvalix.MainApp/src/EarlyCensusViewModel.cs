@@ -560,20 +560,20 @@ namespace Fenvalix.MainApp
       {
         var node = obj as DevExpress.Xpf.Grid.TreeListNode;
         Mouse.OverrideCursor = Cursors.Wait;
-        var analEco = node.Content as EarlyCensusObject;
+        var censusObject = node.Content as EarlyCensusObject;
         ObservableCollection<EarlyCensusObject> children = null;
 
         // Level 0 loads info records and level 1 loads census heads; other levels get no children,
         // which leaves the node empty.
-        if (analEco.Level == 0) 
-          children = _AnalysisService.GetEarlyCensusInfoRecList(analEco);
-        if (analEco.Level == 1)
-          children = _AnalysisService.GetCensusHeads(analEco);
+        if (censusObject.Level == 0) 
+          children = _AnalysisService.GetEarlyCensusInfoRecList(censusObject);
+        if (censusObject.Level == 1)
+          children = _AnalysisService.GetCensusHeads(censusObject);
         node.Nodes.Clear();
         if (children != null)
         {
-          analEco.Children = children;
-          foreach (var child in analEco.Children)
+          censusObject.Children = children;
+          foreach (var child in censusObject.Children)
           {
             // A blank child placeholder gives the node an expand button; it is replaced when that
             // node is loaded.

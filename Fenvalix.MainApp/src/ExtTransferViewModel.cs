@@ -2624,8 +2624,8 @@ namespace Fenvalix.MainApp
                             if (childRec.ExportTypeCode == 210)
                             {
                                 string parText = treeRec.Column1Text;
-                                bool iscj = string.Compare(childRec.Column2Text?? string.Empty, parText, true) != 0;
-                                childRec.IsChecked = iscj;
+                                bool differsFromParent = string.Compare(childRec.Column2Text?? string.Empty, parText, true) != 0;
+                                childRec.IsChecked = differsFromParent;
                             }
 
                         }

@@ -205,7 +205,7 @@ namespace Fenvalix.MainApp
                             // tree row only. A mixed selection is reported with that row's
                             // template group.
                             EListModelType type = (EListModelType)((BaseListItemModel)SelectedCompItems[0]).ModelType;
-                            long templatey = 0;
+                            long templateGroup = 0;
                             int level = 0;
 
                             // These template group codes must stay in step with the ones used for
@@ -215,25 +215,25 @@ namespace Fenvalix.MainApp
                             switch (type)
                             {
                                 case EListModelType.repos:
-                                    templatey = 222189833739529908L;
+                                    templateGroup = 222189833739529908L;
                                     break;
                                 case EListModelType.source:
-                                    templatey = 222189724222748428L;
+                                    templateGroup = 222189724222748428L;
                                     break;
                                 case EListModelType.document:
-                                    templatey = 222189675071699035L;
+                                    templateGroup = 222189675071699035L;
                                     break;
                                 case EListModelType.subject:
-                                    templatey = 222189547906090553L;
+                                    templateGroup = 222189547906090553L;
                                     break;
                                 case EListModelType.PlanProject:
-                                    templatey = 222188855211987091L;
+                                    templateGroup = 222188855211987091L;
                                     break;
                                 case EListModelType.researchobj:
-                                    templatey = 222188919774534357L;
+                                    templateGroup = 222188919774534357L;
                                     break;
                                 case EListModelType.PlanTask:
-                                    templatey = 222189144048679426L;
+                                    templateGroup = 222189144048679426L;
                                     break;
                                 // Undefined, Search and CheckList keep template group 0.
                                 case EListModelType.none:
@@ -250,7 +250,7 @@ namespace Fenvalix.MainApp
                                 level = Math.Max(((BaseListItemModel)o).Level, level);
                             }
 
-                            Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = templatey, ApplyFilter = _FilterActive }); 
+                            Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = templateGroup, ApplyFilter = _FilterActive }); 
                         }
                     }
                     break;
