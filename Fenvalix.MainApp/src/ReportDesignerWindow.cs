@@ -275,8 +275,7 @@ namespace Fenvalix.MainApp
             {
                 if (reportID > 0)
                 {
-                    XtraReport XRReport = ReportStorage.Load(reportID.ToString(), null);
-                    return XRReport;
+                    return ReportStorage.Load(reportID.ToString(), null);
 
                 }
                 else

@@ -688,8 +688,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             _SourceTemplateFormatModel = null;
             // The returned template is not added to SourceTemplateCollection here. The caller
             // decides where it goes.
-            var nuTpl = new SOURCETEMPLATEVM(_DataService.GetSourceTemplate(0));
-            return nuTpl;
+            return new SOURCETEMPLATEVM(_DataService.GetSourceTemplate(0));
         }
         /// <summary>
         /// Each New method clears the descriptor selection so a Delete or Remove aimed at a stale
@@ -699,20 +698,17 @@ namespace Fenvalix.MainApp.TemplateEditor
         {
             // flush descriptor selection
             _selectedSourceFieldDesc = null;
-            var nu = new SOURCETYPELOOKUPVM(_DataService.GetSourceType(0));
-            return nu;
+            return new SOURCETYPELOOKUPVM(_DataService.GetSourceType(0));
         }
         public SOURCECATEGORYLOOKUPVM NewCategory()
         {
             _selectedSourceFieldDesc = null;
-            var nu = new SOURCECATEGORYLOOKUPVM(_DataService.GetSourceCategory(0));
-            return nu;
+            return new SOURCECATEGORYLOOKUPVM(_DataService.GetSourceCategory(0));
         }
         public SOURCECATEGORYFORMLOOKUPVM NewCatForm()
         {
             _selectedSourceFieldDesc = null;
-            var nu = new SOURCECATEGORYFORMLOOKUPVM(_DataService.GetSourceCategoryForm(0));
-            return nu;
+            return new SOURCECATEGORYFORMLOOKUPVM(_DataService.GetSourceCategoryForm(0));
         }
 
         /// <summary>
