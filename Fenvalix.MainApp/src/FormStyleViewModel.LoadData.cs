@@ -81,10 +81,10 @@ namespace Fenvalix.MainApp
 
                     // Reset Validations
                     // set subject name
-                    ((dynamic)ContentDataRecord).Surname = "";
-                    ((dynamic)ContentDataRecord).GivenName = "";
-                    ((dynamic)ContentDataRecord).Title = "";
-                    ((dynamic)ContentDataRecord).Suffix = "";
+                    ContentDataRecord.Surname = "";
+                    ContentDataRecord.GivenName = "";
+                    ContentDataRecord.Title = "";
+                    ContentDataRecord.Suffix = "";
 
                     // Read the name parts fresh from the fields below. The blanks set above keep a
                     // value from a record of another subject type from being left behind.
@@ -94,7 +94,7 @@ namespace Fenvalix.MainApp
                     // Record values are keyed by the field's INFODESCCODE as a string. A field
                     // whose key is absent here gets its validation added but adds nothing to the
                     // name.
-                    var dict = ((dynamic)ContentDataRecord).Model as IDictionary<string, object>;
+                    var dict = ContentDataRecord.Model as IDictionary<string, object>;
 
                     ((ValidatingExpandoVM)ContentDataRecord).Validations.Clear();
 
@@ -115,7 +115,7 @@ namespace Fenvalix.MainApp
                             // the record's SubjectType decides. Otherwise every record uses the
                             // template's type.
                             if (IsMultiSubjType)
-                                projSubjType = ((ESubjectType)((dynamic)ContentDataRecord).SubjectType);
+                                projSubjType = ((ESubjectType)ContentDataRecord.SubjectType);
                             else
                                 projSubjType = subjType;
 
@@ -131,27 +131,27 @@ namespace Fenvalix.MainApp
                                     // template. This test checks the record's own SubjectType as
                                     // well, so a record of another type leaves the name parts
                                     // blank.
-                                    if (((ESubjectType)((dynamic)ContentDataRecord).SubjectType) == ESubjectType.Person)
+                                    if (((ESubjectType)ContentDataRecord.SubjectType) == ESubjectType.Person)
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
                                             case 50922524713815216: // Surname
-                                                ((dynamic)ContentDataRecord).Surname = ((dynamic)ContentDataRecord)[InfoType].ToString();
+                                                ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
                                             case 50922524713932581: // GivenName
-                                                ((dynamic)ContentDataRecord).GivenName = ((dynamic)ContentDataRecord)[InfoType].ToString();
+                                                ContentDataRecord.GivenName = ContentDataRecord[InfoType].ToString();
                                                 break;
                                             case 50922524721962890: // Title
-                                                ((dynamic)ContentDataRecord).Title = ((dynamic)ContentDataRecord)[InfoType].ToString();
+                                                ContentDataRecord.Title = ContentDataRecord[InfoType].ToString();
                                                 break;
                                             case 50922524721816677: // Suffix
-                                                ((dynamic)ContentDataRecord).Suffix = ((dynamic)ContentDataRecord)[InfoType].ToString();
+                                                ContentDataRecord.Suffix = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }
                                     }
                                     break;
                                 case ESubjectType.Organization:
-                                    if (((ESubjectType)((dynamic)ContentDataRecord).SubjectType) == ESubjectType.Organization)
+                                    if (((ESubjectType)ContentDataRecord.SubjectType) == ESubjectType.Organization)
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
@@ -159,40 +159,40 @@ namespace Fenvalix.MainApp
                                             // go into Surname, so one display property holds the
                                             // name for every subject type.
                                             case 50922524721245718: // Organization Name
-                                                ((dynamic)ContentDataRecord).Surname = ((dynamic)ContentDataRecord)[InfoType].ToString();
+                                                ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }
                                     }
                                     break;
                                 case ESubjectType.Building:
-                                    if (((ESubjectType)((dynamic)ContentDataRecord).SubjectType) == ESubjectType.Building)
+                                    if (((ESubjectType)ContentDataRecord.SubjectType) == ESubjectType.Building)
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
                                             case 50922524721169605: // Family Surname
-                                                ((dynamic)ContentDataRecord).Surname = ((dynamic)ContentDataRecord)[InfoType].ToString();
+                                                ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }
                                     }
                                     break;
                                 case ESubjectType.Ship:
-                                    if (((ESubjectType)((dynamic)ContentDataRecord).SubjectType) == ESubjectType.Ship)
+                                    if (((ESubjectType)ContentDataRecord.SubjectType) == ESubjectType.Ship)
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
                                             case 256397323669853457: // Place Name
-                                                ((dynamic)ContentDataRecord).Surname = ((dynamic)ContentDataRecord)[InfoType].ToString();
+                                                ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }
                                     }
                                     break;
                                 case ESubjectType.MediaItem:
-                                    if (((ESubjectType)((dynamic)ContentDataRecord).SubjectType) == ESubjectType.MediaItem)
+                                    if (((ESubjectType)ContentDataRecord.SubjectType) == ESubjectType.MediaItem)
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
                                             case 200583198874438432: // Media Item Name
-                                                ((dynamic)ContentDataRecord).Surname = ((dynamic)ContentDataRecord)[InfoType].ToString();
+                                                ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }
                                     }

@@ -223,7 +223,7 @@ namespace Fenvalix.MainApp
 			{
 				// The index is stored before LoadData because the load reads
 				// CurrentDetailContentDataRec to pick the detail record.
-				this.CurrentDetailContentDataRec = (int)msg.DetailRecordIdx;
+				this.CurrentDetailContentDataRec = msg.DetailRecordIdx;
 				// The reload always uses the Raw context, whatever context this form was opened
 				// in.
 				LoadData(ETemplateLevelType.Details, EEditorContext.Raw, msg.IsNew);
