@@ -345,7 +345,7 @@ namespace Fenvalix.MainApp
         public DelegateCommand CopyActionCommand {
             get
             {
-                return _CopyAction as DelegateCommand;
+                return _CopyAction;
             }
             set
             {
