@@ -52,7 +52,7 @@ namespace Fenvalix.MainApp
                     var rootsel = _selectedFamily;
 
                     while (rootsel != null && rootsel.ParentRec != null)
-                        rootsel = (TreeGridRecordVM)rootsel.ParentRec;
+                        rootsel = rootsel.ParentRec;
 
                     if (rootsel != null)
                         _TargetATM = (((FamilyGridModel)rootsel.Model).SourceObject) as AssertedTargetModelVM;

@@ -108,7 +108,7 @@ namespace Fenvalix.MainApp
 		                                // With AutoFillVitalsIfBlank on, the change is applied
 		                                // without asking; otherwise the prompt defaults to No, so
 		                                // dismissing it leaves the subject unchanged.
-		                                flag = _ConfigService.GetOptions().AutoFillVitalsIfBlank ? true :  _DialogService.ShowYesNoMessage(string.Format("Do you want to update {0}'s {1} {2}?" + Environment.NewLine + "New Value: {3}", (object) name, (object) empty1, (object) str, (object) empty2), "Subject Event Change", MessageBoxButtonDefault.No, (Window) null);
+		                                flag = _ConfigService.GetOptions().AutoFillVitalsIfBlank ? true :  _DialogService.ShowYesNoMessage(string.Format("Do you want to update {0}'s {1} {2}?" + Environment.NewLine + "New Value: {3}", name, empty1, str, empty2), "Subject Event Change", MessageBoxButtonDefault.No, null);
 		                                if (flag)
 		                                {
 		                                    // Finds the detail row for this subject so the grid
