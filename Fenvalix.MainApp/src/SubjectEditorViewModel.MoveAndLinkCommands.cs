@@ -34,7 +34,7 @@ namespace Fenvalix.MainApp
                 // The cast expects TreeRecord to be an ObservableCollection of TreeGridRecordVM.
                 // Any other type throws InvalidCastException, which the catch below logs and shows
                 // to the user.
-                _FamilyService.MoveFamily((ObservableCollection<TreeGridRecordVM>) SelectedFamilyItem.TreeRecord, SelectedFamily, true, out targetRecord);
+                _FamilyService.MoveFamily(SelectedFamilyItem.TreeRecord, SelectedFamily, true, out targetRecord);
                 // The family grid rebinds through this notification, so the moved row appears in
                 // its new position.
                 RaisePropertyChanged("FamilyItemsSet");
@@ -80,7 +80,7 @@ namespace Fenvalix.MainApp
                 TreeGridRecordVM targetRecord = null;
                 // The true flag moves the member up. The down command passes false to the same
                 // service call.
-                _FamilyService.MoveFamilyMember((ObservableCollection<TreeGridRecordVM>)SelectedFamilyItem.TreeRecord, 
+                _FamilyService.MoveFamilyMember(SelectedFamilyItem.TreeRecord, 
                     SelectedFamily, 
                     true, 
                     out targetRecord);
@@ -126,7 +126,7 @@ namespace Fenvalix.MainApp
             {
                 // Move Family member down in sequence.
                 TreeGridRecordVM targetRecord = null;
-                _FamilyService.MoveFamilyMember((ObservableCollection<TreeGridRecordVM>)SelectedFamilyItem.TreeRecord, SelectedFamily, false, out targetRecord);
+                _FamilyService.MoveFamilyMember(SelectedFamilyItem.TreeRecord, SelectedFamily, false, out targetRecord);
                 RaisePropertyChanged("FamilyItemsSet");
             }
             catch (Exception ex)
@@ -162,7 +162,7 @@ namespace Fenvalix.MainApp
             {
                 // Move Event Item up. 
                 TreeGridRecordVM targetRecord = null;
-                _EventService.MoveEvent((ObservableCollection<TreeGridRecordVM>)SelectedEventItem.TreeRecord, SelectedEvent, true, out targetRecord);
+                _EventService.MoveEvent(SelectedEventItem.TreeRecord, SelectedEvent, true, out targetRecord);
                 RaisePropertyChanged("EventItemsSet");
             }
             catch (Exception ex)
@@ -196,7 +196,7 @@ namespace Fenvalix.MainApp
             {
                 // Move Event Item down.
                 TreeGridRecordVM targetRecord = null;
-                _EventService.MoveEvent((ObservableCollection<TreeGridRecordVM>)SelectedEventItem.TreeRecord, SelectedEvent, false, out targetRecord);
+                _EventService.MoveEvent(SelectedEventItem.TreeRecord, SelectedEvent, false, out targetRecord);
                 RaisePropertyChanged("EventItemsSet");
             }
             catch (Exception ex)
@@ -238,7 +238,7 @@ namespace Fenvalix.MainApp
             {
                 // Move Event Participant record up.
                 TreeGridRecordVM targetRecord = null;
-                _EventService.MoveParticipant((ObservableCollection<TreeGridRecordVM>)SelectedEventItem.TreeRecord, SelectedEvent, true, out targetRecord);
+                _EventService.MoveParticipant(SelectedEventItem.TreeRecord, SelectedEvent, true, out targetRecord);
                 RaisePropertyChanged("EventItemsSet");
             }
             catch (Exception ex)
@@ -281,7 +281,7 @@ namespace Fenvalix.MainApp
             {
                 // Move Event Participant down.
                 TreeGridRecordVM targetRecord = null;
-                _EventService.MoveParticipant((ObservableCollection<TreeGridRecordVM>)SelectedEventItem.TreeRecord, SelectedEvent, false, out targetRecord);
+                _EventService.MoveParticipant(SelectedEventItem.TreeRecord, SelectedEvent, false, out targetRecord);
                 RaisePropertyChanged("EventItemsSet");
             }
             catch (Exception ex)
