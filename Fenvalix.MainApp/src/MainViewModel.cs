@@ -822,7 +822,7 @@ namespace Fenvalix.MainApp
                {
                     ScreenChangeMessage msgObj = new ScreenChangeMessage();
                     msgObj.OldValue = (EClzScreenTypes)_SelectedMainTabIndex;
-                    msgObj.NewValue = (EClzScreenTypes)0;
+                    msgObj.NewValue = EClzScreenTypes.Home;
                     msgObj.OldListType = _CurrentListType;
                     msgObj.ShowHelp = FenvalixMain.InitialDisplay;
                     LogUtil.Log(string.Format("SCREEN set to {0} due to no open database", msgObj.NewValue.ToString()), ELogPriority.Information);
@@ -837,7 +837,7 @@ namespace Fenvalix.MainApp
             {
                 ScreenChangeMessage msgObj = new ScreenChangeMessage();
                 msgObj.OldValue = (EClzScreenTypes)_SelectedMainTabIndex;
-                msgObj.NewValue = (EClzScreenTypes)0;
+                msgObj.NewValue = EClzScreenTypes.Home;
                 msgObj.OldListType = _CurrentListType;
                 msgObj.ShowHelp = true;
                 LogUtil.Log(string.Format("SCREEN set to {0} due to no open database", msgObj.NewValue.ToString()), ELogPriority.Information);
