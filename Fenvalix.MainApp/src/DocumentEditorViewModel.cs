@@ -520,7 +520,7 @@ namespace Fenvalix.MainApp
                         ReportID = null,
                         EnableSelections = false,
                         ReportType = EReportTypes.Table,
-                        ReportTemplateGroup = 222189675071699035L,
+                        ReportTemplateGroup = Constants.INFOREC_REPORTS_GROUP,
                         ApplyFilter = false,
                         UseCachedMode = false,
                     });

@@ -1264,7 +1264,7 @@ namespace Fenvalix.MainApp
                         ReportID = null,
                         EnableSelections = false,
                         ReportType = EReportTypes.Table,
-                        ReportTemplateGroup = 222188919774534357L,
+                        ReportTemplateGroup = Constants.OBJECTIVE_REPORTS_GROUP,
                         SpecialTemplateGroup = 0,
                         ApplyFilter = false,
                         UseCachedMode = false

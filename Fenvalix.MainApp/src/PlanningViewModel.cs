@@ -186,13 +186,13 @@ namespace Fenvalix.MainApp
                         switch (ListModelType)
                         {
                             case EListModelType.PlanProject:
-                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = 222188855211987091L, ApplyFilter = _FilterActive });
+                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = Constants.PROJECT_REPORTS_GROUP, ApplyFilter = _FilterActive });
                                 break;
                             case EListModelType.researchobj:
-                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = 222188919774534357L, ApplyFilter = _FilterActive });
+                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = Constants.OBJECTIVE_REPORTS_GROUP, ApplyFilter = _FilterActive });
                                 break;
                             case EListModelType.PlanTask:
-                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = 222189144048679426L, ApplyFilter = _FilterActive });
+                                Messenger.Default.Send(new RunReportMessage { ForceAllRecords = false, RecordSelections = raiseIDs.ToArray(), ReportID = null, EnableSelections = true, ReportType = EReportTypes.Table, ReportTemplateGroup = Constants.TASK_REPORTS_GROUP, ApplyFilter = _FilterActive });
                                 break;
                         }
                     }
@@ -215,25 +215,25 @@ namespace Fenvalix.MainApp
                             switch (type)
                             {
                                 case EListModelType.repos:
-                                    templateGroup = 222189833739529908L;
+                                    templateGroup = Constants.REPOS_REPORTS_GROUP;
                                     break;
                                 case EListModelType.source:
-                                    templateGroup = 222189724222748428L;
+                                    templateGroup = Constants.SOURCE_REPORTS_GROUP;
                                     break;
                                 case EListModelType.document:
-                                    templateGroup = 222189675071699035L;
+                                    templateGroup = Constants.INFOREC_REPORTS_GROUP;
                                     break;
                                 case EListModelType.subject:
-                                    templateGroup = 222189547906090553L;
+                                    templateGroup = Constants.SUBJECT_REPORTS_GROUP;
                                     break;
                                 case EListModelType.PlanProject:
-                                    templateGroup = 222188855211987091L;
+                                    templateGroup = Constants.PROJECT_REPORTS_GROUP;
                                     break;
                                 case EListModelType.researchobj:
-                                    templateGroup = 222188919774534357L;
+                                    templateGroup = Constants.OBJECTIVE_REPORTS_GROUP;
                                     break;
                                 case EListModelType.PlanTask:
-                                    templateGroup = 222189144048679426L;
+                                    templateGroup = Constants.TASK_REPORTS_GROUP;
                                     break;
                                 // Undefined, Search and CheckList keep template group 0.
                                 case EListModelType.none:
@@ -269,13 +269,13 @@ namespace Fenvalix.MainApp
             switch (ListModelType)
             {
                 case EListModelType.PlanProject:
-                    Messenger.Default.Send(new FilterActivityMessage { FilterActive = filterActive, ReportTemplateGroupCode = 222188855211987091L, SpecialTemplateGroup = 0}); 
+                    Messenger.Default.Send(new FilterActivityMessage { FilterActive = filterActive, ReportTemplateGroupCode = Constants.PROJECT_REPORTS_GROUP, SpecialTemplateGroup = 0}); 
                     break;
                 case EListModelType.researchobj:
-                    Messenger.Default.Send(new FilterActivityMessage { FilterActive = filterActive, ReportTemplateGroupCode = 222188919774534357L, SpecialTemplateGroup = 0 }); 
+                    Messenger.Default.Send(new FilterActivityMessage { FilterActive = filterActive, ReportTemplateGroupCode = Constants.OBJECTIVE_REPORTS_GROUP, SpecialTemplateGroup = 0 }); 
                     break;
                 case EListModelType.PlanTask:
-                    Messenger.Default.Send(new FilterActivityMessage { FilterActive = filterActive, ReportTemplateGroupCode = 222189144048679426L, SpecialTemplateGroup = 0 }); 
+                    Messenger.Default.Send(new FilterActivityMessage { FilterActive = filterActive, ReportTemplateGroupCode = Constants.TASK_REPORTS_GROUP, SpecialTemplateGroup = 0 }); 
                     break;
 
             }

@@ -842,7 +842,7 @@ namespace Fenvalix.MainApp
                     ReportID = null,
                     EnableSelections = false,
                     ReportType = EReportTypes.Special,
-                    ReportTemplateGroup = 222188855211987091L,
+                    ReportTemplateGroup = Constants.PROJECT_REPORTS_GROUP,
                     SpecialTemplateGroup = 0L,
                     ApplyFilter = false,
                     UseCachedMode = false

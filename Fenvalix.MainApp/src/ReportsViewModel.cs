@@ -413,31 +413,31 @@ namespace Fenvalix.MainApp
         {
             switch (message.ReportTemplateGroupCode)
             {
-                case 222188855211987091L:
+                case Constants.PROJECT_REPORTS_GROUP:
                     _filterActiveDict[223459089547281081L] = false;
                     _filterActiveDict[223459303811382814L] = false;
                     _filterActiveDict[223459049951370593L] = message.FilterActive;
                     break;
-                case 222188919774534357L:
+                case Constants.OBJECTIVE_REPORTS_GROUP:
                     _filterActiveDict[223459049951370593L] = false;
                     _filterActiveDict[223459303811382814L] = false;
                     _filterActiveDict[223459089547281081L] = message.FilterActive;
                     break;
-                case 222189144048679426L:
+                case Constants.TASK_REPORTS_GROUP:
                     _filterActiveDict[223459049951370593L] = false;
                     _filterActiveDict[223459089547281081L] = false;
                     _filterActiveDict[223459303811382814L] = message.FilterActive;
                     break;
-                case 222189675071699035L:
+                case Constants.INFOREC_REPORTS_GROUP:
                     _filterActiveDict[223458184393465657L] = message.FilterActive;
                     break;
-                case 222189724222748428L:
+                case Constants.SOURCE_REPORTS_GROUP:
                     _filterActiveDict[223458848489601616L] = message.FilterActive;
                     break;
-                case 222189833739529908L:
+                case Constants.REPOS_REPORTS_GROUP:
                     _filterActiveDict[223458927595998034L] = message.FilterActive;
                     break;
-                case 222189547906090553L:
+                case Constants.SUBJECT_REPORTS_GROUP:
                     _filterActiveDict[50919782746606561L] = false;
                     _filterActiveDict[50919782746344993L] = false;
                     _filterActiveDict[50919782746533625L] = false;

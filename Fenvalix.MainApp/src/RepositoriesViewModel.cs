@@ -256,7 +256,7 @@ namespace Fenvalix.MainApp {
                             ReportID = null,
                             EnableSelections = true,
                             ReportType = EReportTypes.Special,
-                            ReportTemplateGroup = 222189833739529908L,
+                            ReportTemplateGroup = Constants.REPOS_REPORTS_GROUP,
                             ApplyFilter = _FilterActive
                         });
                     }
@@ -273,31 +273,31 @@ namespace Fenvalix.MainApp {
                         // row's ID is sent even when the selection mixes types.
                         switch ((EListModelType)(int)((BaseListItemModel)SelectedCompItems[0]).ModelType) {
                             case EListModelType.repos: {
-                                z = 222189833739529908L;
+                                z = Constants.REPOS_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.source: {
-                                z = 222189724222748428L;
+                                z = Constants.SOURCE_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.document: {
-                                z = 222189675071699035L;
+                                z = Constants.INFOREC_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.subject: {
-                                z = 222189547906090553L;
+                                z = Constants.SUBJECT_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.DocMediaLink: {
-                                z = 222188855211987091L;
+                                z = Constants.PROJECT_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.PersonMediaLink: {
-                                z = 222188919774534357L;
+                                z = Constants.OBJECTIVE_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.EventSubjectLink: {
-                                z = 222189144048679426L;
+                                z = Constants.TASK_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.EventDocLink: {
@@ -374,7 +374,7 @@ namespace Fenvalix.MainApp {
         /// Tells listeners whether a filter is on, tagged with the same repository template group
         /// used for grid reports.
         /// </summary>
-        protected override void SendFilterActivityMessage(bool filterActive) { Messenger.Default.Send(new FilterActivityMessage() { FilterActive = filterActive, ReportTemplateGroupCode = 222189833739529908L, SpecialTemplateGroup = 0 }); }
+        protected override void SendFilterActivityMessage(bool filterActive) { Messenger.Default.Send(new FilterActivityMessage() { FilterActive = filterActive, ReportTemplateGroupCode = Constants.REPOS_REPORTS_GROUP, SpecialTemplateGroup = 0 }); }
 
         /// <summary>
         /// Finds the saved repository search option by name and stores its position in the option

@@ -550,7 +550,7 @@ namespace Fenvalix.MainApp
                     return;
                 }
 
-                Messenger.Default.Send<RunReportMessage>(new RunReportMessage() { ForceAllRecords = false, RecordSelections = selects.ToArray(), ReportID = null, EnableSelections = false, ReportType = EReportTypes.Record, ReportTemplateGroup = 222189833739529908, SpecialTemplateGroup = 0, ApplyFilter = false, UseCachedMode = false });
+                Messenger.Default.Send<RunReportMessage>(new RunReportMessage() { ForceAllRecords = false, RecordSelections = selects.ToArray(), ReportID = null, EnableSelections = false, ReportType = EReportTypes.Record, ReportTemplateGroup = Constants.REPOS_REPORTS_GROUP, SpecialTemplateGroup = 0, ApplyFilter = false, UseCachedMode = false });
             }
             catch (Exception ex)
             {

@@ -1115,7 +1115,7 @@ namespace Fenvalix.MainApp
                     ReportID = null,
                     EnableSelections = false,
                     ReportType = EReportTypes.Record,
-                    ReportTemplateGroup = 222189724222748428,
+                    ReportTemplateGroup = Constants.SOURCE_REPORTS_GROUP,
                     SpecialTemplateGroup = 0,
                     ApplyFilter = false,
                     UseCachedMode = false

@@ -315,7 +315,7 @@ namespace Fenvalix.MainApp
 						ReportID = null,
 						EnableSelections = true,
 						ReportType = EReportTypes.Special,
-						ReportTemplateGroup = 222189724222748428L,
+						ReportTemplateGroup = Constants.SOURCE_REPORTS_GROUP,
 						ApplyFilter = _FilterActive
 					});
 					break;
@@ -336,25 +336,25 @@ namespace Fenvalix.MainApp
 					switch (mgType)
 					{
 						case EListModelType.Personfile:
-							templateGroup = 222189833739529908L;
+							templateGroup = Constants.REPOS_REPORTS_GROUP;
 							break;
 						case EListModelType.Ancestor:
-							templateGroup = 222189724222748428L;
+							templateGroup = Constants.SOURCE_REPORTS_GROUP;
 							break;
 						case EListModelType.document:
-							templateGroup = 222189675071699035L;
+							templateGroup = Constants.INFOREC_REPORTS_GROUP;
 							break;
 						case EListModelType.Media:
-							templateGroup = 222189547906090553L;
+							templateGroup = Constants.SUBJECT_REPORTS_GROUP;
 							break;
 						case EListModelType.Places:
-							templateGroup = 222188855211987091L;
+							templateGroup = Constants.PROJECT_REPORTS_GROUP;
 							break;
 						case EListModelType.researchobj:
-							templateGroup = 222188919774534357L;
+							templateGroup = Constants.OBJECTIVE_REPORTS_GROUP;
 							break;
 						case EListModelType.task:
-							templateGroup = 222189144048679426L;
+							templateGroup = Constants.TASK_REPORTS_GROUP;
 							break;
 						case EListModelType.People:
 							break;
@@ -434,7 +434,7 @@ namespace Fenvalix.MainApp
 			Messenger.Default.Send(new FilterActivityMessage()
 			{
 				FilterActive = filterActive,
-				ReportTemplateGroupCode = 222189724222748428L,
+				ReportTemplateGroupCode = Constants.SOURCE_REPORTS_GROUP,
 				SpecialTemplateGroup = 0
 			});
 		}

@@ -793,7 +793,7 @@ public partial class SubjectEditorViewModel : FenvalixPanelViewModel, IInfoGridV
                 ReportID = null,
                 EnableSelections = false,
                 ReportType = EReportTypes.Table,
-                ReportTemplateGroup = 222189547906090553L,
+                ReportTemplateGroup = Constants.SUBJECT_REPORTS_GROUP,
                 SpecialTemplateGroup = 0,
                 ApplyFilter = false,
                 UseCachedMode = false

@@ -211,7 +211,7 @@ namespace Fenvalix.MainApp
 
 					Messenger.Default.Send<RunReportMessage>(new RunReportMessage() { ForceAllRecords = false, RecordSelections = recordIDList.ToArray(), ReportID = null,
 							EnableSelections = true, ReportType = EReportTypes.Record,
-							ReportTemplateGroup = 222189547906090553L, SpecialTemplateGroup = this._SelectedTreeItem.ItemID,
+							ReportTemplateGroup = Constants.SUBJECT_REPORTS_GROUP, SpecialTemplateGroup = this._SelectedTreeItem.ItemID,
 							ApplyFilter = _FilterActive });
 					break;
 				case EListControlTypes.Tree:
@@ -226,25 +226,25 @@ namespace Fenvalix.MainApp
 					switch (modelType)
 					{
 						case EListModelType.CompGedcomExportView:
-							reportTemplateGroup = 222189833739529908L;
+							reportTemplateGroup = Constants.REPOS_REPORTS_GROUP;
 							break;
 						case EListModelType.CompHeirChartExportView:
-							reportTemplateGroup = 222189724222748428L;
+							reportTemplateGroup = Constants.SOURCE_REPORTS_GROUP;
 							break;
 						case EListModelType.CompFTMLExportView:
-							reportTemplateGroup = 222189675071699035L;
+							reportTemplateGroup = Constants.INFOREC_REPORTS_GROUP;
 							break;
 						case EListModelType.subject:
-							reportTemplateGroup = 222189547906090553L;
+							reportTemplateGroup = Constants.SUBJECT_REPORTS_GROUP;
 							break;
 						case EListModelType.project:
-							reportTemplateGroup = 222188855211987091L;
+							reportTemplateGroup = Constants.PROJECT_REPORTS_GROUP;
 							break;
 						case EListModelType.researchobj:
-							reportTemplateGroup = 222188919774534357L;
+							reportTemplateGroup = Constants.OBJECTIVE_REPORTS_GROUP;
 							break;
 						case EListModelType.task:
-							reportTemplateGroup = 222189144048679426L;
+							reportTemplateGroup = Constants.TASK_REPORTS_GROUP;
 							break;
 						// Task views leave the template group at 0.
 						case EListModelType.SubjTaskGridView:
@@ -277,12 +277,12 @@ namespace Fenvalix.MainApp
 			if (this._SelectedTreeItem != null)
 			{
 				Messenger.Default.Send<FilterActivityMessage>(new FilterActivityMessage() { FilterActive = filterActive,
-						ReportTemplateGroupCode = 222189547906090553L, SpecialTemplateGroup = this._SelectedTreeItem.ItemID });
+						ReportTemplateGroupCode = Constants.SUBJECT_REPORTS_GROUP, SpecialTemplateGroup = this._SelectedTreeItem.ItemID });
 			}
 			else
 			{
 				Messenger.Default.Send<FilterActivityMessage>(new FilterActivityMessage() { FilterActive = false,
-						ReportTemplateGroupCode = 222189547906090553L, SpecialTemplateGroup = 50919782746606561L });
+						ReportTemplateGroupCode = Constants.SUBJECT_REPORTS_GROUP, SpecialTemplateGroup = 50919782746606561L });
 			}
 		}
 

@@ -1674,7 +1674,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
                 ReportID = null,
                 EnableSelections = false,
                 ReportType = EReportTypes.Special,
-                ReportTemplateGroup = 222189144048679426L,
+                ReportTemplateGroup = Constants.TASK_REPORTS_GROUP,
                 SpecialTemplateGroup = 0,
                 ApplyFilter = false,
                 UseCachedMode = false
