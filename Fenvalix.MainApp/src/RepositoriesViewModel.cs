@@ -239,7 +239,7 @@ namespace Fenvalix.MainApp {
         /// </summary>
         protected override void RunReportItem() {
             var spIDs = new List<long>();
-            long z;
+            long templateGroup;
 
             switch (_CurrentListType) {
                 case EListControlTypes.Grid: {
@@ -266,38 +266,38 @@ namespace Fenvalix.MainApp {
                     // if any items are selected....
                     //build a report and display the result...
                     if (SelectedCompItems != null) {
-                        // z starts at zero, and EventDocLink and any unlisted model type leave it
+                        // templateGroup starts at zero, and EventDocLink and any unlisted model type leave it
                         // there, so the request goes out with template group 0.
-                        z = 0L;
+                        templateGroup = 0L;
                         // The template group comes from the first selected item's ModelType; every
                         // row's ID is sent even when the selection mixes types.
                         switch ((EListModelType)(int)((BaseListItemModel)SelectedCompItems[0]).ModelType) {
                             case EListModelType.repos: {
-                                z = Constants.REPOS_REPORTS_GROUP;
+                                templateGroup = Constants.REPOS_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.source: {
-                                z = Constants.SOURCE_REPORTS_GROUP;
+                                templateGroup = Constants.SOURCE_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.document: {
-                                z = Constants.INFOREC_REPORTS_GROUP;
+                                templateGroup = Constants.INFOREC_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.subject: {
-                                z = Constants.SUBJECT_REPORTS_GROUP;
+                                templateGroup = Constants.SUBJECT_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.DocMediaLink: {
-                                z = Constants.PROJECT_REPORTS_GROUP;
+                                templateGroup = Constants.PROJECT_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.PersonMediaLink: {
-                                z = Constants.OBJECTIVE_REPORTS_GROUP;
+                                templateGroup = Constants.OBJECTIVE_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.EventSubjectLink: {
-                                z = Constants.TASK_REPORTS_GROUP;
+                                templateGroup = Constants.TASK_REPORTS_GROUP;
                                 break;
                             }
                             case EListModelType.EventDocLink: {
@@ -314,7 +314,7 @@ namespace Fenvalix.MainApp {
                             ReportID = null,
                             EnableSelections = true,
                             ReportType = EReportTypes.Special,
-                            ReportTemplateGroup = z,
+                            ReportTemplateGroup = templateGroup,
                             ApplyFilter = _FilterActive
                         });
                     }
