@@ -29,7 +29,7 @@ namespace Fenvalix.MainApp
                     if (_selectedSubject != null && _ConfigService.GetOptions().AllCapsForSURNAME)
                     {
                         // Blanket some fields to uppercase when proper name fields change.
-                        if ((int)_selectedSubject.SubjectType == 1)
+                        if ((int)_selectedSubject.SubjectType == (int)ESubjectType.Person)
                         {
                             // Name1 must be non-null here, since ToString is called on it
                             // directly.
