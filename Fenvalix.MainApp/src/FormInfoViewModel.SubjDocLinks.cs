@@ -104,27 +104,27 @@ namespace Fenvalix.MainApp
                 {
                     switch (_fieldVM.INFOTYPECODE)
                     {
-                        case 50922524720807730: //relation type
+                        case Constants.SUBJ_DOC_RELATION_INFOTYPECODE: //relation type
                             if (!_dicrelationMappingNames.ContainsKey("RelationCol"))
                                 _dicrelationMappingNames.Add("RelationCol", _fieldVM.INFODESCCODE.ToString());
                             break;
-                        case 50922524713849788: //page
+                        case Constants.SUBJ_DOC_PAGE_INFOTYPECODE: //page
                             if (!_dicrelationMappingNames.ContainsKey("PageCol"))
                                 _dicrelationMappingNames.Add("PageCol", _fieldVM.INFODESCCODE.ToString());
                             break;
-                        case 50922524713702291: //line
+                        case Constants.SUBJ_DOC_LINE_INFOTYPECODE: //line
                             if (!_dicrelationMappingNames.ContainsKey("LineCol"))
                                 _dicrelationMappingNames.Add("LineCol", _fieldVM.INFODESCCODE.ToString());
                             break;
-                        case 50922524714726524: //line role
+                        case Constants.SUBJ_DOC_ROLE_INFOTYPECODE: //line role
                             if (!_dicrelationMappingNames.ContainsKey("RoleCol"))
                                 _dicrelationMappingNames.Add("RoleCol", _fieldVM.INFODESCCODE.ToString());
                             break;
-                        case 50922524721086872: // principal 
+                        case Constants.SUBJ_DOC_PRINCIPAL_INFOTYPECODE: // principal 
                             if (!_dicrelationMappingNames.ContainsKey("PrincipalCol"))
                                 _dicrelationMappingNames.Add("PrincipalCol", _fieldVM.INFODESCCODE.ToString());
                             break;
-                        case 223381801116012728: //detail Col number
+                        case Constants.SUBJ_DOC_COLUMN_INFOTYPECODE: //detail Col number
                             if (!_dicrelationMappingNames.ContainsKey("ColNumberCol"))
                                 _dicrelationMappingNames.Add("ColNumberCol", _fieldVM.INFODESCCODE.ToString());
                             break;
