@@ -62,9 +62,9 @@ namespace Fenvalix.MainApp
                         _TargetATM = ((EventGridModel)x.Model).SourceObject as AssertedTargetModelVM;
                 }
 
-                long? titleth = _CurrentDocument.GetContentInfoDesc(50922524714726524L, true);
+                long? titleth = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_ROLE_INFOTYPECODE, true);
 
-                long? languageth = _CurrentDocument.GetContentInfoDesc(50922524720807730L, true);
+                long? languageth = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_RELATION_INFOTYPECODE, true);
 
                 // Builds the label shown in the manager as "name (role)". When FindRoleText
                 // returns blank or whitespace, only the actual name is shown.

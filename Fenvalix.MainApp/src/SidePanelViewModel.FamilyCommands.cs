@@ -50,8 +50,8 @@ namespace Fenvalix.MainApp
 						_TargetATM = ((FamilyGridModel)parent.Model).SourceObject as AssertedTargetModelVM;
 					// A null descriptor from either lookup becomes 0 through GetValueOrDefault
 					// before being passed to FindRoleText.
-					long? role1Desc = _CurrentDocument.GetContentInfoDesc(50922524714726524L, true);
-					long? role2Desc = _CurrentDocument.GetContentInfoDesc(50922524720807730L, true);
+					long? role1Desc = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_ROLE_INFOTYPECODE, true);
+					long? role2Desc = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_RELATION_INFOTYPECODE, true);
 					foreach (dynamic itm in _Participants)
 					{
 						// An empty or whitespace role leaves the plain name; otherwise the name
