@@ -62,9 +62,9 @@ namespace Fenvalix.MainApp
                         _TargetATM = ((EventGridModel)x.Model).SourceObject as AssertedTargetModelVM;
                 }
 
-                long? titleth = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_ROLE_INFOTYPECODE, true);
+                long? roleInfoDesc = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_ROLE_INFOTYPECODE, true);
 
-                long? languageth = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_RELATION_INFOTYPECODE, true);
+                long? relationInfoDesc = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_RELATION_INFOTYPECODE, true);
 
                 // Builds the label shown in the manager as "name (role)". When FindRoleText
                 // returns blank or whitespace, only the actual name is shown.
@@ -72,7 +72,7 @@ namespace Fenvalix.MainApp
                 {
                     // Find the last non-blank role; if none, find the last non-blank title:
 
-                    string name = FindRoleText(person, titleth.GetValueOrDefault(), languageth.GetValueOrDefault());
+                    string name = FindRoleText(person, roleInfoDesc.GetValueOrDefault(), relationInfoDesc.GetValueOrDefault());
 
                     if (string.IsNullOrWhiteSpace(name))
                     {

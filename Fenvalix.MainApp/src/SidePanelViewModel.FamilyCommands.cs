@@ -50,14 +50,14 @@ namespace Fenvalix.MainApp
 						_TargetATM = ((FamilyGridModel)parent.Model).SourceObject as AssertedTargetModelVM;
 					// A null descriptor from either lookup becomes 0 through GetValueOrDefault
 					// before being passed to FindRoleText.
-					long? role1Desc = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_ROLE_INFOTYPECODE, true);
-					long? role2Desc = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_RELATION_INFOTYPECODE, true);
+					long? roleInfoDesc = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_ROLE_INFOTYPECODE, true);
+					long? relationInfoDesc = _CurrentDocument.GetContentInfoDesc(Constants.SUBJ_DOC_RELATION_INFOTYPECODE, true);
 					foreach (dynamic itm in _Participants)
 					{
 						// An empty or whitespace role leaves the plain name; otherwise the name
 						// gets the role in parentheses, e.g. "Ann" with role "Parent" gives "Ann
 						// (Parent)".
-						string roleText = FindRoleText(itm, role1Desc.GetValueOrDefault(), role2Desc.GetValueOrDefault());
+						string roleText = FindRoleText(itm, roleInfoDesc.GetValueOrDefault(), relationInfoDesc.GetValueOrDefault());
 						if(string.IsNullOrWhiteSpace(roleText))
 							itm.Model.ACTUALNAMEROLE = itm.ACTUALNAME;
 						else
