@@ -367,21 +367,21 @@ namespace Fenvalix.MainApp
             // Line types 220, 221 and 222 publish their type and second-column text to the view
             // model and allow splitting. Any other type resets the values to 0 and an empty
             // string.
-            if (data.ExportTypeCode == 220)
+            if (data.ExportTypeCode == (int)EWhere.eIndividualEvent)
             {
-                ((SidePanelViewModel)DataContext).SelectedLineType = 220;
+                ((SidePanelViewModel)DataContext).SelectedLineType = (int)EWhere.eIndividualEvent;
                 ((SidePanelViewModel)DataContext).SelectedLineText = data.Column2Text;
                 canSplit = true;
             }
-            else if (data.ExportTypeCode == 221)
+            else if (data.ExportTypeCode == (int)EWhere.eAssignmentEvent)
             {
-                ((SidePanelViewModel)DataContext).SelectedLineType = 221;
+                ((SidePanelViewModel)DataContext).SelectedLineType = (int)EWhere.eAssignmentEvent;
                 ((SidePanelViewModel)DataContext).SelectedLineText = data.Column2Text;
                 canSplit = true;
             }
-            else if (data.ExportTypeCode == 222)
+            else if (data.ExportTypeCode == (int)EWhere.eFamilyEvent)
             {
-                ((SidePanelViewModel)DataContext).SelectedLineType = 222;
+                ((SidePanelViewModel)DataContext).SelectedLineType = (int)EWhere.eFamilyEvent;
                 ((SidePanelViewModel)DataContext).SelectedLineText = data.Column2Text;
                 canSplit = true;
             }
