@@ -46,63 +46,63 @@ namespace Fenvalix.MainApp
                         {
                             case EChildListTabType.Censuses:
                                 SubjectDataModel.CustomCensusColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472457820781243L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_CENSUSES_LIST);
                                 break;
                             case EChildListTabType.Directories:
                                 SubjectDataModel.CustomDirColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078630L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_DIRECTORIES_LIST);
                                 break;
                             case EChildListTabType.Civil:
                                 SubjectDataModel.CustomCivilColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078631L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_CIVIL_LIST);
                                 break;
                             case EChildListTabType.Generic:
                                 SubjectDataModel.CustomGenericColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078639L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_GENERIC_LIST);
                                 break;
                             case EChildListTabType.Communications:
                                 SubjectDataModel.CustomCommunicationColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078640L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_COMMUNICATIONS_LIST);
                                 break;
                             case EChildListTabType.Religious:
                                 SubjectDataModel.CustomReligiousColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078632L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_RELIGIOUS_LIST);
                                 break;
                             case EChildListTabType.Land:
                                 SubjectDataModel.CustomLandColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078641L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_LAND_LIST);
                                 break;
                             case EChildListTabType.News:
                                 SubjectDataModel.CustomNewsColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078633L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_NEWS_LIST);
                                 break;
                             case EChildListTabType.Business:
                                 SubjectDataModel.CustomBusinessColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078634L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_BUSINESS_LIST);
                                 break;
                             case EChildListTabType.Historical:
                                 SubjectDataModel.CustomHistColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472465519078635L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_HISTORICAL_LIST);
                                 break;
                             case EChildListTabType.Images:
                                 SubjectDataModel.CustomImageColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472470906457694L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_IMAGES_LIST);
                                 break;
                             case EChildListTabType.Events:
                                 SubjectDataModel.CustomEventColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113467256832813813L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_EVENTS_LIST);
                                 break;
                             case EChildListTabType.Family:
                                 SubjectDataModel.CustomFamilyColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472437378033361L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_FAMILY_LIST);
                                 break;
                             case EChildListTabType.Groups:
                                 SubjectDataModel.CustomGroupColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472448921606353L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_GROUPS_LIST);
                                 break;
                             case EChildListTabType.Links:
                                 SubjectDataModel.CustomLinkColumns = view.CustomColumns;
-                                _DataService.SaveCustomColumnSettings(view.CustomColumns, 113472483465194788L);
+                                _DataService.SaveCustomColumnSettings(view.CustomColumns, Constants.SUBJECT_LINKS_LIST);
                                 break;
                             // The Tasks tab keeps its own layout, so saving is handed to the
                             // planning panel held in the tab's DataContext. If that DataContext is

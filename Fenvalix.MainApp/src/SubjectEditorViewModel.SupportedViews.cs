@@ -580,51 +580,51 @@ namespace Fenvalix.MainApp
                         supView.CustomColumns = SubjectDataModel.CustomCensusColumns;
                         // This runs on every rebuild, so the data service is asked for these
                         // defaults each time the method is called.
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615675515289208);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.CENSUS_LINKS);
                         break;
                     case EChildListTabType.Directories:
                         supView.CustomColumns = SubjectDataModel.CustomDirColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615707502329992);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.DIRECTORY_LINKS);
                         break;
                     case EChildListTabType.Generic:
                         supView.CustomColumns = SubjectDataModel.CustomGenericColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615654255646334);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.GENERIC_LINKS);
                         break;
                     case EChildListTabType.Communications:
                         supView.CustomColumns = SubjectDataModel.CustomCommunicationColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615724416087369);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.COMMS_LINKS);
                         break;
                     case EChildListTabType.Civil:
                         supView.CustomColumns = SubjectDataModel.CustomCivilColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615687541279102);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.CIVIL_LINKS);
                         break;
                     case EChildListTabType.Religious:
                         supView.CustomColumns = SubjectDataModel.CustomReligiousColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615692856849235);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.RELIGIOUS_LINKS);
                         break;
                     case EChildListTabType.Land:
                         supView.CustomColumns = SubjectDataModel.CustomLandColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(162941317984816454);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.LAND_LINKS);
                         break;
                     case EChildListTabType.News:
                         supView.CustomColumns = SubjectDataModel.CustomNewsColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615719898066058);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.NEWS_LINKS);
                         break;
                     // Business tabs exist only in the Family, Group and Generic sets, so this case
                     // runs only for those types.
                     case EChildListTabType.Business:
                         supView.CustomColumns = SubjectDataModel.CustomBusinessColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122624554281792289);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.BUSINESS_LINKS);
                         break;
                     // Only the Place set has a Historical tab, so this case runs only when Place
                     // was built.
                     case EChildListTabType.Historical:
                         supView.CustomColumns = SubjectDataModel.CustomHistColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122624566611719420);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.HIST_LINKS);
                         break;
                     case EChildListTabType.Images:
                         supView.CustomColumns = SubjectDataModel.CustomImageColumns;
-                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(122615738032099294);
+                        supView.DefaultColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.IMAGE_LINKS);
                         break;
                     // Events, Associates, Groups and Links fetch no template from the data
                     // service. Their default layout is built in code from the entry and serialized
