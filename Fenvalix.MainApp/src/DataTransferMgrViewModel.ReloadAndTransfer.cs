@@ -281,8 +281,8 @@ namespace Fenvalix.MainApp
             // only get the settings if we're at the root level
             if (string.IsNullOrEmpty(_CustomIDColumns))
             {
-                _CustomIDColumns = _DataService.GetSpecialCustomColumns(208822081011283152L);
-                _DefaultIDColumns = _DataService.GetTemplateGroupDefaultColumns(208822081011283152L);
+                _CustomIDColumns = _DataService.GetSpecialCustomColumns(Constants.DTM_FENVALIX_GRID);
+                _DefaultIDColumns = _DataService.GetTemplateGroupDefaultColumns(Constants.DTM_FENVALIX_GRID);
             }
 
             if (_RtGridColSettings == null && _rootRecordType == ESyncType.Subject)

@@ -19,7 +19,7 @@ namespace Fenvalix.MainApp
             // Column details are gathered before saving so the stored custom ID column settings
             // match the current grid.
             ExtractColumnDetails();
-            _DataService.SaveCustomColumnSettings(_CustomIDColumns, 208822081011283152L);
+            _DataService.SaveCustomColumnSettings(_CustomIDColumns, Constants.DTM_FENVALIX_GRID);
 
             // Do a final save of external file info if there was a UID change.
             if (CanSaveExtLinksCommand())
