@@ -36,14 +36,14 @@ namespace Fenvalix.MainApp
                 switch (LevelType)
                 {
                     case ETemplateLevelType.Objective:
-                        if (field.INFOTYPECODE == 130149338730928745) // Show Hidden objective
+                        if (field.INFOTYPECODE == Constants.RESEARCH_HIDDEN_INFOTYPECODE) // Show Hidden objective
                         {
                             field.VALIDATION = "";
                             field.HINT = "Controls whether objective should be displayed when Show Hidden mode is off.";
                         }
                         break;
                     case ETemplateLevelType.ResearchTask:
-                        if (field.INFOTYPECODE == 130149338730928745) // Show Hidden task
+                        if (field.INFOTYPECODE == Constants.RESEARCH_HIDDEN_INFOTYPECODE) // Show Hidden task
                         {
                             field.VALIDATION = "";
                             field.HINT = "Controls whether task should be displayed when Show Hidden mode is off.";
@@ -62,7 +62,7 @@ namespace Fenvalix.MainApp
                 switch (field.LevelType)
                 {
                     case ETemplateLevelType.Objective:
-                        if (field.FieldModel.INFOTYPECODE == 130149338730928745) // Show Hidden objective
+                        if (field.FieldModel.INFOTYPECODE == Constants.RESEARCH_HIDDEN_INFOTYPECODE) // Show Hidden objective
                         {
                             if (_CurrentObjective != null && _CurrentObjective.Project != null && _CurrentObjective.Project.HIDDEN)
                             {
@@ -84,7 +84,7 @@ namespace Fenvalix.MainApp
                         }
                         break;
                     case ETemplateLevelType.ResearchTask:
-                        if (field.FieldModel.INFOTYPECODE == 130149338730928745) // Show Hidden task
+                        if (field.FieldModel.INFOTYPECODE == Constants.RESEARCH_HIDDEN_INFOTYPECODE) // Show Hidden task
                         {
                             // For a task the parent checked is its research objective, not the
                             // project.
@@ -146,7 +146,7 @@ namespace Fenvalix.MainApp
             if (!String.IsNullOrEmpty(formField.FieldModel.PRESETVALUE))
             {
                 // Check for country name fields and default name from settings
-                if (formField.FieldModel.INFOTYPECODE == 50922524710717917 && formField.FieldModel.PRESETVALUE.Length > 1)
+                if (formField.FieldModel.INFOTYPECODE == Constants.PLACE_INFOTYPE_COUNTRY && formField.FieldModel.PRESETVALUE.Length > 1)
                 {
                     if (String.IsNullOrEmpty(formField.Data.ToString()))
                     {

@@ -135,16 +135,16 @@ namespace Fenvalix.MainApp
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
-                                            case 50922524713815216: // Surname
+                                            case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE: // Surname
                                                 ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
-                                            case 50922524713932581: // GivenName
+                                            case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE: // GivenName
                                                 ContentDataRecord.GivenName = ContentDataRecord[InfoType].ToString();
                                                 break;
-                                            case 50922524721962890: // Title
+                                            case Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE: // Title
                                                 ContentDataRecord.Title = ContentDataRecord[InfoType].ToString();
                                                 break;
-                                            case 50922524721816677: // Suffix
+                                            case Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE: // Suffix
                                                 ContentDataRecord.Suffix = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }
@@ -158,7 +158,7 @@ namespace Fenvalix.MainApp
                                             // Organisation, family, place and media item names all
                                             // go into Surname, so one display property holds the
                                             // name for every subject type.
-                                            case 50922524721245718: // Organization Name
+                                            case Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE: // Organization Name
                                                 ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }
@@ -169,7 +169,7 @@ namespace Fenvalix.MainApp
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
-                                            case 50922524721169605: // Family Surname
+                                            case Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE: // Family Surname
                                                 ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }
@@ -180,7 +180,7 @@ namespace Fenvalix.MainApp
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
-                                            case 256397323669853457: // Place Name
+                                            case Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE: // Place Name
                                                 ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }
@@ -191,7 +191,7 @@ namespace Fenvalix.MainApp
                                     {
                                         switch (field.INFOTYPECODE)
                                         {
-                                            case 200583198874438432: // Media Item Name
+                                            case Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE: // Media Item Name
                                                 ContentDataRecord.Surname = ContentDataRecord[InfoType].ToString();
                                                 break;
                                         }

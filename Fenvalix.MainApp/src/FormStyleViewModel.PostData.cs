@@ -54,38 +54,38 @@ namespace Fenvalix.MainApp
                         {
                             // Officer is the only type whose display name is built from all four
                             // parts. The other types pass only the surname.
-                            case 50922524713815216:
+                            case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, ContentDataRecord.GivenName, ContentDataRecord.Title, ContentDataRecord.Suffix);
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(50922524713815216);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_SURNAME_INFOTYPECODE);
                                 break;
                                 
                             // After a name part changes, the record is validated again, then the
                             // matching field model is refreshed so its error state follows the new
                             // value.
-                            case 50922524713932581:
+                            case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:
                                 ContentDataRecord.GivenName = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, ContentDataRecord.GivenName, ContentDataRecord.Title, ContentDataRecord.Suffix);
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(50922524713932581);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE);
                                 break;
                                 
                             // Suffix and title changes rebuild the name but skip validation here,
                             // so their error state is refreshed only by the check at the end when
                             // the message carries a validation rule.
-                            case 50922524721816677:
+                            case Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE:
                                 ContentDataRecord.Suffix = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, ContentDataRecord.GivenName, ContentDataRecord.Title, ContentDataRecord.Suffix);
                                 break;
                                 
-                            case 50922524721962890:
+                            case Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE:
                                 ContentDataRecord.Title = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, ContentDataRecord.GivenName, ContentDataRecord.Title, ContentDataRecord.Suffix);
                                 break;
 
                             // Sex is handed to the data service and is not stored as a name part.
-                            case 50922524714169122:
+                            case Constants.SUBJ_DOC_SEX_INFOTYPECODE:
                                 _DataService.UpdateSubjectSex(ContentDataRecord, txt);
                                 break;
                         }
@@ -97,34 +97,34 @@ namespace Fenvalix.MainApp
                             // These two codes write the same surname. Each revalidates the other
                             // field, so whichever one was edited, the twin's error display stays
                             // in step with the shared value.
-                            case 50922524721245718:
+                            case Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
                                 // For single-name subject types the display name is the surname
                                 // alone, and the empty strings keep the other parts out of it.
                                 ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(79695149254341597);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
                                 break;
 
-                            case 79695149254341597:
+                            case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
                                 ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(50922524721245718);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE);
                                 break;
 
                             // GivenName is stored, but the rebuilt name still uses only the
                             // surname, so this edit leaves the display name as it was.
-                            case 50922524721797043:
+                            case Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE:
                                 ContentDataRecord.GivenName = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(50922524721797043);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE);
                                 break;
 
                             // Entity type is written by column name, with no name rebuild and no
                             // validation.
-                            case 200729218838089937:
+                            case Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE:
                                 ContentDataRecord["ENTITYTYPE"] = txt;
                                 break;
                         }
@@ -133,47 +133,47 @@ namespace Fenvalix.MainApp
                     case (ESubjectType.Building):
                         switch(ffcMsg.InfoType)
                         {
-                            case 50922524721169605:
+                            case Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
                                 ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(79695149254341597);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
                                 break;
 
-                            // The code 79695149254341597 also appears for Police, Alias and
+                            // The code Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE also appears for Police, Alias and
                             // Company. The outer switch on subject type decides which twin field
                             // it is paired with.
-                            case 79695149254341597:
+                            case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
                                 ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(50922524721169605);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE);
                                 break;
 
-                            case 50922524713732858:
+                            case Constants.SUBJ_DOC_HOUSENUM_INFOTYPECODE:
                                 ContentDataRecord.GivenName = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(50922524713732858);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_HOUSENUM_INFOTYPECODE);
                                 break;
 
                             // For Address, title and suffix are validated here, unlike the Officer
                             // branch.
-                            case 50922524714161339:
+                            case Constants.SUBJ_DOC_STREET_INFOTYPECODE:
                                 ContentDataRecord.Title = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(50922524714161339);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_STREET_INFOTYPECODE);
                                 break;
 
-                            case 50922524721911197:
+                            case Constants.SUBJ_DOC_FORMERLY_INFOTYPECODE:
                                 ContentDataRecord.Suffix = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(50922524721911197);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_FORMERLY_INFOTYPECODE);
                                 break;
 
-                            case 200729335670194580:
+                            case Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE:
                                 ContentDataRecord["ENTITYTYPE"] = txt;
                                 break;
                         }
@@ -182,45 +182,45 @@ namespace Fenvalix.MainApp
                     case (ESubjectType.Ship):
                         switch(ffcMsg.InfoType)
                         {
-                            // For Alias and Company, 79695149254341597 is the field edited first
+                            // For Alias and Company, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE is the field edited first
                             // in its pair. Its revalidation target is the type-specific twin, not
                             // itself.
-                            case 79695149254341597:
+                            case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
                                 ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(256397323669853457);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE);
                                 break;
 
-                            case 256397323669853457:
+                            case Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
                                 ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(79695149254341597);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
                                 break;
 
-                            case 200732512290985530:
+                            case Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE:
                                 ContentDataRecord.GivenName = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(200732512290985530);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE);
                                 break;
 
-                            case 200903824592535146:
+                            case Constants.SUBJ_DOC_SHIPCALLSIGN_INFOTYPECODE:
                                 ContentDataRecord.Title = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(200903824592535146);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_SHIPCALLSIGN_INFOTYPECODE);
                                 break;
 
-                            case 204042399644568900:
+                            case Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE:
                                 ContentDataRecord.Suffix = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(204042399644568900);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE);
                                 break;
 
-                            case 200729387923433806:
+                            case Constants.SUBJ_SHIPTYPE_INFOTYPECODE:
                                 ContentDataRecord["ENTITYTYPE"] = txt;
                                 break;
                         }
@@ -229,42 +229,42 @@ namespace Fenvalix.MainApp
                     case (ESubjectType.Company):
                         switch(ffcMsg.InfoType)
                         {
-                            case 79695149254341597:
+                            case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
                                 ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(200583198874438432);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE);
                                 break;
 
-                            case 200583198874438432:
+                            case Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
                                 ReloadActualSubjectName(ContentDataRecord, txt, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(79695149254341597);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
                                 break;
 
-                            case 200732604127353960:
+                            case Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE:
                                 ContentDataRecord.GivenName = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(200732604127353960);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE);
                                 break;
 
-                            case 200732625134553461:
+                            case Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE:
                                 ContentDataRecord.Title = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(200732625134553461);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE);
                                 break;
 
-                            case 200732657043759779:
+                            case Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE:
                                 ContentDataRecord.Suffix = txt;
                                 ReloadActualSubjectName(ContentDataRecord, ContentDataRecord.Surname, "", "", "");
                                 ((ValidatingExpandoVM)ContentDataRecord).Validate();
-                                RevalidateFieldModels(200732657043759779);
+                                RevalidateFieldModels(Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE);
                                 break;
 
-                            case 200729414757766841:
+                            case Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE:
                                 ContentDataRecord["ENTITYTYPE"] = txt;
                                 break;
                         }
