@@ -95,15 +95,15 @@ namespace Fenvalix.MainApp
 
                                     // Only an Individual subject fills all four name parts; the
                                     // other types fill only Surname.
-                                    if (field.INFOTYPECODE == 50922524713815216)
+                                    if (field.INFOTYPECODE == Constants.SUBJ_DOC_SURNAME_INFOTYPECODE)
                                         //MAIN_NAME_SURNAME
                                         _selectedSubject.Surname = _selectedSubject[key].ToString();
-                                    else if (field.INFOTYPECODE == 50922524713932581)
+                                    else if (field.INFOTYPECODE == Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE)
                                         //MAIN_NAME_FIRST_NAME
                                         _selectedSubject.GivenName = _selectedSubject[key].ToString();
-                                    else if (field.INFOTYPECODE == 50922524721962890)
+                                    else if (field.INFOTYPECODE == Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE)
                                         _selectedSubject.Title = _selectedSubject[key].ToString();
-                                    else if (field.INFOTYPECODE == 50922524721816677)
+                                    else if (field.INFOTYPECODE == Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE)
                                         _selectedSubject.Suffix = _selectedSubject[key].ToString();
                                     break;
                                 }
@@ -112,28 +112,28 @@ namespace Fenvalix.MainApp
                                     // A field changes the name only when its type matches the
                                     // selected subject's own type.
                                     if ((ESubjectType)_selectedSubject.SubjectType == ESubjectType.Nonindividual
-                                        && field.INFOTYPECODE == 50922524721245718)
+                                        && field.INFOTYPECODE == Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE)
                                         _selectedSubject.Surname = _selectedSubject[key].ToString();
                                     break;
                                 }
                             case ESubjectType.Firearm:
                                 {
                                     if ((ESubjectType)_selectedSubject.SubjectType == ESubjectType.Firearm
-                                        && field.INFOTYPECODE == 50922524721169605)
+                                        && field.INFOTYPECODE == Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE)
                                         _selectedSubject.Surname = _selectedSubject[key].ToString();
                                     break;
                                 }
                             case ESubjectType.Ship:
                                 {
                                     if ((ESubjectType)_selectedSubject.SubjectType == ESubjectType.Ship
-                                        && field.INFOTYPECODE == 256397323669853457)
+                                        && field.INFOTYPECODE == Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE)
                                         _selectedSubject.Surname = _selectedSubject[key].ToString();
                                     break;
                                 }
                             case ESubjectType.Artifact:
                                 {
                                     if ((ESubjectType)_selectedSubject.SubjectType == ESubjectType.Artifact
-                                        && field.INFOTYPECODE == 200583198874438432)
+                                        && field.INFOTYPECODE == Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE)
                                         _selectedSubject.Surname = _selectedSubject[key].ToString();
                                     break;
                                 }
