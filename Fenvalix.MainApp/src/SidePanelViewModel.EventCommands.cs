@@ -418,31 +418,31 @@ namespace Fenvalix.MainApp
 				{
 					// Several codes map to the same NameN field, so different info types can fill
 					// the list from the same participant column.
-					case 50922524713815216L:	aboutField = "Name1"; break;
-					case 50922524713932581L:	aboutField = "Name2"; break;
-					case 50922524721962890L:	aboutField = "Name3"; break;
-					case 50922524721816677L:	aboutField = "Name4"; break;
-					case 50922524721245718L:	aboutField = "Name1"; break;
-					case 50922524721797043L:	aboutField = "Name2"; break;
-					case 50922524721169605L:	aboutField = "Name1"; break;
-					case 50922524714161339L:	aboutField = "Name3"; break;
-					case 50922524721911197L:	aboutField = "Name4"; break;
-					case 256397323669853457L:	aboutField = "Name1"; break;
-					case 200732512290985530L:	aboutField = "Name2"; break;
-					case 200903824592535146L:	aboutField = "Name3"; break;
-					case 204042399644568900L:	aboutField = "Name4"; break;
-					case 200583198874438432L:	aboutField = "Name1"; break;
-					case 200732604127353960L:	aboutField = "Name2"; break;
-					case 200732625134553461L:	aboutField = "Name3"; break;
-					case 200732657043759779L:	aboutField = "Name4"; break;
+					case Constants.SUBJ_DOC_SURNAME_INFOTYPECODE:	aboutField = "Name1"; break;
+					case Constants.SUBJ_DOC_GIVENNAME_INFOTYPECODE:	aboutField = "Name2"; break;
+					case Constants.SUBJ_DOC_PREFIXNAME_INFOTYPECODE:	aboutField = "Name3"; break;
+					case Constants.SUBJ_DOC_SUFFIXNAME_INFOTYPECODE:	aboutField = "Name4"; break;
+					case Constants.SUBJ_DOC_BUSINESSNAME_INFOTYPECODE:	aboutField = "Name1"; break;
+					case Constants.SUBJ_DOC_OWNERNAME_INFOTYPECODE:	aboutField = "Name2"; break;
+					case Constants.SUBJ_DOC_BUILDINGNAME_INFOTYPECODE:	aboutField = "Name1"; break;
+					case Constants.SUBJ_DOC_STREET_INFOTYPECODE:	aboutField = "Name3"; break;
+					case Constants.SUBJ_DOC_FORMERLY_INFOTYPECODE:	aboutField = "Name4"; break;
+					case Constants.SUBJ_DOC_SHIPNAME_IR_INFOTYPECODE:	aboutField = "Name1"; break;
+					case Constants.SUBJ_DOC_SHIPREGISTRATION_INFOTYPECODE:	aboutField = "Name2"; break;
+					case Constants.SUBJ_DOC_SHIPCALLSIGN_INFOTYPECODE:	aboutField = "Name3"; break;
+					case Constants.SUBJ_DOC_SHIPOWNER_INFOTYPECODE:	aboutField = "Name4"; break;
+					case Constants.SUBJ_DOC_ARTIFACTNAME_INFOTYPECODE:	aboutField = "Name1"; break;
+					case Constants.SUBJ_DOC_ARTIFACTMAKER_INFOTYPECODE:	aboutField = "Name2"; break;
+					case Constants.SUBJ_DOC_ARTIFACT_ORIG_OWNER_INFOTYPECODE:	aboutField = "Name3"; break;
+					case Constants.SUBJ_DOC_ARTIFACT_CURRENT_OWNER_INFOTYPECODE:	aboutField = "Name4"; break;
 
 					// place
-					case 50922524710717917L:	aboutField = "ADM0PLACE"; break;
-					case 50922524721441076L:	aboutField = "ADM1PLACE"; break;
-					case 50922524721093122L:	aboutField = "ADM2PLACE"; break;
-					case 50922524713265689L:	aboutField = "ADM3PLACE"; break;
-					case 50922524713647603L:	aboutField = "ADM4PLACE"; break;
-					case 50922524713571722L:	aboutField = "ADM5PLACE"; break;
+					case Constants.PLACE_INFOTYPE_COUNTRY:	aboutField = "ADM0PLACE"; break;
+					case Constants.PLACE_INFOTYPE_1STADMIN:	aboutField = "ADM1PLACE"; break;
+					case Constants.PLACE_INFOTYPE_2NDADMIN:	aboutField = "ADM2PLACE"; break;
+					case Constants.PLACE_INFOTYPE_PARISH:	aboutField = "ADM3PLACE"; break;
+					case Constants.PLACE_INFOTYPE_TOWNSHIP:	aboutField = "ADM4PLACE"; break;
+					case Constants.PLACE_INFOTYPE_LOCALITY:	aboutField = "ADM5PLACE"; break;
 
 					// An unknown code skips the participant, so an unmapped code leaves the list
 					// unchanged apart from sorting.
