@@ -1930,14 +1930,14 @@ namespace Fenvalix.MainApp
 		{
 			string subjAgeStr = "";
 
-			// Information Record Element 50922524714005540 Age in Events
-			subjAgeStr = _DataService.GetDataAccess().GetDetailContentItem(50922524714005540, subjitem.SUBJECTDOCUMENTID);
+			// Information Record Element Constants.SUBJ_DOC_AGE_INFOTYPECODE Age in Events
+			subjAgeStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGE_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
 			// The age source is tried in a fixed order: age in events, then approximate age, then
 			// current age, then years and months. The first value that is not empty wins.
 			if (String.IsNullOrEmpty(subjAgeStr))
 			{
-				// Information Record Elements 50922524720815894 Approximate Age
-				subjAgeStr = _DataService.GetDataAccess().GetDetailContentItem(50922524720815894, subjitem.SUBJECTDOCUMENTID);
+				// Information Record Elements Constants.SUBJ_DOC_AGERND5_INFOTYPECODE Approximate Age
+				subjAgeStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGERND5_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
 				int ibase = 0;
 				if (subjAgeStr != null && int.TryParse(subjAgeStr.Trim(), out ibase))
 				{
@@ -1952,8 +1952,8 @@ namespace Fenvalix.MainApp
 
 			if (String.IsNullOrEmpty(subjAgeStr))
 			{
-				// Information Record Element 50922524720713004 Current Age
-				subjAgeStr = _DataService.GetDataAccess().GetDetailContentItem(50922524720713004, subjitem.SUBJECTDOCUMENTID);
+				// Information Record Element Constants.SUBJ_DOC_AGENEXT_INFOTYPECODE Current Age
+				subjAgeStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGENEXT_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
 				int ibase = 0;
 				if (subjAgeStr != null && int.TryParse(subjAgeStr.Trim(), out ibase))
 				{
@@ -1967,9 +1967,9 @@ namespace Fenvalix.MainApp
 
 			if (String.IsNullOrEmpty(subjAgeStr))
 			{
-				// Information Record Elements 183105698916426549 & 183105810514736472 Years and/or months
-				string subjAgeYrsStr = _DataService.GetDataAccess().GetDetailContentItem(183105698916426549, subjitem.SUBJECTDOCUMENTID);
-				string subjAgeMonthsStr = _DataService.GetDataAccess().GetDetailContentItem(183105810514736472, subjitem.SUBJECTDOCUMENTID);
+				// Information Record Elements Constants.SUBJ_DOC_AGEYEAR_INFOTYPECODE & Constants.SUBJ_DOC_AGEMONTHS_INFOTYPECODE Years and/or months
+				string subjAgeYrsStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGEYEAR_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
+				string subjAgeMonthsStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGEMONTHS_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
 				// Both parts present gives "3y 6m". Only years gives "3". Only months gives "6m".
 				if (!String.IsNullOrEmpty(subjAgeYrsStr) && !String.IsNullOrEmpty(subjAgeMonthsStr))
 					subjAgeStr = subjAgeYrsStr + "y " + subjAgeMonthsStr + "m";
