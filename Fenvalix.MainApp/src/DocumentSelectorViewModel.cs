@@ -51,41 +51,41 @@ namespace Fenvalix.MainApp
                 switch (_SubjTabType)
                 {
                     case EChildListTabType.DocumentsList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122615654255646334L); 
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.GENERIC_LINKS); 
                         break;
                     case EChildListTabType.LinkableDocumentsList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122615675515289208L); 
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.CENSUS_LINKS); 
                         break;
                     case EChildListTabType.WorkspaceDocumentsList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122615707502329992L); 
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.DIRECTORY_LINKS); 
                         break;
                     case EChildListTabType.ActiveDocumentsList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122615687541279102L); 
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.CIVIL_LINKS); 
                         break;
                     case EChildListTabType.TemplateDocumentList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122615692856849235L);
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.RELIGIOUS_LINKS);
                         break;
                     case EChildListTabType.CombinedDocumentList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 162941317984816454L);
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.LAND_LINKS);
                         break;
                     case EChildListTabType.DocumentTemplatesList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122615719898066058L);
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.NEWS_LINKS);
                         break;
                     case EChildListTabType.TemplateDocsList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122615724416087369L);
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.COMMS_LINKS);
                         break;
                     case EChildListTabType.PrecedentDocsList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122624554281792289L);
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.BUSINESS_LINKS);
                         break;
                     case EChildListTabType.NotePrecedentDocsList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122624566611719420L);
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.HIST_LINKS);
                         break;
                     case EChildListTabType.NoteTemplateDocsList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 122615738032099294L);
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.IMAGE_LINKS);
                         break;
                     case EChildListTabType.BAT_List:
                     case EChildListTabType.SourceList:
-                        _SelectedTreeItem = FindNavTreeModel(122615619322959922L, 134029557269219289L); 
+                        _SelectedTreeItem = FindNavTreeModel(Constants.DOCUMENT_LINKS, Constants.ALLRECORD_LINKS); 
                         break;
                 }
                 // A tab type with no case leaves the previous node in place, so the selected flag
@@ -174,37 +174,37 @@ namespace Fenvalix.MainApp
             switch (SubjTabType)
             {
                 case EChildListTabType.DocumentsList:
-                    listID = 50919782746649404L;
+                    listID = Constants.GENERIC_GROUP;
                     break;
                 case EChildListTabType.TemplateDocumentList:
-                    listID = 50919782746476683L;
+                    listID = Constants.RELIGIOUS_RECS_GROUP;
                     break;
                 case EChildListTabType.CombinedDocumentList:
-                    listID = 50919782746372850L;
+                    listID = Constants.LAND_PROP_GROUP;
                     break;
                 case EChildListTabType.LinkableDocumentsList:
-                    listID = 82928144543919057L;
+                    listID = Constants.ALL_CENSUSES;
                     break;
                 case EChildListTabType.ActiveDocumentsList:
-                    listID = 82926535877273819L;
+                    listID = Constants.CIVIL_RECORDS_GROUP;
                     break;
                 case EChildListTabType.WorkspaceDocumentsList:
-                    listID = 50919782746299556L;
+                    listID = Constants.DIRECTORIES_GROUP;
                     break;
                 case EChildListTabType.DocumentTemplatesList:
-                    listID = 50919782746392794L;
+                    listID = Constants.NEWSPAPERS_GROUP;
                     break;
                 case EChildListTabType.TemplateDocsList:
-                    listID = 50919782746225440L;
+                    listID = Constants.CORRESPONDENCE_GROUP;
                     break;
                 case EChildListTabType.PrecedentDocsList:
-                    listID = 50919782746344993L;
+                    listID = Constants.BUSINESSES_GROUP;
                     break;
                 case EChildListTabType.NoteTemplateDocsList:
-                    listID = 50919782746216930L;
+                    listID = Constants.IMAGES_GROUP;
                     break;
                 case EChildListTabType.NotePrecedentDocsList:
-                    listID = 84516745283697346L;
+                    listID = Constants.HISTORICAL_RECS_GROUP;
                     break;
                 case EChildListTabType.SourceList:
                     listID = 50919782746319187L;
@@ -354,39 +354,39 @@ namespace Fenvalix.MainApp
             switch (SubjTabType)
             {
                 case EChildListTabType.LinkableDocumentsList:
-                    listID = 82928144543919057L;
+                    listID = Constants.ALL_CENSUSES;
                     break;
 
                 case EChildListTabType.WorkspaceDocumentsList:
-                    listID = 50919782746299556L;
+                    listID = Constants.DIRECTORIES_GROUP;
                     break;
 
                 case EChildListTabType.ActiveDocumentsList:
-                    listID = 82926535877273819L;
+                    listID = Constants.CIVIL_RECORDS_GROUP;
                     break;
 
                 case EChildListTabType.TemplateDocumentList:
-                    listID = 50919782746476683L;
+                    listID = Constants.RELIGIOUS_RECS_GROUP;
                     break;
 
                 case EChildListTabType.CombinedDocumentList:
-                    listID = 50919782746372850L;
+                    listID = Constants.LAND_PROP_GROUP;
                     break;
 
                 case EChildListTabType.DocumentTemplatesList:
-                    listID = 50919782746392794L;
+                    listID = Constants.NEWSPAPERS_GROUP;
                     break;
 
                 case EChildListTabType.PrecedentDocsList:
-                    listID = 50919782746344993L;
+                    listID = Constants.BUSINESSES_GROUP;
                     break;
 
                 case EChildListTabType.NotePrecedentDocsList:
-                    listID = 84516745283697346L;
+                    listID = Constants.HISTORICAL_RECS_GROUP;
                     break;
 
                 case EChildListTabType.NoteTemplateDocsList:
-                    listID = 50919782746216930L;
+                    listID = Constants.IMAGES_GROUP;
                     break;
 
                 default:
