@@ -530,7 +530,7 @@ namespace Fenvalix.MainApp
                         EnableSelections = true,
                         ReportType = EReportTypes.Special,
                         ReportTemplateGroup = DocListItemModel.RECORD_TEMPLATE_GROUP,
-                        SpecialTemplateGroup = _SelectedTreeItem.ItemID == 82927114939883488 ? 0 : _SelectedTreeItem.ItemID,
+                        SpecialTemplateGroup = _SelectedTreeItem.ItemID == Constants.ALL_DOCUMENTS ? 0 : _SelectedTreeItem.ItemID,
                         ApplyFilter = _FilterActive
                     });
 
@@ -581,7 +581,7 @@ namespace Fenvalix.MainApp
                     }
                     if (lVal == 1)
                     {
-                        spclTemplateGroup = _SelectedTreeItem.ItemID == 82927114939883488 ? 0 : _SelectedTreeItem.ItemID;
+                        spclTemplateGroup = _SelectedTreeItem.ItemID == Constants.ALL_DOCUMENTS ? 0 : _SelectedTreeItem.ItemID;
                     }
                     Messenger.Default.Send<RunReportMessage>(new RunReportMessage()
                     {
@@ -1280,7 +1280,7 @@ namespace Fenvalix.MainApp
                 {
                     // This tree item ID marks the favourites group under which favourite templates
                     // are placed.
-                    if (nt.ItemID == 50919782746507724)
+                    if (nt.ItemID == Constants.FAVORITE_RECS_GROUP)
                     {
                         _favoriteParent = nt;
                     }
@@ -1519,11 +1519,11 @@ namespace Fenvalix.MainApp
             });
 
             // Description
-            if (selectedInfoType == 50919782746216930 ||
-                selectedInfoType == 50922030588526043 ||
-                selectedInfoType == 50922030588982680 ||
-                selectedInfoType == 50922030589897915 ||
-                selectedInfoType == 50922030589909349)
+            if (selectedInfoType == Constants.IMAGES_GROUP ||
+                selectedInfoType == Constants.MAP_TEMPLATE ||
+                selectedInfoType == Constants.PHOTO_TEMPLATE ||
+                selectedInfoType == Constants.VIDEO_TEMPLATE ||
+                selectedInfoType == Constants.AUDIO_TEMPLATE)
             {
                 // Shown at position 4, straight after the four fixed columns; the hidden variant
                 // below uses PositionIndex -1, which these settings use for hidden columns.
@@ -1569,11 +1569,11 @@ namespace Fenvalix.MainApp
             }
 
             // Filename
-            if (selectedInfoType == 50919782746216930 ||
-                selectedInfoType == 50922030588526043 ||
-                selectedInfoType == 50922030588982680 ||
-                selectedInfoType == 50922030589897915 ||
-                selectedInfoType == 50922030589909349)
+            if (selectedInfoType == Constants.IMAGES_GROUP ||
+                selectedInfoType == Constants.MAP_TEMPLATE ||
+                selectedInfoType == Constants.PHOTO_TEMPLATE ||
+                selectedInfoType == Constants.VIDEO_TEMPLATE ||
+                selectedInfoType == Constants.AUDIO_TEMPLATE)
             {
                 // Shown at position 5, after Description; together with the column above these two
                 // are the only ones whose visibility depends on the template.
