@@ -1221,9 +1221,9 @@ namespace Fenvalix.MainApp
                 long eventID = 0;
 
                 //census
-                if (evType == 50921392431450691)                     //census
+                if (evType == Constants.CENSUS_EVENTTYPE)                     //census
                     eventRec.IsChecked = IncludeCensusEvents && eventRec.IsCheckedOriginalValue;
-                else if (evType == 50921392431580834)                //residence
+                else if (evType == Constants.RESIDENCE_EVENTTYPE)                //residence
                     eventRec.IsChecked = IncludeResidenceEvents && eventRec.IsCheckedOriginalValue;
 
                 // For birth and death events, eventID becomes the SUBJECT1ID of the principal
@@ -1231,7 +1231,7 @@ namespace Fenvalix.MainApp
                 // when there is no principal, and then no vitals are recorded for that event.
                 if (eventRec.Model.SourceType == ETreeSourceType.AssertedTargetModel)
                 {
-                    if (evType == 50921392429831852 || evType == 50921392431870872) //birth or death event
+                    if (evType == Constants.BIRTH_EVENTTYPE || evType == Constants.DEATH_EVENTTYPE) //birth or death event
                     {
                         foreach (AssertedTargetModelVM atmRec in ((eventRec.Model as EventGridModel).SourceObject as AssertedTargetModelVM).SubGroups)
                         {
@@ -1332,31 +1332,31 @@ namespace Fenvalix.MainApp
                                 // For this event type, the event notes of participants after the
                                 // first one follow ApplyCensusSummaryToAll. Unlike the other rows,
                                 // this result does not depend on the event row's check.
-                                if (evType == 50921392431450691 && atntRec.Column1Text.StartsWith("Event Notes") && givenIndex > 1)    //census
+                                if (evType == Constants.CENSUS_EVENTTYPE && atntRec.Column1Text.StartsWith("Event Notes") && givenIndex > 1)    //census
                                     atntRec.IsChecked = ApplyCensusSummaryToAll && atntRec.IsCheckedOriginalValue;
                             }
                         }
                     }
                     else if (subRec.Column1Text.StartsWith("Date") && eventID > 0)
                     {
-                        if (evType == 50921392429831852)   //Birth
+                        if (evType == Constants.BIRTH_EVENTTYPE)   //Birth
                         {
                             // One entry is added per principal subject. A second birth or death
                             // event for the same subject would throw here.
                             birthDateDict.Add(eventID, subRec.Column2Text);
                         }
-                        else if (evType == 50921392431870872)    //Death
+                        else if (evType == Constants.DEATH_EVENTTYPE)    //Death
                         {
                             deathDateDict.Add(eventID, subRec.Column2Text);
                         }
                     }
                     else if (subRec.Column1Text.StartsWith("Place:") && eventID > 0)
                     {
-                        if (evType == 50921392429831852)   //Birth
+                        if (evType == Constants.BIRTH_EVENTTYPE)   //Birth
                         {
                             birthLocationDict.Add(eventID, subRec.Column2Text);
                         }
-                        else if (evType == 50921392431870872) //Death
+                        else if (evType == Constants.DEATH_EVENTTYPE) //Death
                         {
                             deathLocationDict.Add(eventID, subRec.Column2Text);
                         }
@@ -1645,7 +1645,7 @@ namespace Fenvalix.MainApp
                 case EOverlayScreenType.Document:
                     exportType = ESyncExportType.Document;
                     //if you're exporting related images, you also have to choose that option at the data level
-                    if (RecordType == 50922030588982680 || RecordType == 50922030588526043 || RecordType == 50922030589909349 || RecordType == 50922030589897915)
+                    if (RecordType == Constants.PHOTO_TEMPLATE || RecordType == Constants.MAP_TEMPLATE || RecordType == Constants.AUDIO_TEMPLATE || RecordType == Constants.VIDEO_TEMPLATE)
                         exportType = ESyncExportType.Image;
                     break;
                 case EOverlayScreenType.Subject:
@@ -2960,15 +2960,15 @@ namespace Fenvalix.MainApp
                             SelectedFamily = null;
 
                             //populate participants with no subject
-                            var feWired = (RecordType == 50922030588982680) || (RecordType == 50922030588526043) ||
-                                (RecordType == 50922030589909349) || (RecordType == 50922030589897915);
+                            var feWired = (RecordType == Constants.PHOTO_TEMPLATE) || (RecordType == Constants.MAP_TEMPLATE) ||
+                                (RecordType == Constants.AUDIO_TEMPLATE) || (RecordType == Constants.VIDEO_TEMPLATE);
                             foreach (TreeGridRecordVM subRec in _PeopleItemsSet)
                             {
                                 var sourceSub = feWired;
                                 foreach (AssertedTargetModelVM atm in _CurrentDocument.Events)
                                 {
-                                    if ((atm.TargetTypeCode == 50921392429831852 || atm.TargetTypeCode == 81658910404653512 || atm.TargetTypeCode == 115729097255000166 ||
-                                         atm.TargetTypeCode == 50921392431870872 || atm.TargetTypeCode == 50921392431819928) && atm.SUBJECT1ID == subRec.SubjectID)
+                                    if ((atm.TargetTypeCode == Constants.BIRTH_EVENTTYPE || atm.TargetTypeCode == Constants.BAPTISM_EVENTTYPE || atm.TargetTypeCode == Constants.CHRISTENING_EVENTTYPE ||
+                                         atm.TargetTypeCode == Constants.DEATH_EVENTTYPE || atm.TargetTypeCode == Constants.BURIAL_EVENTTYPE) && atm.SUBJECT1ID == subRec.SubjectID)
                                     {
                                         sourceSub = false;
                                         break;
@@ -2980,12 +2980,12 @@ namespace Fenvalix.MainApp
                             var templateType = _DataService.GetCurrentDocument().TEMPLATECODE;
                             // For these templates, the article title info is copied onto the
                             // source, along with the document date.
-                            if (templateType == 50922030587102069 || templateType == 117763316331499440)
+                            if (templateType == Constants.DOC_OBITUARY_TEMPLATECODE || templateType == Constants.DOC_NEWSARTICLE_TEMPLATECODE)
                             {
                                 //set article info
                                 foreach (DOCUMENTCOMMONCONTENTVM dm in _DataService.GetCurrentDocument().CommonContentRecs)
                                 {
-                                    if (dm.INFOTYPECODE == 241752592797381584 && dm.VALUE != null)
+                                    if (dm.INFOTYPECODE == Constants.DOC_NEWSTOPIC_INFOTYPECODE && dm.VALUE != null)
                                     {
                                         //copy to source
                                         _CurrentDocument.SOURCE.DocArticleTitle = dm.VALUE.ToString();
@@ -3189,8 +3189,8 @@ namespace Fenvalix.MainApp
             if (RecordClass == EOverlayScreenType.Document)
             {
                 //There could be a situation where there are multiple people and no families or events. User should be able to continue processing...no messages.
-                if ((RecordType == 50922030588982680) || (RecordType == 50922030588526043) || 
-                    (RecordType == 50922030589909349) || (RecordType == 50922030589897915))
+                if ((RecordType == Constants.PHOTO_TEMPLATE) || (RecordType == Constants.MAP_TEMPLATE) || 
+                    (RecordType == Constants.AUDIO_TEMPLATE) || (RecordType == Constants.VIDEO_TEMPLATE))
                 {
                     return true;
                 }
