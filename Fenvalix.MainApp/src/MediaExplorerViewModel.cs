@@ -380,7 +380,7 @@ namespace Fenvalix.MainApp
         {
             // The same column-set code is used in SaveColumns, so saved settings are read back
             // from here.
-            CUSTOMCOLUMNSET mgSet = _DataService.GetDataAccess().GetColumnSetByCode(305994984583697557);
+            CUSTOMCOLUMNSET mgSet = _DataService.GetDataAccess().GetColumnSetByCode(Constants.MEDIA_EXPLR_GROUP);
             MainGridSettings results;
             if (mgSet == null)
             {
@@ -420,7 +420,7 @@ namespace Fenvalix.MainApp
                 string mfSettings = Serializer.Serialize(settingsToStore);
                 SQLiteDataAccess SQLDB = _DataService.GetDataAccess();
                 if (SQLDB != null)
-                    SQLDB.UpdateCustomColumnSettings(mfSettings, "", 305994984583697557);
+                    SQLDB.UpdateCustomColumnSettings(mfSettings, "", Constants.MEDIA_EXPLR_GROUP);
             }
             catch (Exception ex)
             {
