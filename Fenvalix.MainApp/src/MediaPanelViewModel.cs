@@ -1008,9 +1008,9 @@ namespace Fenvalix.MainApp
             MediaLinks = docpkg.MediaLinks;
 
             // Primary marking is shown only for these three template codes.
-            PrimaryVisibility = docpkg.TEMPLATECODE == 50922030588982680 ||     // regular letter
-                                docpkg.TEMPLATECODE == 50922030588526043 ||     // report nt
-                                docpkg.TEMPLATECODE == 50922030589897915        // report
+            PrimaryVisibility = docpkg.TEMPLATECODE == Constants.PHOTO_TEMPLATE ||     // regular letter
+                                docpkg.TEMPLATECODE == Constants.MAP_TEMPLATE ||     // report nt
+                                docpkg.TEMPLATECODE == Constants.VIDEO_TEMPLATE        // report
                                 ? true : false;
 
             bool displayPresentedTo = false;
