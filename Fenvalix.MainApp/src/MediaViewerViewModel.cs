@@ -565,7 +565,7 @@ namespace Fenvalix.MainApp
                             // Performance mode is on only in the Document editor with the current
                             // template's code equal to this value. In every other case it is
                             // false.
-                            bool PerformanceModeUpdate = ((ViewerOwnerType == EMediaOwnerType.DOCUMENT) && (_DataService.GetCurrentTemplate().TEMPLATECODE == 50922030588982680L));
+                            bool PerformanceModeUpdate = ((ViewerOwnerType == EMediaOwnerType.DOCUMENT) && (_DataService.GetCurrentTemplate().TEMPLATECODE == Constants.PHOTO_TEMPLATE));
 
                             ((FenvalixImageViewer)(SupportedMediaViews[0].viewVM.View)).DisplayFile(currentFilename, PerformanceModeUpdate, ViewerSettings);
                             // The path is recorded after display so that ClearViewer can find this
