@@ -513,7 +513,7 @@ namespace Fenvalix.MainApp
                         LogUtil.Log("No Selected Tree Item.   RefreshDisplay ", ELogPriority.Information);
                         return;
                     }
-                    else  if (_SelectedTreeItem.IsGroupItem && _SelectedTreeItem.ItemID == 50919782746631922L)
+                    else  if (_SelectedTreeItem.IsGroupItem && _SelectedTreeItem.ItemID == Constants.DOCUMENT_OVERVIEW_GROUP)
                     {
                         DisplayOverviewGroup();
                     }
