@@ -121,7 +121,7 @@ namespace Fenvalix.MainApp
             ((ObjectiveEditorViewModel)this.DataContext).FinishDataSetup();
             // This view receives this message as well, so FillContentFrames renders the objective
             // form; handlers for other editor contexts ignore it.
-            EditorDataLoadedMessage contentTargetMessage = new EditorDataLoadedMessage() { EditorContext = EEditorContext.Objective, TemplateCode = 130150608030171064, TemplateFormatType = ETemplateFormatType.Form };
+            EditorDataLoadedMessage contentTargetMessage = new EditorDataLoadedMessage() { EditorContext = EEditorContext.Objective, TemplateCode = Constants.RESEARCH_OBJECTIVE_TEMPLATE, TemplateFormatType = ETemplateFormatType.Form };
             Messenger.Default.Send<EditorDataLoadedMessage>(contentTargetMessage);
 
             // Lets queued dispatcher work run before Initialize returns.
