@@ -1732,7 +1732,7 @@ namespace Fenvalix.MainApp
             // The layout is written to the objective's model, so it is persisted with the
             // objective's own save. The call below also stores it as the per-user column setting.
             _DataService.GetCurrentResearchObjective().Model.CustomTaskColumns = CustomColumns;
-            _DataService.SaveCustomColumnSettings(_DataService.GetCurrentResearchObjective().CustomTaskColumns, 130987118591740995L);
+            _DataService.SaveCustomColumnSettings(_DataService.GetCurrentResearchObjective().CustomTaskColumns, Constants.PLANNING_TASKS_LIST);
 
             return;
         }
