@@ -499,20 +499,20 @@ namespace Fenvalix.MainApp
                     // Each editor context loads and saves its column layout under its own key, and
                     // these keys must match the ones in SaveColumnDetails or a saved layout is
                     // never read back.
-                    CustomColumns = _DataService.GetCustomColumns(134929273774849531L);
+                    CustomColumns = _DataService.GetCustomColumns(Constants.DOC_TASKS_LIST);
                     break;
                 case EEditorContext.Document:
-                    CustomColumns = _DataService.GetCustomColumns(134929309812365058L);
+                    CustomColumns = _DataService.GetCustomColumns(Constants.SOURCE_TASKS_LIST);
                     break;
                 case EEditorContext.Repository:
-                    CustomColumns = _DataService.GetCustomColumns(134929668575522158L);
+                    CustomColumns = _DataService.GetCustomColumns(Constants.REPOS_TASKS_LIST);
                     break;
                 case EEditorContext.Subject:
                     // The subject context and any other context share the same layout key.
-                    CustomColumns = _DataService.GetCustomColumns(113472477268758699L);
+                    CustomColumns = _DataService.GetCustomColumns(Constants.SUBJECT_TASKS_LIST);
                     break;
                 default:
-                    CustomColumns = _DataService.GetCustomColumns(113472477268758699L);
+                    CustomColumns = _DataService.GetCustomColumns(Constants.SUBJECT_TASKS_LIST);
                     break;
 
             }
@@ -872,20 +872,20 @@ namespace Fenvalix.MainApp
             switch(EditorContext)
             {
                 case EEditorContext.Source:
-                    _DataService.SaveCustomColumnSettings(CustomColumns, 134929273774849531L);
+                    _DataService.SaveCustomColumnSettings(CustomColumns, Constants.DOC_TASKS_LIST);
                     break;
                 case EEditorContext.Document:
-                    _DataService.SaveCustomColumnSettings(CustomColumns, 134929309812365058L);
+                    _DataService.SaveCustomColumnSettings(CustomColumns, Constants.SOURCE_TASKS_LIST);
                     break;
                 case EEditorContext.Repository:
-                    _DataService.SaveCustomColumnSettings(CustomColumns, 134929668575522158L);
+                    _DataService.SaveCustomColumnSettings(CustomColumns, Constants.REPOS_TASKS_LIST);
                     break;
                 case EEditorContext.Subject:
-                    _DataService.SaveCustomColumnSettings(CustomColumns, 113472477268758699L);
+                    _DataService.SaveCustomColumnSettings(CustomColumns, Constants.SUBJECT_TASKS_LIST);
                     break;
 
                 default:
-                    _DataService.SaveCustomColumnSettings(CustomColumns, 113472477268758699L);
+                    _DataService.SaveCustomColumnSettings(CustomColumns, Constants.SUBJECT_TASKS_LIST);
                     break;
             }
         }
