@@ -151,13 +151,13 @@ namespace Fenvalix.MainApp
             // other node leaves ListModelType unchanged before the base navigation runs.
             switch (_SelectedTreeItem.ItemID)
             {
-                case 50919782746421329L: //Planning projects
+                case Constants.PROJECTS_GROUP: //Planning projects
                     ListModelType = EListModelType.PlanProject;
                     break;
-                case 50919782746550724L: //Research Objectives
+                case Constants.RESEARCH_OBJECTIVES_GROUP: //Research Objectives
                     ListModelType = EListModelType.researchobj;
                     break;
-                case 129128648335416395L: //Research Tasks
+                case Constants.RESEARCH_TASKS_GROUP: //Research Tasks
                     ListModelType = EListModelType.PlanTask;
                     break;
                 default:
@@ -346,11 +346,11 @@ namespace Fenvalix.MainApp
 
             switch (_SelectedTreeItem.ItemID)
             {
-                case 50919782746421329L: //Project
+                case Constants.PROJECTS_GROUP: //Project
                     newItemType = EListModelType.PlanProject;
                     screenType = EOverlayScreenType.Project;
                     break;
-                case 50919782746550724L: //Objective
+                case Constants.RESEARCH_OBJECTIVES_GROUP: //Objective
                     // The project count is cached and only re-queried while it is unknown or zero,
                     // so a zero result is checked again on each request but a positive count is
                     // reused. Deleting a project or receiving "DB OPEN" clears the cache.
@@ -359,7 +359,7 @@ namespace Fenvalix.MainApp
                         // This passes the tree item ID of the projects node, the same constant
                         // matched in ProcessViewNavigation, so the count is taken from the project
                         // list whichever node is selected.
-                        _NumProjects = _DataService.GetPlanningListCount(50919782746421329L);
+                        _NumProjects = _DataService.GetPlanningListCount(Constants.PROJECTS_GROUP);
                     }
                     if (_NumProjects == 0)
                     {
@@ -368,17 +368,17 @@ namespace Fenvalix.MainApp
                     newItemType = EListModelType.researchobj;
                     screenType = EOverlayScreenType.Objective;
                     break;
-                case 129128648335416395L: //Task
+                case Constants.RESEARCH_TASKS_GROUP: //Task
                     // A task needs both a project and an objective, so both cached counts are
                     // refreshed here under the same rule: query again only when the value is null
                     // or zero.
                     if (_NumProjects == null || _NumProjects == 0)
                     {
-                        _NumProjects = _DataService.GetPlanningListCount(50919782746421329L);
+                        _NumProjects = _DataService.GetPlanningListCount(Constants.PROJECTS_GROUP);
                     }
                     if (_NumObjectives == null || _NumObjectives == 0)
                     {
-                        _NumObjectives = _DataService.GetPlanningListCount(50919782746550724L);
+                        _NumObjectives = _DataService.GetPlanningListCount(Constants.RESEARCH_OBJECTIVES_GROUP);
                     }
 
                     // Either count being zero blocks the add. A null count cannot reach this point
@@ -466,13 +466,13 @@ namespace Fenvalix.MainApp
                         // ModelType. A node outside the three planning nodes sends no request.
                         switch (_SelectedTreeItem.ItemID)
                         {
-                            case 50919782746421329L: //Project
+                            case Constants.PROJECTS_GROUP: //Project
                                 eType = EOverlayScreenType.Project;
                                 break;
-                            case 50919782746550724L: //Objective
+                            case Constants.RESEARCH_OBJECTIVES_GROUP: //Objective
                                 eType = EOverlayScreenType.Objective;
                                 break;
-                            case 129128648335416395L: //Task
+                            case Constants.RESEARCH_TASKS_GROUP: //Task
                                 eType = EOverlayScreenType.Task;
                                 break;
                             default:
