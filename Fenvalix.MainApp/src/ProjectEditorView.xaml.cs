@@ -103,7 +103,7 @@ namespace Fenvalix.MainApp
             {
                 EditorContext = EEditorContext.Project
                 ,
-                TemplateCode = 130148875943155461
+                TemplateCode = Constants.RESEARCH_PROJECT_TEMPLATE
                 ,
                 TemplateFormatType = ETemplateFormatType.Form
             };
