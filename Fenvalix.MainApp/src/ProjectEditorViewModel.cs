@@ -1280,7 +1280,7 @@ namespace Fenvalix.MainApp
             ExtractColumnDetails();
             ProjectData.CustomObjectiveColumns = _CustomColumns;
             // The numeric argument is a fixed key passed through unchanged to the data service.
-            _DataService.SaveCustomColumnSettings(_DataService.GetCurrentProject().CustomObjectiveColumns, 130986808952196037L);
+            _DataService.SaveCustomColumnSettings(_DataService.GetCurrentProject().CustomObjectiveColumns, Constants.PLANNING_OBJECTIVES_LIST);
         }
 
         /// <summary>
