@@ -65,17 +65,17 @@ namespace Fenvalix.MainApp
 
             // Every group starts with no active filter. Keys must stay unique, since
             // Dictionary.Add throws on a duplicate and the constructor would fail.
-            _filterActiveDict.Add(223458184393465657L, false);
-            _filterActiveDict.Add(223458927595998034L, false);
-            _filterActiveDict.Add(223458848489601616L, false);
-            _filterActiveDict.Add(50919782746606561L, false);
-            _filterActiveDict.Add(50919782746344993L, false);
-            _filterActiveDict.Add(50919782746533625L, false);
-            _filterActiveDict.Add(200522600511637897L, false);
-            _filterActiveDict.Add(200522633360880048L, false);
-            _filterActiveDict.Add(223459049951370593L, false);
-            _filterActiveDict.Add(223459089547281081L, false);
-            _filterActiveDict.Add(223459303811382814L, false);
+            _filterActiveDict.Add(Constants.INFOREC_LIST_REPORTS_GROUP, false);
+            _filterActiveDict.Add(Constants.REPOS_LIST_REPORTS_GROUP, false);
+            _filterActiveDict.Add(Constants.SOURCE_LIST_REPORTS_GROUP, false);
+            _filterActiveDict.Add(Constants.PEOPLE_GROUP, false);
+            _filterActiveDict.Add(Constants.BUSINESSES_GROUP, false);
+            _filterActiveDict.Add(Constants.BUILDINGS_GROUP, false);
+            _filterActiveDict.Add(Constants.SHIPS_GROUP, false);
+            _filterActiveDict.Add(Constants.ARTIFACTS_GROUP, false);
+            _filterActiveDict.Add(Constants.PROJECT_LIST_REPORTS_GROUP, false);
+            _filterActiveDict.Add(Constants.OBJECTIVE_LIST_REPORTS_GROUP, false);
+            _filterActiveDict.Add(Constants.TASK_LIST_REPORTS_GROUP, false);
 
             // Uses the same permission check as the Edit/Delete menu entries, so the New button
             // appears only to users who may edit reports.
@@ -378,7 +378,7 @@ namespace Fenvalix.MainApp
             bool filteractive = false;
             // For this template group the filter state is looked up by SpecialTemplateGroup
             // instead of TEMPLATEGROUPCODE. Codes not in the dictionary run with no filter.
-            if (this.SelectedGridItem.TEMPLATEGROUPCODE == 223457817010915066L)
+            if (this.SelectedGridItem.TEMPLATEGROUPCODE == Constants.SUBJECT_LIST_REPORTS_GROUP)
             {
                 if (_filterActiveDict.ContainsKey(this.SelectedGridItem.SpecialTemplateGroup))
                 {
@@ -414,53 +414,53 @@ namespace Fenvalix.MainApp
             switch (message.ReportTemplateGroupCode)
             {
                 case Constants.PROJECT_REPORTS_GROUP:
-                    _filterActiveDict[223459089547281081L] = false;
-                    _filterActiveDict[223459303811382814L] = false;
-                    _filterActiveDict[223459049951370593L] = message.FilterActive;
+                    _filterActiveDict[Constants.OBJECTIVE_LIST_REPORTS_GROUP] = false;
+                    _filterActiveDict[Constants.TASK_LIST_REPORTS_GROUP] = false;
+                    _filterActiveDict[Constants.PROJECT_LIST_REPORTS_GROUP] = message.FilterActive;
                     break;
                 case Constants.OBJECTIVE_REPORTS_GROUP:
-                    _filterActiveDict[223459049951370593L] = false;
-                    _filterActiveDict[223459303811382814L] = false;
-                    _filterActiveDict[223459089547281081L] = message.FilterActive;
+                    _filterActiveDict[Constants.PROJECT_LIST_REPORTS_GROUP] = false;
+                    _filterActiveDict[Constants.TASK_LIST_REPORTS_GROUP] = false;
+                    _filterActiveDict[Constants.OBJECTIVE_LIST_REPORTS_GROUP] = message.FilterActive;
                     break;
                 case Constants.TASK_REPORTS_GROUP:
-                    _filterActiveDict[223459049951370593L] = false;
-                    _filterActiveDict[223459089547281081L] = false;
-                    _filterActiveDict[223459303811382814L] = message.FilterActive;
+                    _filterActiveDict[Constants.PROJECT_LIST_REPORTS_GROUP] = false;
+                    _filterActiveDict[Constants.OBJECTIVE_LIST_REPORTS_GROUP] = false;
+                    _filterActiveDict[Constants.TASK_LIST_REPORTS_GROUP] = message.FilterActive;
                     break;
                 case Constants.INFOREC_REPORTS_GROUP:
-                    _filterActiveDict[223458184393465657L] = message.FilterActive;
+                    _filterActiveDict[Constants.INFOREC_LIST_REPORTS_GROUP] = message.FilterActive;
                     break;
                 case Constants.SOURCE_REPORTS_GROUP:
-                    _filterActiveDict[223458848489601616L] = message.FilterActive;
+                    _filterActiveDict[Constants.SOURCE_LIST_REPORTS_GROUP] = message.FilterActive;
                     break;
                 case Constants.REPOS_REPORTS_GROUP:
-                    _filterActiveDict[223458927595998034L] = message.FilterActive;
+                    _filterActiveDict[Constants.REPOS_LIST_REPORTS_GROUP] = message.FilterActive;
                     break;
                 case Constants.SUBJECT_REPORTS_GROUP:
-                    _filterActiveDict[50919782746606561L] = false;
-                    _filterActiveDict[50919782746344993L] = false;
-                    _filterActiveDict[50919782746533625L] = false;
-                    _filterActiveDict[200522600511637897L] = false;
-                    _filterActiveDict[200522633360880048L] = false;
+                    _filterActiveDict[Constants.PEOPLE_GROUP] = false;
+                    _filterActiveDict[Constants.BUSINESSES_GROUP] = false;
+                    _filterActiveDict[Constants.BUILDINGS_GROUP] = false;
+                    _filterActiveDict[Constants.SHIPS_GROUP] = false;
+                    _filterActiveDict[Constants.ARTIFACTS_GROUP] = false;
                     // All five special groups are cleared before the switch, so an unknown
                     // SpecialTemplateGroup leaves them all inactive.
                     switch(message.SpecialTemplateGroup)
                     {
-                        case 50919782746606561L:
-                            _filterActiveDict[50919782746606561L] = message.FilterActive;
+                        case Constants.PEOPLE_GROUP:
+                            _filterActiveDict[Constants.PEOPLE_GROUP] = message.FilterActive;
                             break;
-                        case 50919782746344993L:
-                            _filterActiveDict[50919782746344993L] = message.FilterActive;
+                        case Constants.BUSINESSES_GROUP:
+                            _filterActiveDict[Constants.BUSINESSES_GROUP] = message.FilterActive;
                             break;
-                        case 50919782746533625L:
-                            _filterActiveDict[50919782746533625L] = message.FilterActive;
+                        case Constants.BUILDINGS_GROUP:
+                            _filterActiveDict[Constants.BUILDINGS_GROUP] = message.FilterActive;
                             break;
-                        case 200522600511637897L:
-                            _filterActiveDict[200522600511637897L] = message.FilterActive;
+                        case Constants.SHIPS_GROUP:
+                            _filterActiveDict[Constants.SHIPS_GROUP] = message.FilterActive;
                             break;
-                        case 200522633360880048L:
-                            _filterActiveDict[200522633360880048L] = message.FilterActive;
+                        case Constants.ARTIFACTS_GROUP:
+                            _filterActiveDict[Constants.ARTIFACTS_GROUP] = message.FilterActive;
                             break;
                         default:
                             break;
@@ -521,7 +521,7 @@ namespace Fenvalix.MainApp
                     {
                         // New reports are refused for the group with this ItemID and for any group
                         // that has subgroups, so reports are added only to leaf groups.
-                        return _SelectedTreeItem.ItemID != 222273121447557028L && (this._SelectedTreeItem.SubGroups == null || this._SelectedTreeItem.SubGroups.Count == 0) && _ConfigService.CanEditReports(false);
+                        return _SelectedTreeItem.ItemID != Constants.ALL_REPORTS_GROUP && (this._SelectedTreeItem.SubGroups == null || this._SelectedTreeItem.SubGroups.Count == 0) && _ConfigService.CanEditReports(false);
                     }
                     return base.CanExecuteNewItem();
                 default:
