@@ -1586,35 +1586,35 @@ namespace Fenvalix.MainApp
             // into the default branch until a case is added here.
             switch (SourceData.SOURCETEMPLATECODE)
             {
-                case 77729153271532533:     // Case File
-                    columnSettingRecordCode = 273908250448047249;
+                case Constants.SOURCE_TEMPLATE_BOOK:     // Case File
+                    columnSettingRecordCode = Constants.SOURCE_BOOK_INFORECS_LIST;
                     break;
-                case 77761008260643179:     // Document Library Item
-                    columnSettingRecordCode = 273908272593753978;
+                case Constants.SOURCE_TEMPLATE_CERTIFICATE:     // Document Library Item
+                    columnSettingRecordCode = Constants.SOURCE_CERT_INFORECS_LIST;
                     break;
-                case 77763030526919243:     // News Article
-                    columnSettingRecordCode = 273908280185512363;
+                case Constants.SOURCE_TEMPLATE_JOURNAL:     // News Article
+                    columnSettingRecordCode = Constants.SOURCE_JOURNAL_INFORECS_LIST;
                     break;
-                case 77764373485236449:     // OTS Template
-                    columnSettingRecordCode = 273908287583886614;
+                case Constants.SOURCE_TEMPLATE_NEWSPAPER:     // OTS Template
+                    columnSettingRecordCode = Constants.SOURCE_NEWS_INFORECS_LIST;
                     break;
-                case 77765119095430818:     // Quote Source
-                    columnSettingRecordCode = 273908292018955009;
+                case Constants.SOURCE_TEMPLATE_REGISTER:     // Quote Source
+                    columnSettingRecordCode = Constants.SOURCE_REG_INFORECS_LIST;
                     break;
-                case 77765378580141533:     // Survey Source
-                    columnSettingRecordCode = 273908296104579926;
+                case Constants.SOURCE_TEMPLATE_DOCUMENT:     // Survey Source
+                    columnSettingRecordCode = Constants.SOURCE_DOC_INFORECS_LIST;
                     break;
-                case 77765382027983851:     // Unspecified Source
-                    columnSettingRecordCode = 273908305103689131;  
+                case Constants.SOURCE_TEMPLATE_IMAGE:     // Unspecified Source
+                    columnSettingRecordCode = Constants.SOURCE_IMAGE_INFORECS_LIST;  
                     break;
-                case 77765906724393739:     // Framework Section
-                    columnSettingRecordCode = 273908383012261688;
+                case Constants.SOURCE_TEMPLATE_COMMUNICATIONS:     // Framework Section
+                    columnSettingRecordCode = Constants.SOURCE_COMMS_INFORECS_LIST;
                     break;
-                case 77765383651985061:     // Media Item
-                    columnSettingRecordCode = 273908374288193502;
+                case Constants.SOURCE_TEMPLATE_WEBSITE:     // Media Item
+                    columnSettingRecordCode = Constants.SOURCE_WEBSITE_INFORECS_LIST;
                     break;
                 default:
-                    columnSettingRecordCode = 131762954243777788;  // Hidden_Sources
+                    columnSettingRecordCode = Constants.SOURCE_INFORECS_LIST;  // Hidden_Sources
                     break;
             }
 
@@ -1675,7 +1675,7 @@ namespace Fenvalix.MainApp
                     // empty. The user is asked before the form replaces its existing value.
                     FormUpdateNeededMessage msg = new FormUpdateNeededMessage()
                     {
-                        InfoTypeCode = 77446507955593618,
+                        InfoTypeCode = Constants.SOURCE_SRCURL_INFOTYPECODE,
                         NewValue = SourceData.QUICKURL,
                         ApprovalMessageFormat = reposURLMsg,
                         EditContext = EEditorContext.Source
@@ -2106,14 +2106,14 @@ namespace Fenvalix.MainApp
                             src.SOURCEID = -1;
                             foreach (var item in src.SourceContentRecs)
                             {
-                                if (item.INFOTYPECODE == 77796439747425673)
+                                if (item.INFOTYPECODE == Constants.SOURCE_ID_INFOTYPECODE)
                                     item.FIELDVALUE = "New";
                             }
 
                             // The relabel is broadcast as well, so other open views can show the
                             // "New" label.
                             ChangeInfoTypeValueMessage msg = new ChangeInfoTypeValueMessage()
-                            { FieldInfoType = 77796439747425673, NewFieldValue = "New" };
+                            { FieldInfoType = Constants.SOURCE_ID_INFOTYPECODE, NewFieldValue = "New" };
                             Messenger.Default.Send(msg);
                             //warn the addin tasklist that we've requested a new label
 
@@ -2188,11 +2188,11 @@ namespace Fenvalix.MainApp
                         src.SOURCEID = -1;
                         foreach (var item in src.SourceContentRecs)
                         {
-                            if (item.INFOTYPECODE == 77796439747425673)
+                            if (item.INFOTYPECODE == Constants.SOURCE_ID_INFOTYPECODE)
                                 item.FIELDVALUE = "New";
                         }
 
-                        ChangeInfoTypeValueMessage msg = new ChangeInfoTypeValueMessage() { FieldInfoType = 77796439747425673, NewFieldValue = "New" };
+                        ChangeInfoTypeValueMessage msg = new ChangeInfoTypeValueMessage() { FieldInfoType = Constants.SOURCE_ID_INFOTYPECODE, NewFieldValue = "New" };
                         Messenger.Default.Send(msg);
                         //warn the addin tasklist that we've requested a new label
 
