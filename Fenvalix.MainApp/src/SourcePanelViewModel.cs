@@ -707,7 +707,7 @@ namespace Fenvalix.MainApp {
 		/// <summary>
 		/// Returns true when the source is new, used by at most one record, or the user chooses to
 		/// continue or detach. Detaching sets the IDs to -1 and the field with info type
-		/// 77796439747425673 to "New" so edits go to a new source. Cancel returns false and the
+		/// Constants.SOURCE_ID_INFOTYPECODE to "New" so edits go to a new source. Cancel returns false and the
 		/// caller reverts the selection.
 		/// </summary>
 		private bool AllowSourceTypeSelectChange() {
@@ -729,12 +729,12 @@ namespace Fenvalix.MainApp {
 							SourceData.SOURCEID = -1;
 							SourceID = -1;
 							foreach (SOURCEFIELDCONTENTVM sourceFieldContent in SourceData.SourceContentRecs) {
-								if (sourceFieldContent.INFOTYPECODE == 77796439747425673) {
+								if (sourceFieldContent.INFOTYPECODE == Constants.SOURCE_ID_INFOTYPECODE) {
 									sourceFieldContent.FIELDVALUE = "New";
 								}
 							}
 							ChangeInfoTypeValueMessage msgInfoTypeVal = new ChangeInfoTypeValueMessage();
-							msgInfoTypeVal.FieldInfoType = 77796439747425673;
+							msgInfoTypeVal.FieldInfoType = Constants.SOURCE_ID_INFOTYPECODE;
 							msgInfoTypeVal.NewFieldValue = "New";
 							Messenger.Default.Send(msgInfoTypeVal);
 							return true;
@@ -945,12 +945,12 @@ namespace Fenvalix.MainApp {
 							SourceData.SOURCEID = -1;
 							SourceID = -1;
 							foreach(SOURCEFIELDCONTENTVM sourceFieldContent in SourceData.SourceContentRecs) {
-								if(sourceFieldContent.INFOTYPECODE == 77796439747425673) {
+								if(sourceFieldContent.INFOTYPECODE == Constants.SOURCE_ID_INFOTYPECODE) {
 									sourceFieldContent.FIELDVALUE = "New";
 								}
 							}
 							ChangeInfoTypeValueMessage msgInfoTypeVal = new ChangeInfoTypeValueMessage();
-							msgInfoTypeVal.FieldInfoType = 77796439747425673;
+							msgInfoTypeVal.FieldInfoType = Constants.SOURCE_ID_INFOTYPECODE;
 							msgInfoTypeVal.NewFieldValue = "New";
 							Messenger.Default.Send(msgInfoTypeVal);							
 							return true;
@@ -990,12 +990,12 @@ namespace Fenvalix.MainApp {
 							SourceData.SOURCEID = -1;
 							SourceID = -1;
 							foreach(SOURCEFIELDCONTENTVM sourceFieldContent in SourceData.SourceContentRecs) {
-								if(sourceFieldContent.INFOTYPECODE == 77796439747425673) {
+								if(sourceFieldContent.INFOTYPECODE == Constants.SOURCE_ID_INFOTYPECODE) {
 									sourceFieldContent.FIELDVALUE = "New";
 								}
 							}
 							ChangeInfoTypeValueMessage msgInfoTypeVal = new ChangeInfoTypeValueMessage();
-							msgInfoTypeVal.FieldInfoType = 77796439747425673;
+							msgInfoTypeVal.FieldInfoType = Constants.SOURCE_ID_INFOTYPECODE;
 							msgInfoTypeVal.NewFieldValue = "New";
 							Messenger.Default.Send(msgInfoTypeVal);							
 							return true;
@@ -1030,7 +1030,7 @@ namespace Fenvalix.MainApp {
 					FormUpdateNeededMessage formUpdateMsg = new FormUpdateNeededMessage();
 					// This info type code marks the form field that receives the URL; the receiver
 					// asks the user before replacing an existing value.
-					formUpdateMsg.InfoTypeCode = 77446507955593618;
+					formUpdateMsg.InfoTypeCode = Constants.SOURCE_SRCURL_INFOTYPECODE;
 					formUpdateMsg.NewValue = SourceData.QUICKURL;
 					formUpdateMsg.ApprovalMessageFormat = approvalMessageFormat;
 					formUpdateMsg.EditContext = this.EditorContext;
@@ -1310,7 +1310,7 @@ namespace Fenvalix.MainApp {
 			}
 			if (EditorContext == EEditorContext.Document) {
 				// These template codes are the only record types that show the primary control.
-				PrimaryVisibility = (obj.TemplateCode == 50922030588982680 || obj.TemplateCode == 50922030588526043 || obj.TemplateCode == 50922030589897915);
+				PrimaryVisibility = (obj.TemplateCode == Constants.PHOTO_TEMPLATE || obj.TemplateCode == Constants.MAP_TEMPLATE || obj.TemplateCode == Constants.VIDEO_TEMPLATE);
 			} else {
 				PrimaryVisibility = false;
 			}
