@@ -282,7 +282,7 @@ namespace Fenvalix.MainApp
 			else
 			{
 				Messenger.Default.Send<FilterActivityMessage>(new FilterActivityMessage() { FilterActive = false,
-						ReportTemplateGroupCode = Constants.SUBJECT_REPORTS_GROUP, SpecialTemplateGroup = 50919782746606561L });
+						ReportTemplateGroupCode = Constants.SUBJECT_REPORTS_GROUP, SpecialTemplateGroup = Constants.PEOPLE_GROUP });
 			}
 		}
 
@@ -390,15 +390,15 @@ namespace Fenvalix.MainApp
 
 			long selectionID = this._SelectedTreeItem.ItemID;
 
-			if (selectionID == 50919782746606561L)
+			if (selectionID == Constants.PEOPLE_GROUP)
 				this._SubjectType = ESubjectType.Standard;
-			else if (selectionID == 50919782746344993L)
+			else if (selectionID == Constants.BUSINESSES_GROUP)
 				this._SubjectType = ESubjectType.Business;
-			else if (selectionID == 50919782746533625L)
+			else if (selectionID == Constants.BUILDINGS_GROUP)
 				this._SubjectType = ESubjectType.Building;
-			else if (selectionID == 200522600511637897L)
+			else if (selectionID == Constants.SHIPS_GROUP)
 				this._SubjectType = ESubjectType.CensusTask;
-			else if (selectionID == 200522633360880048L)
+			else if (selectionID == Constants.ARTIFACTS_GROUP)
 				this._SubjectType = ESubjectType.SurveyTask;
 
 			this._DataService.RefreshSubjectsList((int)this._SubjectType, this._CurrentListType);
@@ -893,15 +893,15 @@ namespace Fenvalix.MainApp
 
 			// Tree IDs that are not recognised leave recordType null, and the new-record request
 			// is still sent.
-			if (selectionID == 50919782746344993L)
+			if (selectionID == Constants.BUSINESSES_GROUP)
 				recordType = (int)ESubjectType.Business;
-			else if (selectionID == 50919782746533625L)
+			else if (selectionID == Constants.BUILDINGS_GROUP)
 				recordType = (int)ESubjectType.Building;
-			else if (selectionID == 200522600511637897L)
+			else if (selectionID == Constants.SHIPS_GROUP)
 				recordType = (int)ESubjectType.CensusTask;
-			else if (selectionID == 200522633360880048L)
+			else if (selectionID == Constants.ARTIFACTS_GROUP)
 				recordType = (int)ESubjectType.SurveyTask;
-			else if (selectionID == 50919782746606561L)
+			else if (selectionID == Constants.PEOPLE_GROUP)
 				recordType = (int)ESubjectType.Standard;
 
 		  Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage() { RecordClass = EOverlayScreenType.Subject, RecordID = null, RecordType = recordType, IsNewItem = true });
@@ -1058,7 +1058,7 @@ namespace Fenvalix.MainApp
 
 		protected override void AddCustomSearchOptions()
 		{
-			if(this.SelectedTreeItem.ItemID == 50919782746606561L)
+			if(this.SelectedTreeItem.ItemID == Constants.PEOPLE_GROUP)
 			{
 				// Setup the search options for subjects that are only allowed when this tree item is selected
 				string searchOption = "Surname, Given Name";
@@ -1116,13 +1116,13 @@ namespace Fenvalix.MainApp
 			long selectionID = this._SelectedTreeItem.ItemID;
 			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Subject ID" + Environment.NewLine + "(Personal File #)", FieldName = "COLUMN0", Width = 115, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, ColumnID = 0, PositionIndex = 0, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Subject Name" + Environment.NewLine + "(Year & Event/Record Type)", FieldName = "COLUMN1", Width = 215, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Year, Visible = true, ColumnID = 1, PositionIndex = 1, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
-			if (selectionID == 50919782746606561L)
+			if (selectionID == Constants.PEOPLE_GROUP)
 				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Other Surnames" + Environment.NewLine + "(Names Appearing, Role/Relation)", FieldName = "COLUMN2", Width = 250, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, ColumnID = 2, PositionIndex = 2, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
-			else if(selectionID == 50919782746344993L || selectionID == 50919782746533625L)
+			else if(selectionID == Constants.BUSINESSES_GROUP || selectionID == Constants.BUILDINGS_GROUP)
 				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Owner" + Environment.NewLine + "(Names Appearing, Role/Relation)", FieldName = "COLUMN2", Width = 250, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, ColumnID = 2, PositionIndex = 2, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			else
 				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Other Surnames/Owner" + Environment.NewLine + "(Names Appearing, Role/Relation)", FieldName = "COLUMN2", Width = 250, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.String, SortComparerType = (int)ESortComparerType.Normal, Visible = true, ColumnID = 2, PositionIndex = 2, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Default, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
-			if (selectionID == 50919782746344993L || selectionID == 50919782746533625L)
+			if (selectionID == Constants.BUSINESSES_GROUP || selectionID == Constants.BUILDINGS_GROUP)
 				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Time Span" + Environment.NewLine + "(Location/Description)", FieldName = "COLUMN3", Width = 300, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.DateTime, Visible = true, ColumnID = 3, PositionIndex = 3, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			else
 				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Vital Dates" + Environment.NewLine + "(Location/Description)", FieldName = "COLUMN3", Width = 300, TextAlignment = TextAlignment.Left, TextTrimming = TextTrimming.CharacterEllipsis, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.DateTime, Visible = true, ColumnID = 3, PositionIndex = 3, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
@@ -1143,7 +1143,7 @@ namespace Fenvalix.MainApp
 			gridCols.Add(new MainGridColumnSettings() { HeaderText = "Date Updated", FieldName = "UpdatedDateStr", Width = 120, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.DateTime, Visible = false, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, ColumnID = 15, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 			// The Export Date column is added only for the standard subject tree entry, which
 			// matches the rule that only Standard subjects can be exported.
-			if (selectionID == 50919782746606561L)
+			if (selectionID == Constants.PEOPLE_GROUP)
 				gridCols.Add(new MainGridColumnSettings() { HeaderText = "Export Date", FieldName = "ExportDateStr", Width = 120, TextAlignment = TextAlignment.Left, ToolPanelConditionType = (int)EToolPanelConditionTypes.Numeric, SortComparerType = (int)ESortComparerType.DateTime, Visible = false, CtrlType = EInfoControlType.Editbox, AllowEditing = false, AllowSorting = true, ColumnID = 16, PositionIndex = -1, SortMode = DevExpress.XtraGrid.ColumnSortMode.Custom, DxHorizontalAlignment = DevExpress.Xpf.Editors.Settings.EditSettingsHorizontalAlignment.Default });
 
 			return mgs;
