@@ -97,7 +97,7 @@ namespace Fenvalix.MainApp
             // loads the task form.
             EditorDataLoadedMessage msg = new EditorDataLoadedMessage();
             msg.EditorContext = EEditorContext.Task;
-            msg.TemplateCode = 130151962444383733;
+            msg.TemplateCode = Constants.RESEARCH_TASK_TEMPLATE;
             msg.TemplateFormatType = ETemplateFormatType.Form;
             Messenger.Default.Send(msg);
         }
