@@ -933,7 +933,7 @@ public class TaskEditorViewModel : NotifyDataErrorInfoBase, IInfoGridViewModel
         TaskData.CustomDocColumns = CustomColumns;
         // The column layout is saved to the service as well as to TaskData, so the next task
         // editor opens with the same layout.
-        _DataService.SaveCustomColumnSettings(CustomColumns, 131762954243777787L);  
+        _DataService.SaveCustomColumnSettings(CustomColumns, Constants.PLANNING_SEARCHRESULTS_LIST);  
     }
     
     public List<ContextMenuItem> GetContextMenuItems()
