@@ -327,7 +327,7 @@ namespace Fenvalix.MainApp.TemplateEditor
         {
             // Both IDs and the final argument are fixed values passed straight through. The
             // command applies to every template at once.
-            _DataService.InsertUserFieldsinALLTemplates(61115316273134452, 61115336805190286, 1);
+            _DataService.InsertUserFieldsinALLTemplates(Constants.DOC_USERFLD1_INFOTYPECODE, Constants.DOC_USERFLD2_INFOTYPECODE, 1);
             return;
         }
         #endregion
