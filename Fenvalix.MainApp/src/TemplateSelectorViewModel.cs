@@ -89,7 +89,7 @@ namespace Fenvalix.MainApp
         /// </summary>
         public void SetupTemplateSelection(ObservableCollection<NavTreeModel> viewNavigation, long? startingTemplateCode = default)
         {
-            var tempVN = viewNavigation.Where(t => t.ItemID != 82927114939883488L).ToList();
+            var tempVN = viewNavigation.Where(t => t.ItemID != Constants.ALL_DOCUMENTS).ToList();
             ViewNavigation = tempVN.Select(x => x).ToList();
             SelectedTargetTemplate = null;
             StartingItem = null;
