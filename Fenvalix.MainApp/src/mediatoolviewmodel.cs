@@ -1872,7 +1872,7 @@ namespace Fenvalix.MainApp
 
 
                     // Rows with this fixed event type code are shown with a blank event name.
-                    if (record.EVENTTYPECODE != null && (long)record.EVENTTYPECODE == 50921392431600557)
+                    if (record.EVENTTYPECODE != null && (long)record.EVENTTYPECODE == Constants.NONE_EVENTTYPE)
                     {
                         qevent = "";
                     }
