@@ -64,7 +64,7 @@ namespace Fenvalix.MainApp
         {
             // Selects the navigation tree entry for all objectives; if none is found, the item
             // stays null and the flag false.
-            _SelectedTreeItem = FindNavTreeModel(130986797699673466L, 135002843870193738L);
+            _SelectedTreeItem = FindNavTreeModel(Constants.PLANNING_LINKS, Constants.OBJECTIVE_SELECTOR_LIST);
             _IsTreeItemSelected = _SelectedTreeItem != null;
             ProcessViewNavigation();
         }
