@@ -2960,11 +2960,11 @@ namespace Fenvalix.MainApp
                             SelectedFamily = null;
 
                             //populate participants with no subject
-                            var feWired = (RecordType == Constants.PHOTO_TEMPLATE) || (RecordType == Constants.MAP_TEMPLATE) ||
+                            var isMediaRecord = (RecordType == Constants.PHOTO_TEMPLATE) || (RecordType == Constants.MAP_TEMPLATE) ||
                                 (RecordType == Constants.AUDIO_TEMPLATE) || (RecordType == Constants.VIDEO_TEMPLATE);
                             foreach (TreeGridRecordVM subRec in _PeopleItemsSet)
                             {
-                                var sourceSub = feWired;
+                                var sourceSub = isMediaRecord;
                                 foreach (AssertedTargetModelVM atm in _CurrentDocument.Events)
                                 {
                                     if ((atm.TargetTypeCode == Constants.BIRTH_EVENTTYPE || atm.TargetTypeCode == Constants.BAPTISM_EVENTTYPE || atm.TargetTypeCode == Constants.CHRISTENING_EVENTTYPE ||
