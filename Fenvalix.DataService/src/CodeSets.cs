@@ -170,7 +170,7 @@ namespace Fenvalix.DataService
         public const long Mother = Constants.ROLECODE_MOTHER;
     }
 
-    /// <summary>Info type codes of a document's common fields (DataContentLib.18).</summary>
+    /// <summary>Info type codes of a document's common fields (DataContentLib.CommonContent).</summary>
     public static partial class InfoTypeCodes
     {
         public const long Event_Description = Constants.DOC_DESC_INFOTYPECODE;
@@ -193,7 +193,7 @@ namespace Fenvalix.DataService
         public const long Place_Latitude = Constants.DOC_PLACELAT_INFOTYPECODE;
         public const long Place_Longitude = Constants.DOC_PLACELONG_INFOTYPECODE;
         public const long Place_Country = Constants.PLACE_INFOTYPE_COUNTRY;
-        public const long Event_VenueName1ID = Constants.SUBJ_DOC_NAMECHURCH_INFOTYPECODE;      // 50922524721152629L = Venue1 (SQLiteDataAccess.118)
+        public const long Event_VenueName1ID = Constants.SUBJ_DOC_NAMECHURCH_INFOTYPECODE;      // 50922524721152629L = Venue1 (SQLiteDataAccess.FieldUpgrades)
         public const long Event_VenueName2ID = Constants.SUBJ_DOC_NAMEBURIALPLACE_INFOTYPECODE;  // 50922524714527011L = Venue2
     }
 
@@ -224,7 +224,7 @@ namespace Fenvalix.DataService
         public const long RESEARCH_URL = Constants.DOC_URL;
     }
 
-    /// <summary>Info type codes of a research objective's fields (DataContentLib.31).</summary>
+    /// <summary>Info type codes of a research objective's fields (DataContentLib.ObjectivesAndTasks).</summary>
     public static class EIdCode
     {
         public const long INFORMATION_OBJECTIVE_ID = Constants.RESEARCH_ID_INFOTYPECODE;
@@ -376,7 +376,7 @@ namespace Fenvalix.DataService
         public const long SSN = InfoType.SSN;
     }
 
-    /// <summary>Template groups of the document tables a subject's documents are read from (as DataContentLib.17 reads them).</summary>
+    /// <summary>Template groups of the document tables a subject's documents are read from (as DataContentLib.FillCommonContent reads them).</summary>
     public static class EDocTableType
     {
         public const long Generic = Constants.GENERIC_GROUP;
@@ -431,7 +431,7 @@ namespace Fenvalix.DataService
         public const long Resided_in = Constants.ROLECODE_1935RESIDENCE;
     }
 
-    /// <summary>Standard event types and roles the document-to-event builders use (EventService.11).</summary>
+    /// <summary>Standard event types and roles the document-to-event builders use (EventService.VitalEvents).</summary>
     public static partial class Data
     {
         public static class ETypesOfStandardEvent
@@ -485,7 +485,7 @@ namespace Fenvalix.DataService
         public const long DeathEvents = Constants.DEATH_EVENTTYPE;
     }
 
-    /// <summary>Info types read with GetCommonStringForInfoType / GetDetailStringForInfoType (EventService.9).</summary>
+    /// <summary>Info types read with GetCommonStringForInfoType / GetDetailStringForInfoType (EventService.EventProcessing).</summary>
     public static partial class EInformationType
     {
         public const long CensusEnumDistrict = Constants.SUBJ_DOC_ENUMDISTR_INFOTYPECODE;
@@ -505,7 +505,7 @@ namespace Fenvalix.DataService
         public const long Sex = Constants.SUBJ_DOC_SEX_INFOTYPECODE;
     }
 
-    /// <summary>Subject type compared with SUBJECT.SUBJECTTYPE (EventService.11).</summary>
+    /// <summary>Subject type compared with SUBJECT.SUBJECTTYPE (EventService.VitalEvents).</summary>
     public static class ETARGETTYPES
     {
         public const long Person = (long)ESubjectType.Person;
@@ -516,7 +516,7 @@ namespace Fenvalix.DataService
         public const long PRINCIPAL = Constants.ROLECODE_PRINCIPAL;
     }
 
-    /// <summary>Event types the document-to-event builders of EventService.13 make.</summary>
+    /// <summary>Event types the document-to-event builders of EventService.OccupationAndResidenceEvents make.</summary>
     public static class TARGETTYPES
     {
         public const long CIVILOCCUPATION = Constants.OCCUPATION_EVENTTYPE;
@@ -538,7 +538,7 @@ namespace Fenvalix.DataService
     }
 
     /// <summary>
-    /// ExportTypeCode of the rows of an event tree (the numbers EventService.4 builds them with).
+    /// ExportTypeCode of the rows of an event tree (the numbers EventService.PersonAndMediaTree builds them with).
     /// Rows of the calculated and AKA detail kinds are not built yet; they have values of their own.
     /// </summary>
     public enum ExportColumnTypes
@@ -609,7 +609,7 @@ namespace Fenvalix.DataService
         Female = 1,
     }
 
-    /// <summary>AdvancedExport: which field the alternate person id goes to (1 RefNo, 2 AFN, 3 FSID; cLegacyDataAccess.6).</summary>
+    /// <summary>AdvancedExport: which field the alternate person id goes to (1 RefNo, 2 AFN, 3 FSID; cLegacyDataAccess.Export).</summary>
     public enum EFenvalixAdvExport
     {
         RecnumIsAFN = 1,
@@ -617,7 +617,7 @@ namespace Fenvalix.DataService
         RecnumIsFamSearch = 3,
     }
 
-    /// <summary>Place part types of a subject's ADM0-ADM5 slots (the codes DataContentLib.40 saves them under).</summary>
+    /// <summary>Place part types of a subject's ADM0-ADM5 slots (the codes DataContentLib.Subjects saves them under).</summary>
     public static class EPlacePartField
     {
         public const long Country = Constants.PLACE_INFOTYPE_COUNTRY;
@@ -628,7 +628,7 @@ namespace Fenvalix.DataService
         public const long City = Constants.PLACE_INFOTYPE_LOCALITY;   // the ADM5 slot
     }
 
-    /// <summary>Place part types of a repository's address (as DataContentLib.30 saves them).</summary>
+    /// <summary>Place part types of a repository's address (as DataContentLib.RepositoriesAndObjectives saves them).</summary>
     public static class ESystemPlacePart
     {
         public const long City = Constants.PLACE_INFOTYPE_CITY;
@@ -645,7 +645,7 @@ namespace Fenvalix.DataService
         Suffix = 4,
     }
 
-    /// <summary>Info types of the detail fields SaveDocSubjectContent treats apart (DataContentLib.22).</summary>
+    /// <summary>Info types of the detail fields SaveDocSubjectContent treats apart (DataContentLib.UnloadDetailContent).</summary>
     public static partial class TemplateLibStatic
     {
         public const long ATSLINEINFOTYPECODE = Constants.SUBJ_DOC_LINE_INFOTYPECODE;
@@ -659,7 +659,7 @@ namespace Fenvalix.DataService
         public const long EVENTDATEInfoTypeCode = Constants.DOC_EVENT_DATE_INFOTYPECODE;
     }
 
-    /// <summary>Name info types of a document's detail fields (DataContentLib.7).</summary>
+    /// <summary>Name info types of a document's detail fields (DataContentLib.DocumentRecords).</summary>
     public static partial class EDocumentInfoType
     {
         public const long FullName = Constants.SUBJ_DOC_FULLNAME_INFOTYPECODE;
@@ -681,7 +681,7 @@ namespace Fenvalix.DataService
         public const long EmigrationLastResidence = Constants.SUBJ_DOC_LAST_RESIDENCE_INFOTYPECODE;
     }
 
-    /// <summary>Legacy's tblIR Gender column (read back as 0 M, 1 F, 2 ? in cLegacyDataAccess.8).</summary>
+    /// <summary>Legacy's tblIR Gender column (read back as 0 M, 1 F, 2 ? in cLegacyDataAccess.ExternalLookups).</summary>
     public enum Gender
     {
         Male = 0,
@@ -691,7 +691,7 @@ namespace Fenvalix.DataService
 
     public static class ECensusEventRoles
     {
-        public const long Resident = Constants.ROLECODE_PRINCIPAL;   // the principal labelled "Resident", as EventService.13 sets it
+        public const long Resident = Constants.ROLECODE_PRINCIPAL;   // the principal labelled "Resident", as EventService.OccupationAndResidenceEvents sets it
     }
 
     public static class IMMIGRATIONTREERECKEYWRAPPER
