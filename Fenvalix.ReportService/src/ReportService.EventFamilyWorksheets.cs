@@ -65,7 +65,7 @@ namespace Fenvalix.ReportService
             for (int i = 0; i < pageHeights.Count; i ++)
             {
                 if (pageHeights[i] == 0) continue;
-                ((CellRange)worksheet.Rows[hdrRow++]).RowHeight = pageHeights[i] / 96f;
+                worksheet.Rows[hdrRow++].RowHeight = pageHeights[i] / 96f;
             }
 
             // colcnt is both the number of visible band rows and the index of the main header row.
@@ -100,7 +100,7 @@ namespace Fenvalix.ReportService
                     // The record field key is the column's name with its first three characters
                     // dropped. Column i must therefore be named with a three-character prefix
                     // followed by the field name of leaf i.
-                    string dswhichfield = ((CellRange)worksheet.Columns[i]).Name.Substring(3);
+                    string dswhichfield = worksheet.Columns[i].Name.Substring(3);
                     switch (pageLeaves[i].ValueType)
                     {
                         case EInfoValueType.String:
@@ -108,18 +108,18 @@ namespace Fenvalix.ReportService
                         case EInfoValueType.IntType64:
                         case EInfoValueType.FloatType:
                         case EInfoValueType.DoubleType:
-                            ((CellRange)worksheet.Cells)[rowCnt, i].Value = rec[dswhichfield]?.ToString();
+                            worksheet.Cells[rowCnt, i].Value = rec[dswhichfield]?.ToString();
                             break;
                         case EInfoValueType.Boolean:
-                            ((CellRange)worksheet.Cells)[rowCnt, i].Value = (((bool?)rec[dswhichfield]) == true) ? "X" : "";
+                            worksheet.Cells[rowCnt, i].Value = (((bool?)rec[dswhichfield]) == true) ? "X" : "";
                             break;
                         case EInfoValueType.DateTime:
-                            ((CellRange)worksheet.Cells)[rowCnt, i].Value = (DateTime)rec[dswhichfield];
+                            worksheet.Cells[rowCnt, i].Value = (DateTime)rec[dswhichfield];
                             break;
                         // Control columns get an empty cell, so the column still exists and stays
                         // aligned with its header.
                         case EInfoValueType.Button: //Control Columns
-                            ((CellRange)((CellRange)worksheet.Cells)[rowCnt, i]).Value = "";
+                            worksheet.Cells[rowCnt, i].Value = "";
                             break;
                         default:
                             break;
@@ -135,7 +135,7 @@ namespace Fenvalix.ReportService
                     worksheet.GetDataRange();
                     // Centering covers only the data rows, from colcnt + 1 to rowCnt. The header
                     // block gets its own alignment below.
-                    CellRange cr = (CellRange)worksheet.Range.FromLTRB(recColCnt, colcnt+1, recColCnt, rowCnt);
+                    CellRange cr = worksheet.Range.FromLTRB(recColCnt, colcnt+1, recColCnt, rowCnt);
                     Formatting fm = (Formatting)cr.BeginUpdateFormatting();
                     fm.Alignment.Horizontal = SpreadsheetHorizontalAlignment.Center;
                     cr.EndUpdateFormatting(fm);
@@ -147,7 +147,7 @@ namespace Fenvalix.ReportService
 
 
             // Styles the whole header block, rows 0 to colcnt, across every leaf column.
-            CellRange mainheaderRange = (CellRange)worksheet.Range.FromLTRB(0, 0, pageLeaves.Count - 1, colcnt);
+            CellRange mainheaderRange = worksheet.Range.FromLTRB(0, 0, pageLeaves.Count - 1, colcnt);
             Formatting mainheaderFM = (Formatting)mainheaderRange.BeginUpdateFormatting();
             mainheaderFM.Font.Name = "Microsoft Sans Serif";
             mainheaderFM.Font.Size = 9;
@@ -170,7 +170,7 @@ namespace Fenvalix.ReportService
             Worksheet ws = workbook.Worksheets.Add();
             ws.Name = "Events";
             // Column 10 is the last one: 6 fixed columns + 4 assessment columns + Remarks = 11.
-            CellRange mainheaderRange = (CellRange)ws.Range.FromLTRB(0, 0, 10, 0);
+            CellRange mainheaderRange = ws.Range.FromLTRB(0, 0, 10, 0);
             Formatting mainheaderFM = (Formatting)mainheaderRange.BeginUpdateFormatting();
             mainheaderFM.Font.Name = "Microsoft Sans Serif";
             mainheaderFM.Font.Size = 9;
@@ -184,29 +184,29 @@ namespace Fenvalix.ReportService
             // Each header column does double duty. The event row uses the text before the slash
             // and the participant rows use the text after it.
             int nextCol = 0;
-                ((CellRange)ws.Columns[nextCol]).ColumnWidth = 1.75;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Event Type / Subject Name"; //11
+                ws.Columns[nextCol].ColumnWidth = 1.75;
+            ws.Cells[0, nextCol].Value = $"Event Type / Subject Name"; //11
             nextCol++;
-                ((CellRange)ws.Columns[nextCol]).ColumnWidth = 0.70;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Primary?";
+                ws.Columns[nextCol].ColumnWidth = 0.70;
+            ws.Cells[0, nextCol].Value = $"Primary?";
             nextCol++;
-                ((CellRange)ws.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Date / Role";
+                ws.Columns[nextCol].ColumnWidth = 2;
+            ws.Cells[0, nextCol].Value = $"Date / Role";
             nextCol++;
-                ((CellRange)ws.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Location / Name as Shown";
+                ws.Columns[nextCol].ColumnWidth = 2;
+            ws.Cells[0, nextCol].Value = $"Location / Name as Shown";
             nextCol++;
-                ((CellRange)ws.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Place Detail";
+                ws.Columns[nextCol].ColumnWidth = 2;
+            ws.Cells[0, nextCol].Value = $"Place Detail";
             nextCol++;
-                ((CellRange)ws.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Description";
+                ws.Columns[nextCol].ColumnWidth = 2;
+            ws.Cells[0, nextCol].Value = $"Description";
             nextCol++;
             // Returns the next free column, which is 10 here, so Remarks follows the assessment
             // columns.
             nextCol = AddAssessmentHeaders(ws, nextCol);
-                ((CellRange)ws.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Remarks";
+                ws.Columns[nextCol].ColumnWidth = 2;
+            ws.Cells[0, nextCol].Value = $"Remarks";
             // end column headers row
 
             int nextRow = 1;
@@ -216,43 +216,43 @@ namespace Fenvalix.ReportService
             foreach(AssertedTargetModelVM atm in infoRec.Events)
             {
                 // place separation line
-                CellRange cnewra = (CellRange)ws.Range.FromLTRB(0, nextRow, 10, nextRow);
+                CellRange cnewra = ws.Range.FromLTRB(0, nextRow, 10, nextRow);
                 Formatting newFM = (Formatting)cnewra.BeginUpdateFormatting();
                 newFM.Borders.TopBorder.Color = System.Drawing.Color.Black;
                 newFM.Borders.TopBorder.LineStyle = BorderLineStyle.Medium;
                 cnewra.EndUpdateFormatting(newFM);
 
                 // start the event row
-                ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm.TargetTitle ?? "";
+                ws.Cells[nextRow, nextCol].Value = atm.TargetTitle ?? "";
                 // The event row leaves Primary? empty because that flag applies only to
                 // participants.
                 nextCol++; // past subject name
                 nextCol++; // past primary
-                ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm.TargetDATE ?? "";
+                ws.Cells[nextRow, nextCol].Value = atm.TargetDATE ?? "";
                 nextCol++;
-                ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm.PLACESUMMARY ?? "";
+                ws.Cells[nextRow, nextCol].Value = atm.PLACESUMMARY ?? "";
                 nextCol++;
-                ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm.PLACEDETAIL ?? "";
+                ws.Cells[nextRow, nextCol].Value = atm.PLACEDETAIL ?? "";
                 nextCol++;
-                ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm.DESCRIPTION ?? "";
+                ws.Cells[nextRow, nextCol].Value = atm.DESCRIPTION ?? "";
                 nextCol++;
                 // The event writes its own assessment in the same four columns its participants
                 // use.
                 nextCol = AddAssessmentBlock(ws, nextCol, nextRow, atm);
-                ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm.REMARKS ?? "";
+                ws.Cells[nextRow, nextCol].Value = atm.REMARKS ?? "";
                 nextRow++;
                 nextCol = 0;
 
                 // Participant rows go straight under their event and reuse the shared columns.
                 foreach (AssertedTargetModelVM atm2 in atm.SubGroups)
                 {
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm2.SubjectName ?? "";
+                    ws.Cells[nextRow, nextCol].Value = atm2.SubjectName ?? "";
                     nextCol++;
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm2.ISPRINCIPAL ? "Yes" : "";
+                    ws.Cells[nextRow, nextCol].Value = atm2.ISPRINCIPAL ? "Yes" : "";
                     nextCol++;
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = _dataService.GetRole(atm2.ROLE1CODE ?? 0).ROLEDESCRIPTOR;
+                    ws.Cells[nextRow, nextCol].Value = _dataService.GetRole(atm2.ROLE1CODE ?? 0).ROLEDESCRIPTOR;
                     nextCol++;
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm2.ActualName ?? "";
+                    ws.Cells[nextRow, nextCol].Value = atm2.ActualName ?? "";
                     // Participants have no place or description, so columns 4 and 5 stay blank and
                     // the assessment still starts at column 6.
                     nextCol++; //past Location / Name as shown, we have place detail , description side empty
@@ -261,14 +261,14 @@ namespace Fenvalix.ReportService
                                // description
                     nextCol++; //past description
                     nextCol = AddAssessmentBlock(ws, nextCol, nextRow, atm2);
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm2.REMARKS ?? "";
+                    ws.Cells[nextRow, nextCol].Value = atm2.REMARKS ?? "";
                     nextRow++;
                     nextCol = 0;
                 }
             }
             // Body rows are top-aligned and wrapped, so multi-line rationale or remarks grow the
             // row instead of being clipped.
-            CellRange mainbodyRange = (CellRange)ws.Range.FromLTRB(0, 1, 10, nextRow);
+            CellRange mainbodyRange = ws.Range.FromLTRB(0, 1, 10, nextRow);
             Formatting mainbodyFM = (Formatting)mainbodyRange.BeginUpdateFormatting();
             mainbodyFM.Alignment.Vertical = SpreadsheetVerticalAlignment.Top;
             mainbodyFM.Alignment.WrapText = true;
@@ -282,17 +282,17 @@ namespace Fenvalix.ReportService
         /// </summary>
         public int AddAssessmentHeaders(Worksheet worksheet, int nextCol)
         {
-            ((CellRange)worksheet.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)worksheet.Cells)[0, nextCol]).Value = $"Rationale";
+            worksheet.Columns[nextCol].ColumnWidth = 2;
+            worksheet.Cells[0, nextCol].Value = $"Rationale";
             nextCol++;
-            ((CellRange)worksheet.Columns[nextCol]).ColumnWidth = 1.5;
-            ((CellRange)((CellRange)worksheet.Cells)[0, nextCol]).Value = $"Informant";
+            worksheet.Columns[nextCol].ColumnWidth = 1.5;
+            worksheet.Cells[0, nextCol].Value = $"Informant";
             nextCol++;
-            ((CellRange)worksheet.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)worksheet.Cells)[0, nextCol]).Value = $"Evidence Assessment";
+            worksheet.Columns[nextCol].ColumnWidth = 2;
+            worksheet.Cells[0, nextCol].Value = $"Evidence Assessment";
             nextCol++;
-            ((CellRange)worksheet.Columns[nextCol]).ColumnWidth = 0.75;
-            ((CellRange)((CellRange)worksheet.Cells)[0, nextCol]).Value = $"Confidence Rating";
+            worksheet.Columns[nextCol].ColumnWidth = 0.75;
+            worksheet.Cells[0, nextCol].Value = $"Confidence Rating";
             nextCol++;
             return nextCol;
         }
@@ -303,13 +303,13 @@ namespace Fenvalix.ReportService
         /// </summary>
         public int AddAssessmentBlock(Worksheet worksheet, int nextCol, int nextRow, AssertedTargetModelVM atm)
         {
-            ((CellRange)((CellRange)worksheet.Cells)[nextRow, nextCol]).Value = atm.RATIONALE ?? "";
+            worksheet.Cells[nextRow, nextCol].Value = atm.RATIONALE ?? "";
             nextCol++;
-            ((CellRange)((CellRange)worksheet.Cells)[nextRow, nextCol]).Value = atm.INFORMANT ?? "";
+            worksheet.Cells[nextRow, nextCol].Value = atm.INFORMANT ?? "";
             nextCol++;
-            ((CellRange)((CellRange)worksheet.Cells)[nextRow, nextCol]).Value = atm.EVIDENCEASSESSMENT ?? "";
+            worksheet.Cells[nextRow, nextCol].Value = atm.EVIDENCEASSESSMENT ?? "";
             nextCol++;
-            ((CellRange)((CellRange)worksheet.Cells)[nextRow, nextCol]).Value = atm.INFORATING != null && atm.INFORATING != 0? atm.INFORATING.ToString() : "";
+            worksheet.Cells[nextRow, nextCol].Value = atm.INFORATING != null && atm.INFORATING != 0? atm.INFORATING.ToString() : "";
             nextCol++;
             return nextCol;
         }
@@ -323,7 +323,7 @@ namespace Fenvalix.ReportService
             Worksheet ws = workbook.Worksheets.Add();
             ws.Name = "Families";
             // Column 9 is the last one: 5 fixed columns + 4 assessment columns + Remarks = 10.
-            CellRange mainheaderRange = (CellRange)ws.Range.FromLTRB(0, 0, 9, 0);
+            CellRange mainheaderRange = ws.Range.FromLTRB(0, 0, 9, 0);
             Formatting mainheaderFM = (Formatting)mainheaderRange.BeginUpdateFormatting();
             mainheaderFM.Font.Name = "Microsoft Sans Serif";
             mainheaderFM.Font.Size = 9;
@@ -335,24 +335,24 @@ namespace Fenvalix.ReportService
 
 
             int nextCol = 0;
-            ((CellRange)ws.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Subject Name";
+            ws.Columns[nextCol].ColumnWidth = 2;
+            ws.Cells[0, nextCol].Value = $"Subject Name";
             nextCol++;
-            ((CellRange)ws.Columns[nextCol]).ColumnWidth = 1;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Parent / Child";
+            ws.Columns[nextCol].ColumnWidth = 1;
+            ws.Cells[0, nextCol].Value = $"Parent / Child";
             nextCol++;
-            ((CellRange)ws.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Name as Shown";
+            ws.Columns[nextCol].ColumnWidth = 2;
+            ws.Cells[0, nextCol].Value = $"Name as Shown";
             nextCol++;
-            ((CellRange)ws.Columns[nextCol]).ColumnWidth = 1.35;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Relationship to Mother";
+            ws.Columns[nextCol].ColumnWidth = 1.35;
+            ws.Cells[0, nextCol].Value = $"Relationship to Mother";
             nextCol++;
-            ((CellRange)ws.Columns[nextCol]).ColumnWidth = 1.35;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Relationship to Father";
+            ws.Columns[nextCol].ColumnWidth = 1.35;
+            ws.Cells[0, nextCol].Value = $"Relationship to Father";
             nextCol++;
             nextCol = AddAssessmentHeaders(ws, nextCol);
-            ((CellRange)ws.Columns[nextCol]).ColumnWidth = 2;
-            ((CellRange)((CellRange)ws.Cells)[0, nextCol]).Value = $"Remarks";
+            ws.Columns[nextCol].ColumnWidth = 2;
+            ws.Cells[0, nextCol].Value = $"Remarks";
             // end column headers row
 
 
@@ -361,14 +361,14 @@ namespace Fenvalix.ReportService
             foreach (AssertedTargetModelVM atm in infoRec.Families)
             {
                 // place separation line
-                CellRange cnewra = (CellRange)ws.Range.FromLTRB(0, nextRow, 9, nextRow);
+                CellRange cnewra = ws.Range.FromLTRB(0, nextRow, 9, nextRow);
                 Formatting newFM = (Formatting)cnewra.BeginUpdateFormatting();
                 newFM.Borders.TopBorder.Color = System.Drawing.Color.Black;
                 newFM.Borders.TopBorder.LineStyle = BorderLineStyle.Medium;
                 cnewra.EndUpdateFormatting(newFM);
 
                 // make title italic and merge first 5 columns
-                CellRange titlera = (CellRange)ws.Range.FromLTRB(0, nextRow, 4, nextRow);
+                CellRange titlera = ws.Range.FromLTRB(0, nextRow, 4, nextRow);
                 Formatting titleFM = (Formatting)titlera.BeginUpdateFormatting();
                 titleFM.Font.FontStyle = SpreadsheetFontStyle.Italic;
                 titlera.EndUpdateFormatting(titleFM);
@@ -376,7 +376,7 @@ namespace Fenvalix.ReportService
 
 
 
-                ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = "Family:  " + atm.TargetTitle;
+                ws.Cells[nextRow, nextCol].Value = "Family:  " + atm.TargetTitle;
                 // Skipping five columns puts the family assessment at column 5, in line with its
                 // members.
                 nextCol++; // past the subject name
@@ -385,29 +385,29 @@ namespace Fenvalix.ReportService
                 nextCol++; // past the role 1
                 nextCol++; // past the role 2
                 nextCol = AddAssessmentBlock(ws, nextCol, nextRow, atm);
-                ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm.REMARKS ?? "";
+                ws.Cells[nextRow, nextCol].Value = atm.REMARKS ?? "";
                 nextRow++;
                 nextCol = 0;
 
                 foreach (AssertedTargetModelVM atm2 in atm.SubGroups)
                 {
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm2.SubjectName ?? "";
+                    ws.Cells[nextRow, nextCol].Value = atm2.SubjectName ?? "";
                     nextCol++;
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm2.PARENTCHILD.GetLabel();
+                    ws.Cells[nextRow, nextCol].Value = atm2.PARENTCHILD.GetLabel();
                     nextCol++;
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm2.ActualName ?? "";
+                    ws.Cells[nextRow, nextCol].Value = atm2.ActualName ?? "";
                     nextCol++;
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = _dataService.GetRole(atm2.ROLE1CODE ?? 0).ROLEDESCRIPTOR;
+                    ws.Cells[nextRow, nextCol].Value = _dataService.GetRole(atm2.ROLE1CODE ?? 0).ROLEDESCRIPTOR;
                     nextCol++;
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = _dataService.GetRole(atm2.ROLE2CODE ?? 0).ROLEDESCRIPTOR;
+                    ws.Cells[nextRow, nextCol].Value = _dataService.GetRole(atm2.ROLE2CODE ?? 0).ROLEDESCRIPTOR;
                     nextCol++;
                     nextCol = AddAssessmentBlock(ws, nextCol, nextRow, atm2);
-                    ((CellRange)((CellRange)ws.Cells)[nextRow, nextCol]).Value = atm2.REMARKS ?? "";
+                    ws.Cells[nextRow, nextCol].Value = atm2.REMARKS ?? "";
                     nextRow++;
                     nextCol = 0;
                 }
             }
-            CellRange mainbodyRange = (CellRange)ws.Range.FromLTRB(0, 1, 10, nextRow);
+            CellRange mainbodyRange = ws.Range.FromLTRB(0, 1, 10, nextRow);
             Formatting mainbodyFM = (Formatting)mainbodyRange.BeginUpdateFormatting();
             mainbodyFM.Alignment.Vertical = SpreadsheetVerticalAlignment.Top;
             mainbodyFM.Alignment.WrapText = true;
