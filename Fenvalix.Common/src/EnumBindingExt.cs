@@ -75,7 +75,7 @@ namespace Fenvalix.Common
                     IntValue = Convert.ToInt64(value),
                     Desc = GetLabel(value),
                     Name = MemberField(value).Name
-                }).OrderBy((Func<EnumLabelBinder, string>)((item) => item.Desc)).ToList();
+                }).OrderBy((item) => item.Desc).ToList();
             }
             else
             {
@@ -97,7 +97,7 @@ namespace Fenvalix.Common
                     IntValue = Convert.ToInt64(value),
                     Desc = GetLabel(value),
                     Name = MemberField(value).Name
-                }).OrderBy((Func<EnumLabelBinder, long>)((item) => item.IntValue)).ToList();
+                }).OrderBy((item) => item.IntValue).ToList();
             }
             else
             {

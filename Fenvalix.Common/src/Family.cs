@@ -100,7 +100,7 @@ namespace Fenvalix.Common
 
             set
             {
-                List[index] = (FamilyMember)value;
+                List[index] = value;
             }
         }
 

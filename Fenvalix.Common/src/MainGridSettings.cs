@@ -698,7 +698,7 @@ namespace Fenvalix.Common
             // hidden or not, until ResetPositionIndex runs.
             for (int j = 0; j < Columns.Count; j++)
             {
-                Columns[j].ColumnID = (int)j;
+                Columns[j].ColumnID = j;
                 Columns[j].PositionIndex = ind;
                 ind++;
             }

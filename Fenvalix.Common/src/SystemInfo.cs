@@ -116,7 +116,7 @@ namespace Fenvalix.Common
             Assembly entryAssembly = Assembly.GetEntryAssembly();
             if (entryAssembly != null)
             {
-                programName = ((AssemblyProductAttribute)
+                programName = (
                     Attribute.GetCustomAttributes(entryAssembly, typeof(AssemblyProductAttribute)).OfType<AssemblyProductAttribute>().FirstOrDefault()).Product;
             }
             return programName;

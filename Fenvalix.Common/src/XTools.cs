@@ -71,7 +71,7 @@ namespace Fenvalix.Common {
         /// <param name="value"></param>
         /// <returns></returns>
         public static string ConvertGLToSettingsStr(GridLength value) {
-            GridLength gl = (GridLength)value;
+            GridLength gl = value;
             // The number is written with the current culture, which must match the parse on read.
             string valueStr = gl.Value.ToString();
             switch (gl.GridUnitType) {

@@ -346,7 +346,7 @@ namespace Fenvalix.ReportService
         {
             if (ParamDefDict.ContainsKey(paramType))
             {
-                return (ReportParameterDef)ParamDefDict[paramType];
+                return ParamDefDict[paramType];
             }
             else
             {
@@ -603,7 +603,7 @@ namespace Fenvalix.ReportService
             }
             else
             {
-                _dialogService.ShowErrorMessage("The report file does not exist.", "File Not Found", (Window)null);
+                _dialogService.ShowErrorMessage("The report file does not exist.", "File Not Found", null);
             }
             return report;
         }

@@ -334,7 +334,7 @@ namespace Fenvalix.ReportService
       // A null MONTH makes the comparison false, so Month is empty and the "?? 1" fallback is
       // never reached. Only positive month numbers are turned into a month name in the default
       // locale.
-      Month = docDataModelVM.MONTH > 0 ? ClzDateResources.GetMonthName((int)(docDataModelVM.MONTH ?? 1), EDateLanguage.dlEnglish) : string.Empty;
+      Month = docDataModelVM.MONTH > 0 ? ClzDateResources.GetMonthName(docDataModelVM.MONTH ?? 1, EDateLanguage.dlEnglish) : string.Empty;
       Day = docDataModelVM.DAY; 
       // Trim removes the spaces left by empty leading or trailing parts. Day "", Month "" and Year
       // "1850" give "1850". An empty middle part still leaves two spaces, as in "12  1850".
@@ -564,7 +564,7 @@ namespace Fenvalix.ReportService
             docDataModelVM.SOURCE.DocArticleTitle = Crec.VALUE.ToString();
             docDataModelVM.SOURCE.DocYear = docDataModelVM.YEAR;
             // A null MONTH is stored as 0 here, whereas Month above becomes empty text.
-            docDataModelVM.SOURCE.DocMonth = (int)(docDataModelVM.MONTH ?? 0);
+            docDataModelVM.SOURCE.DocMonth = docDataModelVM.MONTH ?? 0;
             docDataModelVM.SOURCE.DocDay = docDataModelVM.DAY;
 
           }

@@ -117,7 +117,7 @@ namespace Fenvalix.ReportService
                             // Only the current subject is offered
                             SubjListItemModel item = new SubjListItemModel();
                             item.SUBJECTID = currentSubject.SUBJECT.SUBJECTID;
-                            item.SUBJECTTYPE = (long)currentSubject.SUBJECT.SUBJECTTYPE;
+                            item.SUBJECTTYPE = currentSubject.SUBJECT.SUBJECTTYPE;
                             item.Name1 = currentSubject.SUBJECT.Name1;
                             item.Name2 = currentSubject.SUBJECT.Name2;
                             item.Name3 = currentSubject.SUBJECT.Name3;

@@ -627,7 +627,7 @@ public class TemplatedContentSet
         columnWidth = ff.FieldWidth;
       }
 
-      switch ((EInfoValueType)ff.InfoValueType)
+      switch (ff.InfoValueType)
       {
         case EInfoValueType.Boolean:
           ff.TextBoxHeight = 18;
@@ -904,7 +904,7 @@ public class TemplatedContentSet
       field.MinWidth = Math.Max(field.MinWidth, minWidty);
     }
 
-    switch ((EInfoValueType)field.InfoValueType)
+    switch (field.InfoValueType)
     {
       case EInfoValueType.Boolean:
 
@@ -1219,7 +1219,7 @@ public class TemplatedContentSet
   //*****************************************************************************************
   private bool IsMemoField(FormField field)
   {
-    switch ((EInfoValueType)field.InfoValueType)
+    switch (field.InfoValueType)
     {
       case EInfoValueType.Boolean:
         return false;

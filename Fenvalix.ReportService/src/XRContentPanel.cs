@@ -339,7 +339,7 @@ namespace Fenvalix.ReportService
                                         // The thumbnail is placed first so that its rectangle can
                                         // be passed to LoadTemplatedRows, letting the rows lay out
                                         // around the picture at the right edge.
-                                        var i_Adjusted = AddMediaItemToBand((cur_Row as RptRootInformationRecord).ContentSet.Thumbnail);
+                                        var i_Adjusted = AddMediaItemToBand(cur_Row.ContentSet.Thumbnail);
                                         cur_ContentSet.LoadTemplatedRows(fAvailableRowWidth, (Report as XtraReport).StyleSheet, appendMediaItem, i_Adjusted);
                                         float top = 0;
                                         foreach (var trow in cur_ContentSet.ContentRows)
@@ -358,7 +358,7 @@ namespace Fenvalix.ReportService
                                         // instead of the width minus the image.
                                         if (top > i_Adjusted.Height)
                                             i_Adjusted = new RectangleF(0f, 0f, 0f, 0f);
-                                        var srcTrow = cur_ContentSet.LoadSourceCitation((cur_Row as RptRootInformationRecord).Source, (Report as XtraReport).StyleSheet, fAvailableRowWidth - i_Adjusted.Width);
+                                        var srcTrow = cur_ContentSet.LoadSourceCitation(cur_Row.Source, (Report as XtraReport).StyleSheet, fAvailableRowWidth - i_Adjusted.Width);
                                         var cro = new ContentRowPanel(_ReportService, fAvailableRowWidth - i_Adjusted.Width, (Report as XtraReport).StyleSheet);
                                         // The citation sits two extra spacings below the running
                                         // top, which already includes one spacing after the last
@@ -386,7 +386,7 @@ namespace Fenvalix.ReportService
                             if (this.ContentSetType == EReportContentSetTypes.Source)
                             {
                                 bool appendMediaItem = true;
-                                var i_Adjusted = AddMediaItemToBand((cur_Source as RptRootSource).ContentSet.Thumbnail);
+                                var i_Adjusted = AddMediaItemToBand(cur_Source.ContentSet.Thumbnail);
                                 cur_Src_ContentSet.LoadTemplatedRows(fAvailableRowWidth, (Report as XtraReport).StyleSheet, appendMediaItem, i_Adjusted);
                                 float top = 0;
                                 foreach (var trow in cur_Src_ContentSet.ContentRows)
@@ -407,7 +407,7 @@ namespace Fenvalix.ReportService
                             if (this.ContentSetType == EReportContentSetTypes.ResearchProject)
                             {
                                 bool appendMediaItem = true;
-                                var i_Adjusted = AddMediaItemToBand((cur_Project as RptRootResearchProject).ContentSet.Thumbnail);
+                                var i_Adjusted = AddMediaItemToBand(cur_Project.ContentSet.Thumbnail);
                                 cur_Prj_ContentSet.LoadTemplatedRows(fAvailableRowWidth, (Report as XtraReport).StyleSheet, appendMediaItem, i_Adjusted);
                                 float top = 0;
                                 foreach (var trow in cur_Prj_ContentSet.ContentRows)
@@ -428,7 +428,7 @@ namespace Fenvalix.ReportService
                             if (this.ContentSetType == EReportContentSetTypes.ResearchObjective)
                             {
                                 bool appendMediaItem = true;
-                                var i_Adjusted = AddMediaItemToBand((cur_Objective as RptRootResearchObjective).ContentSet.Thumbnail);
+                                var i_Adjusted = AddMediaItemToBand(cur_Objective.ContentSet.Thumbnail);
                                 cur_Obj_ContentSet.LoadTemplatedRows(fAvailableRowWidth, (Report as XtraReport).StyleSheet, appendMediaItem, i_Adjusted);
                                 float top = 0;
                                 foreach (var trow in cur_Obj_ContentSet.ContentRows)
@@ -449,7 +449,7 @@ namespace Fenvalix.ReportService
                             if (this.ContentSetType == EReportContentSetTypes.ResearchTask)
                             {
                                 bool appendMediaItem = true;
-                                var i_Adjusted = AddMediaItemToBand((cur_Task as RptRootResearchTask).ContentSet.Thumbnail);
+                                var i_Adjusted = AddMediaItemToBand(cur_Task.ContentSet.Thumbnail);
                                 cur_Tsk_ContentSet.LoadTemplatedRows(fAvailableRowWidth, (Report as XtraReport).StyleSheet, appendMediaItem, i_Adjusted);
                                 float top = 0;
                                 foreach (var trow in cur_Tsk_ContentSet.ContentRows)
@@ -482,7 +482,7 @@ namespace Fenvalix.ReportService
                 float left = WidthF - media.ImageWidth;
                 XRPictureBox pb = new XRPictureBox
                 {
-                    ImageSource = new ImageSource(false, (byte[])media.Image),
+                    ImageSource = new ImageSource(false, media.Image),
                     LocationF = new System.Drawing.PointF(left, 0),
                     SizeF = new System.Drawing.SizeF(media.ImageWidth, media.ImageHeight),
                     Sizing = ImageSizeMode.ZoomImage,

@@ -369,7 +369,7 @@ namespace Fenvalix.ReportService
                                     cell.WidthF = width;
                                     cell.CanGrow = true;
                                     cell.CanShrink = true;
-                                    ((XRLabel)cell).AllowMarkupText = true;
+                                    cell.AllowMarkupText = true;
                                     cell.StyleName = "Overflow";
                                     cell.TextAlignment = TextAlignment.MiddleLeft;
                                     if (field.InfoValueType == EInfoValueType.Boolean)
@@ -419,7 +419,7 @@ namespace Fenvalix.ReportService
                                     labelCell.CanGrow = true;
                                     labelCell.CanShrink = true;
                                     labelCell.StyleName = "Label";
-                                    ((XRLabel)labelCell).Multiline = true;
+                                    labelCell.Multiline = true;
                                     labelCell.Text = field.Label;
                                     // A colon is appended to labels that lack one, so "Name"
                                     // prints as "Name:" and "Name:" is not doubled.
@@ -435,8 +435,8 @@ namespace Fenvalix.ReportService
                                     textCell.CanGrow = true;
                                     textCell.CanShrink = true;
                                     textCell.StyleName = "Normal";
-                                    ((XRLabel)textCell).AllowMarkupText = true;
-                                    ((XRLabel)textCell).Multiline = true;
+                                    textCell.AllowMarkupText = true;
+                                    textCell.Multiline = true;
                                     textCell.Text = field.Text;
                                     textCell.WordWrap = true;
                                     Rows[field.Row].Cells.Add(textCell);
