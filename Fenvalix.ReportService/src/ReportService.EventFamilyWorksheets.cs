@@ -136,7 +136,7 @@ namespace Fenvalix.ReportService
                     // Centering covers only the data rows, from colcnt + 1 to rowCnt. The header
                     // block gets its own alignment below.
                     CellRange cr = worksheet.Range.FromLTRB(recColCnt, colcnt+1, recColCnt, rowCnt);
-                    Formatting fm = (Formatting)cr.BeginUpdateFormatting();
+                    Formatting fm = cr.BeginUpdateFormatting();
                     fm.Alignment.Horizontal = SpreadsheetHorizontalAlignment.Center;
                     cr.EndUpdateFormatting(fm);
                 }
@@ -148,7 +148,7 @@ namespace Fenvalix.ReportService
 
             // Styles the whole header block, rows 0 to colcnt, across every leaf column.
             CellRange mainheaderRange = worksheet.Range.FromLTRB(0, 0, pageLeaves.Count - 1, colcnt);
-            Formatting mainheaderFM = (Formatting)mainheaderRange.BeginUpdateFormatting();
+            Formatting mainheaderFM = mainheaderRange.BeginUpdateFormatting();
             mainheaderFM.Font.Name = "Microsoft Sans Serif";
             mainheaderFM.Font.Size = 9;
             mainheaderFM.Alignment.Horizontal = SpreadsheetHorizontalAlignment.Center;
@@ -171,7 +171,7 @@ namespace Fenvalix.ReportService
             ws.Name = "Events";
             // Column 10 is the last one: 6 fixed columns + 4 assessment columns + Remarks = 11.
             CellRange mainheaderRange = ws.Range.FromLTRB(0, 0, 10, 0);
-            Formatting mainheaderFM = (Formatting)mainheaderRange.BeginUpdateFormatting();
+            Formatting mainheaderFM = mainheaderRange.BeginUpdateFormatting();
             mainheaderFM.Font.Name = "Microsoft Sans Serif";
             mainheaderFM.Font.Size = 9;
             mainheaderFM.Alignment.Horizontal = SpreadsheetHorizontalAlignment.Center;
@@ -217,7 +217,7 @@ namespace Fenvalix.ReportService
             {
                 // place separation line
                 CellRange cnewra = ws.Range.FromLTRB(0, nextRow, 10, nextRow);
-                Formatting newFM = (Formatting)cnewra.BeginUpdateFormatting();
+                Formatting newFM = cnewra.BeginUpdateFormatting();
                 newFM.Borders.TopBorder.Color = System.Drawing.Color.Black;
                 newFM.Borders.TopBorder.LineStyle = BorderLineStyle.Medium;
                 cnewra.EndUpdateFormatting(newFM);
@@ -269,7 +269,7 @@ namespace Fenvalix.ReportService
             // Body rows are top-aligned and wrapped, so multi-line rationale or remarks grow the
             // row instead of being clipped.
             CellRange mainbodyRange = ws.Range.FromLTRB(0, 1, 10, nextRow);
-            Formatting mainbodyFM = (Formatting)mainbodyRange.BeginUpdateFormatting();
+            Formatting mainbodyFM = mainbodyRange.BeginUpdateFormatting();
             mainbodyFM.Alignment.Vertical = SpreadsheetVerticalAlignment.Top;
             mainbodyFM.Alignment.WrapText = true;
             mainbodyRange.EndUpdateFormatting(mainbodyFM);
@@ -324,7 +324,7 @@ namespace Fenvalix.ReportService
             ws.Name = "Families";
             // Column 9 is the last one: 5 fixed columns + 4 assessment columns + Remarks = 10.
             CellRange mainheaderRange = ws.Range.FromLTRB(0, 0, 9, 0);
-            Formatting mainheaderFM = (Formatting)mainheaderRange.BeginUpdateFormatting();
+            Formatting mainheaderFM = mainheaderRange.BeginUpdateFormatting();
             mainheaderFM.Font.Name = "Microsoft Sans Serif";
             mainheaderFM.Font.Size = 9;
             mainheaderFM.Alignment.Horizontal = SpreadsheetHorizontalAlignment.Center;
@@ -362,14 +362,14 @@ namespace Fenvalix.ReportService
             {
                 // place separation line
                 CellRange cnewra = ws.Range.FromLTRB(0, nextRow, 9, nextRow);
-                Formatting newFM = (Formatting)cnewra.BeginUpdateFormatting();
+                Formatting newFM = cnewra.BeginUpdateFormatting();
                 newFM.Borders.TopBorder.Color = System.Drawing.Color.Black;
                 newFM.Borders.TopBorder.LineStyle = BorderLineStyle.Medium;
                 cnewra.EndUpdateFormatting(newFM);
 
                 // make title italic and merge first 5 columns
                 CellRange titlera = ws.Range.FromLTRB(0, nextRow, 4, nextRow);
-                Formatting titleFM = (Formatting)titlera.BeginUpdateFormatting();
+                Formatting titleFM = titlera.BeginUpdateFormatting();
                 titleFM.Font.FontStyle = SpreadsheetFontStyle.Italic;
                 titlera.EndUpdateFormatting(titleFM);
                 ws.MergeCells(ws.Range.FromLTRB(0, nextRow, 4, nextRow));
@@ -408,7 +408,7 @@ namespace Fenvalix.ReportService
                 }
             }
             CellRange mainbodyRange = ws.Range.FromLTRB(0, 1, 10, nextRow);
-            Formatting mainbodyFM = (Formatting)mainbodyRange.BeginUpdateFormatting();
+            Formatting mainbodyFM = mainbodyRange.BeginUpdateFormatting();
             mainbodyFM.Alignment.Vertical = SpreadsheetVerticalAlignment.Top;
             mainbodyFM.Alignment.WrapText = true;
             mainbodyRange.EndUpdateFormatting(mainbodyFM);
