@@ -50,15 +50,15 @@ namespace Fenvalix.ReportService
             // WPF sizes are in 1/96 inch, so dividing by 96 turns them into inches. For example, a
             // BaseHeaderHeight of 48 gives 0.5.
             double mainheaderHeight = pageBands.BaseHeaderHeight/96f;
-            int colcnt = pageHeights.Count;
+            int mainHeaderRow = pageHeights.Count;
 
             // Band levels with zero height hold no header row. For example, heights {20, 0, 30}
-            // leave colcnt at 2, so the main header sits on row index 2.
+            // leave mainHeaderRow at 2, so the main header sits on row index 2.
             foreach(double d in pageHeights)
             {
-                if (d == 0) colcnt--;
+                if (d == 0) mainHeaderRow--;
             }
-            if (colcnt < 0) colcnt = 0;
+            if (mainHeaderRow < 0) mainHeaderRow = 0;
 
             
             int hdrRow = 0;
@@ -68,9 +68,9 @@ namespace Fenvalix.ReportService
                 worksheet.Rows[hdrRow++].RowHeight = pageHeights[i] / 96f;
             }
 
-            // colcnt is both the number of visible band rows and the index of the main header row.
-            // The first data row is therefore colcnt + 1.
-            worksheet.Rows[colcnt].Height = mainheaderHeight;
+            // mainHeaderRow is both the number of visible band rows and the index of the main header row.
+            // The first data row is therefore mainHeaderRow + 1.
+            worksheet.Rows[mainHeaderRow].Height = mainheaderHeight;
 
             #region The Headers  The rows go down and first column is across then down for subsequent columns
 
@@ -82,16 +82,16 @@ namespace Fenvalix.ReportService
             {
                 foreach (FenvalixTemplateHeaderBandVM ctb in pageBands.PageBands)
                 {
-                    pageLeaves.AddRange(BuildHeaders(worksheet, ctb, colcnt, 0,0, fieldNameDict, ref nextLeaf));
+                    pageLeaves.AddRange(BuildHeaders(worksheet, ctb, mainHeaderRow, 0,0, fieldNameDict, ref nextLeaf));
                 }
             }
 #endregion
 
             #region The Rows of data
 
-            // rowCnt is incremented before each write, so the first record lands on colcnt + 1 and
+            // rowCnt is incremented before each write, so the first record lands on mainHeaderRow + 1 and
             // rowCnt ends on the last data row written.
-            int rowCnt = colcnt;
+            int rowCnt = mainHeaderRow;
             foreach(dynamic rec in docDetails.Records)
             {
                 rowCnt++;
@@ -133,9 +133,9 @@ namespace Fenvalix.ReportService
                 if (ctc.TextAlignment == System.Windows.TextAlignment.Center)
                 {
                     worksheet.GetDataRange();
-                    // Centering covers only the data rows, from colcnt + 1 to rowCnt. The header
+                    // Centering covers only the data rows, from mainHeaderRow + 1 to rowCnt. The header
                     // block gets its own alignment below.
-                    CellRange cr = worksheet.Range.FromLTRB(recColCnt, colcnt+1, recColCnt, rowCnt);
+                    CellRange cr = worksheet.Range.FromLTRB(recColCnt, mainHeaderRow+1, recColCnt, rowCnt);
                     Formatting fm = cr.BeginUpdateFormatting();
                     fm.Alignment.Horizontal = SpreadsheetHorizontalAlignment.Center;
                     cr.EndUpdateFormatting(fm);
@@ -146,8 +146,8 @@ namespace Fenvalix.ReportService
             #endregion
 
 
-            // Styles the whole header block, rows 0 to colcnt, across every leaf column.
-            CellRange mainheaderRange = worksheet.Range.FromLTRB(0, 0, pageLeaves.Count - 1, colcnt);
+            // Styles the whole header block, rows 0 to mainHeaderRow, across every leaf column.
+            CellRange mainheaderRange = worksheet.Range.FromLTRB(0, 0, pageLeaves.Count - 1, mainHeaderRow);
             Formatting mainheaderFM = mainheaderRange.BeginUpdateFormatting();
             mainheaderFM.Font.Name = "Microsoft Sans Serif";
             mainheaderFM.Font.Size = 9;
