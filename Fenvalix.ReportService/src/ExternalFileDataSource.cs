@@ -52,7 +52,7 @@ namespace Fenvalix.ReportService
         // default constructor is needed for using this data source
         public ExternalFileDataSource()
         {
-            TemplateGroupCode = 222189896813385245L;
+            TemplateGroupCode = Constants.OTHER_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.ExternalFile;
         }
 
@@ -60,7 +60,7 @@ namespace Fenvalix.ReportService
         //  constructor used in report, controlling dataset columns with Fields that have absolute values
         public ExternalFileDataSource(bool showLinks)
         {
-            TemplateGroupCode = 222189896813385245L;
+            TemplateGroupCode = Constants.OTHER_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.ExternalFile;
             this.showLinks = showLinks;
         }

@@ -49,7 +49,7 @@ namespace Fenvalix.ReportService
 
         public ExternalFilesListDataSource() : base()
         {
-            TemplateGroupCode = 223459552308998883L;
+            TemplateGroupCode = Constants.EXTFILES_LIST_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.ExternalFiles;
 
             // The filter flags are read once at construction, so changes to ReportDataSpec made

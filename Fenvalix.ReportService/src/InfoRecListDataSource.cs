@@ -28,7 +28,7 @@ namespace Fenvalix.ReportService {
         private bool _UseFullList = true;
 
         public InfoRecListDataSource() : base() {
-            TemplateGroupCode = 223458184393465657; // For Filtering  IR List
+            TemplateGroupCode = Constants.INFOREC_LIST_REPORTS_GROUP; // For Filtering  IR List
             ReportDataSourceType = EReportDataSourceTypes.InfoRecords;
 
             if (ReportService.Instance.ReportDataSpec != null) {

@@ -135,7 +135,7 @@ namespace Fenvalix.ReportService
         {
             // The two constructors use different template group codes. Keep each code paired with
             // its constructor.
-            TemplateGroupCode = 223457996854470768L;
+            TemplateGroupCode = Constants.INFOREC_REC_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.InfoRecord;
         }
 
@@ -144,7 +144,7 @@ namespace Fenvalix.ReportService
             bool showParticipants, bool showFamilies, bool showFamilyMembers,
             bool showExtFileLinks, bool showTasks, bool includeBlankFields, bool combinePlaceFields)
         {
-            TemplateGroupCode = 222189675071699035L;
+            TemplateGroupCode = Constants.INFOREC_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.InfoRecord;
             this.showInfoRecSubjects = showInfoRecSubjects;
             this.showMedia = showMedia;

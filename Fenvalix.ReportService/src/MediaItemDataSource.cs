@@ -54,7 +54,7 @@ namespace Fenvalix.ReportService
         public MediaItemDataSource()
         {
             // This uses the same template group code as ExternalFileDataSource.
-            TemplateGroupCode = 222189896813385245L;
+            TemplateGroupCode = Constants.OTHER_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.MediaItem;
 
             showMediaLinks = false;
@@ -66,7 +66,7 @@ namespace Fenvalix.ReportService
         [HighlightedMember]
         public MediaItemDataSource(bool showMediaLinks, bool showSubjects)
         {
-            TemplateGroupCode = 222189896813385245L;
+            TemplateGroupCode = Constants.OTHER_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.MediaItem;
             this.showMediaLinks = showMediaLinks;
             this.showSubjects = showSubjects;

@@ -48,7 +48,7 @@ namespace Fenvalix.ReportService
 
         public MediaItemsListDataSource() : base()
         {
-            TemplateGroupCode = 223459804901736673L;
+            TemplateGroupCode = Constants.MEDIA_LIST_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.MediaList;
 
             // The filter settings are captured once, when the object is built.

@@ -70,14 +70,14 @@ namespace Fenvalix.ReportService
         // default constructor is needed for using this data source
         public ProjectDataSource()
         {
-            TemplateGroupCode = 223459036385755448L;
+            TemplateGroupCode = Constants.PROJECT_REC_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.Project;
         }
 
         //  constructor used in report, controlling dataset columns with Fields that have absolute values
         public ProjectDataSource(bool showObjectives, bool showTasks, bool includeBlankFields)
         {
-            TemplateGroupCode = 223459036385755448L;
+            TemplateGroupCode = Constants.PROJECT_REC_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.Project;
             this.includeBlankFields = includeBlankFields;
             this.showObjectives = showObjectives;

@@ -41,7 +41,7 @@ namespace Fenvalix.ReportService
     public ProjectsListDataSource ()
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 223459049951370593;
+      TemplateGroupCode = Constants.PROJECT_LIST_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Projects;
 
       // If the helper process has set the report spec filter flag ...

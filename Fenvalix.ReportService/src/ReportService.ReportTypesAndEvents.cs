@@ -27,41 +27,41 @@ namespace Fenvalix.ReportService
         {
             switch (templateGroupCode)
             {
-                case 223457779808357841L:
+                case Constants.SUBJECT_REC_REPORTS_GROUP:
                     return EReportDataSourceTypes.Subject;
-                case 223457817010915066L:
+                case Constants.SUBJECT_LIST_REPORTS_GROUP:
                     return EReportDataSourceTypes.Subjects;
-                case 223457996854470768L:
+                case Constants.INFOREC_REC_REPORTS_GROUP:
                     return EReportDataSourceTypes.InfoRecord;
-                case 223458184393465657L:
+                case Constants.INFOREC_LIST_REPORTS_GROUP:
                     return EReportDataSourceTypes.InfoRecords;
-                case 223458837172730157L:
+                case Constants.SOURCE_REC_REPORTS_GROUP:
                     return EReportDataSourceTypes.Source;
-                case 223458848489601616L:
+                case Constants.SOURCE_LIST_REPORTS_GROUP:
                     return EReportDataSourceTypes.Sources;
-                case 223458912287023746L:
+                case Constants.REPOS_REC_REPORTS_GROUP:
                     return EReportDataSourceTypes.Repository;
-                case 223458927595998034L:
+                case Constants.REPOS_LIST_REPORTS_GROUP:
                     return EReportDataSourceTypes.Repositories;
-                case 223459036385755448L:
+                case Constants.PROJECT_REC_REPORTS_GROUP:
                     return EReportDataSourceTypes.Project;
-                case 223459049951370593L:
+                case Constants.PROJECT_LIST_REPORTS_GROUP:
                     return EReportDataSourceTypes.Projects;
-                case 223459075632221701L:
+                case Constants.OBJECTIVE_REC_REPORTS_GROUP:
                     return EReportDataSourceTypes.Objective;
-                case 223459089547281081L:
+                case Constants.OBJECTIVE_LIST_REPORTS_GROUP:
                     return EReportDataSourceTypes.Objectives;
-                case 223459222455182307L:
+                case Constants.TASK_REC_REPORTS_GROUP:
                     return EReportDataSourceTypes.Task;
-                case 223459303811382814L:
+                case Constants.TASK_LIST_REPORTS_GROUP:
                     return EReportDataSourceTypes.Tasks;
-                case 223459518108962065L:
+                case Constants.EXTFILES_REC_REPORTS_GROUP:
                     return EReportDataSourceTypes.ExternalFile;
-                case 223459552308998883L:
+                case Constants.EXTFILES_LIST_REPORTS_GROUP:
                     return EReportDataSourceTypes.ExternalFiles;
-                case 223459778015198384L:
+                case Constants.MEDIA_REC_REPORTS_GROUP:
                     return EReportDataSourceTypes.MediaItem;
-                case 223459804901736673L:
+                case Constants.MEDIA_LIST_REPORTS_GROUP:
                     return EReportDataSourceTypes.MediaList;
                 default:
                     return EReportDataSourceTypes.Unspecified;
@@ -80,10 +80,10 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Special: return 222189675071699035L;
-                    case (long)EReportTypes.Record: return 223457996854470768L;
-                    case (long)EReportTypes.Table: return 223458184393465657L;
-                    default: return 222189675071699035L;
+                    case (long)EReportTypes.Special: return Constants.INFOREC_REPORTS_GROUP;
+                    case (long)EReportTypes.Record: return Constants.INFOREC_REC_REPORTS_GROUP;
+                    case (long)EReportTypes.Table: return Constants.INFOREC_LIST_REPORTS_GROUP;
+                    default: return Constants.INFOREC_REPORTS_GROUP;
                 }
             }
 
@@ -91,10 +91,10 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Special: return 222189547906090553L;
-                    case (long)EReportTypes.Record: return 223457779808357841L;
-                    case (long)EReportTypes.Table: return 223457817010915066L;
-                    default: return 222189547906090553L;
+                    case (long)EReportTypes.Special: return Constants.SUBJECT_REPORTS_GROUP;
+                    case (long)EReportTypes.Record: return Constants.SUBJECT_REC_REPORTS_GROUP;
+                    case (long)EReportTypes.Table: return Constants.SUBJECT_LIST_REPORTS_GROUP;
+                    default: return Constants.SUBJECT_REPORTS_GROUP;
                 }
             }
 
@@ -102,10 +102,10 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Special: return 222189724222748428L;
-                    case (long)EReportTypes.Record: return 223458837172730157L;
-                    case (long)EReportTypes.Table: return 223458848489601616L;
-                    default: return 222189724222748428L;
+                    case (long)EReportTypes.Special: return Constants.SOURCE_REPORTS_GROUP;
+                    case (long)EReportTypes.Record: return Constants.SOURCE_REC_REPORTS_GROUP;
+                    case (long)EReportTypes.Table: return Constants.SOURCE_LIST_REPORTS_GROUP;
+                    default: return Constants.SOURCE_REPORTS_GROUP;
                 }
             }
 
@@ -113,10 +113,10 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Special: return 222189833739529908L;
-                    case (long)EReportTypes.Record: return 223458912287023746L;
-                    case (long)EReportTypes.Table: return 223458927595998034L;
-                    default: return 222189833739529908L;
+                    case (long)EReportTypes.Special: return Constants.REPOS_REPORTS_GROUP;
+                    case (long)EReportTypes.Record: return Constants.REPOS_REC_REPORTS_GROUP;
+                    case (long)EReportTypes.Table: return Constants.REPOS_LIST_REPORTS_GROUP;
+                    default: return Constants.REPOS_REPORTS_GROUP;
                 }
             }
 
@@ -124,10 +124,10 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Special: return 222189144048679426L;
-                    case (long)EReportTypes.Record: return 223459222455182307L;
-                    case (long)EReportTypes.Table: return 223459303811382814L;
-                    default: return 222189144048679426L;
+                    case (long)EReportTypes.Special: return Constants.TASK_REPORTS_GROUP;
+                    case (long)EReportTypes.Record: return Constants.TASK_REC_REPORTS_GROUP;
+                    case (long)EReportTypes.Table: return Constants.TASK_LIST_REPORTS_GROUP;
+                    default: return Constants.TASK_REPORTS_GROUP;
                 }
             }
 
@@ -135,10 +135,10 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Special: return 222188919774534357L;
-                    case (long)EReportTypes.Record: return 223459075632221701L;
-                    case (long)EReportTypes.Table: return 223459089547281081L;
-                    default: return 222188919774534357L;
+                    case (long)EReportTypes.Special: return Constants.OBJECTIVE_REPORTS_GROUP;
+                    case (long)EReportTypes.Record: return Constants.OBJECTIVE_REC_REPORTS_GROUP;
+                    case (long)EReportTypes.Table: return Constants.OBJECTIVE_LIST_REPORTS_GROUP;
+                    default: return Constants.OBJECTIVE_REPORTS_GROUP;
                 }
             }
 
@@ -146,10 +146,10 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Special: return 222188855211987091L;
-                    case (long)EReportTypes.Record: return 223459036385755448L;
-                    case (long)EReportTypes.Table: return 223459049951370593L;
-                    default: return 222188855211987091L;
+                    case (long)EReportTypes.Special: return Constants.PROJECT_REPORTS_GROUP;
+                    case (long)EReportTypes.Record: return Constants.PROJECT_REC_REPORTS_GROUP;
+                    case (long)EReportTypes.Table: return Constants.PROJECT_LIST_REPORTS_GROUP;
+                    default: return Constants.PROJECT_REPORTS_GROUP;
                 }
             }
 
@@ -157,10 +157,10 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Special: return 223459395275022184L;
-                    case (long)EReportTypes.Record: return 223459778015198384L;
-                    case (long)EReportTypes.Table: return 223459804901736673L;
-                    default: return 223459395275022184L;
+                    case (long)EReportTypes.Special: return Constants.MEDIA_REPORTS_GROUP;
+                    case (long)EReportTypes.Record: return Constants.MEDIA_REC_REPORTS_GROUP;
+                    case (long)EReportTypes.Table: return Constants.MEDIA_LIST_REPORTS_GROUP;
+                    default: return Constants.MEDIA_REPORTS_GROUP;
                 }
             }
 
@@ -168,14 +168,14 @@ namespace Fenvalix.ReportService
             {
                 switch (reportType)
                 {
-                    case (long)EReportTypes.Special: return 223459478187491773L;
-                    case (long)EReportTypes.Record: return 223459518108962065L;
-                    case (long)EReportTypes.Table: return 223459552308998883L;
-                    default: return 223459478187491773L;
+                    case (long)EReportTypes.Special: return Constants.EXTFILES_REPORTS_GROUP;
+                    case (long)EReportTypes.Record: return Constants.EXTFILES_REC_REPORTS_GROUP;
+                    case (long)EReportTypes.Table: return Constants.EXTFILES_LIST_REPORTS_GROUP;
+                    default: return Constants.EXTFILES_REPORTS_GROUP;
                 }
             }
 
-            return 222189896813385245L;
+            return Constants.OTHER_REPORTS_GROUP;
         }
 
         /// <summary>

@@ -37,7 +37,7 @@ namespace Fenvalix.ReportService
     public RepositoriesListDataSource ()
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 223458927595998034;
+      TemplateGroupCode = Constants.REPOS_LIST_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Repositories;
 
       // If the helper process has set the report spec filter flag ...

@@ -28,7 +28,7 @@ namespace Fenvalix.ReportService
     public RepositoryDataSource ()
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 222189833739529908;
+      TemplateGroupCode = Constants.REPOS_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Repository;
       showMedia = false;
       showSources = false;
@@ -40,7 +40,7 @@ namespace Fenvalix.ReportService
     public RepositoryDataSource (bool showMedia, bool showSources, bool showTasks, bool showExtFileLinks, bool includeBlankFields)
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 222189833739529908;
+      TemplateGroupCode = Constants.REPOS_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Repository;
       this.showMedia = showMedia;
       this.showSources = showSources;

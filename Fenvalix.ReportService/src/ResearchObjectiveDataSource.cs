@@ -26,14 +26,14 @@ namespace Fenvalix.ReportService
     public ResearchObjectiveDataSource ()
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 223459075632221701;
+      TemplateGroupCode = Constants.OBJECTIVE_REC_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Objective;
     }
 
     public ResearchObjectiveDataSource (bool showTasks, bool showTargets, bool includeBlankFields)
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 223459075632221701;
+      TemplateGroupCode = Constants.OBJECTIVE_REC_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Objective;
       this.includeBlankFields = includeBlankFields;
       this.showTasks = showTasks;

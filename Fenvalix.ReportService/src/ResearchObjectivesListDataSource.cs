@@ -41,7 +41,7 @@ namespace Fenvalix.ReportService
     public ResearchObjectivesListDataSource ()
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 223459089547281081;
+      TemplateGroupCode = Constants.OBJECTIVE_LIST_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Objectives;
 
       // If the helper process has set the report spec filter flag ...

@@ -25,14 +25,14 @@ namespace Fenvalix.ReportService
     public ResearchTaskDataSource ()
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 223459222455182307;
+      TemplateGroupCode = Constants.TASK_REC_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Task;
     }
 
     public ResearchTaskDataSource (bool showInfoRecs, bool includeBlankFields)
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 223459222455182307;
+      TemplateGroupCode = Constants.TASK_REC_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Task;
       this.includeBlankFields = includeBlankFields;
       this.showInfoRecs = showInfoRecs;

@@ -41,7 +41,7 @@ namespace Fenvalix.ReportService
     public ResearchTasksListDataSource ()
     {
       // Set the TEMPLATECODE property on the object for universal reference
-      TemplateGroupCode = 223459303811382814;
+      TemplateGroupCode = Constants.TASK_LIST_REPORTS_GROUP;
       ReportDataSourceType = EReportDataSourceTypes.Tasks;
 
       // If the helper process has set the report spec filter flag ...

@@ -66,12 +66,12 @@ namespace Fenvalix.ReportService {
 		}
 		public SourceDataSource() : base() {
 			// The two constructors use different template group codes.
-			this.TemplateGroupCode = 223458837172730157;
+			this.TemplateGroupCode = Constants.SOURCE_REC_REPORTS_GROUP;
 			this.ReportDataSourceType = EReportDataSourceTypes.Source;
 		}
 
 		public SourceDataSource(bool showInfoRecs, bool showMedia, bool showTasks, bool showExtFileLinks, bool includeBlankFields) : base() {
-			this.TemplateGroupCode = 222189724222748428;
+			this.TemplateGroupCode = Constants.SOURCE_REPORTS_GROUP;
 			this.ReportDataSourceType = EReportDataSourceTypes.Source;
 
 			this.showInfoRecs = showInfoRecs;

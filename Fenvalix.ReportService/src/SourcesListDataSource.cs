@@ -28,7 +28,7 @@ namespace Fenvalix.ReportService
 
         public SourcesListDataSource()
         {
-            TemplateGroupCode = 223458848489601616;
+            TemplateGroupCode = Constants.SOURCE_LIST_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.Sources;
             // Without a data spec the defaults stand: full list, no filtering.
             if (ReportService.Instance.ReportDataSpec != null)

@@ -41,7 +41,7 @@ namespace Fenvalix.ReportService
         {
             // The parameterless constructor leaves every show flag false and does not register as
             // current data source, unlike the full constructor.
-            TemplateGroupCode = 223457779808357841;
+            TemplateGroupCode = Constants.SUBJECT_REC_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.Subject;
         }
 
@@ -58,7 +58,7 @@ namespace Fenvalix.ReportService
             : base()
         {
             // This constructor uses a different template group code from the parameterless one.
-            TemplateGroupCode = 222189547906090553;
+            TemplateGroupCode = Constants.SUBJECT_REPORTS_GROUP;
             ReportDataSourceType = EReportDataSourceTypes.Subject;
 
             this.showInfoRecs = showInfoRecs;

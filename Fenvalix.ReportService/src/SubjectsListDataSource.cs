@@ -29,7 +29,7 @@ namespace Fenvalix.ReportService
 
         public SubjectsListDataSource()
         {
-            TemplateGroupCode = 223457817010915066;
+            TemplateGroupCode = Constants.SUBJECT_LIST_REPORTS_GROUP;
 
             ReportDataSourceType = EReportDataSourceTypes.Subjects;
             if (ReportService.Instance.ReportDataSpec != null)
