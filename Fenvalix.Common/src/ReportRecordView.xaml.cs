@@ -81,60 +81,60 @@ namespace Fenvalix.Common
 			// 0 is always valid.
 			switch (reportTemplCode)
 			{
-				case 222189547906090553L:
-				case 223457779808357841L:
-				case 223457817010915066L:
+				case Constants.SUBJECT_REPORTS_GROUP:
+				case Constants.SUBJECT_REC_REPORTS_GROUP:
+				case Constants.SUBJECT_LIST_REPORTS_GROUP:
 
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All Subject Types", templateGroupCode = 0, IntValue = 0 } );
-					TemplateGroups.Add(new NavTemplateGroup() { Desc = "People", templateGroupCode = 50919782746606561, IntValue = 0 });
-					TemplateGroups.Add(new NavTemplateGroup() { Desc = "Businesses", templateGroupCode = 50919782746344993, IntValue = 0 });
-					TemplateGroups.Add(new NavTemplateGroup() { Desc = "Buildings", templateGroupCode = 50919782746533625, IntValue = 0 });
-                    TemplateGroups.Add(new NavTemplateGroup() { Desc = "Ships", templateGroupCode = 200522600511637897, IntValue = 0 });
-                    TemplateGroups.Add(new NavTemplateGroup() { Desc = "Artifacts", templateGroupCode = 200522633360880048, IntValue = 0 });
+					TemplateGroups.Add(new NavTemplateGroup() { Desc = "People", templateGroupCode = Constants.PEOPLE_GROUP, IntValue = 0 });
+					TemplateGroups.Add(new NavTemplateGroup() { Desc = "Businesses", templateGroupCode = Constants.BUSINESSES_GROUP, IntValue = 0 });
+					TemplateGroups.Add(new NavTemplateGroup() { Desc = "Buildings", templateGroupCode = Constants.BUILDINGS_GROUP, IntValue = 0 });
+                    TemplateGroups.Add(new NavTemplateGroup() { Desc = "Ships", templateGroupCode = Constants.SHIPS_GROUP, IntValue = 0 });
+                    TemplateGroups.Add(new NavTemplateGroup() { Desc = "Artifacts", templateGroupCode = Constants.ARTIFACTS_GROUP, IntValue = 0 });
                     break;
-				case 222189675071699035L:
-				case 223457996854470768L:
-				case 223458184393465657L:
+				case Constants.INFOREC_REPORTS_GROUP:
+				case Constants.INFOREC_REC_REPORTS_GROUP:
+				case Constants.INFOREC_LIST_REPORTS_GROUP:
 
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All Information Records", templateGroupCode = 0, IntValue = 0 } );
-					TemplateGroups.Add(new NavTemplateGroup() { Desc = "Images & Recordings", templateGroupCode = 50919782746216930, IntValue = 0 });
+					TemplateGroups.Add(new NavTemplateGroup() { Desc = "Images & Recordings", templateGroupCode = Constants.IMAGES_GROUP, IntValue = 0 });
 					break;
-				case 222189724222748428L:
-				case 223458837172730157L:
-				case 223458848489601616L:
+				case Constants.SOURCE_REPORTS_GROUP:
+				case Constants.SOURCE_REC_REPORTS_GROUP:
+				case Constants.SOURCE_LIST_REPORTS_GROUP:
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All Records", templateGroupCode = 0, IntValue = 0 } );
 					break;
-				case 222189833739529908L:
-				case 223458912287023746L:
-				case 223458927595998034L:
+				case Constants.REPOS_REPORTS_GROUP:
+				case Constants.REPOS_REC_REPORTS_GROUP:
+				case Constants.REPOS_LIST_REPORTS_GROUP:
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All Records", templateGroupCode = 0, IntValue = 0 } );
 					break;
-				case 222188855211987091L:
-				case 223459036385755448L:
-				case 223459049951370593L:
+				case Constants.PROJECT_REPORTS_GROUP:
+				case Constants.PROJECT_REC_REPORTS_GROUP:
+				case Constants.PROJECT_LIST_REPORTS_GROUP:
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All Projects", templateGroupCode = 0, IntValue = 0 } );
 					break;
-				case 222188919774534357L:
-				case 223459075632221701L:
-				case 223459089547281081L:
+				case Constants.OBJECTIVE_REPORTS_GROUP:
+				case Constants.OBJECTIVE_REC_REPORTS_GROUP:
+				case Constants.OBJECTIVE_LIST_REPORTS_GROUP:
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All Objectives", templateGroupCode = 0, IntValue = 0 } );
 					break;
-				case 222189144048679426L:
-				case 223459222455182307L:
-				case 223459303811382814L:
+				case Constants.TASK_REPORTS_GROUP:
+				case Constants.TASK_REC_REPORTS_GROUP:
+				case Constants.TASK_LIST_REPORTS_GROUP:
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All Tasks", templateGroupCode = 0, IntValue = 0 } );
 					break;
-				case 222189896813385245L:
+				case Constants.OTHER_REPORTS_GROUP:
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All Types", templateGroupCode = 0, IntValue = 0 } );
 					break;
-				case 223459395275022184L:
-				case 223459778015198384L:
-				case 223459804901736673L:
+				case Constants.MEDIA_REPORTS_GROUP:
+				case Constants.MEDIA_REC_REPORTS_GROUP:
+				case Constants.MEDIA_LIST_REPORTS_GROUP:
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All Media Types", templateGroupCode = 0, IntValue = 0 } );
 					break;
-				case 223459478187491773L:
-				case 223459518108962065L:
-				case 223459552308998883L:
+				case Constants.EXTFILES_REPORTS_GROUP:
+				case Constants.EXTFILES_REC_REPORTS_GROUP:
+				case Constants.EXTFILES_LIST_REPORTS_GROUP:
 					TemplateGroups.Add(new NavTemplateGroup() { Desc = "All File Tyeps", templateGroupCode = 0, IntValue = 0 } );
 					break;
 				default:
