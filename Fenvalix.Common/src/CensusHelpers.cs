@@ -8,23 +8,23 @@ namespace Fenvalix.Common
         public static bool IsEarlyCensus(long templateCode)
         {
             // Exact matches only; every other code gives false.
-            if (templateCode == 50922030587953652 ||
-                templateCode == 50922030588121483 ||
-                templateCode == 50922030588626241 ||
-                templateCode == 50922030588873096 ||
-                templateCode == 50922030588941674 ||
-                templateCode == 50922030589299932 ||
-                templateCode == 50922030589503614 ||
-                templateCode == 50922030589503851 ||
-                templateCode == 50922030589523941 ||
-                templateCode == 50922030589548530 ||
-                templateCode == 50922030589615851 ||
-                templateCode == 50922030590033899 ||
-                templateCode == 64506852105617868 ||
-                templateCode == 74919061280166030 ||
-                templateCode == 75414069352256020 ||
-                templateCode == 76383665865855795 ||
-                templateCode == 98480318249237878)
+            if (templateCode == Constants.Generic_HeadHousehold_Template ||
+                templateCode == Constants.US_1790_Census_Template ||
+                templateCode == Constants.US_1810_Census_Template ||
+                templateCode == Constants.US_1800_Census_Template ||
+                templateCode == Constants.US_1820_Census_Template ||
+                templateCode == Constants.US_1840_Census_Template ||
+                templateCode == Constants.CanadaNS_1851_Census_Template ||
+                templateCode == Constants.US_1830_Census_Template ||
+                templateCode == Constants.CanadaNS_1861_Census_Template ||
+                templateCode == Constants.CanadaFr_1831_Census_Template ||
+                templateCode == Constants.CanadaFr_1825_Census_Template ||
+                templateCode == Constants.CanadaFr_1842_Census_Template ||
+                templateCode == Constants.CanadaE_1825_Census_Template ||
+                templateCode == Constants.CanadaE_1842_Census_Template ||
+                templateCode == Constants.CanadaE_1831_Census_Template ||
+                templateCode == Constants.CanadaPEI_1861_Census_Template ||
+                templateCode == Constants.CanadaWEng_1842_Census_Template)
             {
                 return true;
             }

@@ -580,10 +580,10 @@ namespace Fenvalix.Common {
             // as given.
             switch (templateCode) {
                 case 50919782746216930L:
-                case 50922030588526043L:
-                case 50922030588982680L:
-                case 50922030589897915L:
-                case 50922030589909349L:
+                case Constants.MAP_TEMPLATE:
+                case Constants.PHOTO_TEMPLATE:
+                case Constants.VIDEO_TEMPLATE:
+                case Constants.AUDIO_TEMPLATE:
                     if (!string.IsNullOrEmpty(subject))
                         templateTitle = string.Format("{0}: {1}", templateTitle, subject);
                     break;
