@@ -67,9 +67,9 @@ namespace Fenvalix.ReportService {
 				case EInfoValueType.Integer:
 					switch(field.InfoTypeCode)
 					{
-						case 124451996257303595: //rating
-						case 130149286881543050: //rating
-						case 130149437622055970: //rating
+						case Constants.DOC_USER_RATING_INFOTYPECODE: //rating
+						case Constants.RESEARCH_PRIORITY_INFOTYPECODE: //rating
+						case Constants.RESEARCH_USERRATING_INFOTYPECODE: //rating
 							AddXRRatingField(field);
 							break;
 						default:

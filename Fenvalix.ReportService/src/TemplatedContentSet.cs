@@ -909,7 +909,7 @@ public class TemplatedContentSet
       case EInfoValueType.Boolean:
 
         // Only these Boolean codes get a fixed 75-wide, 18-high cell.
-        if (field.InfoTypeCode == 124451996257303595 || field.InfoTypeCode == 130149286881543050 || field.InfoTypeCode == 130149437622055970)
+        if (field.InfoTypeCode == Constants.DOC_USER_RATING_INFOTYPECODE || field.InfoTypeCode == Constants.RESEARCH_PRIORITY_INFOTYPECODE || field.InfoTypeCode == Constants.RESEARCH_USERRATING_INFOTYPECODE)
         { //Media Thumbnail
           field.TextBoxHeight = 18;
           field.FieldWidth = 75;

@@ -274,9 +274,9 @@ namespace Fenvalix.ReportService
                                     case EInfoValueType.Integer:
                                         // Only these three info type codes get a rating panel; any
                                         // other integer is printed centered as text.
-                                        if (field.InfoTypeCode == 124451996257303595L ||
-                                            field.InfoTypeCode == 130149286881543050L ||
-                                            field.InfoTypeCode == 130149437622055970L)
+                                        if (field.InfoTypeCode == Constants.DOC_USER_RATING_INFOTYPECODE ||
+                                            field.InfoTypeCode == Constants.RESEARCH_PRIORITY_INFOTYPECODE ||
+                                            field.InfoTypeCode == Constants.RESEARCH_USERRATING_INFOTYPECODE)
                                         {
                                             // create the cell container, if this is to be a rating panel then set the control to a rating panel
                                             int rating = 0;
