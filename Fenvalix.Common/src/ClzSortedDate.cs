@@ -160,8 +160,7 @@ namespace Fenvalix.Common
         public string BuildDateStr(Int32 year, Int32 month, Int32 day)
         {
             // Zero-padded so the strings sort in date order; 0 becomes "00000000".
-            string result = year.ToString("D4") + month.ToString("D2") + day.ToString("D2");
-            return result;
+            return year.ToString("D4") + month.ToString("D2") + day.ToString("D2");
         }
 
         /// <summary>

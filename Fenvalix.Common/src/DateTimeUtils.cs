@@ -91,8 +91,7 @@ namespace Fenvalix.Common
             int yr = dt.Year;
             int mo = dt.Month;
             // 15 March 2024 gives 15 + 300 + 20240000 = 20240315.
-            long l = dt.Day + (mo * 100) + (yr * 10000);
-            return l;
+            return dt.Day + (mo * 100) + (yr * 10000);
         }
 
         /// <summary>Converts a long YYYYMMDD number into a date time if possible</summary>

@@ -789,8 +789,7 @@ namespace Fenvalix.Common {
 		}
 
 		private bool IsToolboxOpen() {
-			bool rslt = false;
-			return rslt;
+			return false;
 		}
 
 		private void PrepareToClose() {

@@ -107,9 +107,7 @@ namespace Fenvalix.ReportService {
             if (reportInfo == null) {
                 return rpt;
             }
-            EReportDataSourceTypes dslbl = ReportService.Instance.GetDataSourceType(reportInfo.TEMPLATEGROUPCODE);
-
-            ReportService.Instance.SetupParameters(dslbl);
+            ReportService.Instance.SetupParameters(ReportService.Instance.GetDataSourceType(reportInfo.TEMPLATEGROUPCODE));
             rpt.DisplayName = reportInfo.REPORTNAME;
             ReportService.Instance.InitializeReportEvents(rpt);
             ReportService.Instance.LoadReportParameters(rpt);

@@ -555,8 +555,7 @@ namespace Fenvalix.ReportService
         public DevExpress.XtraReports.UI.XtraReport LoadExistingReport(long reportID)
         {
             // Reports are stored under their numeric ID converted to a string.
-            var rpt = ReportStorageManager.Load(reportID.ToString(), null);
-            return rpt;
+            return ReportStorageManager.Load(reportID.ToString(), null);
         }
 
         public DevExpress.XtraReports.UI.XtraReport CreateNewReport(long reportCode)

@@ -738,8 +738,7 @@ namespace BRIRENEX.Cloud
                 Expression.Lambda(typeof(ObjectActivator<TClass>), newExp, param);
 
             //compile it
-            var compiled = (ObjectActivator<TClass>)lambda.Compile();
-            return compiled;
+            return (ObjectActivator<TClass>)lambda.Compile();
         }
     }
 }
