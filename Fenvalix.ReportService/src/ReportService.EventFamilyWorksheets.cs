@@ -216,11 +216,11 @@ namespace Fenvalix.ReportService
             foreach(AssertedTargetModelVM atm in infoRec.Events)
             {
                 // place separation line
-                CellRange cnewra = ws.Range.FromLTRB(0, nextRow, 10, nextRow);
-                Formatting newFM = cnewra.BeginUpdateFormatting();
+                CellRange separatorRange = ws.Range.FromLTRB(0, nextRow, 10, nextRow);
+                Formatting newFM = separatorRange.BeginUpdateFormatting();
                 newFM.Borders.TopBorder.Color = System.Drawing.Color.Black;
                 newFM.Borders.TopBorder.LineStyle = BorderLineStyle.Medium;
-                cnewra.EndUpdateFormatting(newFM);
+                separatorRange.EndUpdateFormatting(newFM);
 
                 // start the event row
                 ws.Cells[nextRow, nextCol].Value = atm.TargetTitle ?? "";
@@ -361,17 +361,17 @@ namespace Fenvalix.ReportService
             foreach (AssertedTargetModelVM atm in infoRec.Families)
             {
                 // place separation line
-                CellRange cnewra = ws.Range.FromLTRB(0, nextRow, 9, nextRow);
-                Formatting newFM = cnewra.BeginUpdateFormatting();
+                CellRange separatorRange = ws.Range.FromLTRB(0, nextRow, 9, nextRow);
+                Formatting newFM = separatorRange.BeginUpdateFormatting();
                 newFM.Borders.TopBorder.Color = System.Drawing.Color.Black;
                 newFM.Borders.TopBorder.LineStyle = BorderLineStyle.Medium;
-                cnewra.EndUpdateFormatting(newFM);
+                separatorRange.EndUpdateFormatting(newFM);
 
                 // make title italic and merge first 5 columns
-                CellRange titlera = ws.Range.FromLTRB(0, nextRow, 4, nextRow);
-                Formatting titleFM = titlera.BeginUpdateFormatting();
+                CellRange titleRange = ws.Range.FromLTRB(0, nextRow, 4, nextRow);
+                Formatting titleFM = titleRange.BeginUpdateFormatting();
                 titleFM.Font.FontStyle = SpreadsheetFontStyle.Italic;
-                titlera.EndUpdateFormatting(titleFM);
+                titleRange.EndUpdateFormatting(titleFM);
                 ws.MergeCells(ws.Range.FromLTRB(0, nextRow, 4, nextRow));
 
 
