@@ -30,8 +30,8 @@ namespace Fenvalix.Common {
 		private MouseButton mouseButtonDown;
 		private bool mouseIsOverControl = false;
 		private bool toolboxSizeAnimationInProgress = false;
-		private DoubleAnimation dblAnmtn1;
-		private DoubleAnimation dblAnmtn2;
+		private DoubleAnimation opacityAnimation;
+		private DoubleAnimation toolboxWidthAnimation;
 		private const double LEFT_TOOLBOX_COLUMN_WIDTH = 40;
 		private const double RIGHT_TOOLBOX_COLUMN_WIDTH = 177;
 		private double currentToolboxWidth = 0;
@@ -57,7 +57,7 @@ namespace Fenvalix.Common {
 		private EMediaViewerUseModes _UseMode;
 		private EMediaOwnerType _OwnerType = EMediaOwnerType.NONE;
 
-		private GridLengthConverter glc = new GridLengthConverter();
+		private GridLengthConverter gridLengthConverter = new GridLengthConverter();
 		private string _LeftPanelWidth = "0";
 		private string _TopPanelHeight = "0";
 		private string _ViewSettings = "";
@@ -153,8 +153,8 @@ namespace Fenvalix.Common {
 
 			// The panel sizes are set before InitializeComponent so the two-way bindings in the
 			// layout start from 0.
-			SetValue(TopPanelHeightProperty, (GridLength)glc.ConvertFromString(_TopPanelHeight));
-			SetValue(LeftPanelWidthProperty, (GridLength)glc.ConvertFromString(_LeftPanelWidth));
+			SetValue(TopPanelHeightProperty, (GridLength)gridLengthConverter.ConvertFromString(_TopPanelHeight));
+			SetValue(LeftPanelWidthProperty, (GridLength)gridLengthConverter.ConvertFromString(_LeftPanelWidth));
 			InitializeComponent();
 			((FenvalixImageViewerViewModel)DataContext).CurrentViewer = this;
 			mainzoomAndPanControl.ContentScaleChanged += MainzoomAndPanControl_ContentScaleChanged;
@@ -279,21 +279,21 @@ namespace Fenvalix.Common {
 			// Auto cannot be used as a pixel size for the frozen pane, so it is stored as 0, which
 			// hides the pane.
 			if (_TopPanelHeight == "Auto") _TopPanelHeight = "0";
-			SetValue(TopPanelHeightProperty, (GridLength)glc.ConvertFromString(_TopPanelHeight));
+			SetValue(TopPanelHeightProperty, (GridLength)gridLengthConverter.ConvertFromString(_TopPanelHeight));
 			ResizeBlockOutLayout();
 		}
 		public void SetLeftPanelWidth(string width) {
 			_LeftPanelWidth = width;
 			if (_LeftPanelWidth == "Auto") _LeftPanelWidth = "0";
-			SetValue(LeftPanelWidthProperty, (GridLength)glc.ConvertFromString(_LeftPanelWidth));
+			SetValue(LeftPanelWidthProperty, (GridLength)gridLengthConverter.ConvertFromString(_LeftPanelWidth));
 			ResizeBlockOutLayout();
 		}
 		public string GetTopPanelHeight() {
-			_TopPanelHeight = glc.ConvertToString(TopPanelHeight);
+			_TopPanelHeight = gridLengthConverter.ConvertToString(TopPanelHeight);
 			return _TopPanelHeight;
 		}
 		public string GetLeftPanelWidth() {
-			_LeftPanelWidth = glc.ConvertToString(LeftPanelWidth);
+			_LeftPanelWidth = gridLengthConverter.ConvertToString(LeftPanelWidth);
 			return _LeftPanelWidth;
 		}
 
@@ -798,25 +798,25 @@ namespace Fenvalix.Common {
 
 		private void DoOpacityChange(double newOpacity, int delayMS) {
 			controlPanels.BeginAnimation(FrameworkElement.OpacityProperty, null);
-			dblAnmtn1 = new DoubleAnimation {
+			opacityAnimation = new DoubleAnimation {
 				To = newOpacity
 			};
 			if (delayMS > 0) {
-				dblAnmtn1.BeginTime = TimeSpan.FromMilliseconds(delayMS);
+				opacityAnimation.BeginTime = TimeSpan.FromMilliseconds(delayMS);
 			}
 			int duration = SLOWER_DURATION_MS;
 			// Fading in to full opacity is faster than fading out.
 			if (newOpacity == 1) {
 				duration = FAST_DURATION_MS;
 			}
-			dblAnmtn1.Duration = new Duration(TimeSpan.FromMilliseconds(duration));
-			dblAnmtn1.FillBehavior = FillBehavior.HoldEnd;
+			opacityAnimation.Duration = new Duration(TimeSpan.FromMilliseconds(duration));
+			opacityAnimation.FillBehavior = FillBehavior.HoldEnd;
 			// After the animation finishes, the final opacity is also written directly as the
 			// property value.
-			dblAnmtn1.Completed += OpacityChangeCompleted;
+			opacityAnimation.Completed += OpacityChangeCompleted;
 			currentToolboxOpacity = newOpacity;
 
-			controlPanels.BeginAnimation(FrameworkElement.OpacityProperty, dblAnmtn1);
+			controlPanels.BeginAnimation(FrameworkElement.OpacityProperty, opacityAnimation);
 		}
 
 		private void OpacityChangeCompleted(object sender, EventArgs e) {
@@ -851,25 +851,25 @@ namespace Fenvalix.Common {
 			// sees the target position.
 			currentToolboxPosition = newPosition;
 			// Create a animation to change the final value of Width.
-			dblAnmtn2 = new DoubleAnimation {
+			toolboxWidthAnimation = new DoubleAnimation {
 				To = finalWidth
 			};
 			if (delayMS > 0) {
-				dblAnmtn2.BeginTime = TimeSpan.FromMilliseconds(delayMS);
+				toolboxWidthAnimation.BeginTime = TimeSpan.FromMilliseconds(delayMS);
 			}
-			dblAnmtn2.Duration = new Duration(TimeSpan.FromMilliseconds(FAST_DURATION_MS));
-			dblAnmtn2.FillBehavior = FillBehavior.HoldEnd;
-			dblAnmtn2.Completed += ToolboxChangeCompleted;
+			toolboxWidthAnimation.Duration = new Duration(TimeSpan.FromMilliseconds(FAST_DURATION_MS));
+			toolboxWidthAnimation.FillBehavior = FillBehavior.HoldEnd;
+			toolboxWidthAnimation.Completed += ToolboxChangeCompleted;
 			if (currentToolboxPosition == ToolboxPosition.Open) {
 				openToolsButton.Glyph = closeIcon;
 			}
 			toolboxSizeAnimationInProgress = true;
-			imageDisplayArea.BeginAnimation(FrameworkElement.WidthProperty, dblAnmtn2);
+			imageDisplayArea.BeginAnimation(FrameworkElement.WidthProperty, toolboxWidthAnimation);
 		}
 
 		private void ToolboxChangeCompleted(object sender, EventArgs e) {
-			if (dblAnmtn2 != null) {
-				dblAnmtn2.Completed -= ToolboxChangeCompleted;
+			if (toolboxWidthAnimation != null) {
+				toolboxWidthAnimation.Completed -= ToolboxChangeCompleted;
 			}
 			double finalWidth;
 			if (toolboxSizeAnimationInProgress) {
@@ -1209,8 +1209,8 @@ namespace Fenvalix.Common {
 				//  The minimum scaling value corresponds to the ability to show an image so it is twice as small as logical inch.
 				// This might need to be increase slight for very large images, but so far the viewer has been able to handle 
 				//  multi-GB images that are a thousand pixels wide.
-				this.SetValue(TopPanelHeightProperty, (GridLength)glc.ConvertFromString(_TopPanelHeight));
-				this.SetValue(LeftPanelWidthProperty, (GridLength)glc.ConvertFromString(_LeftPanelWidth));
+				this.SetValue(TopPanelHeightProperty, (GridLength)gridLengthConverter.ConvertFromString(_TopPanelHeight));
+				this.SetValue(LeftPanelWidthProperty, (GridLength)gridLengthConverter.ConvertFromString(_LeftPanelWidth));
 
 				double olWidth = origBitmap.PixelWidth;
 				double olHeight = origBitmap.PixelHeight;

@@ -119,7 +119,7 @@ namespace Fenvalix.Common {
         /// <param name="eSortDate"></param>
         /// <returns></returns>
         public static string BuildEventsSortDate(string eSortDate) {
-            string z99 = eSortDate;
+            string rangeEnd = eSortDate;
             // Example: "18500000" gives "18500000~18500000~18509999", so a year-only date spans
             // the whole year in the last part.
             if (string.IsNullOrEmpty(eSortDate) || eSortDate == "99999999" || eSortDate.Length < 8) {
@@ -127,9 +127,9 @@ namespace Fenvalix.Common {
             }
             eSortDate = eSortDate.Substring(0, 8);
             if (eSortDate.Substring(4, 4) == "0000") {
-                z99 = eSortDate.Substring(0, 4) + "9999";
+                rangeEnd = eSortDate.Substring(0, 4) + "9999";
             }
-            return eSortDate + "~" + eSortDate + "~" + z99;
+            return eSortDate + "~" + eSortDate + "~" + rangeEnd;
         }
 
         /// <summary>
@@ -343,11 +343,11 @@ namespace Fenvalix.Common {
                     }
                     // Example: name1 "Smith", name3 "Dr.", name2 "John" gives "Smith, Dr. John";
                     // when name1 is empty the rest is returned with no comma.
-                    string rim = sb.ToString().Trim();
-                    if (!string.IsNullOrEmpty(rim) && !string.IsNullOrEmpty(name1)) {
-                        rim = ", " + sb.ToString().Trim();
+                    string restOfName = sb.ToString().Trim();
+                    if (!string.IsNullOrEmpty(restOfName) && !string.IsNullOrEmpty(name1)) {
+                        restOfName = ", " + sb.ToString().Trim();
                     }
-                    return name1 + rim;
+                    return name1 + restOfName;
                 case ESubjectType.Business:
                 case ESubjectType.Building:
                 case ESubjectType.Ship:

@@ -14,9 +14,9 @@ namespace Fenvalix.Common {
             // Negative lengths are clamped to 0 because GridLength throws on a negative value.
             if (hgtValue < 0)
                 hgtValue = 0;
-            var gut = GridUnitType.Pixel;
-            if (IsStar) gut = GridUnitType.Star;
-            return new GridLength(hgtValue, gut);
+            var unitType = GridUnitType.Pixel;
+            if (IsStar) unitType = GridUnitType.Star;
+            return new GridLength(hgtValue, unitType);
         }
 
         #region "Conversion Helpers for Settings"
