@@ -169,7 +169,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)InsertFile(name, stream);
+            return InsertFile(name, stream);
 
 
 
@@ -183,7 +183,7 @@ namespace BRIRENEX.Cloud.Base
 
 
 
-            return (CloudStorageItemBase)InsertFile(fileName);
+            return InsertFile(fileName);
 
 
 
@@ -294,7 +294,7 @@ namespace BRIRENEX.Cloud.Base
 
             {
 
-                return (CloudStorageItemBase)this[referer];
+                return this[referer];
 
             }
 
@@ -348,7 +348,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)CreateDir(folderName);
+            return CreateDir(folderName);
 
         }
 
@@ -402,7 +402,7 @@ namespace BRIRENEX.Cloud.Base
 
 
 
-            return (CloudStorageItemBase)InsertItem();
+            return InsertItem();
 
 
 
@@ -414,7 +414,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)InsertItem(referer);
+            return InsertItem(referer);
 
 
 
@@ -430,7 +430,7 @@ namespace BRIRENEX.Cloud.Base
 
 
 
-            return (CloudStorageItemBase)InsertItem((TItemType)item);
+            return InsertItem((TItemType)item);
 
 
 
@@ -561,7 +561,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)UpdateItem(referer);
+            return UpdateItem(referer);
 
         }
 
@@ -573,7 +573,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)UpdateItem(index);
+            return UpdateItem(index);
 
         }
 
@@ -583,7 +583,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)UpdateItem((TItemType)item);
+            return UpdateItem((TItemType)item);
 
         }
 
@@ -593,7 +593,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)DeleteItem(referer);
+            return DeleteItem(referer);
 
         }
 
@@ -603,7 +603,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)DeleteItem(index);
+            return DeleteItem(index);
 
 
 
@@ -615,7 +615,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)DeleteItem((TItemType)item);
+            return DeleteItem((TItemType)item);
 
 
 
@@ -637,7 +637,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)AddItem(referer);
+            return AddItem(referer);
 
         }
 
@@ -659,7 +659,7 @@ namespace BRIRENEX.Cloud.Base
 
             {
 
-                return (CloudStorageItemBase)this[index];
+                return this[index];
 
             }
 
@@ -724,7 +724,7 @@ namespace BRIRENEX.Cloud.Base
 
             {
 
-                return (CloudStorageItemBase)this[referer];
+                return this[referer];
 
             }
 
@@ -744,7 +744,7 @@ namespace BRIRENEX.Cloud.Base
 
         {
 
-            return (CloudStorageItemBase)InsertItem(referer);
+            return InsertItem(referer);
 
         }
 
