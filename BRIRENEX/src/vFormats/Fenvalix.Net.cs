@@ -759,7 +759,7 @@ namespace BRIRENEX.vFormats
 
             // Empty or null parts are not written by Text, so cleared lists and unset values
             // vanish from the output.
-            encodeString.Params["UNTIL"].Value = (!_until.HasValue) ? null : Utility.DateTimeToIso((DateTime)_until.Value, "", "", "");
+            encodeString.Params["UNTIL"].Value = (!_until.HasValue) ? null : Utility.DateTimeToIso(_until.Value, "", "", "");
             encodeString.Params["BYSETPOS"].Value = (BySetPos.Count > 0) ? ConvertToNumberList(BySetPos) : "";
             encodeString.Params["BYDAY"].Value = (ByDay.Count > 0) ? ConvertToDayList(ByDay) : "";
             encodeString.Params["BYMONTH"].Value = (ByMonth.Count > 0) ? ConvertToNumberList(ByMonth) : "";
