@@ -114,7 +114,7 @@ namespace Fenvalix.ReportService
                             DISPLAYNAME = doc.GetDocumentTitle(_DataService, true)
                         });
                     else
-                        retVal = _DataService.BuildDocumentsList(EListControlTypes.Report, 82927114939883488L, 0);
+                        retVal = _DataService.BuildDocumentsList(EListControlTypes.Report, Constants.ALL_DOCUMENTS, 0);
                 }
                 catch (System.Exception ex)
                 {
