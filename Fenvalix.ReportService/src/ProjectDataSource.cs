@@ -113,7 +113,7 @@ namespace Fenvalix.ReportService
                 project.ForReportUse = weLoadedItHere;
                 // This overwrites the shared current template's code, and the change stays when
                 // the project was already open.
-                template.TEMPLATECODE = 130148875943155461L;
+                template.TEMPLATECODE = Constants.RESEARCH_PROJECT_TEMPLATE;
                 template.FieldSetModelVM = _DataService.GetCurrentResearchLayout(ETemplateLevelType.Project);
                 // The layout fields are filled from the project before the model reads them, so
                 // this must come before the RptRootResearchProject constructor.

@@ -346,18 +346,18 @@ namespace Fenvalix.ReportService
                     // Addressee/Interviewer.
                     switch((long)ir.TEMPLATECODE)
                     {
-                        case 50922030587102069L:
-                        case 50922030588526043L:
-                        case 50922030588982680L:
-                        case 50922030589897915L:
-                        case 50922030589909349L:
-                        case 117763316331499440L:
+                        case Constants.DOC_OBITUARY_TEMPLATECODE:
+                        case Constants.MAP_TEMPLATE:
+                        case Constants.PHOTO_TEMPLATE:
+                        case Constants.VIDEO_TEMPLATE:
+                        case Constants.AUDIO_TEMPLATE:
+                        case Constants.DOC_NEWSARTICLE_TEMPLATECODE:
                             {
                                 showSubjectTitle = true;
                                 break;
                             }
-                        case 50922030588521848L:
-                        case 80958889161387545L:
+                        case Constants.CORRESPONDECE_TEMPLATE:
+                        case Constants.INTERVIEW_TEMPLATE:
                             {
                                 showSubjectTitle = true;
                                 showInformant = true;

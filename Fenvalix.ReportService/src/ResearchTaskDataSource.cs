@@ -149,7 +149,7 @@ namespace Fenvalix.ReportService
 
         // The template's code and field set are overwritten here, so the current template is
         // changed even when it was not loaded by this method.
-        template.TEMPLATECODE = 130151962444383733; // Research Task
+        template.TEMPLATECODE = Constants.RESEARCH_TASK_TEMPLATE; // Research Task
         template.FieldSetModelVM = _DataService.GetCurrentResearchLayout (ETemplateLevelType.Task);
 
         _DataService.SetupTaskContent (template.FieldSetModelVM.Fields, viewmodel);

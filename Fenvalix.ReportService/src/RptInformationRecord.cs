@@ -554,12 +554,12 @@ namespace Fenvalix.ReportService
       // For these two template codes only, the common-content value with the listed info type
       // becomes the source's article title, together with the record's date parts. Null values are
       // skipped, and among several non-null matches the last one wins.
-      if (docDataModelVM.TEMPLATECODE == 50922030587102069L 
-        || docDataModelVM.TEMPLATECODE == 117763316331499440L)
+      if (docDataModelVM.TEMPLATECODE == Constants.DOC_OBITUARY_TEMPLATECODE 
+        || docDataModelVM.TEMPLATECODE == Constants.DOC_NEWSARTICLE_TEMPLATECODE)
       {
         foreach (var Crec in docDataModelVM.CommonContentRecs)
         {
-          if (Crec.INFOTYPECODE == 241752592797381584L && Crec.VALUE is not null)
+          if (Crec.INFOTYPECODE == Constants.DOC_NEWSTOPIC_INFOTYPECODE && Crec.VALUE is not null)
           {
             docDataModelVM.SOURCE.DocArticleTitle = Crec.VALUE.ToString();
             docDataModelVM.SOURCE.DocYear = docDataModelVM.YEAR;

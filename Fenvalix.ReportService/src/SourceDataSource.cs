@@ -59,7 +59,7 @@ namespace Fenvalix.ReportService {
 				if (currSource != null)
 					tmp.Add(new SourceListItemModel { SOURCEID = currSource.SOURCEID, SOURCETITLE = currSource.SOURCETITLE, SOURCELABEL = currSource.SOURCELABEL, REPOSITORYNAME = currSource.Repository.REPOSITORYNAME, SOURCEAUTHOR = "", DISPLAYNAME = $"{currSource.SOURCEID.ToString()} - {(currSource.SOURCELABEL ?? "").ToString()}" });
 				else
-					tmp = _DataService.GetReportSourceListItems(96511117867637844, true);
+					tmp = _DataService.GetReportSourceListItems(Constants.ALL_SOURCES, true);
 			}
 
 			return tmp;

@@ -97,7 +97,7 @@ namespace Fenvalix.ReportService
             bool useSources = false;
             // Any positive template group other than this one bypasses the grid list and loads by
             // template group instead.
-            if (templateGroup > 0 && templateGroup != 96511117867637844) 
+            if (templateGroup > 0 && templateGroup != Constants.ALL_SOURCES) 
             {
                 useSources = true;
             }
@@ -118,7 +118,7 @@ namespace Fenvalix.ReportService
                 {
                     if (templateGroup == 0)
                     {
-                        templateGroup = 96511117867637844;
+                        templateGroup = Constants.ALL_SOURCES;
                     }
                     SourceList = _DataService.GetReportSourceListItems(templateGroup, true);  // Use sourcelist when no grid vm
                 }
