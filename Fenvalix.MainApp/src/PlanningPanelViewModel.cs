@@ -499,10 +499,10 @@ namespace Fenvalix.MainApp
                     // Each editor context loads and saves its column layout under its own key, and
                     // these keys must match the ones in SaveColumnDetails or a saved layout is
                     // never read back.
-                    CustomColumns = _DataService.GetCustomColumns(Constants.DOC_TASKS_LIST);
+                    CustomColumns = _DataService.GetCustomColumns(134929273774849531L);
                     break;
                 case EEditorContext.Document:
-                    CustomColumns = _DataService.GetCustomColumns(Constants.SOURCE_TASKS_LIST);
+                    CustomColumns = _DataService.GetCustomColumns(134929309812365058L);
                     break;
                 case EEditorContext.Repository:
                     CustomColumns = _DataService.GetCustomColumns(Constants.REPOS_TASKS_LIST);
@@ -872,10 +872,10 @@ namespace Fenvalix.MainApp
             switch(EditorContext)
             {
                 case EEditorContext.Source:
-                    _DataService.SaveCustomColumnSettings(CustomColumns, Constants.DOC_TASKS_LIST);
+                    _DataService.SaveCustomColumnSettings(CustomColumns, 134929273774849531L);
                     break;
                 case EEditorContext.Document:
-                    _DataService.SaveCustomColumnSettings(CustomColumns, Constants.SOURCE_TASKS_LIST);
+                    _DataService.SaveCustomColumnSettings(CustomColumns, 134929309812365058L);
                     break;
                 case EEditorContext.Repository:
                     _DataService.SaveCustomColumnSettings(CustomColumns, Constants.REPOS_TASKS_LIST);
