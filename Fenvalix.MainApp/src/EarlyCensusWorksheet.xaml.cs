@@ -357,7 +357,7 @@ namespace Fenvalix.MainApp
                 // relative to it.
                 int RowOffset = maxRow + 1;
 
-                if (censusObj.TemplateID == 50922030588941674)
+                if (censusObj.TemplateID == Common.Constants.US_1820_Census_Template)
                 {
                     hasDoubleCountNote = true;
                 }

@@ -1,7 +1,7 @@
 namespace Fenvalix.MainApp
 {
     /// <summary>
-    /// Export line types of the event list; EventsPanel tests the same three types as 220, 221 and 222.
+    /// Export line types of the event list; EventsPanel and ExtTransferView test these three types.
     /// </summary>
     public enum EWhere : long
     {

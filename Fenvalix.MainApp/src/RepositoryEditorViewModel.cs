@@ -357,11 +357,11 @@ namespace Fenvalix.MainApp
 
             // The lookup lists are filled after RepositoryData is raised, so the record appears
             // before the city, state and country lists.
-            DropListCity = _DataService.PlacePartLookupList(50922524714645677L);
+            DropListCity = _DataService.PlacePartLookupList(Constants.PLACE_INFOTYPE_CITY);
             this.RaisePropertiesChanged("DropListCity");
-            DropListState = _DataService.PlacePartLookupList(50922524721441076L);
+            DropListState = _DataService.PlacePartLookupList(Constants.PLACE_INFOTYPE_1STADMIN);
             this.RaisePropertiesChanged("DropListState");
-            DropListCountry = _DataService.PlacePartLookupList(50922524710717917L);
+            DropListCountry = _DataService.PlacePartLookupList(Constants.PLACE_INFOTYPE_COUNTRY);
             this.RaisePropertiesChanged("DropListCountry");
 
             LogUtil.Log(String.Format("Opening Repository File...  Completed"), ELogPriority.Information);

@@ -157,11 +157,11 @@ namespace Fenvalix.MainApp
             { LoadRepositoryID(reposID); }
 
             // load corresponding dropdown/selection values
-            DropListCity = _DataService.PlacePartLookupList(50922524714645677);
+            DropListCity = _DataService.PlacePartLookupList(Constants.PLACE_INFOTYPE_CITY);
             RaisePropertiesChanged("DropListCity");
-            DropListState = _DataService.PlacePartLookupList(50922524721441076);
+            DropListState = _DataService.PlacePartLookupList(Constants.PLACE_INFOTYPE_1STADMIN);
             RaisePropertiesChanged("DropListState");
-            DropListCountry = _DataService.PlacePartLookupList(50922524710717917);
+            DropListCountry = _DataService.PlacePartLookupList(Constants.PLACE_INFOTYPE_COUNTRY);
             RaisePropertiesChanged("DropListCountry");
         }
 

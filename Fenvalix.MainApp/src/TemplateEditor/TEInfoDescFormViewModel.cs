@@ -667,7 +667,7 @@ namespace Fenvalix.MainApp.TemplateEditor
             // A Country field whose preset is exactly 4 characters and starts with "[" is resolved
             // into a country name for the sample data. The preset is then cleared on the field
             // model itself, so this branch runs only once per field.
-            if (field.FieldModel.INFOTYPECODE == 50922524710717917 && field.FieldModel.PRESETVALUE.StartsWith("[") && field.FieldModel.PRESETVALUE.Length == 4)    // Country
+            if (field.FieldModel.INFOTYPECODE == Constants.PLACE_INFOTYPE_COUNTRY && field.FieldModel.PRESETVALUE.StartsWith("[") && field.FieldModel.PRESETVALUE.Length == 4)    // Country
             {
               string countryName = _ConfigService.GetDefaultCountryName(field.FieldModel.PRESETVALUE);
               d.StrValue = countryName;
