@@ -1930,13 +1930,13 @@ namespace Fenvalix.MainApp
 		{
 			string subjAgeStr = "";
 
-			// Information Record Element Constants.SUBJ_DOC_AGE_INFOTYPECODE Age in Events
+			// Information Record Element: Age in Events
 			subjAgeStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGE_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
 			// The age source is tried in a fixed order: age in events, then approximate age, then
 			// current age, then years and months. The first value that is not empty wins.
 			if (String.IsNullOrEmpty(subjAgeStr))
 			{
-				// Information Record Elements Constants.SUBJ_DOC_AGERND5_INFOTYPECODE Approximate Age
+				// Information Record Element: Approximate Age
 				subjAgeStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGERND5_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
 				int ibase = 0;
 				if (subjAgeStr != null && int.TryParse(subjAgeStr.Trim(), out ibase))
@@ -1952,7 +1952,7 @@ namespace Fenvalix.MainApp
 
 			if (String.IsNullOrEmpty(subjAgeStr))
 			{
-				// Information Record Element Constants.SUBJ_DOC_AGENEXT_INFOTYPECODE Current Age
+				// Information Record Element: Current Age
 				subjAgeStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGENEXT_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
 				int ibase = 0;
 				if (subjAgeStr != null && int.TryParse(subjAgeStr.Trim(), out ibase))
@@ -1967,7 +1967,7 @@ namespace Fenvalix.MainApp
 
 			if (String.IsNullOrEmpty(subjAgeStr))
 			{
-				// Information Record Elements Constants.SUBJ_DOC_AGEYEAR_INFOTYPECODE & Constants.SUBJ_DOC_AGEMONTHS_INFOTYPECODE Years and/or months
+				// Information Record Elements: Years and/or months
 				string subjAgeYrsStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGEYEAR_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
 				string subjAgeMonthsStr = _DataService.GetDataAccess().GetDetailContentItem(Constants.SUBJ_DOC_AGEMONTHS_INFOTYPECODE, subjitem.SUBJECTDOCUMENTID);
 				// Both parts present gives "3y 6m". Only years gives "3". Only months gives "6m".

@@ -140,8 +140,8 @@ namespace Fenvalix.MainApp
                                 RevalidateFieldModels(Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE);
                                 break;
 
-                            // The code Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE also appears for Police, Alias and
-                            // Company. The outer switch on subject type decides which twin field
+                            // This code also appears for Police, Alias and Company.
+                            // The outer switch on subject type decides which twin field
                             // it is paired with.
                             case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:
                                 ContentDataRecord.Surname = txt;
@@ -182,7 +182,7 @@ namespace Fenvalix.MainApp
                     case (ESubjectType.Ship):
                         switch(ffcMsg.InfoType)
                         {
-                            // For Alias and Company, Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE is the field edited first
+                            // For Alias and Company, this code is the field edited first
                             // in its pair. Its revalidation target is the type-specific twin, not
                             // itself.
                             case Constants.SUBJ_DOC_BussShipBldgNAME_INFOTYPECODE:

@@ -31,9 +31,6 @@ namespace Fenvalix.MainApp
             {
                 // Move family record up.
                 TreeGridRecordVM   targetRecord = null;
-                // The cast expects TreeRecord to be an ObservableCollection of TreeGridRecordVM.
-                // Any other type throws InvalidCastException, which the catch below logs and shows
-                // to the user.
                 _FamilyService.MoveFamily(SelectedFamilyItem.TreeRecord, SelectedFamily, true, out targetRecord);
                 // The family grid rebinds through this notification, so the moved row appears in
                 // its new position.
