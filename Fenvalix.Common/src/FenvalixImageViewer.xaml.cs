@@ -31,7 +31,7 @@ namespace Fenvalix.Common {
 		private bool mouseIsOverControl = false;
 		private bool toolboxSizeAnimationInProgress = false;
 		private DoubleAnimation opacityAnimation;
-		private DoubleAnimation toolboxWidthAnimation;
+		private DoubleAnimation displayAreaWidthAnimation;
 		private const double LEFT_TOOLBOX_COLUMN_WIDTH = 40;
 		private const double RIGHT_TOOLBOX_COLUMN_WIDTH = 177;
 		private double currentToolboxWidth = 0;
@@ -851,25 +851,25 @@ namespace Fenvalix.Common {
 			// sees the target position.
 			currentToolboxPosition = newPosition;
 			// Create a animation to change the final value of Width.
-			toolboxWidthAnimation = new DoubleAnimation {
+			displayAreaWidthAnimation = new DoubleAnimation {
 				To = finalWidth
 			};
 			if (delayMS > 0) {
-				toolboxWidthAnimation.BeginTime = TimeSpan.FromMilliseconds(delayMS);
+				displayAreaWidthAnimation.BeginTime = TimeSpan.FromMilliseconds(delayMS);
 			}
-			toolboxWidthAnimation.Duration = new Duration(TimeSpan.FromMilliseconds(FAST_DURATION_MS));
-			toolboxWidthAnimation.FillBehavior = FillBehavior.HoldEnd;
-			toolboxWidthAnimation.Completed += ToolboxChangeCompleted;
+			displayAreaWidthAnimation.Duration = new Duration(TimeSpan.FromMilliseconds(FAST_DURATION_MS));
+			displayAreaWidthAnimation.FillBehavior = FillBehavior.HoldEnd;
+			displayAreaWidthAnimation.Completed += ToolboxChangeCompleted;
 			if (currentToolboxPosition == ToolboxPosition.Open) {
 				openToolsButton.Glyph = closeIcon;
 			}
 			toolboxSizeAnimationInProgress = true;
-			imageDisplayArea.BeginAnimation(FrameworkElement.WidthProperty, toolboxWidthAnimation);
+			imageDisplayArea.BeginAnimation(FrameworkElement.WidthProperty, displayAreaWidthAnimation);
 		}
 
 		private void ToolboxChangeCompleted(object sender, EventArgs e) {
-			if (toolboxWidthAnimation != null) {
-				toolboxWidthAnimation.Completed -= ToolboxChangeCompleted;
+			if (displayAreaWidthAnimation != null) {
+				displayAreaWidthAnimation.Completed -= ToolboxChangeCompleted;
 			}
 			double finalWidth;
 			if (toolboxSizeAnimationInProgress) {
