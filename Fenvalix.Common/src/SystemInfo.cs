@@ -116,8 +116,7 @@ namespace Fenvalix.Common
             Assembly entryAssembly = Assembly.GetEntryAssembly();
             if (entryAssembly != null)
             {
-                programName = (
-                    Attribute.GetCustomAttributes(entryAssembly, typeof(AssemblyProductAttribute)).OfType<AssemblyProductAttribute>().FirstOrDefault()).Product;
+                programName = Attribute.GetCustomAttributes(entryAssembly, typeof(AssemblyProductAttribute)).OfType<AssemblyProductAttribute>().FirstOrDefault().Product;
             }
             return programName;
         }
