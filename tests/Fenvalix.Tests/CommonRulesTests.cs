@@ -20,7 +20,7 @@ namespace Fenvalix.Tests
         public void EarlyCensusIsKnownByItsTemplateCode()
         {
             Assert.True(CensusHelpers.IsEarlyCensus(Constants.Generic_HeadHousehold_Template));
-            Assert.False(CensusHelpers.IsEarlyCensus(50922030587953653));
+            Assert.False(CensusHelpers.IsEarlyCensus(Constants.Generic_HeadHousehold_Template + 1));
         }
 
         [Fact]
