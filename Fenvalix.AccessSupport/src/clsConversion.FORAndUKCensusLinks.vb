@@ -74,7 +74,6 @@ Partial Public Class clsConversion
 
 
         Dim NewID As Object
-        Dim NewRowID As Object
         Dim NewDocumentID As Object
 
         ' Never assigned, so MartialStatus always receives PR(Nothing). The M/S/Wd value is
@@ -94,7 +93,7 @@ Partial Public Class clsConversion
         Dim NewUpdatedBy As Object
 
 
-        Dim lngPersonID As Object
+        Dim NewPersonID As Object
 
         Dim newSurnameID As Object
         Dim newGivenID As Object
@@ -116,9 +115,9 @@ Partial Public Class clsConversion
 
                     ' i goes to the ID column, GetDocumentID's result to DocumentID, and the old
                     ' PersonID to PersonID, following the INSERT's column order.
-                    NewRowID = i
+                    NewID = i
                     NewDocumentID = GetDocumentID(OldRowPFL.Item("PersonalFileID"), oNewFenvalixConnect)
-                    lngPersonID = OldRowPFL.Item("PersonID")
+                    NewPersonID = OldRowPFL.Item("PersonID")
                     newSurnameID = OldRowPFL.Item("SurnameID")
                     newRelationship = OldRowPFL.Item("Relationship")
                     newGender = OldRowPFL.Item("Sex")
@@ -175,7 +174,7 @@ Partial Public Class clsConversion
         ' keywords.
         cmAddNew.CommandText = "INSERT INTO tblPeopleFileLinkFORCensus  (ID, DocumentID,PersonID, SurnameID, Relationship, Sex, Age, YearsMarried," & _
             "MartialStatus, BirthPlace, IrishLanguage, [Read], [Write], ChildrenBorn, ChildrenLiving, Remarks, Infirmities, OccupationID, ReligionID, Line, DocumentTypeID, UpdateDate, UpdatedBy, " & _
-            "GivenID, Marriage, Relation) VALUES (" & PR(NewRowID) & ", " & PR(NewDocumentID) & ", " & PR(lngPersonID) & ", " & PR(newSurnameID) & ", " & PR(newRelationship) & "," & PR(newGender) & "," & PR(newAge) & "," & PR(newNoMarriage) & ", " & PR(NewMaritalStat) & ", " & PR(NewBirthPlace) & ", " & PR(NewIrishLanguagee) & ", " & PR(NewRead) & ", " & PR(NewWrite) & ", " & PR(NewChildrenBorn) & "," & PR(NewChildrenLiving) & ", " & PR(NewComments) & ", " & PR(NewInfirmities) & ", " & PR(NewOccupation) & ", " & PR(NewReligion) & ", " & PR(newLineNo, CType(-1, eEnumTypeData)) & ", " & PR(newDocumentTypeID) & ", " & PR(NewUpdateDate) & ", " & PR(NewUpdatedBy) & "," & PR(newGivenID) & "," & PR(newMarriage) & "," & PR(newRelation) & ")"
+            "GivenID, Marriage, Relation) VALUES (" & PR(NewID) & ", " & PR(NewDocumentID) & ", " & PR(NewPersonID) & ", " & PR(newSurnameID) & ", " & PR(newRelationship) & "," & PR(newGender) & "," & PR(newAge) & "," & PR(newNoMarriage) & ", " & PR(NewMaritalStat) & ", " & PR(NewBirthPlace) & ", " & PR(NewIrishLanguagee) & ", " & PR(NewRead) & ", " & PR(NewWrite) & ", " & PR(NewChildrenBorn) & "," & PR(NewChildrenLiving) & ", " & PR(NewComments) & ", " & PR(NewInfirmities) & ", " & PR(NewOccupation) & ", " & PR(NewReligion) & ", " & PR(newLineNo, CType(-1, eEnumTypeData)) & ", " & PR(newDocumentTypeID) & ", " & PR(NewUpdateDate) & ", " & PR(NewUpdatedBy) & "," & PR(newGivenID) & "," & PR(newMarriage) & "," & PR(newRelation) & ")"
 
         Try
             cmAddNew.ExecuteNonQuery()
@@ -249,7 +248,6 @@ Partial Public Class clsConversion
         Dim NewDocumentID As Object
         Dim NewDocumentTypeID As Object
         Dim newSurnameID As Object
-        Dim NewRowID As Object
         Dim newGivenID As Object
         Dim newPage As Object
         Dim newOrder As Object
@@ -271,7 +269,7 @@ Partial Public Class clsConversion
         Dim newInfirmities As Object
         Dim newOccupationID As Object
         Dim NewBuildingID As Object = Nothing
-        Dim lngPersonID As Object
+        Dim NewPersonID As Object
         Dim newAtHome As Object = Nothing
         Dim newEmployee As Object = Nothing
         Dim newEmployer As Object = Nothing
@@ -352,9 +350,9 @@ Partial Public Class clsConversion
 
             End Select
 
-            NewRowID = i
+            NewID = i
             NewDocumentID = GetDocumentID(OldRowPFL.Item("PersonalFileID"), oNewFenvalixConnect)
-            lngPersonID = OldRowPFL.Item("PersonID")
+            NewPersonID = OldRowPFL.Item("PersonID")
             newSurnameID = OldRowPFL.Item("SurnameID")
             newGivenID = OldRowPFL.Item("GivenID")
             newPage = OldRowPFL.Item("Page")
@@ -418,8 +416,8 @@ Partial Public Class clsConversion
         ' order. Names do not always match their column: newlineNo fills [Order]. [Order] is
         ' bracketed because ORDER is an SQL keyword.
         cmAddNew.CommandText = "INSERT INTO tblPeopleFileLinkUKCensus(ID, PersonID,DocumentTypeID, SurnameID, DocumentID, GivenID, Page, [Order], LocationID, HouseInh, " & _
-            "HouseUnInh, SheduleNo, Relation, Sex, Age, BeingBuilt, BornInSameCountry, BornPlace, Remarks, Status, OccupationID, LineNo, UpdateDate, UpdatedBy, AtHome, Employee, Employer, Condition, Blind) VALUES (" & PR(NewRowID) & ", " & _
-            PR(lngPersonID) & ", " & PR(NewDocumentTypeID) & "," & PR(newSurnameID) & "," & PR(NewDocumentID) & ", " & PR(newGivenID) & ", " & PR(newPage) & ", " & _
+            "HouseUnInh, SheduleNo, Relation, Sex, Age, BeingBuilt, BornInSameCountry, BornPlace, Remarks, Status, OccupationID, LineNo, UpdateDate, UpdatedBy, AtHome, Employee, Employer, Condition, Blind) VALUES (" & PR(NewID) & ", " & _
+            PR(NewPersonID) & ", " & PR(NewDocumentTypeID) & "," & PR(newSurnameID) & "," & PR(NewDocumentID) & ", " & PR(newGivenID) & ", " & PR(newPage) & ", " & _
             PR(newlineNo, eEnumTypeData.IsString) & ", " & PR(newLocationID) & ", " & PR(newFamily, eEnumTypeData.IsString) & ", " & PR(newDwelling, eEnumTypeData.IsString) & "," & PR(newSheduleNo) & ", " & PR(newRelation) & "," & _
             PR(newSex) & "," & PR(newAge) & "," & PR(newBeingBuilt, eEnumTypeData.IsString) & "," & PR(newBornInSameCountry, eEnumTypeData.IsBoolen) & "," & PR(newBornPlace) & "," & PR(newRemarks) & ", " & PR(newInfirmities) & ", " & _
             PR(newOccupationID) & ", " & PR(NewBuildingID) & ", " & PR(NewUpdateDate) & "," & PR(newUpdatedBy) & ", " & PR(newAtHome, eEnumTypeData.IsBoolen) & ", " & PR(newEmployee, eEnumTypeData.IsBoolen) & ", " & PR(newEmployer, eEnumTypeData.IsBoolen) & "," & PR(newStatus) & "," & PR(newCondition, eEnumTypeData.IsBoolen) & ")"
