@@ -16,7 +16,6 @@ Partial Public Class clsConversion
         Dim AddNew As Boolean
         Dim oCmd As New OleDbCommand
         Dim dbOld As New OleDbDataAdapter
-        Dim intDocumentID As Integer
         Dim DocDate As Date
         Dim sCap As String
         Dim DS1 As New DataSet
@@ -235,7 +234,6 @@ Partial Public Class clsConversion
         Dim rowOld, rowOldPFL As DataRow, nGiven As Object
         Dim oCmd As New OleDbCommand
         Dim dbOld As New OleDbDataAdapter
-        Dim intDocumentID As Integer
         Dim DocDate As Date
         Dim DS1 As New DataSet
         dim DR As DataRelation
