@@ -62,7 +62,6 @@ namespace Fenvalix.DataAccess
         {
             double thumbHeight, thumbWidth;
             bool isError = false;
-            bool hadError;
 
             try
             {
@@ -94,7 +93,7 @@ namespace Fenvalix.DataAccess
                                         // with the record, replacing the older stored type.
                                         me.MEDIATYPE = (int)EMediaType.Picture;
                                     }
-                                    me.THUMBNAIL = mediaService.CreateThumbnailBytes(me.FILEPATH, (EMediaType)me.MEDIATYPE, out thumbHeight, out thumbWidth, out hadError);
+                                    me.THUMBNAIL = mediaService.CreateThumbnailBytes(me.FILEPATH, (EMediaType)me.MEDIATYPE, out thumbHeight, out thumbWidth, out _);
                                     // Thumbnail sizes come back as doubles and are truncated, so
                                     // 120.9 is stored as 120.
                                     me.THUMBHEIGHT = (int)thumbHeight;
