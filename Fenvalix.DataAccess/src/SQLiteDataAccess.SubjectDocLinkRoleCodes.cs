@@ -190,7 +190,7 @@ namespace Fenvalix.DataAccess
             // Find all SubjectDocLinks that refer to documents created using the Document Manager Template 
             // document type ('Collection of Subject Documents'), move ROLECODE to ROLECODE2.
             var documents = _ClzConnection.GetList<DOCUMENT>("where TEMPLATECODE = @tmc",
-                new { tmc = Constants.DOC_OBITUARY_TEMPLATECODE });
+                new { tmc = 50922030587102069L });
             if (documents != null)
             {
                 foreach (var doc in documents)
