@@ -29,7 +29,7 @@ namespace Fenvalix.DataAccess
 
             // Only one of these four branches can match, since the codes differ. An unknown code
             // runs no query and returns 0.
-            if (infoTypeCode == Constants.SOURCE_PUBLISHERID_INFOTYPECODE) // 77446859820997381 = Publisher Table Code
+            if (infoTypeCode == Constants.SOURCE_PUBLISHERID_INFOTYPECODE) // Publisher table code
             {
                 // Without a type argument, Dapper returns dynamic rows. The SOURCEID alias is what
                 // the list method reads back as id.SOURCEID.
@@ -41,7 +41,7 @@ namespace Fenvalix.DataAccess
                     SourceCount += ids.Count();
                 }
             }
-            if (infoTypeCode == Constants.SOURCE_AUTHORID_INFOTYPECODE) // 77446710276827771 = SourceAuthor Table Code
+            if (infoTypeCode == Constants.SOURCE_AUTHORID_INFOTYPECODE) // SourceAuthor table code
             {
                 var ids = _ClzConnection.Query(sqlSourceAuthor, new { LV = lookupID });
                 if (ids != null)
@@ -49,7 +49,7 @@ namespace Fenvalix.DataAccess
                     SourceCount += ids.Count();
                 }
             }
-            if (infoTypeCode == Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE) // 226269192341769017 = WebsiteOwner Table Code
+            if (infoTypeCode == Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE) // WebsiteOwner table code
             {
                 var ids = _ClzConnection.Query(sqlSourceWebsite, new { LV = lookupID });
                 if (ids != null)
@@ -57,7 +57,7 @@ namespace Fenvalix.DataAccess
                     SourceCount += ids.Count();
                 }
             }
-            if (infoTypeCode == Constants.SOURCE_MEDIATYPEID_INFOTYPECODE) // 77447242398366979 = MediaType Table Code
+            if (infoTypeCode == Constants.SOURCE_MEDIATYPEID_INFOTYPECODE) // MediaType table code
             {
                 var ids = _ClzConnection.Query(sqlSourceMediaType, new { LV = lookupID });
                 if (ids != null)
@@ -83,7 +83,7 @@ namespace Fenvalix.DataAccess
            
 
             // An unrecognised code leaves the list empty rather than throwing.
-            if (infoTypeCode == Constants.SOURCE_PUBLISHERID_INFOTYPECODE) // 77446859820997381 = Publisher Table Code
+            if (infoTypeCode == Constants.SOURCE_PUBLISHERID_INFOTYPECODE) // Publisher table code
             {
                 var ids = _ClzConnection.Query(sqlSource, new { LV = lookupID });
                 if (ids != null)
@@ -93,7 +93,7 @@ namespace Fenvalix.DataAccess
                     foreach (var id in ids) { contentUsageModelList.Add(BuildSrcUsageModel(id.SOURCEID)); }
                 }
             }
-            if (infoTypeCode == Constants.SOURCE_AUTHORID_INFOTYPECODE) // 77446710276827771 = SourceAuthor Table Code
+            if (infoTypeCode == Constants.SOURCE_AUTHORID_INFOTYPECODE) // SourceAuthor table code
             {
                 var ids = _ClzConnection.Query(sqlSourceAuthor, new { LV = lookupID });
                 if (ids != null)
@@ -101,7 +101,7 @@ namespace Fenvalix.DataAccess
                     foreach (var id in ids) { contentUsageModelList.Add(BuildSrcUsageModel(id.SOURCEID)); }
                 }
             }
-            if (infoTypeCode == Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE) // 226269192341769017 = WebsiteOwner Table Code
+            if (infoTypeCode == Constants.SOURCE_WEBSITEOWNERID_INFOTYPECODE) // WebsiteOwner table code
             {
                 var ids = _ClzConnection.Query(sqlSourceWebsite, new { LV = lookupID });
                 if (ids != null)
@@ -109,7 +109,7 @@ namespace Fenvalix.DataAccess
                     foreach (var id in ids) { contentUsageModelList.Add(BuildSrcUsageModel(id.SOURCEID)); }
                 }
             }
-            if (infoTypeCode == Constants.SOURCE_MEDIATYPEID_INFOTYPECODE) // 77447242398366979 = MediaType Table Code
+            if (infoTypeCode == Constants.SOURCE_MEDIATYPEID_INFOTYPECODE) // MediaType table code
             {
                 var ids = _ClzConnection.Query(sqlSourceMediaType, new { LV = lookupID });
                 if (ids != null)
