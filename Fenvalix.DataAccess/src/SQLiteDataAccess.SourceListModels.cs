@@ -21,7 +21,7 @@ namespace Fenvalix.DataAccess
 			// sync rows whose SYNCFILEID is 0. Otherwise ExpDate stays null.
 			long externID = GetPrimaryExternalID() ?? 0;
 
-			// A null code or the code 96511117867637844 both take the unfiltered branch, which
+			// A null code or Constants.ALL_SOURCES both take the unfiltered branch, which
 			// lists sources of every template.
 			if (sourceTemplateCode.HasValue && sourceTemplateCode != Constants.ALL_SOURCES)
 			{
