@@ -291,16 +291,16 @@ namespace Fenvalix.DataAccess
                     // leaves infotypecode at 0 and the subject is not updated.
                     switch (subject.SUBJECTTYPE)
                     {
-                        case 2:
+                        case (int)ESubjectType.Business:
                             infotypecode = Constants.SUBJ_BUSINESSTYPE_INFOTYPECODE;
                             break;
-                        case 4:
+                        case (int)ESubjectType.Building:
                             infotypecode = Constants.SUBJ_BUILDINGTYPE_INFOTYPECODE;
                             break;
-                        case 8:
+                        case (int)ESubjectType.Ship:
                             infotypecode = Constants.SUBJ_SHIPTYPE_INFOTYPECODE;
                             break;
-                        case 16:
+                        case (int)ESubjectType.Artifact:
                             infotypecode = Constants.SUBJ_ARTIFACTTYPE_INFOTYPECODE;
                             break;
                     }
