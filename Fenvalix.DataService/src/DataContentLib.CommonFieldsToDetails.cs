@@ -62,7 +62,7 @@ namespace Fenvalix.DataService
 							// Header values are read by the info descriptor code as a string key;
 							// null or empty text leaves the slot unchanged, so an earlier
 							// non-empty value of the same type is kept.
-							case 50922524710717917L:
+							case Constants.PLACE_INFOTYPE_COUNTRY:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -77,7 +77,7 @@ namespace Fenvalix.DataService
 									continue;
 								}
 								continue;
-							case 50922524721441076L:
+							case Constants.PLACE_INFOTYPE_1STADMIN:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -90,7 +90,7 @@ namespace Fenvalix.DataService
 									continue;
 								}
 								continue;
-							case 50922524721093122L:
+							case Constants.PLACE_INFOTYPE_2NDADMIN:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -103,7 +103,7 @@ namespace Fenvalix.DataService
 									continue;
 								}
 								continue;
-							case 50922524713265689L:
+							case Constants.PLACE_INFOTYPE_PARISH:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -118,8 +118,8 @@ namespace Fenvalix.DataService
 								continue;
 							// Both codes feed the same slot, so either header field can supply
 							// slot 5.
-							case 50922524713647603L:
-							case 50922524721353574L:
+							case Constants.PLACE_INFOTYPE_TOWNSHIP:
+							case Constants.PLACE_INFOTYPE_3RDADMIN:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -132,7 +132,7 @@ namespace Fenvalix.DataService
 									continue;
 								}
 								continue;
-							case 50922524713571722L:
+							case Constants.PLACE_INFOTYPE_LOCALITY:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -145,7 +145,7 @@ namespace Fenvalix.DataService
 									continue;
 								}
 								continue;
-							case 50922524721152629L:
+							case Constants.PLACE_CHURCH:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -171,7 +171,7 @@ namespace Fenvalix.DataService
 									continue;
 								}
 								continue;
-							case 80956340184419648L:
+							case Constants.PLACE_FUNERAL:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -184,7 +184,7 @@ namespace Fenvalix.DataService
 									continue;
 								}
 								continue;
-							case 50922524714527011L:
+							case Constants.PLACE_BURIAL:
 								text = "";
 								if (record[infoDescCode.ToString()] != null)
 								{
@@ -211,7 +211,7 @@ namespace Fenvalix.DataService
 
 					switch (field.INFOTYPECODE)
 					{
-						case 50922524710717917L:
+						case Constants.PLACE_INFOTYPE_COUNTRY:
 							// The existing value is turned to text before the blank test; this
 							// calls ToString on whatever newRec returns for the key, so every
 							// layout field is expected to be present in the record.
@@ -223,7 +223,7 @@ namespace Fenvalix.DataService
 						// This extra code takes the same header value as the code below it, so a
 						// detail field of either type gets slot 2.
 						case Constants.PLACE_INFOTYPE_STATE:
-						case 50922524721441076L:
+						case Constants.PLACE_INFOTYPE_1STADMIN:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str2))
 							{
 								newRec[key.ToString()] = str2;
@@ -231,32 +231,32 @@ namespace Fenvalix.DataService
 							break;
 						// As with slot 2, two detail type codes map onto slot 3.
 						case Constants.PLACE_INFOTYPE_COUNTY:
-						case 50922524721093122L:
+						case Constants.PLACE_INFOTYPE_2NDADMIN:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str3))
 							{
 								newRec[key.ToString()] = str3;
 							}
 							break;
-						case 50922524713265689L:
+						case Constants.PLACE_INFOTYPE_PARISH:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str4))
 							{
 								newRec[key.ToString()] = str4;
 							}
 							break;
-						case 50922524713647603L:
-						case 50922524721353574L:
+						case Constants.PLACE_INFOTYPE_TOWNSHIP:
+						case Constants.PLACE_INFOTYPE_3RDADMIN:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str5))
 							{
 								newRec[key.ToString()] = str5;
 							}
 							break;
-						case 50922524713571722L:
+						case Constants.PLACE_INFOTYPE_LOCALITY:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str6))
 							{
 								newRec[key.ToString()] = str6;
 							}
 							break;
-						case 50922524721152629L:
+						case Constants.PLACE_CHURCH:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str7))
 							{
 								newRec[key.ToString()] = str7;
@@ -268,13 +268,13 @@ namespace Fenvalix.DataService
 								newRec[key.ToString()] = str8;
 							}
 							break;
-						case 80956340184419648L:
+						case Constants.PLACE_FUNERAL:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str9))
 							{
 								newRec[key.ToString()] = str9;
 							}
 							break;
-						case 50922524714527011L:
+						case Constants.PLACE_BURIAL:
 							if (string.IsNullOrEmpty(newRec[key.ToString()].ToString()) && !string.IsNullOrEmpty(str10))
 							{
 								newRec[key.ToString()] = str10;
