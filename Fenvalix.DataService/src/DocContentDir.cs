@@ -1000,8 +1000,6 @@ namespace Fenvalix.DataService
                             FatherBirthPlace = idx;
                             break;
 
-                        // This code has no named InfoType constant. It is compared as a literal,
-                        // so a change to the constants table will not reach it.
                         case Constants.SUBJ_DOC_BPLACE_US_INFOTYPECODE:
                             FatherBirthPlace = idx;
                             break;
@@ -1048,7 +1046,6 @@ namespace Fenvalix.DataService
                             MotherBirthPlace = idx;
                             break;
 
-                        // Literal info type code, matched the same way as in the father branch.
                         case Constants.SUBJ_DOC_BPLACE_US_INFOTYPECODE:
                             MotherBirthPlace = idx;
                             break;

@@ -44,7 +44,7 @@ namespace Fenvalix.DataService
             long placeFormatCode = 0;
             if (tmplatVM != null)
             {
-                placeFormatCode = tmplatVM.PLACEFORMATCODE ?? Constants.CLASSIC_PLACEFORMATCODE; //DataConstants.PlaceFormatFullNameCode
+                placeFormatCode = tmplatVM.PLACEFORMATCODE ?? Constants.CLASSIC_PLACEFORMATCODE;
             }
             // One link object is reused for every field. GetPlaceFormatLevel writes LEVEL and
             // PRIORITY back into it, so these are read again after each call rather than kept from
@@ -149,7 +149,7 @@ namespace Fenvalix.DataService
             }
             // Unlike UpdatePlaceSummary, the template is read here with no null check, so this
             // method expects a current template to exist.
-            long placeFormatCode = TemplateLib.GetTemplateVM().PLACEFORMATCODE ?? Constants.CLASSIC_PLACEFORMATCODE; //DataConstants.PlaceFormatFullNameCode
+            long placeFormatCode = TemplateLib.GetTemplateVM().PLACEFORMATCODE ?? Constants.CLASSIC_PLACEFORMATCODE;
             PLACEFORMATINFOTYPELINK linkModel = new PLACEFORMATINFOTYPELINK();
             List<PLACEFORMATINFOTYPELINK> admnPlaceList = new List<PLACEFORMATINFOTYPELINK>();
             for (int lvl = 0; lvl < 6; lvl++)
@@ -584,13 +584,13 @@ namespace Fenvalix.DataService
                 // Only the fields of the layout object returned here are relabelled.
                 foreach (FieldModelVM fld in fieldSetModel.Fields)
                 {
-                    if (fld.INFOTYPECODE == Constants.DOC_USERFLD1_INFOTYPECODE) //DataConstants.BaseUserField1
+                    if (fld.INFOTYPECODE == Constants.DOC_USERFLD1_INFOTYPECODE)
                     {
                         fld.LABEL = _configService.GetOptions().IRUserField1Header;
                         fld.HEADERLABEL = _configService.GetOptions().IRUserField1Header;
                         fld.REPORTINGLABEL = _configService.GetOptions().IRUserField1Header;
                     }
-                    if (fld.INFOTYPECODE == Constants.DOC_USERFLD2_INFOTYPECODE) //DataConstants.BaseUserField2
+                    if (fld.INFOTYPECODE == Constants.DOC_USERFLD2_INFOTYPECODE)
                     {
                         fld.LABEL = _configService.GetOptions().IRUserField2Header;
                         fld.HEADERLABEL = _configService.GetOptions().IRUserField2Header;
