@@ -1373,15 +1373,14 @@ Public Module MCommon
     Public Sub SystemDBAltIDTypeSet(ByVal AltIDType As Integer)
         If AltIDType = 0 Then AltIDType = 0
         ' Same update-then-insert pattern as SystemDBInfoSetValue, under AlternateIDType.
-        Dim typeid As Integer = AltIDType
-        Dim sqlstring As String = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='AlternateIDType'", typeid.ToString)
+        Dim sqlstring As String = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='AlternateIDType'", AltIDType.ToString)
         Try
             Dim I As Integer = gclsDAFenvalix.SQLExecuteNoQuery(sqlstring)
             If I = 0 Then
                 'record doesn't exist. Create it.
                 sqlstring = "INSERT INTO tblSystem ([Parameter], [Value]) VALUES (""AlternateIDType"", """")"
                 gclsDAFenvalix.SQLExecute(sqlstring)
-                sqlstring = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='AlternateIDType'", typeid.ToString)
+                sqlstring = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='AlternateIDType'", AltIDType.ToString)
                 gclsDAFenvalix.SQLExecuteNoQuery(sqlstring)
             End If
         Catch ex As Exception
@@ -1412,15 +1411,14 @@ Public Module MCommon
     Public Sub SystemDBExtSrcIDTypeSet(ByVal AltIDType As Integer)
         If AltIDType = 0 Then AltIDType = 0
         ' Same update-then-insert pattern as SystemDBInfoSetValue, under ExtSourceIDType.
-        Dim typeid As Integer = AltIDType
-        Dim sqlstring As String = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='ExtSourceIDType'", typeid.ToString)
+        Dim sqlstring As String = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='ExtSourceIDType'", AltIDType.ToString)
         Try
             Dim I As Integer = gclsDAFenvalix.SQLExecuteNoQuery(sqlstring)
             If I = 0 Then
                 'record doesn't exist. Create it.
                 sqlstring = "INSERT INTO tblSystem ([Parameter], [Value]) VALUES (""ExtSourceIDType"", """")"
                 gclsDAFenvalix.SQLExecute(sqlstring)
-                sqlstring = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='ExtSourceIDType'", typeid.ToString)
+                sqlstring = String.Format("UPDATE tblSystem SET [Value]='{0}' Where [Parameter]='ExtSourceIDType'", AltIDType.ToString)
                 gclsDAFenvalix.SQLExecuteNoQuery(sqlstring)
             End If
         Catch ex As Exception

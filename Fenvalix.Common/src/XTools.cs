@@ -71,10 +71,9 @@ namespace Fenvalix.Common {
         /// <param name="value"></param>
         /// <returns></returns>
         public static string ConvertGLToSettingsStr(GridLength value) {
-            GridLength gl = value;
             // The number is written with the current culture, which must match the parse on read.
-            string valueStr = gl.Value.ToString();
-            switch (gl.GridUnitType) {
+            string valueStr = value.Value.ToString();
+            switch (value.GridUnitType) {
                 case GridUnitType.Auto:
                     // Auto ignores the value, so it is stored as "1.0;Auto".
                     valueStr = "1.0" + ";Auto";
