@@ -1,6 +1,5 @@
 using Fenvalix.Common;
 using Dapper;
-using Devart.Data.SQLite;
 using System.Collections.Generic;
 
 namespace Fenvalix.DataAccess
