@@ -645,7 +645,7 @@ namespace Fenvalix.DataService
         Suffix = 4,
     }
 
-    /// <summary>Info types of the detail fields SaveDocSubjectContent treats apart (DataContentLib.UnloadDetailContent).</summary>
+    /// <summary>Info types of the detail fields that DataContentLib.UnloadDetailContent treats apart.</summary>
     public static partial class TemplateLibStatic
     {
         public const long ATSLINEINFOTYPECODE = Constants.SUBJ_DOC_LINE_INFOTYPECODE;
