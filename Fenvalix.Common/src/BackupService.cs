@@ -3,6 +3,7 @@ using DevExpress.Mvvm;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -400,15 +401,15 @@ namespace Fenvalix.Common
             // with StampFilename.
             int tsLen = StampFilename(filename).Length - filename.Length;
             string baseName = Path.GetFileNameWithoutExtension(filename);
-            // Names longer than the stamp are treated as already stamped and have the stamp
-            // removed before comparing.
-            if (filename.Length > tsLen) { baseName = filename.Substring(0, filename.Length - tsLen); }
+            // A name that already ends in a stamp has the stamp removed before comparing.
+            DateTime stampTime;
+            if (baseName.Length > tsLen && DateTime.TryParseExact(baseName.Substring(baseName.Length - tsLen + 1), "yyyy-MM-dd HHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, out stampTime)) { baseName = baseName.Substring(0, baseName.Length - tsLen); }
             if (Directory.Exists(buFolderPath))
             {
                 foreach (var file in Directory.EnumerateFiles(buFolderPath))
                 {
                     string name = Path.GetFileNameWithoutExtension(file);
-                    if (name.Length > tsLen) { name = name.Substring(0, name.Length - tsLen); }
+                    if (name.Length > tsLen && DateTime.TryParseExact(name.Substring(name.Length - tsLen + 1), "yyyy-MM-dd HHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, out stampTime)) { name = name.Substring(0, name.Length - tsLen); }
                     // The match ignores case, and any extension is stripped from the names found
                     // in the folder.
                     if (string.Compare(baseName, name, true) == 0) { return true; }
