@@ -59,19 +59,18 @@ namespace Fenvalix.Common
             _syncExport = aSyncExport;
             _family = aFamily;
 
-            // With neither ID positive there is no one to choose, so the dialog closes as
-            // cancelled without being shown.
+            // With neither ID positive there is no one to choose, so ShowModal returns without
+            // showing the dialog; FatherID and MotherID stay -1.
             if(FenvalixID1 <= 0 && FenvalixID2 <= 0)
             {
                 // user can't select neither partner
-                this.DialogResult = false;
                 return;
             }
 
             if(FenvalixID2 <= 0)
             {
-                // A single positive ID must match a member of the family, otherwise the dialog is
-                // cancelled.
+                // A single positive ID must match a member of the family, otherwise ShowModal
+                // returns without showing the dialog.
                 _parent1 = GetMember(FenvalixID1);
                 if(_parent1 != null)
                 {
@@ -99,7 +98,6 @@ namespace Fenvalix.Common
                 }
                 else
                 {
-                    this.DialogResult = false;
                     return;
                 }
             }
@@ -129,7 +127,6 @@ namespace Fenvalix.Common
                 }
                 else
                 {
-                    this.DialogResult = false;
                     return;
                 }
             }
@@ -168,11 +165,16 @@ namespace Fenvalix.Common
         }
 
         /// <summary>
-        /// Closing the window by any route runs the same assignment as OK, so FatherID and MotherID
-        /// are always filled in and DialogResult is true.
+        /// Closing the shown dialog by any route runs the same assignment as OK, so FatherID and
+        /// MotherID are filled in and DialogResult is true. When ShowModal returned without showing
+        /// it, a caller's Close() still raises Closing, and nothing is chosen.
         /// </summary>
         private void Window_Closing(object sender, System.ComponentModel.CancelEventArgs e)
         {
+            if (_parent1 == null || (!_isSingleParent && _parent2 == null))
+            {
+                return;
+            }
             Button_Click(sender, new System.Windows.RoutedEventArgs());
         }
 
