@@ -105,10 +105,12 @@ namespace Fenvalix.MainApp
         {
             if (ReposListFrame.Content.GetType() == typeof(MainGridView))
             {
-                foreach (ReposListItemModel ri in ((RepositoriesViewModel)this.DataContext).GridItemsSet)
+                var items = ((RepositoriesViewModel)this.DataContext).GridItemsSet;
+                foreach (ReposListItemModel ri in items)
                 {
                     if (ri.REPOSITORYID == reposID)
                     {
+                        ((MainGridView)ReposListFrame.Content).SelectRow(items.IndexOf(ri));
                         break;
                     }
                 }
