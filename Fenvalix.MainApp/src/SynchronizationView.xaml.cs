@@ -52,14 +52,17 @@ namespace Fenvalix.MainApp
             {
                 if ((this.DataContext as SynchronizationViewModel).SyncActionCommand.CanExecute(null))
                 {
-                    // The window is hidden before the transfer runs, so the sync work does not run
-                    // behind a visible dialog, and the DialogResult of true is what the caller
-                    // reads.
+                    // Setting the DialogResult closes the window before the transfer runs, so the sync
+                    // work does not run behind a visible dialog, and the DialogResult of true is what
+                    // the caller reads.
                     _closed = true;
 
                     this.DialogResult = true;
 
-                    this.Hide();
+                    if (this.IsVisible)
+                    {
+                        this.Hide();
+                    }
 
                     (this.DataContext as SynchronizationViewModel).SyncActionCommand.Execute(null);
                 }
