@@ -170,9 +170,9 @@ Partial Public Class CBLCensus
             ' MosAtSchool sends 0 when blank, unlike the other month counts above, which send
             ' null.
             .AddWithValue("@MosAtSchool", IIf(CANCensus.MosAtSchool = Nothing, 0, CANCensus.MosAtSchool))
-            ' Unlike the other check fields, English sends null when it is 0, so an unticked
-            ' English box is stored as null, not 0.
-            .AddWithValue("@English", IIf(CANCensus.English = 0, System.DBNull.Value, CANCensus.English))
+            ' Like the other check fields, English sends 0 when it is 0, so an unticked
+            ' English box is stored as 0, not null.
+            .AddWithValue("@English", IIf(CANCensus.English = 0, 0, CANCensus.English))
             .AddWithValue("@MotherTongue", IIf(CANCensus.MotherTongue = Nothing, System.DBNull.Value, CANCensus.MotherTongue))
             ' UpdateDate, UpdatedBy and ID are passed as they are, with no blank check, so the
             ' caller must have set all three. ID is added last, so its placeholder must be the
