@@ -124,7 +124,7 @@ Partial Public Class CBLCensus
         CurrentParameterCollection.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_ANNUAL_KINDS), IIf(USCensus.Annual_Kinds = Nothing, System.DBNull.Value, USCensus.Annual_Kinds))
         CurrentParameterCollection.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_ANNUAL_VALUES), IIf(USCensus.Annual_Values = Nothing, System.DBNull.Value, USCensus.Annual_Values))
         CurrentParameterCollection.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_CAPITAL), IIf(USCensus.Capital = Nothing, System.DBNull.Value, USCensus.Capital))
-        CurrentParameterCollection.AddWithValue(FieldNameToParamName("Ages"), IIf(USCensus.Age = Nothing, System.DBNull.Value, USCensus.Age))
+        CurrentParameterCollection.AddWithValue(FieldNameToParamName("Ages"), IIf(USCensus.Ages = Nothing, System.DBNull.Value, USCensus.Ages))
         CurrentParameterCollection.AddWithValue(FieldNameToParamName("Sex"), IIf(USCensus.Sex = Nothing, System.DBNull.Value, USCensus.Sex))
         CurrentParameterCollection.AddWithValue(FieldNameToParamName("Color"), IIf(USCensus.Color = Nothing, System.DBNull.Value, USCensus.Color))
         CurrentParameterCollection.AddWithValue(FieldNameToParamName(PFL_US_CENSUS_FREESLAVE), IIf(USCensus.FreeSlave = Nothing, System.DBNull.Value, USCensus.FreeSlave))
