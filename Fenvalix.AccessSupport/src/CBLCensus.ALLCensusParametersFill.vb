@@ -71,7 +71,7 @@ Partial Public Class CBLCensus
             .AddWithValue(FieldNameToParamName("UpdateDate"), ALLCensus.UpdateDate)
             .AddWithValue(FieldNameToParamName("UpdatedBy"), ALLCensus.UpdatedBy)
 
-            .AddWithValue(FieldNameToParamName("DwellingHouse"), IIf(ALLCensus.DwellingNo = Nothing, DBNull.Value, ALLCensus.DwellingNo))
+            .AddWithValue(FieldNameToParamName("DwellingHouse"), IIf(ALLCensus.DwellingHouse = Nothing, DBNull.Value, ALLCensus.DwellingHouse))
             ' From here on, every household, land, crop, livestock, produce and mineral count uses
             ' the empty-to-null rule. A count of 0 in a numeric property is therefore stored as
             ' null, not 0.
