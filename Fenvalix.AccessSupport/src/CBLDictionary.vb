@@ -414,8 +414,9 @@ Public Class CBLDictionary
             Try
                 '= Do the Replace only if there are double quotes within the text, but no pair of
                 '= double quotes already, because a pair of double quotes is hard to tell apart
-                '= from one added by a query using a concatenation
-                If NewValue(0).IndexOf(""""c) > -1 And NewValue(0).IndexOf(sDblQoute) < 0 Then
+                '= from one added by a query using a concatenation. Only the modes that build SQL
+                '= text do this; saved queries take the text through parameters exactly as given
+                If NewValue(0).IndexOf(""""c) > -1 And NewValue(0).IndexOf(sDblQoute) < 0 And (DictionaryMode = DictionaryModesEnum.dmLocation Or DictionaryMode = DictionaryModesEnum.dmEvent Or DictionaryMode = DictionaryModesEnum.dmLegacySourceType Or DictionaryMode = DictionaryModesEnum.dmItemType Or DictionaryMode = DictionaryModesEnum.dmMediaType) Then
                     '= Replace any occurances of a double quote with (2) double quotes
                     '= This causes a database error when a double quote is in the working memory
                     NewValue(0) = NewValue(0).Replace("""", """""")
