@@ -585,7 +585,7 @@ Public Class CBLImage
     ''' querying.
     ''' </summary>
     Friend Function GetPFNCount(pfn As String) As Integer
-        Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
+        Using cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
         If String.IsNullOrEmpty(pfn) Then Return 0
         ' The ? placeholder is positional, so the "@PhotoFile" name given below plays no part in
         ' matching. COUNT(*) always yields one row, which is 0 when nothing matches.
@@ -594,6 +594,7 @@ Public Class CBLImage
         Dim iRet As Integer = CInt(cmd.ExecuteScalar)
         If IsDBNull(iRet) Then iRet = 0
         Return iRet
+        End Using
     End Function
 
     ''' <summary>
