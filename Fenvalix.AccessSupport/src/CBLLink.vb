@@ -214,8 +214,8 @@ Public Class CBLLink
                 strTableName = "tblPeopleFileLinkUSCensus_D"
         End Select
 
-        ' Only OleDbException is swallowed, in which case lngID stays 0. The "Record already
-        ' exists" exception is a plain Exception and reaches the caller.
+        ' An OleDbException is passed on to the caller. The "Record already exists" exception
+        ' is a plain Exception and also reaches the caller.
         Try
             If strTableName <> "" Then
                 Dim lngCount As Long
@@ -259,6 +259,7 @@ Public Class CBLLink
                 lngID = gclsDAFenvalix.SPExecute(strSPName, COLEDBDataAccess.CommandExecuteEnum.enmExecuteNonQuery, alParameters)
             End If
         Catch objException As OleDbException
+            Throw
         End Try
         ' lngID is a Long but the function returns Integer. A value beyond Integer range
         ' throws OverflowException here.
@@ -268,7 +269,7 @@ Public Class CBLLink
     ''' <summary>
     ''' Deletes one link row by its own ID, not by the person or business pair. Values 1 to 8
     ''' use a saved delete query and return its result. Values 10 to 24 delete with direct SQL
-    ''' and always return 0. Unlike Link, database errors are not caught here.
+    ''' and always return 0. As in Link, database errors are not caught here.
     ''' </summary>
     Public Function UnLink(ByVal UnLinkType As LinkTypeEnum, ByVal ID As Integer, _
             Optional ByVal DocumentTypeID As Long = -1) As Integer
