@@ -192,12 +192,9 @@ Public Class COLEDBDataAccess
             Catch
             End Try
 
-            ' Errors with this code are dropped after rollback. The function then returns its
-            ' current value, which is 0 if the statement itself failed. Exceptions that are
+            ' Errors are passed to the caller after rollback. Exceptions that are
             ' not OleDbException skip the rollback.
-            If ExOleDbException.ErrorCode <> -2147467259 Then
-                Throw ExOleDbException
-            End If
+            Throw
         End Try
     End Function
 
