@@ -204,7 +204,8 @@ Public Module MCommon
             Dim cmdSQL As OleDbCommand = New System.Data.OleDb.OleDbCommand(sExec, gclsDAFenvalix.Connection)
             ' When no row matches, ExecuteScalar returns Nothing, which becomes 0 here and falls
             ' into the None case.
-            Dim ReferrerType As Integer = cmdSQL.ExecuteScalar
+            Dim ReferrerResult As Object = cmdSQL.ExecuteScalar
+            Dim ReferrerType As Integer = If(IsDBNull(ReferrerResult), 0, ReferrerResult)
             If IsDBNull(ReferrerType) OrElse ReferrerType = 0 Then
                 'Set initial value if nothing is registered yet or row was removed
                 syncFileRefType = eFileInterfaceType.None 'corresponds to FENVALIX type
@@ -516,7 +517,7 @@ Public Module MCommon
                 cmd.CommandText = "UPDATE tblPeople SET AltSurnames = " & Chr(34) & QuoteDoubler(nm) & Chr(34) & " WHERE PersonID = " & PersonID.ToString
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
-
+                Throw
             End Try
 
         End If
@@ -550,7 +551,7 @@ Public Module MCommon
 
         If drRowIndex <> -1 Then
             'Row found. Returns this row
-            Return dtTableToSearch.Rows(drRowIndex)
+            Return dtTableToSearch.DefaultView(drRowIndex).Row
         Else
             Return Nothing
         End If
@@ -671,9 +672,11 @@ Public Module MCommon
                             gblsLegacySWVersion = a
                             LegacyFound = True
                         End If
+                        key.Close()
                     End If
                 End If
             Next
+            regKey.Close()
             Return LegacyFound
         Else
             Return False
@@ -1355,7 +1358,7 @@ Public Module MCommon
             If String.IsNullOrEmpty(filepath) Then filepath = "None"
             sqlstring = String.Format("SELECT [SyncFileType] FROM tblSyncFile WHERE [FileID]={0}", FileID.ToString)
             cmdSQL = New System.Data.OleDb.OleDbCommand(sqlstring, gclsDAFenvalix.Connection)
-            Dim inttype As Integer
+            Dim inttype As Object
             inttype = cmdSQL.ExecuteScalar()
             If IsDBNull(inttype) Then
                 filetype = eFileInterfaceType.None
