@@ -39,6 +39,7 @@ Partial Public Class V3Migration
 
         ' Retrieve the data
         Dim reader As OleDbDataReader = cmd.ExecuteReader()
+        Try
 
         ' Processing Loop
         _Sources = New List(Of Dictionary(Of String, String))
@@ -264,7 +265,9 @@ Partial Public Class V3Migration
                 BlockCounter = pcnt
             End If
         Loop
-        reader.Close()
+        Finally
+            reader.Close()
+        End Try
         EndConversionTask()
     End Sub
 
@@ -282,6 +285,7 @@ Partial Public Class V3Migration
 
         ' Processing Loop
         Dim stateDict As New Dictionary(Of Long, XRefLookupModel)
+        Try
 
         ' Setup processing task
         Dim dt = reader.GetSchemaTable()
@@ -327,7 +331,9 @@ Partial Public Class V3Migration
             ' stop the build.
             stateDict.Add(dID, xrf)
         Loop
-        reader.Close()
+        Finally
+            reader.Close()
+        End Try
 
         Return stateDict
     End Function
