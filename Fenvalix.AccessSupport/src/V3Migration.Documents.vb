@@ -29,7 +29,7 @@ Partial Public Class V3Migration
             Case enmDocTypes.PhotoMaps
             Case Else
                 Cmd.CommandText = "SELECT DocumentID, DocumentTypeID, PersonalFileID, Year, Month, Day, tblStreet.Street as StreetID, tblStreet.FormerStreetName as FormerStID, tblCities.City as CityID, tblCountry.Country as CountryID, tblCounty.County as CountyID, tblET.EventType as EventID, tblState.State as StateID, tblTownship.Township as TownshipID, tblParish.Parish as ParishID, tParish2.Parish as ParishSubID, tblFarm.Farm as FarmID, tblDistrict.District as DistrictID, tblVillage.Village as VillageID, tDist2.District as Place1ID, tDist3.District as Place2ID, Head, [All], TitleID, [Call#], ED, SD, OS, Extra1, Extra2, Extra7, Description, File, FileType, tDistNorway.District as NorTownshipID, Thumbnail, ShipName, DepPort, ArPort, UpdateDate, UpdatedBy, tDist4.District as RegDID, tDist5.District as SubRDID, RegDNo, SubRDNo FROM (((((((((((((((((tblDocuments tdoc LEFT JOIN tblCountry ON tdoc.CountryID = tblCountry.CountryID) LEFT JOIN tblState ON tdoc.StateID = tblState.StateID) LEFT JOIN tblCounty ON tdoc.CountyID = tblCounty.CountyID) LEFT JOIN tblTownship ON tdoc.TownshipID = tblTownship.TownshipID) LEFT JOIN tblCities ON tdoc.CityID = tblCities.CityID) LEFT JOIN tblVillage ON tdoc.VillageID = tblVillage.VillageID) LEFT JOIN tblFarm ON tdoc.FarmID = tblFarm.FarmID) LEFT JOIN tblParish ON tdoc.ParishID = tblParish.ParishID) LEFT JOIN tblParish tParish2 ON tdoc.ParishSubID = tParish2.ParishID) LEFT JOIN tblDistrict ON tdoc.DistrictID = tblDistrict.DistrictID) LEFT JOIN tblDistrict tDist2 ON tdoc.Place1ID = tDist2.DistrictID) LEFT JOIN tblDistrict tDist3 ON tdoc.Place2ID = tDist3.DistrictID) LEFT JOIN tblDistrict tDist4 ON tdoc.RegDID = tDist4.DistrictID) LEFT JOIN tblDistrict tDist5 ON tdoc.SubRDID = tDist5.DistrictID) LEFT JOIN tblDistrict tDistNorway ON tdoc.TownshipID = tDistNorway.DistrictID) LEFT JOIN tblStreet ON tdoc.StreetID = tblStreet.StreetID) LEFT JOIN tblType ON tdoc.TypeID = tblType.TypeID) LEFT JOIN tblET ON tdoc.EventID = tblET.IDET WHERE ((tdoc.DocumentTypeID > 0) AND (tdoc.DocumentTypeID NOT IN (1,4,5)) AND (tdoc.DocumentTypeID NOT BETWEEN 127 AND 137)) ORDER BY tdoc.DocumentTypeID, tdoc.DocumentID"
-                CountCmd.CommandText = "SELECT COUNT(*) FROM tblDocuments WHERE ((DocumentTypeID NOT IN (1,4,5)) AND (DocumentTypeID NOT BETWEEN 127 AND 137))"
+                CountCmd.CommandText = "SELECT COUNT(*) FROM tblDocuments WHERE ((DocumentTypeID > 0) AND (DocumentTypeID NOT IN (1,4,5)) AND (DocumentTypeID NOT BETWEEN 127 AND 137))"
         End Select
 
         Dim DocCount As Integer = CInt(CountCmd.ExecuteScalar())
@@ -46,6 +46,7 @@ Partial Public Class V3Migration
         BeginConversionTask("Preparing to process documents...", DocCount)
 
         Dim rdr As OleDbDataReader = Cmd.ExecuteReader()
+        Try
         Dim tblRecords As New List(Of Dictionary(Of String, String))
         Dim Record As Dictionary(Of String, String)
 
@@ -240,10 +241,13 @@ Partial Public Class V3Migration
 
         End While
 
-        rdr.Close()
-        EndConversionTask()
-
         Return tblRecords
+        Finally
+            rdr.Close()
+            EndConversionTask()
+            Cmd.Dispose()
+            CountCmd.Dispose()
+        End Try
     End Function
 
 #End Region
