@@ -24,6 +24,7 @@ Partial Public Class V3Migration
         sql = String.Format("SELECT * FROM {0} WHERE DocumentID = {1}", tablename, docID.ToString)
         cmd.CommandText = sql
         reader = cmd.ExecuteReader()
+        Try
         ' Index 0 is blank so that a month number can index the list directly: 1 gives "January"
         ' and 12 gives "December". A value of 13 or more throws ArgumentOutOfRangeException.
         months = New List(Of String)(New String() {"", "January", "February", "March", "April", "May", "June", "July", "August",
@@ -196,9 +197,8 @@ Partial Public Class V3Migration
             ' In merge mode every matching row writes into the dictionary already at the end of
             ' _Details. _Details must hold at least one entry before this call, or Last throws
             ' InvalidOperationException. When several rows match, they all merge into that one
-            ' entry. Branches that call Add without a ContainsKey check throw ArgumentException on
-            ' a second value for the same key. Branches that check keep the first value and log
-            ' the rest.
+            ' entry. Every branch checks ContainsKey before Add, so a second value for the same key
+            ' keeps the first value. Some branches also log the rest.
             If asLastSubjLink Then
                 ' Use last link to populate the Document Detail
                 newItem = _Details.Last
@@ -223,12 +223,12 @@ Partial Public Class V3Migration
                                 ' nothing. A short value that is not a number throws
                                 ' FormatException.
                                 If Not String.IsNullOrEmpty(strValue) And strValue.Length > 2 Then
-                                    newItem.Add(fieldNames(indx), strValue)
+                                    If Not newItem.ContainsKey(fieldNames(indx)) Then newItem.Add(fieldNames(indx), strValue)
                                 Else
                                     If Not String.IsNullOrEmpty(strValue) Then
                                         month = Integer.Parse(strValue)
                                         theString = months.Item(month)
-                                        If Not String.IsNullOrEmpty(theString) Then
+                                        If Not String.IsNullOrEmpty(theString) AndAlso Not newItem.ContainsKey(fieldNames(indx)) Then
                                             newItem.Add(fieldNames(indx), theString)
                                         End If
                                     End If
@@ -246,33 +246,29 @@ Partial Public Class V3Migration
                                         yrValue = "1860"
                                     End If
                                 End If
-                                newItem.Add(fieldNames(indx), yrValue)
+                                If Not newItem.ContainsKey(fieldNames(indx)) Then newItem.Add(fieldNames(indx), yrValue)
                             Case "TonsCoal"
                                 Dim temp As Object
                                 Dim strValue As String
                                 temp = reader(indx)
                                 strValue = SetToString(temp)
+                                If Not String.IsNullOrEmpty(strValue) Then
+                                    Dim key As String = If(tablename.EndsWith("Census_F"), "TonsCoalF", fieldNames(indx))
+                                    If Not newItem.ContainsKey(key) Then newItem.Add(key, strValue)
+                                End If
                             Case Else
                                 Dim temp As Object
                                 Dim strValue As String
                                 temp = reader(indx)
                                 strValue = SetToString(temp)
                                 If Not String.IsNullOrEmpty(strValue) Then
-                                    If fieldNames(indx) = "TonsCoal" Then
-                                        If tablename.EndsWith("Census_F") Then
-                                            newItem.Add("TonsCoalF", strValue)
-                                        Else
-                                            newItem.Add(fieldNames(indx), strValue)
-                                        End If
+                                    ' The first value for a key is kept and later ones are
+                                    ' only logged. In merge mode this means a field already
+                                    ' present on the last entry is not overwritten.
+                                    If Not newItem.ContainsKey(fieldNames(indx)) Then
+                                        newItem.Add(fieldNames(indx), strValue)
                                     Else
-                                        ' The first value for a key is kept and later ones are
-                                        ' only logged. In merge mode this means a field already
-                                        ' present on the last entry is not overwritten.
-                                        If Not newItem.ContainsKey(fieldNames(indx)) Then
-                                            newItem.Add(fieldNames(indx), strValue)
-                                        Else
-                                            LogUtil.Log("Duplicate key while building Document Details: {0}", fieldNames(indx), ELogPriority.Information, Nothing)
-                                        End If
+                                        LogUtil.Log("Duplicate key while building Document Details: {0}", fieldNames(indx), ELogPriority.Information, Nothing)
                                     End If
                                 End If
                         End Select
@@ -626,7 +622,13 @@ Partial Public Class V3Migration
                                 If iVal > 0 Then
                                     val = _Dictionaries.GetDictString(iVal, CBLDictionary.DictionaryModesEnum.dmSurname)
                                 End If
-                            Case "MonthID", "DocumentTypeID"
+                            Case "DocumentTypeID"
+                                iVal = If(IsDBNull(reader(indx)), 0, CInt(reader.GetDouble(indx)))
+                                If iVal > 0 Then
+                                    val = iVal.ToString
+                                End If
+                                DocumentTypeID = iVal
+                            Case "MonthID"
                                 iVal = If(IsDBNull(reader(indx)), 0, CInt(reader.GetDouble(indx)))
                                 If iVal > 0 Then
                                     val = months.Item(iVal)
@@ -644,9 +646,9 @@ Partial Public Class V3Migration
                             Case Else
                                 Throw New Exception(String.Format("Unhandled field: {0}", fieldNames(indx)))
                         End Select
-                        ' Unlike the Int32 branch, duplicates are not checked here. A key already
-                        ' on the entry throws ArgumentException in merge mode.
-                        If Not String.IsNullOrEmpty(val) Then
+                        ' As in the Int32 branch, a key already on the entry keeps its first
+                        ' value in merge mode.
+                        If Not String.IsNullOrEmpty(val) AndAlso Not newItem.ContainsKey(fieldNames(indx)) Then
                             newItem.Add(fieldNames(indx), val)
                         End If
 
@@ -657,7 +659,7 @@ Partial Public Class V3Migration
                         val = If(CBool(If(IsDBNull(reader(indx)), 0, reader(indx))), "1", "0")
                         Select Case fieldNames(indx)
                             Case Else
-                                If String.Compare(val, "1") = 0 Then
+                                If String.Compare(val, "1") = 0 AndAlso Not newItem.ContainsKey(fieldNames(indx)) Then
                                     newItem.Add(fieldNames(indx), val)
                                 End If
                         End Select
@@ -703,7 +705,10 @@ Partial Public Class V3Migration
             ' the last item in _Details.
             If Not asLastSubjLink Then _Details.Add(newItem)
         End While
-        reader.Close()
+        Finally
+            reader.Close()
+            cmd.Dispose()
+        End Try
 
     End Sub
 
