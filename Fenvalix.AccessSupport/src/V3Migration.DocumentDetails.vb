@@ -50,6 +50,7 @@ Partial Public Class V3Migration
 
         Dim dt As CBLDoc.v3DocTypeEnum = CType(docType, CBLDoc.v3DocTypeEnum)
         Dim lnk As String = GetTableNameForDocType(dt, subjType)
+        If String.IsNullOrEmpty(lnk) Then Return _Details
         Dim fldList As New List(Of String)
         Dim typeList As New List(Of DATATYPES)
 
@@ -59,6 +60,7 @@ Partial Public Class V3Migration
             lnk, docID.ToString)
 
         Dim rdr = cmd.ExecuteReader
+        Try
         ' Index 0 is empty so that a month number is its own index: 3 gives "March", and 0 yields
         ' nothing.
         Dim months As New List(Of String) From {
@@ -107,12 +109,12 @@ Partial Public Class V3Migration
                             Case "Month"
                                 Dim value = MCommon.SetToString(rdr(i))
                                 ' A Month text longer than two characters is kept as it stands.
-                                ' Anything shorter is read as a month number, so "07" gives
+                                ' A shorter non-empty text is read as a month number, so "07" gives
                                 ' "July".
-                                If Not String.IsNullOrEmpty(value) And
+                                If Not String.IsNullOrEmpty(value) AndAlso
                                         value.Length > 2 Then
                                     docDet.Add(fldList(i), value)
-                                Else
+                                ElseIf Not String.IsNullOrEmpty(value) Then
                                     Dim m As Integer = Integer.Parse(rdr.GetString(i))
                                     Dim mm As String = months(m)
                                     If Not String.IsNullOrEmpty(mm) Then _
@@ -301,7 +303,10 @@ Partial Public Class V3Migration
 
         Loop
 
-        rdr.Close()
+        Finally
+            rdr.Close()
+            cmd.Dispose()
+        End Try
 
         Return _Details
 
