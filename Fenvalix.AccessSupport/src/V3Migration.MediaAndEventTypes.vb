@@ -220,6 +220,7 @@ Partial Public Class V3Migration
         Dim cntRows As Integer = cmd.ExecuteScalar
         cmd.CommandText = "SELECT * FROM tblPhotoFiles "
         Dim dr As OleDbDataReader = cmd.ExecuteReader
+        Try
 
         _Media = New List(Of v3Media)
 
@@ -332,7 +333,9 @@ Partial Public Class V3Migration
             EndRowConversion(_Media.Count)
         End While
 
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
 
         EndConversionTask()
 
