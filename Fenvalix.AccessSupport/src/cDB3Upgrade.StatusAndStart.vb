@@ -305,11 +305,13 @@ Partial Public Class cDB3Upgrade
             ExecuteInitialize()
 
         Catch ex As Exception
-            ' Unlike the upgrade path, this path sets no status flag on failure; it only shows a
-            ' message box.
+            ' On failure this path shows a message box, and logs the error as the upgrade steps do,
+            ' which raises the error flag that the caller reads.
             MsgBox("Project Name: FENVALIX." & vbCrLf & _
             "Source: " & ex.TargetSite.ReflectedType.Name & "." & ex.TargetSite.Name & vbCrLf & _
             "Description: " & ex.Message, vbCritical + vbOKOnly, "Error")
+            ConversionLogMessage("Error while initializing the database.", ex.Message, ELogPriority.Error, False)
+            SetStatusFlag(ELogPriority.Error)
         End Try
 
     End Sub
