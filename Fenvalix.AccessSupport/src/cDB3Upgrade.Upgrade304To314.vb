@@ -73,17 +73,25 @@ Partial Public Class cDB3Upgrade
                 clsDBUpgrade.DeleteTable("tblSyncRecLink")
             End If
 
-            ' Nothing here copies the old values across, so the three re-added columns start out
-            ' empty. The widths are 120, 120 and 255 characters.
+            ' The old values are held in temporary columns and copied back into the three
+            ' re-added columns. The widths are 120, 120 and 255 characters.
             If mUserFenvalixDbVersion < modVersionInfo.eFenvalixVersion.v304 Then
 
                 ' replace the three key fields
+                clsDBUpgrade.AddColumn("tblPeople", "PrefixOld", cDBUpgrade.ColumnType.MEMO, -1, True)
+                clsDBUpgrade.AddColumn("tblPeople", "SuffixOld", cDBUpgrade.ColumnType.MEMO, -1, True)
+                clsDBUpgrade.AddColumn("tblPeople", "MarriedNamesOld", cDBUpgrade.ColumnType.MEMO, -1, True)
+                clsDBUpgrade.SQLExecute("UPDATE tblPeople SET PrefixOld = Prefix, SuffixOld = Suffix, MarriedNamesOld = MarriedNames")
                 clsDBUpgrade.DeleteColumn("tblPeople", "Prefix")
                 clsDBUpgrade.DeleteColumn("tblPeople", "Suffix")
                 clsDBUpgrade.DeleteColumn("tblPeople", "MarriedNames")
                 clsDBUpgrade.AddColumn("tblPeople", "Prefix", cDBUpgrade.ColumnType.TEXT, 120, True)
                 clsDBUpgrade.AddColumn("tblPeople", "Suffix", cDBUpgrade.ColumnType.TEXT, 120, True)
                 clsDBUpgrade.AddColumn("tblPeople", "MarriedNames", cDBUpgrade.ColumnType.TEXT, 255, True)
+                clsDBUpgrade.SQLExecute("UPDATE tblPeople SET Prefix = PrefixOld, Suffix = SuffixOld, MarriedNames = MarriedNamesOld")
+                clsDBUpgrade.DeleteColumn("tblPeople", "PrefixOld")
+                clsDBUpgrade.DeleteColumn("tblPeople", "SuffixOld")
+                clsDBUpgrade.DeleteColumn("tblPeople", "MarriedNamesOld")
             End If
 
             ' This runs for every version, so the sync table and any links it held are rebuilt
@@ -126,7 +134,7 @@ Partial Public Class cDB3Upgrade
             ' The second argument lists the query's parameters by name and type. An empty string
             ' is passed for queries that take none.
             clsDBUpgrade.AddQuery("qrySyncRecLinkDeleteByID", "[@ID] INT", qrySyncRecLinkDeleteByID)
-            clsDBUpgrade.AddQuery("qrySyncRecLinkGetByUniqueID", "[@SyncFileID] INT, [@FenvalixRecType] INT, [@SyncUniqueID] INT", qrySyncRecLinkGetByUniqueID)
+            clsDBUpgrade.AddQuery("qrySyncRecLinkGetByUniqueID", "[@SyncFileID] INT, [@FenvalixRecType] INT, [@SyncUniqueID] TEXT", qrySyncRecLinkGetByUniqueID)
             clsDBUpgrade.AddQuery("qrySyncRecLinkGetByFenvalixID", "[@SyncFileID] INT, [@FenvalixRecType] INT, [@FenvalixID] INT", qrySyncRecLinkGetByFenvalixID)
             clsDBUpgrade.AddQuery("qrySyncRecLinkGetByID", "[@ID] INT", qrySyncRecLinkGetByID)
             clsDBUpgrade.AddQuery("qryDocPhotoLinkUpdate", "", qryDocPhotoLinkUpdate)
@@ -371,9 +379,9 @@ Partial Public Class cDB3Upgrade
             Exit Sub
         End Try
 
-        ' This block is allowed to fail. Deleting an index or column that is already gone throws,
-        ' and the exception is discarded so the rebuild below still runs; any other error raised
-        ' here is dropped in the same way and never logged.
+        ' This block is allowed to fail. DeleteIndex and DeleteColumn discard their own errors, so
+        ' an index or column that is already gone does not stop the rebuild below; any other error
+        ' raised here is dropped as well and never logged.
         Try
             ' remove the PhotoID field from the Sources; remove the automatic deletion of Photos from the trigger
             ' allow non-unique entries in the Photo tables again
