@@ -88,7 +88,7 @@ Partial Public Class cDB3Upgrade
         ' logs ERR and exits.
         Try
             Dim stSQL As String = ""
-            stSQL = "UPDATE tblSource SET [URL] = [DigitalFile] WHERE UCASE(LEFT(DigitalFile, 5))=""HTTP:"";"
+            stSQL = "UPDATE tblSource SET [URL] = [DigitalFile] WHERE UCASE(LEFT(DigitalFile, 5))=""HTTP:"" OR UCASE(LEFT(DigitalFile, 6))=""HTTPS:"";"
             clsDBUpgrade.SQLExecute(stSQL)
             ' These two updates keep both spellings of the column in step. Each fills only nulls
             ' from the other, so a non-null value is never overwritten. Where both are set and
