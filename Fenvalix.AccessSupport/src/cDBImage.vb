@@ -115,7 +115,9 @@ Public Class cDBImage
 
         Try
             ' The copy made by New Bitmap does not depend on the memory stream staying open.
-            TotBitmap = New Bitmap(Bitmap.FromStream(New System.IO.MemoryStream(BitmapBytes)))
+            Using SrcImage As Image = Bitmap.FromStream(New System.IO.MemoryStream(BitmapBytes))
+                TotBitmap = New Bitmap(SrcImage)
+            End Using
             Dim decHeight As Single
             Dim intWidth As Integer
             intWidth = TotBitmap.Width
