@@ -278,6 +278,8 @@ Public Class cDBUpgrade
             strNull = "NOT NULL"
         End If
 
+        strType = strType.Replace("AUTONUMBER", "AUTOINCREMENT")
+
         strText = "CREATE TABLE [" & TableName & _
                     "](" & _
                         "[" & ColumnName & "] " & strType & " " & strNull & _
@@ -362,7 +364,7 @@ Public Class cDBUpgrade
         End If
 
         ' Jet DDL spells the autonumber type AUTOINCREMENT, so the enum name is rewritten before
-        ' the statement is built. AddTable and ChangeColumn do not rewrite it.
+        ' the statement is built. AddTable and ChangeColumn rewrite it the same way.
         strType = strType.Replace("AUTONUMBER", "AUTOINCREMENT")
 
         If ColumnNullable Then
@@ -407,6 +409,8 @@ Public Class cDBUpgrade
         Else
             strNull = "NOT NULL"
         End If
+
+        strType = strType.Replace("AUTONUMBER", "AUTOINCREMENT")
 
         sbText = "ALTER TABLE [" & TableName & "] " & _
                     "ALTER COLUMN [" & ColumnName & "] " & strType & " " & strNull & ";"
@@ -655,13 +659,15 @@ Public Class cDBUpgrade
                         If drFound Is Nothing Then
                             docBL = New CBLDoc
                             intDocID = dr.Item("DocumentID")
+                            Dim strFileID As String
                             Try
                                 objDoc = docBL.DocumentGet(CBLDoc.v3DocTypeEnum.dtDocument, intDocID)
+                                strFileID = objDoc.PersonalFileID
                             Catch ExDoc As Exception
-                                objDoc.PersonalFileID = "<error>"
+                                strFileID = "<error>"
                             End Try
                             intDetailID = dr.Item("DetailID")
-                            WriteToLog(String.Format("Warning:  Surname (ID: {0}; used in document ID: {1}, Personal File ID: {2}, Detail ID: {3}) is missing from the surname list.", n, intDocID, objDoc.PersonalFileID, intDetailID), "", ELogPriority.Warning, emode, True)
+                            WriteToLog(String.Format("Warning:  Surname (ID: {0}; used in document ID: {1}, Personal File ID: {2}, Detail ID: {3}) is missing from the surname list.", n, intDocID, strFileID, intDetailID), "", ELogPriority.Warning, emode, True)
                         Else
                             altSurname = CStr(IIf(IsDBNull(drFound.Item(1)), "", drFound.Item(1))).Trim
                             ' A name is kept only if it is not blank, differs from the person's
@@ -772,7 +778,7 @@ Public Class cDBUpgrade
                     Dim str As String = IIf(IsDBNull(rdrLegacy.Item("EventType")), "", rdrLegacy.Item("EventType"))
                     If lngOldID > 1 Then
                         If dictDAL.DictionaryDataAdd(CBLDictionary.DictionaryModesEnum.dmEvent, 0, {str}) < 1 Then
-                            MessageBox.Show(String.Format("Error writing to Event table, ID: {0}, Value: {1}.", "0", str))
+                            MessageBox.Show(String.Format("Error writing to Event table, ID: {0}, Value: {1}.", lngOldID, str))
                         Else
                             ' The value from FenvalixIdentityGet, read right after the add, is
                             ' recorded as the new event's ID.
@@ -1109,6 +1115,8 @@ Public Class cDBUpgrade
                         reftypetxt = "Source"
                 End Select
                 WriteToLog(String.Format("Error moving attached file: {0}  ({1} ID: {2})", Path, reftypetxt, refId), Ex.Message, ELogPriority.Error, eTypeOperation.Upgrade)
+            Finally
+                If rdrFiles IsNot Nothing AndAlso Not rdrFiles.IsClosed Then rdrFiles.Close()
             End Try
 
         End If
