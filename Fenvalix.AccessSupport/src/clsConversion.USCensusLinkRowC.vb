@@ -606,6 +606,8 @@ Partial Public Class clsConversion
             Throw New Exception("  [PFL:  PersonalFileID=" & OldRowPFL("PersonalFileID") & "]  " & _
                                                                 ex.Message _
                                                                 )
+        Finally
+            oNewFenvalixCommand.Dispose()
         End Try
 
         Return True
