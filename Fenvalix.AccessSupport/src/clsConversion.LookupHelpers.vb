@@ -310,6 +310,7 @@ Partial Public Class clsConversion
     Private Function GetDocumentTypeID(ByVal Year As String, ByVal Country As String, ByVal oConnect As OleDbConnection) As Integer
         Dim cn As New OleDbConnection(oConnect.ConnectionString)
         cn.Open()
+        Try
         Dim oComm As New OleDbCommand("select * from tblDocumentType", cn)
         Dim oReader As OleDbDataReader = oComm.ExecuteReader
         Do While oReader.Read
@@ -390,7 +391,9 @@ Partial Public Class clsConversion
                 Case Else
             End Select
         Loop
-        cn.Close()
+        Finally
+            cn.Close()
+        End Try
     End Function
 
     ''' <summary>
