@@ -1,5 +1,6 @@
 Imports system.IO
 Imports System.Data.OleDb
+Imports System.Globalization
 Imports System.Data.SqlClient
 Imports System.Windows.Forms
 Imports DevExpress.Mvvm
@@ -89,7 +90,7 @@ Partial Public Class clsConversion
     End Function
 
     Private Function GetYearFromPFLByPersonalFileID(ByVal PersonalFileID As String) As Object
-        Dim oConnect As New OleDbConnection(oOldFenvalixConnect.ConnectionString)
+        Using oConnect As New OleDbConnection(oOldFenvalixConnect.ConnectionString)
         Dim sYear As Object = Nothing
         oConnect.Open()
         Dim oCommand As New OleDbCommand("select Year from PeopleFileLink where PersonalFileID=?", oConnect)
@@ -107,6 +108,7 @@ Partial Public Class clsConversion
         End While
         oReader.Close()
         Return sYear
+        End Using
     End Function
 
     Private Function IsFieldExists(ByVal Table As DataTable, ByVal ColumnName As String) As Boolean
@@ -151,9 +153,9 @@ Partial Public Class clsConversion
                 Return "'" & FormatString(value) & "'"
             End If
             If TypeOf value Is DateTime Then
-                Return String.Format("#{0}#", value.ToString())
+                Return String.Format("#{0}#", CType(value, DateTime).ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture))
             End If
-            Return value.ToString()
+            Return Convert.ToString(value, CultureInfo.InvariantCulture)
         Catch ex As Exception
             Throw ex
         End Try
@@ -186,7 +188,7 @@ Partial Public Class clsConversion
                     If value Is Nothing Then
                         Return "Null"
                     End If
-                    Return value.ToString()
+                    Return Convert.ToString(value, CultureInfo.InvariantCulture)
                 Catch ex As Exception
                     Throw ex
                 End Try
