@@ -1,4 +1,5 @@
 Imports Fenvalix.Common
+Imports System.Collections.Generic
 
 
 Partial Public Class clsConversion
@@ -204,6 +205,7 @@ Partial Public Class clsConversion
 		oDA.Fill(oDSData, st.OutputTableName)
 
 		' clear current data from table, because we want to add records to it below
+		ClearNewFenvalixTable(oNewFenvalixConnect, st.OutputTableName)
 		oDSData.Tables(st.OutputTableName).Rows.Clear()
 		oDSData.AcceptChanges()
 
@@ -224,8 +226,8 @@ Partial Public Class clsConversion
 			End If
 		Next oDR
 
-		oDSData.AcceptChanges()
 		oDA.Update(oDSData, st.OutputTableName)
+		oDSData.AcceptChanges()
 
 		Return intRowCount
 	End Function
@@ -523,6 +525,7 @@ Partial Public Class clsConversion
 		oC.Connection = NewFenvalixConnect
 		oDA.SelectCommand = oC
 		Dim oCB As New OleDb.OleDbCommandBuilder(oDA)
+		AddHandler oDA.RowUpdated, AddressOf LocationRowUpdated
 		oDA.Fill(ds, st.OutputTableName)
 
 
@@ -541,6 +544,7 @@ Partial Public Class clsConversion
 		' Maps old ID 0 to new ID 0. Dictionary.Add throws if the key is already there, so this
 		' runs only once per dictionary instance.
 		transLR.Add(0, 0)
+		Dim dctPending As New Dictionary(Of Object, DataRow)
 
 		' IDs from 1 to the maximum are walked instead of the rows, so gaps give a Nothing row
 		' that is skipped. With IDs 1, 2 and 5 the loop runs five times, adds three rows and
@@ -554,9 +558,9 @@ Partial Public Class clsConversion
 
 				ds.Tables(st.OutputTableName).Rows.Add(odataRow)
 				EndRowConversion(intRow)
-				' IDLR is read from the in-memory row right after Add, before the Update below
-				' sends anything to the database. Add throws on a repeated LocationID.
-				transLR.Add(dr("LocationID"), odataRow("IDLR"))
+				' The row is kept with its old ID; IDLR is read after the Update below has
+				' stored it. Add throws on a repeated LocationID.
+				dctPending.Add(dr("LocationID"), odataRow)
 			End If
 			DoEvents()
 
@@ -568,10 +572,20 @@ Partial Public Class clsConversion
 
 		' commit new data to table
 		oDA.Update(ds, st.OutputTableName)
+		For Each kv As KeyValuePair(Of Object, DataRow) In dctPending
+			transLR.Add(kv.Key, kv.Value("IDLR"))
+		Next kv
 
 		Return intMaxID
 
 	End Function
+
+	Private Sub LocationRowUpdated(ByVal sender As Object, ByVal e As OleDb.OleDbRowUpdatedEventArgs)
+		If e.Status = UpdateStatus.Continue AndAlso e.StatementType = StatementType.Insert Then
+			Dim oCID As New OleDb.OleDbCommand("SELECT @@IDENTITY", e.Command.Connection)
+			e.Row("IDLR") = oCID.ExecuteScalar()
+		End If
+	End Sub
 
 	Private Function tblEvent(ByVal st As stTablesArray, ByVal OldFenvalixConnect As OleDb.OleDbConnection, ByVal NewFenvalixConnect As OleDb.OleDbConnection) As String
 
@@ -594,6 +608,7 @@ Partial Public Class clsConversion
 		' be open.
 		Dim oDRED As OleDb.OleDbDataReader = oCOld.ExecuteReader
 		Dim intRow As Integer = 0
+		Try
 		transET.Add(0, 0)
 
 		Do While (oDRED.Read())
@@ -615,12 +630,13 @@ Partial Public Class clsConversion
 			End If
 		Loop
 
-		oDRED.Close()
+		Finally
+			oDRED.Close()
+		End Try
 
 
-		' This returns the last dictionary ID, not a row count; it is 0 when no row had a usable
-		' EventID.
-		Return intNewID
+		' This returns the number of converted rows, like the cancel path.
+		Return intRow
 
 	End Function
 
