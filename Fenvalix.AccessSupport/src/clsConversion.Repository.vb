@@ -31,7 +31,7 @@ Partial Public Class clsConversion
             oInputDataAdapt.SelectCommand = oInputCommand
             Dim i As Integer
             Dim cmdInsert As OleDbCommand = New OleDbCommand("SELECT @@IDENTITY", oNewFenvalixConnect)
-            Dim oDataReader As OleDbDataReader = oInputCommand.ExecuteReader()
+            Using oDataReader As OleDbDataReader = oInputCommand.ExecuteReader()
             i = 0
             ' Key 0 is seeded so an old ID of 0 later replaces this entry instead of being added.
             ' Add throws on a key already present, so transAR must not already hold 0.
@@ -83,6 +83,7 @@ Partial Public Class clsConversion
                     Exit Function
                 End If
             Loop
+            End Using
             oOutputDataAdapt.Update(dsOutputData, st.OutputTableName)
             tblRepository = CStr(i)
             '-----------------END NEW CODE INSERT----------------------------------------
