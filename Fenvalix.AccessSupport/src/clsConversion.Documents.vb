@@ -85,6 +85,9 @@ Partial Public Class clsConversion
         For Each r As DataRow In diOldAccessDS.Tables(st.InputTableName).Rows
             di += 1
             BeginRowConversion(r, di)
+            s3ID = 0
+            s2ID = 0
+            s1ID = 0
             ' Concatenating "" turns a DBNull year into an empty string.
             Dim strOriginalText As Object = r("Year") & ""
             Dim strDay As Object = IsValidSizeValue(r("Day"), r("PersonalFileID"), "Day", r.Table.TableName, "Day", "tblDocuments")
@@ -363,7 +366,7 @@ Partial Public Class clsConversion
             & ",Null," & PR(strTypeData) & ", Null, Null , Null, Null, " _
             & PR(r("PersonalFileID")) & "," & PR(r("Place1ID")) & "," & PR(r("Place2ID")) & "," & CStr(iP3ID + mintDistrictIncreament) & "," & PR(r("Place4ID")) & "," & PR(r("Place5ID")) & "," & intRepoIDSource _
             & ",Null," & PR(r("Roll#")) & ", Null," & PR(r("SD")) & ",Null,Null," & PR(strStateID) _
-            & ",Null, Null, Null," & PR(r("TitleID")) & ", " & PR(r("TownshipID")) & ",Null, " & PR(strSourceJoinDate) & ", """"" _
+            & ",Null, Null, Null," & PR(r("TitleID")) & ", " & PR(r("TownshipID")) & ",Null, " & PR(strSourceJoinDate) & ", " & PR(userName, eEnumTypeData.IsString) _
             & ", Null," & PR(strOriginalText) & "," & PR(r("YearPub")) & "," & CStr(s3ID) & "," & CStr(s2ID) & "," & CStr(s1ID) & ")"
 
             ' Any failure aborts the whole conversion with the PersonalFileID added. Rows inserted
