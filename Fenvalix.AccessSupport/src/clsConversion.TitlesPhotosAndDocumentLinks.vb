@@ -95,11 +95,11 @@ Partial Public Class clsConversion
                         'format is FileName#Location. There could be only filename
                         Dim str() As String = oRow.Item("File").Split("#")
                         If UBound(str) = 0 Then
-                            strFileName = str(0)
+                            strFileName = str(0).ToLower
                         Else
-                            strFileName = str(1)
+                            strFileName = str(1).ToLower
                         End If
-                        If strFileName.EndsWith("bmp") Or strFileName.EndsWith("jpg") Or strFileName.EndsWith("gif") Or strFileName.EndsWith("tif") Then
+                        If strFileName.EndsWith("bmp") Or strFileName.EndsWith("jpg") Or strFileName.EndsWith("gif") Or strFileName.EndsWith("tif") Or strFileName.EndsWith("png") Then
                             strFileName = CStr(IIf(UBound(str) = 0, str(0), str(1)))
                             strFileType = "Picture"
                         ElseIf strFileName.StartsWith("www") Or strFileName.StartsWith("http") Then
