@@ -220,8 +220,8 @@ Partial Public Class clsConversion
                     End If
                     ' The location text goes on its own line ahead of the old remarks. With
                     ' location "X" and remarks "Y" this gives "X" & vbCrLf & "Y". With no
-                    ' location, p stays "", so the remarks then begin with an empty line.
-                    .Remarks = p & vbCrLf & .Remarks
+                    ' location, p stays "", and the remarks are kept as they are.
+                    If p <> "" Then .Remarks = p & vbCrLf & .Remarks
                     .Primary = IIf(IsDBNull(OldRowPFL("Extra20")), False, OldRowPFL("Extra20"))
                 ' Types not listed above, including the default of -1, save nothing and return
                 ' False. The caller must treat False as "skipped", not as an error.
