@@ -326,7 +326,7 @@ Partial Public Class clsConversion
                     DwellingNo = OldRowPFL("Dwelling#")
                     ' Color is read only when mblnPFLColor is set; otherwise Colored is stored
                     ' as DBNull.
-                    Colored = IIf(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
+                    Colored = If(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
                     ' Mother is used twice in 1901: as raw text for Nationality and, through
                     ' the lookup, for NationalityID.
                     NationalityID = GetNationalityIDByName(OldRowPFL("Mother"))
