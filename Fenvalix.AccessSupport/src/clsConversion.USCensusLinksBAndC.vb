@@ -25,7 +25,7 @@ Partial Public Class clsConversion
         oDataAdapter.SelectCommand = New OleDbCommand(sSQLString, oOldFenvalixConnect)
         oDataAdapter.Fill(oDataSet, "PeopleFileLink")
 
-        Dim oRelation As DataRelation = New DataRelation("rlDocument", oDataSet.Tables("Document").Columns("PersonalFileID"), oDataSet.Tables("PeopleFileLink").Columns("PersonalFileID"))
+        Dim oRelation As DataRelation = New DataRelation("rlDocument", oDataSet.Tables("Document").Columns("PersonalFileID"), oDataSet.Tables("PeopleFileLink").Columns("PersonalFileID"), False)
         oDataSet.Relations.Add(oRelation)
 
         Call FillCountriesList()
@@ -79,7 +79,7 @@ Partial Public Class clsConversion
                     [Year] = "1870"
                     DW = OldRowPFL("Dwelling#")
                     Fam = OldRowPFL("Family#")
-                    Color = IIf(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
+                    Color = If(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
                     Sex = OldRowPFL("Sex")
                     Age = OldRowPFL("Age")
                     MonthBornID = OldRowPFL("Bmonth")
