@@ -333,8 +333,8 @@ Partial Public Module modDateRoutines
                 MonthNameFinnish = LCase(RTrim(Mid("Tam   Hel   Maa   Huh   Tou   Kes   Hei   Elo   Syy   Lok   M" &
                      "ar   Jou   ", CInt((m - 1) * 6 + 1), 6)))
             Else
-                MonthNameFinnish = LCase(RTrim(Mid("Tammikuu    Helmikuu    Mmaaliskuu  Hhuhtikuu   Toukokuu    Kes" &
-                              "äkuu     Heinäkuu    Elokuu      Syyskuu     Lokakuuu    Marraskuu   Joulukuu    ",
+                MonthNameFinnish = LCase(RTrim(Mid("Tammikuu    Helmikuu    Maaliskuu   Huhtikuu    Toukokuu    Kes" &
+                              "äkuu     Heinäkuu    Elokuu      Syyskuu     Lokakuu     Marraskuu   Joulukuu    ",
                        CInt((m - 1) * 12 + 1), 12)))
             End If
         End If
@@ -349,8 +349,8 @@ Partial Public Module modDateRoutines
                 MonthNameSwedish = LCase(RTrim(Mid("jan   feb   mar   apr   maj   jun   jul   aug   sep   okt   nov " &
                         "  dec   ", CInt((m - 1) * 6 + 1), 6)))
             Else
-                MonthNameSwedish = LCase(RTrim(Mid("Januar      Februar     März        April       Mai         Jun" &
-                            "i        Juli        August      September   Oktober     November    Dezember    ",
+                MonthNameSwedish = LCase(RTrim(Mid("Januari     Februari    Mars        April       Maj         Jun" &
+                            "i        Juli        Augusti     September   Oktober     November    December    ",
                        CInt((m - 1) * 12 + 1), 12)))
             End If
         End If
