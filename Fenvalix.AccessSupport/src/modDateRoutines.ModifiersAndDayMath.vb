@@ -504,6 +504,7 @@ Partial Public Module modDateRoutines
         mdfr(iCounter) = "a" ' ES : to
         iCounter = iCounter + 1
         mdfr(iCounter) = "till" ' NO : to
+        iCounter = iCounter + 1
         mdfr(iCounter) = "xxx" ' PT : to
         iCounter = iCounter + 1
         ' Unlike the other boundaries, dt13 is taken before subtracting one, and iCounter is then
@@ -528,7 +529,7 @@ NotValid_______:
         Exit Function
     End Function
     'This sub removes all non-numeric characters
-    Public Sub StripNonNumbers(ByVal s As String)
+    Public Sub StripNonNumbers(ByRef s As String)
         Dim c As Integer
         Dim ii As Integer
         If Len(s) Then
@@ -718,7 +719,7 @@ NotValid_______:
             End If
         Loop
         'Make sure that the long variable is valid if negative
-        If iSDmth < 0 Then
+        If iSDmth < 1 Then
             iSDyr = iSDyr - 1 : iSDmth = iSDmth + 12
         ElseIf iSDmth > 12 Then
             iSDyr = iSDyr + 1 : iSDmth = iSDmth - 12
@@ -833,7 +834,7 @@ ExitFailure_____:
     ' Purpose: to figure the difference of days of two months --> True/Biological month
     ' Input: a true date, a bio date, a bio year if leap year
     ' Output months and days difference
-    Public Sub FigureDays(ByVal dday As Long, ByVal dmonth As Long, ByVal dyear As Long, ByVal dday2 As Long, ByVal dmonth2 As Long, ByVal dyear2 As Long, ByVal byear As Long)
+    Public Sub FigureDays(ByRef dday As Long, ByRef dmonth As Long, ByVal dyear As Long, ByVal dday2 As Long, ByVal dmonth2 As Long, ByVal dyear2 As Long, ByVal byear As Long)
         Dim iPrevMonth As Integer
         ' When the later day is not smaller, months and days subtract directly. Otherwise a month
         ' is borrowed and the days are counted through the end of the month before dmonth2.
