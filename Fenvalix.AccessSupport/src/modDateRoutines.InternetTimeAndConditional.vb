@@ -31,14 +31,16 @@ Partial Public Module modDateRoutines
         Dim dt As DateTime = CDate(DateSerial(CInt(sYear), CInt(sMonth), CInt(sDay)) & " " & TimeSerial(CInt(sHour), CInt(sMinute), CInt(sSecond)))
         ' make sure to accept dates with or without time zone, like 2009-02-04T18:45:09Z,  2009-02-04T18:45:09+01:00, or 2009-02-04T18:45:09
         sUtcOffset = Replace(sUtcOffset, "Z", "+00:00", 1, -1, CompareMethod.Text)
+        If Len(sUtcOffset) = 0 Then sUtcOffset = "+00:00"
         Dim IsPositiveFromUtc As Boolean = IIf(Left(sUtcOffset, 1) = "+", True, False)
         ' The hours are read from the last six characters of the offset; "+01:00" gives 1.
-        Dim HoursOffsetFromUtc As Long = CLng(Val(Mid(sUtcOffset, Len(sUtcOffset) - 4, 2)) + CInt(Right(sUtcOffset, 2)) * 100 / 60)
+        Dim HoursOffsetFromUtc As Long = CLng(Val(Mid(sUtcOffset, Len(sUtcOffset) - 4, 2)))
+        Dim MinutesOffsetFromUtc As Long = HoursOffsetFromUtc * 60 + CInt(Right(sUtcOffset, 2))
 
         If IsPositiveFromUtc = True Then
-            dt = DateAdd("H", HoursOffsetFromUtc, dt)
+            dt = DateAdd("n", -MinutesOffsetFromUtc, dt)
         Else
-            dt = DateAdd("H", -HoursOffsetFromUtc, dt)
+            dt = DateAdd("n", MinutesOffsetFromUtc, dt)
         End If
 
         Return GetLocalTimeHere(dt)
@@ -52,8 +54,9 @@ Partial Public Module modDateRoutines
             sFixupRfc822 = Replace(sFixupRfc822, "GMT", "+0000")
         End If
         ' 25 characters is a date with a day name but no zone, such as "Thu, 04 Feb 2009
-        ' 18:45:09". The zero offset is appended so the sign and digit positions read below exist.
-        If Len(Trim(sFixupRfc822)) = 25 Then
+        ' 18:45:09", and 20 characters with no comma is the same without the day name. The zero
+        ' offset is appended so the sign and digit positions read below exist.
+        If Len(Trim(sFixupRfc822)) = 25 Or (InStr(1, sFixupRfc822, ",") = 0 And Len(Trim(sFixupRfc822)) = 20) Then
             sFixupRfc822 = sFixupRfc822 & " +0000"
         End If
         ' A fixed day name is added when there is no comma, so the string always has the "Day, "
@@ -70,12 +73,13 @@ Partial Public Module modDateRoutines
         ' other than "-" counts as positive.
         Dim IsPositiveFromUtc As Boolean = IIf(Mid(sFixupRfc822, Len(sFixupRfc822) - 4, 1) = "-", False, True)
         ' The hours digits start four characters from the end; "-0500" gives 5.
-        Dim HoursOffsetFromUtc As Long = CLng(Val(Mid(sFixupRfc822, Len(sFixupRfc822) - 3, 2)) + CInt(Right(sFixupRfc822, 2)) * 100 / 60)
+        Dim HoursOffsetFromUtc As Long = CLng(Val(Mid(sFixupRfc822, Len(sFixupRfc822) - 3, 2)))
+        Dim MinutesOffsetFromUtc As Long = HoursOffsetFromUtc * 60 + CInt(Right(sFixupRfc822, 2))
 
         If IsPositiveFromUtc = True Then
-            dt = DateAdd("H", HoursOffsetFromUtc, dt)
+            dt = DateAdd("n", -MinutesOffsetFromUtc, dt)
         Else
-            dt = DateAdd("H", -HoursOffsetFromUtc, dt)
+            dt = DateAdd("n", MinutesOffsetFromUtc, dt)
         End If
 
         Return GetLocalTimeHere(dt)
@@ -165,7 +169,7 @@ L1:
                         ' With no "::" the whole body is the first choice and the second choice is
                         ' empty.
                         Z = InStr(ii + 3, s, "::")
-                        If Z Then
+                        If Z > 0 And Z < iii Then
                             If Z > ii + 2 Then sActual = Trim(Mid(s, ii + 3, Z - ii - 3))
                             If iii > Z + 1 Then sAlt = Trim(Mid(s, Z + 2, iii - Z - 2))
                         Else
@@ -204,7 +208,7 @@ L2:
                         End If
 
                         Z = InStr(ii + 2, s, "::")
-                        If Z Then
+                        If Z > 0 And Z < iii Then
                             If Z > ii + 1 Then sActual = Trim(Mid(s, ii + 2, Z - ii - 2))
                             If iii > Z + 1 Then sAlt = Trim(Mid(s, Z + 2, iii - Z - 2))
                         Else
@@ -236,7 +240,7 @@ L2:
                             iii = InStr(ii + 1, s, "]")
                             If iii = 0 Then iii = Len(s)
                             Z = InStr(ii + 3, s, "::")
-                            If Z Then
+                            If Z > 0 And Z < iii Then
                                 If Z > ii + 2 Then sActual = Trim(Mid(s, ii + 3, Z - ii - 3))
                                 If iii > Z + 1 Then sAlt = Trim(Mid(s, Z + 2, iii - Z - 2))
                             Else
@@ -287,11 +291,12 @@ L1:
 
     Public Function CheckPart(ByVal ThePart As String) As Integer
 
+        Dim i, j As Integer
         j = 0
-        ' Returns 1 when every character of s8, upper-cased, is A to Z or lies between À and ß. An
-        ' empty s8 also returns 1. The value 1000 is only a marker for a failed character.
-        For i = 1 To Len(s8)
-            j = Asc(UCase(Mid(s8, i, 1)))
+        ' Returns 1 when every character of ThePart, upper-cased, is A to Z or lies between À and ß. An
+        ' empty ThePart also returns 1. The value 1000 is only a marker for a failed character.
+        For i = 1 To Len(ThePart)
+            j = Asc(UCase(Mid(ThePart, i, 1)))
             If j < Asc("A") Or j > Asc("Z") And j < AscW("À") Or j > AscW("ß") Then
                 j = 1000
                 Exit For
