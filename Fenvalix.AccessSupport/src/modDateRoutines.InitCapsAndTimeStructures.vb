@@ -186,7 +186,7 @@ Partial Public Module modDateRoutines
 		
 	End Function
 
-	Public Sub InitCapLocation(s As String)
+	Public Sub InitCapLocation(ByRef s As String)
 		Dim Found, Pos, I, L, wasOK, AbrvPos, NextPos As Long, nameLen As Long
 		Dim Checks, Temp, ss As String
 
