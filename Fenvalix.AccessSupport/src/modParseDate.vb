@@ -55,6 +55,7 @@ L0:
         QuestionDate = 0
         PrivateDate = 0
         SkipCheck = 0
+        posdash = 0
         to_midword = 0
         wft = 0
         abt = 0
@@ -110,13 +111,13 @@ L0:
             dt = LTrim(Mid(dt, 14))
         End If
         If Left(UCase(dt), 10) = "@#DJULIAN@" Then
-            dt = LTrim(Mid(dt, 10)) + " (Julian)"
+            dt = LTrim(Mid(dt, 11)) + " (Julian)"
         End If
         If Left(UCase(dt), 10) = "@#DHEBREW@" Then
-            dt = LTrim(Mid(dt, 10)) + " (Hebrew)"
+            dt = LTrim(Mid(dt, 11)) + " (Hebrew)"
         End If
         If Left(UCase(dt), 12) = "@#DFRENCH R@" Then
-            dt = LTrim(Mid(dt, 12)) + " (French)"
+            dt = LTrim(Mid(dt, 13)) + " (French)"
         End If
 
         If Len(Trim(dt)) = 0 Then
@@ -402,7 +403,7 @@ L0:
                 Exit For
             End If
         Next
-        If xx <= dt6 Then GoTo skcir
+        If xx <= dt7 Then GoTo skcir
 
 
         If part(0) = "estimated" Or part(0) = "est" Then
@@ -1894,6 +1895,7 @@ not4:
                         End If
                         dmonth2 = X4
                         dyear2 = X5
+                        GoTo grlv
                     End If
 
                 End If
@@ -2411,10 +2413,10 @@ grv:
             If PrivateDate Then Mid(stdt, 1, 1) = "["
 
             ' Undoes the offset given to zero-led four-digit years: 5850 becomes 850. A typed year
-            ' from 5001 to 6000 is reduced the same way. Anything over 6000 is already 9999 from
-            ' XMax.
-            If dyear > 5000 Then dyear = dyear - 5000
-            If dyear2 > 5000 Then dyear2 = dyear2 - 5000
+            ' from 5001 to 6000 is reduced the same way. A year over 6000 (9999 from XMax, or a
+            ' typed year read another way) becomes 9999 and is rejected below.
+            If dyear > 6000 Then dyear = 9999 Else If dyear > 5000 Then dyear = dyear - 5000
+            If dyear2 > 6000 Then dyear2 = 9999 Else If dyear2 > 5000 Then dyear2 = dyear2 - 5000
 
             ' The start date's day, month and year follow the two code characters, and the end
             ' date's fields follow those. The checks below read the two year fields at positions 7
@@ -2696,7 +2698,7 @@ usmonth:
                     j = InStr(ss, MonthNameInternational(lng, 0, xi))
                     If j Then datelen = Len(MonthNameInternational(lng, 0, xi)) : Exit For
                 Next
-                If xi <= 5 Then Exit For
+                If xi <= 8 Then Exit For
             Next
 
             If lng <= 12 Then GoTo jumpbacknow
