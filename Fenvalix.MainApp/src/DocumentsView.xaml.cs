@@ -130,9 +130,14 @@ namespace Fenvalix.MainApp
             //Look inside the gridview and see if the new record ID Is in the collection
             if (DocListFrame.Content.GetType() == typeof(MainGridView))
             {
-                foreach (DocListItemModel listDoc in ((DocumentsViewModel)this.DataContext).GridItemsSet)
+                var items = ((DocumentsViewModel)this.DataContext).GridItemsSet;
+                foreach (DocListItemModel listDoc in items)
                 {
-                    _ = listDoc.DOCUMENTID;
+                    if (listDoc.DOCUMENTID == docID)
+                    {
+                        ((MainGridView)DocListFrame.Content).SelectRow(items.IndexOf(listDoc));
+                        break;
+                    }
                 }
             }
             else

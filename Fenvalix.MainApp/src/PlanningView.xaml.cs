@@ -130,13 +130,16 @@ namespace Fenvalix.MainApp
 
         public void SelectItemByID(long id)
         {
-            // The grid branch only walks GridItemsSet and selects nothing; only the composite tree
-            // view gets a row selected for the given ID.
             if (PlanningListFrame.Content.GetType() == typeof(MainGridView))
             {
-                foreach (PlanningListItemModel item in ((PlanningViewModel)DataContext).GridItemsSet)
+                var items = ((PlanningViewModel)DataContext).GridItemsSet;
+                foreach (PlanningListItemModel item in items)
                 {
-                    long itemId = item.ID;
+                    if (item.ID == id)
+                    {
+                        ((MainGridView)PlanningListFrame.Content).SelectRow(items.IndexOf(item));
+                        break;
+                    }
                 }
             }
             else

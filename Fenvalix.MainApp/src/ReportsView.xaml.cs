@@ -119,13 +119,16 @@ namespace Fenvalix.MainApp
         /// </summary>
         public void SelectReportByID(long reportID)
         {
-            // In the grid view the loop only reads IDs and selects nothing; selection by ID takes
-            // effect only in the composite view below.
             if (ReportListFrame.Content.GetType() == typeof(MainGridView))
             {
-                foreach (var item in ((ReportsViewModel)this.DataContext).GridItemsSet)
+                var items = ((ReportsViewModel)this.DataContext).GridItemsSet;
+                foreach (var item in items)
                 {
-                    long itemID = item.ID;
+                    if (item.ID == reportID)
+                    {
+                        ((MainGridView)ReportListFrame.Content).SelectRow(items.IndexOf(item));
+                        break;
+                    }
                 }
             }
             else

@@ -108,9 +108,14 @@ namespace Fenvalix.MainApp
 			// set, GetType would fail on null.
 			if (this.SourceListFrame.Content.GetType() == typeof(MainGridView))
 			{
-				foreach (SourceListItemModel ci in ((SourcesViewModel)this.DataContext).GridItemsSet)
+				var items = ((SourcesViewModel)this.DataContext).GridItemsSet;
+				foreach (SourceListItemModel ci in items)
 				{
-					var x = ci.SOURCEID;
+					if (ci.SOURCEID == sourceID)
+					{
+						((MainGridView)this.SourceListFrame.Content).SelectRow(items.IndexOf(ci));
+						break;
+					}
 				}
 			}
 			else

@@ -244,6 +244,8 @@ namespace Fenvalix.MainApp
                 {
                     if (item.SUBJECTID == subjectID)
                     {
+                        ((MainGridView)SubjectListFrame.Content).SelectRow(ViewModel.GridItemsSet.IndexOf(item));
+                        break;
                     }
                 }
             }
