@@ -147,7 +147,7 @@ Partial Public Class CBLDoc
 
     'RETURN the count of documents with the same PFN
     Friend Function GetPFNCount(ByVal pfn As String) As Integer
-        Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
+        Using cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
         ' A null or empty identifier never reaches the database and counts as 0.
         If String.IsNullOrEmpty(pfn) Then
             Return 0
@@ -163,6 +163,7 @@ Partial Public Class CBLDoc
             cnt = 0
         End If
         Return cnt
+        End Using
     End Function
 
     'OrigPfn is the name of the Original PFN used as the PFLink when  the SFN is changed
