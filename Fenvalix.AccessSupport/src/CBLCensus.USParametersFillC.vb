@@ -130,7 +130,7 @@ Partial Public Class CBLCensus
             ' reordering.
             .AddWithValue(FieldNameToParamName("Disabled"), IIf(USCensus.DisailityChk = Nothing, False, USCensus.DisailityChk))
             .AddWithValue(FieldNameToParamName("Sick"), IIf(USCensus.Sick = Nothing, DBNull.Value, USCensus.Sick))
-            .AddWithValue(FieldNameToParamName(PFL_US_CENSUS_INSANE), IIf(USCensus.Insane = Nothing, DBNull.Value, USCensus.Insane))
+            .AddWithValue(FieldNameToParamName(PFL_US_CENSUS_INSANE), IIf(USCensus.Insane = Nothing, False, USCensus.Insane))
             ' The parameter name Idiotik maps to the Idiots_Epileptic property. Only the position
             ' in this list ties it to its column.
             .AddWithValue(FieldNameToParamName("Idiotik"), IIf(USCensus.Idiots_Epileptic = Nothing, False, USCensus.Idiots_Epileptic))
