@@ -644,11 +644,6 @@ Public Class cFenvalixDataAccess
                 iOldID = IIf(IsDBNull(drtResults.Item("CityID")), 0, drtResults.Item("CityID"))
 
                 strData = IIf(IsDBNull(drtResults.Item("City")), "", drtResults.Item("City"))
-                ' Double quotes are doubled before both the lookup and the add, so a file value
-                ' 12" Pine is searched for and stored as 12"" Pine.
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
 
                 If iOldID > 0 Then
                     ' Empty or whitespace-only text maps to 0 and adds nothing to the current
@@ -732,9 +727,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("CountryID")), 0, drtResults.Item("CountryID"))
                 strData = IIf(IsDBNull(drtResults.Item("Country")), "", drtResults.Item("Country"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
 
                     If String.IsNullOrEmpty(strData.Trim) Then
@@ -782,9 +774,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("CountyID")), 0, drtResults.Item("CountyID"))
                 strData = IIf(IsDBNull(drtResults.Item("County")), "", drtResults.Item("County"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transCounty.Add(iOldID, 0)
@@ -831,9 +820,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("DistrictID")), 0, drtResults.Item("DistrictID"))
                 strData = IIf(IsDBNull(drtResults.Item("District")), "", drtResults.Item("District"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transDistrict.Add(iOldID, 0)
@@ -880,9 +866,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("EstablishmentID")), 0, drtResults.Item("EstablishmentID"))
                 strData = IIf(IsDBNull(drtResults.Item("Establishment")), "", drtResults.Item("Establishment"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transEstab.Add(iOldID, 0)
@@ -929,9 +912,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("FarmID")), 0, drtResults.Item("FarmID"))
                 strData = IIf(IsDBNull(drtResults.Item("Farm")), "", drtResults.Item("Farm"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transFarm.Add(iOldID, 0)
@@ -980,9 +960,6 @@ Public Class cFenvalixDataAccess
                 ' The Given list is matched and added on the AlternateGiven column, keyed by
                 ' GivenID.
                 strData = IIf(IsDBNull(drtResults.Item("AlternateGiven")), "", drtResults.Item("AlternateGiven"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transGiven.Add(iOldID, 0)
@@ -1029,9 +1006,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("NameID")), 0, drtResults.Item("NameID"))
                 strData = IIf(IsDBNull(drtResults.Item("Name")), "", drtResults.Item("Name"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transName.Add(iOldID, 0)
@@ -1078,9 +1052,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("NationalityID")), 0, drtResults.Item("NationalityID"))
                 strData = IIf(IsDBNull(drtResults.Item("Nationality")), "", drtResults.Item("Nationality"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transNationality.Add(iOldID, 0)
@@ -1127,9 +1098,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("OccupationID")), 0, drtResults.Item("OccupationID"))
                 strData = IIf(IsDBNull(drtResults.Item("Occupation")), "", drtResults.Item("Occupation"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transOccupation.Add(iOldID, 0)
@@ -1176,9 +1144,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("ParishID")), 0, drtResults.Item("ParishID"))
                 strData = IIf(IsDBNull(drtResults.Item("Parish")), "", drtResults.Item("Parish"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transParish.Add(iOldID, 0)
@@ -1225,9 +1190,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("PlaceID")), 0, drtResults.Item("PlaceID"))
                 strData = IIf(IsDBNull(drtResults.Item("Place")), "", drtResults.Item("Place"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transPlace.Add(iOldID, 0)
@@ -1274,9 +1236,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("ReligionID")), 0, drtResults.Item("ReligionID"))
                 strData = IIf(IsDBNull(drtResults.Item("Religion")), "", drtResults.Item("Religion"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transReligion.Add(iOldID, 0)
@@ -1323,9 +1282,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("RelationID")), 0, drtResults.Item("RelationID"))
                 strData = IIf(IsDBNull(drtResults.Item("Relation")), "", drtResults.Item("Relation"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transRelation.Add(iOldID, 0)
@@ -1376,9 +1332,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("RoleID")), 0, drtResults.Item("RoleID"))
                 strData = IIf(IsDBNull(drtResults.Item("Role")), "", drtResults.Item("Role"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transRole.Add(iOldID, 0)
@@ -1425,9 +1378,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("StateID")), 0, drtResults.Item("StateID"))
                 strData = IIf(IsDBNull(drtResults.Item("State")), "", drtResults.Item("State"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transState.Add(iOldID, 0)
@@ -1474,9 +1424,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("StreetID")), 0, drtResults.Item("StreetID"))
                 strData = IIf(IsDBNull(drtResults.Item("Street")), "", drtResults.Item("Street"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 ' These two fields are read only for the add. They take no part in the match.
                 strStreetNo = IIf(IsDBNull(drtResults.Item("StreetNo")), "", drtResults.Item("StreetNo"))
                 strFormerStreetName = IIf(IsDBNull(drtResults.Item("FormerStreetName")), "", drtResults.Item("FormerStreetName"))
@@ -1530,9 +1477,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("SubjectID")), 0, drtResults.Item("SubjectID"))
                 strData = IIf(IsDBNull(drtResults.Item("Subject")), "", drtResults.Item("Subject"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transSubject.Add(iOldID, 0)
@@ -1579,9 +1523,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("SurnameID")), 0, drtResults.Item("SurnameID"))
                 strData = IIf(IsDBNull(drtResults.Item("Surname")), "", drtResults.Item("Surname"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transSurname.Add(iOldID, 0)
@@ -1628,9 +1569,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("TownshipID")), 0, drtResults.Item("TownshipID"))
                 strData = IIf(IsDBNull(drtResults.Item("Township")), "", drtResults.Item("Township"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transTownship.Add(iOldID, 0)
@@ -1677,9 +1615,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("VillageID")), 0, drtResults.Item("VillageID"))
                 strData = IIf(IsDBNull(drtResults.Item("Village")), "", drtResults.Item("Village"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transVillage.Add(iOldID, 0)
@@ -1728,9 +1663,6 @@ Public Class cFenvalixDataAccess
                 ' ItemType and MediaType are keyed on a column named ID.
                 iOldID = IIf(IsDBNull(drtResults.Item("ID")), 0, drtResults.Item("ID"))
                 strData = IIf(IsDBNull(drtResults.Item("ItemType")), "", drtResults.Item("ItemType"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     If String.IsNullOrEmpty(strData.Trim) Then
                         transItemType.Add(iOldID, 0)
@@ -1778,9 +1710,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("ID")), 0, drtResults.Item("ID"))
                 strData = IIf(IsDBNull(drtResults.Item("MediaType")), "", drtResults.Item("MediaType"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     ' Here only an empty string maps to 0. Text of spaces alone is looked up and
                     ' can be added, unlike the lists above that Trim first.
@@ -1830,9 +1759,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("TypeID")), 0, drtResults.Item("TypeID"))
                 strData = IIf(IsDBNull(drtResults.Item("Type")), "", drtResults.Item("Type"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     ' As with MediaType, only an empty string maps to 0 here, with no Trim.
                     If String.IsNullOrEmpty(strData) Then
@@ -1882,9 +1808,6 @@ Public Class cFenvalixDataAccess
                 lTotalRecs += 1
                 iOldID = IIf(IsDBNull(drtResults.Item("IDET")), 0, drtResults.Item("IDET"))
                 strData = IIf(IsDBNull(drtResults.Item("EventType")), "", drtResults.Item("EventType"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     ' As with MediaType, only an empty string maps to 0 here, with no Trim.
                     If String.IsNullOrEmpty(strData) Then
@@ -1937,9 +1860,6 @@ Public Class cFenvalixDataAccess
             Try
                 iOldID = IIf(IsDBNull(drtResults.Item("IDLR")), 0, drtResults.Item("IDLR"))
                 strData = IIf(IsDBNull(drtResults.Item("Location")), "", drtResults.Item("Location"))
-                If strData.IndexOf(Chr(34)) > -1 Then
-                    strData = strData.Replace(Chr(34), Chr(34) & Chr(34))
-                End If
                 If iOldID > 0 Then
                     ' As with MediaType, only an empty string maps to 0 here, with no Trim.
                     If String.IsNullOrEmpty(strData) Then
