@@ -1248,7 +1248,8 @@ Public Class cDBUpgrade
                 End If
                 relText = relText.Trim
                 ' Quotes are doubled because the text goes inside "..." literals in the UPDATE
-                ' statements below. The doubled text is also what is passed to DictionaryDataAdd.
+                ' statements below. DictionaryDataAdd gets the text as it is, undoubled.
+                Dim relPlain As String = relText
                 relText = relText.Replace(ControlChars.Quote, ControlChars.Quote & ControlChars.Quote)
 
                 ' Only rows with no RelationID and non-empty text create an entry. Once an entry
@@ -1256,7 +1257,7 @@ Public Class cDBUpgrade
                 ' with that text read from later tables then already carry a RelationID and add
                 ' nothing.
                 If relNew = 0 And Not String.IsNullOrEmpty(relText) _
-                    AndAlso dicDAL.DictionaryDataAdd(modeDAL, -1, {relText}) > 0 Then
+                    AndAlso dicDAL.DictionaryDataAdd(modeDAL, -1, {relPlain}) > 0 Then
                     'New relationship written to the database
                     relNew = FenvalixIdentityGet()
                     ' This counts new dictionary entries, not rows; it is the "different
