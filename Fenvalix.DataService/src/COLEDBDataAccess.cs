@@ -213,8 +213,8 @@ namespace Fenvalix.DataService
 
 
         /// <summary>
-        /// Wraps a single statement in a transaction and returns the affected row count. The count
-        /// is 0 when a swallowed error occurs.
+        /// Wraps a single statement in a transaction and returns the affected row count. An OLE DB
+        /// error is logged, rolled back and rethrown.
         /// </summary>
         public int SQLExecuteNoQuery(string SQL)
         {
@@ -235,7 +235,6 @@ namespace Fenvalix.DataService
 				LogUtil.Log("Attempting to execute a noquery.", ELogPriority.Error);
 				LogUtil.LogException(exception);
 
-				OleDbException oleDbException = exception;
 				try
 				{
 					transaction.Rollback();
@@ -245,12 +244,7 @@ namespace Fenvalix.DataService
 					LogUtil.Log("Attempting to execute a noquery.", ELogPriority.Error);
 					LogUtil.LogException(exception2);
 				}
-				// Errors with this code are logged but not rethrown, so the caller receives 0
-				// instead of an exception. Any other OLE DB error is rethrown after rollback.
-				if (oleDbException.ErrorCode != -2147467259)
-				{
-					throw oleDbException;
-				}
+				throw;
 			}
 
 
