@@ -563,6 +563,7 @@ Public Class cDBUpgrade
             Next
 
         Catch Ex As Exception
+            If rdrData IsNot Nothing AndAlso Not rdrData.IsClosed Then rdrData.Close()
             WriteToLog("Error building persona name lists (for other surname field)", Ex.Message, ELogPriority.Error, emode)
             EndInitialization()
             Return False
