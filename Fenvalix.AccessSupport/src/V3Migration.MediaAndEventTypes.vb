@@ -343,18 +343,21 @@ Partial Public Class V3Migration
 
     ''' <summary>
     ''' Loads tblET into a new dictionary keyed by IDET, replacing any earlier one. A repeated IDET
-    ''' throws on Add and leaves the reader open.
+    ''' throws on Add.
     ''' </summary>
     Public Sub GetEventTypes()
 
         Dim cmd = gclsDAFenvalix.Connection.CreateCommand
         cmd.CommandText = "SELECT * FROM tblET"
         Dim dr As OleDbDataReader = cmd.ExecuteReader
+        Try
         _EventTypesDict = New Dictionary(Of Long, String)
         While dr.Read
             _EventTypesDict.Add(dr!IDET, SetToString(dr!EventType))
         End While
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
 
     End Sub
 

@@ -201,6 +201,7 @@ Partial Public Class V3Migration
 		Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
 		cmd.CommandText = "SELECT * FROM tblPeople"
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
+		Try
 		_People = New List(Of v3Person)
 		While rdr.Read
 			' PersonID is assigned without a DBNull check, so every row must have one. IIf
@@ -227,13 +228,16 @@ Partial Public Class V3Migration
 			}
 			_People.Add(vPerson)
 		End While
-		rdr.Close()
+		Finally
+			rdr.Close()
+		End Try
 	End Sub
 	Function GetMediaTypes() As Dictionary(Of Int16, String)
 		Dim MedTypeDict As New Dictionary(Of Int16, String)
 		Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
 		cmd.CommandText = "SELECT * FROM tblMediaType"
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
+		Try
 		While rdr.Read
 			' ID must be non-null, fit in Int16 and be unique. A repeated ID makes Dictionary.Add
 			' throw and ends the load.
@@ -241,7 +245,9 @@ Partial Public Class V3Migration
 			Dim tmpName As String = SetToString(rdr.Item("MediaType"))
 			MedTypeDict.Add(tmpID, tmpName)
 		End While
-		rdr.Close()
+		Finally
+			rdr.Close()
+		End Try
 		Return MedTypeDict
 	End Function
 
@@ -250,6 +256,7 @@ Partial Public Class V3Migration
 		Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
 		cmd.CommandText = "SELECT * FROM tblType"
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
+		Try
 		While rdr.Read
 			' The same rules as GetMediaTypes apply: TypeID must be non-null, fit in Int16 and be
 			' unique.
@@ -257,7 +264,9 @@ Partial Public Class V3Migration
 			Dim tmpName As String = SetToString(rdr.Item("Type"))
 			MedTypeDict.Add(tmpID, tmpName)
 		End While
-		rdr.Close()
+		Finally
+			rdr.Close()
+		End Try
 		Return MedTypeDict
 	End Function
 
@@ -265,6 +274,7 @@ Partial Public Class V3Migration
 		Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
 		cmd.CommandText = "SELECT * FROM tblBusiness"
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
+		Try
 		_Businesses = New List(Of v3Business)
 		While rdr.Read
 			' Column names containing spaces and slashes are read exactly as the old schema spells
@@ -282,7 +292,9 @@ Partial Public Class V3Migration
 			}
 			_Businesses.Add(vBusiness)
 		End While
-		rdr.Close()
+		Finally
+			rdr.Close()
+		End Try
 	End Sub
 	Public Sub GetBuildings()
 
@@ -303,6 +315,7 @@ Partial Public Class V3Migration
 	 "LEFT JOIN tblCounty ON tblDocuments.CountyID = tblCounty.CountyID) LEFT JOIN tblType ON tblDocuments.TypeID = tblType.TypeID) " & _
 	 "LEFT JOIN tblStreet ON tblDocuments.StreetID = tblStreet.StreetID WHERE tblDocuments.DocumentTypeID = 1"
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
+		Try
 		_Buildings = New List(Of v3Building)
 		While rdr.Read
 			Dim tmpBuild As v3Building
@@ -373,12 +386,15 @@ Partial Public Class V3Migration
 			tmpBuild.BldgHistory = vBldgHist
 			_Buildings.Add(tmpBuild)
 		End While
-		rdr.Close()
+		Finally
+			rdr.Close()
+		End Try
 	End Sub
 	Public Sub GetRepositories()
 		Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
 		cmd.CommandText = "SELECT * FROM tblAR"
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
+		Try
 		_Repositories = New List(Of v3Repository)
 		While rdr.Read
 			Dim vRepo As New v3Repository With {
@@ -398,12 +414,15 @@ Partial Public Class V3Migration
 			}
 			_Repositories.Add(vRepo)
 		End While
-		rdr.Close()
+		Finally
+			rdr.Close()
+		End Try
 	End Sub
 	Public Sub GetDocPhotoLInks()
 		Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
 		cmd.CommandText = "SELECT * FROM tblDocPhotoLink"
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
+		Try
 		_PhotoLinks = New List(Of v3DocPhotoLink)
 		While rdr.Read
 			' Every link gets the default date and an empty UpdatedBy, whatever the row holds.
@@ -418,12 +437,15 @@ Partial Public Class V3Migration
 			}
 			_PhotoLinks.Add(vPhotoLink)
 		End While
-		rdr.Close()
+		Finally
+			rdr.Close()
+		End Try
 	End Sub
 	Public Sub GetSyncFiles()
 		Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
 		cmd.CommandText = "SELECT * FROM tblSyncFile"
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
+		Try
 		_SyncFiles = New List(Of v3SyncFile)
 		While rdr.Read
 			' FileID and SyncFileType must be non-null. Only UpdateDate has a fallback.
@@ -436,12 +458,15 @@ Partial Public Class V3Migration
 			}
 			_SyncFiles.Add(vSyncFile)
 		End While
-		rdr.Close()
+		Finally
+			rdr.Close()
+		End Try
 	End Sub
 	Public Sub GetSyncLinks()
 		Dim cmd As OleDb.OleDbCommand = gclsDAFenvalix.Connection.CreateCommand
 		cmd.CommandText = "SELECT * FROM tblSyncRecLink"
 		Dim rdr As OleDb.OleDbDataReader = cmd.ExecuteReader
+		Try
 		_SyncLinks = New List(Of v3SyncLink)
 		While rdr.Read
 			' ID, SyncFileID, FenvalixID and FenvalixRecType must be non-null. The text columns go
@@ -461,7 +486,9 @@ Partial Public Class V3Migration
 			}
 			_SyncLinks.Add(vSyncLink)
 		End While
-		rdr.Close()
+		Finally
+			rdr.Close()
+		End Try
 	End Sub
 
 End Class
