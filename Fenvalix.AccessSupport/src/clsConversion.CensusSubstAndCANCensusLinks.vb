@@ -34,9 +34,9 @@ Partial Public Class clsConversion
         dbOld.SelectCommand = New OleDbCommand(sql, oOldFenvalixConnect)
         dbOld.Fill(DS1, "PeopleFileLink")
 
-        ' Adding this relation throws if Document has duplicate PersonalFileID values or a
-        ' PeopleFileLink row points to a missing document.
-        DR = New DataRelation("rlDocument", DS1.Tables("Document").Columns("PersonalFileID"), DS1.Tables("PeopleFileLink").Columns("PersonalFileID"))
+        ' The relation is added without constraints, so a duplicate PersonalFileID in Document or a
+        ' link without a matching document does not stop the table's conversion.
+        DR = New DataRelation("rlDocument", DS1.Tables("Document").Columns("PersonalFileID"), DS1.Tables("PeopleFileLink").Columns("PersonalFileID"), False)
         ds1.Relations.Add(dr)
 
         FillCountriesList()
@@ -252,7 +252,7 @@ Partial Public Class clsConversion
         dbOld.SelectCommand = New OleDbCommand(sql, oOldFenvalixConnect)
         dbOld.Fill(DS1, "PeopleFileLink")
 
-        DR = New DataRelation("rlDocument", DS1.Tables("Document").Columns("PersonalFileID"), DS1.Tables("PeopleFileLink").Columns("PersonalFileID"))
+        DR = New DataRelation("rlDocument", DS1.Tables("Document").Columns("PersonalFileID"), DS1.Tables("PeopleFileLink").Columns("PersonalFileID"), False)
         ds1.Relations.Add(dr)
 
         FillCountriesList()

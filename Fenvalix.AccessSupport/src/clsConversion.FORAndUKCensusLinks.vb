@@ -26,10 +26,10 @@ Partial Public Class clsConversion
         odbDataAdapter.SelectCommand = New OleDb.OleDbCommand(strOldTableSQL1, oOldFenvalixConnect)
         odbDataAdapter.Fill(dsDocument, strOldTableName1)
 
-        ' Adding the relation also adds a unique constraint on Document.PersonalFileID and a
-        ' foreign key on PeopleFileLink. Duplicate document IDs or orphan links make Add throw
-        ' before anything is cleared. Links are only reached through their parent document.
-        relDocument = New DataRelation("rlDocument", dsDocument.Tables(strOldTableName).Columns("PersonalFileID"), dsDocument.Tables(strOldTableName1).Columns("PersonalFileID"))
+        ' The relation is added without constraints, so a duplicate PersonalFileID in Document or a
+        ' link without a matching document does not stop the table's conversion.
+        ' Links are only reached through their parent document.
+        relDocument = New DataRelation("rlDocument", dsDocument.Tables(strOldTableName).Columns("PersonalFileID"), dsDocument.Tables(strOldTableName1).Columns("PersonalFileID"), False)
         dsDocument.Relations.Add(relDocument)
         FillCountriesList()
         ' The target table is emptied first, so a rerun replaces rather than appends, and IDs
@@ -210,7 +210,7 @@ Partial Public Class clsConversion
         odbDataAdapter.SelectCommand = New OleDb.OleDbCommand(strOldTableSQL1, oOldFenvalixConnect)
         odbDataAdapter.Fill(dsDocument, strOldTableName1)
 
-        relDocument = New DataRelation("rlDocument", dsDocument.Tables(strOldTableName).Columns("PersonalFileID"), dsDocument.Tables(strOldTableName1).Columns("PersonalFileID"))
+        relDocument = New DataRelation("rlDocument", dsDocument.Tables(strOldTableName).Columns("PersonalFileID"), dsDocument.Tables(strOldTableName1).Columns("PersonalFileID"), False)
         dsDocument.Relations.Add(relDocument)
         FillCountriesList()
         ClearNewFenvalixTable(oNewFenvalixConnect, "tblPeopleFileLinkUKCensus")

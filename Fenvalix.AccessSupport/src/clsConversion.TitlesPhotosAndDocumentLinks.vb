@@ -402,10 +402,10 @@ Partial Public Class clsConversion
         DaOld.SelectCommand = New OleDbCommand(strOldSql, oOldFenvalixConnect)
         DaOld.Fill(oOldDS, "PeopleFileLink")
 
-        ' Adding the relation also creates constraints. It fails if Document has duplicate
-        ' PersonalFileID values, or if a PeopleFileLink row points to no Document. Links are
-        ' reached only through their Document row.
-        relDocument = New System.Data.DataRelation("rlDocument", oOldDS.Tables("Document").Columns("PersonalFileID"), oOldDS.Tables("PeopleFileLink").Columns("PersonalFileID"))
+        ' The relation is added without constraints, so a duplicate PersonalFileID in Document or a
+        ' link without a matching document does not stop the table's conversion.
+        ' Links are reached only through their Document row.
+        relDocument = New System.Data.DataRelation("rlDocument", oOldDS.Tables("Document").Columns("PersonalFileID"), oOldDS.Tables("PeopleFileLink").Columns("PersonalFileID"), False)
         oOldDS.Relations.Add(relDocument)
 
         ' These flags are class fields, set again from the PeopleFileLink columns on each call.

@@ -29,9 +29,9 @@ Partial Public Class clsConversion
         oOldFenvalixAdapter.Fill(oDS, "PeopleFileLink")
 
 
-        ' Adding this relation also adds constraints: PersonalFileID must be unique in Document,
-        ' and every PeopleFileLink value must exist there, or Relations.Add throws.
-        relation = New DataRelation("rlDocument", oDS.Tables("Document").Columns("PersonalFileID"), oDS.Tables("PeopleFileLink").Columns("PersonalFileID"))
+        ' The relation is added without constraints, so a duplicate PersonalFileID in Document or a
+        ' link without a matching document does not stop the table's conversion.
+        relation = New DataRelation("rlDocument", oDS.Tables("Document").Columns("PersonalFileID"), oDS.Tables("PeopleFileLink").Columns("PersonalFileID"), False)
 
         oDS.Relations.Add(relation)
         'should have the US dataset now

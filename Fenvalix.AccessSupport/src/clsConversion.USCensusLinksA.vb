@@ -35,10 +35,10 @@ Partial Public Class clsConversion
 
         oRelation = New DataRelation("rlDocument",
             oDataSet.Tables("Document").Columns("PersonalFileID"),
-                oDataSet.Tables("PeopleFileLink").Columns("PersonalFileID"))
+                oDataSet.Tables("PeopleFileLink").Columns("PersonalFileID"), False)
 
-        ' Adding the relation also adds constraints, so a duplicate PersonalFileID in Document or
-        ' a link without a matching document makes this throw.
+        ' The relation is added without constraints, so a duplicate PersonalFileID in Document or a
+        ' link without a matching document does not stop the table's conversion.
         oDataSet.Relations.Add(oRelation)
         FillCountriesList()
 

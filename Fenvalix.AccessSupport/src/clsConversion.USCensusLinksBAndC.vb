@@ -192,7 +192,7 @@ Partial Public Class clsConversion
         oDataAdapter.SelectCommand = New OleDbCommand(sSQLString, oOldFenvalixConnect)
         oDataAdapter.Fill(oDataSet, "PeopleFileLink")
 
-        Dim oRelation As DataRelation = New DataRelation("rlDocument", oDataSet.Tables("Document").Columns("PersonalFileID"), oDataSet.Tables("PeopleFileLink").Columns("PersonalFileID"))
+        Dim oRelation As DataRelation = New DataRelation("rlDocument", oDataSet.Tables("Document").Columns("PersonalFileID"), oDataSet.Tables("PeopleFileLink").Columns("PersonalFileID"), False)
         oDataSet.Relations.Add(oRelation)
 
         Call FillCountriesList()
