@@ -279,7 +279,7 @@ Partial Public Class clsConversion
                     Dwelling = OldRowPFL("Dwelling#")
                     Family = OldRowPFL("Family#")
                     ' Color is read only when mblnPFLColor is set; otherwise it is DBNull.
-                    Color = IIf(mblnPFLColor, OldRowPFL("Color"), System.DBNull.Value)
+                    Color = If(mblnPFLColor, OldRowPFL("Color"), System.DBNull.Value)
                     Sex = OldRowPFL("Sex")
                     Age = OldRowPFL("Age")
                     BirthPlace = OldRowPFL("BirthPlace")
@@ -326,7 +326,7 @@ Partial Public Class clsConversion
                     Remarks = OldRowPFL("Remarks")
                     Dwelling = OldRowPFL("Dwelling#")
                     Family = OldRowPFL("Family#")
-                    Color = IIf(mblnPFLColor, OldRowPFL("Color"), System.DBNull.Value)
+                    Color = If(mblnPFLColor, OldRowPFL("Color"), System.DBNull.Value)
                     Sex = OldRowPFL("Sex")
                     Age = OldRowPFL("Age")
                     BirthPlace = OldRowPFL("BirthPlace")

@@ -152,10 +152,8 @@ Partial Public Class clsConversion
                 ' Relationship column stays empty because _Relationship is never set in this
                 ' branch.
                 _Relatinship = OldRowPFL("Relationship")
-                ' IIf evaluates both of its arguments, so the Color column is read from the old
-                ' row even when mblnPFLColor is False. The flag only decides whether that value or
-                ' DBNull is kept, and the source table still needs a Color column either way.
-                _Color = IIf(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
+                ' Color is read only when mblnPFLColor is set; otherwise it is DBNull.
+                _Color = If(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
                 _Sex = OldRowPFL("Sex")
                 _Age = OldRowPFL("Age")
                 _BirthMonth = OldRowPFL("Bmonth")
@@ -254,7 +252,7 @@ Partial Public Class clsConversion
                 _EnlistAddress = OldRowPFL("O/R")
                 _Military = OldRowPFL("M/F")
                 _Vessel = OldRowPFL("F/H")
-                _Color = IIf(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
+                _Color = If(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
                 _Farm = OldRowPFL("Farm#")
                 _Sex = OldRowPFL("Sex")
                 _Age = OldRowPFL("Age")
@@ -317,7 +315,7 @@ Partial Public Class clsConversion
                 _EnlistAddress = OldRowPFL("O/R")
                 _Military = OldRowPFL("M/F")
                 _Vessel = OldRowPFL("F/H")
-                _Color = IIf(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
+                _Color = If(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
                 _Farm = OldRowPFL("Farm#")
                 _Sex = OldRowPFL("Sex")
                 _Age = OldRowPFL("Age")
@@ -381,7 +379,7 @@ Partial Public Class clsConversion
                 _Relationship = OldRowPFL("Relationship")
                 _EnlistAddress = OldRowPFL("O/R")
                 _Military = OldRowPFL("M/F")
-                _Color = IIf(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
+                _Color = If(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
                 _Farm = OldRowPFL("Farm#")
                 _Sex = OldRowPFL("Sex")
                 _Age = OldRowPFL("Age")
@@ -436,7 +434,7 @@ Partial Public Class clsConversion
                 _House = OldRowPFL("Street#")
                 _Relationship = OldRowPFL("Relationship")
                 _EnlistAddress = OldRowPFL("O/R")
-                _Color = IIf(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
+                _Color = If(mblnPFLColor, OldRowPFL("Color"), DBNull.Value)
                 _Farm = OldRowPFL("Farm#")
                 _Sex = OldRowPFL("Sex")
                 _Age = OldRowPFL("Age")
