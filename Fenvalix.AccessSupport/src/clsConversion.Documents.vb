@@ -164,7 +164,7 @@ Partial Public Class clsConversion
                     End If
 
                     'bmp extension was missed
-                    If strFile.EndsWith("bmp""") Or strFile.EndsWith("jpg""") Or strFile.EndsWith("jpeg""") Or strFile.EndsWith("gif""") Or strFile.EndsWith("tif""") Or strFile.EndsWith("tiff""") Then
+                    If strFile.ToLower.EndsWith("bmp""") Or strFile.ToLower.EndsWith("jpg""") Or strFile.ToLower.EndsWith("jpeg""") Or strFile.ToLower.EndsWith("gif""") Or strFile.ToLower.EndsWith("tif""") Or strFile.ToLower.EndsWith("tiff""") Or strFile.ToLower.EndsWith("png""") Then
                         strFileType = """Picture"""
                     ElseIf strFile.ToLower.StartsWith("""www") Or strFile.ToLower.StartsWith("""http") Then
                         strFileType = """Website"""
