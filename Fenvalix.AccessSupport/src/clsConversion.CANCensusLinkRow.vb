@@ -417,6 +417,8 @@ Partial Public Class clsConversion
             ' PersonalFileID so the failing source row can be found. The original exception
             ' type and stack trace are not kept.
             Throw New Exception("  [PFL:  PersonalFileID=" & OldRowPFL("PersonalFileID") & "]  " & ex.Message & "")
+        Finally
+            oOleDbCommand.Dispose()
         End Try
         Return True
     End Function

@@ -180,6 +180,8 @@ Partial Public Class clsConversion
             cmAddNew.ExecuteNonQuery()
         Catch ex As Exception
             Throw New Exception("  [PFL:  PersonalFileID=" & OldRowPFL.Item("PersonalFileID") & "]  " & ex.Message & "")
+        Finally
+            cmAddNew.Dispose()
         End Try
 
         Return True
@@ -428,6 +430,8 @@ Partial Public Class clsConversion
             cmAddNew.ExecuteNonQuery()
         Catch ex As Exception
             Throw New Exception("  [PFL:  PersonalFileID=" & OldRowPFL.Item("PersonalFileID") & "]  " & ex.Message & "")
+        Finally
+            cmAddNew.Dispose()
         End Try
 
         Return True

@@ -458,6 +458,8 @@ Partial Public Class clsConversion
             ' the driver's text, and the original exception is not attached as InnerException.
             ' Other exceptions pass through unchanged.
             Throw New Exception("  [PFL: " & " PersonalFileID=" & OldRowPFL("PersonalFileID") & "]  " & ex.Message & "")
+        Finally
+            oCmd.Dispose()
         End Try
         ' True means the insert ran without error. Every False path returns before any SQL is
         ' sent.

@@ -475,6 +475,8 @@ Partial Public Class clsConversion
             ' PersonalFileID prefix lets the caller report which source file failed.
             Throw New Exception("  [PFL:  PersonalFileID=" & OldRowPFL.Item("PersonalFileID") & "]  " & ex.Message & "")
 
+        Finally
+            oCommand.Dispose()
         End Try
 
         Return True

@@ -165,6 +165,8 @@ Partial Public Class clsConversion
             oNewAccessCommand.ExecuteNonQuery()
         Catch ex As Exception
             Throw New Exception("  " & "[PFL:  PersonalFileID=" & OldRowPFL("PersonalFileID") & "]  " & ex.Message & "")
+        Finally
+            oNewAccessCommand.Dispose()
         End Try
 
         Return True
