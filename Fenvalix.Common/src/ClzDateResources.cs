@@ -162,7 +162,7 @@ namespace Fenvalix.Common
         public const string MonthNameES = "enero       febrero     marzo       abril       mayo        junio       julio       agosto      septiembre  octubre     noviembre   diciembre   ";
         public const string MonthNameDE = "Januar      Februar     März        April       Mai         Juni        Juli        August      September   Oktober     November    Dezember    ";
         public const string MonthNameDA = "januar      februar     marts       april       maj         juni        juli        august      september   oktober     november    december    ";
-        public const string MonthNameFI = "tammikuu    helmikuu    maaliskuu   huhtikuu    toukokuu    kesäkuu     heinäkuu    elokuu      syyskuu     lokakuuu    marraskuu   joulukuu    ";
+        public const string MonthNameFI = "tammikuu    helmikuu    maaliskuu   huhtikuu    toukokuu    kesäkuu     heinäkuu    elokuu      syyskuu     lokakuu     marraskuu   joulukuu    ";
         public const string MonthNameSV = "januari     februari    mars        april       maj         juni        juli        augusti     september   oktober     november    december    ";
 
         /// <summary>

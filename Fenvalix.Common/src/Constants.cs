@@ -65,7 +65,7 @@ namespace Fenvalix.Common {
                 "juli","august","september","oktober","november","december"};
         public static string[] MonthLookupFI = new string [] { "",
                 "tammikuu","helmikuu","maaliskuu","huhtikuu","toukokuu","kesäkuu",
-                "heinäkuu","elokuu","syyskuu","lokakuuu","marraskuu","joulukuu" };
+                "heinäkuu","elokuu","syyskuu","lokakuu","marraskuu","joulukuu" };
         public static string[] MonthLookupSV = new string[] { "",
                 "januari","februari","mars","april","maj","juni",
                 "juli","augusti","september","oktober","november","december" };
