@@ -54,6 +54,7 @@ namespace Fenvalix.Common
                 {
                     // The "" default means a missing value gives an empty string.
                     _rootpath = key.GetValue("FH Root Folder", "").ToString();
+                    key.Close();
                 }
 				if (string.IsNullOrEmpty(_rootpath))
 				{
