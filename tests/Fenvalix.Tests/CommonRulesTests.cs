@@ -157,6 +157,9 @@ namespace Fenvalix.Tests
                     Directory.GetFiles(dir).Select(Path.GetFileName).OrderBy(n => n, StringComparer.Ordinal).ToArray());
                 Assert.True(backup.BackupExists("Family.fdb", dir));
                 Assert.False(backup.BackupExists("Smith.fdb", dir));
+                // A name longer than a stamp is compared whole, not cut by the stamp's length.
+                File.WriteAllText(Path.Combine(dir, "Smith Family Database 2024-01-01 100000.zip"), "");
+                Assert.True(backup.BackupExists("Smith Family Database.fdb", dir));
             }
             finally
             {
