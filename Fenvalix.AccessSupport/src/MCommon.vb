@@ -206,7 +206,7 @@ Public Module MCommon
             ' into the None case.
             Dim ReferrerResult As Object = cmdSQL.ExecuteScalar
             Dim ReferrerType As Integer = If(IsDBNull(ReferrerResult), 0, ReferrerResult)
-            If IsDBNull(ReferrerType) OrElse ReferrerType = 0 Then
+            If ReferrerType = 0 Then
                 'Set initial value if nothing is registered yet or row was removed
                 syncFileRefType = eFileInterfaceType.None 'corresponds to FENVALIX type
                 Return 1
