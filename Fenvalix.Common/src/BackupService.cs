@@ -400,22 +400,26 @@ namespace Fenvalix.Common
             // tsLen is the length of the stamp, 18, taken from a real stamp so it stays in step
             // with StampFilename.
             int tsLen = StampFilename(filename).Length - filename.Length;
-            string baseName = Path.GetFileNameWithoutExtension(filename);
-            // A name that already ends in a stamp has the stamp removed before comparing.
-            DateTime stampTime;
-            if (baseName.Length > tsLen && DateTime.TryParseExact(baseName.Substring(baseName.Length - tsLen + 1), "yyyy-MM-dd HHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, out stampTime)) { baseName = baseName.Substring(0, baseName.Length - tsLen); }
+            string baseName = RemoveStamp(Path.GetFileNameWithoutExtension(filename), tsLen);
             if (Directory.Exists(buFolderPath))
             {
                 foreach (var file in Directory.EnumerateFiles(buFolderPath))
                 {
-                    string name = Path.GetFileNameWithoutExtension(file);
-                    if (name.Length > tsLen && DateTime.TryParseExact(name.Substring(name.Length - tsLen + 1), "yyyy-MM-dd HHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, out stampTime)) { name = name.Substring(0, name.Length - tsLen); }
+                    string name = RemoveStamp(Path.GetFileNameWithoutExtension(file), tsLen);
                     // The match ignores case, and any extension is stripped from the names found
                     // in the folder.
                     if (string.Compare(baseName, name, true) == 0) { return true; }
                 }
             }
             return false;
+        }
+
+        // A name that already ends in a stamp has the stamp removed before comparing.
+        private static string RemoveStamp(string name, int tsLen)
+        {
+            DateTime stampTime;
+            if (name.Length > tsLen && DateTime.TryParseExact(name.Substring(name.Length - tsLen + 1), "yyyy-MM-dd HHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, out stampTime)) { return name.Substring(0, name.Length - tsLen); }
+            return name;
         }
 
         // Limit the number of backups of the same file based on a setting
