@@ -185,11 +185,9 @@ namespace Fenvalix.Common
                 return result;
 
             IEnumerable<string> entries;
-            // The same key that BadPathMatch records. Once a folder has failed, later calls return
-            // an empty list without touching the disk.
+            // The same key that BadPathMatch records, so a failing folder is logged once; every
+            // call still lists the folder.
             string x = Path.Combine(normalized,_options.SearchPattern);
-            if (this.BadPathsCount.ContainsKey(x))
-                return result;
 
             try
             {
@@ -236,8 +234,7 @@ namespace Fenvalix.Common
                 catch (Exception ex)
                 {
                     // Keyed on the folder and not on the entry, so only the first failing entry in
-                    // a folder is logged. That failure also marks the folder, so the next GetFiles
-                    // or GetDirectories call on it returns an empty list.
+                    // a folder is logged.
                     if (!BadPathMatch(x))
                     {
                         {
@@ -277,8 +274,6 @@ namespace Fenvalix.Common
 
             IEnumerable<string> entries;
             string x = Path.Combine(normalized, _options.SearchPattern);
-            if (this.BadPathsCount.ContainsKey(x))
-                return result;
 
             try
             {
@@ -317,8 +312,7 @@ namespace Fenvalix.Common
                 }
                 catch (Exception ex)
                 {
-                    // As in GetFiles, a failing entry marks the whole folder, so the next call on
-                    // it is skipped.
+                    // As in GetFiles, only the first failing entry in a folder is logged.
                     if (!BadPathMatch(x))
                     {
                         {

@@ -177,6 +177,29 @@ namespace Fenvalix.Tests
             Assert.Equal(FileAccessErrorType.PathTooLong, FileAccessErrorClassifier.Classify(new UnauthorizedAccessException(), path + new string('x', 260)));
         }
 
+        /// <summary>
+        /// The enumerator lists "\\?\" + root, which Mono maps to "/?" + root; a name holding a
+        /// backslash cannot be read back through that mapping, so it stands in for an unreadable
+        /// entry.
+        /// </summary>
+        [Fact]
+        public void AFolderWithAnUnreadableEntryIsListedInFullOnEveryCall()
+        {
+            string root = Path.Combine(Path.GetTempPath(), "fenvalix-list-" + Guid.NewGuid().ToString("N"));
+            Func<string, bool> shell = command => { using (var p = System.Diagnostics.Process.Start("sh", "-c \"" + command + "\"")) { p.WaitForExit(); return p.ExitCode == 0; } };
+            Assert.True(shell("mkdir -p '/?" + root + "' && touch '/?" + root + "/a.txt' '/?" + root + "/b\\\\c'"));
+            try
+            {
+                var enumerator = new FileSystemEnumerator(new FileSystemEnumerator.Options { EnableLongPaths = true });
+                Assert.Single(enumerator.GetFiles(root));
+                Assert.Single(enumerator.GetFiles(root));
+            }
+            finally
+            {
+                shell("rm -rf '/?" + root + "'; rmdir '/?" + Path.GetTempPath() + "' '/?'");
+            }
+        }
+
         [Fact]
         public void CheckingATransferRuleChecksItsParentsAndUncheckingClearsItsChildren()
         {
