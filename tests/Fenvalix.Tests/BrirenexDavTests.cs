@@ -169,6 +169,22 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void CalDav_RefreshWhosePushIsRefusedSendsItOnce()
+        {
+            _server.Collection("eve", "events", "VCALENDAR");
+            CalDav calDav = Open(new CalDav { UrlAddress = _server.Url }, "eve");
+            CalDavItem item = calDav.Calendars.Single().Items.InsertItem();
+            // Two events with different UIDs in one resource: the server refuses it.
+            item.VCalendar.VEvents.Add().Id = "e1";
+            item.VCalendar.VEvents.Add().Id = "e2";
+            int refused = 0;
+            calDav.Error += (object sender, CloudResponse response, Stream content, ref bool handled) => refused++;
+
+            Assert.Throws<CloudWebException>(() => calDav.Refresh());
+            Assert.Equal(1, refused);
+        }
+
+        [Fact]
         public void CalDav_EventDeletedOnTheServerIsGoneAfterRefresh()
         {
             _server.Collection("dee", "events", "VCALENDAR");

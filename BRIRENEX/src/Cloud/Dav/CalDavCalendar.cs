@@ -48,7 +48,7 @@ namespace BRIRENEX.Cloud.Dav
             }
             finally
             {
-                SyncToServer();
+                SaveToSynchronizer();
             }
 
         }
