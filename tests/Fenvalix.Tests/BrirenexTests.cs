@@ -153,6 +153,18 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void RequestStatus_ReadsEveryLineAndWritesThemBack()
+        {
+            var calendar = Load<VCalendar>("BEGIN:VCALENDAR\r\nBEGIN:VEVENT\r\nUID:r\r\nREQUEST-STATUS:2.0;Success\r\n" +
+                                           "REQUEST-STATUS:3.1;Invalid property value;DTSTART:96-Apr-01\r\nEND:VEVENT\r\nEND:VCALENDAR\r\n");
+
+            Assert.Equal(new[] { "2.0;Success", "3.1;Invalid property value;DTSTART:96-Apr-01" },
+                calendar.VEvents[0].RequestStatus.Select(s => s.Value));
+            string text = Save(calendar);
+            Assert.Contains("\r\nREQUEST-STATUS:2.0;Success\r\nREQUEST-STATUS:3.1;Invalid property value;DTSTART:96-Apr-01\r\n", text);
+        }
+
+        [Fact]
         public void Dates_KeepDateOnlyValuesAndRecurrenceDaySigns()
         {
             var calendar = Load<VCalendar>("BEGIN:VCALENDAR\r\nBEGIN:VEVENT\r\nUID:d\r\nDTSTART;VALUE=DATE:20240229\r\n" +

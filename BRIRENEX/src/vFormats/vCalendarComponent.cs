@@ -109,7 +109,7 @@ namespace BRIRENEX.vFormats
             vProperties.Add("ORGANIZER", vValueType.Organizer, false, false, false, 0);
             vProperties.Add("URL", vValueType.Uri, false, false, false, 0);
             vProperties.Add<TParticipationStatus>("ATTENDEE", vValueType.vAttendee, true,false,false,0);
-            vProperties.Add("REQUEST-STATUS", vValueType.Duration, false, false, false, 0);
+            vProperties.AddComponent("REQUEST-STATUS", new vTypeCollection<vRequestStatus> { PropertyName = "REQUEST-STATUS" });
         }
     }
 }
