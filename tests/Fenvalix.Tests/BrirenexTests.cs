@@ -64,6 +64,17 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void VCard_MailingLabelIsWrittenAsItsText()
+        {
+            var card = new vCard();
+            vCardAddress address = card.Contacts.Add().Addresses.Add();
+            address.City = "Springfield";
+            address.MailingLabel.Text = "1 Main St." + Environment.NewLine + "Springfield";
+
+            Assert.Contains("LABEL=\"1 Main St.\\nSpringfield\"", Save(card));
+        }
+
+        [Fact]
         public void VCard21_WritesBareTypeParameters()
         {
             var card = new vCard { vCardVersion = vCardVersion.v21 };

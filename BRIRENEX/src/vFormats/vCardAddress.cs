@@ -60,7 +60,7 @@ namespace BRIRENEX.vFormats
 	        // A LABEL parameter is written only when a mailing label exists.
 	        if (MailingLabel.Count > 0)
 	        {
-	            Params["LABEL"].Value = Regex.Escape(MailingLabel.Text);
+	            Params["LABEL"].Value = string.Join("\\n", MailingLabel);
 	        }
 
 	        // Field order here must match the indexes read in Decode.
