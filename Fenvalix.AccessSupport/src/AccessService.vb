@@ -274,9 +274,10 @@ Public Class AccessService
 
         Try
             ' Case-insensitive and replaces every occurrence, not just the extension:
-            ' "C:\Data\Family.MDB" becomes "C:\Data\Family.cdbt". If the name has no ".mdb", the
-            ' target equals the source path.
+            ' "C:\Data\Family.MDB" becomes "C:\Data\Family.cdbt". If the name has no ".mdb",
+            ' ".cdbt" is appended so the target never equals the source path.
             gstrFenvalixDBName = Replace(gstrFenvalixDBNameToConvert, ".mdb", ".cdbt", 1, -1, CompareMethod.Text)
+            If gstrFenvalixDBName = gstrFenvalixDBNameToConvert Then gstrFenvalixDBName &= ".cdbt"
             If File.Exists(gstrFenvalixDBName) Then
                 File.Delete(gstrFenvalixDBName)
             End If
@@ -325,8 +326,8 @@ Public Class AccessService
 
             blnConversionSuccessful = False
 
-            ' The extension check keeps a failed run from deleting the source file when the name
-            ' had no ".mdb" to replace.
+            ' The extension check deletes only a ".cdbt" target; the target is never the source
+            ' file.
             If Path.GetExtension(gstrFenvalixDBName).ToLower = ".cdbt" And IO.File.Exists(gstrFenvalixDBName) Then
                 ' Runs pending finalizers so objects that may still hold the file can release it
                 ' before the delete.
