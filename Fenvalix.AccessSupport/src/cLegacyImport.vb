@@ -671,8 +671,8 @@ Public Class cLegacyImport
                     sSQLstring = String.Format(
                         "UPDATE tblBR SET PicName = ""{0}"", PicSoundname = ""{1}"", PicNameURL = ""{2}"", PicSoundNameURL = ""{3}"", IDBPPic = {4}, IDBPSound = {5} WHERE IDBR = {6}",
                         PicName,
-                        PicNameUrl,
                         PicSoundName,
+                        PicNameUrl,
                         PicSoundNameURL,
                         IDBPPic,
                         IDBPSound,
