@@ -287,6 +287,7 @@ Partial Public Class clsConversion
                             Case "tblPlace5"
                                 intRowsInTable = tblRole(stNewTable, oOldFenvalixConnect, oNewFenvalixConnect)
                             Case "tblLocation"
+                                intRowsInTable = tblLocation(stNewTable, oOldFenvalixConnect, oNewFenvalixConnect)
                             Case "tblEvent"
                                 intRowsInTable = tblEvent(stNewTable, oOldFenvalixConnect, oNewFenvalixConnect)
                             Case "tblRepository"
