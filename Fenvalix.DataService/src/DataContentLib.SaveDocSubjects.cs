@@ -211,12 +211,12 @@ namespace Fenvalix.DataService
                     // Save the Subject-Document link.
                     if (item.SUBJDOCLINK.SUBJECTDOCUMENTID <= 0)
                     {
-                        // This copies the ID before SaveSubjectDocumentLink runs, so the record
-                        // receives the link's ID as it was before the save. SaveDetailContent
-                        // below runs after the save, using the same record.
+                        // This copies the ID after SaveSubjectDocumentLink runs, so the record
+                        // receives the link's new ID from the save. SaveDetailContent below
+                        // runs after the save, using the same record.
+                        SaveSubjectDocumentLink(DocSubj.SUBJDOCLINK, item.Subject.SUBJECTID);
                         if (matchingRecord != null)
                             matchingRecord.LinkedIndex = item.SUBJDOCLINK.SUBJECTDOCUMENTID;
-                        SaveSubjectDocumentLink(DocSubj.SUBJDOCLINK, item.Subject.SUBJECTID);
                     }
                     else if (item.SUBJDOCLINK.IsChanged)
                     {

@@ -856,6 +856,12 @@ namespace Fenvalix.Tests
             Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
             var linked = service.GetDataAccess().GetSQLiteConnection().Query<long>("SELECT SUBJECTID FROM SUBJECTDOCUMENTLINK WHERE DOCUMENTID = @record", new { record = service.CurrentDocumentID() });
             Assert.Equal(new[] { "Jones Mary", "Smith " }, linked.Select(id => service.GetSubject(id)).Select(p => p.Name1 + " " + p.Name2).OrderBy(n => n));
+
+            // The new person's row, changed after that save, is saved with the record again.
+            row["Name1"] = "Brown";
+            service.UpdateDocSubjectsContent(service.GetCurrentDocument());
+            service.SaveCurrentDocument();
+            Assert.Equal(new[] { "Brown Mary", "Smith " }, linked.Select(id => service.GetSubject(id)).Select(p => p.Name1 + " " + p.Name2).OrderBy(n => n));
         }
 
         /// <summary>
