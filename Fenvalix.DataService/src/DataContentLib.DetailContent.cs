@@ -95,7 +95,6 @@ namespace Fenvalix.DataService
                      if (long.TryParse(strRetVal, out luID))
                      {
                         ELangType lang = (ELangType)DataSvc.GetCurrentTemplate().LANGUAGE;
-                        lang = ELangType.Dutch;
                         // The parsed number is used directly as the key into the month table. A
                         // number with no entry throws, and the catch below turns that into the
                         // error text.
