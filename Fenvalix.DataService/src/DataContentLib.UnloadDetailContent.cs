@@ -392,7 +392,6 @@ namespace Fenvalix.DataService
                             isMonthNames = true; // always names.
 
                         ELangType langCode = (ELangType)DataSvc.GetCurrentTemplate().LANGUAGE;
-                        langCode = ELangType.English;
                       
                         string[] monthList = Constants.MonthLookup(
                                                 langCode,

@@ -658,7 +658,6 @@ namespace Fenvalix.DataService
                         capMonth = true;
                     }
                     ELangType language = (ELangType)GetCurrentTemplate().LANGUAGE;
-                    language = ELangType.English;
                     ObservableCollection<IndexedNameListItem> monthlist = new ObservableCollection<IndexedNameListItem>();
                     // Each month's ID is its zero-based position in the list returned by
                     // Constants.MonthLookup.
