@@ -100,9 +100,7 @@ namespace Fenvalix.DataService
                         bool useSpelledDateMonths = DataSvc.ConfigService().GetOptions().MonthNameFormat == EDateNameFormat.Spelled;
                         bool capitalizeMonthNames = DataSvc.ConfigService().GetOptions().ShowMonthAllCaps;
                         ELangType langtype = (ELangType)DataSvc.GetCurrentTemplate().LANGUAGE;
-                        // The language read from the template is overwritten here, so month names
-                        // are always matched against the English table.
-                        langtype = ELangType.English;
+                        // Month names are matched against the table of the template's language.
                         string[] monthLookup = Constants.MonthLookup(langtype, useSpelledDateMonths,  capitalizeMonthNames );
 
                         // Indexes 0 to 12 are scanned, so the month table must hold at least 13
