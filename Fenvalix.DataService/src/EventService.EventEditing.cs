@@ -572,13 +572,14 @@ namespace Fenvalix.DataService
         }
   
         /// <summary>
-        /// Events is set only for this call and is null again afterwards.
+        /// Events is set only for this call and is restored to its former collection afterwards.
         /// </summary>
         public void MoveParticipant(ObservableCollection<Wrappers.TreeGridRecordVM> events, Wrappers.TreeGridRecordVM mvRec, bool dirUp, out Wrappers.TreeGridRecordVM selectedItem)
         {
+            var formerEvents = Events;
             Events = events;
             MoveParticipant(mvRec, dirUp, out selectedItem);
-            Events = null;
+            Events = formerEvents;
         }
         public void MoveParticipant(Wrappers.TreeGridRecordVM mvRec, bool dirUp, out Wrappers.TreeGridRecordVM selectedItem)
         {
@@ -615,9 +616,10 @@ namespace Fenvalix.DataService
         }
         public void MoveEvent(ObservableCollection<Wrappers.TreeGridRecordVM> events, Wrappers.TreeGridRecordVM mvRec, bool dirUp, out Wrappers.TreeGridRecordVM selectedItem)
         {
+            var formerEvents = Events;
             Events = events;
             MoveEvent(mvRec, dirUp, out selectedItem);
-            Events = null;
+            Events = formerEvents;
         }
         public void MoveEvent(Wrappers.TreeGridRecordVM mvRec, bool dirUp, out Wrappers.TreeGridRecordVM selectedItem)
         {

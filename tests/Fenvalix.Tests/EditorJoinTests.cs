@@ -515,6 +515,33 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// The program's one event service, once the subject editor's Move Person Down has moved the
+        /// first person of the Birth of a person of the saved record above (opened as in the test
+        /// above), still adds an event to the record, as the record's events panel's Add button asks
+        /// it; the record's save writes it.
+        /// </summary>
+        [Fact]
+        public void EventServiceAddsAnEventToTheRecordAfterTheSubjectEditorMovedAPerson()
+        {
+            SavedRecord(out EventService events, out FamilyService families, out long[] persons);
+            long record = service.CurrentDocumentID().Value;
+            var editor = Editor<SubjectEditorViewModel>(new object[] { events, families }, ("MoveEvtPersonDownCommand", "ExecutesEvtPersonDownCommand", "CanExecEvtPersDownCmd"));
+            service.LoadCurrentSubject(persons[0], ESubjectType.Person);
+            events.FillSubjEventTree();
+            editor.SelectedEventItem = editor.EventListItems.First();
+            editor.SelectedEvent = editor.EventItemsSet.Single().Children.Single(c => c.ExportTypeCode == 10).Children[0];
+            ICommand down = Button(editor, "EventDetailsPanel", "EvtPerDownMenuItem");
+            Assert.True(down.CanExecute(null));
+            down.Execute(null);
+
+            events.AddNewEvent();
+            service.SaveCurrentDocument();
+
+            Assert.All(dialogProxy.Calls, c => Assert.Contains("System.Windows.Thickness", c));
+            Assert.Equal(3, service.GetDataAccess().GetSQLiteConnection().ExecuteScalar<long>("SELECT COUNT(*) FROM EVENT WHERE DOCUMENTID = @record", new { record }));
+        }
+
+        /// <summary>
         /// The rows' own rules, on a record with a Birth of Jones, a Baptism of no one, a
         /// family of Jones and his son Smith, one of Smith alone and one of Smith, Brown and Green as
         /// parents, made as above: in its trees as the side panel shows them (rebuilt by the editor's
