@@ -23,9 +23,8 @@ Partial Public Class CBLCensus
             If Actiontype = MCommon.enmActionTypes.atAdd Then
                 .AddWithValue(MCommon.FieldNameToParamName("ID"), USCensus.ID)
             End If
-            ' In VB, comparing with Nothing tests for the type's default value. A numeric 0 or an
-            ' empty String is therefore stored as null, and a real zero count cannot be saved as
-            ' 0. For example, Gangs = 0 is written as DBNull and reads back as blank.
+            ' These fields are Strings: comparing with Nothing matches only an empty String, so an
+            ' empty entry is stored as null and an entered "0" is kept.
             .AddWithValue("@Gangs", IIf(USCensus.Gangs = Nothing, System.DBNull.Value, USCensus.Gangs))
             .AddWithValue("@SawsInGang", IIf(USCensus.SawsInGang = Nothing, System.DBNull.Value, USCensus.SawsInGang))
             .AddWithValue("@CircularSaws", IIf(USCensus.CircularSaws = Nothing, System.DBNull.Value, USCensus.CircularSaws))
