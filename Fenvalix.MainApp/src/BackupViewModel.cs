@@ -33,6 +33,12 @@ namespace Fenvalix.MainApp
 		/// renamed copy back.
 		/// </summary>
 		string _extractedDBPath;
+		/// <summary>
+		/// Set while a compaction waits for its backup's zip to finish, with the database that was
+		/// open before it (empty when none was); BackupOperationCompleted compacts and reopens it.
+		/// </summary>
+		bool _compactAfterBackup;
+		string _compactReopenPath;
 
 		bool _openRecoveredDB = true;
 
@@ -227,6 +233,30 @@ namespace Fenvalix.MainApp
 							// Only the up/down variant closed the database before zipping, so only
 							// it reopens, and it does so whether or not the backup succeeded.
 							if (_DataService.SetupOpenExistingDatabase(FilePath, false))
+							{
+								_DataService.OpenExistingDatabase();
+							}
+						}
+
+						//a compaction waits until its backup's zip has finished reading the file
+						if (_compactAfterBackup && obj.OperationType == EBackupSvcOperation.ZipWithDOWN)
+						{
+							_compactAfterBackup = false;
+							if (obj.IsSuccessful)
+							{
+								LogUtil.Log("Performing d/b Compaction and Analysis");
+
+								//then do the actual compaction
+								_DataService.CompactDB(_FilePath);
+
+								LogUtil.Log("Compaction completed");
+
+								//notify the user of completion
+								Messenger.Default.Send(new UserMessage() { Message = "Database backup with compaction completed successfully." });
+							}
+
+							//then open db if it was open before the compaction operation
+							if (!string.IsNullOrEmpty(_compactReopenPath) && _DataService.SetupOpenExistingDatabase(_compactReopenPath, false))
 							{
 								_DataService.OpenExistingDatabase();
 							}
@@ -738,8 +768,9 @@ namespace Fenvalix.MainApp
 
 		private void ExecuteCompactionCommand()
 		{
-			// Runs a backup without the up/down reopen, then compacts synchronously. It then
-			// reports success and reopens the database that was open before.
+			// Runs a backup without the up/down reopen. The backup service zips asynchronously;
+			// when it reports success, BackupOperationCompleted compacts and reports it, and either
+			// way it reopens the database that was open before.
 			bool wasOpen = false;
 			string currentOpenDbPath = "";
 			//check if db is currently open - we need to close it up to do the compaction process
@@ -750,33 +781,17 @@ namespace Fenvalix.MainApp
 				currentOpenDbPath = _DataService.GetDbPath();
 				_DataService.CloseFenvalixDatabase();
 			}
-			//perform the backup
+			//perform the backup; set first, as the service may report before PerformBackup returns
+			_compactAfterBackup = true;
+			_compactReopenPath = wasOpen ? currentOpenDbPath : "";
 			if (PerformBackup(false) == false)
 			{
+				_compactAfterBackup = false;
 				if (wasOpen && _DataService.SetupOpenExistingDatabase(currentOpenDbPath, false))
 				{
 					_DataService.OpenExistingDatabase();
 				}
 				return;
-			}
-
-			LogUtil.Log("Performing d/b Compaction and Analysis");
-
-			//then do the actual compaction
-			_DataService.CompactDB(_FilePath);
-
-			LogUtil.Log("Compaction completed");
-
-			//notify the user of completion
-			Messenger.Default.Send(new UserMessage() { Message = "Database backup with compaction completed successfully." });
-
-			//then open db if it was open before the compaction operation
-			if (wasOpen)
-			{
-				if (_DataService.SetupOpenExistingDatabase(currentOpenDbPath, false))
-				{
-					_DataService.OpenExistingDatabase();
-				}
 			}
 		}
 		#endregion
