@@ -278,7 +278,7 @@ namespace Fenvalix.MainApp
                     }
                     else if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.EXPDATE"))
                     {
-                        SortComparers.Add(new SortComparer() { Comparer = new UpdatedDateComparer(), PropertyName = FieldName });
+                        SortComparers.Add(new SortComparer() { Comparer = new ExportedDateComparer(), PropertyName = FieldName });
                         sortMode = ColumnSortMode.Custom;
                     }
                     break;

@@ -279,7 +279,7 @@ namespace Fenvalix.MainApp
                     }
                     else if (FieldName.ToUpper().StartsWith("ROWDATA.ROW.EXPDATE"))
                     {
-                        SortComparers.Add(new SortComparer { Comparer = new UpdatedDateComparer(), PropertyName = FieldName });
+                        SortComparers.Add(new SortComparer { Comparer = new ExportedDateComparer(), PropertyName = FieldName });
                         sortMode = DevExpress.XtraGrid.ColumnSortMode.Custom;
                     }
                     break;
