@@ -104,32 +104,35 @@ namespace Fenvalix.MainApp
                 {
                     Mouse.OverrideCursor = Cursors.Wait;
 
-                    // Only the clicked item's own record is deleted here, even when several rows
-                    // are selected. Record types outside these cases delete nothing, but their
-                    // sync rows are still removed below.
-                    switch (_rootRecordType)
+                    // When several rows are selected, each selected row's own record is deleted;
+                    // otherwise the clicked item's. Record types outside these cases delete
+                    // nothing, but their sync rows are still removed below.
+                    foreach (DTMGridModelVM item in (SelectedFenvalixGridItems.Count > 1 ? SelectedFenvalixGridItems.Cast<DTMGridModelVM>() : new List<DTMGridModelVM> { selectedObj }))
                     {
-                        case ESyncType.Subject:
-                            _DataService.GetDataAccess().DeleteRecord<SUBJECT>(selectedObj.ID);
-                            break;
-                        case ESyncType.Source:
-                            _DataService.GetDataAccess().DeleteRecord<SOURCE>(selectedObj.ID);
-                            break;
-                        case ESyncType.InfoRecord:
-                            _DataService.GetDataAccess().DeleteRecord<DOCUMENT>(selectedObj.ID);
-                            break;
-                        case ESyncType.Repository:
-                            _DataService.GetDataAccess().DeleteRecord<REPOSITORY>(selectedObj.ID);
-                            break;
-                        case ESyncType.Project:
-                            _DataService.GetDataAccess().DeleteRecord<PROJECT>(selectedObj.ID);
-                            break;
-                        case ESyncType.Objective:
-                            _DataService.GetDataAccess().DeleteRecord<RESEARCHOBJECTIVE>(selectedObj.ID);
-                            break;
-                        case ESyncType.Task:
-                            _DataService.GetDataAccess().DeleteRecord<RESEARCHTASK>(selectedObj.ID);
-                            break;
+                        switch (_rootRecordType)
+                        {
+                            case ESyncType.Subject:
+                                _DataService.GetDataAccess().DeleteRecord<SUBJECT>(item.ID);
+                                break;
+                            case ESyncType.Source:
+                                _DataService.GetDataAccess().DeleteRecord<SOURCE>(item.ID);
+                                break;
+                            case ESyncType.InfoRecord:
+                                _DataService.GetDataAccess().DeleteRecord<DOCUMENT>(item.ID);
+                                break;
+                            case ESyncType.Repository:
+                                _DataService.GetDataAccess().DeleteRecord<REPOSITORY>(item.ID);
+                                break;
+                            case ESyncType.Project:
+                                _DataService.GetDataAccess().DeleteRecord<PROJECT>(item.ID);
+                                break;
+                            case ESyncType.Objective:
+                                _DataService.GetDataAccess().DeleteRecord<RESEARCHOBJECTIVE>(item.ID);
+                                break;
+                            case ESyncType.Task:
+                                _DataService.GetDataAccess().DeleteRecord<RESEARCHTASK>(item.ID);
+                                break;
+                        }
                     }
 
                     if (SelectedFenvalixGridItems.Count > 1)
