@@ -1922,6 +1922,7 @@ namespace Fenvalix.DataService
             {
                 if (dsDataSet == null) FillDTMgrDataSet();
                 DataRow[] dr = dsDataSet.Tables["tblMarriages"].Select("MarrID = " + "'" + iMRecNo.ToString() + "'");
+                if (dr.Length == 0) iMRecNo = 0;   // a marriage not in the table (deleted or empty) ends the chain
                 for (int i = 0; i < dr.Length; i++)
                 {
                     if (iPersonRIN == (int)dr[i]["HusbID"])

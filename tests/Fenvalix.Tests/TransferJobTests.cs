@@ -396,6 +396,24 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// An Ancestral Quest file whose John Smith still points to his marriage (record 1), which the
+        /// file no longer holds (deleted): opened in the transfer manager, its persons are listed.
+        /// </summary>
+        [Fact]
+        public void AncestralQuestPersonWhoseMarriageIsGoneIsListed()
+        {
+            string path = WriteAncestralQuest();
+            using (var w = new BinaryWriter(File.OpenWrite(path)))
+            {
+                w.BaseStream.Position = 10240 + 8192 + 512; // John's marriage pointer
+                w.Write(1);
+            }
+            var open = System.Threading.Tasks.Task.Run(() => OpenTransferManager(EFileInterfaceType.AncQuest, path, false));
+            Assert.True(open.Wait(TimeSpan.FromSeconds(20)), "the file was still being read");
+            Assert.Equal(new[] { "Ann Brown", "John Smith", "Mary Jones" }, Names(open.Result.OtherGridItemsSet));
+        }
+
+        /// <summary>
         /// A file at revision 148 (without the URL column its revision 149 adds, two information
         /// types and two event types fewer, its rows dated as an older master dated them) has its
         /// version checked as it opens (DbVersionCheck; its splash, wait cursor and question are
