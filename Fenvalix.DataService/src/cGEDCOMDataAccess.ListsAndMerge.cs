@@ -149,7 +149,7 @@ namespace Fenvalix.DataService
                     string sourceLabel = TextUtils.ObjectToString(Convert.IsDBNull(aRow["SourceLabel"]) ? "" : aRow["SourceLabel"]);
                     string sourceTitle = TextUtils.ObjectToString(Convert.IsDBNull(aRow["SourceTitle"]) ? "" : aRow["SourceTitle"]);
 
-                    if (srcTitleMode == ESourceTitlingMode.cByLabel)
+                    if (srcTitleMode == ESourceTitlingMode.SourceTitle)
                     {
                         titleStr = sourceTitle;
                         if (string.IsNullOrEmpty(titleStr))

@@ -713,6 +713,35 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A GEDCOM source with a title and an abbreviation (its label) kept at a repository: the
+        /// repository chosen in the transfer manager's repository grid and imported with its sources
+        /// (SetupTransferOfSelectedExtItems' repository step, ExpandExternalRepositorywithSources) queues
+        /// the source under the name the source titling option asks for: its title when the option
+        /// is the title, its label otherwise.
+        /// </summary>
+        [Fact]
+        public void GedcomRepositorySourceIsNamedAsTheTitlingOptionAsks()
+        {
+            string path = WriteGedcom("tree.ged", "TEST");
+            File.WriteAllText(path, File.ReadAllText(path).Replace("1 TITL Leeds Parish Register", "1 TITL Leeds Parish Register\r\n1 ABBR Leeds PR\r\n1 REPO @R1@")
+                .Replace("0 TRLR", "0 @R1@ REPO\r\n1 NAME Leeds Archives\r\n0 TRLR"));
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.GEDCOM, path, false);
+            Set(manager, "_rootRecordType", ESyncType.Repository);
+            Call(manager, "ResetGridData");
+            long repository = manager.OtherGridItemsSet.Single().ID;
+            ExtDataService external = External(manager);
+            FenvalixTransferObjects sources = Transfers(external, "_sourceTransfers");
+
+            foreach (var option in new[] { ESourceTitlingMode.SourceTitle, ESourceTitlingMode.SourceLabel, ESourceTitlingMode.cByLabel })
+            {
+                config.GetOptions().SourceTitlingMode = option;
+                sources.XferDict.Clear();
+                Call(external, "ExpandExternalRepositorywithSources", false, repository);
+                Assert.Equal(option == ESourceTitlingMode.SourceTitle ? "Leeds Parish Register" : "Leeds PR", sources.XferDict.Values.Single().SourceName);
+            }
+        }
+
+        /// <summary>
         /// A GEDCOM file imported, Mary's birth then entered in the new file and a _UID given to her
         /// in the GEDCOM file; her link is made again in the transfer manager (its ID cell edited:
         /// Link). Her new UID is written to her record, and her birth stays, as the file has none.
