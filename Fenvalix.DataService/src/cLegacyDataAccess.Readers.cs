@@ -477,7 +477,7 @@ namespace Fenvalix.DataService
 
             var pCmd = conMain.CreateCommand();
             // Media rows for idType 41 are not keyed by the owner ID directly; they are matched
-            // through tblSX detail rows whose IDSR equals extID, so extID is a source ID here.
+            // through the person's own tblSX citation rows, whose IDIME equals extID.
             if (idType == 41 && mDBVersion < 768)
             {
                 // Databases with mDBVersion below 768 have no PicNameURL or PicSoundNameURL
@@ -489,7 +489,7 @@ namespace Fenvalix.DataService
                                                                                 "LEFT JOIN tblBP AS picBP ON tblBR.IDBPPic = picBP.IDBP " +
                                                                           "WHERE ((tblBR.IDType = {1}) " +
                                                                           "AND (tblBR.IDIR IN " +
-                                                                          "(SELECT tblSX.IDSX FROM tblSX WHERE tblSX.IDSR= {0}))); ", extID.ToString(), idType.ToString());
+                                                                          "(SELECT tblSX.IDSX FROM tblSX WHERE tblSX.IDIME= {0} AND ((tblSX.Type < 10) Or (tblSX.Type = 15) Or (tblSX.Type = 16) Or (tblSX.Type = 26) Or (tblSX.Type = 27))))); ", extID.ToString(), idType.ToString());
             }
             else if (idType == 41)
             {
@@ -499,7 +499,7 @@ namespace Fenvalix.DataService
                                                                                         "LEFT JOIN tblBP AS picBP ON tblBR.IDBPPic = picBP.IDBP " +
                                                                                     "WHERE ((tblBR.IDType = {1}) " +
                                                                                     "AND (tblBR.IDIR IN " +
-                                                                                    "(SELECT tblSX.IDSX FROM tblSX WHERE tblSX.IDSR= {0}))); ", extID.ToString(), idType.ToString());
+                                                                                    "(SELECT tblSX.IDSX FROM tblSX WHERE tblSX.IDIME= {0} AND ((tblSX.Type < 10) Or (tblSX.Type = 15) Or (tblSX.Type = 16) Or (tblSX.Type = 26) Or (tblSX.Type = 27))))); ", extID.ToString(), idType.ToString());
             }
             else if (mDBVersion < 768)
             {
@@ -671,8 +671,8 @@ namespace Fenvalix.DataService
             if (attachType == EMediaOwnerType.Individual)
             {
                 idType = 41;
-                // For idType 41 InputMediaLinks treats extID as a source ID, so the person's own
-                // ID is used here as a tblSX.IDSR value.
+                // For idType 41 InputMediaLinks takes the media of the person's own citations
+                // (tblSX rows whose IDIME is the person's ID).
                 InputMediaLinks(extID, idType, ref mediaLinks);
             }
             if (attachType == EMediaOwnerType.SOURCE)
