@@ -77,20 +77,20 @@ namespace Fenvalix.DataAccess
 
                     resultModel.PersonalFileNum = (t.PFNo ?? string.Empty);
 
-                    resultModel.SubjectID = t.SubjectID;
+                    resultModel.SubjectID = t.SubjectID ?? 0;
                     resultModel.AlternateID = t.AltID ?? string.Empty;
                     resultModel.USERFIELD1 = t.UserID1 ?? string.Empty;
                     resultModel.USERFIELD2 = t.UserID2 ?? string.Empty;
-                    // SubjectType comes from a LEFT JOIN, so a link with no matching subject
-                    // yields null here, and the cast to the enum fails at enumeration time.
-                    resultModel.SubjectType = ((Fenvalix.Common.ESubjectType)(t.SubjectType)).MemberName();
-                    resultModel.SubjectTypeID = (int)(t.SubjectType);
+                    // SubjectID and SubjectType come from a LEFT JOIN, so a link with no matching
+                    // subject yields null here, which is taken as 0.
+                    resultModel.SubjectType = ((Fenvalix.Common.ESubjectType)(t.SubjectType ?? 0)).MemberName();
+                    resultModel.SubjectTypeID = (int)(t.SubjectType ?? 0);
                     resultModel.SubjectSurname = (t.SubjectSurname ?? string.Empty);
                     resultModel.SubjectGivenNames = (t.SubjectGivenNames ?? string.Empty);
                     resultModel.SubjectPrefix = (t.SubjectPrefix ?? string.Empty);
                     resultModel.SubjectSuffix = (t.SubjectSuffix ?? string.Empty);
                     resultModel.SubjectName = TextUtils.BuildLastFirstName(t.SubjectSurname ?? string.Empty, t.SubjectGivenNames ?? string.Empty, t.SubjectPrefix ?? string.Empty, t.SubjectSuffix ?? string.Empty,
-                        (Fenvalix.Common.ESubjectType)(t.SubjectType));
+                        (Fenvalix.Common.ESubjectType)(t.SubjectType ?? 0));
                     // A document whose event type allows zero principals treats every linked
                     // subject as a principal. Otherwise a null or zero flag means not a principal,
                     // and any other value means principal. A missing event type gives a null
@@ -105,7 +105,7 @@ namespace Fenvalix.DataAccess
                     // Built from the names recorded on the link, while SubjectName uses the stored
                     // subject names. Both use the subject's type.
                     resultModel.ActualName = TextUtils.BuildLastFirstName(t.ActualSurname ?? string.Empty, t.ActualGivenNames ?? string.Empty, t.ActualPrefix ?? string.Empty, t.ActualSuffix ?? string.Empty,
-                        (Fenvalix.Common.ESubjectType)(t.SubjectType));
+                        (Fenvalix.Common.ESubjectType)(t.SubjectType ?? 0));
 
                     return resultModel;
                 });

@@ -290,5 +290,17 @@ namespace Fenvalix.Tests
 
             Assert.Equal(new[] { "new" }, da.GetSQLiteConnection().Query<string>("SELECT VALUE FROM DOCUMENTDETAILSCONTENT WHERE SUBJECTDOCUMENTID = 1").ToArray());
         }
+
+        [Fact]
+        public void InfoSubjectListKeepsALinkWhoseSubjectIsMissing()
+        {
+            da.ExecuteSQL("INSERT INTO SUBJECT (SUBJECTID, SUBJECTTYPE) VALUES (5, 1);" +
+                          "INSERT INTO SUBJECTDOCUMENTLINK (SUBJECTDOCUMENTID, DOCUMENTID, SUBJECTID, DETAILLINEID) VALUES (1, 10, 5, 1), (2, 10, 99, 2);");
+
+            var rows = da.GetInfoSubjListModels().ToList();
+
+            Assert.Equal(new long[] { 5, 0 }, rows.Select(r => r.SubjectID).ToArray());
+            Assert.Equal(new[] { (int)ESubjectType.Person, 0 }, rows.Select(r => r.SubjectTypeID).ToArray());
+        }
     }
 }
