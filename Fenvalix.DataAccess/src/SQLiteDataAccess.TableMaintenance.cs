@@ -158,7 +158,7 @@ namespace Fenvalix.DataAccess
             }
 
             var result = _ClzConnection.Query(sql).FirstOrDefault();
-            DateTime? maxDate = (DateTime?)result.UPDATEDDATE;
+            DateTime? maxDate = (DateTime?)result?.UPDATEDDATE;
             if (maxDate == null)
             {
                 return DateTime.Now;

@@ -302,5 +302,14 @@ namespace Fenvalix.Tests
             Assert.Equal(new long[] { 5, 0 }, rows.Select(r => r.SubjectID).ToArray());
             Assert.Equal(new[] { (int)ESubjectType.Person, 0 }, rows.Select(r => r.SubjectTypeID).ToArray());
         }
+
+        [Fact]
+        public void LatestMasterDateOfATableWithOnlyUserRowsIsNow()
+        {
+            da.ExecuteSQL("UPDATE ROLELOOKUP SET STANDARD = 0;");
+            DateTime before = DateTime.Now;
+
+            Assert.InRange(da.GetLatestRecord<ROLELOOKUP>(), before, DateTime.Now);
+        }
     }
 }
