@@ -311,5 +311,17 @@ namespace Fenvalix.Tests
 
             Assert.InRange(da.GetLatestRecord<ROLELOOKUP>(), before, DateTime.Now);
         }
+
+        [Fact]
+        public void DocumentsOfATaskAreListedOncePerDocumentWithTheirOwnSubjectCounts()
+        {
+            da.ExecuteSQL("INSERT INTO SEARCHRESULTLINK (SEARCHRESULTID, DOCUMENTID, TASKID) VALUES (1, 10, 7), (2, 11, 7);" +
+                          "INSERT INTO SUBJECTDOCUMENTLINK (SUBJECTDOCUMENTID, DOCUMENTID, SUBJECTID) VALUES (1, 10, 5), (2, 10, 6), (3, 11, 5);");
+
+            var docs = da.GetDocumentsBySearchResult(new PlanningListItemModel { TASKID = 7, Level = 1 });
+
+            Assert.Equal(new long[] { 10, 11 }, Ids(docs));
+            Assert.Equal(new long[] { 2, 1 }, docs.OrderBy(d => d.DOCUMENTID).Select(d => (long)d.CHILDCOUNT).ToArray());
+        }
     }
 }
