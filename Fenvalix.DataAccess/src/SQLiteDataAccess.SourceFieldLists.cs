@@ -17,13 +17,14 @@ namespace Fenvalix.DataAccess {
 			return _ClzConnection.Query(query, new { srcID = sourceID, projID = projectID }).Select(t => (long)t.roID).ToList();
 		}
 		public List<long> GetInfoRecIDsForSource(long sourceID, long projectID) {
-			string query = "SELECT ro.RESEARCHOBJECTIVEID as roID"
+			string query = "SELECT DISTINCT sr.DOCUMENTID as docID"
 				+ " FROM RESEARCHTASK task"
+				+ " INNER JOIN SEARCHRESULTLINK sr ON task.TASKID = sr.TASKID"
 				+ " LEFT JOIN RESEARCHOBJECTIVE ro ON task.RESEARCHOBJECTIVEID = ro.RESEARCHOBJECTIVEID"
 				+ " LEFT JOIN PROJECT proj ON ro.PROJECTID = proj.PROJECTID"
 				+ " WHERE task.SOURCEID = @srcID and proj.PROJECTID = @projID;";
-			// There is no DISTINCT here, so an objective appears once for every matching task.
-			return _ClzConnection.Query(query, new { srcID = sourceID, projID = projectID }).Select(t => (long)t.roID).ToList();
+			// DISTINCT lists each information record once, even when several tasks found it.
+			return _ClzConnection.Query(query, new { srcID = sourceID, projID = projectID }).Select(t => (long)t.docID).ToList();
 		}
 		public IEnumerable<ListEditorTreeModel> GetSourceFieldTypes() {
 			// Only source fields and source details whose TABLENAMEID is 1 are listed, sorted by

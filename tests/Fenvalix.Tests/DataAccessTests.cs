@@ -323,5 +323,16 @@ namespace Fenvalix.Tests
             Assert.Equal(new long[] { 10, 11 }, Ids(docs));
             Assert.Equal(new long[] { 2, 1 }, docs.OrderBy(d => d.DOCUMENTID).Select(d => (long)d.CHILDCOUNT).ToArray());
         }
+
+        [Fact]
+        public void InfoRecordsOfASourceInAProjectAreTheDocumentsItsTasksFound()
+        {
+            da.ExecuteSQL("INSERT INTO PROJECT (PROJECTID, TITLE) VALUES (1, 'Smith');" +
+                          "INSERT INTO RESEARCHOBJECTIVE (RESEARCHOBJECTIVEID, PROJECTID) VALUES (3, 1);" +
+                          "INSERT INTO RESEARCHTASK (TASKID, RESEARCHOBJECTIVEID, SOURCEID) VALUES (7, 3, 1), (8, 3, 1);" +
+                          "INSERT INTO SEARCHRESULTLINK (SEARCHRESULTID, DOCUMENTID, TASKID) VALUES (1, 10, 7), (2, 10, 8), (3, 11, 8);");
+
+            Assert.Equal(new long[] { 10, 11 }, da.GetInfoRecIDsForSource(1, 1).OrderBy(i => i).ToArray());
+        }
     }
 }
