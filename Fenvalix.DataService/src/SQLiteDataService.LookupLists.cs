@@ -218,7 +218,7 @@ namespace Fenvalix.DataService
                                 break;
 
                             case EContentListTable.GROUPTYPELOOKUP:
-                                GROUPTYPELOOKUP grouplookup = null;
+                                GROUPTYPELOOKUP grouplookup = _SQLiteDataAccess.GetFilteredRecords<GROUPTYPELOOKUP>(lookupid.GetValueOrDefault(), "GROUPTYPECODE").FirstOrDefault();
                                 grouplookup.GROUPTYPENAME = newText;
                                 _SQLiteDataAccess.UpdateRecord(grouplookup);
                                 IList<ListItemContentModel> grouptypes = _SQLiteDataAccess.GetListValuesFromText(newText, infotypecode);

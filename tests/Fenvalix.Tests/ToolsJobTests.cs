@@ -235,6 +235,25 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A group type added in the list editor (InsertTextItems, which returns its code) and
+        /// renamed there: the editor's save (EditTextItems with the list's modified items) writes
+        /// the new name to that group type.
+        /// </summary>
+        [Fact]
+        public void RenamedGroupTypeIsSavedUnderItsNewName()
+        {
+            Assert.True(service.CreateNewDatabase(Path.Combine(dir, "family.clz"), false));
+            Fenvalix.Models.ListItemContentModel Item(long id) => new Fenvalix.Models.ListItemContentModel { LookupID = id, Text = "Cousin", IsLookupTableType = true, TableType = EContentListTable.GroupType };
+            long code = service.InsertTextItems(new Fenvalix.DataService.Wrappers.ListItemContentModelVM(Item(-1))).Value;
+            var list = new Fenvalix.DataService.Wrappers.ChangeTrackingCollection<Fenvalix.DataService.Wrappers.ListItemContentModelVM>(new[] { new Fenvalix.DataService.Wrappers.ListItemContentModelVM(Item(code)) });
+            list[0].Text = "Cousins";
+
+            service.EditTextItems(list.ModifiedItems);
+
+            Assert.Equal("Cousins", service.GetDataAccess().GetFilteredRecords<GROUPTYPELOOKUP>(code, "GROUPTYPECODE").Single().GROUPTYPENAME);
+        }
+
+        /// <summary>
         /// The event location editor's list (BuildEventLocationList, which its constructor calls)
         /// over events with and without a place summary: the events with none make one entry. Its
         /// constructor sizes a column from WPF's Application.Current, so the editor is made without
