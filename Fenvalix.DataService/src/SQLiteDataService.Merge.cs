@@ -326,9 +326,14 @@ namespace Fenvalix.DataService
             // DataContentLib2 does the inserts.
             SetupCloneLibs(subjectID, ENavigation_Class.ncSubject);
             // A transaction is only opened when none is active, so a caller's transaction is
-            // joined; the commit or rollback below depends on okClone.
+            // joined; the commit or rollback below depends on okClone and is left to that caller
+            // when it owns the transaction.
+            bool transactionStarted = false;
             if (!GetDataAccess().HasTransaction())
+            {
                 GetDataAccess().BeginTransaction();
+                transactionStarted = true;
+            }
 
             bool okClone = false;
             // Null means the subject row could not be inserted, so no links are copied and okClone
@@ -375,7 +380,7 @@ namespace Fenvalix.DataService
             }
 
             // okClone decides whether the transaction is committed or rolled back.
-            if (GetDataAccess().HasTransaction())
+            if (transactionStarted)
                 GetDataAccess().CloseTransaction(okClone);
 
             // The merge libraries are always cleared, even after a failure, so later merges start
@@ -506,8 +511,12 @@ namespace Fenvalix.DataService
             // DataContentLib1 supplies the document to copy, whose view model is then changed in
             // place to become the clone.
             SetupCloneLibs(documentID, ENavigation_Class.ncDocument);
+            bool transactionStarted = false;
             if (!GetDataAccess().HasTransaction())
+            {
                 GetDataAccess().BeginTransaction();
+                transactionStarted = true;
+            }
 
             DocumentDataModelVM docDataVM = DataContentLib1.GetCurrentDocument();
             // Null means the document row failed, so no links are copied and the transaction is
@@ -536,7 +545,7 @@ namespace Fenvalix.DataService
                 }
             }
 
-            if (GetDataAccess().HasTransaction())
+            if (transactionStarted)
                 GetDataAccess().CloseTransaction(okClone);
 
             ShutDownMergeLibs();

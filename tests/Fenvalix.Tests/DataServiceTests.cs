@@ -139,4 +139,32 @@ namespace Fenvalix.Tests
             }
         }
     }
+
+    /// <summary>
+    /// The data service that ViewModelLocator registers, on a new file made by CreateNewDatabase.
+    /// </summary>
+    [Collection("DataAccess")]
+    public class DataServiceFileTests : NewFileTests
+    {
+        public DataServiceFileTests() : base("fenvalix-dsvc-", "family.clz") { }
+
+        /// <summary>
+        /// A person cloned (the subjects list's clone command calls CloneSubject) while the caller
+        /// holds a transaction: the clone joins it, so the caller's rollback takes the clone back.
+        /// </summary>
+        [Fact]
+        public void SubjectClonedInACallersTransactionIsUndoneByItsRollback()
+        {
+            Fenvalix.DataAccess.SQLiteDataAccess data = service.GetDataAccess();
+            long subject = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = (int)Fenvalix.Common.ESubjectType.Person });
+            int count = data.GetAllRecords<Fenvalix.DataAccess.SUBJECT>().Count();
+            data.BeginTransaction();
+
+            Assert.True(service.CloneSubject(subject));
+            Assert.True(data.HasTransaction());
+            data.CloseTransaction(false);
+
+            Assert.Equal(count, data.GetAllRecords<Fenvalix.DataAccess.SUBJECT>().Count());
+        }
+    }
 }
