@@ -22,8 +22,8 @@ namespace Fenvalix.DataService
         {
             string strResult;
             bool blResult;
-            // These start empty, so a place type that no detail row supplies is written to the
-            // header as an empty reference.
+            // These start empty, and a place type that no detail row supplies stays empty and
+            // leaves its header column as it was.
             string strPlaceProvCode = "";
             string strPlaceKabCode = "";
             string strPlaceKecCode = "";
@@ -43,7 +43,7 @@ namespace Fenvalix.DataService
             bool blPlaceRt = true;
 
             // With no detail rows, every flag stays true and every string stays empty. The second
-            // pass then writes empty values to the header.
+            // pass then writes nothing to the header.
             dynamic dynDetData = v4DataModelVM.DetailContent.Records;
             foreach (var tData in dynDetData)
             {
@@ -163,11 +163,10 @@ namespace Fenvalix.DataService
                             break;
                         case EInfoRegistered.infoRegisUserKab:
                             {
-                                // Unlike the province, this overwrites the header unconditionally
-                                // while the flag is true. For example, if no detail row held a
-                                // regency value, the header regency becomes an empty reference
-                                // even if it had one before.
-                                if ((lDesCode > 0) && blPlaceKab)
+                                // Unlike the province, this overwrites the header while the flag
+                                // is true and a detail row held a regency value. For example, if
+                                // none did, the header regency keeps the value it had before.
+                                if ((lDesCode > 0) && blPlaceKab && !string.IsNullOrEmpty(strPlaceKabCode))
                                 {
                                     tCommData[lDesCode.ToString()] = DataContentLib.TextToObject(strPlaceKabCode, EInfoValueType.infoValueRef);
                                 }
@@ -175,7 +174,7 @@ namespace Fenvalix.DataService
                             break;
                         case EInfoRegistered.infoRegisUserKec:
                             {
-                                if ((lDesCode > 0) && blPlaceKec)
+                                if ((lDesCode > 0) && blPlaceKec && !string.IsNullOrEmpty(strPlaceKecCode))
                                 {
                                     tCommData[lDesCode.ToString()] = DataContentLib.TextToObject(strPlaceKecCode, EInfoValueType.infoValueRef);
                                 }
@@ -183,7 +182,7 @@ namespace Fenvalix.DataService
                             break;
                         case EInfoRegistered.infoRegisUserKel:
                             {
-                                if ((lDesCode > 0) && blPlaceDesa)
+                                if ((lDesCode > 0) && blPlaceDesa && !string.IsNullOrEmpty(strPlaceDesaCode))
                                 {
                                     tCommData[lDesCode.ToString()] = DataContentLib.TextToObject(strPlaceDesaCode, EInfoValueType.infoValueRef);
                                 }
@@ -191,7 +190,7 @@ namespace Fenvalix.DataService
                             break;
                         case EInfoRegistered.infoRegisUserAddress:
                             {
-                                if ((lDesCode > 0) && blPlaceAddress)
+                                if ((lDesCode > 0) && blPlaceAddress && !string.IsNullOrEmpty(strPlaceAddress))
                                 {
                                     tCommData[lDesCode.ToString()] = DataContentLib.TextToObject(strPlaceAddress, EInfoValueType.infoValueRef);
                                 }
@@ -199,7 +198,7 @@ namespace Fenvalix.DataService
                             break;
                         case EInfoRegistered.infoRegisUserRT:
                             {
-                                if ((lDesCode > 0) && blPlaceRt)
+                                if ((lDesCode > 0) && blPlaceRt && !string.IsNullOrEmpty(strPlaceRt))
                                 {
                                     tCommData[lDesCode.ToString()] = DataContentLib.TextToObject(strPlaceRt, EInfoValueType.infoValueRef);
                                 }
