@@ -177,15 +177,14 @@ namespace Fenvalix.ReportService
 
             if (showTasks)
             {
-                // Each task panel row yields a task with default values only; no fields are copied
-                // from taskPanel.
+                // Each task panel row is copied into a report task, as for the other record roots.
                 List<TaskPanelRecord> outList = dataService.GetTaskPanelData(REPOSITORYID, EEditorContext.Repository, EResearchTargetType.Unspecified);
 
                 if (outList != null)
                 {
                     foreach (TaskPanelRecord taskPanel in outList)
                     {
-                        RptResearchTask rptTask = new RptResearchTask();
+                        RptResearchTask rptTask = new RptResearchTask(new TaskPanelRecordVM(taskPanel), dataService);
                         Tasks.Add(rptTask);
                     }
                 }

@@ -36,6 +36,25 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void RepositoryRecordWithTasksShownListsEachResearchTaskOfTheRepository()
+        {
+            var data = service.GetDataAccess();
+            long id = data.InsertRecord(new Fenvalix.DataAccess.REPOSITORY { REPOSITORYNAME = "County Archive" });
+            long project = data.InsertRecord(new Fenvalix.DataAccess.PROJECT { TITLE = "Smith family", DESCRIPTION = "" });
+            long objective = data.InsertRecord(new Fenvalix.DataAccess.RESEARCHOBJECTIVE { PROJECTID = project, TITLE = "Parents of John Smith" });
+            long task = data.InsertRecord(new Fenvalix.DataAccess.RESEARCHTASK { RESEARCHOBJECTIVEID = objective, REPOSITORYID = id, TITLE = "Search the parish registers" });
+
+            // The repository report with its Tasks option on (showMedia, showSources, showTasks, showExtFileLinks, includeBlankFields).
+            var record = new RepositoryDataSource(false, false, true, false, true).GetDetailRecords(new[] { id }).Single();
+
+            var row = Assert.Single(record.Tasks);
+            Assert.Equal(task, row.TaskID);
+            Assert.Equal("Search the parish registers", row.Title);
+            Assert.Equal(objective, row.ResearchObjectiveID);
+            Assert.Equal("Parents of John Smith", row.ObjectiveTitle);
+        }
+
+        [Fact]
         public void SubjectDetailsOfAnotherSubjectAreBuiltForItsIdAndLeaveTheCurrentSubjectOpen()
         {
             var data = service.GetDataAccess();
