@@ -188,7 +188,7 @@ namespace Fenvalix.ReportService {
                 if (this._ApplyFiltering && !this._UseFullList) {
                     InfoRecordList = _DataService.GetGridListItems();
 
-                    foreach (var dditem in InfoRecordList) {
+                    foreach (var dditem in InfoRecordList ?? Enumerable.Empty<DocListItemModel>()) {
                         matchDict.Add(dditem.DOCUMENTID, dditem.IsFilterMatch);
                     }
 

@@ -128,6 +128,23 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void FilteredInformationRecordSubjectDetailsReportRunsBeforeAnyDocumentsListIsBuilt()
+        {
+            // A new information records list report whose data member the designer switches to the
+            // "Info Rec - Subj Details List" member, saved.
+            XtraReport designed = OpenDesigner().OpenReport(0, Constants.INFOREC_LIST_REPORTS_GROUP);
+            ((ObjectDataSource)designed.DataSource).DataMember = "GetDetailedRecordsList";
+            ReportModelVM saved = SaveNewReport(designed, "Record subjects");
+
+            // Run with the filter on (RunReportMessage.ApplyFilter), while the data service holds no
+            // documents grid list: no record matches the filter.
+            XtraReport report = reports.InitReportForDisplay(
+                new ReportDataSpecModel(saved.ID, false, EReportTypes.Table, Constants.INFOREC_LIST_REPORTS_GROUP, true, 0));
+            report.Parameters["FilterMode"].Value = 1;
+            Assert.Empty(((ObjectDataSource)report.DataSource).Cast<InfoSubjListModel>());
+        }
+
+        [Fact]
         public void ReportSelectorOffersTheSavedReportsOfTheDataType()
         {
             ReportModelVM saved = SaveNewReport(OpenDesigner().OpenReport(0, RepositoriesGroup), "Repositories");
