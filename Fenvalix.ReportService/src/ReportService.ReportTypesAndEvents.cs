@@ -207,15 +207,15 @@ namespace Fenvalix.ReportService
                 case EReportDataSourceTypes.Objectives:
                 case EReportDataSourceTypes.Tasks:
                 case EReportDataSourceTypes.MediaList:
-                // MediaItemBasic and ExternalFileBasic are listed as DetailPaged, and
-                // ExternalFileDetail kinds as Basic; GetDataSourceType never returns the two Basic
-                // kinds.
+                // MediaItemBasic and ExternalFileBasic are listed as DetailPaged; GetDataSourceType
+                // never returns the two Basic kinds.
                 case EReportDataSourceTypes.MediaItemBasic:
                 case EReportDataSourceTypes.ExternalFileBasic:
                     return EReportTypes.Table;
                 case EReportDataSourceTypes.ExternalFile:
+                    return EReportTypes.Record;
                 case EReportDataSourceTypes.ExternalFiles:
-                    return EReportTypes.Special;
+                    return EReportTypes.Table;
                 default:
                     return EReportTypes.Unspecified;
             }            

@@ -159,6 +159,22 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void ReportSelectorOffersSavedExternalFileRecordAndListReportsAsTheirTypes()
+        {
+            ReportModelVM record = SaveNewReport(OpenDesigner().OpenReport(0, Constants.EXTFILES_REC_REPORTS_GROUP), "File record");
+            ReportModelVM list = SaveNewReport(OpenDesigner().OpenReport(0, Constants.EXTFILES_LIST_REPORTS_GROUP), "File list");
+
+            // Each beside the master's standard report of the type.
+            var selector = new ReportSelectorViewModel(service, dialogs, config, reports);
+            selector.Initialize(Constants.EXTFILES_REC_REPORTS_GROUP, 0, EReportTypes.Record);
+            Assert.Equal(record.ID, Assert.Single(selector.ReportItemsSet, r => !r.Standard).ID);
+            Assert.Single(selector.ReportItemsSet, r => r.Standard);
+            selector.Initialize(Constants.EXTFILES_LIST_REPORTS_GROUP, 0, EReportTypes.Table);
+            Assert.Equal(list.ID, Assert.Single(selector.ReportItemsSet, r => !r.Standard).ID);
+            Assert.Single(selector.ReportItemsSet, r => r.Standard);
+        }
+
+        [Fact]
         public void RepositoryWorkbookSavedToXlsxHoldsTheRepositoryNameAndFields()
         {
             long id = AddRepository("County Archive", "12 Court Street", "archive@example.org");
