@@ -370,7 +370,7 @@ namespace Fenvalix.ReportService
                                     }
                                 }
                             }
-                            else if (ContentSetType == EReportContentSetTypes.InformationRecordDetails && SubjectDetailFormat == SubjDetailFormat.FormStyle && rptInfoRec_Cur.TableColumnLayouts == null)
+                            else if (ContentSetType == EReportContentSetTypes.InformationRecordDetails && SubjectDetailFormat == SubjDetailFormat.FormStyle && rptInfoRec_Cur?.TableColumnLayouts == null)
                             {
                                 this.Visible = true;
                                 DrawTemplatedContent();

@@ -145,6 +145,22 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void SubjectDetailsPanelInADetailBandOfAnInformationRecordReportPrintsWithNoRecordSelected()
+        {
+            // A new information record report; the designer's toolbox puts a content panel for the
+            // subject details, in form style, into a detail report band. No record is selected.
+            XtraReport report = OpenDesigner().OpenReport(0, Constants.INFOREC_REC_REPORTS_GROUP);
+            var panel = new XRContentPanel { ContentSetType = EReportContentSetTypes.InformationRecordDetails, SubjectDetailFormat = EReportSubjDetailFormat.FormStyle };
+            var band = new DetailReportBand();
+            band.Controls.Add(panel);
+            report.Bands.Add(band);
+
+            // Printing the band runs the panel's BeforePrint.
+            Call(panel, "OnBeforePrint", new System.ComponentModel.CancelEventArgs());
+            Assert.Empty(panel.Controls);
+        }
+
+        [Fact]
         public void ReportSelectorOffersTheSavedReportsOfTheDataType()
         {
             ReportModelVM saved = SaveNewReport(OpenDesigner().OpenReport(0, RepositoriesGroup), "Repositories");
