@@ -183,10 +183,10 @@ namespace Fenvalix.DataService
                 Conflicts.Add(new Conflict() { FieldName = "Death date",          SourceValue = isExport ? fenvalixSubject.EVENT3DATE : extSubject.DeathYear,      TargetValue = isExport ? extSubject.DeathYear : fenvalixSubject.EVENT3DATE});
                 Conflicts.Add(new Conflict() { FieldName = "Death location",      SourceValue = isExport ? fenvalixSubject.EVENT3LOCATION : extSubject.DeathLoc,   TargetValue = isExport ? extSubject.DeathLoc : fenvalixSubject.EVENT3LOCATION});
 
-                // Unlike the event checks, this branch increments when the two FamilySearch IDs
-                // are both present and match ignoring case and surrounding spaces. So a matching
-                // ID alone is enough to keep the rows listed.
-                if (!string.IsNullOrEmpty(fenvalixSubject.FSFTID) && !string.IsNullOrEmpty(extSubject.FSID) && string.Compare(extSubject.FSID.Trim(), fenvalixSubject.FSFTID.Trim(), true) == 0)
+                // Like the event checks, this branch increments when the two FamilySearch IDs
+                // are both present and differ ignoring case and surrounding spaces. A matching
+                // ID adds nothing.
+                if (!string.IsNullOrEmpty(fenvalixSubject.FSFTID) && !string.IsNullOrEmpty(extSubject.FSID) && string.Compare(extSubject.FSID.Trim(), fenvalixSubject.FSFTID.Trim(), true) != 0)
                 {
                     nameSimilarity++;
                 }

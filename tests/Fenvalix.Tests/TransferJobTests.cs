@@ -683,6 +683,27 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A GEDCOM file whose William carries his FamilySearch ID, imported and opened again
+        /// unchanged. William, queued unselected (as a relative of a chosen person is), is compared
+        /// with his record as AddObject's VerifyNeedToUpdate compares him: the two agree in every
+        /// field, the ID among them, so no conflict is listed.
+        /// </summary>
+        [Fact]
+        public void UnchangedPersonWithTheSameFamilySearchIDIsNotListedAsAConflict()
+        {
+            string tree = WriteGedcom("tree.ged", "TEST");
+            File.WriteAllText(tree, File.ReadAllText(tree).Replace("1 NAME William /Smith/", "1 NAME William /Smith/\r\n1 _FSFTID LZ12-3AB"));
+            Import(OpenTransferManager(EFileInterfaceType.GEDCOM, tree, false));
+            DevExpress.Mvvm.Messenger.Default = new DevExpress.Mvvm.Messenger();
+
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.GEDCOM, tree, false);
+            long william = manager.OtherGridItemsSet.Single(p => p.NameCol2 == "William").ID;
+            TransferObj linked = Transfers(External(manager), "_subjectTransfers").XferDict[william];
+            Assert.Equal("LZ12-3AB", service.GetSubject(linked.CurrentID, 0).FSFTID);
+            Assert.Empty((ObservableCollection<Conflict>)Call(External(manager), "IdentifySubjectConflicts", william, linked.CurrentID, false, false, null));
+        }
+
+        /// <summary>
         /// A RootsMagic event date kept as free text (its code starts with T), as the RootsMagic
         /// reader turns each stored date code into the date it lists.
         /// </summary>
