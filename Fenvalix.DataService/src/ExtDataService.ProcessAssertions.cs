@@ -310,10 +310,10 @@ namespace Fenvalix.DataService
                                 case EMediaOwnerType.DOCUMENT: entity.ATTACHID = _documentTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
                                 case EMediaOwnerType.SOURCE: entity.ATTACHID = _sourceTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
                                 case EMediaOwnerType.REPOSITORY: entity.ATTACHID = _repositoryTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
-                                // A ResearchTarget owner is remapped through _subjectTransfers,
-                                // not ResearchTargetDict.
+                                // A ResearchTarget owner is remapped through ResearchTargetDict,
+                                // which ProcessResearchTargets filled before this step.
                                 case EMediaOwnerType.ResearchTarget: 
-                                    entity.ATTACHID = _subjectTransfers.GetCurrentID(entity.ATTACHID ?? 0);
+                                    entity.ATTACHID = ResearchTargetDict.TryGetValue(entity.ATTACHID ?? 0, out var targetId) ? targetId : null;
                                     break;
                             }
                         }

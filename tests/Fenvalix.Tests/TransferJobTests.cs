@@ -100,7 +100,8 @@ namespace Fenvalix.Tests
         /// <summary>
         /// ExtDataService.Initialize for a given path, for a caller (the transfer manager) or none
         /// (the synchronization): the type, the file's link record through ResetTransferStructures
-        /// when the file exists (other programs' files checked for the caller only), then the reader.
+        /// when the file exists (other programs' files checked for the caller only), then the reader,
+        /// or for another Fenvalix file its own data service.
         /// </summary>
         ExtDataService OpenExternal(EFileInterfaceType type, string path, bool exportOnly, object sender)
         {
@@ -109,7 +110,18 @@ namespace Fenvalix.Tests
             Set(external, "_exportOnlyMode", exportOnly);
             Set(external, "_externalFilePath", path);
             if (File.Exists(path))
-                external.ResetTransferStructures(false, true, sender, sender == null);
+                external.ResetTransferStructures(false, type != EFileInterfaceType.Fenvalix, sender, sender == null);
+            if (type == EFileInterfaceType.Fenvalix)
+            {
+                // Another Fenvalix file is opened with a second data service instead.
+                var other = new SQLiteDataService(dialogs, config, media);
+                other.SetAsExternalDatabase(true);
+                Assert.True(other.SetupOpenExistingDatabase(path, false));
+                other.OpenExistingDatabase();
+                Assert.True(other.FenvalixDBReady());
+                Set(external, "_fenvalix2DataService", other);
+                return external;
+            }
             Assert.True(external.CreateExternalDBAccess(type, exportOnly, type == EFileInterfaceType.FHist ? "" : path));
             if (type == EFileInterfaceType.FHist)
                 OpenFamilyHistorian((cFHDataAccess)external.GetExtOtherDataAccess(), path);
@@ -701,6 +713,67 @@ namespace Fenvalix.Tests
             TransferObj linked = Transfers(External(manager), "_subjectTransfers").XferDict[william];
             Assert.Equal("LZ12-3AB", service.GetSubject(linked.CurrentID, 0).FSFTID);
             Assert.Empty((ObservableCollection<Conflict>)Call(External(manager), "IdentifySubjectConflicts", william, linked.CurrentID, false, false, null));
+        }
+
+        /// <summary>
+        /// The full merge of another Fenvalix file (FenvalixToFenvalixFullMerge, which ExecuteActualImport
+        /// runs beneath its wait cursor): its progress messages pump WPF, so its stages are called
+        /// here in its order, each group in its own transaction, the link records saved in the last.
+        /// </summary>
+        void FullMerge(ExtDataService external)
+        {
+            string[][] groups = {
+                new[] { "ProcessPlaceParts", "ProcessEventTypes", "ProcessRoles", "ProcessGroupTypes" }, new[] { "ProcessListValues" },
+                new[] { "ProcessNames 1", "ProcessNames 2", "ProcessNames 3", "ProcessNames 4" }, new[] { "ProcessResearchers", "ProcessMedia", "ProcessProjects" },
+                new[] { "ProcessSubjects", "ProcessRepositories" }, new[] { "ProcessResearchObjectives", "ProcessSources" }, new[] { "ProcessInfoRecs" },
+                new[] { "ProcessResearchTasks", "ProcessSourceContent", "ProcessCommonContent" }, new[] { "ProcessGroups", "ProcessFamilies", "ProcessEvents", "ProcessSearchResults" },
+                new[] { "ProcessSubjDocLinks" }, new[] { "ProcessDetailContent" },
+                new[] { "ProcessResearchTargets", "ProcessGroupAssertions", "ProcessFamilyAssertions", "ProcessEventAssertions", "ProcessOwnerMediaLinks" } };
+            Set(external, "IsDirty", true);
+            foreach (string[] group in groups)
+            {
+                service.GetDataAccess().BeginTransaction();
+                foreach (string[] stage in group.Select(g => g.Split(' ')))
+                    Assert.True((bool)Call(external, stage[0], stage.Skip(1).Select(n => (object)int.Parse(n)).ToArray()), stage[0]);
+                if (group == groups.Last())
+                    service.SaveExternalLinkModel((ExternalLinkModelVM)Get(external, "ExternalLinkModelVM"));
+                service.GetDataAccess().CloseTransaction(true);
+            }
+        }
+
+        /// <summary>
+        /// Another Fenvalix file, made by CreateNewDatabase, with its researchers, a project, a research
+        /// target and a picture of that target, merged whole into the open file, where the project's
+        /// researcher is already known and one research target exists.
+        /// </summary>
+        [Fact]
+        public void FullMergeOfAnotherFileKeepsTheMediaOfItsResearchTarget()
+        {
+            var data = service.GetDataAccess();
+            long ann = data.InsertRecord(new Fenvalix.DataAccess.RESEARCHER { NAME = "Ann Baker" });
+            long here = data.InsertRecord(new Fenvalix.DataAccess.RESEARCHTARGETLINK { TARGETTYPE = (int)EResearchTargetType.Subject });
+            string otherFile = Path.Combine(dir, "other.clz");
+            var made = new SQLiteDataService(dialogs, config, media);
+            Assert.True(made.CreateNewDatabase(otherFile, false));
+            var otherData = made.GetDataAccess();
+            otherData.InsertRecord(new Fenvalix.DataAccess.RESEARCHER { NAME = "Tom Carter" });
+            long otherAnn = otherData.InsertRecord(new Fenvalix.DataAccess.RESEARCHER { NAME = "Ann Baker" });
+            otherData.InsertRecord(new Fenvalix.DataAccess.PROJECT { TITLE = "Smith family", CREATEDBYID = otherAnn, UPDATEDBYID = otherAnn });
+            long target = otherData.InsertRecord(new Fenvalix.DataAccess.RESEARCHTARGETLINK { TARGETTYPE = (int)EResearchTargetType.Subject });
+            long picture = otherData.InsertRecord(new Fenvalix.DataAccess.MEDIA { FILEPATH = Path.Combine(dir, "john.jpg"), TITLE = "John" });
+            otherData.InsertRecord(new Fenvalix.DataAccess.OWNERMEDIALINK { ATTACHID = target, ATTACHTYPE = (long)EMediaOwnerType.ResearchTarget, MEDIAID = picture, CREATEDBYID = otherAnn });
+            // Its event types are left out: SaveFenvalixLookup takes an event type for the Models
+            // class of that name, so any event type stops the merge at its second stage.
+            otherData.GetSQLiteConnection().Execute("DELETE FROM EVENTTYPELOOKUP");
+            otherData.GetSQLiteConnection().Dispose();
+
+            FullMerge(External(OpenTransferManager(EFileInterfaceType.Fenvalix, otherFile, false)));
+
+            Assert.Equal(ann, data.GetAllRecords<Fenvalix.DataAccess.PROJECT>().Single().CREATEDBYID);
+            Fenvalix.DataAccess.RESEARCHTARGETLINK copied = data.GetAllRecords<Fenvalix.DataAccess.RESEARCHTARGETLINK>().Single(t => t.RESEARCHTARGETID != here);
+            Fenvalix.DataAccess.OWNERMEDIALINK link = data.GetAllRecords<Fenvalix.DataAccess.OWNERMEDIALINK>().Single();
+            Assert.Equal(copied.RESEARCHTARGETID, link.ATTACHID);
+            Assert.Equal("John", data.GetRecord<Fenvalix.DataAccess.MEDIA>(link.MEDIAID.Value).TITLE);
         }
 
         /// <summary>
