@@ -67,8 +67,7 @@ public partial class ExtDataService
                     subjDocLink.SUBJECTDOCUMENTID = null;
                     subjDocLink.DOCUMENTID = currentDocID;
                     // A link with no subject looks up ID 0. When no subject is found, only a
-                    // console message is written, and the SUBJECTTYPE read below then throws into
-                    // the catch block, which ends the whole transfer for this document.
+                    // console message is written, and the link is copied with its names as text.
                     targetSubject = _dataService.GetDataAccess().GetRecord<SUBJECT>(subjDocLink.SUBJECTID.GetValueOrDefault());
                     if (targetSubject == null)
                     {
@@ -76,7 +75,7 @@ public partial class ExtDataService
                     }
                     // Only subjects with SUBJECTTYPE above 1 can hold list-based names; type 1
                     // keeps its names as plain text, so they are copied unchanged.
-                    if(targetSubject.SUBJECTTYPE>1)
+                    if(targetSubject?.SUBJECTTYPE>1)
                     {
                         long? nameHolder1 = null;
                         long? nameHolder2 = null;

@@ -777,6 +777,80 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// The merge of the chosen persons of another Fenvalix file with their information records
+        /// (FenvalixToFenvalixPartialMerge), whose progress messages pump WPF, so its steps are called
+        /// here in its transactions: the transfer lists from the selection, then projects, persons
+        /// and repositories; objectives and sources; information records with their links; tasks.
+        /// Its rules are those of the selected merge for persons (PerformLimitedFenvalixTransfer):
+        /// the first asks for each person's information records, its first two sub-rules for their
+        /// events and families, the second for media; the rule tree that Initialize builds for a
+        /// Fenvalix file has another shape, so the rules are made here, with the records alone.
+        /// </summary>
+        void PartialMerge(DataTransferMgrViewModel manager)
+        {
+            var infoRecords = new RecordRule { InclusionRecordType = ESyncType.InfoRecord, IsChecked = true };
+            infoRecords.SubRules.Add(new RecordRule { InclusionRecordType = ESyncType.Event, ParentRule = infoRecords });
+            infoRecords.SubRules.Add(new RecordRule { InclusionRecordType = ESyncType.Family, ParentRule = infoRecords });
+            var rules = new TransferRules
+            {
+                SelectingType = ESyncType.Subject, ExtendSubjectsAndInfoRecs = false,
+                RuleSet = new ObservableCollection<RecordRule> { infoRecords, new RecordRule { InclusionRecordType = ESyncType.Media } }
+            };
+            ExtDataService external = External(manager);
+            Set(external, "IsDirty", true);
+            Assert.True(external.SetupTransferOfSelectedFenvalixItems(rules, manager.SelectedOtherGridItems));
+            var data = service.GetDataAccess();
+            data.BeginTransaction();
+            // The repositories and sources steps start with a progress message; none are queued here.
+            Assert.Empty(Transfers(external, "_repositoryTransfers").XferDict);
+            Assert.Empty(Transfers(external, "_sourceTransfers").XferDict);
+            Assert.True((bool)Call(external, "DoProjectsImport") && (bool)Call(external, "DoSubjectsImport", 0.0, 0.0, rules.AlwaysIncludeMedia));
+            data.CloseTransaction(true);
+            data.BeginTransaction();
+            Assert.True((bool)Call(external, "DoResearchObjectivesImport"));
+            data.CloseTransaction(true);
+            data.BeginTransaction();
+            Assert.True((bool)Call(external, "DoInformationRecordsImport", rules));
+            data.CloseTransaction(true);
+            data.BeginTransaction();
+            Assert.True((bool)Call(external, "DoResearchTasksImport"));
+            service.SaveExternalLinkModel((ExternalLinkModelVM)Get(external, "ExternalLinkModelVM"));
+            data.CloseTransaction(true);
+        }
+
+        /// <summary>
+        /// Another Fenvalix file, made by CreateNewDatabase, holding a marriage record of John and
+        /// Mary Smith; Mary was then deleted from the subjects list, which keeps her link to the
+        /// record. John, chosen in the transfer manager, is merged with his records: his record comes
+        /// with his link, past Mary's.
+        /// </summary>
+        [Fact]
+        public void PartialMergeBringsTheRecordLinksPastOneWhosePersonWasDeleted()
+        {
+            string otherFile = Path.Combine(dir, "other.clz");
+            var made = new SQLiteDataService(dialogs, config, media);
+            Assert.True(made.CreateNewDatabase(otherFile, false));
+            var otherData = made.GetDataAccess();
+            long smith = otherData.InsertRecord(new Fenvalix.DataAccess.NAME1LOOKUP { NAMETEXT = "Smith", SUBJECTTYPE = 1 });
+            long john = otherData.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 1, NAMEID1 = smith, NAMEID2 = otherData.InsertRecord(new Fenvalix.DataAccess.NAME2LOOKUP { NAMETEXT = "John", SUBJECTTYPE = 1 }) });
+            long mary = otherData.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 1, NAMEID1 = smith, NAMEID2 = otherData.InsertRecord(new Fenvalix.DataAccess.NAME2LOOKUP { NAMETEXT = "Mary", SUBJECTTYPE = 1 }) });
+            long marriage = otherData.InsertRecord(new Fenvalix.DataAccess.DOCUMENT { DESCRIPTION = "Marriage of John and Mary Smith", YEAR = "1875" });
+            otherData.InsertRecord(new Fenvalix.DataAccess.SUBJECTDOCUMENTLINK { DOCUMENTID = marriage, SUBJECTID = mary, ACTUALNAME1 = "Jones", ACTUALNAME2 = "Mary" });
+            otherData.InsertRecord(new Fenvalix.DataAccess.SUBJECTDOCUMENTLINK { DOCUMENTID = marriage, SUBJECTID = john, ACTUALNAME1 = "Smith", ACTUALNAME2 = "John" });
+            made.DeleteSubject(mary, "Mary Smith");
+            otherData.GetSQLiteConnection().Dispose();
+
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.Fenvalix, otherFile, false);
+            manager.SelectedOtherGridItems.Add(manager.OtherGridItemsSet.Single(p => p.ID == john));
+            PartialMerge(manager);
+
+            var data = service.GetDataAccess();
+            Fenvalix.DataAccess.DOCUMENT copied = data.GetAllRecords<Fenvalix.DataAccess.DOCUMENT>().Single(d => d.DESCRIPTION == "Marriage of John and Mary Smith");
+            Assert.Contains(data.GetAllRecords<Fenvalix.DataAccess.SUBJECTDOCUMENTLINK>(), l => l.DOCUMENTID == copied.DOCUMENTID && l.ACTUALNAME2 == "John"
+                && data.GetRecord<Fenvalix.DataAccess.SUBJECT>(l.SUBJECTID.Value).NAMEID2 == data.GetAllRecords<Fenvalix.DataAccess.NAME2LOOKUP>().Single(n => n.NAMETEXT == "John").NAMEID);
+        }
+
+        /// <summary>
         /// A RootsMagic event date kept as free text (its code starts with T), as the RootsMagic
         /// reader turns each stored date code into the date it lists.
         /// </summary>
