@@ -364,13 +364,13 @@ Partial Public Class clsConversion
             Return True
         Catch ex As ThreadAbortException
             WriteToLog("An error occurred converting table " & stNewTable.InputTableName & " to " & stNewTable.OutputTableName, ex.Message, ELogPriority.Error, False)
-            oOldFenvalixConnect.Close()
-            oNewFenvalixConnect.Close()
+            oOldFenvalixConnect?.Close()
+            oNewFenvalixConnect?.Close()
             Return False
         Catch ex As Exception
             WriteToLog("An Error occurred converting table " & stNewTable.InputTableName & " To " & stNewTable.OutputTableName, ex.Message, ELogPriority.Error, False)
-            oOldFenvalixConnect.Close()
-            oNewFenvalixConnect.Close()
+            oOldFenvalixConnect?.Close()
+            oNewFenvalixConnect?.Close()
             ErrorConversion("Error converting table " & stNewTable.InputTableName & " To " & stNewTable.OutputTableName, ex.Message)
             Return False
         End Try
