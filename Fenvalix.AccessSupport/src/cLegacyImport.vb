@@ -1592,12 +1592,9 @@ Public Class cLegacyImport
         comSourceType.CommandText = SQLString
         comSourceType.Parameters.AddWithValue("@SrcType", sType.Trim())
         Try
-            ' When no row matches, ExecuteScalar returns Nothing, which becomes 0 and is then
-            ' mapped to 1.
+            ' When no row matches, ExecuteScalar returns Nothing, which becomes 0. The fallbacks
+            ' below try again on 0, and a 0 left after them is mapped to 1.
             index = comSourceType.ExecuteScalar()
-            If IsDBNull(index) OrElse index = 0 Then
-                index = 1
-            End If
             If index = 0 AndAlso sTitle.Contains("Census") Then
                 ' Try again
                 SQLString = "SELECT tblST.IDST FROM tblST WHERE UCASE(tblST.SrcType) LIKE ""%CENSUS%"""
@@ -1624,6 +1621,9 @@ Public Class cLegacyImport
                         End If
                     End If
                 End If
+            End If
+            If IsDBNull(index) OrElse index = 0 Then
+                index = 1
             End If
         Catch ex As Exception
             mbExportError = True
