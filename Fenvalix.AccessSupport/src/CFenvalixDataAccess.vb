@@ -1944,7 +1944,8 @@ Public Class cFenvalixDataAccess
                     Else
                         ' avoid quotes from breaking SQL
                         strFilter = QuoteDoubler(strData)
-                        oldRepos.IDAR = 0
+                        ' A name not in the current database gives IDAR 0, so the row is added.
+                        oldRepos = newDoc.ReposGet(newDoc.ReposIDbyName(strData))
                         If oldRepos.IDAR = 0 Then
                             If newDoc.ReposManage(MCommon.enmActionTypes.atAdd, newRepos) < 1 Then
                                 strID = iOldID.ToString
