@@ -353,8 +353,10 @@ namespace Fenvalix.MainApp
             }
             else if (msg == "ERROR IN THE TEXT VIEWER")
             {
-                // This is raised from outside the class. The text view is dropped and the item
+                // This is raised from outside the class and reaches every viewer instance, so only
+                // one whose current item is shown in its text view drops that view, and the item
                 // falls back to the system viewer.
+                if (CurrentMediaVM == null || CurrentMediaVM.UseSystemViewer || _MediaService.DetermineType(CurrentMediaVM.Media.FILEPATH) != EMediaViewTypes.TextViewer) return;
                 ShutdownTextViewer();
             }
         }
