@@ -440,7 +440,7 @@ namespace Fenvalix.MainApp
                     Messenger.Default.Send<string>("CLOSE REPOS WINDOW");
                 }
                 // Sent after the close message, carrying the ID read after the save.
-                Messenger.Default.Send<RecordChangeMessage>(new RecordChangeMessage() { ID = updatedID, IsNew = (_OriginalID < 0), ScreenType = EClzScreenTypes.Repositories });
+                Messenger.Default.Send<RecordChangeMessage>(new RecordChangeMessage() { ID = updatedID, IsNew = (_OriginalID <= 0), ScreenType = EClzScreenTypes.Repositories });
 
             }
             catch (Exception ex)

@@ -150,6 +150,26 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A new repository (RepositoryEditorView's Initialize for the new item: OpenRepository(0)),
+        /// its name typed, saved by its Save button: the record change message the screens hear
+        /// carries it as new.
+        /// </summary>
+        [Fact]
+        public void NewRepositorySavedByItsSaveButtonIsReportedAsNew()
+        {
+            var changes = new List<RecordChangeMessage>();
+            Messenger.Default.Register<RecordChangeMessage>(this, changes.Add);
+            var repositoryEditor = Editor<RepositoryEditorViewModel>(null, ("SaveRepositoryCommand", "ExecuteSaveRepository", "CanSaveRepository"));
+            repositoryEditor.OpenRepository(0);
+            repositoryEditor.RepositoryData.REPOSITORYNAME = "County Record Office";
+            Button(repositoryEditor, "RepositoryEditorView", "saveBtn").Execute(null);
+
+            RecordChangeMessage change = changes.Single();
+            Assert.Equal(service.GetRepositoriesList().Single().ID, change.ID);
+            Assert.True(change.IsNew);
+        }
+
+        /// <summary>
         /// The new-subject dialog for a person (NewSubjectView's constructor and Window_Loaded:
         /// InitLists, SelectedSubjectType, GetSubject).
         /// </summary>
