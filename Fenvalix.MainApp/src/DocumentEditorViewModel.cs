@@ -377,8 +377,8 @@ namespace Fenvalix.MainApp
 
 
 
-                // 0 is treated as the default choice, 1. Both handled choices send the same Excel
-                // export request. Any other value falls through the switch and sends nothing.
+                // 0 is treated as the default choice, 1. Choice 1 sends an Excel export request and
+                // choice 2 a PDF one. Any other value falls through the switch and sends nothing.
                 if (obj==0)
                 {
                     obj = 1;
@@ -404,8 +404,8 @@ namespace Fenvalix.MainApp
                                 EditorContext = EEditorContext.Document,
                                 ItemName = _DataService.GetCurrentTemplate().TITLE,
                                 PrintRecord = false,
-                                ExportToExcel = true,
-                                ExportToPdf = false
+                                ExportToExcel = false,
+                                ExportToPdf = true
                             });
                             break;
                         }

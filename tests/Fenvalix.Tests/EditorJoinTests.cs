@@ -170,6 +170,25 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A saved record's Export button with its second choice (ExecuteExportRecordCmd(2)): the
+        /// print record message it sends asks for a PDF, not an Excel file.
+        /// </summary>
+        [Fact]
+        public void RecordEditorsSecondExportChoiceAsksForAPdf()
+        {
+            var sent = new List<PrintRecordMessage>();
+            Messenger.Default.Register<PrintRecordMessage>(this, sent.Add);
+            var editor = Editor<DocumentEditorViewModel>(null, ("ExportRecordCommand", "ExecuteExportRecordCmd", "CanExportRecord"));
+            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
+            service.GetCustomDocSettings();
+            service.SaveCurrentDocument();
+            editor.ExportRecordCommand.Execute(2);
+
+            PrintRecordMessage export = sent.Single();
+            Assert.True(export.ExportToPdf && !export.ExportToExcel);
+        }
+
+        /// <summary>
         /// The new-subject dialog for a person (NewSubjectView's constructor and Window_Loaded:
         /// InitLists, SelectedSubjectType, GetSubject).
         /// </summary>
