@@ -316,12 +316,14 @@ namespace Fenvalix.DataService
                         if (string.IsNullOrEmpty(contentValue))
                         {
                             DeleteCommonContent(contentItem.CONTENTID);
+                            contentItem.Model.CONTENTID = -1;
                             return;
                         }
 
                         if (contentItem.VALUETYPE == EInfoValueType.Boolean && contentItem.VALUE == "0")
                         {
                             DeleteCommonContent(contentItem.CONTENTID);
+                            contentItem.Model.CONTENTID = -1;
                             return;
                         }
 

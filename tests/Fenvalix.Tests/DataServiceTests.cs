@@ -166,5 +166,29 @@ namespace Fenvalix.Tests
 
             Assert.Equal(count, data.GetAllRecords<Fenvalix.DataAccess.SUBJECT>().Count());
         }
+
+        /// <summary>
+        /// A Parish field of a new marriage record typed and saved (the information record editor's
+        /// save, SaveCurrentDocument), then cleared and saved, then typed anew and saved: the file
+        /// holds the value typed last. The field's row is the one NewCommonContent builds for a
+        /// field added to the template (building the template's field list needs WPF here), and its
+        /// value is set as UnloadCommonContent sets it from the editor's grid.
+        /// </summary>
+        [Fact]
+        public void RecordFieldClearedAndTypedAnewIsStoredByTheNextSave()
+        {
+            var record = service.CreateNewDocument(Fenvalix.Common.Constants.DOC_MARRIAGE_TEMPLATECODE);
+            var field = new DOCUMENTCOMMONCONTENTVM(new DOCUMENTCOMMONCONTENT { CONTENTID = -1, INFODESCCODE = 1, INFOTYPECODE = Fenvalix.Common.Constants.LOC_PARISH_INFOTYPECODE,
+                SORTVALUE = "", VALUE = "", VALUETYPE = Fenvalix.Common.EInfoValueType.String, ISCONTENT = true });
+            record.CommonContentRecs.Add(field);
+            foreach (string value in new[] { "St Mary", "", "St John" })
+            {
+                field.VALUE = value;
+                service.SaveCurrentDocument();
+            }
+
+            Assert.Empty(dialogProxy.Calls.Where(c => !c.Contains("System.Windows.Thickness")));
+            Assert.Equal("St John", service.GetDataAccess().GetAllRecords<Fenvalix.DataAccess.DOCUMENTCOMMONCONTENT>().Single().VALUE);
+        }
     }
 }
