@@ -1123,10 +1123,9 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels[ECensusType.FreeColored].Add(0, new List<string>() { "M/F" });
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { "M/F" });
-                        // This test is always true, so the template is taken from the last census
-                        // whose year ties or beats the current maximum. For equal years, the later
-                        // one in the list wins.
-                        if (this._MaxEarlyUSYear <= Math.Max(eco.Year, this._MaxEarlyUSYear))
+                        // The template is taken from the census whose year ties or beats the
+                        // current maximum. For equal years, the later one in the list wins.
+                        if (this._MaxEarlyUSYear <= eco.Year)
                         {
                             this._MaxEarlyUSYear = Math.Max(eco.Year, this._MaxEarlyUSYear);
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
@@ -1146,7 +1145,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels[ECensusType.FreeColored].Add(0, new List<string>() { "M/F" });
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { "M/F" });
-                        if (this._MaxEarlyUSYear <= Math.Max(eco.Year, this._MaxEarlyUSYear))
+                        if (this._MaxEarlyUSYear <= eco.Year)
                         {
                             this._MaxEarlyUSYear = Math.Max(eco.Year, this._MaxEarlyUSYear);
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
@@ -1166,7 +1165,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels[ECensusType.FreeColored].Add(0, new List<string>() { "M/F" });
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { "M/F" });
-                        if (this._MaxEarlyUSYear <= Math.Max(eco.Year, this._MaxEarlyUSYear))
+                        if (this._MaxEarlyUSYear <= eco.Year)
                         {
                             this._MaxEarlyUSYear = Math.Max(eco.Year, this._MaxEarlyUSYear);
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
@@ -1188,7 +1187,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { "M" });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { "F" });
-                        if (this._MaxEarlyUSYear <= Math.Max(eco.Year, this._MaxEarlyUSYear))
+                        if (this._MaxEarlyUSYear <= eco.Year)
                         {
                             this._MaxEarlyUSYear = Math.Max(eco.Year, this._MaxEarlyUSYear);
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
@@ -1210,7 +1209,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { "M" });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { "F" });
-                        if (this._MaxEarlyUSYear <= Math.Max(eco.Year, this._MaxEarlyUSYear))
+                        if (this._MaxEarlyUSYear <= eco.Year)
                         {
                             this._MaxEarlyUSYear = Math.Max(eco.Year, this._MaxEarlyUSYear);
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
@@ -1232,7 +1231,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { "M" });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { "F" });
-                        if (this._MaxEarlyUSYear <= Math.Max(eco.Year, this._MaxEarlyUSYear))
+                        if (this._MaxEarlyUSYear <= eco.Year)
                         {
                             this._MaxEarlyUSYear = Math.Max(eco.Year, this._MaxEarlyUSYear);
                             this._MaxEarlyUSYearTemplID = eco.TemplateID;
@@ -1256,7 +1255,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { String.Empty });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { String.Empty });
-                        if (this._MaxEarlyCanYear <= Math.Max(eco.Year, this._MaxEarlyCanYear))
+                        if (this._MaxEarlyCanYear <= eco.Year)
                         {
                             this._MaxEarlyCanYear = Math.Max(eco.Year, this._MaxEarlyCanYear);
                             this._MaxEarlyCanYearTemplID = eco.TemplateID;
@@ -1280,7 +1279,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { String.Empty });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { String.Empty });
-                        if (this._MaxEarlyCanYear <= Math.Max(eco.Year, this._MaxEarlyCanYear))
+                        if (this._MaxEarlyCanYear <= eco.Year)
                         {
                             this._MaxEarlyCanYear = Math.Max(eco.Year, this._MaxEarlyCanYear);
                             this._MaxEarlyCanYearTemplID = eco.TemplateID;
@@ -1306,7 +1305,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { String.Empty });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { String.Empty });
-                        if (this._MaxEarlyCanYear <= Math.Max(eco.Year, this._MaxEarlyCanYear))
+                        if (this._MaxEarlyCanYear <= eco.Year)
                         {
                             this._MaxEarlyCanYear = Math.Max(eco.Year, this._MaxEarlyCanYear);
                             this._MaxEarlyCanYearTemplID = eco.TemplateID;
@@ -1329,7 +1328,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { String.Empty });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { String.Empty });
                         this._MaxEarlyNVPEIYear = Math.Max(eco.Year, this._MaxEarlyNVPEIYear);
-                        if (this._MaxEarlyNVPEIYear <= Math.Max(eco.Year, this._MaxEarlyNVPEIYear))
+                        if (this._MaxEarlyNVPEIYear <= eco.Year)
                         {
                             this._MaxEarlyNVPEIYear = Math.Max(eco.Year, this._MaxEarlyNVPEIYear);
                             this._MaxEarlyNVPEIYearTemplID = eco.TemplateID;
@@ -1355,7 +1354,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { String.Empty });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { String.Empty });
-                        if (this._MaxEarlyNVPEIYear <= Math.Max(eco.Year, this._MaxEarlyNVPEIYear))
+                        if (this._MaxEarlyNVPEIYear <= eco.Year)
                         {
                             this._MaxEarlyNVPEIYear = Math.Max(eco.Year, this._MaxEarlyNVPEIYear);
                             this._MaxEarlyNVPEIYearTemplID = eco.TemplateID;
@@ -1377,7 +1376,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { String.Empty });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { String.Empty });
-                        if (this._MaxEarlyNVPEIYear <= Math.Max(eco.Year, this._MaxEarlyNVPEIYear))
+                        if (this._MaxEarlyNVPEIYear <= eco.Year)
                         {
                             this._MaxEarlyNVPEIYear = Math.Max(eco.Year, this._MaxEarlyNVPEIYear);
                             this._MaxEarlyNVPEIYearTemplID = eco.TemplateID;
@@ -1401,7 +1400,7 @@ namespace Fenvalix.DataService
                         eco.HeaderLabels.Add(ECensusType.Slaves, new Dictionary<int, List<string>>());
                         eco.HeaderLabels[ECensusType.Slaves].Add(0, new List<string>() { "M" });
                         eco.HeaderLabels[ECensusType.Slaves].Add(1, new List<string>() { "F" });
-                        if (this._MaxEarlyUSYear <= Math.Max(eco.Year, this._MaxEarlyUSYear))
+                        if (this._MaxEarlyUSYear <= eco.Year)
                         {
                             this._MaxEarlyUSYear = Math.Max(eco.Year, this._MaxEarlyUSYear);
                             this._MaxEarlyUSYearTemplID = eco.Year;
