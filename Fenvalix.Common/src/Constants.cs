@@ -751,7 +751,7 @@ namespace Fenvalix.Common {
         public const long EVENTS_REPORTS_GROUP = 223459423914167194L; // 3049B0-00084947 EventsReportGroup.xml
         public const long EVENTS_LIST_REPORTS_GROUP = 223459818514709561L; // 3049B0-00101510 EventsListReportGroup.xml
 
-        public const long FAMILIES_REPORTS_GROUP = 223459818514709561L; // 3049B0-00101510 EventsListReportGroup.xml
+        public const long FAMILIES_REPORTS_GROUP = 223459439206912485L; // FamilyReportGroup.xml
         public const long FAMILIES_LIST_REPORTS_GROUP = 223459459027437357L; // 3049B0-00085735 FamilyListReportGroup.xml
 
         public const long EXTFILES_REPORTS_GROUP = 223459478187491773L; // 3049B0-00086481 ExtFilesReportGroup.xml
