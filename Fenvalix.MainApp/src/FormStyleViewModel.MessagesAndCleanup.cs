@@ -179,12 +179,12 @@ namespace Fenvalix.MainApp
       FormFields = null;
       // unsubscribe from all messages
 
-      Messenger.Default.Unregister<FormFieldChangeMessage>(this, PostData);
-      Messenger.Default.Unregister<LoadFormDetailsDataMessage>(this, ResetDetailData);
-      Messenger.Default.Unregister<ChangeInfoTypeValueMessage>(this, ChangeInfoTypeValue);
-      Messenger.Default.Unregister<UpdateHiddenFieldMessage>(this, UpdateDynamicField);
-      Messenger.Default.Unregister<UpdateActualNameMessage>(this, UpdateActualNames);
-      Messenger.Default.Unregister<FormUpdateNeededMessage>(this, UpdateFormValue);
+      Messenger.Default.Unregister<FormFieldChangeMessage>(this);
+      Messenger.Default.Unregister<LoadFormDetailsDataMessage>(this);
+      Messenger.Default.Unregister<ChangeInfoTypeValueMessage>(this);
+      Messenger.Default.Unregister<UpdateHiddenFieldMessage>(this);
+      Messenger.Default.Unregister<UpdateActualNameMessage>(this);
+      Messenger.Default.Unregister<FormUpdateNeededMessage>(this);
     }
     #endregion // IDisposable Support
   }

@@ -564,5 +564,21 @@ namespace Fenvalix.Tests
             Assert.Equal(new[] { "Census years" }, Layouts());
             Assert.Contains("saving the grid column configuration", dialogProxy.Calls.Single());
         }
+
+        /// <summary>
+        /// An information record editor's form (FormStyleView, Document level) cleaned up as the view's
+        /// "DOCUMENT BEING DESTROYED" handler does (the view is WPF: its call on the view model is made
+        /// here), then a field typed into the form of the record opened next: its change message
+        /// (FormFieldModel.ChangeProcessing) reaches no handler of the cleaned form.
+        /// </summary>
+        [Fact]
+        public void FieldTypedAfterAFormIsCleanedUpIsNotPostedToThatForm()
+        {
+            var form = new FormStyleViewModel(service, config, dialogs, media) { ViewModelLevel = ETemplateLevelType.Document, ViewModelEditorContext = EEditorContext.Document };
+            form.Cleanup();
+            service.CreateNewDocument(Constants.DOC_GENERIC_TEMPLATECODE);
+
+            Messenger.Default.Send(new FormFieldChangeMessage { ID = 1, Value = "Smith", Level = ETemplateLevelType.Document, EditorContext = EEditorContext.Document, valueType = EInfoValueType.String });
+        }
     }
 }
