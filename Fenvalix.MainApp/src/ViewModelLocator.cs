@@ -136,7 +136,6 @@ namespace Fenvalix.MainApp
             // CleanTemplateModels removes and may register again. Keep this list and the two lists
             // in CleanTemplateModels matching when adding or removing a template screen.
             SimpleIoc.Default.Register<TemplateViewModel>();
-            SimpleIoc.Default.Register<MainViewModel>();
             SimpleIoc.Default.Register<BlankEditViewModel>();
             SimpleIoc.Default.Register<TemplateFillListViewModel>();
             SimpleIoc.Default.Register<TemplateGroupColumnBldrViewModel>(); 
@@ -845,15 +844,11 @@ namespace Fenvalix.MainApp
         //AND in Add-Template when a new template is added to repository
         public static void CleanTemplateModels(bool reset)
         {
-            // Every screen model of the template editor is unregistered here. The set includes
-            // MainViewModel, so MainVM depends on this method too. With reset false, none of these
+            // Every screen model of the template editor is unregistered here. MainViewModel, which
+            // MainVM gives the main window, is not one of them. With reset false, none of these
             // types is registered again by this method. Each binding property that resolves one of
             // them then has no registration to resolve until something registers the type again.
             SimpleIoc.Default.Unregister<TemplateViewModel>();
-            // MainViewModel is also used outside the template editor, through MainVM.
-            // Unregistering it here affects the main screen binding as well as the template
-            // screens.
-            SimpleIoc.Default.Unregister<MainViewModel>();
                         
             SimpleIoc.Default.Unregister<BlankEditViewModel>();
             SimpleIoc.Default.Unregister<TemplateFillListViewModel>();
@@ -879,7 +874,6 @@ namespace Fenvalix.MainApp
                 //These VMs are re-registered when a new template
                 //is created and selected - reset flag is toggled
                 SimpleIoc.Default.Register<TemplateViewModel>();
-                SimpleIoc.Default.Register<MainViewModel>();
                                 
                 SimpleIoc.Default.Register<BlankEditViewModel>();
                 SimpleIoc.Default.Register<TemplateFillListViewModel>();
