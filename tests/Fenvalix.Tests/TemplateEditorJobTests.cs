@@ -227,5 +227,22 @@ namespace Fenvalix.Tests
             editor.SaveRoles.Execute(null);
             Assert.Equal("Godparent", new EventsRolesViewModel(service, dialogs).RolesCollection.Single(r => r.ROLECODE == code).ROLEDESCRIPTOR);
         }
+
+        /// <summary>
+        /// The template editor's tabs with no template open, shown for an administrator and then for a
+        /// user who is not one. TemplatesMainView's SetTabVisibility is WPF: its steps (the Show list
+        /// made visible, then the Hide list collapsed) are made here on the set of visible tabs.
+        /// </summary>
+        [Fact]
+        public void ListTabsShownForANonAdministratorLeaveOutInfoAndNews()
+        {
+            var visible = new System.Collections.Generic.HashSet<TEScreenTypes>();
+            DevExpress.Mvvm.Messenger.Default.Register<Fenvalix.MainApp.SetTEScreenVisibilityMessage>(this, m => { visible.UnionWith(m.Show); visible.ExceptWith(m.Hide); });
+            var tabs = new TemplatesMainViewModel(service, config);
+            tabs.ShowTemplateDesigners(false);
+            tabs.ShowTemplateDesigners(false, false);
+
+            Assert.Equal(new[] { TEScreenTypes.Template, TEScreenTypes.Events, TEScreenTypes.Places, TEScreenTypes.Sources, TEScreenTypes.CiteCategories }.OrderBy(t => t), visible.OrderBy(t => t));
+        }
     }
 }

@@ -91,7 +91,7 @@ namespace Fenvalix.MainApp.TemplateEditor
                         },
                     Hide =
                         {
-                            TEScreenTypes.Common, TEScreenTypes.Detail, TEScreenTypes.InfoClass
+                            TEScreenTypes.Common, TEScreenTypes.Detail, TEScreenTypes.InfoClass, TEScreenTypes.News
                         }
                 };
                 Messenger.Default.Send(tevis);
