@@ -59,8 +59,8 @@ namespace Fenvalix.MainApp
                 case EMediaViewerUseModes.FloatWithDock:
                     {
                         var img = commandButton1.Content as Image;
-                        img.Source = Resources["Float"] as System.Windows.Media.ImageSource;
-                        commandButton1.ToolTip = "Float viewer as a separate window.";
+                        img.Source = Resources["Dock"] as System.Windows.Media.ImageSource;
+                        commandButton1.ToolTip = "Dock the viewer back into the Information Record Editor window.";
                         commandButton1.InvalidateVisual();
                         commandButton2.ToolTip = "Close the media viewer.";
                         commandButton2.InvalidateVisual();
@@ -69,8 +69,8 @@ namespace Fenvalix.MainApp
                 case EMediaViewerUseModes.Internal:
                     {
                         var img = commandButton1.Content as System.Windows.Controls.Image;
-                        img.Source = Resources["Dock"] as System.Windows.Media.ImageSource;
-                        commandButton1.ToolTip = "Dock the viewer back into the Information Record Editor window.";
+                        img.Source = Resources["Float"] as System.Windows.Media.ImageSource;
+                        commandButton1.ToolTip = "Float viewer as a separate window.";
                         commandButton1.InvalidateVisual();
                         commandButton2.ToolTip = "Close the media viewer.";
                         commandButton2.InvalidateVisual();
