@@ -323,6 +323,7 @@ namespace Fenvalix.DataService
                     {
                         // delete current content since it is empty now
                         DeleteSourceContentItem(contentItem.FIELDID);
+                        contentItem.Model.FIELDID = -1;
                     }
                     else if (contentItem.IsChanged)
                     {

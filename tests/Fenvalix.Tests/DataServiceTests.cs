@@ -190,5 +190,26 @@ namespace Fenvalix.Tests
             Assert.Empty(dialogProxy.Calls.Where(c => !c.Contains("System.Windows.Thickness")));
             Assert.Equal("St John", service.GetDataAccess().GetAllRecords<Fenvalix.DataAccess.DOCUMENTCOMMONCONTENT>().Single().VALUE);
         }
+
+        /// <summary>
+        /// A source's field typed and saved (the source editor's save, SaveCurrentSource), then
+        /// cleared and saved, then typed anew and saved: the file holds the value typed last. The
+        /// field's row is the one the source's template gives (building it needs WPF here).
+        /// </summary>
+        [Fact]
+        public void SourceFieldClearedAndTypedAnewIsStoredByTheNextSave()
+        {
+            var source = service.CreateNewCurrentSource(Fenvalix.Common.Constants.ALL_SOURCES);
+            var field = new SOURCEFIELDCONTENTVM(new SOURCEFIELDCONTENT { FIELDID = -1, FIELDDESCCODE = 1, SORTVALUE = "", FIELDVALUE = "",
+                VALUETYPE = Fenvalix.Common.EInfoValueType.String, ISCONTENT = true });
+            source.SourceContentRecs.Add(field);
+            foreach (string value in new[] { "Vol. 2", "", "Vol. 3" })
+            {
+                field.FIELDVALUE = value;
+                service.SaveCurrentSource();
+            }
+
+            Assert.Equal("Vol. 3", service.GetDataAccess().GetAllRecords<Fenvalix.DataAccess.SOURCEFIELDCONTENT>().Single().FIELDVALUE);
+        }
     }
 }
