@@ -133,6 +133,17 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void RecurrenceRule_WithNoPartsYetIsSavedWithoutIt()
+        {
+            var calendar = new VCalendar();
+            vEvent ev = calendar.VEvents.Add();
+            ev.Id = "n";
+            ev.RecurrenceRules.Add();
+
+            Assert.DoesNotContain("RRULE", Save(calendar));
+        }
+
+        [Fact]
         public void LongLines_AreFoldedAndUnfolded()
         {
             var calendar = new VCalendar();

@@ -119,7 +119,7 @@ namespace BRIRENEX.vFormats
 
                 // A ':' is written even when Value is empty; vRecur relies on this and removes the
                 // final character afterwards.
-                if (propertyBuilder.Length > 0) propertyBuilder.Append(':');
+                propertyBuilder.Append(':');
                 if (!string.IsNullOrEmpty(Value))
                 {
                     // DontConvertToCrLf keeps Value byte for byte; otherwise its line breaks go
