@@ -12,6 +12,7 @@ using BRIRENEX.Cloud.Dropbox;
 using BRIRENEX.Cloud.GoogleCalendar;
 using BRIRENEX.Cloud.GoogleDrive;
 using BRIRENEX.Cloud.OneDrive;
+using BRIRENEX.Common.AntiFreeze;
 using BRIRENEX.vFormats;
 using Xunit;
 
@@ -436,6 +437,44 @@ namespace Fenvalix.Tests
             Assert.Equal("root", files[0].FileParents.Single().Id);
             Assert.Equal("GET /drive/files?maxResults=1000&q='root' in parents and trashed=false Bearer tok", requests[0]);
             Assert.Equal("GET /drive/files?maxResults=1000&q='root' in parents and trashed=false&pageToken=p2 Bearer tok", requests[1]);
+        }
+
+        /// <summary>
+        /// Stands for a window's message loop under the anti-freeze: the first DoEvents handles one
+        /// click.
+        /// </summary>
+        private class ClickDuringWait : IAntiFreezeBase
+        {
+            public Action Click;
+            public bool ShowWaitingPanel { get; set; }
+            public void DoEvents() { Action click = Click; Click = null; click?.Invoke(); }
+            public void BeginWork(CloudBase parent) { }
+            public void EndWork(CloudBase parent) { }
+            public void WorkingProgress(HttpWorkType worktype, HttpRequestContext requestcontext, long workcount, long contentlength) { }
+        }
+
+        [Fact]
+        public void CloudBase_RequestFromAClickHandledWhileAnotherWaitsIsAnswered()
+        {
+            // The click handled in DoEvents sends a second request on the same client, as a
+            // button's handler would while the first request's waiting panel is shown.
+            string first = null, second = null;
+            List<string> requests = ServeJson(Root("af"), new[]
+            {
+                new[] { "POST /af/a", "{}" },
+                new[] { "POST /af/b", "{}" }
+            }, root =>
+            {
+                var cloud = new LoopbackCloud(root);
+                cloud.AntiFreeze = new ClickDuringWait { Click = () => second = cloud.Post("b", "2") };
+                Task call = Task.Run(() => first = cloud.Post("a", "1"));
+                Assert.True(call.Wait(10000));
+            });
+
+            Assert.Equal("{}", first);
+            Assert.Equal("{}", second);
+            string auth = " Basic " + Convert.ToBase64String(Encoding.UTF8.GetBytes("ann:secret"));
+            Assert.Equal(new[] { "POST /af/a" + auth + " 1", "POST /af/b" + auth + " 2" }, requests.OrderBy(r => r));
         }
 
         [Fact]

@@ -26,6 +26,7 @@ namespace BRIRENEX.Cloud.Base
         protected bool _loading;
         protected bool _loadingActive;
         private int _lockCount = 0;
+        private System.Threading.Thread _lockThread;
         protected object InternalCountLock = new object();
         protected AuthenticationRequired _authenticationRequired = AuthenticationRequired.OnDemand;
         private bool _preAuthenticate = true;
@@ -1397,13 +1398,16 @@ namespace BRIRENEX.Cloud.Base
 
                 if (AntiFreeze != null && _enableAntiFreeze)
                 {
-                    while (LockCount > 0)
+                    // A request sent from an event handled in DoEvents below runs on the thread
+                    // that holds the lock, whose request cannot end until it returns: it does not wait.
+                    while (LockCount > 0 && _lockThread != System.Threading.Thread.CurrentThread)
                     {
                         AntiFreeze.DoEvents();
                     }
                     try
                     {
                         LockCount++;
+                        _lockThread = System.Threading.Thread.CurrentThread;
                         bool done = false;
                         HttpDoRequest hDoRequest = InternalDoRequest;
                         IAsyncResult rs = hDoRequest.BeginInvoke(method, url, requestStream, responseStream, requestInfo, x =>
