@@ -145,6 +145,15 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void RecurrenceDates_AreReadAndWrittenBack()
+        {
+            var calendar = Load<VCalendar>("BEGIN:VCALENDAR\r\nBEGIN:VEVENT\r\nUID:r\r\nRDATE:20240105T090000Z\r\nEND:VEVENT\r\nEND:VCALENDAR\r\n");
+
+            Assert.Equal(new DateTime(2024, 1, 5, 9, 0, 0), calendar.VEvents[0].RecurrenceDates.Single().DateTimeValue);
+            Assert.Contains("\r\nRDATE:20240105T090000Z\r\n", Save(calendar));
+        }
+
+        [Fact]
         public void LongLines_AreFoldedAndUnfolded()
         {
             var calendar = new VCalendar();

@@ -916,7 +916,7 @@ namespace BRIRENEX.vFormats
             vProperties.Add("EXDATE", vValueType.DateTime, true, false);
             vProperties.Add("EXRULE", vValueType.Recur, true, false);
             vProperties.Add("RELATED", vValueType.DateTime, false, false);
-            vProperties.Add("RDATE", vValueType.Date, true, false);
+            vProperties.Add("RDATE", vValueType.DateTime, true, false);
             vProperties.Add("RRULE", vValueType.Recur, true, false);
             vProperties.Add("GEO", vValueType.GeoLocation, false, false);
             vProperties.Add("STATUS", vValueType.Text, false, false);
