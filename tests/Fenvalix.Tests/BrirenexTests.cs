@@ -154,6 +154,15 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void Classification_IsReadAndWrittenBack()
+        {
+            var calendar = Load<VCalendar>("BEGIN:VCALENDAR\r\nBEGIN:VEVENT\r\nUID:p\r\nCLASS:PRIVATE\r\nEND:VEVENT\r\nEND:VCALENDAR\r\n");
+
+            Assert.Equal(vRecurringClass.Private, calendar.VEvents[0].Classification);
+            Assert.Contains("\r\nCLASS:PRIVATE\r\n", Save(calendar));
+        }
+
+        [Fact]
         public void LongLines_AreFoldedAndUnfolded()
         {
             var calendar = new VCalendar();

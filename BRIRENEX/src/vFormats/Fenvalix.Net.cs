@@ -907,6 +907,7 @@ namespace BRIRENEX.vFormats
             vProperties.Add("DTEND", vValueType.DateTimeExtended, false, false);
             vProperties.Add("SEQ", vValueType.Integer, false, false);
             vProperties.Add("SUMMARY", vValueType.Text, false, false);
+            vProperties.Add("CLASS", vValueType.Text, false, false);
             vProperties.Add("RECURID", vValueType.Text, false, false);
             vProperties.Add("ATTACH", vValueType.Data, true, false);
             vProperties.Add("CATEGORIES", vValueType.TextComma, false, false);
