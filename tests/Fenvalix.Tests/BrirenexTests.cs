@@ -163,6 +163,15 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void RecurrenceRule_WeekStartDayIsReadAndWrittenBack()
+        {
+            var calendar = Load<VCalendar>("BEGIN:VCALENDAR\r\nBEGIN:VEVENT\r\nUID:k\r\nRRULE:FREQ=WEEKLY;WKST=MO;BYDAY=TU\r\nEND:VEVENT\r\nEND:VCALENDAR\r\n");
+
+            Assert.Equal((int)DayOfWeek.Monday, calendar.VEvents[0].RecurrenceRules[0].WeekDay);
+            Assert.Contains("WKST=MO", Save(calendar));
+        }
+
+        [Fact]
         public void LongLines_AreFoldedAndUnfolded()
         {
             var calendar = new VCalendar();

@@ -576,6 +576,9 @@ namespace BRIRENEX.vFormats
             set { _interval = value; }
         }
 
+        /// <summary>
+        /// WKST, the first day of the week, as a DayOfWeek value.
+        /// </summary>
         public int? WeekDay
         {
             get { return _weekDay; }
@@ -726,7 +729,7 @@ namespace BRIRENEX.vFormats
             _byYearDay = ImportToNumberList(decodeString.Params["BYYEARDAY"].Value);
             _byWeekNo = ImportToNumberList(decodeString.Params["BYWEEKNO"].Value);
             _interval = (!string.IsNullOrEmpty(decodeString.Params["INTERVAL"].Value)) ? Convert.ToInt32(decodeString.Params["INTERVAL"].Value) : (int?)null;
-            _weekDay = (!string.IsNullOrEmpty(decodeString.Params["WKST"].Value)) ? Convert.ToInt32(decodeString.Params["WKST"].Value) : (int?)null;
+            _weekDay = (!string.IsNullOrEmpty(decodeString.Params["WKST"].Value)) ? (int)ImportToDayList(decodeString.Params["WKST"].Value)[0].DayOfWeek : (int?)null;
 
             // Value is rebuilt from the parsed text, minus the trailing ':' that Text always adds.
             Value = decodeString.Text.Substring(0, decodeString.Text.Length - 1);
@@ -771,7 +774,7 @@ namespace BRIRENEX.vFormats
             encodeString.Params["BYYEARDAY"].Value = (ByYearDay.Count > 0) ? ConvertToNumberList(ByYearDay) : "";
             encodeString.Params["BYWEEKNO"].Value = (ByWeekNo.Count > 0) ? ConvertToNumberList(ByWeekNo) : "";
             encodeString.Params["INTERVAL"].Value = (Interval.HasValue) ? Interval.Value.ToString() : "";
-            encodeString.Params["WKST"].Value = (WeekDay.HasValue) ? WeekDay.Value.ToString() : "";
+            encodeString.Params["WKST"].Value = (WeekDay.HasValue) ? ConvertToDayList(new List<VDay> { new VDay { DayOfWeek = (DayOfWeek)WeekDay.Value } }) : "";
             // The last character removed is the ':' that Text appends.
             Value = encodeString.Text.Substring(0, encodeString.Text.Length - 1);
         }
