@@ -76,6 +76,17 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void VCard_MailingLabelReadsBackAndIsWrittenAgain()
+        {
+            string text = "BEGIN:VCARD\r\nVERSION:4.0\r\nUID:l\r\nFN:Ann Lee\r\nN:Lee;Ann;;;\r\n" +
+                          "ADR;LABEL=\"1 Main St.\\nSpringfield\":;;1 Main St;Springfield;;;\r\nEND:VCARD\r\n";
+            var card = Load<vCard>(text);
+
+            Assert.Equal(new[] { "1 Main St.", "Springfield" }, card.Contacts.Single().Addresses[0].MailingLabel);
+            Assert.Contains("LABEL=\"1 Main St.\\nSpringfield\"", Save(card));
+        }
+
+        [Fact]
         public void VCard21_WritesBareTypeParameters()
         {
             var card = new vCard { vCardVersion = vCardVersion.v21 };

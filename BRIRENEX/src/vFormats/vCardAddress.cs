@@ -79,6 +79,8 @@ namespace BRIRENEX.vFormats
 	    public override void Decode(vCardVersion version)
 	    {
 	        AddressType = vUtility.StrToAddressType(Params, version);
+	        // The label's lines are joined with the vCard \n line break, as Encode writes them.
+	        MailingLabel.Text = Params["LABEL"].Value?.Replace("\\n", Environment.NewLine);
 
 	        var value = new StringList();
             value.Delimiter = ';';
