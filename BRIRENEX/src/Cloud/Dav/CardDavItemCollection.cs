@@ -158,7 +158,7 @@ namespace BRIRENEX.Cloud.Dav
                                                                                           ChildNodes[l].InnerText);
                                                         break;
                                                     case "displayname":
-                                                        // As with status, Value on an element is null, so
+                                                        // Value on an element is null, so
                                                         // this clears the caption and the getter falls back
                                                         // to contact names.
                                                         item.DisplayText =
