@@ -305,8 +305,7 @@ namespace Fenvalix.DataService
                         {
                             switch((EMediaOwnerType)entity.ATTACHTYPE)
                             {
-                                // Subject attachments keep their old ATTACHID unchanged.
-                                case EMediaOwnerType.SUBJECT: break;
+                                case EMediaOwnerType.SUBJECT: entity.ATTACHID = _subjectTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
                                 case EMediaOwnerType.DOCUMENT: entity.ATTACHID = _documentTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
                                 case EMediaOwnerType.SOURCE: entity.ATTACHID = _sourceTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;
                                 case EMediaOwnerType.REPOSITORY: entity.ATTACHID = _repositoryTransfers.GetCurrentID(entity.ATTACHID ?? 0); break;

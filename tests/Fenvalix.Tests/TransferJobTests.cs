@@ -933,5 +933,32 @@ namespace Fenvalix.Tests
             Assert.Contains("0123456789ABCDEF0123456789ABCDEF", mary.UIDLIST);
             Assert.Equal("1852", mary.EVENT1DATE);
         }
+
+        /// <summary>
+        /// Another Fenvalix file, made by CreateNewDatabase, with a person and his picture, merged
+        /// whole into the open file, which already holds a person: the copied person gets a new ID,
+        /// and his picture comes attached to him, not to the person already there.
+        /// </summary>
+        [Fact]
+        public void FullMergeOfAnotherFileKeepsThePictureOfItsPerson()
+        {
+            var data = service.GetDataAccess();
+            long here = data.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 1 });
+            string otherFile = Path.Combine(dir, "other.clz");
+            var made = new SQLiteDataService(dialogs, config, media);
+            Assert.True(made.CreateNewDatabase(otherFile, false));
+            var otherData = made.GetDataAccess();
+            long john = otherData.InsertRecord(new Fenvalix.DataAccess.SUBJECT { SUBJECTTYPE = 1, NAMEID2 = otherData.InsertRecord(new Fenvalix.DataAccess.NAME2LOOKUP { NAMETEXT = "John", SUBJECTTYPE = 1 }) });
+            long picture = otherData.InsertRecord(new Fenvalix.DataAccess.MEDIA { FILEPATH = Path.Combine(dir, "john.jpg"), TITLE = "John" });
+            otherData.InsertRecord(new Fenvalix.DataAccess.OWNERMEDIALINK { ATTACHID = john, ATTACHTYPE = (long)EMediaOwnerType.SUBJECT, MEDIAID = picture });
+            // Its event types are left out, as in the merge above.
+            otherData.GetSQLiteConnection().Execute("DELETE FROM EVENTTYPELOOKUP");
+            otherData.GetSQLiteConnection().Dispose();
+
+            FullMerge(External(OpenTransferManager(EFileInterfaceType.Fenvalix, otherFile, false)));
+
+            Fenvalix.DataAccess.SUBJECT copied = data.GetAllRecords<Fenvalix.DataAccess.SUBJECT>().Single(p => p.SUBJECTID != here);
+            Assert.Equal(copied.SUBJECTID, data.GetAllRecords<Fenvalix.DataAccess.OWNERMEDIALINK>().Single().ATTACHID);
+        }
     }
 }
