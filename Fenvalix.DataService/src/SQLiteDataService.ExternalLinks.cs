@@ -656,12 +656,13 @@ namespace Fenvalix.DataService
         {
             if (GetDataAccess() != null)
             {
-                // The record is read before the delete so the activity entry can name the file. If
-                // the ID is unknown, EXT is null and this throws before anything is deleted.
+                // The record is read before the delete so the activity entry can name the file. A
+                // file never saved or an unknown ID has no record, so no activity is logged for it.
                 DataAccess.EXTERNALSYNCFILE EXT = GetDataAccess().GetRecord<DataAccess.EXTERNALSYNCFILE>(extFileId);
-                AddActivity(EActivityAction.Deleted
-                    , Path.GetFileName(EXT.SYNCFILEPATH)
-                    , (EFileInterfaceType)EXT.SYNCFILETYPE);
+                if (EXT != null)
+                    AddActivity(EActivityAction.Deleted
+                        , Path.GetFileName(EXT.SYNCFILEPATH)
+                        , (EFileInterfaceType)EXT.SYNCFILETYPE);
 
                 DataContentLib.DeleteExternalFile(extFileId);
             }

@@ -211,5 +211,22 @@ namespace Fenvalix.Tests
 
             Assert.Equal("Vol. 3", service.GetDataAccess().GetAllRecords<Fenvalix.DataAccess.SOURCEFIELDCONTENT>().Single().FIELDVALUE);
         }
+
+        /// <summary>
+        /// A transfer's link model whose file was never saved (GetExternalLinksModel's new model, ID
+        /// -1), with no path: the transfer manager's Save Links and its close delete such a model
+        /// (DeleteExternalLinkModel). There is no stored file to delete, and no error.
+        /// </summary>
+        [Fact]
+        public void UnsavedExternalFileLinksWithNoPathAreDeletedWithoutError()
+        {
+            var links = new ExternalLinkModelVM(service.GetExternalLinksModel());
+            Assert.Equal("", links.ExternalFile.SYNCFILEPATH);
+
+            service.DeleteExternalLinkModel(links);
+
+            Assert.Empty(service.GetAllExternalFiles());
+            Assert.Empty(dialogProxy.Calls);
+        }
     }
 }
