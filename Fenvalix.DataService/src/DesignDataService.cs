@@ -84,12 +84,12 @@ namespace Fenvalix.DataService
             return ETemplateFormatType.Document;
         }
         /// <summary>
-        /// All three of the template, details layout and common layout must be non-null here.
-        /// Unlike CurrentTemplateCode, this method has no null check.
+        /// A template or layout that is not set counts as unchanged, as CurrentTemplateCode allows
+        /// for no template.
         /// </summary>
         public bool CurrentTemplateIsChanged()
         {
-            return CurrentTemplate.IsChanged || CurrentDetailsLayout.IsChanged || CurrentCommonLayout.IsChanged;
+            return (CurrentTemplate != null && CurrentTemplate.IsChanged) || (CurrentDetailsLayout != null && CurrentDetailsLayout.IsChanged) || (CurrentCommonLayout != null && CurrentCommonLayout.IsChanged);
         }
         public void SetTemplateStatus(bool Accepted)
         {
