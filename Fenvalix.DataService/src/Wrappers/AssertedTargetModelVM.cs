@@ -697,11 +697,13 @@ namespace Fenvalix.DataService.Wrappers
 			ActualSuffix = srcATM.ActualSuffix;
 			TargetTypeName = srcATM.TargetTypeName;
 			IsUserdefineable = srcATM.IsUserdefineable;
-			// TreeRecord and MediaLinks are assigned by reference, so after the copy both records
-			// point to the same collection objects. These new collections are not passed to
-			// RegisterCollection here, unlike those set up in InitializeCollectionProperties.
-			TreeRecord = srcATM.TreeRecord;
-			MediaLinks = srcATM.MediaLinks;
+			// TreeRecord and MediaLinks take the source's items into this record's own collections,
+			// registered in InitializeCollectionProperties, so this record's model lists follow them
+			// and adding or removing an item on one record leaves the other's lists alone.
+			TreeRecord.Clear();
+			foreach (TreeGridRecordVM treeRec in srcATM.TreeRecord) TreeRecord.Add(treeRec);
+			MediaLinks.Clear();
+			foreach (MediaLinkModelVM mediaLink in srcATM.MediaLinks) MediaLinks.Add(mediaLink);
 			UpdatedBy = srcATM.UpdatedBy;
 			CreatedBy = srcATM.CreatedBy;
 			DocumentDate = srcATM.DocumentDate;
