@@ -2880,6 +2880,7 @@ namespace Fenvalix.DataService
             List<aq_citation> retList = new List<aq_citation>();
             if (CiteDict != null && CiteDict.Count > 0)
             {
+                int firstRIN = cRIN;
                 while (cRIN > 0 && CiteDict.ContainsKey(cRIN))
                 {
                     aq_citation rec_c = CiteDict[cRIN];
@@ -2887,7 +2888,7 @@ namespace Fenvalix.DataService
                     {
                         retList.Add(rec_c);
                     }
-                    cRIN = rec_c.next;
+                    cRIN = rec_c.next != firstRIN ? rec_c.next : 0;
                 }
             }
             else

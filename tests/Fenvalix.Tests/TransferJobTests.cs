@@ -225,6 +225,37 @@ namespace Fenvalix.Tests
         static List<string> Names(IEnumerable<DTMGridModelVM> grid) => grid.Select(p => p.NameCol2 + " " + p.NameCol1).OrderBy(n => n).ToList();
 
         /// <summary>
+        /// An Ancestral Quest file whose source (record 1) has two citations chained in a ring, the second
+        /// leading back to the first, as the reader's file branch ends such a chain: opened in the transfer
+        /// manager, the source's persons are looked up as a repository's sources are expanded with theirs.
+        /// </summary>
+        [Fact]
+        public void AncestralQuestSourceWhoseCitationsLeadBackToTheFirstIsRead()
+        {
+            const int first = 10240, block = 8192;
+            string path = WriteAncestralQuest();
+            using (var w = new BinaryWriter(File.OpenWrite(path)))
+            {
+                BinaryWriter At(long pos) { w.BaseStream.Position = pos; return w; }
+                At(2048 + 2 * (6 - 1)).Write((short)1); // a block of citations (type 6) and one of sources (7)
+                w.Write((short)1);
+                At(first + 3).Write(new byte[] { 6, 7 });
+                for (int k = 0; k < 2; k++)
+                {
+                    At(first + 3 * block + 70 * k).Write((byte)'N');
+                    At(first + 3 * block + 70 * k + 12).Write(2 - k); // citation 1 leads to 2, 2 back to 1
+                }
+                At(first + 4 * block + 4).Write(1); // the source's first citation
+                At(first + 4 * block + 113).Write((byte)'N');
+            }
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.AncQuest, path, false);
+            var read = System.Threading.Tasks.Task.Run(() => External(manager).GetExtOtherDataAccess().GetListSubjectIDsFromSourceID(1));
+            Assert.True(read.Wait(TimeSpan.FromSeconds(20)), "the source's citations were still being read");
+            Assert.Empty(read.Result);
+            Assert.Empty(dialogProxy.Calls);
+        }
+
+        /// <summary>
         /// The source's fields (its title among them) are not checked: the source field list's
         /// models start with a WPF Thickness, which cannot be made here.
         /// </summary>
