@@ -293,7 +293,8 @@ namespace Fenvalix.DataService
                 var newFile = new cGEDFile();
                 // A path that does not exist but ends in .ged, in any case, is created as a new
                 // empty GEDCOM file instead of being reported missing.
-                bRetVal = WriteGEDCOM(newFile, "");
+                bRetVal = WriteGEDCOM(newFile, filepath);
+                FilePath = filepath;
                 ExtFileType = EFileInterfaceType.cFileTypeGEDCOM;
 
             }

@@ -256,6 +256,21 @@ namespace Fenvalix.Tests
         }
 
         /// <summary>
+        /// A GEDCOM path that does not exist yet, opened for an export (CreateExternalDBAccess opens
+        /// it, as ExtDataService.Initialize does a chosen file): the new file is made at that path and
+        /// the reader keeps it, so the transfer manager lists its (no) persons.
+        /// </summary>
+        [Fact]
+        public void NewGedcomPathOpenedForExportIsCreatedThere()
+        {
+            string path = Path.Combine(dir, "new.ged");
+            DataTransferMgrViewModel manager = OpenTransferManager(EFileInterfaceType.GEDCOM, path, true);
+            Assert.True(File.Exists(path));
+            Assert.Equal(path, External(manager).GetExtOtherDataAccess().FilePath);
+            Assert.Empty(manager.OtherGridItemsSet);
+        }
+
+        /// <summary>
         /// The source's fields (its title among them) are not checked: the source field list's
         /// models start with a WPF Thickness, which cannot be made here.
         /// </summary>
