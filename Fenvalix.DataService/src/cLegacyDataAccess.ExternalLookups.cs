@@ -408,14 +408,14 @@ namespace Fenvalix.DataService
 				try
 				{
 					OleDbCommand oleDbCommand = conMain.CreateCommand();
-					// The first assignment is overwritten whenever the second condition is also
-					// true. Major version 6 and below read SrcRollNum and SrcMPub from tblSR, and
+					// Major version 7 and later read UseStandard from tblSR, as the source list
+					// does. Major version 6 and below read SrcRollNum and SrcMPub from tblSR, and
 					// the other queries return empty strings for them.
 					if (mDBMajorVersion >= 7)
 					{
 						oleDbCommand.CommandText = "SELECT tblSR.IDSR AS SourceID, tblSR.IDSR AS ExternalID, tblSR.SrcTitle AS [SourceTitle], tblSr.SrcName as [SourceLabel], tblSR.SrcAuthor AS [SourceAuthor], tblSR.SrcText, tblSR.SrcPubl as [SrcPubl], tblSR.SrcNote as [SrcNote], tblSR.SrcCallNum as [SrcCallNum], \"\" as [SrcRollNum], \"\" as [SrcMPub], tblSR.FilingRef as [FilingRef], tblSR.IDAR as [IDAR], tblSR.UseStandard as [UseStandard], tblST.SrcType AS [Document Type] FROM tblSR INNER JOIN tblST ON tblSR.IDST = tblST.IDST WHERE [tblSR].[IDSR] = " + num.ToString();
 					}
-					if (mDBMajorVersion > 6)
+					else if (mDBMajorVersion > 6)
 					{
 						oleDbCommand.CommandText = "SELECT tblSR.IDSR AS SourceID, tblSR.IDSR AS ExternalID, tblSR.SrcTitle AS [SourceTitle], tblSr.SrcName as [SourceLabel], tblSR.SrcAuthor AS [SourceAuthor], tblSR.SrcText, tblSR.SrcPubl as [SrcPubl], tblSR.SrcNote as [SrcNote], tblSR.SrcCallNum as [SrcCallNum], \"\" as [SrcRollNum], \"\" as [SrcMPub], tblSR.FilingRef as [FilingRef], tblSR.IDAR as [IDAR], 1 as UseStandard, tblST.SrcType AS [Document Type] FROM tblSR INNER JOIN tblST ON tblSR.IDST = tblST.IDST WHERE [tblSR].[IDSR] = " + num.ToString();
 					}
