@@ -42,6 +42,7 @@ namespace Fenvalix.DataAccess
                 + "sdl.LINE, "
                 + "d.PLACESUMMARY, "
                 + " d.SOURCEID, "
+                + "d.REPOSITORYID, "
                 + "IFNULL(lvlu.VALUE, '') as SUBEVENTTYPE, "
                 + "IFNULL(pp0.PLACENAME, 'Unspecified') as PName0, "
                 + "IFNULL(pp1.PLACENAME, '') as PName1, "

@@ -334,5 +334,15 @@ namespace Fenvalix.Tests
 
             Assert.Equal(new long[] { 10, 11 }, da.GetInfoRecIDsForSource(1, 1).OrderBy(i => i).ToArray());
         }
+
+        [Fact]
+        public void SubjectAnalysisRowsKnowTheRepositoryOfTheirInfoRecord()
+        {
+            da.ExecuteSQL("UPDATE DOCUMENT SET REPOSITORYID = 1 WHERE DOCUMENTID = 10;" +
+                          "INSERT INTO SUBJECT (SUBJECTID, SUBJECTTYPE) VALUES (5, 1);" +
+                          "INSERT INTO SUBJECTDOCUMENTLINK (SUBJECTDOCUMENTID, DOCUMENTID, SUBJECTID) VALUES (1, 10, 5);");
+
+            Assert.Equal(1, da.GetSubjectDocModelData().Single().REPOSITORYID);
+        }
     }
 }
