@@ -344,5 +344,14 @@ namespace Fenvalix.Tests
 
             Assert.Equal(1, da.GetSubjectDocModelData().Single().REPOSITORYID);
         }
+
+        [Fact]
+        public void SubjectAnalysisKeepsALinkWhoseSubjectWasDeleted()
+        {
+            da.ExecuteSQL("INSERT INTO SUBJECT (SUBJECTID, SUBJECTTYPE) VALUES (5, 1);" +
+                          "INSERT INTO SUBJECTDOCUMENTLINK (SUBJECTDOCUMENTID, DOCUMENTID, SUBJECTID) VALUES (1, 10, 5), (2, 10, 99);");
+
+            Assert.Equal(new long[] { 1, 0 }, da.GetSubjectDocModelData().OrderBy(r => r.SubjInfoRecID).Select(r => r.SUBJECTTYPE).ToArray());
+        }
     }
 }
