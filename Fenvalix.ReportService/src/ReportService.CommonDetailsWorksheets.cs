@@ -270,9 +270,9 @@ namespace Fenvalix.ReportService
                 detailsSheet = workbook.Worksheets[0];
             }
 
-            // This reads the common layout, not detailsFieldSet, so the Details sheet gets the
-            // same field labels as the Common sheet. Only the values are looked up in detailsData.
-            var Fields_List = _dataService.GetCurrentCommonLayout().Fields;
+            // The rows come from the first page of detailsFieldSet, as the form workbook lays out
+            // the details; their values are looked up in detailsData.
+            var Fields_List = detailsFieldSet.Pages[0].Fields;
 
             double ControlWidth = 200.0;
             double LabelWidth = 200.0;
