@@ -492,7 +492,7 @@ namespace Fenvalix.MainApp
                         // Only the first selected record is opened for conversion; NewTemplateCode
                         // carries the target template so the editor can apply the change.
                         Messenger.Default.Send<EditRecordRequestMessage>(new EditRecordRequestMessage()
-                        { RecordClass = EOverlayScreenType.Document, RecordID = ids[0], RecordType = newTemplate, IsNewItem = false, NewTemplateCode = newTemplate });
+                        { RecordClass = EOverlayScreenType.Document, RecordID = ids[0], RecordType = (items[0] as DocListItemModel).TEMPLATECODE, IsNewItem = false, NewTemplateCode = newTemplate });
                     }
                     break;
                 case EListControlTypes.Tree:
