@@ -692,7 +692,7 @@ L1:
             If DateFormat_ = FORMAT_YYYYMD Then
                 rdt = D4d(FourDigitYear_, lYearToL, lMonthToL, lDayToL) & "." & OneOrTwoDigit(lMonthToL) & "." & OneOrTwoDigit(lDayFromL) & sRange & OneOrTwoDigit(lDayToL)
             End If
-            sSort = MakeSortDate(lType, lYearFromL, lMonthFromL, lDayFromL)
+            sSort = MakeSortDate(lType, lYearToL, lMonthToL, lDayFromL)
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL > 0 And lDayToL > 0 And lMonthToL = 0 And lYearToL = 0 Then
             ' dates within one month
             If DateFormat_ = FORMAT_MMMDDYYYY Then

@@ -84,4 +84,12 @@ Public Class DateRoutinesTests
         Store("12 Mar 1850 xyz", code, sortKey)
         Assert.Equal(18500312L, sortKey)
     End Sub
+
+    <Fact>
+    Public Sub RangeWithItsYearWrittenOnlyAtTheEndSortsInThatYear()
+        Dim code As String = Nothing, sortKey As Long
+        Assert.Equal("5-7 Mar 1850", Store("5-7 Mar 1850", code, sortKey))
+        Assert.Equal("000500000007031850", code)
+        Assert.Equal(18500305L, sortKey)
+    End Sub
 End Class
