@@ -1076,7 +1076,7 @@ L1:
                     sSort = d4(1, lYearToL + 1) & "0101"
                 End If
             Else
-                sSort = MakeSortDate(lType, lYearFromL, lMonthFromL, lDayFromL)
+                sSort = MakeSortDate(lType, lYearToL, lMonthFromL, lDayFromL)
             End If
         ElseIf lDayFromL > 0 And lMonthFromL > 0 And lYearFromL > 0 And lDayToL = 0 And lMonthToL = 0 And lYearToL > 0 Then
             If DateFormat_ = FORMAT_MMMDDYYYY Then

@@ -91,5 +91,7 @@ Public Class DateRoutinesTests
         Assert.Equal("5-7 Mar 1850", Store("5-7 Mar 1850", code, sortKey))
         Assert.Equal("000500000007031850", code)
         Assert.Equal(18500305L, sortKey)
+        Assert.Equal("5 Mar-Apr 1850", Store("5 Mar - Apr 1850", code, sortKey))
+        Assert.Equal(18500305L, sortKey)
     End Sub
 End Class
