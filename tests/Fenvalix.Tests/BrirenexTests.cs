@@ -174,6 +174,15 @@ namespace Fenvalix.Tests
         }
 
         [Fact]
+        public void Related_IsReadAndWrittenBack()
+        {
+            var calendar = Load<VCalendar>("BEGIN:VCALENDAR\r\nBEGIN:VEVENT\r\nUID:p\r\nRELATED:parent-1\r\nEND:VEVENT\r\nEND:VCALENDAR\r\n");
+
+            Assert.Equal("parent-1", calendar.VEvents[0].Related);
+            Assert.Contains("\r\nRELATED:parent-1\r\n", Save(calendar));
+        }
+
+        [Fact]
         public void RecurrenceRule_WeekStartDayIsReadAndWrittenBack()
         {
             var calendar = Load<VCalendar>("BEGIN:VCALENDAR\r\nBEGIN:VEVENT\r\nUID:k\r\nRRULE:FREQ=WEEKLY;WKST=MO;BYDAY=TU\r\nEND:VEVENT\r\nEND:VCALENDAR\r\n");

@@ -919,7 +919,7 @@ namespace BRIRENEX.vFormats
             vProperties.Add("CONTACT", vValueType.Text, true, false);
             vProperties.Add("EXDATE", vValueType.DateTime, true, false);
             vProperties.Add("EXRULE", vValueType.Recur, true, false);
-            vProperties.Add("RELATED", vValueType.DateTime, false, false);
+            vProperties.Add("RELATED", vValueType.Text, false, false);
             vProperties.Add("RDATE", vValueType.DateTime, true, false);
             vProperties.Add("RRULE", vValueType.Recur, true, false);
             vProperties.Add("GEO", vValueType.GeoLocation, false, false);
