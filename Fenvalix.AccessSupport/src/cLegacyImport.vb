@@ -76,7 +76,8 @@ Public Class cLegacyImport
 
     ''' <summary>
     ''' The first character is read as the major version and the second as the minor. For example,
-    ''' "7n" gives major 7 and minor "n". A value shorter than two characters makes Substring throw.
+    ''' "7n" gives major 7 and minor "n". A value shorter than two characters gives major 0 or
+    ''' minor "" for the missing part.
     ''' </summary>
     Public Property DBVersion() As String
         Get
@@ -84,8 +85,8 @@ Public Class cLegacyImport
         End Get
         Set(ByVal value As String)
             mDBVersion = value
-            Integer.TryParse(mDBVersion.Substring(0, 1), mDBMajorVersion)
-            mDBMinorVersion = mDBVersion.Substring(1, 1)
+            Integer.TryParse(Left(mDBVersion, 1), mDBMajorVersion)
+            mDBMinorVersion = Mid(mDBVersion, 2, 1)
         End Set
     End Property
 
@@ -381,7 +382,7 @@ Public Class cLegacyImport
         Dim objectGetVersion As OleDbCommand = Connection.CreateCommand
         objectGetVersion.CommandText = "SELECT tblHR.Setting FROM tblHR WHERE tblHR.Item = 'Version'"
         Dim versionNumber As String = CType(objectGetVersion.ExecuteScalar(), String)
-        If IsDBNull(DBVersion) Then
+        If versionNumber Is Nothing Then
             versionNumber = ""
         End If
         DBVersion = versionNumber
